@@ -1,0 +1,48 @@
+Imports SDKDatabase
+
+Partial Public Class CreditCardCredits
+
+#Region "Member Variables"
+#End Region
+
+#Region "Member Functions"
+
+#Region "Send Response to Database"
+
+    ''' <summary>
+    ''' Picks the populate routine for the configured database type.
+    ''' </summary>
+    Private Sub SendResponseToDatabase(ByVal _creditCardCreditList As List(Of CreditCardCredit))
+
+        Try
+            ' A DbType matching none of these cases writes nothing and logs nothing.
+            Select Case Module_SDKCore.gDatabaseSchema.DbType
+                Case Enumerations.DatabaseType.ACCESS
+                    AccessPopulate(_creditCardCreditList)
+
+                Case Enumerations.DatabaseType.SQL,
+                     Enumerations.DatabaseType.SQLEXPRESS
+                    SQLServerPopulate(_creditCardCreditList)
+
+                Case Enumerations.DatabaseType.MYSQL
+                    MySQLServerPopulate(_creditCardCreditList)
+
+                Case Enumerations.DatabaseType.ORACLE
+                    OraclePopulate(_creditCardCreditList)
+
+            End Select
+
+        Catch ex As Exception
+            ' Any exception from a populate routine is logged here and not rethrown, so the caller
+            ' cannot tell that the transfer failed.
+            glog.LogEntry(gError, "Error Sending CreditCardCredit Response to database. " & ex.Message, gMyName, False)
+        End Try
+
+    End Sub
+
+#End Region
+
+#End Region
+
+
+End Class

@@ -1,0 +1,21 @@
+''' <summary>
+''' Every field is held as text, with an empty string meaning no value was set.
+''' </summary>
+Public Class DateDrivenTerms
+
+    Public Const TableNameDB As String = "datedriventerms"
+
+    Public ListID As String = ""
+    Public TimeCreated As String = ""
+    Public TimeModified As String = ""
+    Public EditSequence As String = ""
+    Public Name As String = ""
+    Public IsActive As String = ""
+
+    '-- Class specific fields
+    Public DayOfMonthDue As String = ""
+    Public DueNextMonthDays As String = ""
+    Public DiscountDayOfMonth As String = ""
+    Public DiscountPct As String = ""
+
+End Class
