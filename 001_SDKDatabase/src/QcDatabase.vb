@@ -227,7 +227,7 @@ Partial Public Class QcDatabase
             Globals_SDKDB.gLog.LogEntry(Globals_SDKDB.gInfo, "Adding tables to the database: AddTablesToDatabase. " & _databaseName, "SDKDatabase", False)
 
             'MS SQL
-            If mDatabaseType = DatabaseType.MSSQLServer Then
+            If mDatabaseType = DatabaseType.SQLServer Then
                 CreateTablesForSQL(overwriteTable, False, "", "")
             End If
             'AZURE
@@ -262,7 +262,7 @@ Partial Public Class QcDatabase
         mDatabaseName = _databaseName
         mConnectionString = _connectionString
         'MS Access
-        If mDatabaseType = DatabaseType.MSAccess Then
+        If mDatabaseType = DatabaseType.Access Then
             ' Only the file name is kept as the database name. For example, "C:\Data\Shop.mdb"
             ' gives "Shop.mdb", while m_MDBPath keeps the full path.
             Dim temp() As String = Split(mDatabaseName, "\")
@@ -290,7 +290,7 @@ Partial Public Class QcDatabase
         End If
 
         'MS SQL
-        If Not (mDatabaseType = DatabaseType.MSSQLServer) Then GoTo skipSQL
+        If Not (mDatabaseType = DatabaseType.SQLServer) Then GoTo skipSQL
         oConnSQL = New SqlConnection(mConnectionString)
 ' The retry reuses oConnSQL, which must be closed before the CREATE reopens it.
 retrySQL:
@@ -339,10 +339,11 @@ skipMySQL:
 ' also ends up here.
 ErrHand:
         'MS SQL
-        If Err.Description.Contains("exists") Then
+        If Err.Description.Contains("exists") And mDatabaseType = DatabaseType.SQLServer Then
             If Overwrite Then
                 commandSQL = New SqlCommand("DROP DATABASE [" & Replace(mDatabaseName, "]", "]]") & "]", oConnSQL)
                 Globals_SDKDB.gLog.LogEntry(Globals_SDKDB.gInfo, "Database: " & mDatabaseName & " was droped and recreated.", "SDKDatabase", False)
+                oConnSQL.Close()
                 commandSQL.Connection.Open()
                 commandSQL.ExecuteNonQuery()
                 oConnSQL.Close()
@@ -353,12 +354,11 @@ ErrHand:
             End If
         End If
 
-        ' This block runs after the one above whatever the database type, since both test only the
-        ' message text.
-        If Err.Description.Contains("exists") Then
+        If Err.Description.Contains("exists") And mDatabaseType = DatabaseType.MySQL Then
             If Overwrite Then
                 commandMySQL = New MySql.Data.MySqlClient.MySqlCommand("DROP DATABASE `" & Replace(mDatabaseName, "`", "``") & "`", oConnMySQL)
                 Globals_SDKDB.gLog.LogEntry(Globals_SDKDB.gInfo, "Database: " & mDatabaseName & " was droped and recreated. CreateDataBase", "SDKDatabase", False)
+                oConnMySQL.Close()
                 commandMySQL.Connection.Open()
                 commandMySQL.ExecuteNonQuery()
                 oConnMySQL.Close()
@@ -380,9 +380,9 @@ ErrHand:
 
         ' A type outside these five does nothing.
         Select Case _databaseType
-            Case DatabaseType.MSAccess
+            Case DatabaseType.Access
                 CreateTablesForAccess(overwriteTable, _openConnection, _tableNameDBToCreate, _connectionString)
-            Case DatabaseType.MSSQLServer
+            Case DatabaseType.SQLServer
                 CreateTablesForSQL(overwriteTable, _openConnection, _tableNameDBToCreate, _connectionString)
             Case DatabaseType.Azure
                 CreateTablesForAzure(overwriteTable, _openConnection, _tableNameDBToCreate, _connectionString)

@@ -242,7 +242,7 @@ Partial Public Class ARRefundCreditCards
                 .OpenAggregateOnly("TxnDateRangeFilter", "", "", "")
                 ' The enum code is translated to its qbXML tag through the DateMacro enum table
                 ' instead of being sent as a number.
-                .CreateElement("DateMacro", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.DateMacro).GetEnumXMLtagByCode(DateMacro))
+                .CreateElement("DateMacro", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbDateMacro).GetEnumXMLtagByCode(DateMacro))
                 .EndAggregate("TxnDateRangeFilter")
                 If IncludeLineItems Then .CreateElement("IncludeLineItems", "1")
                 .EndAggregate("ARRefundCreditCardQueryRq")

@@ -24,7 +24,7 @@ Partial Public Class ARRefundCreditCards
                 Return False
             End If
 
-            GetRecordAndDataStart(TableNameQB, qbARRefundCreditCardQuery, True, "")
+            GetRecordAndDataStart(TableNameQB, Enumerations.qbTableName.ARRefundCreditCard, True, "")
 
 
             RaiseEvent StatusEvent("QuickBooks Queried")
@@ -84,7 +84,7 @@ Partial Public Class ARRefundCreditCards
 
                 ' False with gIteratorID continues the iterator opened by the first query (True,
                 ' ""), so each pass fetches the next block rather than starting over.
-                GetRecordAndDataStart(TableNameQB, qbARRefundCreditCardQuery, False, gIteratorID)
+                GetRecordAndDataStart(TableNameQB, Enumerations.qbTableName.ARRefundCreditCard, False, gIteratorID)
 
 
                 RaiseEvent StatusEvent("QuickBooks Queried")
@@ -148,7 +148,7 @@ Partial Public Class ARRefundCreditCards
             ' fetched. Any error in that step is logged inside it and the refresh still goes on.
             HandlesDeletedTxnFromQB()
 
-            SendRequestToQB_RefreshOperation(TableNameQB, qbARRefundCreditCardQuery)
+            SendRequestToQB_RefreshOperation(TableNameQB, Enumerations.qbTableName.ARRefundCreditCard)
 
             RaiseEvent StatusEvent("QuickBooks Queried")
 
@@ -211,7 +211,7 @@ Partial Public Class ARRefundCreditCards
     ''' </summary>
     Private Sub HandlesDeletedTxnFromQB()
         Try
-            SendRequestToQB_TxnDeletedQuery(TableNameQB, qbARRefundCreditCardQuery)
+            SendRequestToQB_TxnDeletedQuery(TableNameQB, Enumerations.qbTableName.ARRefundCreditCard)
             GetAttributesTxnDeleted()
 
             If gStatusCode = "0" Then

@@ -160,16 +160,16 @@ Partial Public Class ARRefundCreditCards
     Private Sub SendResponseToDatabase(_aRRefundCreditCardtList As List(Of ARRefundCreditCard))
         Try
 
-            ' SQL Server 2000 and 2008 share one writer; any other DbType writes nothing and
+            ' SQL Server and Azure share one writer; any other DbType writes nothing and
             ' raises no error.
             Select Case gDatabaseSchema.DbType
                 Case DatabaseType.Access
                     AccessPopulate(_aRRefundCreditCardtList)
-                Case DatabaseType.MSSqlServer2000
+                Case DatabaseType.SQLServer
                     SQLServerPopulate(_aRRefundCreditCardtList)
-                Case DatabaseType.MSSqlServer2008
+                Case DatabaseType.Azure
                     SQLServerPopulate(_aRRefundCreditCardtList)
-                Case DatabaseType.MySql
+                Case DatabaseType.MySQL
                     MySQLServerPopulate(_aRRefundCreditCardtList)
                 Case DatabaseType.Oracle
                     OraclePopulate(_aRRefundCreditCardtList)

@@ -24,11 +24,11 @@ Partial Public Class ARRefundCreditCards
     Public Const DeleteAllows As Boolean = True
     Public Const FullPopulate As Boolean = False
     'fire on every event
-    Public Event StatusEvent(ByVal obj As String)
+    Public Event StatusEvent As StatusEventEventHandler
     'only appear if event found
-    Public Event RecordEvent(ByVal recordnumber As Integer, ByVal totalrecord As Integer)
-    Public Event CancelEvent()
-    Public Event ErrorEvent(ByVal objs As String)
+    Public Event RecordEvent As RecordEventEventHandler
+    Public Event CancelEvent As CancelEventEventHandler
+    Public Event ErrorEvent As ErrorEventEventHandler
     Private errorList As New List(Of ErrorClass)
 
     Private mResponseQueue As New Queue(Of String)

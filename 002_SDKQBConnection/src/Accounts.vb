@@ -153,7 +153,7 @@ Public Class Accounts
                 .OpenAggregateOnly("AccountQueryRq", "", "", "")
                 ' ActiveStatus is turned into its XML tag through gEnum. The default, All, asks
                 ' for active and inactive accounts alike.
-                .CreateElement("ActiveStatus", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.ActiveStatus).GetEnumXMLtagByCode(ActiveStatus))
+                .CreateElement("ActiveStatus", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbActiveStatus).GetEnumXMLtagByCode(ActiveStatus))
                 .EndAggregate("AccountQueryRq")
                 gResponse = .NewSendRequest
 
@@ -1526,14 +1526,14 @@ Public Class Accounts
     ''' </summary>
     Private Sub SendResponseToDatabase()
         Try
-            ' Writes accountList to the database type named in gDatabaseSchema. SQL Server and SQL
-            ' Server Express share one routine. Any other type writes nothing and raises no error.
+            ' Writes accountList to the database type named in gDatabaseSchema. SQL Server and
+            ' Azure share one routine. Any other type writes nothing and raises no error.
             Select Case gDatabaseSchema.DbType
                 Case Enumerations.DatabaseType.Access
                     AccessPopulate()
-                Case Enumerations.DatabaseType.MSSQLServer
+                Case Enumerations.DatabaseType.SQLServer
                     SQLServerPopulate()
-                Case Enumerations.DatabaseType.SQLServerExpress
+                Case Enumerations.DatabaseType.Azure
                     SQLServerPopulate()
                 Case Enumerations.DatabaseType.MySQL
                     MySQLServerPopulate()

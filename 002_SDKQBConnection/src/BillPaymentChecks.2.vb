@@ -18,7 +18,7 @@ Partial Public Class BillPaymentChecks
             Dim lLinkedTxn As LinkedTxn
             ' The deleted-transaction list is only walked when QuickBooks answers with status code
             ' "0".
-            SendRequestToQB_TxnDeletedQuery(TableNameQB, qbTableName.TxnDeletedQuery)
+            SendRequestToQB_TxnDeletedQuery(TableNameQB, qbTableName.BillPaymentCheck)
             Call GetAttributesTxnDeleted()
             If gStatusCode = "0" Then
                 WalkTxnDeletedRetQueryRs()

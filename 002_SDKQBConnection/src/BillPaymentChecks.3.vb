@@ -119,16 +119,16 @@ Partial Public Class BillPaymentChecks
         Try
             ' A database type not listed here refreshes nothing and raises no error.
             Select Case gDatabaseSchema.DbType
-                Case DatabaseType.ACCESS
+                Case DatabaseType.Access
                     AccessPopulate(_billPaymentCheckList)
-                Case DatabaseType.MSSQL
+                Case DatabaseType.SQLServer
                     SQLServerPopulate(_billPaymentCheckList)
-                ' Both SQL Server types use the same population routine.
-                Case DatabaseType.MSSQLWithQBSDKSetOnNUMERIC_SDK_DB
+                ' SQL Server and Azure use the same population routine.
+                Case DatabaseType.Azure
                     SQLServerPopulate(_billPaymentCheckList)
-                Case DatabaseType.MySql
+                Case DatabaseType.MySQL
                     MySQLServerPopulate(_billPaymentCheckList)
-                Case DatabaseType.ORACLE
+                Case DatabaseType.Oracle
                     OraclePopulate(_billPaymentCheckList)
             End Select
         Catch oEx As Exception

@@ -871,9 +871,9 @@ Public Class BillPaymentCreditCards
                     AccessPopulate(_billPaymentCreditCardList)
                 Case DatabaseType.SQLServer
                     SQLServerPopulate(_billPaymentCreditCardList)
-                Case DatabaseType.LSSQLServer
+                Case DatabaseType.Azure
                     SQLServerPopulate(_billPaymentCreditCardList)
-                Case DatabaseType.MySQLServer
+                Case DatabaseType.MySQL
                     MySQLServerPopulate(_billPaymentCreditCardList)
                 Case DatabaseType.Oracle
                     OraclePopulate(_billPaymentCreditCardList)

@@ -1,4 +1,3 @@
-Imports Interop.QBFC13
 Imports System.Data.SqlClient
 Imports System.Runtime.CompilerServices
 

@@ -1,6 +1,5 @@
 Imports System.Runtime.CompilerServices
 Imports System.Data.SqlClient
-Imports Interop.QBFC13
 
 
 'Column Name                                Column Size     Mandatory   Remarks

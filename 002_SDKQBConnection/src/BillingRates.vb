@@ -470,13 +470,13 @@ Public Class BillingRates
     '************************************************************************************************
     Private Sub SendResponseToDatabase()
         Try
-            ' SQL Server and SQL Server Native share one routine. Any other DbType writes nothing.
+            ' SQL Server and Azure share one routine. Any other DbType writes nothing.
             Select Case gDatabaseSchema.DbType
-                Case DatabaseType.MSAccess
+                Case DatabaseType.Access
                     AccessPopulate()
                 Case DatabaseType.SQLServer
                     SQLServerPopulate()
-                Case DatabaseType.SQLServerNative
+                Case DatabaseType.Azure
                     SQLServerPopulate()
                 Case DatabaseType.MySQL
                     MySQLServerPopulate()

@@ -1,4 +1,3 @@
-Imports Interop.QBFC16
 Imports System.Data.OleDb
 Imports System.Data.SqlClient
 Imports MySql.Data.MySqlClient

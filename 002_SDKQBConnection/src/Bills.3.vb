@@ -20,7 +20,7 @@ Partial Public Class Bills
     ''' errorMsg and raises ErrorEvent. Cancelling raises CancelEvent instead and leaves errorMsg
     ''' untouched. An empty result with an unchanged errorMsg means success with no matches.
     ''' </summary>
-    Public Function GetBillByEntityListIDWithChildren(ByVal ListIDWithChildren As String, Optional ByVal IncludeLineItems As Boolean = False, Optional ByVal IncludeLinkedTxns As Boolean = False, Optional ByVal PaidStatus As qbPaidStatus = qbPaidStatus.PaidStatusAll, Optional ByVal MaxReturned As Integer = 0, Optional ByRef errorMsg As String = "") As List(Of Bill)
+    Public Function GetBillByEntityListIDWithChildren(ByVal ListIDWithChildren As String, Optional ByVal IncludeLineItems As Boolean = False, Optional ByVal IncludeLinkedTxns As Boolean = False, Optional ByVal PaidStatus As qbPaidStatus = qbPaidStatus.All, Optional ByVal MaxReturned As Integer = 0, Optional ByRef errorMsg As String = "") As List(Of Bill)
         Try
             Dim SearchCriteria As List(Of String)
             If Not gConnected Then
@@ -56,9 +56,9 @@ Partial Public Class Bills
                 .EndAggregate("EntityFilter")
                 If IncludeLineItems Then .CreateElement("IncludeLineItems", "1")
                 If IncludeLinkedTxns Then .CreateElement("IncludeLinkedTxns", "1")
-                ' PaidStatusAll leaves the element out, which returns paid and unpaid bills alike.
+                ' All leaves the element out, which returns paid and unpaid bills alike.
                 ' Any other value is sent as the XML tag looked up for its code.
-                If PaidStatus <> qbPaidStatus.PaidStatusAll Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
+                If PaidStatus <> qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 .EndAggregate("BillQueryRq")
                 gResponse = .NewSendRequest()
             End With
@@ -122,7 +122,7 @@ Partial Public Class Bills
     ''' Same as GetBillByEntityListIDWithChildren, but the entity and its children are matched by
     ''' full name.
     ''' </summary>
-    Public Function GetBillByEntityFullNameWithChildren(ByVal FullNameWithChildren As String, Optional ByVal IncludeLineItems As Boolean = False, Optional ByVal IncludeLinkedTxns As Boolean = False, Optional ByVal PaidStatus As qbPaidStatus = qbPaidStatus.PaidStatusAll, Optional ByVal MaxReturned As Integer = 0, Optional ByRef errorMsg As String = "") As List(Of Bill)
+    Public Function GetBillByEntityFullNameWithChildren(ByVal FullNameWithChildren As String, Optional ByVal IncludeLineItems As Boolean = False, Optional ByVal IncludeLinkedTxns As Boolean = False, Optional ByVal PaidStatus As qbPaidStatus = qbPaidStatus.All, Optional ByVal MaxReturned As Integer = 0, Optional ByRef errorMsg As String = "") As List(Of Bill)
         Try
             Dim SearchCriteria As List(Of String)
             If Not gConnected Then
@@ -151,7 +151,7 @@ Partial Public Class Bills
                 .EndAggregate("EntityFilter")
                 If IncludeLineItems Then .CreateElement("IncludeLineItems", "1")
                 If IncludeLinkedTxns Then .CreateElement("IncludeLinkedTxns", "1")
-                If PaidStatus <> qbPaidStatus.PaidStatusAll Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
+                If PaidStatus <> qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 .EndAggregate("BillQueryRq")
                 gResponse = .NewSendRequest()
             End With
@@ -202,7 +202,7 @@ Partial Public Class Bills
     ''' Filters by expense account. ListID and ListIDs are merged into one AccountFilter, with
     ''' ListID sent last. Either one may be Nothing.
     ''' </summary>
-    Public Function GetBillByAccountListIDs(ByVal ListID As String, Optional ByVal ListIDs As List(Of String) = Nothing, Optional ByVal IncludeLineItems As Boolean = False, Optional ByVal IncludeLinkedTxns As Boolean = False, Optional ByVal PaidStatus As qbPaidStatus = qbPaidStatus.PaidStatusAll, Optional ByVal MaxReturned As Integer = 0, Optional ByRef errorMsg As String = "") As List(Of Bill)
+    Public Function GetBillByAccountListIDs(ByVal ListID As String, Optional ByVal ListIDs As List(Of String) = Nothing, Optional ByVal IncludeLineItems As Boolean = False, Optional ByVal IncludeLinkedTxns As Boolean = False, Optional ByVal PaidStatus As qbPaidStatus = qbPaidStatus.All, Optional ByVal MaxReturned As Integer = 0, Optional ByRef errorMsg As String = "") As List(Of Bill)
         Try
             Dim SearchCriteria As List(Of String)
             If Not gConnected Then
@@ -246,7 +246,7 @@ Partial Public Class Bills
                 .EndAggregate("AccountFilter")
                 If IncludeLineItems Then .CreateElement("IncludeLineItems", "1")
                 If IncludeLinkedTxns Then .CreateElement("IncludeLinkedTxns", "1")
-                If PaidStatus <> qbPaidStatus.PaidStatusAll Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
+                If PaidStatus <> qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 .EndAggregate("BillQueryRq")
                 gResponse = .NewSendRequest()
             End With
@@ -297,7 +297,7 @@ Partial Public Class Bills
     ''' Filters by account full names. FullName and FullNames are merged into one AccountFilter,
     ''' with FullName sent last. Either one may be Nothing.
     ''' </summary>
-    Public Function GetBillByAccountFullNames(ByVal FullName As String, Optional ByVal FullNames As List(Of String) = Nothing, Optional ByVal IncludeLineItems As Boolean = False, Optional ByVal IncludeLinkedTxns As Boolean = False, Optional ByVal PaidStatus As qbPaidStatus = qbPaidStatus.PaidStatusAll, Optional ByVal MaxReturned As Integer = 0, Optional ByRef errorMsg As String = "") As List(Of Bill)
+    Public Function GetBillByAccountFullNames(ByVal FullName As String, Optional ByVal FullNames As List(Of String) = Nothing, Optional ByVal IncludeLineItems As Boolean = False, Optional ByVal IncludeLinkedTxns As Boolean = False, Optional ByVal PaidStatus As qbPaidStatus = qbPaidStatus.All, Optional ByVal MaxReturned As Integer = 0, Optional ByRef errorMsg As String = "") As List(Of Bill)
         Try
             Dim SearchCriteria As List(Of String)
             If Not gConnected Then
@@ -339,7 +339,7 @@ Partial Public Class Bills
                 .EndAggregate("AccountFilter")
                 If IncludeLineItems Then .CreateElement("IncludeLineItems", "1")
                 If IncludeLinkedTxns Then .CreateElement("IncludeLinkedTxns", "1")
-                If PaidStatus <> qbPaidStatus.PaidStatusAll Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
+                If PaidStatus <> qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 .EndAggregate("BillQueryRq")
                 gResponse = .NewSendRequest()
             End With
@@ -390,7 +390,7 @@ Partial Public Class Bills
     ''' Filters by one account and its child accounts through ListIDWithChildren. Failure and cancel
     ''' handling match the entity methods.
     ''' </summary>
-    Public Function GetBillByAccountListIDWithChildren(ByVal ListIDWithChildren As String, Optional ByVal IncludeLineItems As Boolean = False, Optional ByVal IncludeLinkedTxns As Boolean = False, Optional ByVal PaidStatus As qbPaidStatus = qbPaidStatus.PaidStatusAll, Optional ByVal MaxReturned As Integer = 0, Optional ByRef errorMsg As String = "") As List(Of Bill)
+    Public Function GetBillByAccountListIDWithChildren(ByVal ListIDWithChildren As String, Optional ByVal IncludeLineItems As Boolean = False, Optional ByVal IncludeLinkedTxns As Boolean = False, Optional ByVal PaidStatus As qbPaidStatus = qbPaidStatus.All, Optional ByVal MaxReturned As Integer = 0, Optional ByRef errorMsg As String = "") As List(Of Bill)
         Try
             Dim SearchCriteria As List(Of String)
             If Not gConnected Then
@@ -420,7 +420,7 @@ Partial Public Class Bills
                 .EndAggregate("AccountFilter")
                 If IncludeLineItems Then .CreateElement("IncludeLineItems", "1")
                 If IncludeLinkedTxns Then .CreateElement("IncludeLinkedTxns", "1")
-                If PaidStatus <> qbPaidStatus.PaidStatusAll Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
+                If PaidStatus <> qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 .EndAggregate("BillQueryRq")
                 gResponse = .NewSendRequest()
             End With

@@ -5,7 +5,7 @@ Partial Public Class Bills
     ''' errorMsg is ByRef, so callers that pass a variable get the same text that ErrorEvent
     ''' carries. It stays unchanged on success.
     ''' </summary>
-    Public Function GetBillByAccountFullNameWithChildren(ByVal FullNameWithChildren As String, Optional ByVal IncludeLineItems As Boolean = False, Optional ByVal IncludeLinkedTxns As Boolean = False, Optional PaidStatus As qbPaidStatus = qbPaidStatus.qbPaidStatusAll, Optional ByVal MaxReturned As Integer = 0, Optional ByRef errorMsg As String = "") As List(Of Bill)
+    Public Function GetBillByAccountFullNameWithChildren(ByVal FullNameWithChildren As String, Optional ByVal IncludeLineItems As Boolean = False, Optional ByVal IncludeLinkedTxns As Boolean = False, Optional PaidStatus As qbPaidStatus = qbPaidStatus.All, Optional ByVal MaxReturned As Integer = 0, Optional ByRef errorMsg As String = "") As List(Of Bill)
         Dim requestIDList As List(Of String)
         Try
             If Not gConnected Then
@@ -45,9 +45,9 @@ Partial Public Class Bills
                 If IncludeLineItems Then .CreateElement("IncludeLineItems", "1")
                 If IncludeLinkedTxns Then .CreateElement("IncludeLinkedTxns", "1")
 
-                ' qbPaidStatusAll sends no element, which leaves paid and unpaid bills both in the
+                ' All sends no element, which leaves paid and unpaid bills both in the
                 ' result.
-                If Not PaidStatus = qbPaidStatus.qbPaidStatusAll Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
+                If Not PaidStatus = qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
 
                 .EndAggregate("BillQueryRq")
                 gResponse = .NewSendRequest
@@ -91,7 +91,7 @@ Partial Public Class Bills
             Return New List(Of Bill)
         End Try
     End Function
-    Public Function GetBillByRefNumberMatch(ByVal RefNumber As String, MatchCriterion As qbMatchCriterion, Optional ByVal IncludeLineItems As Boolean = False, Optional ByVal IncludeLinkedTxns As Boolean = False, Optional PaidStatus As qbPaidStatus = qbPaidStatus.qbPaidStatusAll, Optional ByVal MaxReturned As Integer = 0, Optional ByRef errorMsg As String = "") As List(Of Bill)
+    Public Function GetBillByRefNumberMatch(ByVal RefNumber As String, MatchCriterion As qbMatchCriterion, Optional ByVal IncludeLineItems As Boolean = False, Optional ByVal IncludeLinkedTxns As Boolean = False, Optional PaidStatus As qbPaidStatus = qbPaidStatus.All, Optional ByVal MaxReturned As Integer = 0, Optional ByRef errorMsg As String = "") As List(Of Bill)
         Dim requestIDList As List(Of String)
         Try
             If Not gConnected Then
@@ -132,7 +132,7 @@ Partial Public Class Bills
 
                 If IncludeLineItems Then .CreateElement("IncludeLineItems", "1")
                 If IncludeLinkedTxns Then .CreateElement("IncludeLinkedTxns", "1")
-                If Not PaidStatus = qbPaidStatus.qbPaidStatusAll Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
+                If Not PaidStatus = qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
 
                 .EndAggregate("BillQueryRq")
                 gResponse = .NewSendRequest
@@ -176,7 +176,7 @@ Partial Public Class Bills
             Return New List(Of Bill)
         End Try
     End Function
-    Public Function GetBillByRefNumberRange(ByVal FromRefNumber As String, ByVal ToRefNumber As String, Optional ByVal IncludeLineItems As Boolean = False, Optional ByVal IncludeLinkedTxns As Boolean = False, Optional PaidStatus As qbPaidStatus = qbPaidStatus.qbPaidStatusAll, Optional ByVal MaxReturned As Integer = 0, Optional ByRef errorMsg As String = "") As List(Of Bill)
+    Public Function GetBillByRefNumberRange(ByVal FromRefNumber As String, ByVal ToRefNumber As String, Optional ByVal IncludeLineItems As Boolean = False, Optional ByVal IncludeLinkedTxns As Boolean = False, Optional PaidStatus As qbPaidStatus = qbPaidStatus.All, Optional ByVal MaxReturned As Integer = 0, Optional ByRef errorMsg As String = "") As List(Of Bill)
         Dim requestIDList As List(Of String)
         Try
             If Not gConnected Then
@@ -215,7 +215,7 @@ Partial Public Class Bills
 
                 If IncludeLineItems Then .CreateElement("IncludeLineItems", "1")
                 If IncludeLinkedTxns Then .CreateElement("IncludeLinkedTxns", "1")
-                If Not PaidStatus = qbPaidStatus.qbPaidStatusAll Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
+                If Not PaidStatus = qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
 
                 .EndAggregate("BillQueryRq")
                 gResponse = .NewSendRequest

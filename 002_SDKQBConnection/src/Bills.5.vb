@@ -45,7 +45,7 @@ Partial Public Class Bills
                 Return New Queue(Of Bill)
             End If
 
-            GetRecordAndDataStart(TableNameQB, qbTableName.qb_Bill, False, gIteratorID)
+            GetRecordAndDataStart(TableNameQB, qbTableName.Bill, False, gIteratorID)
 
             TotalRecordNumber = gtotalRecord
             RemainingRecordNumber = Integer.Parse(gIteratorRemainingCount)
@@ -96,13 +96,13 @@ Partial Public Class Bills
             End If
 
             'Check if record >0
-            GetRecordCountFullPopulateTables(TableNameQB, qbTableName.qb_Bill)
+            GetRecordCountFullPopulateTables(TableNameQB, qbTableName.Bill)
 
             ' With a zero count the load is skipped, and the status message check after this block
             ' decides between a warning and an error.
             If gRetCount = "0" Then
             Else
-                GetRecordCount(TableNameQB, qbTableName.qb_Bill)
+                GetRecordCount(TableNameQB, qbTableName.Bill)
 
                 ' If the count is not numeric, or it fits in one query, the single-request path
                 ' below is used.
@@ -126,7 +126,7 @@ Partial Public Class Bills
                     Return False
                 End If
 
-                SendRequestToQB(TableNameQB, qbTableName.qb_Bill)
+                SendRequestToQB(TableNameQB, qbTableName.Bill)
 
                 RaiseEvent StatusEvent("QuickBooks Queried")
 
@@ -302,7 +302,7 @@ Partial Public Class Bills
         Dim billListL As New List(Of Bill)
 
         Try
-            GetRecordAndDataStart(TableNameQB, qbTableName.qb_Bill, True, "")
+            GetRecordAndDataStart(TableNameQB, qbTableName.Bill, True, "")
 
 
             mResponseQueue.Enqueue(gResponse)
@@ -334,7 +334,7 @@ Partial Public Class Bills
                     Thread.Sleep(100)
                 Loop
 
-                GetRecordAndDataStart(TableNameQB, qbTableName.qb_Bill, False, gIteratorID)
+                GetRecordAndDataStart(TableNameQB, qbTableName.Bill, False, gIteratorID)
 
                 mResponseQueue.Enqueue(gResponse)
 
@@ -386,7 +386,7 @@ Partial Public Class Bills
             End If
 
 
-            GetRecordAndDataStart(TableNameQB, qbTableName.qb_Bill, True, "")
+            GetRecordAndDataStart(TableNameQB, qbTableName.Bill, True, "")
 
             RaiseEvent StatusEvent("QuickBooks Queried")
 
@@ -435,7 +435,7 @@ Partial Public Class Bills
                     Return False
                 End If
 
-                GetRecordAndDataStart(TableNameQB, qbTableName.qb_Bill, False, gIteratorID)
+                GetRecordAndDataStart(TableNameQB, qbTableName.Bill, False, gIteratorID)
 
 
                 RaiseEvent StatusEvent("QuickBooks Queried")
@@ -505,7 +505,7 @@ Partial Public Class Bills
             ' caught inside HandlesDeletedTxnFromQB and do not stop the refresh.
             HandlesDeletedTxnFromQB()
 
-            SendRequestToQB_RefreshOperation(TableNameQB, qbTableName.qb_Bill)
+            SendRequestToQB_RefreshOperation(TableNameQB, qbTableName.Bill)
 
             RaiseEvent StatusEvent("QuickBooks Queried")
 
@@ -575,7 +575,7 @@ Partial Public Class Bills
     End Function
     Private Sub HandlesDeletedTxnFromQB()
         Try
-            SendRequestToQB_TxnDeletedQuery(TableNameQB, qbTableName.qb_Bill)
+            SendRequestToQB_TxnDeletedQuery(TableNameQB, qbTableName.Bill)
 
             GetAttributesTxnDeleted()
             If gStatusCode = "0" Then

@@ -468,7 +468,7 @@ Partial Public Class Bills
                     AccessPopulate(_billList)
                 Case DatabaseType.SQLServer
                     SQLServerPopulate(_billList)
-                Case DatabaseType.AzureSQL
+                Case DatabaseType.Azure
                     SQLServerPopulate(_billList)
                 Case DatabaseType.MySQL
                     MySQLServerPopulate(_billList)

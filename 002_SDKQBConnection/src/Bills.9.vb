@@ -1,7 +1,6 @@
 Imports System.Collections.Generic
 Imports System.Xml.Serialization
 Imports System.Linq
-Imports Interop.QBFC16
 Imports MySql.Data.MySqlClient
 Imports System.Data.SqlClient
 Imports Oracle.ManagedDataAccess.Client

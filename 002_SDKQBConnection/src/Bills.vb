@@ -14,7 +14,6 @@ Partial Public Class Bills
     Public StatusSeverity As String = ""
     Public StatusMessage As String = ""
 
-    Public Const TableNameQB As String = "Bill"
     Public Const TableNameDB As String = "bill"
     Public Const EnumTableName As qbTableName = qbTableName.BILL
 

@@ -933,18 +933,18 @@ Retry:
     ''' </summary>
     Private Sub SendResponseToDatabase(ByVal _buildAssemblyList As List(Of BuildAssembly))
         Try
-            ' SQLServer and SQLServerNative share one routine. Any other database type writes
+            ' SQLServer and Azure share one routine. Any other database type writes
             ' nothing.
             Select Case gDatabaseSchema.DbType
                 Case DatabaseType.Access
                     AccessPopulate(_buildAssemblyList)
                 Case DatabaseType.SQLServer
                     SQLServerPopulate(_buildAssemblyList)
-                Case DatabaseType.SQLServerNative
+                Case DatabaseType.Azure
                     SQLServerPopulate(_buildAssemblyList)
-                Case DatabaseType.MySQLServer
+                Case DatabaseType.MySQL
                     MySQLServerPopulate(_buildAssemblyList)
-                Case DatabaseType.OracleServer
+                Case DatabaseType.Oracle
                     OraclePopulate(_buildAssemblyList)
             End Select
         Catch ex As Exception

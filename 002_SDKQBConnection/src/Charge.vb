@@ -145,19 +145,19 @@ Public Class Charge
             If IsDBNull(dr("Amount")) Then Amount = "" Else Amount = dr("Amount")
             If IsDBNull(dr("BalanceRemaining")) Then BalanceRemaining = "" Else BalanceRemaining = dr("BalanceRemaining")
 
-            ' Oracle and OleDB rows name the column Description, while the other database types
+            ' MySQL and Oracle rows name the column Description, while the other database types
             ' use Desc. Any DbType not listed here leaves Desc at its current value, which is ""
             ' on a new object.
             Select Case gDatabaseSchema.DbType
-                Case DatabaseType.MySQL
+                Case DatabaseType.Access
                     If IsDBNull(dr("Desc")) Then Desc = "" Else Desc = dr("Desc")
-                Case DatabaseType.MSSQLServer
+                Case DatabaseType.SQLServer
                     If IsDBNull(dr("Desc")) Then Desc = "" Else Desc = dr("Desc")
-                Case DatabaseType.SqlServerNative
+                Case DatabaseType.Azure
                     If IsDBNull(dr("Desc")) Then Desc = "" Else Desc = dr("Desc")
-                Case DatabaseType.OracleNative
+                Case DatabaseType.Oracle
                     If IsDBNull(dr("Description")) Then Desc = "" Else Desc = dr("Description")
-                Case DatabaseType.OleDB
+                Case DatabaseType.MySQL
                     If IsDBNull(dr("Description")) Then Desc = "" Else Desc = dr("Description")
             End Select
 

@@ -921,13 +921,13 @@ Public Class Charges
     Private Sub SendResponseToDatabase(ByVal _chargeList As List(Of Charge))
         Try
             Select Case gDatabaseSchema.DbType
-                Case Enumerations.DatabaseType.MSAccess
+                Case Enumerations.DatabaseType.Access
                     AccessPopulate(_chargeList)
 
                 Case Enumerations.DatabaseType.SQLServer
                     SQLServerPopulate(_chargeList)
 
-                Case Enumerations.DatabaseType.SQLServerNative
+                Case Enumerations.DatabaseType.Azure
                     SQLServerPopulate(_chargeList)
 
                 Case Enumerations.DatabaseType.MySQL

@@ -194,10 +194,10 @@ Partial Public Class Checks
                 ' A DbType not listed here falls through without writing or logging anything.
                 Case DatabaseType.Access ' access
                     AccessPopulate(_checkList)
-                Case DatabaseType.MSSQLServer ' MSSQLServer
+                Case DatabaseType.SQLServer ' SQLServer
                     SQLServerPopulate(_checkList)
-                ' Both SQL Server variants use the same writer.
-                Case DatabaseType.MSSQLServer2008 ' MSSQLSer
+                ' SQL Server and Azure use the same writer.
+                Case DatabaseType.Azure ' Azure
                     SQLServerPopulate(_checkList)
                 Case DatabaseType.MySQL ' MySQL
                     MySQLServerPopulate(_checkList)

@@ -1,7 +1,7 @@
 Option Strict Off
 Option Explicit On
 
-Imports SDKDatabase.GlobalVariable
+Imports SDKQBConnection.GlobalVariable
 Imports System.Data.SqlClient
 Imports Oracle.ManagedDataAccess.Client
 Partial Public Class Checks

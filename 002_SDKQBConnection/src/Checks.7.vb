@@ -1,6 +1,5 @@
 Imports System.Data.OleDb
 Imports System.Runtime.InteropServices
-Imports Interop.QBXMLRP2
 Imports System.Windows.Forms
 Imports MySql.Data.MySqlClient
 Imports Oracle.ManagedDataAccess.Client

@@ -2,7 +2,6 @@ Option Explicit On
 Option Strict Off
 
 Imports NetConnectionClass
-Imports Interop.QBFC13
 Imports System.Xml
 Partial Public Class Checks
 #Region "helper functions FillCheckQuery"

@@ -507,16 +507,16 @@ Public Class Classes
 
     Private Sub SendResponseToDatabase()
         Try
-            ' Both SQL Server types use the SqlClient writer. A DbType not listed here writes
+            ' SQL Server and Azure use the SqlClient writer. A DbType not listed here writes
             ' nothing and raises no error.
             Select Case gDatabaseSchema.DbType
                 Case Enumerations.DatabaseType.Access
                     AccessPopulate()
-                Case Enumerations.DatabaseType.Sqlserver
+                Case Enumerations.DatabaseType.SQLServer
                     SQLServerPopulate()
-                Case Enumerations.DatabaseType.SqlserverOdbc
+                Case Enumerations.DatabaseType.Azure
                     SQLServerPopulate()
-                Case Enumerations.DatabaseType.MySQLserver
+                Case Enumerations.DatabaseType.MySQL
                     MySQLServerPopulate()
                 Case Enumerations.DatabaseType.Oracle
                     OraclePopulate()

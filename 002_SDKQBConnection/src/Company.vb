@@ -240,14 +240,14 @@ Public Class Company
             Select Case gDatabaseSchema.DbType
                 Case Enumerations.DatabaseType.Access
                     AccessPopulate()
-                Case Enumerations.DatabaseType.SqlServer
+                Case Enumerations.DatabaseType.SQLServer
                     SQLServerPopulate()
-                ' SQL Server Express uses the same writer as SQL Server.
-                Case Enumerations.DatabaseType.SqlServerExprees
+                ' Azure uses the same writer as SQL Server.
+                Case Enumerations.DatabaseType.Azure
                     SQLServerPopulate()
-                Case Enumerations.DatabaseType.MySQLServer
+                Case Enumerations.DatabaseType.MySQL
                     MySQLServerPopulate()
-                Case Enumerations.DatabaseType.OracleServer
+                Case Enumerations.DatabaseType.Oracle
                     OraclePopulate()
             End Select
         Catch ex As Exception

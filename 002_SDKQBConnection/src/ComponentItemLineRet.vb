@@ -64,28 +64,28 @@ Public Class ComponentItemLineRet
                 InvSiteLocRef_FullName = dr("InvSiteLocRef_FullName")
             End If
 
-            ' The description column is named Desc on SQL Server, MySQL and DB2 but Description on
-            ' Access and Oracle. On any other engine, Desc is left unchanged.
+            ' The description column is named Desc on Access, SQL Server and Azure but Description on
+            ' MySQL and Oracle. On any other engine, Desc is left unchanged.
             Select Case gDatabaseSchema.DbType
-                Case Enumerations.DatabaseType.SqlServer
-                    If IsDBNull(dr("Desc")) Then
-                        Desc = ""
-                    Else
-                        Desc = dr("Desc")
-                    End If
-                Case Enumerations.DatabaseType.mySQL
-                    If IsDBNull(dr("Desc")) Then
-                        Desc = ""
-                    Else
-                        Desc = dr("Desc")
-                    End If
-                Case Enumerations.DatabaseType.DB2
+                Case Enumerations.DatabaseType.SQLServer
                     If IsDBNull(dr("Desc")) Then
                         Desc = ""
                     Else
                         Desc = dr("Desc")
                     End If
                 Case Enumerations.DatabaseType.Access
+                    If IsDBNull(dr("Desc")) Then
+                        Desc = ""
+                    Else
+                        Desc = dr("Desc")
+                    End If
+                Case Enumerations.DatabaseType.Azure
+                    If IsDBNull(dr("Desc")) Then
+                        Desc = ""
+                    Else
+                        Desc = dr("Desc")
+                    End If
+                Case Enumerations.DatabaseType.MySQL
                     If IsDBNull(dr("Description")) Then
                         Desc = ""
                     Else

@@ -22,12 +22,12 @@ Partial Public Class CreditCardCharges
             Select Case gDatabaseSchema.DbType
                 Case Enumerations.DatabaseType.Access
                     AccessPopulate(_creditCardChargeList)
-                ' Both SQL Server versions share one writer.
-                Case Enumerations.DatabaseType.SQLServer2000
+                ' SQL Server and Azure share one writer.
+                Case Enumerations.DatabaseType.SQLServer
                     SQLServerPopulate(_creditCardChargeList)
-                Case Enumerations.DatabaseType.SQLServer2005AndUp
+                Case Enumerations.DatabaseType.Azure
                     SQLServerPopulate(_creditCardChargeList)
-                Case Enumerations.DatabaseType.MySQL4AndUp
+                Case Enumerations.DatabaseType.MySQL
                     MySQLServerPopulate(_creditCardChargeList)
                 Case Enumerations.DatabaseType.Oracle
                     OraclePopulate(_creditCardChargeList)

@@ -3,7 +3,7 @@ Partial Public Class CreditCardCharges
     '***************************************************************************************************
 
 #Region "CreditCardCharge QuickBooks functions"
-    Private Sub WalkCreditCardChargeQueryRs(_creditCardChargeList As List(Of SDKDatabase.CreditCardCharge), Optional ByVal _Response As String = "", Optional ByVal _AddRs As Boolean = False, Optional ByVal _ModRs As Boolean = False)
+    Private Sub WalkCreditCardChargeQueryRs(_creditCardChargeList As List(Of CreditCardCharge), Optional ByVal _Response As String = "", Optional ByVal _AddRs As Boolean = False, Optional ByVal _ModRs As Boolean = False)
         Try
             If gCancel Then Exit Sub
             Dim objResponseXMLDoc As New XmlDocument

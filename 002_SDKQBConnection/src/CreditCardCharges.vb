@@ -11,9 +11,9 @@ Partial Public Class CreditCardCharges
     Public creditCardChargeList As New List(Of CreditCardCharge)
     Public creditCardChargeListToUpd As New List(Of CreditCardCharge)
 
-    Public Event StatusEvent(statusText As String)
-    Public Event RecordEvent()
-    Public Event CancelEvent()
+    Public Event StatusEvent As StatusEventEventHandler
+    Public Event RecordEvent As RecordEventEventHandler
+    Public Event CancelEvent As CancelEventEventHandler
 
     Private mResponseQueue As New Queue(Of String)
     Private mRecordCount As Integer = 0

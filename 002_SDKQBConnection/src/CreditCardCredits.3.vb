@@ -17,17 +17,17 @@ Partial Public Class CreditCardCredits
         Try
             ' A DbType matching none of these cases writes nothing and logs nothing.
             Select Case Module_SDKCore.gDatabaseSchema.DbType
-                Case Enumerations.DatabaseType.ACCESS
+                Case Enumerations.DatabaseType.Access
                     AccessPopulate(_creditCardCreditList)
 
-                Case Enumerations.DatabaseType.SQL,
-                     Enumerations.DatabaseType.SQLEXPRESS
+                Case Enumerations.DatabaseType.SQLServer,
+                     Enumerations.DatabaseType.Azure
                     SQLServerPopulate(_creditCardCreditList)
 
-                Case Enumerations.DatabaseType.MYSQL
+                Case Enumerations.DatabaseType.MySQL
                     MySQLServerPopulate(_creditCardCreditList)
 
-                Case Enumerations.DatabaseType.ORACLE
+                Case Enumerations.DatabaseType.Oracle
                     OraclePopulate(_creditCardCreditList)
 
             End Select

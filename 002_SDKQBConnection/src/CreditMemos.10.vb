@@ -1,5 +1,5 @@
 Imports System
-Imports SDKQBConnection.Enumerations
+Imports Enumerations
 Imports QBFC13Lib
 Imports QuickBooks
 Imports Oracle.ManagedDataAccess.Client

@@ -301,7 +301,7 @@ Partial Public Class CreditMemos
 
                     If gRefreshDatabase Then
                         'populating the database
-                        SendRequestToQB_TxnID(TableNameQB, qbTableName.creditmemo_table, txnID)
+                        SendRequestToQB_TxnID(TableNameQB, qbTableName.CreditMemo, txnID)
                         GetAttributes(TableNameQB)
                         If gStatusSeverity <> "Error" And gResponse <> "" Then
 

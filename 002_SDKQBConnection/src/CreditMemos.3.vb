@@ -139,7 +139,7 @@ Partial Public Class CreditMemos
                     Next
 
                     'Send the record to QuickBooks
-                    SendRequestToQB_TxnID(TableNameQB, Enumerations.qbTableName.QBCreditMemo, myTxnId)
+                    SendRequestToQB_TxnID(TableNameQB, Enumerations.qbTableName.CreditMemo, myTxnId)
 
                     'Get Attributes oStatusCode, oStatusSeverity, oStatusMessage from Module_SDKCore
                     GetAttributes(TableNameQB)
@@ -219,11 +219,11 @@ Partial Public Class CreditMemos
                 Case Enumerations.DatabaseType.Access
                     'Populate the credit memo table
                     AccessPopulate(_creditMemoList)
-                Case Enumerations.DatabaseType.SqlServer
+                Case Enumerations.DatabaseType.SQLServer
                     'Populate the credit memo table
                     SQLServerPopulate(_creditMemoList)
-                ' Both SQL Server variants share one writer.
-                Case Enumerations.DatabaseType.SqlServerName
+                ' SQL Server and Azure share one writer.
+                Case Enumerations.DatabaseType.Azure
                     'Populate the credit memo table
                     SQLServerPopulate(_creditMemoList)
                 Case Enumerations.DatabaseType.MySQL

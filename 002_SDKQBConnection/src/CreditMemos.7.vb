@@ -1,4 +1,3 @@
-Imports Interop.QBFC16
 Imports System.Data.SqlClient
 Imports Oracle.ManagedDataAccess.Client
 Partial Public Class CreditMemos

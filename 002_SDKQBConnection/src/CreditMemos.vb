@@ -11,7 +11,7 @@ Partial Public Class CreditMemos
   Public Const TableNameQB As String = "CreditMemo"
   Public Const TableNameDB As String = "creditmemo"
 
-  Public Const EnumTableName As qbTableName = qbTableName.CREDIT_MEMO
+  Public Const EnumTableName As qbTableName = qbTableName.CreditMemo
 
   Public Const InsertAllows As Boolean = True
   Public Const UpdateAllows As Boolean = True
@@ -19,9 +19,9 @@ Partial Public Class CreditMemos
   Public Const FullPopulate As Boolean = True
 
   Private mRecordCount As Integer = 0
-  Public Event StatusEvent(status As String)
-  Public Event RecordEvent(numOfRecord As Integer)
-  Public Event CancelEvent()
+  Public Event StatusEvent As StatusEventEventHandler
+  Public Event RecordEvent As RecordEventEventHandler
+  Public Event CancelEvent As CancelEventEventHandler
 
   ''' <summary>
   ''' Raw response strings from the reader thread, waiting to be parsed.
@@ -50,7 +50,7 @@ Partial Public Class CreditMemos
         RaiseEvent CancelEvent()
         Return False
       End If
-      GetRecordCount(TableNameQB, qbTableName.CREDIT_MEMO)
+      GetRecordCount(TableNameQB, qbTableName.CreditMemo)
       ' gRetCount is compared as a string. On "0", control drops to the status-message check below
       ' and returns False.
       If gRetCount = "0" Then
@@ -71,7 +71,7 @@ Partial Public Class CreditMemos
           RaiseEvent CancelEvent()
           Return False
         End If
-        SendRequestToQB(TableNameQB, qbTableName.CREDIT_MEMO)
+        SendRequestToQB(TableNameQB, qbTableName.CreditMemo)
         RaiseEvent StatusEvent("QuickBooks Queried")
         If gCancel Then RaiseEvent CancelEvent() : Return False
         If gResponse = "" Then
@@ -208,7 +208,7 @@ Partial Public Class CreditMemos
   Private Sub GetRecordsFromQb()
     Dim tempList As New List(Of CreditMemo)
     Try
-      GetRecordAndDataStart(TableNameQB, qbTableName.CREDIT_MEMO, True, "")
+      GetRecordAndDataStart(TableNameQB, qbTableName.CreditMemo, True, "")
       mResponseQueue.Enqueue(gResponse)
       ' The total is this block's returned count plus what the iterator reports as remaining.
       ' Example: 1000 returned and 1500 remaining gives 2500.
@@ -232,7 +232,7 @@ Partial Public Class CreditMemos
         End While
 
         ' Passing False and gIteratorID continues the iterator that the first call opened.
-        GetRecordAndDataStart(TableNameQB, qbTableName.CREDIT_MEMO, False, gIteratorID)
+        GetRecordAndDataStart(TableNameQB, qbTableName.CreditMemo, False, gIteratorID)
         mResponseQueue.Enqueue(gResponse)
 
         tempList = New List(Of CreditMemo)
@@ -263,7 +263,7 @@ Partial Public Class CreditMemos
         RaiseEvent CancelEvent()
         Return False
       End If
-      GetRecordAndDataStart(TableNameQB, qbTableName.CREDIT_MEMO, True, "")
+      GetRecordAndDataStart(TableNameQB, qbTableName.CreditMemo, True, "")
       RaiseEvent StatusEvent("QuickBooks Queried")
       If gCancel Then RaiseEvent CancelEvent() : Return False
 
@@ -296,7 +296,7 @@ Partial Public Class CreditMemos
           RaiseEvent CancelEvent()
           Return False
         End If
-        GetRecordAndDataStart(TableNameQB, qbTableName.CREDIT_MEMO, False, gIteratorID)
+        GetRecordAndDataStart(TableNameQB, qbTableName.CreditMemo, False, gIteratorID)
 
         RaiseEvent StatusEvent("QuickBooks Queried")
         If gCancel Then RaiseEvent CancelEvent() : Return False
@@ -341,7 +341,7 @@ Partial Public Class CreditMemos
       ' Deletions are applied before the changed-records query, so a deleted transaction is not
       ' left in the table after this refresh.
       HandlesDeletedTxnFromQB()
-      SendRequestToQB_RefreshOperation(TableNameQB, qbTableName.CREDIT_MEMO)
+      SendRequestToQB_RefreshOperation(TableNameQB, qbTableName.CreditMemo)
       '--------------------------------------------Valid response from QuickBooks--------------------------------
       RaiseEvent StatusEvent("QuickBooks Queried")
       If gCancel Then RaiseEvent CancelEvent() : Return False
@@ -388,7 +388,7 @@ Partial Public Class CreditMemos
     Dim isDeleted As Boolean
     Try
 
-      SendRequestToQB_TxnDeletedQuery(TableNameQB, qbTableName.CREDIT_MEMO)
+      SendRequestToQB_TxnDeletedQuery(TableNameQB, qbTableName.CreditMemo)
       GetAttributesTxnDeleted()
       If gStatusCode = "0" Then
         WalkTxnDeletedRetQueryRs()

@@ -830,7 +830,7 @@ intuitTID:
                         ' or emptied before any record is written. Every row then comes from this
                         ' QuickBooks response.
                         If gAppendData = "del" And gCreateTablesFromScratch = True Then 'Add and Replace ALL DATA option
-                            gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, drop:=True, create:=True, TableName:=TableNameDB, gConnectionString)
+                            gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
                         ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then  'Add and Replace ALL DATA option
                             DeleteRecordFromDB(TableNameDB, True)
                         End If
@@ -1302,7 +1302,7 @@ intuitTID:
             ' no error.
             Select Case gDatabaseSchema.DbType
                 Case Enumerations.DatabaseType.Access : AccessPopulate()
-                Case Enumerations.DatabaseType.SqlServer : SQLServerPopulate()
+                Case Enumerations.DatabaseType.SQLServer : SQLServerPopulate()
                 Case Enumerations.DatabaseType.Azure : SQLServerPopulate()
                 Case Enumerations.DatabaseType.MySQL : MySQLServerPopulate()
                 Case Enumerations.DatabaseType.Oracle : OraclePopulate()

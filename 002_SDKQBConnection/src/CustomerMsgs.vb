@@ -445,7 +445,7 @@ Public Class CustomerMsgs
                     AccessPopulate()
                 Case Enumerations.DatabaseType.SQLServer
                     SQLServerPopulate()
-                Case Enumerations.DatabaseType.SQLAzure
+                Case Enumerations.DatabaseType.Azure
                     SQLServerPopulate()
                 Case Enumerations.DatabaseType.MySQL
                     MySQLServerPopulate()

@@ -500,7 +500,7 @@ Public Class CustomerTypes
 
     Private Sub SendResponseToDatabase()
         Try
-            ' Both SQL Server types share one writer. A DbType not listed here writes nothing.
+            ' SQL Server and Azure share one writer. A DbType not listed here writes nothing.
             Select Case gDatabaseSchema.DbType
                 Case Enumerations.DatabaseType.Access
 
@@ -511,7 +511,7 @@ Public Class CustomerTypes
 
                     'SQL Server
                     SQLServerPopulate()
-                Case Enumerations.DatabaseType.SQLServerNewer
+                Case Enumerations.DatabaseType.Azure
 
                     'SQL Server
                     SQLServerPopulate()

@@ -4,8 +4,8 @@ Partial Public Class Customers
     ''' <summary>
     ''' Set only from a successful response, and not cleared when a query fails.
     ''' </summary>
-    Public StatusSeverity As String
-    Public StatusMessage As String
+    Public StatusSeverity As String = ""
+    Public StatusMessage As String = ""
 
     ''' <summary>
     ''' Queries customers modified between the two dates. Returns an empty list, never Nothing,

@@ -7,7 +7,7 @@ Partial Public Class Customers
     ''' Cancellation returns an empty list without setting errorMsg, and so does a query with no
     ''' matches, so check errorMsg to tell them apart.
     ''' </summary>
-    Public Function GetCustomerByClassListIDWithChildren(ByVal ListIDWithChildren As String, Optional ByVal MaxReturned As Integer = 0, Optional ByVal BalanceFilter As qbOperator = qbOperator.NO_FILTER, Optional ByVal Balance As String = "", Optional ByRef errorMsg As String = "") As List(Of Customer)
+    Public Function GetCustomerByClassListIDWithChildren(ByVal ListIDWithChildren As String, Optional ByVal MaxReturned As Integer = 0, Optional ByVal BalanceFilter As qbOperator = qbOperator.None, Optional ByVal Balance As String = "", Optional ByRef errorMsg As String = "") As List(Of Customer)
         Dim ListFullName As List(Of String)
 
         Try
@@ -42,7 +42,7 @@ Partial Public Class Customers
                 ' The balance filter is sent only when an operator is chosen and Balance is not
                 ' empty. Decimal.Parse uses the current culture, and text it cannot parse throws
                 ' into the Catch, which returns an empty list.
-                If BalanceFilter <> qbOperator.NO_FILTER And Balance <> "" Then
+                If BalanceFilter <> qbOperator.None And Balance <> "" Then
                     .OpenAggregateOnly("TotalBalanceFilter", "", "", "")
                     .CreateElement("Operator", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbOperator).GetEnumXMLtagByCode(BalanceFilter))
                     .CreateElement("Amount", .QBFormatDecimal(Decimal.Parse(Balance)))
@@ -93,7 +93,7 @@ Partial Public Class Customers
     ''' Same contract as GetCustomerByClassListIDWithChildren, but the class is matched by full
     ''' name, sub-classes included.
     ''' </summary>
-    Public Function GetCustomerByClassFullNameWithChildren(ByVal FullNameWithChildren As String, Optional ByVal MaxReturned As Integer = 0, Optional ByVal BalanceFilter As qbOperator = qbOperator.NO_FILTER, Optional ByVal Balance As String = "", Optional ByRef errorMsg As String = "") As List(Of Customer)
+    Public Function GetCustomerByClassFullNameWithChildren(ByVal FullNameWithChildren As String, Optional ByVal MaxReturned As Integer = 0, Optional ByVal BalanceFilter As qbOperator = qbOperator.None, Optional ByVal Balance As String = "", Optional ByRef errorMsg As String = "") As List(Of Customer)
         Dim ListFullName As List(Of String)
 
         Try
@@ -120,7 +120,7 @@ Partial Public Class Customers
                 .OpenAggregateOnly("ClassFilter", "", "", "")
                 .CreateElement("FullNameWithChildren", FullNameWithChildren)
                 .EndAggregate("ClassFilter")
-                If BalanceFilter <> qbOperator.NO_FILTER And Balance <> "" Then
+                If BalanceFilter <> qbOperator.None And Balance <> "" Then
                     .OpenAggregateOnly("TotalBalanceFilter", "", "", "")
                     .CreateElement("Operator", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbOperator).GetEnumXMLtagByCode(BalanceFilter))
                     .CreateElement("Amount", .QBFormatDecimal(Decimal.Parse(Balance)))

@@ -215,7 +215,7 @@ Partial Public Class Customers
                         End If
                         ' Re-queried by ListID after the custom fields are written, so the
                         ' returned record includes them.
-                        SendRequestToQB_ListID(TableNameQB, qbTableName.Q_Customer, tempCustomerList.First.ListID)
+                        SendRequestToQB_ListID(TableNameQB, qbTableName.Customer, tempCustomerList.First.ListID)
                         If gResponse = "" Or gResponseQBError <> "" Or gStatusCode <> "0" Then
                             NewError(TableNameQB, "UpdateQuickBooks", gResponseQBError,
                                     tempCustomerList.First.ListID, errorList)

@@ -21,7 +21,7 @@ Partial Public Class Customers
 
             Dim counter As Integer = 0
 
-            For Each data In gCustomFieldList
+            For Each data As String In gCustomFieldList
                 Try
                     ' The counter is raised before use, so field numbers passed to the request
                     ' builders are 1-based: 1 to 15.
@@ -82,7 +82,7 @@ Partial Public Class Customers
 
             Dim counter As Integer = 0
 
-            For Each data In gCustomFieldList
+            For Each data As String In gCustomFieldList
                 Try
                     If data = oldData(counter) Then
                         counter += 1

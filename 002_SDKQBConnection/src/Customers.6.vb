@@ -92,7 +92,7 @@ Partial Public Class Customers
     Private Sub GetRecordsFromQb()
         Dim tCustomerList As List(Of Customer) = New List(Of Customer)
         Try
-            GetRecordAndDataStart(TableNameQB, qbTableName.qbCustomer, True, "")
+            GetRecordAndDataStart(TableNameQB, qbTableName.Customer, True, "")
             mResponseQueue.Enqueue(gResponse)
             ' The total is the records returned so far plus those still left in the iterator. For
             ' example, 1000 returned and 1500 remaining gives 2500.
@@ -114,7 +114,7 @@ Partial Public Class Customers
                     Thread.Sleep(100)
                 Loop
 
-                GetRecordAndDataStart(TableNameQB, qbTableName.qbCustomer, False, gIteratorID)
+                GetRecordAndDataStart(TableNameQB, qbTableName.Customer, False, gIteratorID)
                 mResponseQueue.Enqueue(gResponse)
                 tCustomerList = New List(Of Customer)
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek)
@@ -159,7 +159,7 @@ Partial Public Class Customers
             ' Deleted customers are removed before the changed-records query runs. Errors in that
             ' step are logged there and do not stop the refresh.
             HandlesDeletedListFromQB()
-            SendRequestToQB_RefreshOperation(TableNameQB, qbTableName.qbCustomer)
+            SendRequestToQB_RefreshOperation(TableNameQB, qbTableName.Customer)
             RaiseEvent StatusEvent("QuickBooks Queried")
             If gCancel = True Then
                 RaiseEvent CancelEvent()
@@ -217,7 +217,7 @@ Partial Public Class Customers
     ''' </summary>
     Private Sub HandlesDeletedListFromQB()
         Try
-            SendRequestToQB_ListDeletedQuery(TableNameQB, qbTableName.qbCustomer)
+            SendRequestToQB_ListDeletedQuery(TableNameQB, qbTableName.Customer)
             GetAttributesListDeleted()
             If gStatusCode = "0" Then
                 WalkListDeletedRetQueryRs()
@@ -270,7 +270,7 @@ Partial Public Class Customers
     ''' Sends local changes to QuickBooks. Records are loaded in the order updates, adds, deletes,
     ''' and each record is dispatched by its Operation value.
     ''' </summary>
-    Private Function UpdateQB() As Boolean
+    Public Function UpdateQB() As Boolean
         Try
             glog.LogEntry(gInfo, "Updating to QuickBooks. Customer table.", gMyName, False)
             RaiseEvent StatusEvent("Updating to QuickBooks. Customer table.")

@@ -545,10 +545,10 @@ Partial Public Class Customers
             Select Case gDatabaseSchema.DbType
                 Case DatabaseType.Access
                     AccessPopulate(_customerList)
-                ' SQL Server and SQL Server Express share one routine.
+                ' SQL Server and Azure share one routine.
                 Case DatabaseType.SQLServer
                     SQLServerPopulate(_customerList)
-                Case DatabaseType.SQLServerExpress
+                Case DatabaseType.Azure
                     SQLServerPopulate(_customerList)
                 Case DatabaseType.MySQL
                     MySQLServerPopulate(_customerList)

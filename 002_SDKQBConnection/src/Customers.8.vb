@@ -1,6 +1,5 @@
 Imports System.Data.OleDb
 Imports Enumerations
-Imports Interop.QBFC13
 Imports MySql.Data.MySqlClient
 Imports Oracle.ManagedDataAccess.Client
 Imports System.Net.Mail

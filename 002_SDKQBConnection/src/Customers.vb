@@ -13,7 +13,7 @@ Imports AccessControl
 Partial Public Class Customers
     Public customerList As New List(Of Customer)
     Public customerListToUpd As New List(Of Customer)
-    Public StatusCode As String = "", StatusSeverity As String = "", StatusMessage As String = ""
+    Public StatusCode As String = ""
     Public Const TableNameQB As String = "Customer"
     Public Const TableNameDB As String = "customer"
     Public Const EnumTableName As Enumerations.qbTableName = Enumerations.qbTableName.Customer
@@ -21,8 +21,8 @@ Partial Public Class Customers
     Public Const UpdateAllows As Boolean = True
     Public Const DeleteAllows As Boolean = True
     Public Const FullPopulate As Boolean = False
-    Public Event StatusEvent(tmsg As String)
-    Public Event RecordEvent(scount As Integer)
+    Public Event StatusEvent As StatusEventEventHandler
+    Public Event RecordEvent As RecordEventEventHandler
     Private errorList As New List(Of ErrorClass)
     Private mRecordCount As Integer = 0
 
@@ -143,10 +143,10 @@ Partial Public Class Customers
 
 
     ''' <summary>
-    ''' Omitted or default arguments add no filter element: ActiveStatusAll, a MaxReturned of zero
+    ''' Omitted or default arguments add no filter element: All, a MaxReturned of zero
     ''' or less, a None operator, or an empty Balance.
     ''' </summary>
-    Public Function GetAllCustomer(Optional ActiveStatus As Enumerations.qbActiveStatus = Enumerations.qbActiveStatus.ActiveStatusAll,
+    Public Function GetAllCustomer(Optional ActiveStatus As Enumerations.qbActiveStatus = Enumerations.qbActiveStatus.All,
                                    Optional ByVal MaxReturned As Integer = 0,
                                    Optional ByVal BalanceFilter As Enumerations.qbOperator = Enumerations.qbOperator.None,
                                    Optional ByVal Balance As String = "",
@@ -168,7 +168,7 @@ Partial Public Class Customers
             With gXmlBuilder
                 .NewClear()
                 .OpenAggregateOnly("CustomerQueryRq")
-                If ActiveStatus <> Enumerations.qbActiveStatus.ActiveStatusAll Then .CreateElement("ActiveStatus", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbActiveStatus).GetEnumXMLtagByCode(ActiveStatus))
+                If ActiveStatus <> Enumerations.qbActiveStatus.All Then .CreateElement("ActiveStatus", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbActiveStatus).GetEnumXMLtagByCode(ActiveStatus))
                 If MaxReturned > 0 Then .CreateElement("MaxReturned", MaxReturned)
                 ' The filter is written only when the operator is not zero and Balance is
                 ' non-empty. Decimal.Parse uses the current culture and throws on text such as

@@ -16,7 +16,7 @@ Public Class DataExtDefs
     Public dataExtDefList As New List(Of DataExtDef)
     Public Const TableNameQB = "DataExtDef"
     Public Const TableNameDB = "dataextdef"
-    Public Const EnumTableName = qbTableName.TableDataExtDef
+    Public Const EnumTableName = qbTableName.DataExtDef
     Public Const InsertAllows = False
     Public Const UpdateAllows = False
     Public Const DeleteAllows = False
@@ -248,7 +248,7 @@ Public Class DataExtDefs
     ''' each row's Operation value. A row matching none of "delete", "add" or "update" sends nothing
     ''' but still takes a request ID.
     ''' </summary>
-    Private Function UpdateQB() As Boolean
+    Public Function UpdateQB() As Boolean
         Try
             glog.LogEntry(gInfo, "Updating to QuickBooks. DataExtDef table.", gMyName)
             RaiseEvent StatusEvent("Updating to QuickBooks. DataExtDef table.")
@@ -490,13 +490,13 @@ Public Class DataExtDefs
     Private Sub SendResponseToDatabase() 'Common routine that most QB tables will use.
         Try
             Select Case gDatabaseSchema.DbType
-                Case DatabaseType.MicrosoftAccess
+                Case DatabaseType.Access
                     AccessPopulate()
-                Case DatabaseType.MicrosoftSQLServer
+                Case DatabaseType.SQLServer
                     SQLServerPopulate()
-                Case DatabaseType.MicrosoftSQLServerLocalDB
+                Case DatabaseType.Azure
                     SQLServerPopulate()
-                Case DatabaseType.MySql
+                Case DatabaseType.MySQL
                     MySQLServerPopulate()
                 Case DatabaseType.Oracle
                     OraclePopulate()

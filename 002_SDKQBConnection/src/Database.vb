@@ -41,7 +41,7 @@ Public Class Database
                 Return "MySQL"
             Case DatabaseType.Oracle
                 Return "Oracle"
-            Case DatabaseType.SQL_Server
+            Case DatabaseType.SQLServer
                 Return "SQL Server"
             Case DatabaseType.Azure
                 Return "Azure"
@@ -86,7 +86,7 @@ Public Class Database
                             "(ADDRESS=(PROTOCOL=TCP)(HOST=" & DbServer & ")(PORT=" & DbPort & "))" &
                             "(CONNECT_DATA=(SERVICE_NAME=" & OracleSID & ")));" &
                             "User id=" & DbUser & ";Password=" & DbPassword & ";"
-            Case DatabaseType.SQL_Server
+            Case DatabaseType.SQLServer
                 If IntegratedSecurity = True Then
                     result = "Data Source=" & DbServer & ";Initial Catalog=;Integrated Security=SSPI"
                 Else
@@ -117,7 +117,7 @@ Public Class Database
 
             Return result
 
-        ElseIf DbType = Enumerations.DatabaseType.SQL_Server Then
+        ElseIf DbType = Enumerations.DatabaseType.SQLServer Then
             Dim result As String
             If IntegratedSecurity Then
                 result = "Data Source=" & DbServer & ";Initial Catalog=;Integrated Security=SSPI"

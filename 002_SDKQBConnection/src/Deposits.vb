@@ -1088,14 +1088,14 @@ ModifyAgain:
             Select Case gDatabaseSchema.DbType
                 Case Enumerations.DatabaseType.Access
                     AccessPopulate(_depositList)
-                ' Both SQL Server types share one writer.
-                Case Enumerations.DatabaseType.MSSQLServer2008R2
+                ' SQL Server and Azure share one writer.
+                Case Enumerations.DatabaseType.SQLServer
                     SQLServerPopulate(_depositList)
-                Case Enumerations.DatabaseType.MSSQLServer2012
+                Case Enumerations.DatabaseType.Azure
                     SQLServerPopulate(_depositList)
-                Case Enumerations.DatabaseType.MySQL_5_6
+                Case Enumerations.DatabaseType.MySQL
                     MySQLServerPopulate(_depositList)
-                Case Enumerations.DatabaseType.Oracle12C
+                Case Enumerations.DatabaseType.Oracle
                     OraclePopulate(_depositList)
             End Select
 

@@ -305,13 +305,13 @@ Partial Public Class Employees
     Private Sub SendResponseToDatabase(_employeeList As List(Of Employee))
         Try
             Select Case gDatabaseSchema.DbType
-                Case DatabaseType.MSAccess
+                Case DatabaseType.Access
                     Call AccessPopulate(_employeeList)
-                Case DatabaseType.SQLExpress
+                Case DatabaseType.Azure
                     Call SQLServerPopulate(_employeeList)
                 Case DatabaseType.SQLServer
                     Call SQLServerPopulate(_employeeList)
-                Case DatabaseType.MySQLServer
+                Case DatabaseType.MySQL
                     Call MySQLServerPopulate(_employeeList)
                 Case DatabaseType.Oracle
                     Call OraclePopulate(_employeeList)

@@ -1,4 +1,3 @@
-Imports Interop.QBFC14
 Imports System.Data
 Imports System.Data.OleDb
 Imports System.Globalization.CultureInfo

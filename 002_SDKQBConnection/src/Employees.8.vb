@@ -2,7 +2,6 @@ Imports System.Data.SqlClient
 Imports System.Data.SQLite
 Imports System.Data.Odbc
 Imports Oracle.ManagedDataAccess.Client
-Imports Interop.QBFC13
 Imports System.Xml.Serialization
 Imports System.Data
 Imports System.ComponentModel

@@ -14,7 +14,7 @@ Partial Public Class Employees
     Public StatusMessage As String = ""
 
     'Constants
-    Public Const EnumTableName As Enumerations.qbTableName = qbTableName.qbEmployee
+    Public Const EnumTableName As Enumerations.qbTableName = qbTableName.Employee
     Public Const InsertAllows = True
     Public Const UpdateAllows = True
     Public Const DeleteAllows = True
@@ -22,10 +22,10 @@ Partial Public Class Employees
     Public Const FullPopulate = True
 
     'Event definitions
-    Public Event StatusEvent(Msg As String)
-    Public Event RecordEvent()
-    Public Event CancelEvent()
-    Public Event ErrorEvent(Msg As String)
+    Public Event StatusEvent As StatusEventEventHandler
+    Public Event RecordEvent As RecordEventEventHandler
+    Public Event CancelEvent As CancelEventEventHandler
+    Public Event ErrorEvent As ErrorEventEventHandler
 
     'Private
     Private errorList As New List(Of ErrorClass)
@@ -51,9 +51,9 @@ Partial Public Class Employees
 #Region "Functions" '-------------------------------------------------------------
 
     ''' <summary>
-    ''' Without an argument only active employees are returned; pass aAll for every employee.
+    ''' Without an argument only active employees are returned; pass All for every employee.
     ''' </summary>
-    Public Function GetAllEmployees(Optional ActiveStatus As qbActiveStatus = Enumerations.qbActiveStatus.aActive, Optional ByRef errorMsg As String = "") As List(Of Employee)
+    Public Function GetAllEmployees(Optional ActiveStatus As qbActiveStatus = Enumerations.qbActiveStatus.ActiveOnly, Optional ByRef errorMsg As String = "") As List(Of Employee)
         Try
             If Not gConnected Then
                 ' errorMsg is written only on failure; on success it keeps whatever value the
@@ -111,7 +111,7 @@ Partial Public Class Employees
         End Try
     End Function
 
-    Public Function GetEmployeesByFullNames(FullName As String, Optional FullNames As List(Of String) = Nothing, Optional ActiveStatus As qbActiveStatus = Enumerations.qbActiveStatus.aAll, Optional MaxReturned As Integer = 0, Optional ByRef errorMsg As String = "") As List(Of Employee)
+    Public Function GetEmployeesByFullNames(FullName As String, Optional FullNames As List(Of String) = Nothing, Optional ActiveStatus As qbActiveStatus = Enumerations.qbActiveStatus.All, Optional MaxReturned As Integer = 0, Optional ByRef errorMsg As String = "") As List(Of Employee)
         Try
             If Not gConnected Then
                 errorMsg = "No QuickBooks connection was found"
@@ -139,9 +139,9 @@ Partial Public Class Employees
                 For Each tmpVar As String In sendList
                     .CreateElement("FullName", tmpVar)
                 Next
-                ' aAll is sent by leaving out the ActiveStatus element, while GetAllEmployees
+                ' All is sent by leaving out the ActiveStatus element, while GetAllEmployees
                 ' always writes one.
-                If ActiveStatus <> Enumerations.qbActiveStatus.aAll Then .CreateElement("ActiveStatus", gEnum.GetQBEnumByEnumType(EnumType.qbActiveStatus).GetEnumXMLtagByCode(ActiveStatus))
+                If ActiveStatus <> Enumerations.qbActiveStatus.All Then .CreateElement("ActiveStatus", gEnum.GetQBEnumByEnumType(EnumType.qbActiveStatus).GetEnumXMLtagByCode(ActiveStatus))
                 ' Zero or a negative value leaves out MaxReturned, so the number of rows is not
                 ' capped.
                 If MaxReturned > 0 Then .CreateElement("MaxReturned", MaxReturned)

@@ -13,7 +13,7 @@ Partial Public Class Estimates
     ''' Estimates whose modified date falls between the two dates. Rejects the range before any
     ''' request if From is equal to or later than To, so equal dates fail too.
     ''' </summary>
-    Public Function GetEstimateModifiedDateRange(ByVal FromModifiedDate As Date, ByVal ToModifiedDate As Date, Optional IncludeLineItems As Boolean = False, Optional IncludeLinkedTxns As Boolean = False, Optional ByVal PaidStatus As qbPaidStatus = qbPaidStatus._pstAll, Optional ByVal MaxReturned As Integer = vbNullString, Optional ByRef errorMsg As String = "") As List(Of Estimate)
+    Public Function GetEstimateModifiedDateRange(ByVal FromModifiedDate As Date, ByVal ToModifiedDate As Date, Optional IncludeLineItems As Boolean = False, Optional IncludeLinkedTxns As Boolean = False, Optional ByVal PaidStatus As qbPaidStatus = qbPaidStatus.All, Optional ByVal MaxReturned As Integer = vbNullString, Optional ByRef errorMsg As String = "") As List(Of Estimate)
 
         Try
             If Not gConnected Then
@@ -73,9 +73,9 @@ Partial Public Class Estimates
                     .CreateElement("IncludeLinkedTxns", "1")
                 End If
 
-                ' _pstAll writes no PaidStatus element. Any other value is turned into its XML tag
+                ' All writes no PaidStatus element. Any other value is turned into its XML tag
                 ' through the gEnum lookup.
-                If PaidStatus <> qbPaidStatus._pstAll Then
+                If PaidStatus <> qbPaidStatus.All Then
                     .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(39).GetEnumXMLtagByCode(PaidStatus))
                 End If
 
@@ -135,7 +135,7 @@ Partial Public Class Estimates
     ''' Same flow as the modified-date query, but it filters on transaction date with
     ''' TxnDateRangeFilter.
     ''' </summary>
-    Public Function GetEstimateTxnDateRange(ByVal FromTxnDate As Date, ByVal ToTxnDate As Date, Optional IncludeLineItems As Boolean = False, Optional IncludeLinkedTxns As Boolean = False, Optional ByVal PaidStatus As qbPaidStatus = qbPaidStatus._pstAll, Optional ByVal MaxReturned As Integer = vbNullString, Optional ByRef errorMsg As String = "") As List(Of Estimate)
+    Public Function GetEstimateTxnDateRange(ByVal FromTxnDate As Date, ByVal ToTxnDate As Date, Optional IncludeLineItems As Boolean = False, Optional IncludeLinkedTxns As Boolean = False, Optional ByVal PaidStatus As qbPaidStatus = qbPaidStatus.All, Optional ByVal MaxReturned As Integer = vbNullString, Optional ByRef errorMsg As String = "") As List(Of Estimate)
 
         Try
             If Not gConnected Then
@@ -187,7 +187,7 @@ Partial Public Class Estimates
                     .CreateElement("IncludeLinkedTxns", "1")
                 End If
 
-                If PaidStatus <> qbPaidStatus._pstAll Then
+                If PaidStatus <> qbPaidStatus.All Then
                     .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(39).GetEnumXMLtagByCode(PaidStatus))
                 End If
 
@@ -243,7 +243,7 @@ Partial Public Class Estimates
     ''' Range query on transaction date using a named date macro instead of explicit dates, so there
     ''' are no dates to validate.
     ''' </summary>
-    Public Function GetEstimateTxnDateMacro(ByVal DateMacro As qbDateMacro, Optional IncludeLineItems As Boolean = False, Optional IncludeLinkedTxns As Boolean = False, Optional ByVal PaidStatus As qbPaidStatus = qbPaidStatus._pstAll, Optional ByVal MaxReturned As Integer = vbNullString, Optional ByRef errorMsg As String = "") As List(Of Estimate)
+    Public Function GetEstimateTxnDateMacro(ByVal DateMacro As qbDateMacro, Optional IncludeLineItems As Boolean = False, Optional IncludeLinkedTxns As Boolean = False, Optional ByVal PaidStatus As qbPaidStatus = qbPaidStatus.All, Optional ByVal MaxReturned As Integer = vbNullString, Optional ByRef errorMsg As String = "") As List(Of Estimate)
 
         Try
             If Not gConnected Then
@@ -289,7 +289,7 @@ Partial Public Class Estimates
                     .CreateElement("IncludeLinkedTxns", "1")
                 End If
 
-                If PaidStatus <> qbPaidStatus._pstAll Then
+                If PaidStatus <> qbPaidStatus.All Then
                     .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(39).GetEnumXMLtagByCode(PaidStatus))
                 End If
 
@@ -345,7 +345,7 @@ Partial Public Class Estimates
     ''' Estimates for one or more entities chosen by ListID. The single ListID and the ListIDs list
     ''' are merged into one EntityFilter.
     ''' </summary>
-    Public Function GetEstimateByEntityListIDs(ByVal ListID As String, Optional ByVal ListIDs As List(Of String) = Nothing, Optional ByVal IncludeLineItems As Boolean = False, Optional ByVal IncludeLinkedTxns As Boolean = False, Optional ByVal PaidStatus As qbPaidStatus = qbPaidStatus._pstAll, Optional ByVal MaxReturned As Integer = vbNullString, Optional ByRef errorMsg As String = "") As List(Of Estimate)
+    Public Function GetEstimateByEntityListIDs(ByVal ListID As String, Optional ByVal ListIDs As List(Of String) = Nothing, Optional ByVal IncludeLineItems As Boolean = False, Optional ByVal IncludeLinkedTxns As Boolean = False, Optional ByVal PaidStatus As qbPaidStatus = qbPaidStatus.All, Optional ByVal MaxReturned As Integer = vbNullString, Optional ByRef errorMsg As String = "") As List(Of Estimate)
 
         Try
             If Not gConnected Then
@@ -400,7 +400,7 @@ Partial Public Class Estimates
                     .CreateElement("IncludeLinkedTxns", "1")
                 End If
 
-                If PaidStatus <> qbPaidStatus._pstAll Then
+                If PaidStatus <> qbPaidStatus.All Then
                     .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(39).GetEnumXMLtagByCode(PaidStatus))
                 End If
 
@@ -453,7 +453,7 @@ Partial Public Class Estimates
     ''' <summary>
     ''' Same as the ListID query, but entities are chosen by FullName.
     ''' </summary>
-    Public Function GetEstimateByEntityFullNames(ByVal FullName As String, Optional ByVal FullNames As List(Of String) = Nothing, Optional ByVal IncludeLineItems As Boolean = False, Optional ByVal IncludeLinkedTxns As Boolean = False, Optional ByVal PaidStatus As qbPaidStatus = qbPaidStatus._pstAll, Optional ByVal MaxReturned As Integer = vbNullString, Optional ByRef errorMsg As String = "") As List(Of Estimate)
+    Public Function GetEstimateByEntityFullNames(ByVal FullName As String, Optional ByVal FullNames As List(Of String) = Nothing, Optional ByVal IncludeLineItems As Boolean = False, Optional ByVal IncludeLinkedTxns As Boolean = False, Optional ByVal PaidStatus As qbPaidStatus = qbPaidStatus.All, Optional ByVal MaxReturned As Integer = vbNullString, Optional ByRef errorMsg As String = "") As List(Of Estimate)
 
         Try
             If Not gConnected Then
@@ -508,7 +508,7 @@ Partial Public Class Estimates
                     .CreateElement("IncludeLinkedTxns", "1")
                 End If
 
-                If PaidStatus <> qbPaidStatus._pstAll Then
+                If PaidStatus <> qbPaidStatus.All Then
                     .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(39).GetEnumXMLtagByCode(PaidStatus))
                 End If
 

@@ -172,9 +172,9 @@ TryToSendAgain:
                     AccessPopulate(_estimateList)
                 Case DatabaseType.SQLServer
                     SQLServerPopulate(_estimateList)
-                Case DatabaseType.SQLServerExpress
+                Case DatabaseType.Azure
                     SQLServerPopulate(_estimateList)
-                Case DatabaseType.MySQLServer
+                Case DatabaseType.MySQL
                     MySQLServerPopulate(_estimateList)
                 Case DatabaseType.Oracle
                     OraclePopulate(_estimateList)

@@ -581,16 +581,16 @@ Public Class InventorySites
         ' nothing. Exceptions are only logged; they do not reach NewError or the caller.
         Try
             Select Case gDatabaseSchema.DbType
-                Case Enumerations.DatabaseType.ACCESS 'access             
+                Case Enumerations.DatabaseType.Access 'access             
                     AccessPopulate()
-                Case Enumerations.DatabaseType.SQLSERVER 'sql server
+                Case Enumerations.DatabaseType.SQLServer 'sql server
                     SQLServerPopulate()
-                ' SQL Express takes the same path as SQL Server.
-                Case Enumerations.DatabaseType.SQLEXPRESS 'sql server express
+                ' Azure takes the same path as SQL Server.
+                Case Enumerations.DatabaseType.Azure 'azure
                     SQLServerPopulate()
-                Case Enumerations.DatabaseType.MYSQL 'MYSQL
+                Case Enumerations.DatabaseType.MySQL 'MYSQL
                     MySQLServerPopulate()
-                Case Enumerations.DatabaseType.ORACLE 'ORACLE
+                Case Enumerations.DatabaseType.Oracle 'ORACLE
                     OraclePopulate()
             End Select
         Catch ex As Exception

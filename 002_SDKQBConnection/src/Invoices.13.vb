@@ -1,5 +1,4 @@
 Imports System.Data.SqlClient
-Imports Interop.QBFC13
 Imports System.Data.OleDb
 Imports Oracle.ManagedDataAccess.Client
 Imports MySql.Data.MySqlClient

@@ -4,7 +4,6 @@ Imports System.Data.OleDb
 Imports Enumerations
 
 Imports System
-Imports Interop.QBXMLRP2
 Imports SDKQBConnection.Database
 
 Partial Public Class Invoices

@@ -18,14 +18,14 @@ Partial Public Class Invoices
     ''' <param name="ToModifiedDate">To date. This parameter is required.</param>
     ''' <param name="IncludeLineItems">If true, LineItem aggregates are to be included in the response for each Invoice. This parameter is optional.</param>
     ''' <param name="IncludeLinkedTxns">If true, linked transaction data is to be included in response. This parameter is optional</param>
-    ''' <param name="PaidStatus">DefaultAll. Indicates whether the invoice is paid, unpaid, or either. This parameter is optional.</param>
+    ''' <param name="PaidStatus">All. Indicates whether the invoice is paid, unpaid, or either. This parameter is optional.</param>
     ''' <param name="MaxReturned">Maximum number of returned records. This parameter is optional.</param>
     ''' <param name="errorMsg">Custom error message as string to be filled when there is a catched error</param>
     ''' <returns>Return a List with filled Invoice items</returns>
     Public Function GetInvoiceModifiedDateRange(ByVal FromModifiedDate As Date, ByVal ToModifiedDate As Date,
                                         Optional IncludeLineItems As Boolean = False,
                                         Optional IncludeLinkedTxns As Boolean = False,
-                                        Optional PaidStatus As qbPaidStatus = qbPaidStatus.DefaultAll,
+                                        Optional PaidStatus As qbPaidStatus = qbPaidStatus.All,
                                         Optional MaxReturned As Integer = 0,
                                         Optional ByRef errorMsg As String = "") As List(Of Invoice)
         ' Failures never throw to the caller, and each failure path returns a new empty list, so
@@ -87,10 +87,10 @@ Partial Public Class Invoices
                 If IncludeLinkedTxns Then
                     .CreateElement("IncludeLinkedTxns", "1")
                 End If
-                ' DefaultAll sends no PaidStatus element; any other value is mapped to its XML tag
+                ' All sends no PaidStatus element; any other value is mapped to its XML tag
                 ' through the PaidStatus enum table.
-                If PaidStatus <> qbPaidStatus.DefaultAll Then
-                    Dim QBEnum As Global.Enumerations.QBEnum = gEnum.GetQBEnumByEnumType(Enumerations.EnumType.PaidStatus)
+                If PaidStatus <> qbPaidStatus.All Then
+                    Dim QBEnum As Global.Enumerations.QBEnum = gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbPaidStatus)
                     .CreateElement("PaidStatus", QBEnum.GetEnumXMLtagByCode(PaidStatus))
                 End If
                 .EndAggregate("InvoiceQueryRq")
@@ -158,14 +158,14 @@ Partial Public Class Invoices
     ''' <param name="ToTxnDate">To date. This parameter is required.</param>
     ''' <param name="IncludeLineItems">If true, LineItem aggregates are to be included in the response for each Invoice. This parameter is optional.</param>
     ''' <param name="IncludeLinkedTxns">If true, linked transaction data is to be included in response. This parameter is optional</param>
-    ''' <param name="PaidStatus">DefaultAll. Indicates whether the invoice is paid, unpaid, or either. This parameter is optional.</param>
+    ''' <param name="PaidStatus">All. Indicates whether the invoice is paid, unpaid, or either. This parameter is optional.</param>
     ''' <param name="MaxReturned">Maximum number of returned records. This parameter is optional.</param>
     ''' <param name="errorMsg">Custom error message as string to be filled when there is a catched error</param>
     ''' <returns>Return a List with filled Invoice items</returns>
     Public Function GetInvoiceTxnDateRange(ByVal FromTxnDate As Date, ByVal ToTxnDate As Date,
                                         Optional IncludeLineItems As Boolean = False,
                                         Optional IncludeLinkedTxns As Boolean = False,
-                                        Optional PaidStatus As qbPaidStatus = qbPaidStatus.DefaultAll,
+                                        Optional PaidStatus As qbPaidStatus = qbPaidStatus.All,
                                         Optional MaxReturned As Integer = 0,
                                         Optional ByRef errorMsg As String = "") As List(Of Invoice)
         Try
@@ -209,8 +209,8 @@ Partial Public Class Invoices
                 If IncludeLinkedTxns Then
                     .CreateElement("IncludeLinkedTxns", "1")
                 End If
-                If PaidStatus <> qbPaidStatus.DefaultAll Then
-                    Dim QBEnum As Global.Enumerations.QBEnum = gEnum.GetQBEnumByEnumType(Enumerations.EnumType.PaidStatus)
+                If PaidStatus <> qbPaidStatus.All Then
+                    Dim QBEnum As Global.Enumerations.QBEnum = gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbPaidStatus)
                     .CreateElement("PaidStatus", QBEnum.GetEnumXMLtagByCode(PaidStatus))
                 End If
                 .EndAggregate("InvoiceQueryRq")
@@ -260,14 +260,14 @@ Partial Public Class Invoices
     ''' <param name="DateMacro">The TxnDateMacro clause. An enumeration of Enumerations.qbDateMacro. This parameter is required.</param>
     ''' <param name="IncludeLineItems">If true, LineItem aggregates are to be included in the response for each Invoice. This parameter is optional.</param>
     ''' <param name="IncludeLinkedTxns">If true, linked transaction data is to be included in response. This parameter is optional</param>
-    ''' <param name="PaidStatus">DefaultAll. Indicates whether the invoice is paid, unpaid, or either. This parameter is optional.</param>
+    ''' <param name="PaidStatus">All. Indicates whether the invoice is paid, unpaid, or either. This parameter is optional.</param>
     ''' <param name="MaxReturned">Maximum number of returned records. This parameter is optional.</param>
     ''' <param name="errorMsg">Custom error message as string to be filled when there is a catched error</param>
     ''' <returns>Return a List with filled Invoice items</returns>
     Public Function GetInvoiceTxnDateMacro(ByVal DateMacro As qbDateMacro,
                                         Optional IncludeLineItems As Boolean = False,
                                         Optional IncludeLinkedTxns As Boolean = False,
-                                        Optional PaidStatus As qbPaidStatus = qbPaidStatus.DefaultAll,
+                                        Optional PaidStatus As qbPaidStatus = qbPaidStatus.All,
                                         Optional MaxReturned As Integer = 0,
                                         Optional ByRef errorMsg As String = "") As List(Of Invoice)
         Try
@@ -301,7 +301,7 @@ Partial Public Class Invoices
 
                 ' DateMacro has no value that is skipped, so it is always mapped and sent, in
                 ' place of From and To dates inside TxnDateRangeFilter.
-                Dim QBEnum As Global.Enumerations.QBEnum = gEnum.GetQBEnumByEnumType(Enumerations.EnumType.DateMacro)
+                Dim QBEnum As Global.Enumerations.QBEnum = gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbDateMacro)
                 .CreateElement("DateMacro", QBEnum.GetEnumXMLtagByCode(DateMacro))
 
                 .EndAggregate("TxnDateRangeFilter")
@@ -311,10 +311,10 @@ Partial Public Class Invoices
                 If IncludeLinkedTxns Then
                     .CreateElement("IncludeLinkedTxns", "1")
                 End If
-                If PaidStatus <> qbPaidStatus.DefaultAll Then
+                If PaidStatus <> qbPaidStatus.All Then
                     ' The QBEnum variable from the DateMacro lookup is reused here for the
                     ' PaidStatus table.
-                    QBEnum = gEnum.GetQBEnumByEnumType(Enumerations.EnumType.PaidStatus)
+                    QBEnum = gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbPaidStatus)
                     .CreateElement("PaidStatus", QBEnum.GetEnumXMLtagByCode(PaidStatus))
                 End If
                 .EndAggregate("InvoiceQueryRq")
@@ -364,14 +364,14 @@ Partial Public Class Invoices
     ''' <param name="ListIDs">Indicates a collection of ListID values. This parameter is optional</param>
     ''' <param name="IncludeLineItems">If true, LineItem aggregates are to be included in the response for each Invoice.This parameter is optional</param>
     ''' <param name="IncludeLinkedTxns">If true, linked transaction data is to be included in response. This parameter is optional</param>
-    ''' <param name="PaidStatus">DefaultAll. Indicates whether the invoice is paid, unpaid, or either. This parameter is optional</param>
+    ''' <param name="PaidStatus">All. Indicates whether the invoice is paid, unpaid, or either. This parameter is optional</param>
     ''' <param name="MaxReturned">Maximum number of returned records. This parameter is optional.</param>
     ''' <param name="errorMsg">Custom error message as string to be filled when there is a catched error</param>
     ''' <returns>Return a List with filled Invoice items</returns>
     Public Function GetInvoiceByEntityListIDs(ByVal ListID As String, Optional ByVal ListIDs As List(Of String) = Nothing,
                                         Optional IncludeLineItems As Boolean = False,
                                         Optional IncludeLinkedTxns As Boolean = False,
-                                        Optional PaidStatus As qbPaidStatus = qbPaidStatus.DefaultAll,
+                                        Optional PaidStatus As qbPaidStatus = qbPaidStatus.All,
                                         Optional MaxReturned As Integer = 0,
                                         Optional ByRef errorMsg As String = "") As List(Of Invoice)
         Try
@@ -425,8 +425,8 @@ Partial Public Class Invoices
                 If IncludeLinkedTxns Then
                     .CreateElement("IncludeLinkedTxns", "1")
                 End If
-                If PaidStatus <> qbPaidStatus.DefaultAll Then
-                    Dim QBEnum As Global.Enumerations.QBEnum = gEnum.GetQBEnumByEnumType(Enumerations.EnumType.PaidStatus)
+                If PaidStatus <> qbPaidStatus.All Then
+                    Dim QBEnum As Global.Enumerations.QBEnum = gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbPaidStatus)
                     .CreateElement("PaidStatus", QBEnum.GetEnumXMLtagByCode(PaidStatus))
                 End If
                 .EndAggregate("InvoiceQueryRq")
@@ -476,14 +476,14 @@ Partial Public Class Invoices
     ''' <param name="FullNames">Indicates a collection of Full Names. All Full Names must be of the same entity type, i.e., Customer or Job. This parameter is optional</param>
     ''' <param name="IncludeLineItems">If true, LineItem aggregates are to be included in the response for each Invoice.This parameter is optional</param>
     ''' <param name="IncludeLinkedTxns">If true, linked transaction data is to be included in response. This parameter is optional</param>
-    ''' <param name="PaidStatus">DefaultAll. Indicates whether the invoice is paid, unpaid, or either. This parameter is optional</param>
+    ''' <param name="PaidStatus">All. Indicates whether the invoice is paid, unpaid, or either. This parameter is optional</param>
     ''' <param name="MaxReturned">Maximum number of returned records. This parameter is optional.</param>
     ''' <param name="errorMsg">Custom error message as string to be filled when there is a catched error</param>
     ''' <returns>Return a List with filled Invoice items</returns>
     Public Function GetInvoiceByEntityFullNames(ByVal FullName As String, Optional ByVal FullNames As List(Of String) = Nothing,
                                         Optional IncludeLineItems As Boolean = False,
                                         Optional IncludeLinkedTxns As Boolean = False,
-                                        Optional PaidStatus As qbPaidStatus = qbPaidStatus.DefaultAll,
+                                        Optional PaidStatus As qbPaidStatus = qbPaidStatus.All,
                                         Optional MaxReturned As Integer = 0,
                                         Optional ByRef errorMsg As String = "") As List(Of Invoice)
         Try
@@ -536,8 +536,8 @@ Partial Public Class Invoices
                 If IncludeLinkedTxns Then
                     .CreateElement("IncludeLinkedTxns", "1")
                 End If
-                If PaidStatus <> qbPaidStatus.DefaultAll Then
-                    Dim QBEnum As Global.Enumerations.QBEnum = gEnum.GetQBEnumByEnumType(Enumerations.EnumType.PaidStatus)
+                If PaidStatus <> qbPaidStatus.All Then
+                    Dim QBEnum As Global.Enumerations.QBEnum = gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbPaidStatus)
                     .CreateElement("PaidStatus", QBEnum.GetEnumXMLtagByCode(PaidStatus))
                 End If
                 .EndAggregate("InvoiceQueryRq")

@@ -18,7 +18,7 @@ Partial Public Class Invoices
 
 #Region "Public Methods"
 
-  Public Function GetInvoiceByAccountFullNameWithChildren(ByVal FullNameWithChildren As String, Optional ByVal IncludeLineItems As Boolean = False, Optional ByVal IncludeLinkedTxns As Boolean = False, Optional PaidStatus As Enumerations.qbPaidStatus = qbPaidStatus.piqbdefault, Optional ByVal MaxReturned As Integer = 0, Optional ByRef errorMsg As String = "") As List(Of Invoice)
+  Public Function GetInvoiceByAccountFullNameWithChildren(ByVal FullNameWithChildren As String, Optional ByVal IncludeLineItems As Boolean = False, Optional ByVal IncludeLinkedTxns As Boolean = False, Optional PaidStatus As Enumerations.qbPaidStatus = Enumerations.qbPaidStatus.All, Optional ByVal MaxReturned As Integer = 0, Optional ByRef errorMsg As String = "") As List(Of Invoice)
     Try
 
       ' Stops before any request or status event when no session is open.
@@ -67,7 +67,7 @@ Partial Public Class Invoices
         If IncludeLinkedTxns = True Then .CreateElement("IncludeLinkedTxns", "1")  'Optional Boolean
         ' The default value sends no PaidStatus element. Any other value is turned into its qbXML
         ' tag through the enum lookup by its integer code.
-        If PaidStatus <> qbPaidStatus.piqbdefault Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.etqbPaidStatus).GetEnumXMLtagByCode(CInt(PaidStatus)))
+        If PaidStatus <> Enumerations.qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbPaidStatus).GetEnumXMLtagByCode(CInt(PaidStatus)))
 
 
         .EndAggregate("InvoiceQueryRq")
@@ -126,7 +126,7 @@ Partial Public Class Invoices
     End Try
 
   End Function
-  Public Function GetInvoiceByRefNumberMatch(ByVal RefNumber As String, ByVal MatchCriterion As Enumerations.qbMatchCriterion, Optional ByVal IncludeLineItems As Boolean = False, Optional ByVal IncludeLinkedTxns As Boolean = False, Optional PaidStatus As Enumerations.qbPaidStatus = qbPaidStatus.piqbdefault, Optional ByVal MaxReturned As Integer = 0, Optional ByRef errorMsg As String = "") As List(Of Invoice)
+  Public Function GetInvoiceByRefNumberMatch(ByVal RefNumber As String, ByVal MatchCriterion As Enumerations.qbMatchCriterion, Optional ByVal IncludeLineItems As Boolean = False, Optional ByVal IncludeLinkedTxns As Boolean = False, Optional PaidStatus As Enumerations.qbPaidStatus = Enumerations.qbPaidStatus.All, Optional ByVal MaxReturned As Integer = 0, Optional ByRef errorMsg As String = "") As List(Of Invoice)
     Try
 
       If gConnected = False Then
@@ -161,7 +161,7 @@ Partial Public Class Invoices
         .OpenAggregateOnly("RefNumberFilter", "", "", "")
         ' MatchCriterion is required inside RefNumberFilter, so it is always written, and it comes
         ' before RefNumber.
-        .CreateElement("MatchCriterion", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.etqbMatchCriterion).GetEnumXMLtagByCode(CInt(MatchCriterion))) 'required Enum
+        .CreateElement("MatchCriterion", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbMatchCriterion).GetEnumXMLtagByCode(CInt(MatchCriterion))) 'required Enum
         .CreateElement("RefNumber", RefNumber)
         .EndAggregate("RefNumberFilter")
 
@@ -169,7 +169,7 @@ Partial Public Class Invoices
         If MaxReturned > 0 Then .CreateElement("MaxReturned", CStr(MaxReturned))
         If IncludeLineItems = True Then .CreateElement("IncludeLineItems", "1")  'Optional Boolean
         If IncludeLinkedTxns = True Then .CreateElement("IncludeLinkedTxns", "1")  'Optional Boolean
-        If PaidStatus <> qbPaidStatus.piqbdefault Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.etqbPaidStatus).GetEnumXMLtagByCode(CInt(PaidStatus)))
+        If PaidStatus <> Enumerations.qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbPaidStatus).GetEnumXMLtagByCode(CInt(PaidStatus)))
 
 
         .EndAggregate("InvoiceQueryRq")
@@ -219,7 +219,7 @@ Partial Public Class Invoices
     End Try
 
   End Function
-  Public Function GetInvoiceByRefNumberRange(ByVal FromRefNumber As String, ByVal ToRefNumber As String, Optional ByVal IncludeLineItems As Boolean = False, Optional ByVal IncludeLinkedTxns As Boolean = False, Optional PaidStatus As Enumerations.qbPaidStatus = qbPaidStatus.piqbdefault, Optional ByVal MaxReturned As Integer = 0, Optional ByRef errorMsg As String = "") As List(Of Invoice)
+  Public Function GetInvoiceByRefNumberRange(ByVal FromRefNumber As String, ByVal ToRefNumber As String, Optional ByVal IncludeLineItems As Boolean = False, Optional ByVal IncludeLinkedTxns As Boolean = False, Optional PaidStatus As Enumerations.qbPaidStatus = Enumerations.qbPaidStatus.All, Optional ByVal MaxReturned As Integer = 0, Optional ByRef errorMsg As String = "") As List(Of Invoice)
     Try
 
       If gConnected = False Then
@@ -259,7 +259,7 @@ Partial Public Class Invoices
         If MaxReturned > 0 Then .CreateElement("MaxReturned", CStr(MaxReturned))
         If IncludeLineItems = True Then .CreateElement("IncludeLineItems", "1")  'Optional Boolean
         If IncludeLinkedTxns = True Then .CreateElement("IncludeLinkedTxns", "1")  'Optional Boolean
-        If PaidStatus <> qbPaidStatus.piqbdefault Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.etqbPaidStatus).GetEnumXMLtagByCode(CInt(PaidStatus)))
+        If PaidStatus <> Enumerations.qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbPaidStatus).GetEnumXMLtagByCode(CInt(PaidStatus)))
 
 
         .EndAggregate("InvoiceQueryRq")

@@ -52,7 +52,7 @@ Partial Public Class Invoices
     ''' Returns False only on cancellation or an unexpected error. A failure on a single record is
     ''' logged and the loop moves on.
     ''' </summary>
-    Private Function UpdateQB() As Boolean
+    Public Function UpdateQB() As Boolean
         Try
             'Initialize local Invoice table variables
             glog.LogEntry(gInfo, "Updating to QuickBooks. Invoice table.", gMyName)

@@ -261,16 +261,16 @@ modretry:
 
 
             Select Case gDatabaseSchema.DbType
-                Case DatabaseType.accdb
+                Case DatabaseType.Access
                     AccessPopulate(_invoiceList)
-                Case DatabaseType.mssql
+                Case DatabaseType.SQLServer
                     SQLServerPopulate(_invoiceList)
                 ' Azure uses the same SQL Server path.
-                Case DatabaseType.azure
+                Case DatabaseType.Azure
                     SQLServerPopulate(_invoiceList)
-                Case DatabaseType.mysql
+                Case DatabaseType.MySQL
                     MySQLServerPopulate(_invoiceList)
-                Case DatabaseType.oraclenet
+                Case DatabaseType.Oracle
                     OraclePopulate(_invoiceList)
             End Select
 

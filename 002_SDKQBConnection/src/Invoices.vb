@@ -62,17 +62,17 @@ Partial Public Class Invoices
     ''' Raised with "Querying QuickBooks" before each request and with "QuickBooks Queried" after it
     ''' returns.
     ''' </summary>
-    Public Event StatusEvent(Status As String)
-    Public Event RecordEvent(Count As Integer)
+    Public Event StatusEvent As StatusEventEventHandler
+    Public Event RecordEvent As RecordEventEventHandler
     ''' <summary>
     ''' Raised when gCancel is set, either before the request is built or after the response
     ''' arrives. The method then returns -1 or an empty list.
     ''' </summary>
-    Public Event CancelEvent()
+    Public Event CancelEvent As CancelEventEventHandler
     ''' <summary>
     ''' The message always starts with "Invoice table". errorMsg is given the same detail.
     ''' </summary>
-    Public Event ErrorEvent(ErrorString As String)
+    Public Event ErrorEvent As ErrorEventEventHandler
 #End Region
 
 #Region "Variables"

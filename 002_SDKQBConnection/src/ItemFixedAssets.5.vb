@@ -41,9 +41,8 @@ Partial Public Class ItemFixedAssets
             ' In "del" mode the table is cleared before any block is written, either by rebuilding
             ' it or by deleting every row. This happens before the connection is opened.
             If gAppendData = "del" And gCreateTablesFromScratch = True Then
-                Dim _BRetVal As Boolean
 
-                _BRetVal = gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
+                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
             ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
                 DeleteRecordFromDB(TableNameDB, True)
             End If

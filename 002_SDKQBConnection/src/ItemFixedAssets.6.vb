@@ -88,7 +88,7 @@ Partial Public Class ItemFixedAssets
                     If gRefreshDatabase = True Then
                         ' The item is queried again after the custom fields are written, so the
                         ' refreshed row includes them; the Add response above predates them.
-                        SendRequestToQB_ListID(TableNameQB, qbTableName.iItemFixedAsset, tempListID)
+                        SendRequestToQB_ListID(TableNameQB, qbTableName.ItemFixedAsset, tempListID)
                         GetAttributes(TableNameQB)
                         If gStatusSeverity <> "Error" And gResponse <> "" Then
                             itemFixedAssetList = New List(Of ItemFixedAsset)
@@ -211,7 +211,7 @@ Partial Public Class ItemFixedAssets
 
                     ' In a modify, the re-query runs even when gRefreshDatabase is off. The result
                     ' becomes "Updated" only if that query succeeds.
-                    SendRequestToQB_ListID(TableNameQB, qbTableName.iItemFixedAsset, tempListID)
+                    SendRequestToQB_ListID(TableNameQB, qbTableName.ItemFixedAsset, tempListID)
                     GetAttributes(TableNameQB)
                     If gStatusSeverity <> "Error" And gResponse <> "" Then
                         gOperationResult = "Updated"
@@ -268,15 +268,15 @@ Partial Public Class ItemFixedAssets
     Private Sub SendResponseToDatabase(_itemFixedAssetList As List(Of ItemFixedAsset))
         Try
             Select Case gDatabaseSchema.DbType
-                Case DatabaseType.dbAccess
+                Case DatabaseType.Access
                     AccessPopulate(_itemFixedAssetList)
-                Case DatabaseType.dbSQLServer
+                Case DatabaseType.SQLServer
                     SQLServerPopulate(_itemFixedAssetList)
-                Case DatabaseType.dbSQLServerUrl
+                Case DatabaseType.Azure
                     SQLServerPopulate(_itemFixedAssetList)
-                Case DatabaseType.dbMySQL
+                Case DatabaseType.MySQL
                     MySQLServerPopulate(_itemFixedAssetList)
-                Case DatabaseType.dbOracle
+                Case DatabaseType.Oracle
                     OraclePopulate(_itemFixedAssetList)
             End Select
         Catch ex As Exception

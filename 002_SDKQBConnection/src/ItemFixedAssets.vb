@@ -15,17 +15,17 @@ Partial Public Class ItemFixedAssets
 
     Public Const TableNameQB As String = "ItemFixedAsset"
     Public Const TableNameDB As String = "itemfixedasset"
-    Public Const EnumTableName As qbTableName = Enumerations.qbTableName.qbItemFixedAsset
+    Public Const EnumTableName As qbTableName = Enumerations.qbTableName.ItemFixedAsset
     Public Const InsertAllows As Boolean = True
     Public Const UpdateAllows As Boolean = True
     Public Const DeleteAllows As Boolean = True
     Public Const FullPopulate As Boolean = True
 
     Private mRecordCount As Integer = 0
-    Public Event StatusEvent As StatusEventEventHandler
-    Public Event RecordEvent As RecordEventEventHandler
-    Public Event CancelEvent As CancelEventEventHandler
-    Public Event ErrorEvent As ErrorEventEventHandler
+    Public Event StatusEvent(_Status As String)
+    Public Event RecordEvent(_CountSent As Integer, _CountTotal As Integer)
+    Public Event CancelEvent()
+    Public Event ErrorEvent(_Message As String)
     Private errorList As New List(Of ErrorClass)
 
     ''' <summary>
@@ -127,7 +127,7 @@ Partial Public Class ItemFixedAssets
     ''' Never returns Nothing: every failure or cancel gives a new empty list, so only errorMsg and
     ''' ErrorEvent tell an error apart from zero matches.
     ''' </summary>
-    Public Function GetAllItemFixedAsset(Optional ActiveStatus As qbActiveStatus = qbActiveStatus.qbAll, Optional MaxReturned As Integer = 0, Optional ByRef errorMsg As String = "") As List(Of ItemFixedAsset)
+    Public Function GetAllItemFixedAsset(Optional ActiveStatus As qbActiveStatus = qbActiveStatus.All, Optional MaxReturned As Integer = 0, Optional ByRef errorMsg As String = "") As List(Of ItemFixedAsset)
         Try
 
             If Not gConnected Then
@@ -152,8 +152,8 @@ Partial Public Class ItemFixedAssets
                 .NewClear()
                 .OpenAggregateOnly("ItemFixedAssetQueryRq", "", "", "")
                 ' qbAll sends no ActiveStatus element at all.
-                If ActiveStatus <> qbActiveStatus.qbAll Then
-                    .CreateElement("ActiveStatus", gEnum.GetQBEnumByEnumType(EnumType.qbActiveStatusEType).GetEnumXMLtagByCode(ActiveStatus))
+                If ActiveStatus <> qbActiveStatus.All Then
+                    .CreateElement("ActiveStatus", gEnum.GetQBEnumByEnumType(EnumType.qbActiveStatus).GetEnumXMLtagByCode(ActiveStatus))
                 End If
                 ' A MaxReturned of zero or less sends no limit element.
                 If MaxReturned > 0 Then

@@ -1,6 +1,6 @@
 Imports System.Xml
 Imports SDKDatabase.SDKUtilities
-Imports SDKQBConnection.Enumerations
+Imports Enumerations
 
 Partial Public Class ItemPayments
 

@@ -201,13 +201,13 @@ GoBackItemPayment:
             Select Case gDatabaseSchema.DbType
                 Case DatabaseType.Access
                     AccessPopulate(_itemPaymentList)
-                Case DatabaseType.SqlServer
+                Case DatabaseType.SQLServer
                     SQLServerPopulate(_itemPaymentList)
-                Case DatabaseType.SqlServerNative
+                Case DatabaseType.Azure
                     SQLServerPopulate(_itemPaymentList)
-                Case DatabaseType.MySQLServer
+                Case DatabaseType.MySQL
                     MySQLServerPopulate(_itemPaymentList)
-                Case DatabaseType.OracleServer
+                Case DatabaseType.Oracle
                     OraclePopulate(_itemPaymentList)
             End Select
         Catch ex As Exception

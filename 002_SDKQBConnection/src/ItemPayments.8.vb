@@ -1,5 +1,4 @@
 Option Explicit On
-Imports Interop.QBFC13
 Imports MySql.Data.MySqlClient
 Imports System.Data.SqlClient
 Partial Public Class ItemPayments

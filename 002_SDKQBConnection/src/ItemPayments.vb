@@ -32,10 +32,10 @@ Partial Public Class ItemPayments
     Private mResponseQueue As New Queue(Of String)
     Private mItemPaymentParsedQueue As New Queue(Of List(Of ItemPayment))
 
-    Public Event StatusEvent(status As String)
-    Public Event RecordEvent()
-    Public Event CancelEvent()
-    Public Event ErrorEvent(err As String)
+    Public Event StatusEvent As StatusEventEventHandler
+    Public Event RecordEvent As RecordEventEventHandler
+    Public Event CancelEvent As CancelEventEventHandler
+    Public Event ErrorEvent As ErrorEventEventHandler
 
     Public Sub ClearErrorList()
         ' This replaces the list instead of clearing it, so a reference obtained earlier from
@@ -142,7 +142,7 @@ Partial Public Class ItemPayments
     ''' <param name="errorMsg">Optional Error return on failure (ByRef)</param>
     ''' <returns>Returns a list of ItemPayment objects</returns>
     Public Function GetAllItemPayment(
-             Optional ByVal ActiveStatus As Enumerations.qbActiveStatus = Enumerations.qbActiveStatus.Both,
+             Optional ByVal ActiveStatus As Enumerations.qbActiveStatus = Enumerations.qbActiveStatus.All,
              Optional MaxReturned As Integer = 0,
              Optional ByRef errorMsg As String = "") As List(Of ItemPayment)
         Dim retList As New List(Of ItemPayment)
@@ -173,7 +173,7 @@ Partial Public Class ItemPayments
                 .OpenAggregateOnly("ItemPaymentQueryRq", "", "", "")
                 ' Both is expressed by leaving ActiveStatus out, because an absent filter returns
                 ' active and inactive records alike.
-                If ActiveStatus <> Enumerations.qbActiveStatus.Both Then .CreateElement("ActiveStatus", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbActiveStatus).GetEnumXMLtagByCode(ActiveStatus)) 'is more efficient.. more targeted
+                If ActiveStatus <> Enumerations.qbActiveStatus.All Then .CreateElement("ActiveStatus", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbActiveStatus).GetEnumXMLtagByCode(ActiveStatus)) 'is more efficient.. more targeted
 
 
                 ' A MaxReturned of zero or less writes no element, so the result is not capped.

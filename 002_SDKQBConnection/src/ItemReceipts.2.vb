@@ -298,7 +298,7 @@ Partial Public Class ItemReceipts
                         ' an added receipt has no TxnID until the accounting package assigns one.
                         ' When any field request was sent, the receipt is queried again by TxnID.
                         If UpdateCustomFields(tempItemReceipt, sendInvoiceList.First) = True Then
-                            SendRequestToQB_TxnID(TableNameQB, Enumerations.qbTableName.qbItemReceipt, sendInvoiceList.First.TxnID)
+                            SendRequestToQB_TxnID(TableNameQB, Enumerations.qbTableName.ItemReceipt, sendInvoiceList.First.TxnID)
 
                             If gResponse = "" Or gResponseQBError <> "" Or gStatusCode <> "0" Then
                                 NewError(TableNameQB, "UpdateQuickBooks", gResponseQBError, sendInvoiceList.First.TxnID, errorList)

@@ -126,7 +126,7 @@ Partial Public Class ItemReceipts
                     Next
                     ' Re-queries the receipt after the custom fields are written, so the
                     ' refresh sees their values.
-                    SendRequestToQB_TxnID(TableNameQB, qbTableName.itemrcpt, _txnID)
+                    SendRequestToQB_TxnID(TableNameQB, qbTableName.ItemReceipt, _txnID)
 
                     GetAttributes(TableNameQB)
 
@@ -192,13 +192,13 @@ Partial Public Class ItemReceipts
     Private Sub SendResponseToDatabase(_itemReceipList As List(Of ItemReceipt))
         Try
             Select Case gDatabaseSchema.DbType
-                Case DatabaseType.AccessDBType
+                Case DatabaseType.Access
                     AccessPopulate(_itemReceipList)
-                Case DatabaseType.SQLServer2008, DatabaseType.SQLServer2014
+                Case DatabaseType.SQLServer, DatabaseType.Azure
                     SQLServerPopulate(_itemReceipList)
-                Case DatabaseType.MySQL55
+                Case DatabaseType.MySQL
                     MySQLServerPopulate(_itemReceipList)
-                Case DatabaseType.OracleExpress
+                Case DatabaseType.Oracle
                     OraclePopulate(_itemReceipList)
             End Select
 

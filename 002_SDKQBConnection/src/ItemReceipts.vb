@@ -41,10 +41,10 @@ Partial Public Class ItemReceipts
     ''' Every failure raises ErrorEvent, and every early stop after gCancel raises CancelEvent
     ''' instead.
     ''' </summary>
-    Public Event StatusEvent(message As String)
-    Public Event RecordEvent()
-    Public Event CancelEvent()
-    Public Event ErrorEvent(message As String)
+    Public Event StatusEvent As StatusEventEventHandler
+    Public Event RecordEvent As RecordEventEventHandler
+    Public Event CancelEvent As CancelEventEventHandler
+    Public Event ErrorEvent As ErrorEventEventHandler
 
 #End Region
 
@@ -158,7 +158,7 @@ Partial Public Class ItemReceipts
     ''' Every failure or cancel returns a new empty list. errorMsg is set on failures but not on
     ''' cancel, so an empty list alone does not mean nothing matched.
     ''' </summary>
-    Public Function GetAllItemReceipt(Optional ByVal ActiveStatus As qbActiveStatus = qbActiveStatus.NotSet, Optional MaxReturned As Integer = 0, Optional ByRef errorMsg As String = "") As List(Of ItemReceipt)
+    Public Function GetAllItemReceipt(Optional ByVal ActiveStatus As qbActiveStatus = qbActiveStatus.All, Optional MaxReturned As Integer = 0, Optional ByRef errorMsg As String = "") As List(Of ItemReceipt)
 
         Try
             If Not gConnected Then
@@ -186,8 +186,8 @@ Partial Public Class ItemReceipts
                 .OpenAggregateOnly(TableNameQB & "QueryRq", "", "", "")
                 ' NotSet writes no ActiveStatus element. Any other value is sent as its qbXML tag
                 ' text.
-                If ActiveStatus <> qbActiveStatus.NotSet Then
-                    .CreateElement("ActiveStatus", gEnum.GetQBEnumByEnumType(EnumType.ActiveStatus).GetEnumXMLtagByCode(ActiveStatus))
+                If ActiveStatus <> qbActiveStatus.All Then
+                    .CreateElement("ActiveStatus", gEnum.GetQBEnumByEnumType(EnumType.qbActiveStatus).GetEnumXMLtagByCode(ActiveStatus))
                 End If
 
                 ' A MaxReturned of 0 or less omits the element, so the result is not capped by

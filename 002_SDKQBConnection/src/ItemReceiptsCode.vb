@@ -136,7 +136,7 @@ Partial Public Class ItemReceipts
                 .OpenAggregateOnly("NameFilter", "", "", "")
                 ' The enum value is turned into its XML tag through the MatchCriterion lookup
                 ' table, so a value missing from that table fails there and ends in the catch.
-                .CreateElement("MatchCriterion", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.MatchCriterion).GetEnumXMLtagByCode(MatchCriterion))
+                .CreateElement("MatchCriterion", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbMatchCriterion).GetEnumXMLtagByCode(MatchCriterion))
                 .CreateElement("Name", Name)
                 .EndAggregate("NameFilter")
                 If MaxReturned > 0 Then .CreateElement("MaxReturned", CStr(MaxReturned))

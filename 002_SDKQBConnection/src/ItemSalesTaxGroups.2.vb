@@ -155,7 +155,7 @@ Partial Public Class ItemSalesTaxGroups
                 .OpenAggregateOnly("NameFilter", "", "", "")
                 ' The MatchCriterion code is mapped to its XML tag through the shared enumeration
                 ' lookup, not written as a number.
-                .CreateElement("MatchCriterion", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.MatchCriterion).GetEnumXMLtagByCode(MatchCriterion))
+                .CreateElement("MatchCriterion", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbMatchCriterion).GetEnumXMLtagByCode(MatchCriterion))
                 .CreateElement("Name", Name)
                 .EndAggregate("NameFilter")
                 If MaxReturned > 0 Then

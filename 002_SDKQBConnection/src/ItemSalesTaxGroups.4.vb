@@ -38,7 +38,7 @@ Partial Public Class ItemSalesTaxGroups
          End If
          ' False continues the existing iterator named by gIteratorID instead of starting a new
          ' one.
-         GetRecordAndDataStart(TableNameQB, qbTableName.qbItemSalesTaxGroup, False, gIteratorID)
+         GetRecordAndDataStart(TableNameQB, qbTableName.ItemSalesTaxGroup, False, gIteratorID)
          TotalRecordNumber = gtotalRecord
          RemainingRecordNumber = Integer.Parse(gIteratorRemainingCount)
          ' The count keeps adding up across calls and is reset only when a block populate starts.
@@ -77,7 +77,7 @@ Partial Public Class ItemSalesTaxGroups
             Return itemSalesTaxGroupList
          End If
 
-         GetRecordCountFullPopulateTables(TableNameQB, qbTableName.qbItemSalesTaxGroup)
+         GetRecordCountFullPopulateTables(TableNameQB, qbTableName.ItemSalesTaxGroup)
          ' A zero count skips the query and goes straight to the status-message checks.
          If gRetCount <> "0" Then
 
@@ -151,7 +151,7 @@ Partial Public Class ItemSalesTaxGroups
             RaiseEvent CancelEvent()
             Return False
          End If
-         GetRecordCount(TableNameQB, qbTableName.qbItemSalesTaxGroup)
+         GetRecordCount(TableNameQB, qbTableName.ItemSalesTaxGroup)
          If gRetCount <> "0" Then
 
             ' If the count is not numeric, it falls through to the single-request path.
@@ -172,7 +172,7 @@ Partial Public Class ItemSalesTaxGroups
                RaiseEvent CancelEvent()
                Return False
             End If
-            SendRequestToQB(TableNameQB, qbTableName.qbItemSalesTaxGroup)
+            SendRequestToQB(TableNameQB, qbTableName.ItemSalesTaxGroup)
             RaiseEvent StatusEvent("QuickBooks Queried")
             If gCancel Then
                RaiseEvent CancelEvent()
@@ -323,7 +323,7 @@ Partial Public Class ItemSalesTaxGroups
       Try
          ' True with an empty ID starts a new iterator. Later calls continue it through
          ' gIteratorID.
-         GetRecordAndDataStart(TableNameQB, qbTableName.qbItemSalesTaxGroup, True, "")
+         GetRecordAndDataStart(TableNameQB, qbTableName.ItemSalesTaxGroup, True, "")
          mResponseQueue.Enqueue(gResponse)
          ' The total is taken from the first response as returned plus remaining. For example, 100
          ' returned with 150 remaining gives 250.
@@ -349,7 +349,7 @@ Partial Public Class ItemSalesTaxGroups
             Do While mResponseQueue.Count > 10
                Thread.Sleep(100)
             Loop
-            GetRecordAndDataStart(TableNameQB, qbTableName.qbItemSalesTaxGroup, False, gIteratorID)
+            GetRecordAndDataStart(TableNameQB, qbTableName.ItemSalesTaxGroup, False, gIteratorID)
             mResponseQueue.Enqueue(gResponse)
             ParsedList = New List(Of ItemSalesTaxGroup)
             TracePopulateSave(TableNameQB, mResponseQueue.Peek)
@@ -386,7 +386,7 @@ Partial Public Class ItemSalesTaxGroups
             RaiseEvent CancelEvent()
             Return False
          End If
-         GetRecordAndDataStart(TableNameQB, qbTableName.qbItemSalesTaxGroup, True, "")
+         GetRecordAndDataStart(TableNameQB, qbTableName.ItemSalesTaxGroup, True, "")
          RaiseEvent StatusEvent("QuickBooks Queried")
          If gCancel Then
             RaiseEvent CancelEvent()
@@ -428,7 +428,7 @@ Partial Public Class ItemSalesTaxGroups
                Return False
             End If
 
-            GetRecordAndDataStart(TableNameQB, qbTableName.qbItemSalesTaxGroup, False, gIteratorID)
+            GetRecordAndDataStart(TableNameQB, qbTableName.ItemSalesTaxGroup, False, gIteratorID)
             RaiseEvent StatusEvent("QuickBooks Queried")
             If gCancel Then
                RaiseEvent CancelEvent()

@@ -127,18 +127,18 @@ Partial Public Class ItemSalesTaxGroups
     ' **************************************************************************
     Private Sub SendResponseToDatabase(_itemSalesTaxGroupList As List(Of ItemSalesTaxGroup))
         Try
-            ' SQL Server and SQL Server Express share one path. Any other database type writes
+            ' SQL Server and Azure share one path. Any other database type writes
             ' nothing and raises no error.
             Select Case gDatabaseSchema.DbType
                 Case Enumerations.DatabaseType.Access
                     AccessPopulate(_itemSalesTaxGroupList)
                 Case Enumerations.DatabaseType.SQLServer
                     SQLServerPopulate(_itemSalesTaxGroupList)
-                Case Enumerations.DatabaseType.SQLServerExpress
+                Case Enumerations.DatabaseType.Azure
                     SQLServerPopulate(_itemSalesTaxGroupList)
-                Case Enumerations.DatabaseType.MySQLServer
+                Case Enumerations.DatabaseType.MySQL
                     MySQLServerPopulate(_itemSalesTaxGroupList)
-                Case Enumerations.DatabaseType.OracleServer
+                Case Enumerations.DatabaseType.Oracle
                     OraclePopulate(_itemSalesTaxGroupList)
             End Select
         Catch ex As Exception

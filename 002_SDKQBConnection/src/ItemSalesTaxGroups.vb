@@ -1,5 +1,5 @@
 Imports SDKDatabase.Properties
-Imports SDKQBConnection.Enumerations
+Imports Enumerations
 
 Partial Public Class ItemSalesTaxGroups
 
@@ -184,7 +184,7 @@ Partial Public Class ItemSalesTaxGroups
                 .NewClear()
                 .OpenAggregateOnly("ItemSalesTaxGroupQueryRq", "", "", "")
                 ' All sends no ActiveStatus element; other values are turned into their qbXML tag.
-                If ActiveStatus <> qbActiveStatus.All Then .CreateElement("ActiveStatus", gEnum.GetQBEnumByEnumType(EnumType.ActiveStatus).GetEnumXMLtagByCode(ActiveStatus))
+                If ActiveStatus <> qbActiveStatus.All Then .CreateElement("ActiveStatus", gEnum.GetQBEnumByEnumType(EnumType.qbActiveStatus).GetEnumXMLtagByCode(ActiveStatus))
                 ' Zero or a negative value sends no MaxReturned, so the result is not capped.
                 If MaxReturned > 0 Then .CreateElement("MaxReturned", MaxReturned)
                 ' OwnerID 0 asks QuickBooks to return the public custom fields with each item.

@@ -372,7 +372,7 @@ Partial Public Class ItemSalesTaxes
                 Return New Queue(Of ItemSalesTax)
             End If
 
-            GetRecordAndDataStart(TableNameQB, qbTableName.qbItemSalesTax, True, "")
+            GetRecordAndDataStart(TableNameQB, qbTableName.ItemSalesTax, True, "")
             ' The total is this block plus what the iterator still holds. For example, gRetCount
             ' "100" and gIteratorRemainingCount "250" give 350. A count that is not numeric makes
             ' Integer.Parse throw, and the Catch returns an empty queue.
@@ -441,7 +441,7 @@ Partial Public Class ItemSalesTaxes
 
             ' False with gIteratorID continues the iterator opened by StartRecordAndDataBlock, so
             ' Start must run first.
-            GetRecordAndDataStart(TableNameQB, qbTableName.qbItemSalesTax, False, gIteratorID)
+            GetRecordAndDataStart(TableNameQB, qbTableName.ItemSalesTax, False, gIteratorID)
 
             ' This method does not recompute gtotalRecord, so the total reported is the one
             ' computed in the last StartRecordAndDataBlock call.

@@ -2,7 +2,7 @@
 
 Imports System.Xml
 
-Imports SDKQBConnection.Enumerations
+Imports Enumerations
 
 #End Region
 

@@ -335,15 +335,15 @@ Partial Public Class ItemSalesTaxes
 
     Private Sub SendResponseToDatabase(_itemSalesTaxList As List(Of ItemSalesTax))
         Try
-            ' SQLNCLI11 uses the SQL Server path. Any other DbType writes nothing.
+            ' Azure uses the SQL Server path. Any other DbType writes nothing.
             Select Case gDatabaseSchema.DbType
                 Case DatabaseType.Access
                     AccessPopulate(_itemSalesTaxList)
                 Case DatabaseType.SQLServer
                     SQLServerPopulate(_itemSalesTaxList)
-                Case DatabaseType.SQLNCLI11
+                Case DatabaseType.Azure
                     SQLServerPopulate(_itemSalesTaxList)
-                Case DatabaseType.MySQLServer
+                Case DatabaseType.MySQL
                     MySQLServerPopulate(_itemSalesTaxList)
                 Case DatabaseType.Oracle
                     OraclePopulate(_itemSalesTaxList)

@@ -7,7 +7,7 @@ Partial Public Class ItemSalesTaxes
     Public StatusMessage As String = ""
     Public Const TableNameQB As String = "ItemSalesTax"
     Public Const TableNameDB As String = "itemsalestax"
-    Public Const EnumTableName As qbTableName = qbTableName.QB_ITEMSALESTAX
+    Public Const EnumTableName As qbTableName = qbTableName.ItemSalesTax
     Public Const InsertAllows As Boolean = True
     Public Const UpdateAllows As Boolean = True
     Public Const DeleteAllows As Boolean = True
@@ -110,7 +110,7 @@ Partial Public Class ItemSalesTaxes
 
     ' Get all item sales tax function
     Public Function GetAllItemSalesTax(
-                Optional ByVal ActiveStatus As qbActiveStatus = qbActiveStatus.QBOB_ALL,
+                Optional ByVal ActiveStatus As qbActiveStatus = qbActiveStatus.All,
                 Optional ByVal MaxReturned As Integer = 0,
                 Optional ByRef errorMsg As String = "") As List(Of ItemSalesTax)
 
@@ -137,10 +137,10 @@ Partial Public Class ItemSalesTaxes
                 .NewClear()
                 'declare in QBSDK as:              <!ELEMENT ItemSalesTaxQueryRq ((ListID | FullName)*, MetaData?, OwnerID*)>
                 .OpenAggregateOnly("ItemSalesTaxQueryRq", "", "", "")
-                ' QBOB_ALL sends no ActiveStatus element. Any other value is translated through
+                ' All sends no ActiveStatus element. Any other value is translated through
                 ' the active-status enum table into its XML tag.
-                If Not ActiveStatus = qbActiveStatus.QBOB_ALL Then
-                    .CreateElement("ActiveStatus", gEnum.GetQBEnumByEnumType(EnumType.QB_ACTIVESTATUS).GetEnumXMLtagByCode(CInt(ActiveStatus)))
+                If Not ActiveStatus = qbActiveStatus.All Then
+                    .CreateElement("ActiveStatus", gEnum.GetQBEnumByEnumType(EnumType.qbActiveStatus).GetEnumXMLtagByCode(CInt(ActiveStatus)))
                 End If
 
                 ' A MaxReturned of 0 or less writes no limit element.

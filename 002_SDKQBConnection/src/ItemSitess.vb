@@ -736,13 +736,13 @@ Public Class ItemSitess
             Select Case gDatabaseSchema.DbType
                 Case Enumerations.DatabaseType.Access
                     AccessPopulate(_itemSitesList)
-                Case Enumerations.DatabaseType.SqlServer
+                Case Enumerations.DatabaseType.SQLServer
                     SQLServerPopulate(_itemSitesList)
-                Case Enumerations.DatabaseType.SqlServerNative
+                Case Enumerations.DatabaseType.Azure
                     SQLServerPopulate(_itemSitesList)
-                Case Enumerations.DatabaseType.MySQLServer
+                Case Enumerations.DatabaseType.MySQL
                     MySQLServerPopulate(_itemSitesList)
-                Case Enumerations.DatabaseType.OracleServer
+                Case Enumerations.DatabaseType.Oracle
                     OraclePopulate(_itemSitesList)
             End Select
 

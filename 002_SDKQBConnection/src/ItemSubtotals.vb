@@ -1371,9 +1371,9 @@ TryToSendAgain:
                     AccessPopulate(_itemSubtotalList)
                 Case DatabaseType.SQLServer
                     SQLServerPopulate(_itemSubtotalList)
-                Case DatabaseType.SQLServer_2014
+                Case DatabaseType.Azure
                     SQLServerPopulate(_itemSubtotalList)
-                Case DatabaseType.MySQLServer
+                Case DatabaseType.MySQL
                     MySQLServerPopulate(_itemSubtotalList)
                 Case DatabaseType.Oracle
                     OraclePopulate(_itemSubtotalList)

@@ -148,13 +148,13 @@ Partial Public Module Module_SDKCore
             End If
 
             Select Case gDatabaseSchema.DbType
-                Case DatabaseType.MSAccess
+                Case DatabaseType.Access
                     SetOperationFieldTxnIDAccess(_tableName, _TxnID)
-                Case DatabaseType.MSSQL
+                Case DatabaseType.SQLServer
                     SetOperationFieldTxnIDSql(_tableName, _TxnID)
-                Case DatabaseType.MSSQLExp
+                Case DatabaseType.Azure
                     SetOperationFieldTxnIDSql(_tableName, _TxnID)
-                Case DatabaseType.MYSQL
+                Case DatabaseType.MySQL
                     SetOperationFieldTxnIDMySql(_tableName, _TxnID)
                 Case DatabaseType.Oracle
                     SetOperationFieldTxnIDOracle(_tableName, _TxnID)

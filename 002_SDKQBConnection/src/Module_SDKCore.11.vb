@@ -429,16 +429,16 @@ Partial Public Module Module_SDKCore
                 "WHENEVER WHERE WITH"
 
         Select Case gDatabaseSchema.DbType
-            Case Enumerations.DatabaseType.ACCESS
+            Case Enumerations.DatabaseType.Access
                 Return ReservedWord_Access.Contains(UCase(_nameCorrected))
-            Case Enumerations.DatabaseType.SQLSERVER
+            Case Enumerations.DatabaseType.SQLServer
                 Return ReservedWord.Contains(UCase(_nameCorrected))
-            ' PostgreSQL shares the general list with SQL Server.
-            Case Enumerations.DatabaseType.POSTGRES
+            ' Azure shares the general list with SQL Server.
+            Case Enumerations.DatabaseType.Azure
                 Return ReservedWord.Contains(UCase(_nameCorrected))
-            Case Enumerations.DatabaseType.MYSQL
+            Case Enumerations.DatabaseType.MySQL
                 Return ReservedWord_MySQL.Contains(UCase(_nameCorrected))
-            Case Enumerations.DatabaseType.ORACLE
+            Case Enumerations.DatabaseType.Oracle
                 Return ReservedWord_Oracle.Contains(UCase(_nameCorrected))
             ' For any other database type no name is treated as reserved, so no Col_ prefix is
             ' added.

@@ -112,21 +112,21 @@ Partial Public Module Module_SDKCore
             End If
 
             Select Case gDatabaseSchema.DbType
-                Case Enumerations.DatabaseType.MicrosoftAccess
+                Case Enumerations.DatabaseType.Access
                     ' Every call builds a new connection object and replaces the one held in the
                     ' module variable. A freshly created connection is in the Closed state, so
                     ' Open always runs.
                     oConnAccess = New OleDbConnection(gDatabaseSchema.ConnectionString)
                     If oConnAccess.State = ConnectionState.Closed Then oConnAccess.Open()
                     gConnectionString = gDatabaseSchema.ConnectionString
-                Case Enumerations.DatabaseType.MicrosoftSQLSvr
+                Case Enumerations.DatabaseType.SQLServer
                     ' The database name is appended to the connection string. gConnectionString
                     ' records that same combined string so later connections reach the same
                     ' database.
                     oConnSQL = New SqlConnection(gDatabaseSchema.ConnectionString & ";" & "database=" & gDatabaseSchema.DbName)
                     If oConnSQL.State = ConnectionState.Closed Then oConnSQL.Open()
                     gConnectionString = gDatabaseSchema.ConnectionString & ";" & "database=" & gDatabaseSchema.DbName
-                Case Enumerations.DatabaseType.MySQL
+                Case Enumerations.DatabaseType.Azure
                     ' This case stores its connection in oConnSQL, and
                     ' CloseDatabaseConnectionModule closes oConnSQL for the same type, so the two
                     ' must stay paired.
@@ -134,11 +134,11 @@ Partial Public Module Module_SDKCore
                     If oConnSQL.State = ConnectionState.Closed Then oConnSQL.Open()
                     gConnectionString = gDatabaseSchema.ConnectionString
 
-                Case Enumerations.DatabaseType.MySQLLocal
+                Case Enumerations.DatabaseType.MySQL
                     oConnMySQL = New MySqlConnection(gDatabaseSchema.ConnectionString & ";" & "database=" & gDatabaseSchema.DbName)
                     If oConnMySQL.State = ConnectionState.Closed Then oConnMySQL.Open()
                     gConnectionString = gDatabaseSchema.ConnectionString & ";" & "database=" & gDatabaseSchema.DbName
-                Case Enumerations.DatabaseType.OracleDB
+                Case Enumerations.DatabaseType.Oracle
                     oConnOracle = New OracleConnection(gDatabaseSchema.ConnectionString)
                     If oConnOracle.State = ConnectionState.Closed Then oConnOracle.Open()
                     gConnectionString = gDatabaseSchema.ConnectionString
@@ -160,15 +160,15 @@ Partial Public Module Module_SDKCore
             ' A missing schema or a connection that was never opened throws, and the error is only
             ' logged.
             Select Case gDatabaseSchema.DbType
-                Case Enumerations.DatabaseType.MicrosoftAccess
+                Case Enumerations.DatabaseType.Access
                     oConnAccess.Close()
-                Case Enumerations.DatabaseType.MicrosoftSQLSvr
+                Case Enumerations.DatabaseType.SQLServer
+                    oConnSQL.Close()
+                Case Enumerations.DatabaseType.Azure
                     oConnSQL.Close()
                 Case Enumerations.DatabaseType.MySQL
-                    oConnSQL.Close()
-                Case Enumerations.DatabaseType.MySQLLocal
                     oConnMySQL.Close()
-                Case Enumerations.DatabaseType.OracleDB
+                Case Enumerations.DatabaseType.Oracle
                     oConnOracle.Close()
             End Select
 
@@ -197,7 +197,7 @@ Partial Public Module Module_SDKCore
                 Case Enumerations.qbReportDateMacro.All
                     _FromReportDate = ""
                     _ToReportDate = ""
-                Case Enumerations.qbReportDateMacro.Unknown
+                Case Enumerations.qbReportDateMacro.None
                     Exit Sub
                 Case Enumerations.qbReportDateMacro.LastMonth
                     ' Going back curday - 1 days lands on the 1st of this month, and one month

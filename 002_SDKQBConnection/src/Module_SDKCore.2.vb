@@ -137,13 +137,13 @@ Partial Module Module_SDKCore
         Try
 
             Select Case gDatabaseSchema.DbType
-                Case DatabaseType.MSACCESS
+                Case DatabaseType.Access
                     Return GetDataRecordsToAddByTableNameAccess(_tableNameDB)
-                Case DatabaseType.SQLSERVER2008, DatabaseType.SQLSERVER2012
+                Case DatabaseType.SQLServer, DatabaseType.Azure
                     Return GetDataRecordsToAddByTableNameSql(_tableNameDB)
-                Case DatabaseType.MYSQL
+                Case DatabaseType.MySQL
                     Return GetDataRecordsToAddByTableNameMySql(_tableNameDB)
-                Case DatabaseType.ORACLE
+                Case DatabaseType.Oracle
                     Return GetDataRecordsToAddByTableNameOracle(_tableNameDB)
                 Case Else
                     Return Nothing
@@ -277,13 +277,13 @@ Partial Module Module_SDKCore
         Try
 
             Select Case gDatabaseSchema.DbType
-                Case DatabaseType.MSACCESS
+                Case DatabaseType.Access
                     Return GetDataRecordsToDeleteByTableNameAccess(_tableNameDB)
-                Case DatabaseType.SQLSERVER2008, DatabaseType.SQLSERVER2012
+                Case DatabaseType.SQLServer, DatabaseType.Azure
                     Return GetDataRecordsToDeleteByTableNameSql(_tableNameDB)
-                Case DatabaseType.MYSQL
+                Case DatabaseType.MySQL
                     Return GetDataRecordsToDeleteByTableNameMySql(_tableNameDB)
-                Case DatabaseType.ORACLE
+                Case DatabaseType.Oracle
                     Return GetDataRecordsToDeleteByTableNameOracle(_tableNameDB)
                 Case Else
                     Return Nothing
@@ -417,13 +417,13 @@ Partial Module Module_SDKCore
         Try
 
             Select Case gDatabaseSchema.DbType
-                Case DatabaseType.MSACCESS
+                Case DatabaseType.Access
                     Return GetTableRecordFromDatabaseByListIDAccess(_tableNameDB, _ListID)
-                Case DatabaseType.SQLSERVER2008, DatabaseType.SQLSERVER2012
+                Case DatabaseType.SQLServer, DatabaseType.Azure
                     Return GetTableRecordFromDatabaseByListIDSql(_tableNameDB, _ListID)
-                Case DatabaseType.MYSQL
+                Case DatabaseType.MySQL
                     Return GetTableRecordFromDatabaseByListIDMySql(_tableNameDB, _ListID)
-                Case DatabaseType.ORACLE
+                Case DatabaseType.Oracle
                     Return GetTableRecordFromDatabaseByListIDOracle(_tableNameDB, _ListID)
                 Case Else
                     Return Nothing
@@ -533,13 +533,13 @@ Partial Module Module_SDKCore
         Try
 
             Select Case gDatabaseSchema.DbType
-                Case DatabaseType.MSACCESS
+                Case DatabaseType.Access
                     Return GetTableRecordFromDatabaseByFullNameAccess(_tableNameDB, _FullName)
-                Case DatabaseType.SQLSERVER2008, DatabaseType.SQLSERVER2012
+                Case DatabaseType.SQLServer, DatabaseType.Azure
                     Return GetTableRecordFromDatabaseByFullNameSql(_tableNameDB, _FullName)
-                Case DatabaseType.MYSQL
+                Case DatabaseType.MySQL
                     Return GetTableRecordFromDatabaseByFullNameMySql(_tableNameDB, _FullName)
-                Case DatabaseType.ORACLE
+                Case DatabaseType.Oracle
                     Return GetTableRecordFromDatabaseByFullNameOracle(_tableNameDB, _FullName)
                 Case Else
                     Return Nothing

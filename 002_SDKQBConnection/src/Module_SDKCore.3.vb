@@ -116,13 +116,13 @@ Partial Public Module Module_SDKCore
             Select Case gDatabaseSchema.DbType
                 Case DatabaseType.Access
                     Return GetTableRecordFromDatabaseByTxnIDAccess(_tableNameDB, _TxnID)
-                Case DatabaseType.SQLSERVER
+                Case DatabaseType.SQLServer
                     Return GetTableRecordFromDatabaseByTxnIDSql(_tableNameDB, _TxnID)
-                Case DatabaseType.LOCALDB
+                Case DatabaseType.Azure
                     Return GetTableRecordFromDatabaseByTxnIDSql(_tableNameDB, _TxnID)
-                Case DatabaseType.MYSQL
+                Case DatabaseType.MySQL
                     Return GetTableRecordFromDatabaseByTxnIDMySql(_tableNameDB, _TxnID)
-                Case DatabaseType.ORACLE
+                Case DatabaseType.Oracle
                     Return GetTableRecordFromDatabaseByTxnIDOracle(_tableNameDB, _TxnID)
 
 
@@ -224,13 +224,13 @@ Partial Public Module Module_SDKCore
             Select Case gDatabaseSchema.DbType
                 Case DatabaseType.Access
                     Return GetDataRecordsByTableNameAccess(_tableNameDB)
-                Case DatabaseType.SQLSERVER
+                Case DatabaseType.SQLServer
                     Return GetDataRecordsByTableNameSql(_tableNameDB)
-                Case DatabaseType.LOCALDB
+                Case DatabaseType.Azure
                     Return GetDataRecordsByTableNameSql(_tableNameDB)
-                Case DatabaseType.MYSQL
+                Case DatabaseType.MySQL
                     Return GetDataRecordsByTableNameMySql(_tableNameDB)
-                Case DatabaseType.ORACLE
+                Case DatabaseType.Oracle
                     Return GetDataRecordsByTableNameOracle(_tableNameDB)
                 Case Else
             End Select
@@ -346,13 +346,13 @@ Partial Public Module Module_SDKCore
             Select Case gDatabaseSchema.DbType
                 Case DatabaseType.Access
                     Return GetDataRecordsByTableChildNameAccess(_tableNameDB, _PARENT_IDKEY)
-                Case DatabaseType.SQLSERVER
+                Case DatabaseType.SQLServer
                     Return GetDataRecordsByTableChildNameSql(_tableNameDB, _PARENT_IDKEY)
-                Case DatabaseType.LOCALDB
+                Case DatabaseType.Azure
                     Return GetDataRecordsByTableChildNameSql(_tableNameDB, _PARENT_IDKEY)
-                Case DatabaseType.MYSQL
+                Case DatabaseType.MySQL
                     Return GetDataRecordsByTableChildNameMySql(_tableNameDB, _PARENT_IDKEY)
-                Case DatabaseType.ORACLE
+                Case DatabaseType.Oracle
                     Return GetDataRecordsByTableChildNameOracle(_tableNameDB, _PARENT_IDKEY)
                 Case Else
 
@@ -456,13 +456,13 @@ Partial Public Module Module_SDKCore
             Select Case gDatabaseSchema.DbType
                 Case DatabaseType.Access
                     Return GetDataRecordsByTableChildNameGroupPARENTAccess(_tableNameDB, _GroupPARENT_IDKEY)
-                Case DatabaseType.SQLSERVER
+                Case DatabaseType.SQLServer
                     Return GetDataRecordsByTableChildNameGroupPARENTSql(_tableNameDB, _GroupPARENT_IDKEY)
-                Case DatabaseType.LOCALDB
+                Case DatabaseType.Azure
                     Return GetDataRecordsByTableChildNameGroupPARENTSql(_tableNameDB, _GroupPARENT_IDKEY)
-                Case DatabaseType.MYSQL
+                Case DatabaseType.MySQL
                     Return GetDataRecordsByTableChildNameGroupPARENTMySql(_tableNameDB, _GroupPARENT_IDKEY)
-                Case DatabaseType.ORACLE
+                Case DatabaseType.Oracle
                     Return GetDataRecordsByTableChildNameGroupPARENTOracle(_tableNameDB, _GroupPARENT_IDKEY)
                 Case Else
 

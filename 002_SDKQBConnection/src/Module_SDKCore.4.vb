@@ -105,24 +105,24 @@ Partial Public Module Module_SDKCore
     Public Function GetDataRecordsDataExtRetTable(_tableNameDB As String, _PARENT_IDKEY As String) As Object
         Try
             Select Case gDatabaseSchema.DbType
-                Case DatabaseType.ACCESS_DB_TYPE
+                Case DatabaseType.Access
                     Dim rows As OleDb.OleDbDataReader
                     rows = GetDataRecordsDataExtRetTableAccess(_tableNameDB, _PARENT_IDKEY)
                     Return rows
-                ' Both SQL Server types take the same SqlClient path.
-                Case DatabaseType.MSSQL
+                ' SQL Server and Azure take the same SqlClient path.
+                Case DatabaseType.SQLServer
                     Dim rows As SqlClient.SqlDataReader
                     rows = GetDataRecordsDataExtRetTableSql(_tableNameDB, _PARENT_IDKEY)
                     Return rows
-                Case DatabaseType.MSSQL_SERVER_EXPRESS
+                Case DatabaseType.Azure
                     Dim rows As SqlClient.SqlDataReader
                     rows = GetDataRecordsDataExtRetTableSql(_tableNameDB, _PARENT_IDKEY)
                     Return rows
-                Case DatabaseType.MYSQL_TYPE
+                Case DatabaseType.MySQL
                     Dim rows As MySql.Data.MySqlClient.MySqlDataReader
                     rows = GetDataRecordsDataExtRetTableMySql(_tableNameDB, _PARENT_IDKEY)
                     Return rows
-                Case DatabaseType.ORACLE_DB_TYPE
+                Case DatabaseType.Oracle
                     Dim rows As Oracle.ManagedDataAccess.Client.OracleDataReader
                     rows = GetDataRecordsDataExtRetTableOracle(_tableNameDB, _PARENT_IDKEY)
                     Return rows
@@ -247,23 +247,23 @@ Partial Public Module Module_SDKCore
     Public Function GetDataRecordsByTableGroupPARENTName(_tableNameDB As String, _GroupPARENT_IDKEY As String) As Object
         Try
             Select Case gDatabaseSchema.DbType
-                Case DatabaseType.ACCESS_DB_TYPE
+                Case DatabaseType.Access
                     Dim rows As OleDb.OleDbDataReader
                     rows = GetDataRecordsByTableGroupPARENTNameAccess(_tableNameDB, _GroupPARENT_IDKEY)
                     Return rows
-                Case DatabaseType.MSSQL
+                Case DatabaseType.SQLServer
                     Dim rows As SqlClient.SqlDataReader
                     rows = GetDataRecordsByTableGroupPARENTNameSql(_tableNameDB, _GroupPARENT_IDKEY)
                     Return rows
-                Case DatabaseType.MSSQL_SERVER_EXPRESS
+                Case DatabaseType.Azure
                     Dim rows As SqlClient.SqlDataReader
                     rows = GetDataRecordsByTableGroupPARENTNameSql(_tableNameDB, _GroupPARENT_IDKEY)
                     Return rows
-                Case DatabaseType.MYSQL_TYPE
+                Case DatabaseType.MySQL
                     Dim rows As MySql.Data.MySqlClient.MySqlDataReader
                     rows = GetDataRecordsByTableGroupPARENTNameMySql(_tableNameDB, _GroupPARENT_IDKEY)
                     Return rows
-                Case DatabaseType.ORACLE_DB_TYPE
+                Case DatabaseType.Oracle
                     Dim rows As Oracle.ManagedDataAccess.Client.OracleDataReader
                     rows = GetDataRecordsByTableGroupPARENTNameOracle(_tableNameDB, _GroupPARENT_IDKEY)
                     Return rows
@@ -287,15 +287,15 @@ Partial Public Module Module_SDKCore
     Public Sub DataExtDefPopulate(_tableNameDB As String, _PARENT_IDKEY As String, _tempDataExtRetList As List(Of DataExtRet))
         Try
             Select Case gDatabaseSchema.DbType
-                Case DatabaseType.ACCESS_DB_TYPE
+                Case DatabaseType.Access
                     Call DataExtDefPopulateAccess(_tableNameDB, _PARENT_IDKEY, _tempDataExtRetList)
-                Case DatabaseType.MSSQL
+                Case DatabaseType.SQLServer
                     Call DataExtDefPopulateSql(_tableNameDB, _PARENT_IDKEY, _tempDataExtRetList)
-                Case DatabaseType.MSSQL_SERVER_EXPRESS
+                Case DatabaseType.Azure
                     Call DataExtDefPopulateSql(_tableNameDB, _PARENT_IDKEY, _tempDataExtRetList)
-                Case DatabaseType.MYSQL_TYPE
+                Case DatabaseType.MySQL
                     Call DataExtDefPopulateMySql(_tableNameDB, _PARENT_IDKEY, _tempDataExtRetList)
-                Case DatabaseType.ORACLE_DB_TYPE
+                Case DatabaseType.Oracle
                     Call DataExtDefPopulateOracle(_tableNameDB, _PARENT_IDKEY, _tempDataExtRetList)
             End Select
         Catch ex As Exception

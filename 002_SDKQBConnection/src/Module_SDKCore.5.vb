@@ -101,8 +101,8 @@ Partial Public Module Module_SDKCore
                 gTable.TableNameEnumValue <> qbTableName.qbCheckingSavings And
                 gTable.TableNameEnumValue <> qbTableName.qbTerms And
                 gTable.TableNameEnumValue <> qbTableName.qbCreditCard And
-                gTable.TableNameEnumValue <> qbTableName.qbClass And
-                gTable.TableNameEnumValue <> qbTableName.qbOtherName Then
+                gTable.TableNameEnumValue <> qbTableName.Class_ And
+                gTable.TableNameEnumValue <> qbTableName.OtherName Then
                     gXmlBuilder.CreateElement("ActiveStatus", "All")
 
                     'Entity/ListDel Do Not Have FromModifiedDate or ToModifiedDate
@@ -215,8 +215,8 @@ Partial Public Module Module_SDKCore
                 gTable.TableNameEnumValue <> qbTableName.qbCheckingSavings And
                 gTable.TableNameEnumValue <> qbTableName.qbTerms And
                 gTable.TableNameEnumValue <> qbTableName.qbCreditCard And
-                gTable.TableNameEnumValue <> qbTableName.qbClass And
-                gTable.TableNameEnumValue <> qbTableName.qbOtherName Then
+                gTable.TableNameEnumValue <> qbTableName.Class_ And
+                gTable.TableNameEnumValue <> qbTableName.OtherName Then
                     gXmlBuilder.CreateElement("ActiveStatus", "All")
 
                     'Entity/ListDel Do Not Have FromModifiedDate or ToModifiedDate
@@ -233,7 +233,7 @@ Partial Public Module Module_SDKCore
             If gTable.HasDataExts Then gXmlBuilder.CreateElement("OwnerID", "0")
 
             ' Currency replies are limited to ListID, FullName and Name.
-            If gTable.TableNameEnumValue = qbTableName.qbCurrency Then
+            If gTable.TableNameEnumValue = qbTableName.Currency Then
                 With gXmlBuilder
                     .CreateElement("IncludeRetElement", "ListID")
                     .CreateElement("IncludeRetElement", "FullName")
@@ -530,11 +530,11 @@ Partial Public Module Module_SDKCore
                 gTable.TableNameEnumValue <> qbTableName.qbCheckingSavings And
                 gTable.TableNameEnumValue <> qbTableName.qbTerms And
                 gTable.TableNameEnumValue <> qbTableName.qbCreditCard And
-                gTable.TableNameEnumValue <> qbTableName.qbClass And
-                gTable.TableNameEnumValue <> qbTableName.qbOtherName And
-                gTable.TableNameEnumValue <> qbTableName.qbEstimate And
+                gTable.TableNameEnumValue <> qbTableName.Class_ And
+                gTable.TableNameEnumValue <> qbTableName.OtherName And
+                gTable.TableNameEnumValue <> qbTableName.Estimate And
                 gTable.TableNameEnumValue <> qbTableName.qbUnit And
-                gTable.TableNameEnumValue <> qbTableName.qbDataExtDef And
+                gTable.TableNameEnumValue <> qbTableName.DataExtDef And
                 gTable.TableNameEnumValue <> qbTableName.qbList Then
 
                     ' This list of tables without ActiveStatus is longer than the one in the count

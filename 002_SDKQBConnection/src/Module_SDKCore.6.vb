@@ -468,14 +468,14 @@ Partial Public Module Module_SDKCore
         Try
             'pick the current database type
             Select Case gDatabaseSchema.DbType
-                Case DatabaseType.MicrosoftAccess
+                Case DatabaseType.Access
                     DeleteTxnRecordFromDBAccess(_tableNameDB, _TxnID, _RecordDeleted)
-                ' SQL Server and SQL Express share the SqlClient path.
-                Case DatabaseType.MsSQLServer
+                ' SQL Server and Azure share the SqlClient path.
+                Case DatabaseType.SQLServer
                     DeleteTxnRecordFromDBSql(_tableNameDB, _TxnID, _RecordDeleted)
-                Case DatabaseType.SQLExpress
+                Case DatabaseType.Azure
                     DeleteTxnRecordFromDBSql(_tableNameDB, _TxnID, _RecordDeleted)
-                Case DatabaseType.MySql
+                Case DatabaseType.MySQL
                     DeleteTxnRecordFromDBMySql(_tableNameDB, _TxnID, _RecordDeleted)
                 Case DatabaseType.Oracle
                     DeleteTxnRecordFromDBOracle(_tableNameDB, _TxnID, _RecordDeleted)
@@ -688,13 +688,13 @@ Partial Public Module Module_SDKCore
         Try
             'pick the current database type
             Select Case gDatabaseSchema.DbType
-                Case DatabaseType.MicrosoftAccess
+                Case DatabaseType.Access
                     DeleteDataExtDefRecordFromDBAccess(_tableNameDB, _DataExtID)
-                Case DatabaseType.MsSQLServer
+                Case DatabaseType.SQLServer
                     DeleteDataExtDefRecordFromDBSql(_tableNameDB, _DataExtID)
-                Case DatabaseType.SQLExpress
+                Case DatabaseType.Azure
                     DeleteDataExtDefRecordFromDBSql(_tableNameDB, _DataExtID)
-                Case DatabaseType.MySql
+                Case DatabaseType.MySQL
                     DeleteDataExtDefRecordFromDBMySql(_tableNameDB, _DataExtID)
                 Case DatabaseType.Oracle
                     DeleteDataExtDefRecordFromDBOracle(_tableNameDB, _DataExtID)
@@ -808,37 +808,6 @@ Partial Public Module Module_SDKCore
         Catch ex As Exception
             glog.LogEntry(gError, ex.Message & ". Method: DeleteDataExtDefRecordFromDBOracle", gMyName, False)
             NewError("ModuleDLL", "DeleteDataExtDefRecordFromDBOracle", ex.Message, "")
-        End Try
-
-    End Sub
-
-    Private Sub DeleteDataExtDefRecordFromDBSql(ByVal _tableNameDB As String, ByVal _DataExtID As String)
-
-        Try
-            Dim sSQL As String
-
-            sSQL = "DELETE FROM " & _tableNameDB & " WHERE DataExtID=@DataExtID"
-
-            commandSQL = New SqlCommand(sSQL, oConnSQL)
-
-            With commandSQL
-                .Connection = oConnSQL
-                .CommandType = System.Data.CommandType.Text
-                .CommandText = sSQL
-
-                'Clear params list for new query
-                .Parameters.Clear()
-
-                'The parameter name should map to _DataExtID field
-                commandSQL.Parameters.AddWithValue("@DataExtID", _DataExtID)
-            End With
-
-            commandSQL.ExecuteNonQuery()
-            commandSQL.Dispose()
-
-        Catch ex As Exception
-            glog.LogEntry(gError, ex.Message & ". Method: DeleteDataExtDefRecordFromDBSql", gMyName, False)
-            NewError("ModuleDLL", "DeleteDataExtDefRecordFromDBSql", ex.Message, "")
         End Try
 
     End Sub

@@ -1,4 +1,4 @@
-Imports SDKQBConnection.Enumerations
+Imports Enumerations
 
 Partial Public Module Module_SDKCore
 
@@ -51,14 +51,14 @@ Partial Public Module Module_SDKCore
         ' nothing and leaves _RecordDeleted unchanged.
         Try
             Select Case gDatabaseSchema.DbType
-                Case Enumerations.DatabaseType.MicrosoftAccess
+                Case Enumerations.DatabaseType.Access
                     DeleteListRecordFromDBAccess(_tableNameDB, _ListID, _RecordDeleted)
-                ' MSSQL and MSSQL2016 share the SqlClient implementation.
-                Case Enumerations.DatabaseType.MSSQL
+                ' SQL Server and Azure share the SqlClient implementation.
+                Case Enumerations.DatabaseType.SQLServer
                     DeleteListRecordFromDBSql(_tableNameDB, _ListID, _RecordDeleted)
-                Case Enumerations.DatabaseType.MSSQL2016
+                Case Enumerations.DatabaseType.Azure
                     DeleteListRecordFromDBSql(_tableNameDB, _ListID, _RecordDeleted)
-                Case Enumerations.DatabaseType.MySql
+                Case Enumerations.DatabaseType.MySQL
                     DeleteListRecordFromDBMySql(_tableNameDB, _ListID, _RecordDeleted)
                 Case Enumerations.DatabaseType.Oracle
                     DeleteListRecordFromDBOracle(_tableNameDB, _ListID, _RecordDeleted)
@@ -196,13 +196,13 @@ Partial Public Module Module_SDKCore
     Public Sub DeleteChildRecordFromDB(_tableNameDB As String, _PARENT_IDKEY As String)
         Try
             Select Case gDatabaseSchema.DbType
-                Case Enumerations.DatabaseType.MicrosoftAccess
+                Case Enumerations.DatabaseType.Access
                     DeleteChildRecordFromDBAccess(_tableNameDB, _PARENT_IDKEY)
-                Case Enumerations.DatabaseType.MSSQL
+                Case Enumerations.DatabaseType.SQLServer
                     DeleteChildRecordFromDBSql(_tableNameDB, _PARENT_IDKEY)
-                Case Enumerations.DatabaseType.MSSQL2016
+                Case Enumerations.DatabaseType.Azure
                     DeleteChildRecordFromDBSql(_tableNameDB, _PARENT_IDKEY)
-                Case Enumerations.DatabaseType.MySql
+                Case Enumerations.DatabaseType.MySQL
                     DeleteChildRecordFromDBMySql(_tableNameDB, _PARENT_IDKEY)
                 Case Enumerations.DatabaseType.Oracle
                     DeleteChildRecordFromDBOracle(_tableNameDB, _PARENT_IDKEY)
@@ -329,13 +329,13 @@ Partial Public Module Module_SDKCore
     Public Sub DeleteRecordFromDB(_tableNameDB As String, Optional _LogError As Boolean = True)
         Try
             Select Case gDatabaseSchema.DbType
-                Case Enumerations.DatabaseType.MicrosoftAccess
+                Case Enumerations.DatabaseType.Access
                     DeleteRecordFromDBAccess(_tableNameDB, _LogError)
-                Case Enumerations.DatabaseType.MSSQL
+                Case Enumerations.DatabaseType.SQLServer
                     DeleteRecordFromDBSql(_tableNameDB, _LogError)
-                Case Enumerations.DatabaseType.MSSQL2016
+                Case Enumerations.DatabaseType.Azure
                     DeleteRecordFromDBSql(_tableNameDB, _LogError)
-                Case Enumerations.DatabaseType.MySql
+                Case Enumerations.DatabaseType.MySQL
                     DeleteRecordFromDBMySql(_tableNameDB, _LogError)
                 Case Enumerations.DatabaseType.Oracle
                     DeleteRecordFromDBOracle(_tableNameDB, _LogError)

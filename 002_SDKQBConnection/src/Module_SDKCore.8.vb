@@ -374,13 +374,13 @@ Partial Public Module Module_SDKCore
         Try
             If gAppendData = "del" Then Exit Sub 'this is a special case
 
-            ' SQL Express shares the SQL Server path; any other DbType does nothing.
+            ' Azure shares the SQL Server path; any other DbType does nothing.
             Select Case gDatabaseSchema.DbType
-                Case DatabaseType.MicrosoftAccess
+                Case DatabaseType.Access
                     AppendStartQueryAccess(_tableName)
-                Case DatabaseType.MicrosoftSQLServer
+                Case DatabaseType.SQLServer
                     AppendStartQuerySql(_tableName)
-                Case DatabaseType.MicrosoftSQLExpress
+                Case DatabaseType.Azure
                     AppendStartQuerySql(_tableName)
                 Case DatabaseType.MySQL
                     AppendStartQueryMySql(_tableName)

@@ -16,13 +16,13 @@ Partial Public Module Module_SDKCore
             Select Case gDatabaseSchema.DbType
                 Case DatabaseType.Access
                     AppendStartQueryAccessChild(_tableName, _PARENT_IDKEY)
-                Case DatabaseType.SqlCe
-                    ' SQL Server Compact goes through the same SqlClient routine as SQL Server and
+                Case DatabaseType.Azure
+                    ' Azure goes through the same SqlClient routine as SQL Server and
                     ' uses oConnSQL.
                     AppendStartQuerySqlChild(_tableName, _PARENT_IDKEY)
-                Case DatabaseType.SqlServer
+                Case DatabaseType.SQLServer
                     AppendStartQuerySqlChild(_tableName, _PARENT_IDKEY)
-                Case DatabaseType.MySql
+                Case DatabaseType.MySQL
                     AppendStartQueryMySqlChild(_tableName, _PARENT_IDKEY)
                 Case DatabaseType.Oracle
                     AppendStartQueryOracleChild(_tableName, _PARENT_IDKEY)
@@ -158,11 +158,11 @@ Partial Public Module Module_SDKCore
             Select Case gDatabaseSchema.DbType
                 Case DatabaseType.Access
                     AppendStartQueryAccessChildGroup(_tableName, _GroupPARENT_IDKEY)
-                Case DatabaseType.SqlCe
+                Case DatabaseType.Azure
                     AppendStartQuerySqlChildGroup(_tableName, _GroupPARENT_IDKEY)
-                Case DatabaseType.SqlServer
+                Case DatabaseType.SQLServer
                     AppendStartQuerySqlChildGroup(_tableName, _GroupPARENT_IDKEY)
-                Case DatabaseType.MySql
+                Case DatabaseType.MySQL
                     AppendStartQueryMySqlChildGroup(_tableName, _GroupPARENT_IDKEY)
                 Case DatabaseType.Oracle
                     AppendStartQueryOracleChildGroup(_tableName, _GroupPARENT_IDKEY)
@@ -287,11 +287,11 @@ Partial Public Module Module_SDKCore
             Select Case gDatabaseSchema.DbType
                 Case DatabaseType.Access
                     AppendStartQueryAccessSubTableListID(_tableName, _ListID)
-                Case DatabaseType.SqlCe
+                Case DatabaseType.Azure
                     AppendStartQuerySqlSubTableListID(_tableName, _ListID)
-                Case DatabaseType.SqlServer
+                Case DatabaseType.SQLServer
                     AppendStartQuerySqlSubTableListID(_tableName, _ListID)
-                Case DatabaseType.MySql
+                Case DatabaseType.MySQL
                     AppendStartQueryMySqlSubTableListID(_tableName, _ListID)
                 Case DatabaseType.Oracle
                     AppendStartQueryOracleSubTableListID(_tableName, _ListID)
@@ -416,15 +416,15 @@ Partial Public Module Module_SDKCore
             ' When the marker is "del", this routine deletes nothing for every database type. This
             ' check runs before the dispatch, so it applies to all providers.
             If gAppendData = "del" Then Exit Sub
-            ' SQL Server Compact shares the SqlClient routine here too.
+            ' Azure shares the SqlClient routine here too.
             Select Case gDatabaseSchema.DbType
                 Case DatabaseType.Access
                     AppendEndQueryAccess(_tableName)
-                Case DatabaseType.SqlCe
+                Case DatabaseType.Azure
                     AppendEndQuerySql(_tableName)
-                Case DatabaseType.SqlServer
+                Case DatabaseType.SQLServer
                     AppendEndQuerySql(_tableName)
-                Case DatabaseType.MySql
+                Case DatabaseType.MySQL
                     AppendEndQueryMySQL(_tableName)
                 Case DatabaseType.Oracle
                     AppendEndQueryOracle(_tableName)
@@ -558,16 +558,16 @@ Partial Public Module Module_SDKCore
             ' The update runs only if at least one of the two config options is on. With both off,
             ' the routine returns before any database work is done.
             If gConfig.SetOperationFieldToNULL = False And gConfig.SetOperationFieldToResult = False Then Exit Sub
-            ' Uses the same dispatch rule as the tagging routines. SQL Server Compact shares the
+            ' Uses the same dispatch rule as the tagging routines. Azure shares the
             ' SqlClient routine, and any other type does nothing.
             Select Case gDatabaseSchema.DbType
                 Case DatabaseType.Access
                     SetOperationFieldListIDAccess(_tableName, _ListID)
-                Case DatabaseType.SqlCe
+                Case DatabaseType.Azure
                     SetOperationFieldListIDSql(_tableName, _ListID)
-                Case DatabaseType.SqlServer
+                Case DatabaseType.SQLServer
                     SetOperationFieldListIDSql(_tableName, _ListID)
-                Case DatabaseType.MySql
+                Case DatabaseType.MySQL
                     SetOperationFieldListIDMySql(_tableName, _ListID)
                 Case DatabaseType.Oracle
                     SetOperationFieldListIDOracle(_tableName, _ListID)

@@ -45,8 +45,8 @@ Partial Public Module Module_SDKCore
 
     Public oConnSQL As New SqlClient.SqlConnection
     Public commandSQL As New SqlClient.SqlCommand
-    Public oConnAccess As New OleDb.OleDbConnection
-    Public commandAccess As New OleDb.OleDbCommand
+    Public oConnAccess As OleDb.OleDbConnection
+    Public commandAccess As OleDb.OleDbCommand
     Public oConnMySQL As New MySqlClient.MySqlConnection
     Public commandMySQL As New MySqlClient.MySqlCommand
     Public oConnOracle As New Oracle.ManagedDataAccess.Client.OracleConnection
@@ -358,18 +358,19 @@ Partial Public Module Module_SDKCore
                 Case Enumerations.DatabaseType.Access
                     PopulateErrorTablesAccess()
 
-                ' Both mySQL and SQLServer write through oConnSQL with SqlClient. MySqlServer uses
+                ' Both Azure and SQLServer write through oConnSQL with SqlClient. MySQL uses
                 ' the MySQL connector connection.
-                Case Enumerations.DatabaseType.mySQL
+                Case Enumerations.DatabaseType.Azure
                     PopulateErrorTablesSqlServer()
 
                 Case Enumerations.DatabaseType.SQLServer
                     PopulateErrorTablesSqlServer()
 
-                Case Enumerations.DatabaseType.MySqlServer
+                Case Enumerations.DatabaseType.MySQL
                     PopulateErrorTablesMySQLServer()
 
                 Case Enumerations.DatabaseType.Oracle
+                    PopulateErrorTablesOracle()
 
             End Select
 
@@ -653,13 +654,13 @@ Partial Public Module Module_SDKCore
                 Case Enumerations.DatabaseType.Access
                     Return GetDataRecordsToUpdateByTableNameAccess(_tableNameDB)
 
-                Case Enumerations.DatabaseType.mySQL
+                Case Enumerations.DatabaseType.Azure
                     Return GetDataRecordsToUpdateByTableNameSql(_tableNameDB)
 
                 Case Enumerations.DatabaseType.SQLServer
                     Return GetDataRecordsToUpdateByTableNameSql(_tableNameDB)
 
-                Case Enumerations.DatabaseType.MySqlServer
+                Case Enumerations.DatabaseType.MySQL
                     Return GetDataRecordsToUpdateByTableNameMySql(_tableNameDB)
 
                 Case Enumerations.DatabaseType.Oracle

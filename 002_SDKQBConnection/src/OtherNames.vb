@@ -699,16 +699,16 @@ TOP:
   Private Sub SendResponseToDatabase()
     Try
       Select Case gDatabaseSchema.DbType
-        Case DatabaseType.dbAccess
+        Case DatabaseType.Access
           AccessPopulate()
-        Case DatabaseType.dbSQLServer
+        Case DatabaseType.SQLServer
           SQLServerPopulate()
-        ' dbSQLServerBellaLios uses the same SQL Server routine.
-        Case DatabaseType.dbSQLServerBellaLios
+        ' Azure uses the same SQL Server routine.
+        Case DatabaseType.Azure
           SQLServerPopulate()
-        Case DatabaseType.dbMySQLServer
+        Case DatabaseType.MySQL
           MySQLServerPopulate()
-        Case DatabaseType.dbOracleServer
+        Case DatabaseType.Oracle
           OraclePopulate()
       End Select
     Catch ex As Exception

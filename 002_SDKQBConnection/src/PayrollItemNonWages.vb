@@ -263,10 +263,10 @@ Public Class PayrollItemNonWages
                     AccessPopulate()
                 Case Enumerations.DatabaseType.SQLServer
                     SQLServerPopulate()
-                ' The ODBC variant is also written through SqlClient by SQLServerPopulate.
-                Case Enumerations.DatabaseType.SqlServer_odbc
+                ' Azure is also written through SqlClient by SQLServerPopulate.
+                Case Enumerations.DatabaseType.Azure
                     SQLServerPopulate()
-                Case Enumerations.DatabaseType.MySQLServer
+                Case Enumerations.DatabaseType.MySQL
                     MySQLServerPopulate()
                 Case Enumerations.DatabaseType.Oracle
                     OraclePopulate()

@@ -481,7 +481,7 @@ Public Class PayrollItemWages
                 AccessPopulate()
             ElseIf gDatabaseSchema.DbType = DatabaseType.SQLServer Then
                 SQLServerPopulate()
-            ElseIf gDatabaseSchema.DbType = DatabaseType.SQLServerCE Then
+            ElseIf gDatabaseSchema.DbType = DatabaseType.Azure Then
                 SQLServerPopulate()
             ElseIf gDatabaseSchema.DbType = DatabaseType.MySQL Then
                 MySQLServerPopulate()

@@ -677,23 +677,23 @@ ModError:
 
         Try
 
-            ' SQL Server and SQL Server Express share one writer. Any other DbType writes nothing,
+            ' SQL Server and Azure share one writer. Any other DbType writes nothing,
             ' and errors here are logged without NewError.
             Select Case gDatabaseSchema.DbType
 
-                Case Enumerations.DatabaseType.dbAccess
+                Case Enumerations.DatabaseType.Access
                     AccessPopulate()
 
-                Case Enumerations.DatabaseType.dbSQLServer
+                Case Enumerations.DatabaseType.SQLServer
                     SQLServerPopulate()
 
-                Case Enumerations.DatabaseType.dbSQLServerEx
+                Case Enumerations.DatabaseType.Azure
                     SQLServerPopulate()
 
-                Case Enumerations.DatabaseType.dbMySQLServer
+                Case Enumerations.DatabaseType.MySQL
                     MySQLServerPopulate()
 
-                Case Enumerations.DatabaseType.dbOracle
+                Case Enumerations.DatabaseType.Oracle
                     OraclePopulate()
 
             End Select

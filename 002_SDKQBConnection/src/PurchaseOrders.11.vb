@@ -1,4 +1,3 @@
-Imports Interop.QBFC13
 Imports System.Data.SqlClient
 Imports MySql.Data.MySqlClient
 Imports Oracle.ManagedDataAccess.Client

@@ -1,5 +1,4 @@
 Imports SDKDatabase
-Imports Interop.QBFC13
 Imports System.Data.OleDb
 Imports QuickBookEntities
 

@@ -16,7 +16,7 @@ Partial Public Class PurchaseOrders
     ''' <param name="ToModifiedDate">DateTime value for the ending date range filter for the query (Mandatory)</param>
     ''' <param name="IncludeLineItems">"Flag to indicate whether line items should be fetched with the query. (Optional, default is False)</param>
     ''' <param name="IncludeLinkedTxns">Flag to indicate whether linked transactions should be returned. (Optional, default is False)</param>
-    ''' <param name="PaidStatus">Enum qbPaidStatus to indicate if associated bill should be paid or not. (Optional, default qbPaidStatusAll)</param>
+    ''' <param name="PaidStatus">Enum qbPaidStatus to indicate if associated bill should be paid or not. (Optional, default All)</param>
     ''' <param name="MaxReturned">Integer specifying the max amounts of objects to be fetched. (Optional default = 0 for all records)</param>
     ''' <param name="errorMsg">If any problem is found within this method or internally, errorMsg will contain a details message of that error (Optional)</param>
     ''' <remarks>
@@ -140,7 +140,7 @@ Partial Public Class PurchaseOrders
     ''' <param name="ToTxnDate">DateTime value for the ending date range filter for the query (Mandatory)</param>
     ''' <param name="IncludeLineItems">"Flag to indicate whether line items should be fetched with the query. (Optional, default is False)</param>
     ''' <param name="IncludeLinkedTxns">Flag to indicate whether linked transactions should be returned. (Optional, default is False)</param>
-    ''' <param name="PaidStatus">qbPaidStatus enum to indicate if associated bill should be paid or not. (Optional, default qbPaidStatusAll)</param>
+    ''' <param name="PaidStatus">qbPaidStatus enum to indicate if associated bill should be paid or not. (Optional, default All)</param>
     ''' <param name="MaxReturned">Integer specifying the max amounts of objects to be fetched. (Optional default = 0 for all records)</param>
     ''' <param name="errorMsg">If any problem is found within this method or internally, errorMsg will contain a details message of that error (Optional)</param>
     ''' <remarks>
@@ -240,7 +240,7 @@ Partial Public Class PurchaseOrders
     ''' <param name="DateMacro">Enum qbDateMacro member to specify the date range macro for the query</param>
     ''' <param name="IncludeLineItems">Flag to indicate whether line items should be fetched with the query. (Optional, default is False)</param>
     ''' <param name="IncludeLinkedTxns">Flag to indicate whether linked transactions should be returned. (Optional, default is False)</param>
-    ''' <param name="PaidStatus">Enum qbPaidStatus to indicate if associated bill should be paid or not. (Optional, default qbPaidStatusAll)</param>
+    ''' <param name="PaidStatus">Enum qbPaidStatus to indicate if associated bill should be paid or not. (Optional, default All)</param>
     ''' <param name="MaxReturned">Integer specifying the max amounts of objects to be fetched. (Optional default = 0 for all records)</param>
     ''' <param name="errorMsg">If any problem is found within this method or internally, errorMsg will contain a details message of that error (Optional)</param>
     ''' <remarks>
@@ -335,7 +335,7 @@ Partial Public Class PurchaseOrders
     ''' <param name="ListIDs">List of string representing multiple ListID's from QuickBooks entities (Optional)</param>
     ''' <param name="IncludeLineItems">Flag to indicate whether line items should be fetched with the query. (Optional, default is False)</param>
     ''' <param name="IncludeLinkedTxns">Flag to indicate whether linked transactions should be returned. (Optional, default is False)</param>
-    ''' <param name="PaidStatus">Enum qbPaidStatus to indicate if associated bill should be paid or not. (Optional, default qbPaidStatusAll)</param>
+    ''' <param name="PaidStatus">Enum qbPaidStatus to indicate if associated bill should be paid or not. (Optional, default All)</param>
     ''' <param name="MaxReturned">Integer specifying the max amounts of objects to be fetched. (Optional default = 0 for all records)</param>
     ''' <param name="errorMsg">If any problem is found within this method or internally, errorMsg will contain details message of that error (Optional)</param>
     ''' <remarks>

@@ -12,7 +12,7 @@ Partial Public Class PurchaseOrders
     ''' failure, cancel or exception returns a new empty list, never Nothing. An empty list alone
     ''' does not show whether it failed or found no match, so check errorMsg or ErrorEvent.
     ''' </summary>
-    Public Function GetPurchaseOrderByAccountListIDWithChildren(ListIDWithChildren As String, Optional IncludeLineItems As Boolean = False, Optional IncludeLinkedTxns As Boolean = False, Optional PaidStatus As qbPaidStatus = qbPaidStatus.qbAll, Optional MaxReturned As Integer = Nothing, Optional ByRef errorMsg As String = "") As List(Of PurchaseOrder)
+    Public Function GetPurchaseOrderByAccountListIDWithChildren(ListIDWithChildren As String, Optional IncludeLineItems As Boolean = False, Optional IncludeLinkedTxns As Boolean = False, Optional PaidStatus As qbPaidStatus = qbPaidStatus.All, Optional MaxReturned As Integer = Nothing, Optional ByRef errorMsg As String = "") As List(Of PurchaseOrder)
         Try
             ' No events besides ErrorEvent fire when disconnected. StatusEvent is not raised.
             If gConnected = False Then
@@ -44,7 +44,7 @@ Partial Public Class PurchaseOrders
                 If IncludeLinkedTxns = True Then .CreateElement("IncludeLinkedTxns", "1")
                 ' qbAll is never sent. Any other value is turned into its XML tag through the enum
                 ' table.
-                If PaidStatus <> qbPaidStatus.qbAll Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
+                If PaidStatus <> qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 .EndAggregate("PurchaseOrderQueryRq")
                 gResponse = .NewSendRequest()
             End With
@@ -98,7 +98,7 @@ Partial Public Class PurchaseOrders
     ''' Same as the ListID query, but filters by account full name including sub-accounts. Failure
     ''' returns an empty list.
     ''' </summary>
-    Public Function GetPurchaseOrderByAccountFullNameWithChildren(FullNameWithChildren As String, Optional IncludeLineItems As Boolean = False, Optional IncludeLinkedTxns As Boolean = False, Optional PaidStatus As qbPaidStatus = qbPaidStatus.qbAll, Optional MaxReturned As Integer = Nothing, Optional ByRef errorMsg As String = "") As List(Of PurchaseOrder)
+    Public Function GetPurchaseOrderByAccountFullNameWithChildren(FullNameWithChildren As String, Optional IncludeLineItems As Boolean = False, Optional IncludeLinkedTxns As Boolean = False, Optional PaidStatus As qbPaidStatus = qbPaidStatus.All, Optional MaxReturned As Integer = Nothing, Optional ByRef errorMsg As String = "") As List(Of PurchaseOrder)
         Try
             If gConnected = False Then
                 errorMsg = "No QuickBooks connection was found"
@@ -122,7 +122,7 @@ Partial Public Class PurchaseOrders
                 .EndAggregate("AccountFilter")
                 If IncludeLineItems = True Then .CreateElement("IncludeLineItems", "1")
                 If IncludeLinkedTxns = True Then .CreateElement("IncludeLinkedTxns", "1")
-                If PaidStatus <> qbPaidStatus.qbAll Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
+                If PaidStatus <> qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 .EndAggregate("PurchaseOrderQueryRq")
                 gResponse = .NewSendRequest()
             End With
@@ -163,7 +163,7 @@ Partial Public Class PurchaseOrders
     ''' Queries by RefNumber using MatchCriterion, which is translated through the enum table.
     ''' Failure returns an empty list.
     ''' </summary>
-    Public Function GetPurchaseOrderByRefNumberMatch(RefNumber As String, MatchCriterion As Enumerations.qbMatchCriterion, Optional IncludeLineItems As Boolean = False, Optional IncludeLinkedTxns As Boolean = False, Optional PaidStatus As qbPaidStatus = qbPaidStatus.qbAll, Optional MaxReturned As Integer = Nothing, Optional ByRef errorMsg As String = "") As List(Of PurchaseOrder)
+    Public Function GetPurchaseOrderByRefNumberMatch(RefNumber As String, MatchCriterion As Enumerations.qbMatchCriterion, Optional IncludeLineItems As Boolean = False, Optional IncludeLinkedTxns As Boolean = False, Optional PaidStatus As qbPaidStatus = qbPaidStatus.All, Optional MaxReturned As Integer = Nothing, Optional ByRef errorMsg As String = "") As List(Of PurchaseOrder)
         Try
             If gConnected = False Then
                 errorMsg = "No QuickBooks connection was found"
@@ -191,7 +191,7 @@ Partial Public Class PurchaseOrders
                 If MaxReturned > 0 Then .CreateElement("MaxReturned", CStr(MaxReturned))
                 If IncludeLineItems = True Then .CreateElement("IncludeLineItems", "1")
                 If IncludeLinkedTxns = True Then .CreateElement("IncludeLinkedTxns", "1")
-                If PaidStatus <> qbPaidStatus.qbAll Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
+                If PaidStatus <> qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 .EndAggregate("PurchaseOrderQueryRq")
                 gResponse = .NewSendRequest()
             End With
@@ -232,7 +232,7 @@ Partial Public Class PurchaseOrders
     ''' Queries the inclusive RefNumber range From..To. Both bounds are always sent, even when
     ''' empty. Failure returns an empty list.
     ''' </summary>
-    Public Function GetPurchaseOrderByRefNumberRange(FromRefNumber As String, ToRefNumber As String, Optional IncludeLineItems As Boolean = False, Optional IncludeLinkedTxns As Boolean = False, Optional PaidStatus As qbPaidStatus = qbPaidStatus.qbAll, Optional MaxReturned As Integer = Nothing, Optional ByRef errorMsg As String = "") As List(Of PurchaseOrder)
+    Public Function GetPurchaseOrderByRefNumberRange(FromRefNumber As String, ToRefNumber As String, Optional IncludeLineItems As Boolean = False, Optional IncludeLinkedTxns As Boolean = False, Optional PaidStatus As qbPaidStatus = qbPaidStatus.All, Optional MaxReturned As Integer = Nothing, Optional ByRef errorMsg As String = "") As List(Of PurchaseOrder)
         Try
             If gConnected = False Then
                 errorMsg = "No QuickBooks connection was found"
@@ -257,7 +257,7 @@ Partial Public Class PurchaseOrders
                 If MaxReturned > 0 Then .CreateElement("MaxReturned", CStr(MaxReturned))
                 If IncludeLineItems = True Then .CreateElement("IncludeLineItems", "1")
                 If IncludeLinkedTxns = True Then .CreateElement("IncludeLinkedTxns", "1")
-                If PaidStatus <> qbPaidStatus.qbAll Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
+                If PaidStatus <> qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 .EndAggregate("PurchaseOrderQueryRq")
                 gResponse = .NewSendRequest()
             End With

@@ -338,7 +338,7 @@ Partial Public Class PurchaseOrders
                 Return New Queue(Of PurchaseOrder)
             End If
 
-            GetRecordAndDataStart(TableNameQB, qbTableName.qbPurchaseOrder, True, "")
+            GetRecordAndDataStart(TableNameQB, qbTableName.PurchaseOrder, True, "")
 
             ' The total is the number returned in this batch plus the number the iterator still
             ' holds. For example, 100 returned and 250 remaining gives 350. A non-numeric count

@@ -162,7 +162,7 @@ resend:
             Select Case gDatabaseSchema.DbType
                 Case Enumerations.DatabaseType.Access
                     AccessPopulate(_purchaseOrderList)
-                Case Enumerations.DatabaseType.SQLServer2008, Enumerations.DatabaseType.SQLServer
+                Case Enumerations.DatabaseType.Azure, Enumerations.DatabaseType.SQLServer
                     SQLServerPopulate(_purchaseOrderList)
                 Case Enumerations.DatabaseType.MySQL
                     MySQLServerPopulate(_purchaseOrderList)

@@ -110,7 +110,7 @@ Partial Public Class PurchaseOrders
     ''' Every failure path returns a new empty list and never Nothing. errorMsg is set and
     ''' ErrorEvent is raised, except on cancel, which raises only CancelEvent.
     ''' </summary>
-    Public Function GetAllPurchaseOrder(Optional IncludeLineItems As Boolean = False, Optional IncludeLinkedTxns As Boolean = False, Optional PaidStatus As qbPaidStatus = qbPaidStatus.qbIgnore, Optional MaxReturned As Integer = 0, Optional ByRef errorMsg As String = "") As List(Of PurchaseOrder)
+    Public Function GetAllPurchaseOrder(Optional IncludeLineItems As Boolean = False, Optional IncludeLinkedTxns As Boolean = False, Optional PaidStatus As qbPaidStatus = qbPaidStatus.All, Optional MaxReturned As Integer = 0, Optional ByRef errorMsg As String = "") As List(Of PurchaseOrder)
         Try
 
             If Not gConnected Then
@@ -144,9 +144,9 @@ Partial Public Class PurchaseOrders
                     .CreateElement(qbFieldName.IncludeLinkedTxns, qbBooleanValue.Include)
                 End If
 
-                ' qbIgnore writes no PaidStatus element. Other values are sent as the XML tag
+                ' All writes no PaidStatus element. Other values are sent as the XML tag
                 ' mapped from the enum code.
-                If Not PaidStatus = qbPaidStatus.qbIgnore Then
+                If Not PaidStatus = qbPaidStatus.All Then
                     .CreateElement(qbFieldName.PaidStatus, gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 End If
                 .EndAggregate(qbEntityMsgRqType.PurchaseOrderQuery)
@@ -288,7 +288,7 @@ Partial Public Class PurchaseOrders
     ''' </summary>
     Public Function GetPurchaseOrderByRefNumbers(RefNumber As String, Optional RefNumbers As List(Of String) = Nothing, Optional RefNumberCaseSensitive As Boolean = False,
                                                  Optional IncludeLineItems As Boolean = False, Optional IncludeLinkedTxns As Boolean = False,
-                                        Optional PaidStatus As qbPaidStatus = qbPaidStatus.qbIgnore, Optional MaxReturned As Integer = 0, Optional ByRef errorMsg As String = "") As List(Of PurchaseOrder)
+                                        Optional PaidStatus As qbPaidStatus = qbPaidStatus.All, Optional MaxReturned As Integer = 0, Optional ByRef errorMsg As String = "") As List(Of PurchaseOrder)
         Try
 
             If Not gConnected Then
@@ -342,7 +342,7 @@ Partial Public Class PurchaseOrders
                 If IncludeLinkedTxns = True Then
                     .CreateElement(qbFieldName.IncludeLinkedTxns, qbBooleanValue.Include)
                 End If
-                If Not PaidStatus = qbPaidStatus.qbIgnore Then
+                If Not PaidStatus = qbPaidStatus.All Then
                     .CreateElement(qbFieldName.PaidStatus, gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 End If
                 .EndAggregate(qbEntityMsgRqType.PurchaseOrderQuery)

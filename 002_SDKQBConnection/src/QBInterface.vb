@@ -605,11 +605,11 @@ Public Class QBInterface
             ' SQL Server and Azure share one reader. A DbType that matches no case returns
             ' Date.MinValue.
             Select Case gDatabaseSchema.DbType
-                Case Enumerations.DatabaseType.MSAccess
+                Case Enumerations.DatabaseType.Access
                     latestDateTable = GetLatestDateModifiedTableAccess(_tableName)
                 Case Enumerations.DatabaseType.SQLServer
                     latestDateTable = GetLatestDateModifiedTableSql_Azure(_tableName)
-                Case Enumerations.DatabaseType.SQLAzure
+                Case Enumerations.DatabaseType.Azure
                     latestDateTable = GetLatestDateModifiedTableSql_Azure(_tableName)
                 Case Enumerations.DatabaseType.MySQL
                     latestDateTable = GetLatestDateModifiedTableMySQL(_tableName)
@@ -839,11 +839,11 @@ Public Class QBInterface
             ' Dispatch follows gDatabaseSchema, so the history row goes to whichever database was
             ' selected last. SQL Server and Azure share one writer.
             Select Case gDatabaseSchema.DbType
-                Case Enumerations.DatabaseType.MSAccess
+                Case Enumerations.DatabaseType.Access
                     UpdateHistoryTableAccess(_tableName, _operation, _Added, _Updated, _Deleted)
                 Case Enumerations.DatabaseType.SQLServer
                     UpdateHistoryTableSql_Azure(_tableName, _operation, _Added, _Updated, _Deleted)
-                Case Enumerations.DatabaseType.SQLAzure
+                Case Enumerations.DatabaseType.Azure
                     UpdateHistoryTableSql_Azure(_tableName, _operation, _Added, _Updated, _Deleted)
                 Case Enumerations.DatabaseType.MySQL
                     UpdateHistoryTableMySQL(_tableName, _operation, _Added, _Updated, _Deleted)
@@ -1321,7 +1321,7 @@ Public Class QBInterface
             ' The rows are copied into a DataTable, and that table is returned as Object.
             Dim dt As New DataTable
             Select Case gDatabaseSchema.DbType
-                Case Enumerations.DatabaseType.MSAccess
+                Case Enumerations.DatabaseType.Access
                     dataReaderAccess = Nothing
                     commandAccess = New OleDb.OleDbCommand(strSql, oConnAccess)
                     dataReaderAccess = commandAccess.ExecuteReader
@@ -1331,7 +1331,7 @@ Public Class QBInterface
                     commandSQL = New SqlCommand(strSql, oConnSQL)
                     dataReaderSql = commandSQL.ExecuteReader
                     dt.Load(dataReaderSql)
-                Case Enumerations.DatabaseType.SQLAzure
+                Case Enumerations.DatabaseType.Azure
                     dataReaderSql = Nothing
                     commandSQL = New SqlCommand(strSql, oConnSQL)
                     dataReaderSql = commandSQL.ExecuteReader
@@ -1371,8 +1371,8 @@ Public Class QBInterface
             ' it is, even when _databaseName names another database, and a Broken connection is
             ' not reopened.
             Select Case gDatabaseSchema.DbType
-                Case Enumerations.DatabaseType.MSAccess
-                    If oConnAccess.State = ConnectionState.Closed Then
+                Case Enumerations.DatabaseType.Access
+                    If oConnAccess Is Nothing OrElse oConnAccess.State = ConnectionState.Closed Then
                         oConnAccess = New System.Data.OleDb.OleDbConnection(gDatabaseSchema.ConnectionString)
                         oConnAccess.Open()
                         ' gConnectionString holds the configured string without any appended
@@ -1388,7 +1388,7 @@ Public Class QBInterface
                         oConnSQL.Open()
                         gConnectionString = gDatabaseSchema.ConnectionString
                     End If
-                Case Enumerations.DatabaseType.SQLAzure
+                Case Enumerations.DatabaseType.Azure
                     If oConnSQL.State = ConnectionState.Closed Then
                         oConnSQL = New System.Data.SqlClient.SqlConnection(gDatabaseSchema.ConnectionString)
                         oConnSQL.Open()
@@ -1421,11 +1421,11 @@ Public Class QBInterface
             ' Only the connection matching the current gDatabaseSchema type is closed. A
             ' connection of another type stays open.
             Select Case gDatabaseSchema.DbType
-                Case Enumerations.DatabaseType.MSAccess
+                Case Enumerations.DatabaseType.Access
                     oConnAccess.Close()
                 Case Enumerations.DatabaseType.SQLServer
                     oConnSQL.Close()
-                Case Enumerations.DatabaseType.SQLAzure
+                Case Enumerations.DatabaseType.Azure
                     oConnSQL.Close()
                 Case Enumerations.DatabaseType.MySQL
                     oConnMySQL.Close()
@@ -1462,11 +1462,11 @@ Public Class QBInterface
             OpenDatabaseConnection()
             ' _Tables is passed ByRef, but the counts are written to the QBTable items themselves.
             Select Case gDatabaseSchema.DbType
-                Case Enumerations.DatabaseType.MSAccess
+                Case Enumerations.DatabaseType.Access
                     GetAddUpdateDeleteRecordCountAccess(_Tables)
                 Case Enumerations.DatabaseType.SQLServer
                     GetAddUpdateDeleteRecordCountSql(_Tables)
-                Case Enumerations.DatabaseType.SQLAzure
+                Case Enumerations.DatabaseType.Azure
                     GetAddUpdateDeleteRecordCountSql(_Tables)
                 Case Enumerations.DatabaseType.MySQL
                     GetAddUpdateDeleteRecordCountMySql(_Tables)

@@ -76,16 +76,16 @@ Partial Public Class ReceivePayments
 
                 ' Azure and on-premise servers share one populate routine. Unlisted types write
                 ' nothing.
-                Case DatabaseType.AzureSQLServer
+                Case DatabaseType.Azure
                     SQLServerPopulate(_receivePaymentList)
 
-                Case DatabaseType.OnPremiseSQLServer
+                Case DatabaseType.SQLServer
                     SQLServerPopulate(_receivePaymentList)
 
-                Case DatabaseType.MySQLServer
+                Case DatabaseType.MySQL
                     MySQLServerPopulate(_receivePaymentList)
 
-                Case DatabaseType.OracleServer
+                Case DatabaseType.Oracle
                     OraclePopulate(_receivePaymentList)
 
             End Select

@@ -31,16 +31,15 @@ Partial Public Class ReceivePayments
     ''' <summary>
     ''' Event raised for status updates
     ''' </summary>
-    ''' <param name="StatusMessage"></param>
-    Public Event StatusEvent(ByVal StatusMessage As String)
+    Public Event StatusEvent As StatusEventEventHandler
     ''' <summary>
     ''' Event raised when a record is processed
     ''' </summary>
-    Public Event RecordEvent()
+    Public Event RecordEvent As RecordEventEventHandler
     ''' <summary>
     ''' Event raised when user cancels operation
     ''' </summary>
-    Public Event CancelEvent()
+    Public Event CancelEvent As CancelEventEventHandler
 
     ''' <summary>
     ''' Hand-off between GetRecordsFromQb on the background thread and the writing loop in

@@ -150,15 +150,15 @@ Partial Public Class Report
         Try
             With gDatabaseSchema.DbType
                 Select Case gDatabaseSchema.DbType
-                    Case Enumerations.DatabaseType._ACCESS
+                    Case Enumerations.DatabaseType.Access
                         CreateReportTableAccess()
-                    Case Enumerations.DatabaseType._SQLSERVER
+                    Case Enumerations.DatabaseType.SQLServer
                         CreateReportTableSqlServer()
-                    Case Enumerations.DatabaseType._SQLSERVEREXPRESS
+                    Case Enumerations.DatabaseType.Azure
                         CreateReportTableSqlServer()
-                    Case Enumerations.DatabaseType._MYSQL
+                    Case Enumerations.DatabaseType.MySQL
                         CreateReportTableMySQLServer()
-                    Case Enumerations.DatabaseType._ORACLE
+                    Case Enumerations.DatabaseType.Oracle
                         CreateReportTableOracle()
                 End Select
             End With
@@ -180,15 +180,15 @@ Partial Public Class Report
 
             With gDatabaseSchema.DbType
                 Select Case gDatabaseSchema.DbType
-                    Case Enumerations.DatabaseType._ACCESS
+                    Case Enumerations.DatabaseType.Access
                         SendReportDataToDatabaseAccess()
-                    Case Enumerations.DatabaseType._SQLSERVER
+                    Case Enumerations.DatabaseType.SQLServer
                         SendReportDataToDatabaseSqlServer()
-                    Case Enumerations.DatabaseType._SQLSERVEREXPRESS
+                    Case Enumerations.DatabaseType.Azure
                         SendReportDataToDatabaseSqlServer()
-                    Case Enumerations.DatabaseType._MYSQL
+                    Case Enumerations.DatabaseType.MySQL
                         SendReportDataToDatabaseMySQLServer()
-                    Case Enumerations.DatabaseType._ORACLE
+                    Case Enumerations.DatabaseType.Oracle
                         SendReportDataToDatabaseOracle()
                 End Select
             End With
@@ -254,9 +254,9 @@ Partial Public Class Report
                             ' otherwise it is named from the type's description. CorrectFieldName
                             ' must map both the same way the table was created, or the INSERT
                             ' names a missing column.
-                            _columnName = CorrectFieldName(columnDescList(col.colID - 1).colValue)
+                            _columnName = CorrectFieldName(columnDescList(col.colID - 1).colValue, False)
                         Else
-                            _columnName = CorrectFieldName(gEnum.GetQBEnumByEnumType(EnumType.qbReportColType).GetEnumDescriptionByCode(columnDescList(col.colID - 1).colType))
+                            _columnName = CorrectFieldName(gEnum.GetQBEnumByEnumType(EnumType.qbReportColType).GetEnumDescriptionByCode(columnDescList(col.colID - 1).colType), False)
                         End If
                         With commandSQL
                             .Parameters.AddWithValue("@" + _columnName, col.colValue)
@@ -360,9 +360,9 @@ Partial Public Class Report
                 Else
                     For Each col As ReportColumn In row.coldata
                         If columnDescList(col.colID - 1).colType = qbReportColType.None Then
-                            _columnName = CorrectFieldName(columnDescList(col.colID - 1).colValue)
+                            _columnName = CorrectFieldName(columnDescList(col.colID - 1).colValue, False)
                         Else
-                            _columnName = CorrectFieldName(gEnum.GetQBEnumByEnumType(EnumType.qbReportColType).GetEnumDescriptionByCode(columnDescList(col.colID - 1).colType))
+                            _columnName = CorrectFieldName(gEnum.GetQBEnumByEnumType(EnumType.qbReportColType).GetEnumDescriptionByCode(columnDescList(col.colID - 1).colType), False)
                         End If
                         With commandAccess
                             .Parameters.AddWithValue("@" + _columnName, col.colValue)
@@ -453,9 +453,9 @@ Partial Public Class Report
                 Else
                     For Each col As ReportColumn In row.coldata
                         If columnDescList(col.colID - 1).colType = qbReportColType.None Then
-                            _columnName = CorrectFieldName(columnDescList(col.colID - 1).colValue)
+                            _columnName = CorrectFieldName(columnDescList(col.colID - 1).colValue, False)
                         Else
-                            _columnName = CorrectFieldName(gEnum.GetQBEnumByEnumType(EnumType.qbReportColType).GetEnumDescriptionByCode(columnDescList(col.colID - 1).colType))
+                            _columnName = CorrectFieldName(gEnum.GetQBEnumByEnumType(EnumType.qbReportColType).GetEnumDescriptionByCode(columnDescList(col.colID - 1).colType), False)
                         End If
                         With commandMySQL
                             .Parameters.AddWithValue("@" + _columnName, col.colValue)
@@ -548,9 +548,9 @@ Partial Public Class Report
                 Else
                     For Each col As ReportColumn In row.coldata
                         If columnDescList(col.colID - 1).colType = qbReportColType.None Then
-                            _columnName = CorrectFieldName(columnDescList(col.colID - 1).colValue)
+                            _columnName = CorrectFieldName(columnDescList(col.colID - 1).colValue, False)
                         Else
-                            _columnName = CorrectFieldName(gEnum.GetQBEnumByEnumType(EnumType.qbReportColType).GetEnumDescriptionByCode(columnDescList(col.colID - 1).colType))
+                            _columnName = CorrectFieldName(gEnum.GetQBEnumByEnumType(EnumType.qbReportColType).GetEnumDescriptionByCode(columnDescList(col.colID - 1).colType), False)
                         End If
                         With commandOracle
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter(_columnName, col.colValue))
@@ -725,7 +725,7 @@ Partial Public Class Report
                 ' Unlike the other options, this one has no "not set" check and is always sent
                 ' when allowed.
                 If AllowsReportDetailLevelFilter = True Then
-                    .CreateElement("ReportDetailLevelFilter", gEnum.GetQBEnumByEnumType(EnumType.qbReportDetailFilter).GetEnumXMLtagByCode(ReportFilters.ReportDetailLevelFilter))
+                    .CreateElement("ReportDetailLevelFilter", gEnum.GetQBEnumByEnumType(EnumType.qbReportDetailLevelFilter).GetEnumXMLtagByCode(ReportFilters.ReportDetailLevelFilter))
                 End If
                 If AllowsReportPostingStatusFilter = True Then
                     If ReportFilters.ReportPostingStatusFilter <> 0 Then
@@ -750,7 +750,7 @@ Partial Public Class Report
                     ' reports use ReportOpenBalanceAsOf. Budget and tax reports leave the name
                     ' empty.
                     Select Case ReportType
-                        Case qbReportType.AgingReports
+                        Case qbReportType.AGED_RECEIVABLE_OR_PAYABLE
                             _asof = "ReportAgingAsOf"
                         Case qbReportType.IncomeStatement
                             _asof = "ReportOpenBalanceAsOf"
@@ -758,7 +758,7 @@ Partial Public Class Report
                             _asof = "ReportOpenBalanceAsOf"
                         Case qbReportType.BalanceSheet
                             _asof = "ReportOpenBalanceAsOf"
-                        Case qbReportType.BudgetReports
+                        Case qbReportType.BUDGET_OVERVIEW
                         Case qbReportType.TaxReports
                     End Select
                     If ReportFilters.ReportAsOf <> 0 Then
@@ -772,7 +772,7 @@ Partial Public Class Report
                     End If
                 End If
                 ' FiscalYear is sent for every budget report, regardless of any Allows flag.
-                If ReportType = qbReportType.BudgetReports Then
+                If ReportType = qbReportType.BUDGET_OVERVIEW Then
                     .CreateElement("FiscalYear", ReportFilters.FiscalYear)
                 End If
                 If AllowsBudgetCriterion = True Then
@@ -782,22 +782,22 @@ Partial Public Class Report
                 End If
                 If AllowsSummarizeBudgetColumnsBy = True Then
                     If ReportFilters.SummarizeBudgetColumnsBy <> 0 Then
-                        .CreateElement("SummarizeBudgetColumnsBy", gEnum.GetQBEnumByEnumType(EnumType.qbSummarizeBudgetReportColumnBy).GetEnumXMLtagByCode(ReportFilters.SummarizeBudgetColumnsBy))
+                        .CreateElement("SummarizeBudgetColumnsBy", gEnum.GetQBEnumByEnumType(EnumType.qbSummarizeBudgetColumnsBy).GetEnumXMLtagByCode(ReportFilters.SummarizeBudgetColumnsBy))
                     End If
                 End If
                 If AllowsSummarizeBudgetRowsBy = True Then
                     If ReportFilters.SummarizeBudgetRowsBy <> 0 Then
-                        .CreateElement("SummarizeBudgetRowsBy", gEnum.GetQBEnumByEnumType(EnumType.qbSummarizeBudgetRowBy).GetEnumXMLtagByCode(ReportFilters.SummarizeBudgetRowsBy))
+                        .CreateElement("SummarizeBudgetRowsBy", gEnum.GetQBEnumByEnumType(EnumType.qbSummarizeBudgetRowsBy).GetEnumXMLtagByCode(ReportFilters.SummarizeBudgetRowsBy))
                     End If
                 End If
                 If AllowsSummarizeRowsBy = True Then
                     If ReportFilters.SummarizeRowsBy <> 0 Then
-                        .CreateElement("SummarizeRowsBy", gEnum.GetQBEnumByEnumType(EnumType.qbSummarizeRowBy).GetEnumXMLtagByCode(ReportFilters.SummarizeRowsBy))
+                        .CreateElement("SummarizeRowsBy", gEnum.GetQBEnumByEnumType(EnumType.qbSummarizeColumnsRowsBy).GetEnumXMLtagByCode(ReportFilters.SummarizeRowsBy))
                     End If
                 End If
                 If AllowsSummarizeColumnsBy = True Then
                     If ReportFilters.SummarizeColumnsBy <> 0 Then
-                        .CreateElement("SummarizeColumnsBy", gEnum.GetQBEnumByEnumType(EnumType.qbSummarizeRowBy).GetEnumXMLtagByCode(ReportFilters.SummarizeColumnsBy))
+                        .CreateElement("SummarizeColumnsBy", gEnum.GetQBEnumByEnumType(EnumType.qbSummarizeColumnsRowsBy).GetEnumXMLtagByCode(ReportFilters.SummarizeColumnsBy))
                     End If
                 End If
                 If AllowsReportBasis = True Then
@@ -812,12 +812,12 @@ Partial Public Class Report
                 End If
                 If AllowsReturnRows = True Then
                     If ReportFilters.ReturnRows <> 0 Then
-                        .CreateElement("ReturnRows", gEnum.GetQBEnumByEnumType(EnumType.qbReportReturnRowsColumns).GetEnumXMLtagByCode(ReportFilters.ReturnRows))
+                        .CreateElement("ReturnRows", gEnum.GetQBEnumByEnumType(EnumType.qbReturnColumnsRows).GetEnumXMLtagByCode(ReportFilters.ReturnRows))
                     End If
                 End If
                 If AllowsReturnColumns = True Then
                     If ReportFilters.ReturnColumns <> 0 Then
-                        .CreateElement("ReturnColumns", gEnum.GetQBEnumByEnumType(EnumType.qbReportReturnRowsColumns).GetEnumXMLtagByCode(ReportFilters.ReturnColumns))
+                        .CreateElement("ReturnColumns", gEnum.GetQBEnumByEnumType(EnumType.qbReturnColumnsRows).GetEnumXMLtagByCode(ReportFilters.ReturnColumns))
                     End If
                 End If
                 .EndAggregate(EnumXMLListTag + "QueryRq")

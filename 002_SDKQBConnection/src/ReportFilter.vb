@@ -1,4 +1,4 @@
-Imports SDKQBConnection.Enumerations
+Imports Enumerations
 
 Public Class ReportFilter
 
@@ -9,7 +9,7 @@ Public Class ReportFilter
     Public FromReportDate As String = ""
     Public ToReportDate As String = ""
 
-    Public ReportDateMacro As qbReportDateMacro = qbReportDateMacro.qbAll
+    Public ReportDateMacro As qbReportDateMacro = qbReportDateMacro.All
 
     'Account Filters
     Public AccountTypeFilter As qbAccountTypeFilter = qbAccountTypeFilter.qbNone
@@ -52,7 +52,7 @@ Public Class ReportFilter
     ''' <summary>
     ''' Items default to qbAll, while the account and entity type filters default to qbNone.
     ''' </summary>
-    Public ItemTypeFilter As qbItemTypeFilter = qbItemTypeFilter.qbAll
+    Public ItemTypeFilter As qbItemTypeFilter = qbItemTypeFilter.All
     Public ItemListIDList As New List(Of String)
     Public ItemFullNameList As New List(Of String)
 

@@ -1,4 +1,4 @@
-Imports SDKQBConnection.Enumerations
+Imports Enumerations
 
 Public Class ReportRow
 

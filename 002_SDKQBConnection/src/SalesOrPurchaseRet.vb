@@ -35,18 +35,18 @@ Public Class SalesOrPurchaseRet
     Sub SetDataFromDB(ByRef dr As Object)
 
         Try
-            ' SQL Server and SQLite name the column "Description", the other kinds "Desc". Any
+            ' MySQL and Oracle name the column "Description", the other kinds "Desc". Any
             ' other DbType leaves Desc unchanged.
             Select Case gDatabaseSchema.DbType
-                Case DatabaseType.MySql
-                    If IsDBNull(dr("Desc")) Then Desc = "" Else Desc = dr("Desc")
-                Case DatabaseType.PostgreSQL
-                    If IsDBNull(dr("Desc")) Then Desc = "" Else Desc = dr("Desc")
-                Case DatabaseType.PervasiveCTree
+                Case DatabaseType.Access
                     If IsDBNull(dr("Desc")) Then Desc = "" Else Desc = dr("Desc")
                 Case DatabaseType.SQLServer
+                    If IsDBNull(dr("Desc")) Then Desc = "" Else Desc = dr("Desc")
+                Case DatabaseType.Azure
+                    If IsDBNull(dr("Desc")) Then Desc = "" Else Desc = dr("Desc")
+                Case DatabaseType.MySQL
                     If IsDBNull(dr("Description")) Then Desc = "" Else Desc = dr("Description")
-                Case DatabaseType.SqlLite
+                Case DatabaseType.Oracle
                     If IsDBNull(dr("Description")) Then Desc = "" Else Desc = dr("Description")
             End Select
             If IsDBNull(dr("Price")) Then Price = "" Else Price = dr("Price")

@@ -2,7 +2,6 @@ Imports System.Data.OleDb
 Imports ErrorObj
 Imports System.Data.SqlClient
 Imports QBFC13Lib
-Imports Interop.QBFC13
 
 Partial Public Class SalesOrders
 #Region "Local Functions"

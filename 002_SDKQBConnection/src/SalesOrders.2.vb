@@ -1,4 +1,4 @@
-Imports SDKQBConnection.Enumerations
+Imports Enumerations
 Partial Public Class SalesOrders
 
 #Region "DeclarationsQB"
@@ -11,7 +11,7 @@ Partial Public Class SalesOrders
     ''' cancel; it never returns Nothing. errorMsg is written only on failure and is left as it was
     ''' on success or cancel.
     ''' </summary>
-    Public Function GetSalesOrderModifiedDateRange(FromModifiedDate As Date, ToModifiedDate As Date, Optional IncludeLineItems As Boolean = False, Optional IncludeLinkedTxns As Boolean = False, Optional PaidStatus As qbPaidStatus = qbPaidStatus.NoFilter, Optional MaxReturned As Integer = Nothing, Optional ByRef errorMsg As String = "") As List(Of SalesOrder)
+    Public Function GetSalesOrderModifiedDateRange(FromModifiedDate As Date, ToModifiedDate As Date, Optional IncludeLineItems As Boolean = False, Optional IncludeLinkedTxns As Boolean = False, Optional PaidStatus As qbPaidStatus = qbPaidStatus.All, Optional MaxReturned As Integer = Nothing, Optional ByRef errorMsg As String = "") As List(Of SalesOrder)
         Try
             If gConnected = False Then
                 errorMsg = "No QuickBooks connection was found"
@@ -117,7 +117,7 @@ Partial Public Class SalesOrders
     ''' Same flow as the modified-date query, but filtered on transaction date inside
     ''' TxnDateRangeFilter.
     ''' </summary>
-    Public Function GetSalesOrderTxnDateRange(FromTxnDate As Date, ToTxnDate As Date, Optional IncludeLineItems As Boolean = False, Optional IncludeLinkedTxns As Boolean = False, Optional PaidStatus As qbPaidStatus = qbPaidStatus.NoFilter, Optional MaxReturned As Integer = Nothing, Optional ByRef errorMsg As String = "") As List(Of SalesOrder)
+    Public Function GetSalesOrderTxnDateRange(FromTxnDate As Date, ToTxnDate As Date, Optional IncludeLineItems As Boolean = False, Optional IncludeLinkedTxns As Boolean = False, Optional PaidStatus As qbPaidStatus = qbPaidStatus.All, Optional MaxReturned As Integer = Nothing, Optional ByRef errorMsg As String = "") As List(Of SalesOrder)
         Try
             If gConnected = False Then
                 errorMsg = "No QuickBooks connection was found"
@@ -201,7 +201,7 @@ Partial Public Class SalesOrders
     ''' The date macro takes the place of explicit From and To dates inside TxnDateRangeFilter, so
     ''' there is no range check here.
     ''' </summary>
-    Public Function GetSalesOrderTxnDateMacro(DateMacro As qbDateMacro, Optional IncludeLineItems As Boolean = False, Optional IncludeLinkedTxns As Boolean = False, Optional PaidStatus As qbPaidStatus = qbPaidStatus.NoFilter, Optional MaxReturned As Integer = Nothing, Optional ByRef errorMsg As String = "") As List(Of SalesOrder)
+    Public Function GetSalesOrderTxnDateMacro(DateMacro As qbDateMacro, Optional IncludeLineItems As Boolean = False, Optional IncludeLinkedTxns As Boolean = False, Optional PaidStatus As qbPaidStatus = qbPaidStatus.All, Optional MaxReturned As Integer = Nothing, Optional ByRef errorMsg As String = "") As List(Of SalesOrder)
         Try
             If gConnected = False Then
                 errorMsg = "No QuickBooks connection was found"
@@ -280,7 +280,7 @@ Partial Public Class SalesOrders
     ''' Matches orders by customer ListID. ListID and the ListIDs list are sent together, and a
     ''' Nothing ListID is skipped.
     ''' </summary>
-    Public Function GetSalesOrderByEntityListIDs(ListID As String, Optional ListIDs As List(Of String) = Nothing, Optional IncludeLineItems As Boolean = False, Optional IncludeLinkedTxns As Boolean = False, Optional PaidStatus As qbPaidStatus = qbPaidStatus.NoFilter, Optional MaxReturned As Integer = Nothing, Optional ByRef errorMsg As String = "") As List(Of SalesOrder)
+    Public Function GetSalesOrderByEntityListIDs(ListID As String, Optional ListIDs As List(Of String) = Nothing, Optional IncludeLineItems As Boolean = False, Optional IncludeLinkedTxns As Boolean = False, Optional PaidStatus As qbPaidStatus = qbPaidStatus.All, Optional MaxReturned As Integer = Nothing, Optional ByRef errorMsg As String = "") As List(Of SalesOrder)
         Try
             If gConnected = False Then
                 errorMsg = "No QuickBooks connection was found"
@@ -374,7 +374,7 @@ Partial Public Class SalesOrders
     ''' Same as the ListID query, but every entry is sent as a FullName element. ListID and FullName
     ''' are not mixed in one filter here.
     ''' </summary>
-    Public Function GetSalesOrderByEntityFullNames(FullName As String, Optional FullNames As List(Of String) = Nothing, Optional IncludeLineItems As Boolean = False, Optional IncludeLinkedTxns As Boolean = False, Optional PaidStatus As qbPaidStatus = qbPaidStatus.NoFilter, Optional MaxReturned As Integer = Nothing, Optional ByRef errorMsg As String = "") As List(Of SalesOrder)
+    Public Function GetSalesOrderByEntityFullNames(FullName As String, Optional FullNames As List(Of String) = Nothing, Optional IncludeLineItems As Boolean = False, Optional IncludeLinkedTxns As Boolean = False, Optional PaidStatus As qbPaidStatus = qbPaidStatus.All, Optional MaxReturned As Integer = Nothing, Optional ByRef errorMsg As String = "") As List(Of SalesOrder)
         Try
             If gConnected = False Then
                 errorMsg = "No QuickBooks connection was found"

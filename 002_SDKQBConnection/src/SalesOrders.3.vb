@@ -20,7 +20,7 @@ Partial Public Class SalesOrders
     ''' it. Sends one SalesOrderQueryRq through the shared global builder and connection, then fills
     ''' salesOrderList from the response.
     ''' </summary>
-    Public Function GetSalesOrderByEntityListIDWithChildren(ByVal ListIDWithChildren As String, Optional ByVal IncludeLineItems As Boolean = False, Optional ByVal IncludeLinkedTxns As Boolean = False, Optional ByVal PaidStatus As qbPaidStatus = qbPaidStatus.qbPaidStatusAll, Optional ByVal MaxReturned As Integer = 0, Optional ByRef errorMsg As String = "") As List(Of SalesOrder)
+    Public Function GetSalesOrderByEntityListIDWithChildren(ByVal ListIDWithChildren As String, Optional ByVal IncludeLineItems As Boolean = False, Optional ByVal IncludeLinkedTxns As Boolean = False, Optional ByVal PaidStatus As qbPaidStatus = qbPaidStatus.All, Optional ByVal MaxReturned As Integer = 0, Optional ByRef errorMsg As String = "") As List(Of SalesOrder)
 
         Try
 
@@ -67,9 +67,9 @@ Partial Public Class SalesOrders
 
                 If IncludeLineItems Then .CreateElement("IncludeLineItems", "1")
                 If IncludeLinkedTxns Then .CreateElement("IncludeLinkedTxns", "1")
-                ' PaidStatusAll is the default, so it sends nothing. Other values are turned into
+                ' All is the default, so it sends nothing. Other values are turned into
                 ' their qbXML tag through the enum lookup.
-                If PaidStatus <> qbPaidStatus.qbPaidStatusAll Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatusEnum).GetEnumXMLtagByCode(PaidStatus))
+                If PaidStatus <> qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
 
                 .EndAggregate("SalesOrderQueryRq")
 
@@ -142,7 +142,7 @@ Partial Public Class SalesOrders
     ''' Same as the ListIDWithChildren entity query, but the entity filter uses
     ''' FullNameWithChildren.
     ''' </summary>
-    Public Function GetSalesOrderByEntityFullNameWithChildren(ByVal FullNameWithChildren As String, Optional ByVal IncludeLineItems As Boolean = False, Optional ByVal IncludeLinkedTxns As Boolean = False, Optional ByVal PaidStatus As qbPaidStatus = qbPaidStatus.qbPaidStatusAll, Optional ByVal MaxReturned As Integer = 0, Optional ByRef errorMsg As String = "") As List(Of SalesOrder)
+    Public Function GetSalesOrderByEntityFullNameWithChildren(ByVal FullNameWithChildren As String, Optional ByVal IncludeLineItems As Boolean = False, Optional ByVal IncludeLinkedTxns As Boolean = False, Optional ByVal PaidStatus As qbPaidStatus = qbPaidStatus.All, Optional ByVal MaxReturned As Integer = 0, Optional ByRef errorMsg As String = "") As List(Of SalesOrder)
 
         Try
 
@@ -183,7 +183,7 @@ Partial Public Class SalesOrders
 
                 If IncludeLineItems Then .CreateElement("IncludeLineItems", "1")
                 If IncludeLinkedTxns Then .CreateElement("IncludeLinkedTxns", "1")
-                If PaidStatus <> qbPaidStatus.qbPaidStatusAll Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatusEnum).GetEnumXMLtagByCode(PaidStatus))
+                If PaidStatus <> qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
 
                 .EndAggregate("SalesOrderQueryRq")
 
@@ -246,7 +246,7 @@ Partial Public Class SalesOrders
     ''' Queries sales orders by account. ListID and every entry in ListIDs are sent as ListID
     ''' elements inside a single AccountFilter.
     ''' </summary>
-    Public Function GetSalesOrderByAccountListIDs(ByVal ListID As String, Optional ByVal ListIDs As List(Of String) = Nothing, Optional ByVal IncludeLineItems As Boolean = False, Optional ByVal IncludeLinkedTxns As Boolean = False, Optional ByVal PaidStatus As qbPaidStatus = qbPaidStatus.qbPaidStatusAll, Optional ByVal MaxReturned As Integer = 0, Optional ByRef errorMsg As String = "") As List(Of SalesOrder)
+    Public Function GetSalesOrderByAccountListIDs(ByVal ListID As String, Optional ByVal ListIDs As List(Of String) = Nothing, Optional ByVal IncludeLineItems As Boolean = False, Optional ByVal IncludeLinkedTxns As Boolean = False, Optional ByVal PaidStatus As qbPaidStatus = qbPaidStatus.All, Optional ByVal MaxReturned As Integer = 0, Optional ByRef errorMsg As String = "") As List(Of SalesOrder)
 
         Try
 
@@ -299,7 +299,7 @@ Partial Public Class SalesOrders
 
                 If IncludeLineItems Then .CreateElement("IncludeLineItems", "1")
                 If IncludeLinkedTxns Then .CreateElement("IncludeLinkedTxns", "1")
-                If PaidStatus <> qbPaidStatus.qbPaidStatusAll Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatusEnum).GetEnumXMLtagByCode(PaidStatus))
+                If PaidStatus <> qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
 
                 .EndAggregate("SalesOrderQueryRq")
 
@@ -362,7 +362,7 @@ Partial Public Class SalesOrders
     ''' Queries sales orders by account full name. FullName and every entry in FullNames go into a
     ''' single AccountFilter as FullName elements.
     ''' </summary>
-    Public Function GetSalesOrderByAccountFullNames(ByVal FullName As String, Optional ByVal FullNames As List(Of String) = Nothing, Optional ByVal IncludeLineItems As Boolean = False, Optional ByVal IncludeLinkedTxns As Boolean = False, Optional ByVal PaidStatus As qbPaidStatus = qbPaidStatus.qbPaidStatusAll, Optional ByVal MaxReturned As Integer = 0, Optional ByRef errorMsg As String = "") As List(Of SalesOrder)
+    Public Function GetSalesOrderByAccountFullNames(ByVal FullName As String, Optional ByVal FullNames As List(Of String) = Nothing, Optional ByVal IncludeLineItems As Boolean = False, Optional ByVal IncludeLinkedTxns As Boolean = False, Optional ByVal PaidStatus As qbPaidStatus = qbPaidStatus.All, Optional ByVal MaxReturned As Integer = 0, Optional ByRef errorMsg As String = "") As List(Of SalesOrder)
 
         Try
 
@@ -411,7 +411,7 @@ Partial Public Class SalesOrders
 
                 If IncludeLineItems Then .CreateElement("IncludeLineItems", "1")
                 If IncludeLinkedTxns Then .CreateElement("IncludeLinkedTxns", "1")
-                If PaidStatus <> qbPaidStatus.qbPaidStatusAll Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatusEnum).GetEnumXMLtagByCode(PaidStatus))
+                If PaidStatus <> qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
 
                 .EndAggregate("SalesOrderQueryRq")
 
@@ -473,7 +473,7 @@ Partial Public Class SalesOrders
     ''' <summary>
     ''' Queries sales orders for the account given by ListIDWithChildren and the accounts below it.
     ''' </summary>
-    Public Function GetSalesOrderByAccountListIDWithChildren(ByVal ListIDWithChildren As String, Optional ByVal IncludeLineItems As Boolean = False, Optional ByVal IncludeLinkedTxns As Boolean = False, Optional ByVal PaidStatus As qbPaidStatus = qbPaidStatus.qbPaidStatusAll, Optional ByVal MaxReturned As Integer = 0, Optional ByRef errorMsg As String = "") As List(Of SalesOrder)
+    Public Function GetSalesOrderByAccountListIDWithChildren(ByVal ListIDWithChildren As String, Optional ByVal IncludeLineItems As Boolean = False, Optional ByVal IncludeLinkedTxns As Boolean = False, Optional ByVal PaidStatus As qbPaidStatus = qbPaidStatus.All, Optional ByVal MaxReturned As Integer = 0, Optional ByRef errorMsg As String = "") As List(Of SalesOrder)
 
         Try
 
@@ -515,7 +515,7 @@ Partial Public Class SalesOrders
 
                 If IncludeLineItems Then .CreateElement("IncludeLineItems", "1")
                 If IncludeLinkedTxns Then .CreateElement("IncludeLinkedTxns", "1")
-                If PaidStatus <> qbPaidStatus.qbPaidStatusAll Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatusEnum).GetEnumXMLtagByCode(PaidStatus))
+                If PaidStatus <> qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
 
                 .EndAggregate("SalesOrderQueryRq")
 

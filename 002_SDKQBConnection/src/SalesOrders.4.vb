@@ -7,7 +7,7 @@ Partial Public Class SalesOrders
     ''' Queries sales orders for an account and its sub-accounts. IncludeLineItems and
     ''' IncludeLinkedTxns add elements only when True.
     ''' </summary>
-    Public Function GetSalesOrderByAccountFullNameWithChildren(FullNameWithChildren As String, Optional IncludeLineItems As Boolean = False, Optional IncludeLinkedTxns As Boolean = False, Optional PaidStatus As qbPaidStatus = qbPaidStatus.BothPaidAndNotPaid, Optional MaxReturned As Integer = Nothing, Optional ByRef errorMsg As String = "") As List(Of SalesOrder)
+    Public Function GetSalesOrderByAccountFullNameWithChildren(FullNameWithChildren As String, Optional IncludeLineItems As Boolean = False, Optional IncludeLinkedTxns As Boolean = False, Optional PaidStatus As qbPaidStatus = qbPaidStatus.All, Optional MaxReturned As Integer = Nothing, Optional ByRef errorMsg As String = "") As List(Of SalesOrder)
 
         Try
 
@@ -48,9 +48,9 @@ Partial Public Class SalesOrders
                 .EndAggregate("AccountFilter")
                 If IncludeLineItems = True Then .CreateElement("IncludeLineItems", "1")
                 If IncludeLinkedTxns = True Then .CreateElement("IncludeLinkedTxns", "1")
-                ' BothPaidAndNotPaid is expressed by leaving the element out. Any other value is
+                ' All is expressed by leaving the element out. Any other value is
                 ' sent as the XML tag that gEnum maps it to.
-                If PaidStatus <> qbPaidStatus.BothPaidAndNotPaid Then
+                If PaidStatus <> qbPaidStatus.All Then
                     .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 End If
                 .EndAggregate("SalesOrderQueryRq")
@@ -105,7 +105,7 @@ Partial Public Class SalesOrders
     ''' Queries by reference number. MatchCriterion sets how RefNumber is compared, and it is sent
     ''' as the XML tag that gEnum maps it to.
     ''' </summary>
-    Public Function GetSalesOrderByRefNumberMatch(RefNumber As String, MatchCriterion As qbMatchCriterion, Optional IncludeLineItems As Boolean = False, Optional IncludeLinkedTxns As Boolean = False, Optional PaidStatus As qbPaidStatus = qbPaidStatus.BothPaidAndNotPaid, Optional MaxReturned As Integer = Nothing, Optional ByRef errorMsg As String = "") As List(Of SalesOrder)
+    Public Function GetSalesOrderByRefNumberMatch(RefNumber As String, MatchCriterion As qbMatchCriterion, Optional IncludeLineItems As Boolean = False, Optional IncludeLinkedTxns As Boolean = False, Optional PaidStatus As qbPaidStatus = qbPaidStatus.All, Optional MaxReturned As Integer = Nothing, Optional ByRef errorMsg As String = "") As List(Of SalesOrder)
 
         Try
 
@@ -141,7 +141,7 @@ Partial Public Class SalesOrders
                 End If
                 If IncludeLineItems = True Then .CreateElement("IncludeLineItems", "1")
                 If IncludeLinkedTxns = True Then .CreateElement("IncludeLinkedTxns", "1")
-                If PaidStatus <> qbPaidStatus.BothPaidAndNotPaid Then
+                If PaidStatus <> qbPaidStatus.All Then
                     .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 End If
                 .EndAggregate("SalesOrderQueryRq")
@@ -189,7 +189,7 @@ Partial Public Class SalesOrders
     ''' <summary>
     ''' Queries sales orders whose reference numbers fall between FromRefNumber and ToRefNumber.
     ''' </summary>
-    Public Function GetSalesOrderByRefNumberRange(FromRefNumber As String, ToRefNumber As String, Optional IncludeLineItems As Boolean = False, Optional IncludeLinkedTxns As Boolean = False, Optional PaidStatus As qbPaidStatus = qbPaidStatus.BothPaidAndNotPaid, Optional MaxReturned As Integer = Nothing, Optional ByRef errorMsg As String = "") As List(Of SalesOrder)
+    Public Function GetSalesOrderByRefNumberRange(FromRefNumber As String, ToRefNumber As String, Optional IncludeLineItems As Boolean = False, Optional IncludeLinkedTxns As Boolean = False, Optional PaidStatus As qbPaidStatus = qbPaidStatus.All, Optional MaxReturned As Integer = Nothing, Optional ByRef errorMsg As String = "") As List(Of SalesOrder)
 
         Try
 
@@ -225,7 +225,7 @@ Partial Public Class SalesOrders
                 End If
                 If IncludeLineItems = True Then .CreateElement("IncludeLineItems", "1")
                 If IncludeLinkedTxns = True Then .CreateElement("IncludeLinkedTxns", "1")
-                If PaidStatus <> qbPaidStatus.BothPaidAndNotPaid Then
+                If PaidStatus <> qbPaidStatus.All Then
                     .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 End If
                 .EndAggregate("SalesOrderQueryRq")

@@ -337,9 +337,8 @@ Partial Public Class SalesOrders
                     Thread.Sleep(100)
                 Loop
 
-                ' The omitted third argument takes its default, and gIteratorID continues the
-                ' iterator started above.
-                GetRecordAndDataStart(TableNameQB, qbTableName.SalesOrder, , gIteratorID)
+                ' gIteratorID continues the iterator started above.
+                GetRecordAndDataStart(TableNameQB, qbTableName.SalesOrder, False, gIteratorID)
 
                 mResponseQueue.Enqueue(gresponse)
 
@@ -436,7 +435,7 @@ Partial Public Class SalesOrders
                     Return False
                 End If
 
-                GetRecordAndDataStart(TableNameQB, qbTableName.SalesOrder, , gIteratorID)
+                GetRecordAndDataStart(TableNameQB, qbTableName.SalesOrder, False, gIteratorID)
 
                 RaiseEvent StatusEvent("QuickBooks Queried")
 

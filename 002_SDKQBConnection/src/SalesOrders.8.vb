@@ -25,7 +25,7 @@ Partial Public Class SalesOrders
             _errormsg = _tempSalesOrder.CheckBeforeSend_ModRq
             If _errormsg = "" Then
                 'Get the SalesOrder information in order to get the salesOrderLineRID value when needed
-                SendRequestToQB_TxnID(TableNameQB, qbTableName.SalesOrderQBEntry, _tempSalesOrder.TxnID)
+                SendRequestToQB_TxnID(TableNameQB, qbTableName.SalesOrder, _tempSalesOrder.TxnID)
                 GetAttributes(TableNameQB)
 
                 ' Organize the salesOrderLineRetList assigning the TxnLineID if is present in the QuickBooks or assigning "-1" if the salesOrderLineRet is being added to the SALESORDER
@@ -134,7 +134,7 @@ Partial Public Class SalesOrders
 
                     ' The order is queried again after the custom fields are written, so a
                     ' database refresh also carries the new custom field values.
-                    SendRequestToQB_TxnID(TableNameQB, qbTableName.SalesOrderQBEntry, _ID)
+                    SendRequestToQB_TxnID(TableNameQB, qbTableName.SalesOrder, _ID)
                     GetAttributes(TableNameQB)
                     If gStatusSeverity <> "Error" And gResponse <> "" Then
                         gOperationResult = "Updated"
@@ -195,9 +195,9 @@ Partial Public Class SalesOrders
                     Call AccessPopulate(_salesOrderList)
                 Case DatabaseType.SQLServer
                     Call SQLServerPopulate(_salesOrderList)
-                Case DatabaseType.SQLServerWindowsAuth
+                Case DatabaseType.Azure
                     Call SQLServerPopulate(_salesOrderList)
-                Case DatabaseType.MySQLServer
+                Case DatabaseType.MySQL
                     Call MySQLServerPopulate(_salesOrderList)
                 Case DatabaseType.Oracle
                     Call OraclePopulate(_salesOrderList)

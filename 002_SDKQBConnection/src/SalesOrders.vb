@@ -17,10 +17,10 @@ Partial Public Class SalesOrders
   Public Const FullPopulate As Boolean = True
 
   Dim mRecordCount As Integer = 0
-  Public Event StatusEvent(StatusMsg As String)
-  Public Event RecordEvent(qbType As Enumerations.qbTableName, recCount As Integer, recEvent As Enumerations.qbEvent, uniqID As String)
-  Public Event CancelEvent()
-  Public Event ErrorEvent(ErrorMsg As String)
+  Public Event StatusEvent As StatusEventEventHandler
+  Public Event RecordEvent As RecordEventEventHandler
+  Public Event CancelEvent As CancelEventEventHandler
+  Public Event ErrorEvent As ErrorEventEventHandler
 
   Private errorList As New List(Of ErrorClass)
   Private mResponseQueue As New Queue(Of String)
@@ -147,7 +147,7 @@ Partial Public Class SalesOrders
         'Element - 'IncludeLinkedTxns
         If IncludeLinkedTxns Then .CreateElement("IncludeLinkedTxns", "1")
         'Element - 'PaidStatus
-        If PaidStatus <> Enumerations.qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qb_qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
+        If PaidStatus <> Enumerations.qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
 
         'Aggregate - end 'SalesOrderQueryRq
         .EndAggregate(TableNameQB + "QueryRq")
@@ -340,7 +340,7 @@ Partial Public Class SalesOrders
         'Element - 'IncludeLinkedTxns
         If IncludeLinkedTxns Then .CreateElement("IncludeLinkedTxns", "1")
         'Element - 'PaidStatus
-        If PaidStatus <> Enumerations.qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qb_qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
+        If PaidStatus <> Enumerations.qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
 
         'Aggregate - end ''SalesOrderQueryRq''
         .EndAggregate(TableNameQB + "QueryRq")

@@ -1,4 +1,4 @@
-Imports SDKQBConnection.Enumerations
+Imports Enumerations
 
 Partial Public Class SalesReceipts
 #Region "GlobalVariable"
@@ -211,16 +211,16 @@ Partial Public Class SalesReceipts
     ''' <remarks></remarks>
     Private Sub SendResponseToDatabase(ByVal _salesReceiptList As List(Of SalesReceipt))
         Try
-            ' Both SQL Server types use the same writer, and any other DbType writes nothing.
+            ' SQL Server and Azure use the same writer, and any other DbType writes nothing.
             ' Errors are logged and not rethrown, so the caller's result stays "Updated".
             Select Case gDatabaseSchema.DbType
-                Case Enumerations.DatabaseType.MSOAccess  'MS Office Access
+                Case Enumerations.DatabaseType.Access  'MS Office Access
                     AccessPopulate(_salesReceiptList)
-                Case Enumerations.DatabaseType.MSSQLServer08  'SQL SERVER 2008
+                Case Enumerations.DatabaseType.Azure  'Azure
                     SQLServerPopulate(_salesReceiptList)
-                Case Enumerations.DatabaseType.MSSQLServer  'MS SQL Server 
+                Case Enumerations.DatabaseType.SQLServer  'MS SQL Server 
                     SQLServerPopulate(_salesReceiptList)
-                Case Enumerations.DatabaseType.mySQL  'MySQL Server
+                Case Enumerations.DatabaseType.MySQL  'MySQL Server
                     MySQLServerPopulate(_salesReceiptList)
                 Case Enumerations.DatabaseType.Oracle  'Oracle
                     OraclePopulate(_salesReceiptList)

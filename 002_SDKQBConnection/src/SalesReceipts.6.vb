@@ -4,7 +4,6 @@ Imports DataConnectionBase
 Imports EnumerationsBase
 Imports MySql.Data.MySqlClient
 Imports Oracle.ManagedDataAccess.Client
-Imports Interop.QBFC13
 Imports System.Security.Cryptography
 
 Partial Public Class SalesReceipts

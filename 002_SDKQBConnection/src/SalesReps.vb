@@ -83,7 +83,7 @@ Public Class SalesReps
                 .NewClear()
                 .OpenAggregateOnly("SalesRepQueryRq", "", "", "")
                 ' ActiveStatus is sent as the qbXML tag that gEnum maps from the enum code.
-                .CreateElement("ActiveStatus", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.enActiveStatus).GetEnumXMLtagByCode(ActiveStatus))
+                .CreateElement("ActiveStatus", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbActiveStatus).GetEnumXMLtagByCode(ActiveStatus))
                 .EndAggregate("SalesRepQueryRq")
                 gResponse = .NewSendRequest
             End With
@@ -379,7 +379,7 @@ Public Class SalesReps
                 .OpenAggregateOnly("NameFilter", "", "", "")
                 ' MatchCriterion is sent as the qbXML tag that gEnum maps from the enum code. Name
                 ' is sent as given.
-                .CreateElement("MatchCriterion", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.enMatchCriterion).GetEnumXMLtagByCode(MatchCriterion))
+                .CreateElement("MatchCriterion", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbMatchCriterion).GetEnumXMLtagByCode(MatchCriterion))
                 .CreateElement("Name", Name)
                 .EndAggregate("NameFilter")
                 .EndAggregate("SalesRepQueryRq")
@@ -1363,15 +1363,15 @@ tryAnotherTime:
         ' through the Select and writes nothing.
         Try
             Select Case gDatabaseSchema.DbType
-                Case Enumerations.DatabaseType.dtAccess
+                Case Enumerations.DatabaseType.Access
                     AccessPopulate()
-                Case Enumerations.DatabaseType.dtSQLServer
+                Case Enumerations.DatabaseType.SQLServer
                     SQLServerPopulate() 'Populate Sql Server Database table
-                Case Enumerations.DatabaseType.dtSQLServerNative11
+                Case Enumerations.DatabaseType.Azure
                     SQLServerPopulate() 'Populate Sql Server Database table
-                Case Enumerations.DatabaseType.dtMySQL
+                Case Enumerations.DatabaseType.MySQL
                     MySQLServerPopulate() 'Populate MySQL Database table
-                Case Enumerations.DatabaseType.dtOracle
+                Case Enumerations.DatabaseType.Oracle
                     OraclePopulate() 'Populate Oracle Database table
             End Select
 
@@ -1480,10 +1480,10 @@ tryAnotherTime:
                                 sqlstatement0 = sqlstatement0 & " WHERE ListID=@ListID"
                             End If
 
-                            .Connection = oConnAccess
-                            .CommandType = CommandType.Text
-                            .CommandText = sqlstatement0
                         End With
+                        .Connection = oConnAccess
+                        .CommandType = CommandType.Text
+                        .CommandText = sqlstatement0
                     End With
                     commandAccess.ExecuteNonQuery()
                     commandAccess.Dispose()
@@ -1554,10 +1554,10 @@ tryAnotherTime:
                             '----------------------------Finalize building the sqlQuery statement
                             sqlstatement0 = sqlstatement0 & sqlstatementL & " ) VALUES ( " & sqlstatementR & " )"
 
-                            .Connection = oConnAccess
-                            .CommandType = CommandType.Text
-                            .CommandText = sqlstatement0
                         End With
+                        .Connection = oConnAccess
+                        .CommandType = CommandType.Text
+                        .CommandText = sqlstatement0
                     End With
                     commandAccess.ExecuteNonQuery()
                     commandAccess.Dispose()
@@ -1654,10 +1654,10 @@ tryAnotherTime:
                                 sqlstatement0 = sqlstatement0 & " WHERE ListID=@ListID"
                             End If
 
-                            .Connection = oConnSQL
-                            .CommandType = CommandType.Text
-                            .CommandText = sqlstatement0
                         End With
+                        .Connection = oConnSQL
+                        .CommandType = CommandType.Text
+                        .CommandText = sqlstatement0
                     End With
                     commandSQL.ExecuteNonQuery()
                     commandSQL.Dispose()
@@ -1723,10 +1723,10 @@ tryAnotherTime:
                             '----------------------------Finalize building the sqlQuery statement
                             sqlstatement0 = sqlstatement0 & sqlstatementL & " ) VALUES ( " & sqlstatementR & " )"
 
-                            .Connection = oConnSQL
-                            .CommandType = CommandType.Text
-                            .CommandText = sqlstatement0
                         End With
+                        .Connection = oConnSQL
+                        .CommandType = CommandType.Text
+                        .CommandText = sqlstatement0
                     End With
                     commandSQL.ExecuteNonQuery()
                     commandSQL.Dispose()
@@ -1821,10 +1821,10 @@ tryAnotherTime:
                                 sqlstatement0 = sqlstatement0 & " WHERE ListID=@ListID"
                             End If
 
-                            .Connection = oConnMySQL
-                            .CommandType = CommandType.Text
-                            .CommandText = sqlstatement0
                         End With
+                        .Connection = oConnMySQL
+                        .CommandType = CommandType.Text
+                        .CommandText = sqlstatement0
                     End With
                     commandMySQL.ExecuteNonQuery()
                     commandMySQL.Dispose()
@@ -1890,10 +1890,10 @@ tryAnotherTime:
                             '----------------------------Finalize building the sqlQuery statement
                             sqlstatement0 = sqlstatement0 & sqlstatementL & " ) VALUES ( " & sqlstatementR & " )"
 
-                            .Connection = oConnMySQL
-                            .CommandType = CommandType.Text
-                            .CommandText = sqlstatement0
                         End With
+                        .Connection = oConnMySQL
+                        .CommandType = CommandType.Text
+                        .CommandText = sqlstatement0
                     End With
                     commandMySQL.ExecuteNonQuery()
                     commandMySQL.Dispose()
@@ -1994,10 +1994,10 @@ tryAnotherTime:
                                 sqlstatement0 = sqlstatement0 & " WHERE ListID=:ListID"
                             End If
 
-                            .Connection = oConnOracle
-                            .CommandType = CommandType.Text
-                            .CommandText = sqlstatement0
                         End With
+                        .Connection = oConnOracle
+                        .CommandType = CommandType.Text
+                        .CommandText = sqlstatement0
                     End With
                     commandOracle.ExecuteNonQuery()
                     commandOracle.Dispose()
@@ -2064,10 +2064,10 @@ tryAnotherTime:
                             '----------------------------Finalize building the sqlQuery statement
                             sqlstatement0 = sqlstatement0 & sqlstatementL & " ) VALUES ( " & sqlstatementR & " )"
 
-                            .Connection = oConnOracle
-                            .CommandType = CommandType.Text
-                            .CommandText = sqlstatement0
                         End With
+                        .Connection = oConnOracle
+                        .CommandType = CommandType.Text
+                        .CommandText = sqlstatement0
                     End With
                     commandOracle.ExecuteNonQuery()
                     commandOracle.Dispose()

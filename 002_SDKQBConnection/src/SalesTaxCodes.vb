@@ -1245,18 +1245,18 @@ Public Class SalesTaxCodes
     End Sub
     Private Sub SendResponseToDatabase()
         Try
-            ' SQLSERVEREXPRESS shares the SQL Server writer. Any other DbType writes nothing and
+            ' Azure shares the SQL Server writer. Any other DbType writes nothing and
             ' raises no error.
             Select Case gDatabaseSchema.DbType
-                Case DatabaseType.ACCESS
+                Case DatabaseType.Access
                     AccessPopulate()
-                Case DatabaseType.SQLSERVER
+                Case DatabaseType.SQLServer
                     SQLServerPopulate()
-                Case DatabaseType.SQLSERVEREXPRESS
+                Case DatabaseType.Azure
                     SQLServerPopulate()
-                Case DatabaseType.MYSQL
+                Case DatabaseType.MySQL
                     MySQLServerPopulate()
-                Case DatabaseType.ORACLE
+                Case DatabaseType.Oracle
                     OraclePopulate()
             End Select
         Catch ex As Exception

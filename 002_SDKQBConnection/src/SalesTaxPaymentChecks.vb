@@ -1014,11 +1014,11 @@ Public Class SalesTaxPaymentChecks
             Select Case gDatabaseSchema.DbType
                 Case DatabaseType.Access
                     AccessPopulate(_salesTaxPaymentCheckList)
-                Case DatabaseType.SQLOLE
+                Case DatabaseType.SQLServer
                     SQLServerPopulate(_salesTaxPaymentCheckList)
-                Case DatabaseType.SQLNCli
+                Case DatabaseType.Azure
                     SQLServerPopulate(_salesTaxPaymentCheckList)
-                Case DatabaseType.MySQLNDP
+                Case DatabaseType.MySQL
                     MySQLServerPopulate(_salesTaxPaymentCheckList)
                 Case DatabaseType.Oracle
                     OraclePopulate(_salesTaxPaymentCheckList)

@@ -544,11 +544,11 @@ Public Class ShipMethods
         Try
 
             Select Case gDatabaseSchema.DbType
-                Case DatabaseType.Microsoft_Access
+                Case DatabaseType.Access
                     AccessPopulate()
-                Case DatabaseType.Microsoft_SQLServer
+                Case DatabaseType.SQLServer
                     SQLServerPopulate()
-                Case DatabaseType.Microsoft_SQLServerExpress
+                Case DatabaseType.Azure
                     SQLServerPopulate()
                 Case DatabaseType.MySQL
                     MySQLServerPopulate()

@@ -13,6 +13,7 @@ Public Class Task
     Public Operation As TaskOperation
     Public Tables As New List(Of String)
     Public AmountRecordsPerQuery As Integer = 100
+    Public NumberQBQueryWait As Integer = 10
     Public DateMacro As qbDateMacro = qbDateMacro.qbDateMacroAll
     Public FromDate As String = ""
     Public ToDate As String = ""

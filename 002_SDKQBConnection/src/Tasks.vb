@@ -201,7 +201,7 @@ Public Class Tasks
                         ' Each day is followed by a dot. Load splits on dots and drops the empty
                         ' last piece.
                         Dim strDays As String = ""
-                        For Each day In item.DaysOfTheWeek
+                        For Each day As Enumerations.DaysOfTheWeek In item.DaysOfTheWeek
                             strDays &= day & "."
                         Next
                         daysOfTheWeek = configDoc.CreateElement("DaysOfTheWeek")
@@ -330,7 +330,7 @@ Public Class Tasks
                         ' skipped.
                         Dim tmpDays() As String = Split(strDays, ".")
                         Dim days As New List(Of Enumerations.DaysOfTheWeek)
-                        For Each day In tmpDays
+                        For Each day As String In tmpDays
                             If day <> "" Then days.Add(day)
                         Next
                         item.DaysOfTheWeek = days

@@ -214,13 +214,13 @@ Public Class Templates
             Select Case gDatabaseSchema.DbType
                 Case DatabaseType.Access
                     AccessPopulate()
-                Case DatabaseType.MSSQLSERVER2000
+                Case DatabaseType.SQLServer
                     SQLServerPopulate()
-                Case DatabaseType.MSSQLSERVER2008
+                Case DatabaseType.Azure
                     SQLServerPopulate()
-                Case DatabaseType.MySQLServer
+                Case DatabaseType.MySQL
                     MySQLServerPopulate()
-                Case DatabaseType.OracleServer
+                Case DatabaseType.Oracle
                     OraclePopulate()
             End Select
 

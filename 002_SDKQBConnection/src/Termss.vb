@@ -296,12 +296,12 @@ Public Class Termss
     End Sub
     Private Sub SendResponseToDatabase()
         Try
-            ' SQLExpress and SQLServer share one path. A DbType value not listed here sends
+            ' Azure and SQLServer share one path. A DbType value not listed here sends
             ' nothing, and the caller still returns True.
             Select Case gDatabaseSchema.DbType
                 Case Enumerations.DatabaseType.Access
                     AccessPopulate()
-                Case Enumerations.DatabaseType.SQLExpress
+                Case Enumerations.DatabaseType.Azure
                     SQLServerPopulate()
                 Case Enumerations.DatabaseType.SQLServer
                     SQLServerPopulate()

@@ -203,7 +203,7 @@ Partial Public Class TimeTrackings
                 RaiseEvent CancelEvent()
                 Return New Queue(Of TimeTracking)()
             End If
-            GetRecordAndDataStart(TableNameQB, Enumerations.qbTableName.TimeTrackingTable, True, "")
+            GetRecordAndDataStart(TableNameQB, Enumerations.qbTableName.TimeTracking, True, "")
             ' The total is the first page plus what the iterator still holds. For example, 100
             ' returned and 250 remaining give 350.
             gtotalRecord = Integer.Parse(gRetCount) + Integer.Parse(gIteratorRemainingCount)
@@ -260,7 +260,7 @@ Partial Public Class TimeTrackings
                 Return New Queue(Of TimeTracking)()
             End If
 
-            GetRecordAndDataStart(TableNameQB, Enumerations.qbTableName.TimeTrackingTable, False, gIteratorID)
+            GetRecordAndDataStart(TableNameQB, Enumerations.qbTableName.TimeTracking, False, gIteratorID)
             TotalRecordNumber = gtotalRecord
             RemainingRecordNumber = Integer.Parse(gIteratorRemainingCount)
             mRecordCount += Integer.Parse(gRetCount)
@@ -299,13 +299,13 @@ Partial Public Class TimeTrackings
                 Return False
             End If
 
-            GetRecordCountFullPopulateTables(TableNameQB, Enumerations.qbTableName.TimeTrackingTable)
+            GetRecordCountFullPopulateTables(TableNameQB, Enumerations.qbTableName.TimeTracking)
 
             'No record in table
             If gRetCount = "0" Then
             Else
                 'There are records in table
-                GetRecordCount(TableNameQB, Enumerations.qbTableName.TimeTrackingTable)
+                GetRecordCount(TableNameQB, Enumerations.qbTableName.TimeTracking)
 
 
                 ' If the count cannot be parsed, the single-request path below is taken.
@@ -324,7 +324,7 @@ Partial Public Class TimeTrackings
                     RaiseEvent CancelEvent()
                     Return False
                 End If
-                SendRequestToQB(TableNameQB, Enumerations.qbTableName.TimeTrackingTable)
+                SendRequestToQB(TableNameQB, Enumerations.qbTableName.TimeTracking)
                 RaiseEvent StatusEvent("QuickBooks Queried")
 
                 If gCancel Then
@@ -472,7 +472,7 @@ Partial Public Class TimeTrackings
     Private Sub GetRecordsFromQb()
         Dim parsedList As New List(Of TimeTracking)
         Try
-            GetRecordAndDataStart(TableNameQB, Enumerations.qbTableName.TimeTrackingTable, True, "")
+            GetRecordAndDataStart(TableNameQB, Enumerations.qbTableName.TimeTracking, True, "")
 
             mResponseQueue.Enqueue(gResponse)
             ' The total is recomputed from the first page of the iterator. It then bounds the loop
@@ -496,7 +496,7 @@ Partial Public Class TimeTrackings
                 While mResponseQueue.Count > 10
                     Threading.Thread.Sleep(100)
                 End While
-                GetRecordAndDataStart(TableNameQB, Enumerations.qbTableName.TimeTrackingTable, False, gIteratorID)
+                GetRecordAndDataStart(TableNameQB, Enumerations.qbTableName.TimeTracking, False, gIteratorID)
                 mResponseQueue.Enqueue(gResponse)
 
 

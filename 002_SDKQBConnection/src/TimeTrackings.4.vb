@@ -18,7 +18,7 @@ Partial Public Class TimeTrackings
                 RaiseEvent CancelEvent()
                 Return False
             End If
-            GetRecordAndDataStart(TableNameQB, qbTableName.TimeTracking_, True)
+            GetRecordAndDataStart(TableNameQB, qbTableName.TimeTracking, True)
             RaiseEvent StatusEvent("QuickBooks Queried")
             If gCancel = True Then
                 RaiseEvent CancelEvent()
@@ -66,7 +66,7 @@ Partial Public Class TimeTrackings
                 End If
                 ' False together with gIteratorID continues the existing iterator instead of
                 ' starting a new one.
-                GetRecordAndDataStart(TableNameQB, qbTableName.TimeTracking_, False, gIteratorID)
+                GetRecordAndDataStart(TableNameQB, qbTableName.TimeTracking, False, gIteratorID)
                 RaiseEvent StatusEvent("QuickBooks Queried")
                 If gCancel = True Then
                     RaiseEvent CancelEvent()
@@ -123,7 +123,7 @@ Partial Public Class TimeTrackings
             ' Deletions are applied before the change query. Errors here are logged but do not
             ' stop the refresh.
             HandlesDeletedTxnFromQB()
-            SendRequestToQB_RefreshOperation(TableNameQB, qbTableName.TimeTracking_)
+            SendRequestToQB_RefreshOperation(TableNameQB, qbTableName.TimeTracking)
             RaiseEvent StatusEvent("QuickBooks Queried")
             If gCancel = True Then
                 RaiseEvent CancelEvent()
@@ -175,7 +175,7 @@ Partial Public Class TimeTrackings
 
     Private Sub HandlesDeletedTxnFromQB()
         Try
-            SendRequestToQB_TxnDeletedQuery(TableNameQB, qbTableName.TimeTracking_)
+            SendRequestToQB_TxnDeletedQuery(TableNameQB, qbTableName.TimeTracking)
             GetAttributesTxnDeleted()
             If gStatusCode = "0" Then
                 WalkTxnDeletedRetQueryRs()
@@ -201,7 +201,7 @@ Partial Public Class TimeTrackings
             Select Case gDatabaseSchema.DbType
                 Case Enumerations.DatabaseType.Access
                     AccessPopulate(_timeTrackingList)
-                Case Enumerations.DatabaseType.SQLServerCompact40, Enumerations.DatabaseType.SQLServer
+                Case Enumerations.DatabaseType.Azure, Enumerations.DatabaseType.SQLServer
                     SQLServerPopulate(_timeTrackingList)
                 Case Enumerations.DatabaseType.MySQL
                     MySQLServerPopulate(_timeTrackingList)

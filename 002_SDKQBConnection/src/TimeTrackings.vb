@@ -15,7 +15,7 @@ Partial Public Class TimeTrackings
     Public StatusMessage As String = ""
     Public Const TableNameQB As String = "TimeTracking"
     Public Const TableNameDB As String = "timetracking"
-    Public Const EnumTableName As qbTableName = qbTableName.qbTimeTracking
+    Public Const EnumTableName As qbTableName = qbTableName.TimeTracking
     Public Const InsertAllows As Boolean = True
     Public Const UpdateAllows As Boolean = True
     Public Const DeleteAllows As Boolean = True

@@ -595,15 +595,15 @@ Public Class ToDos
     Private Sub SendResponseToDatabase()
         Try
             Select Case gDatabaseSchema.DbType
-                Case Enumerations.DatabaseType.DatabaseAccess
+                Case Enumerations.DatabaseType.Access
                     AccessPopulate()
-                Case Enumerations.DatabaseType.DatabaseSQLServer
+                Case Enumerations.DatabaseType.SQLServer
                     SQLServerPopulate()
-                Case Enumerations.DatabaseType.DatabaseSQLServerExpress
+                Case Enumerations.DatabaseType.Azure
                     SQLServerPopulate()
-                Case Enumerations.DatabaseType.DatabaseMySQL
+                Case Enumerations.DatabaseType.MySQL
                     MySQLServerPopulate()
-                Case Enumerations.DatabaseType.DatabaseOracle
+                Case Enumerations.DatabaseType.Oracle
                     OraclePopulate()
             End Select
         Catch ex As Exception

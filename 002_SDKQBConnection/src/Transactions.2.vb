@@ -66,7 +66,7 @@ Partial Public Class Transactions
                 ' The NotSet value leaves the paid-status filter out, so paid and unpaid
                 ' transactions are both returned.
                 If TransactionPaidStatus <> qbTransactionPaidStatus.qbTransactionPaidStatuseNotSet Then
-                    .CreateElement("TransactionPaidStatusFilter", gEnum.GetQBEnumByEnumType(EnumType.qbTransactionPaidStatusEnum).GetEnumXMLtagByCode(TransactionPaidStatus))
+                    .CreateElement("TransactionPaidStatusFilter", gEnum.GetQBEnumByEnumType(EnumType.qbTransactionPaidStatus).GetEnumXMLtagByCode(TransactionPaidStatus))
                 End If
 
                 .EndAggregate("TransactionQueryRq")
@@ -157,11 +157,11 @@ Partial Public Class Transactions
                 .OpenAggregateOnly("TransactionModifiedDateRangeFilter", "", "", "")
                 ' The macro is written as its XML tag looked up through gEnum, not as its numeric
                 ' value.
-                .CreateElement("DateMacro", gEnum.GetQBEnumByEnumType(EnumType.qbDateMacroEnum).GetEnumXMLtagByCode(DateMacro))
+                .CreateElement("DateMacro", gEnum.GetQBEnumByEnumType(EnumType.qbDateMacro).GetEnumXMLtagByCode(DateMacro))
                 .EndAggregate("TransactionModifiedDateRangeFilter")
 
                 If TransactionPaidStatus <> qbTransactionPaidStatus.qbTransactionPaidStatuseNotSet Then
-                    .CreateElement("TransactionPaidStatusFilter", gEnum.GetQBEnumByEnumType(EnumType.qbTransactionPaidStatusEnum).GetEnumXMLtagByCode(TransactionPaidStatus))
+                    .CreateElement("TransactionPaidStatusFilter", gEnum.GetQBEnumByEnumType(EnumType.qbTransactionPaidStatus).GetEnumXMLtagByCode(TransactionPaidStatus))
                 End If
 
                 .EndAggregate("TransactionQueryRq")
@@ -254,7 +254,7 @@ Partial Public Class Transactions
                 .EndAggregate("TransactionDateRangeFilter")
 
                 If TransactionPaidStatus <> qbTransactionPaidStatus.qbTransactionPaidStatuseNotSet Then
-                    .CreateElement("TransactionPaidStatusFilter", gEnum.GetQBEnumByEnumType(EnumType.qbTransactionPaidStatusEnum).GetEnumXMLtagByCode(TransactionPaidStatus))
+                    .CreateElement("TransactionPaidStatusFilter", gEnum.GetQBEnumByEnumType(EnumType.qbTransactionPaidStatus).GetEnumXMLtagByCode(TransactionPaidStatus))
                 End If
 
                 .EndAggregate("TransactionQueryRq")
@@ -332,11 +332,11 @@ Partial Public Class Transactions
                 End If
 
                 .OpenAggregateOnly("TransactionDateRangeFilter", "", "", "")
-                .CreateElement("DateMacro", gEnum.GetQBEnumByEnumType(EnumType.qbDateMacroEnum).GetEnumXMLtagByCode(DateMacro))
+                .CreateElement("DateMacro", gEnum.GetQBEnumByEnumType(EnumType.qbDateMacro).GetEnumXMLtagByCode(DateMacro))
                 .EndAggregate("TransactionDateRangeFilter")
 
                 If TransactionPaidStatus <> qbTransactionPaidStatus.qbTransactionPaidStatuseNotSet Then
-                    .CreateElement("TransactionPaidStatusFilter", gEnum.GetQBEnumByEnumType(EnumType.qbTransactionPaidStatusEnum).GetEnumXMLtagByCode(TransactionPaidStatus))
+                    .CreateElement("TransactionPaidStatusFilter", gEnum.GetQBEnumByEnumType(EnumType.qbTransactionPaidStatus).GetEnumXMLtagByCode(TransactionPaidStatus))
                 End If
 
                 .EndAggregate("TransactionQueryRq")
@@ -440,7 +440,7 @@ Partial Public Class Transactions
                 .EndAggregate("TransactionEntityFilter")
 
                 If TransactionPaidStatus <> qbTransactionPaidStatus.qbTransactionPaidStatuseNotSet Then
-                    .CreateElement("TransactionPaidStatusFilter", gEnum.GetQBEnumByEnumType(EnumType.qbTransactionPaidStatusEnum).GetEnumXMLtagByCode(TransactionPaidStatus))
+                    .CreateElement("TransactionPaidStatusFilter", gEnum.GetQBEnumByEnumType(EnumType.qbTransactionPaidStatus).GetEnumXMLtagByCode(TransactionPaidStatus))
                 End If
 
                 .EndAggregate("TransactionQueryRq")

@@ -83,7 +83,7 @@ Partial Public Class Transactions
                 ' restriction is sent. Any other value is sent as the tag text gEnum returns for
                 ' it.
                 If Not TransactionPaidStatus = qbTransactionPaidStatus.All Then
-                    .CreateElement("TransactionPaidStatusFilter", gEnum.GetQBEnumByEnumType(EnumType.eqbTransactionPaidStatusEnum).GetEnumXMLtagByCode(TransactionPaidStatus))
+                    .CreateElement("TransactionPaidStatusFilter", gEnum.GetQBEnumByEnumType(EnumType.qbTransactionPaidStatus).GetEnumXMLtagByCode(TransactionPaidStatus))
                 End If
 
 
@@ -228,7 +228,7 @@ Partial Public Class Transactions
                 .EndAggregate("TransactionEntityFilter") 'TransactionEntityFilter - Accounts : UpperCase
 
                 If Not TransactionPaidStatus = qbTransactionPaidStatus.All Then
-                    .CreateElement("TransactionPaidStatusFilter", gEnum.GetQBEnumByEnumType(EnumType.eqbTransactionPaidStatusEnum).GetEnumXMLtagByCode(TransactionPaidStatus))
+                    .CreateElement("TransactionPaidStatusFilter", gEnum.GetQBEnumByEnumType(EnumType.qbTransactionPaidStatus).GetEnumXMLtagByCode(TransactionPaidStatus))
                 End If
 
 
@@ -348,7 +348,7 @@ Partial Public Class Transactions
                 .EndAggregate("TransactionEntityFilter") 'TransactionEntityFilter - Accounts : UpperCase
 
                 If Not TransactionPaidStatus = qbTransactionPaidStatus.All Then
-                    .CreateElement("TransactionPaidStatusFilter", gEnum.GetQBEnumByEnumType(EnumType.eqbTransactionPaidStatusEnum).GetEnumXMLtagByCode(TransactionPaidStatus))
+                    .CreateElement("TransactionPaidStatusFilter", gEnum.GetQBEnumByEnumType(EnumType.qbTransactionPaidStatus).GetEnumXMLtagByCode(TransactionPaidStatus))
                 End If
 
 
@@ -466,7 +466,7 @@ Partial Public Class Transactions
                 .EndAggregate("TransactionEntityFilter") 'TransactionEntityFilter - Accounts : UpperCase
 
                 If Not TransactionPaidStatus = qbTransactionPaidStatus.All Then
-                    .CreateElement("TransactionPaidStatusFilter", gEnum.GetQBEnumByEnumType(EnumType.eqbTransactionPaidStatusEnum).GetEnumXMLtagByCode(TransactionPaidStatus))
+                    .CreateElement("TransactionPaidStatusFilter", gEnum.GetQBEnumByEnumType(EnumType.qbTransactionPaidStatus).GetEnumXMLtagByCode(TransactionPaidStatus))
                 End If
 
 
@@ -578,13 +578,13 @@ Partial Public Class Transactions
                 ' The account type is sent as the tag text gEnum returns from the
                 ' eqbAccountTypeFilterEnum table. Unlike the paid status, it has no skip value, so
                 ' this element is always written.
-                .CreateElement("AccountTypeFilter", gEnum.GetQBEnumByEnumType(EnumType.eqbAccountTypeFilterEnum).GetEnumXMLtagByCode(AccountTypeFilter)) 'AccountTypeFilter filter - UpperCase
+                .CreateElement("AccountTypeFilter", gEnum.GetQBEnumByEnumType(EnumType.qbAccountTypeFilter).GetEnumXMLtagByCode(AccountTypeFilter)) 'AccountTypeFilter filter - UpperCase
                 .EndAggregate("TransactionAccountFilter") 'TransactionAccountFilter : UpperCase
 
                 ' Written after TransactionAccountFilter to keep the schema order used in the
                 ' other queries.
                 If Not TransactionPaidStatus = qbTransactionPaidStatus.All Then
-                    .CreateElement("TransactionPaidStatusFilter", gEnum.GetQBEnumByEnumType(EnumType.eqbTransactionPaidStatusEnum).GetEnumXMLtagByCode(TransactionPaidStatus))
+                    .CreateElement("TransactionPaidStatusFilter", gEnum.GetQBEnumByEnumType(EnumType.qbTransactionPaidStatus).GetEnumXMLtagByCode(TransactionPaidStatus))
                 End If
 
 

@@ -335,15 +335,15 @@ Partial Public Class Transactions
     Private Sub SendResponseToDatabase(ByVal _transactionList As List(Of Transaction))
         Try
             Select Case gDatabaseSchema.DbType
-                Case DatabaseType.ACCESS
+                Case DatabaseType.Access
                     AccessPopulate(_transactionList)
-                Case DatabaseType.SQLSERVER
+                Case DatabaseType.SQLServer
                     SQLServerPopulate(_transactionList)
-                Case DatabaseType.SQLEXPRESS
+                Case DatabaseType.Azure
                     SQLServerPopulate(_transactionList)
-                Case DatabaseType.MYSQL
+                Case DatabaseType.MySQL
                     MySQLServerPopulate(_transactionList)
-                Case DatabaseType.ORACLE
+                Case DatabaseType.Oracle
                     OraclePopulate(_transactionList)
             End Select
         Catch ex As Exception

@@ -24,10 +24,10 @@ Partial Public Class Transactions
     Public StatusSeverity As String = ""
     Public StatusMessage As String = ""
 
-    Public Event StatusEvent(ByVal msg As String)
-    Public Event RecordEvent(ByVal count As Integer)
-    Public Event CancelEvent()
-    Public Event ErrorEvent(ByVal msg As String)
+    Public Event StatusEvent As StatusEventEventHandler
+    Public Event RecordEvent As RecordEventEventHandler
+    Public Event CancelEvent As CancelEventEventHandler
+    Public Event ErrorEvent As ErrorEventEventHandler
 
     Dim errorList As New List(Of ErrorClass)
 
@@ -163,9 +163,9 @@ Partial Public Class Transactions
                 ' Zero or a negative value leaves MaxReturned out, so no row limit is sent.
                 If MaxReturned > 0 Then .CreateElement("MaxReturned", MaxReturned)
 
-                ' NUL means no PaidStatusFilter element. Any other code is turned into its XML tag
+                ' qbTransactionPaidStatuseNotSet means no PaidStatusFilter element. Any other code is turned into its XML tag
                 ' through gEnum before it is sent.
-                If TransactionPaidStatus <> qbTransactionPaidStatus.NUL Then
+                If TransactionPaidStatus <> qbTransactionPaidStatus.qbTransactionPaidStatuseNotSet Then
                     Dim e = gEnum.GetQBEnumByEnumType(EnumType.qbTransactionPaidStatus)
                     .CreateElement($"{TableNameQB.Trim}PaidStatusFilter", e.GetEnumXMLtagByCode(TransactionPaidStatus))
                 End If
@@ -376,8 +376,8 @@ Partial Public Class Transactions
                 If MaxReturned > 0 Then .CreateElement("MaxReturned", MaxReturned)
 
                 ' The paid-status filter is added after the RefNumber and MaxReturned elements,
-                ' and NUL leaves it out.
-                If TransactionPaidStatus <> qbTransactionPaidStatus.NUL Then
+                ' and qbTransactionPaidStatuseNotSet leaves it out.
+                If TransactionPaidStatus <> qbTransactionPaidStatus.qbTransactionPaidStatuseNotSet Then
                     Dim e = gEnum.GetQBEnumByEnumType(EnumType.qbTransactionPaidStatus)
                     .CreateElement($"{TableNameQB.Trim}PaidStatusFilter", e.GetEnumXMLtagByCode(TransactionPaidStatus))
                 End If

@@ -1016,16 +1016,16 @@ Public Class TransferInventories
     Private Sub SendResponseToDatabase(_transferInventoryList As List(Of TransferInventory))
         Try
 
-            ' AzureSQL shares the SQL Server path. A DbType not listed falls through the Select
+            ' Azure shares the SQL Server path. A DbType not listed falls through the Select
             ' and writes nothing, without a log entry.
             Select Case gDatabaseSchema.DbType
                 Case Enumerations.DatabaseType.Access
                     AccessPopulate(_transferInventoryList)
-                Case Enumerations.DatabaseType.SqlServer
+                Case Enumerations.DatabaseType.SQLServer
                     SQLServerPopulate(_transferInventoryList)
-                Case Enumerations.DatabaseType.AzureSQL
+                Case Enumerations.DatabaseType.Azure
                     SQLServerPopulate(_transferInventoryList)
-                Case Enumerations.DatabaseType.MySQLServer
+                Case Enumerations.DatabaseType.MySQL
                     MySQLServerPopulate(_transferInventoryList)
                 Case Enumerations.DatabaseType.Oracle
                     OraclePopulate(_transferInventoryList)

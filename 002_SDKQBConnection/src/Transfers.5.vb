@@ -19,7 +19,7 @@ Partial Public Class Transfers
                     AccessPopulate(_transferList)
                 Case Enumerations.DatabaseType.SQLServer
                     SQLServerPopulate(_transferList)
-                Case Enumerations.DatabaseType.Azure_SQLServer
+                Case Enumerations.DatabaseType.Azure
                     SQLServerPopulate(_transferList)
                 Case Enumerations.DatabaseType.MySQL
                     MySQLServerPopulate(_transferList)

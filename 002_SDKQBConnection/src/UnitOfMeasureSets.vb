@@ -548,13 +548,13 @@ Public Class UnitOfMeasureSets
                 Case Enumerations.DatabaseType.Access
                     AccessPopulate()
 
-                Case Enumerations.DatabaseType.SqlServer
+                Case Enumerations.DatabaseType.SQLServer
                     SQLServerPopulate()
 
-                Case Enumerations.DatabaseType.SqlServerLS
+                Case Enumerations.DatabaseType.Azure
                     SQLServerPopulate()
 
-                Case Enumerations.DatabaseType.MySqlServer
+                Case Enumerations.DatabaseType.MySQL
                     MySQLServerPopulate()
 
 

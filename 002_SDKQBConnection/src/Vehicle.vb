@@ -80,34 +80,34 @@ Public Class Vehicle
             End If
 
 
-            ' MySql, OleDb and Oracle rows carry the description as "Desc", while SQLServer and
-            ' Sqlite rows use "Description". Any other DbType leaves Desc as it was.
+            ' Access, SQL Server and Azure rows carry the description as "Desc", while MySQL and
+            ' Oracle rows use "Description". Any other DbType leaves Desc as it was.
             Select Case gDatabaseSchema.DbType
-                Case DatabaseType.MySql
-                    If IsDBNull(dr.Item("Desc")) Then
-                        Desc = ""
-                    Else
-                        Desc = dr("Desc")
-                    End If
-                Case DatabaseType.OleDb
-                    If IsDBNull(dr.Item("Desc")) Then
-                        Desc = ""
-                    Else
-                        Desc = dr("Desc")
-                    End If
-                Case DatabaseType.Oracle
-                    If IsDBNull(dr.Item("Desc")) Then
-                        Desc = ""
-                    Else
-                        Desc = dr("Desc")
-                    End If
                 Case DatabaseType.SQLServer
+                    If IsDBNull(dr.Item("Desc")) Then
+                        Desc = ""
+                    Else
+                        Desc = dr("Desc")
+                    End If
+                Case DatabaseType.Access
+                    If IsDBNull(dr.Item("Desc")) Then
+                        Desc = ""
+                    Else
+                        Desc = dr("Desc")
+                    End If
+                Case DatabaseType.Azure
+                    If IsDBNull(dr.Item("Desc")) Then
+                        Desc = ""
+                    Else
+                        Desc = dr("Desc")
+                    End If
+                Case DatabaseType.MySQL
                     If IsDBNull(dr.Item("Description")) Then
                         Desc = ""
                     Else
                         Desc = dr("Description")
                     End If
-                Case DatabaseType.Sqlite
+                Case DatabaseType.Oracle
                     If IsDBNull(dr.Item("Description")) Then
                         Desc = ""
                     Else

@@ -935,7 +935,7 @@ Public Class VehicleMileages
                     AccessPopulate(_vehicleMileageList)
                 Case Enumerations.DatabaseType.SQLServer
                     SQLServerPopulate(_vehicleMileageList)
-                Case Enumerations.DatabaseType.MSSQLServer
+                Case Enumerations.DatabaseType.Azure
                     SQLServerPopulate(_vehicleMileageList)
                 Case Enumerations.DatabaseType.MySQL
                     MySQLServerPopulate(_vehicleMileageList)

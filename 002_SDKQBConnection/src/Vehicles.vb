@@ -605,7 +605,7 @@ Public Class Vehicles
                     AccessPopulate()
                 Case Enumerations.DatabaseType.SQLServer
                     SQLServerPopulate()
-                Case DatabaseType.SqlServerDeluxe
+                Case DatabaseType.Azure
                     SQLServerPopulate()
                 Case Enumerations.DatabaseType.MySQL
                     MySQLServerPopulate()

@@ -2,7 +2,6 @@
 
 Imports System.Collections.Generic
 Imports Enumerations
-Imports Interop.QBFC16
 Imports SDKDatabase
 Imports System.Security.Cryptography
 Imports System.Xml.Serialization
@@ -17,12 +16,12 @@ Partial Public Class VendorCredits
             Select Case gDatabaseSchema.DbType
                 Case DatabaseType.Access
                     AccessPopulate(_vendorCreditList)
-                Case DatabaseType.SqlServer
+                Case DatabaseType.SQLServer
                     SQLServerPopulate(_vendorCreditList)
-                ' Both SQL Server types load through the same routine.
-                Case DatabaseType.SqlServerNative
+                ' SQL Server and Azure load through the same routine.
+                Case DatabaseType.Azure
                     SQLServerPopulate(_vendorCreditList)
-                Case DatabaseType.MySql
+                Case DatabaseType.MySQL
                     MySQLServerPopulate(_vendorCreditList)
                 Case DatabaseType.Oracle
                     OraclePopulate(_vendorCreditList)

@@ -1,7 +1,6 @@
 Option Strict Off
 Option Explicit On
 
-Imports Interop.QBFC13
 Imports System.Data.SqlClient
 Imports MySql.Data.MySqlClient
 Imports Oracle.ManagedDataAccess.Client

@@ -573,11 +573,11 @@ Public Class VendorTypes
                     AccessPopulate()
                 Case DatabaseType.SQLServer
                     SQLServerPopulate()
-                Case DatabaseType.SQLNative
+                Case DatabaseType.Azure
                     SQLServerPopulate()
                 Case DatabaseType.MySQL
                     MySQLServerPopulate()
-                Case DatabaseType.OracleOdbc
+                Case DatabaseType.Oracle
                     OraclePopulate()
             End Select
         Catch ex As Exception

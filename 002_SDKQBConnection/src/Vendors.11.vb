@@ -1,8 +1,6 @@
-Imports Interop.QBFC13
 Imports System.Data.OleDb
 Imports Oracle.ManagedDataAccess.Client
 Imports Oracle.ManagedDataAccess.Types
-Imports QuickBooksEnterprise = Interop.QBFC13
 Imports DataProcessingBlocks
 Imports DataProcessingBlocks.CSVProcessing
 Imports DataProcessingBlocks.XMLProcessing

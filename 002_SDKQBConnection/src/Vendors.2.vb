@@ -105,7 +105,7 @@ Partial Public Class Vendors
                         End If
                         ' The balance filter is written only when both an operator and a non-empty
                         ' amount are given; either one alone is ignored.
-                        If BalanceFilter <> Enumerations.qbOperator.NotSet And Balance <> "" Then
+                        If BalanceFilter <> Enumerations.qbOperator.None And Balance <> "" Then
                             .OpenAggregateOnly("TotalBalanceFilter", "", "", "")
                             .CreateElement("Operator", gEnum.GetQBEnumByEnumType((Enumerations.EnumType.qbOperator)).GetEnumXMLtagByCode(BalanceFilter))
                             ' Decimal.Parse uses the current culture and throws on text that is
@@ -190,7 +190,7 @@ Partial Public Class Vendors
                         .OpenAggregateOnly("VendorQueryRq", "", "", "")
                         ' Entries are written in list order without checks, so duplicates are sent
                         ' as they are.
-                        For Each str In xList
+                        For Each str As String In xList
                             .CreateElement("ListID", str)
                         Next
                         If MaxReturned > 0 Then
@@ -269,7 +269,7 @@ Partial Public Class Vendors
                         .OpenAggregateOnly("VendorQueryRq", "", "", "")
                         ' Names are written in list order without checks, so duplicates are sent
                         ' as they are.
-                        For Each str In xList
+                        For Each str As String In xList
                             .CreateElement("FullName", str)
                         Next
                         If MaxReturned > 0 Then

@@ -465,7 +465,7 @@ Partial Public Class Vendors
                             ' The vendor is queried again after the custom fields are sent, so the
                             ' rows written back include the custom field values. This overwrites
                             ' gResponse from the add.
-                            SendRequestToQB_ListID(TableNameQB, qbTableName.idkeyTableVendor, tempListID)
+                            SendRequestToQB_ListID(TableNameQB, qbTableName.Vendor, tempListID)
                             'Get the status code, info and the severity
                             GetAttributes(TableNameQB)
                             'CheckError - Verify if result is ok

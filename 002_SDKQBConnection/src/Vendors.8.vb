@@ -164,7 +164,7 @@ RECHECK:
                     AccessPopulate(_vendorList)
                 Case DatabaseType.SQLServer
                     SQLServerPopulate(_vendorList)
-                Case DatabaseType.SQLServerExpress
+                Case DatabaseType.Azure
                     SQLServerPopulate(_vendorList)
                 Case DatabaseType.MySQL
                     MySQLServerPopulate(_vendorList)

@@ -26,10 +26,10 @@ Partial Public Class Vendors
     Public StatusSeverity As String = ""
     Public StatusMessage As String = ""
     Private mRecordCount As Integer = 0
-    Public Event StatusEvent(status As String)
-    Public Event RecordEvent(recordCount As Integer)
-    Public Event CancelEvent()
-    Public Event ErrorEvent(logData As String)
+    Public Event StatusEvent As StatusEventEventHandler
+    Public Event RecordEvent As RecordEventEventHandler
+    Public Event CancelEvent As CancelEventEventHandler
+    Public Event ErrorEvent As ErrorEventEventHandler
     ''' <summary>
     ''' This replaces the list rather than clearing it, so a reference taken earlier from
     ''' GetErrorList keeps its old entries.

@@ -1,0 +1,10 @@
+''' <summary>
+''' The ItemDiscount table as QBInterface holds it: only the events that QBInterface handles.
+''' </summary>
+Public Class ItemDiscounts
+
+    Public Event StatusEvent(_Status As String)
+    Public Event RecordEvent(_CountSent As Integer, _CountTotal As Integer)
+    Public Event CancelEvent()
+
+End Class
