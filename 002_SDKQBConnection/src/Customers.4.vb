@@ -205,7 +205,7 @@ Partial Public Class Customers
                     If gStatusSeverity <> "Error" And gResponse <> "" And LCase(aCustomer.Operation) <> "delete" Then
                         ' The add or modify response gives the saved record's ListID, which the
                         ' custom fields and the re-query below need.
-                        WalkCustomerQueryRs(tempCustomerList, gResponse, True, False)
+                        WalkCustomerQueryRs(tempCustomerList, gResponse, LCase(aCustomer.Operation) = "add", LCase(aCustomer.Operation) = "update")
                         If LCase(aCustomer.Operation) = "add" Then
                             AddCustomFields(aCustomer, tempCustomerList.First)
                         Else
