@@ -276,6 +276,9 @@ Namespace QBXMLRP2Lib
                             Case "EndsWith" : If Not value.EndsWith(part) Then Return False
                             Case Else : If Not value.Contains(part) Then Return False
                         End Select
+                    Case "EntityFilter", "AccountFilter", "ClassFilter"
+                        ' Any reference of the record (CustomerRef, ARAccountRef, ClassRef, ...) that the filter names.
+                        If Not g.First().Elements().Any(Function(f) r.Elements().Any(Function(ref) ref.Name.LocalName.EndsWith("Ref") AndAlso RefMatches(ref, f))) Then Return False
                     Case "NameRangeFilter", "RefNumberRangeFilter"
                         Dim value As String = Field(r, If(g.Key = "NameRangeFilter", If(Field(r, "FullName") <> "", "FullName", "Name"), "RefNumber"))
                         For Each bound In g.First().Elements()
@@ -301,6 +304,17 @@ Namespace QBXMLRP2Lib
                 If If(isFrom, Date.Parse(value) < at, Date.Parse(value) > at) Then Return False
             Next
             Return True
+        End Function
+
+        ''' <summary>True when a reference matches a filter's ListID, FullName, or ...WithChildren (the list record or one under it).</summary>
+        Private Shared Function RefMatches(ref As XElement, f As XElement) As Boolean
+            If f.Name.LocalName.StartsWith("ListID") AndAlso Field(ref, "ListID") = f.Value Then Return True
+            Dim name As String = f.Value
+            If f.Name.LocalName = "ListIDWithChildren" Then name = Field(Company.Elements().FirstOrDefault(Function(e) Field(e, "ListID") = f.Value), "FullName")
+            If name = "" OrElse f.Name.LocalName = "ListID" Then Return False
+            Dim fullName As String = Field(ref, "FullName")
+            Return String.Equals(fullName, name, StringComparison.OrdinalIgnoreCase) OrElse
+                   (f.Name.LocalName.EndsWith("WithChildren") AndAlso fullName.StartsWith(name & ":", StringComparison.OrdinalIgnoreCase))
         End Function
 
         ''' <summary>A copy of a stored record as a query answers it (only the IncludeRetElement fields when asked).</summary>

@@ -812,7 +812,7 @@ Public Class Accounts
                     ' Operation is lowercased first, so "Delete" and "DELETE" also match here. A
                     ' delete adds nothing to the returned list but still uses up a request ID.
                     If LCase(_tempAccount.Operation) = "delete" Then
-                        DeleteTxnRecordFromQB(_tempAccount.ListID, TableNameQB)
+                        DeleteListRecordFromQB(_tempAccount.ListID, TableNameQB)
                         _requestID += 1
                         Continue For
                     End If
@@ -831,7 +831,7 @@ Public Class Accounts
                         Continue For
                     End If
                     If gStatusSeverity <> "Error" And gResponse <> "" Then
-                        WalkAccountQueryRs(_retList, gResponse, True)
+                        WalkAccountQueryRs(_retList, gResponse, LCase(_tempAccount.Operation) = "add", LCase(_tempAccount.Operation) = "update")
                         ' The last entry is the account just parsed from this reply, and it gets
                         ' back the UserData that was set aside before sending. If the reply yields
                         ' no account, the index is -1, and the inner catch records that as an

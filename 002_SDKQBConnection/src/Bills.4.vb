@@ -341,7 +341,7 @@ Partial Public Class Bills
                     'here if there no error, we pass the data returned to a list and add it to response for requery
                     '----------------------------------------------------
                     If gStatusSeverity <> "Error" And gResponse <> "" Then
-                        WalkBillQueryRs(ReturnList, gResponse, True, False)
+                        WalkBillQueryRs(ReturnList, gResponse, LCase(_tempBill.Operation) = "add", LCase(_tempBill.Operation) = "update")
                         ' The bill for this request is taken as the last entry of ReturnList, and
                         ' the caller's UserData is put back on it. If the reply added no bill, the
                         ' index is -1, which throws and is caught below.
@@ -471,7 +471,7 @@ LableStartCode:
             billQueue = New Queue(Of Bill)
             ' This must be set before GetRecordAndDataStart so that the block size applies to the
             ' first request.
-            gAmountRecordsPerQuery = MaxReturnedPerRequest
+            gTask.AmountRecordsPerQuery = MaxReturnedPerRequest
             RaiseEvent StatusEvent("Querying QuickBooks")
             '*****************************************************
             'Are we cancelling?

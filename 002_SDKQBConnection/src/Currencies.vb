@@ -645,7 +645,7 @@ Public Class Currencies
                             Continue For
                         End If
                         If gStatusSeverity <> "Error" And gResponse <> "" Then
-                            WalkCurrencyQueryRs(UpdateResponseList, gResponse, True)
+                            WalkCurrencyQueryRs(UpdateResponseList, gResponse, LCase(_tempCurrency.Operation) = "add", LCase(_tempCurrency.Operation) = "update")
                             ' This assumes the walk appended exactly one record for this response.
                             ' If it appended none, Item(-1) throws and the inner Catch records the
                             ' error for this ListID.

@@ -183,7 +183,7 @@ Partial Public Class Customers
                     ' Deletes get no response check and no read-back, so they never appear in the
                     ' returned list.
                     If LCase(aCustomer.Operation) = "delete" Then
-                        DeleteTxnRecordFromQB(aCustomer.ListID, TableNameQB)
+                        DeleteListRecordFromQB(aCustomer.ListID, TableNameQB)
                         ' _requestID goes up once per record on every path, failures included, so
                         ' the third record always uses ID 3.
                         _requestID += 1
@@ -223,7 +223,7 @@ Partial Public Class Customers
                             Continue For
                         End If
                         If gStatusSeverity <> "Error" And gResponse <> "" Then
-                            WalkCustomerQueryRs(tempCustomerList, gResponse, True, False)
+                            tempCustomerList.Clear() : WalkCustomerQueryRs(tempCustomerList, gResponse, False, False)
                         End If
                         If LCase(aCustomer.Operation) = "add" Then
                             ' The new labels let callers tell records returned from the program

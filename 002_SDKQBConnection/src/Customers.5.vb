@@ -153,7 +153,7 @@ Partial Public Class Customers
             Dim customerQ = New Queue(Of Customer)
             ' This page size is kept globally and also governs the following
             ' ContinueRecordAndDataBlock calls.
-            gAmountRecordsPerQuery = MaxReturnedPerRequest
+            gTask.AmountRecordsPerQuery = MaxReturnedPerRequest
             RaiseEvent StatusEvent("Querying QuickBooks")
 
             'Query and set Response

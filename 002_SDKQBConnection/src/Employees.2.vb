@@ -326,7 +326,7 @@ Partial Public Class Employees
                     ' other than add, update or delete sends nothing. gResponse then stays empty,
                     ' and the check below records an error.
                     If LCase(employee.Operation) = "delete" Then
-                        DeleteTxnRecordFromQB(employee.ListID, TableNameQB)
+                        DeleteListRecordFromQB(employee.ListID, TableNameQB)
                         reference += 1
                         Continue For
                     End If
@@ -347,7 +347,7 @@ Partial Public Class Employees
                         Continue For
                     End If
                     If gStatusSeverity <> "Error" And gResponse <> "" Then
-                        WalkEmployeeQueryRs(tempEmployeeList, gResponse, True, False)
+                        WalkEmployeeQueryRs(tempEmployeeList, gResponse, LCase(employee.Operation) = "add", LCase(employee.Operation) = "update")
                         ' When UpdateCustomFields returns True, the record is read again by its
                         ' ListID so that the returned record includes the custom field values.
                         If UpdateCustomFields(employee, tempEmployeeList.First) = True Then
@@ -360,7 +360,7 @@ Partial Public Class Employees
                                 Continue For
                             End If
                             If gStatusSeverity <> "Error" And gResponse <> "" Then
-                                WalkEmployeeQueryRs(tempEmployeeList, gResponse, True, False)
+                                tempEmployeeList.Clear() : WalkEmployeeQueryRs(tempEmployeeList, gResponse, False, False)
                             End If
                         End If
                         tempEmployeeList.First.UserData = gUserData

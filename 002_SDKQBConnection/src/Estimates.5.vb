@@ -265,7 +265,7 @@ Partial Public Class Estimates
 
                     If gStatusSeverity <> "Error" And gResponse <> "" Then
 
-                        WalkEstimateQueryRs(tempEstimateList2, gResponse, True, False)
+                        WalkEstimateQueryRs(tempEstimateList2, gResponse, LCase(tempEstimate.Operation) = "add", LCase(tempEstimate.Operation) = "update")
 
                         'First need to update the custom fields. 
                         If UpdateCustomFields(tempEstimate, tempEstimateList2.First) Then
@@ -277,7 +277,7 @@ Partial Public Class Estimates
                                 index = index + 1
                                 Continue For
                             End If
-                            If gStatusSeverity <> "Error" And gResponse <> "" Then WalkEstimateQueryRs(tempEstimateList2, gResponse, True, False)
+                            If gStatusSeverity <> "Error" And gResponse <> "" Then tempEstimateList2.Clear() : WalkEstimateQueryRs(tempEstimateList2, gResponse, False, False)
                         End If
                         tempEstimateList2.First.UserData = gUserData
                         ' The result holds records built from QuickBooks responses, not the input
@@ -463,7 +463,7 @@ Partial Public Class Estimates
             Dim returnEstimateList As New List(Of Estimate)
             Dim returnEstimateBuffer As New Queue(Of Estimate)
             ' The page size must be set before GetRecordAndDataStart, which starts the query.
-            gAmountRecordsPerQuery = MaxReturnedPerRequest
+            gTask.AmountRecordsPerQuery = MaxReturnedPerRequest
             RaiseEvent StatusEvent("Querying QuickBooks")
 
             If gCancel Then

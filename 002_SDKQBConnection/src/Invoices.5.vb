@@ -276,7 +276,8 @@ Partial Public Class Invoices
                             ' If the response yields no record, First throws. The per-item catch
                             ' then records the error against item.TxnID and moves on to the next
                             ' item.
-                            WalkInvoiceQueryRs(tempListAdded, gResponse, True, False)
+                            ' An update ends with UpdateRecords' re-query, so its reply is a query reply.
+                            WalkInvoiceQueryRs(tempListAdded, gResponse, LCase(item.Operation) = "add", False)
                             ' Runs only for adds, once the add response has supplied the new
                             ' TxnID. It runs before the re-query so the record read back can
                             ' include the custom fields.
@@ -284,10 +285,10 @@ Partial Public Class Invoices
                             'Will request the information that was just added from QB
                             SendRequestToQB_TxnID(TableNameQB, qbTableName.Invoice, tempListAdded.First.TxnID)
                             If gResponse <> "" And gResponseQBError = "" And gStatusCode = "0" Then
-                                If gStatusSeverity <> "Error" And gResponse <> "" Then WalkInvoiceQueryRs(tempListAdded, gResponse, True, False)
+                                If gStatusSeverity <> "Error" And gResponse <> "" Then tempListAdded.Clear() : WalkInvoiceQueryRs(tempListAdded, gResponse, False, False)
                                 ' The past-tense value lets the caller tell processed records
                                 ' apart from the requested operation.
-                                If LCase(item.Operation) = "add" Then tempListAdded.First.Operation = "Added" Else If LCase(item.Operation) = "update" Then tempListAdded.First.Operation = "Updated"
+                                If LCase(item.Operation) = "add" Then tempListAdded.First.Operation = "Added" Else If LCase(item.Operation) = "updated" Then tempListAdded.First.Operation = "Updated"
                                 tempListAdded.First.UserData = gUserData
                                 tempInvoiceList.Add(tempListAdded.First)
                             Else

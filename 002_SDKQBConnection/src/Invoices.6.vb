@@ -432,7 +432,7 @@ TryAgain:
 
             ' This is stored in a shared global before the iterator is started, not passed to
             ' GetRecordAndDataStart.
-            gAmountRecordsPerQuery = MaxReturnedPerRequest
+            gTask.AmountRecordsPerQuery = MaxReturnedPerRequest
 
             RaiseEvent StatusEvent("Querying QuickBooks")
             ' Check for Cancel Request

@@ -404,7 +404,7 @@ Partial Public Class ItemFixedAssets
                     ' delete sends nothing, leaves gResponse empty and is logged as an error
                     ' below.
                     If LCase(tempItemFixedAsset.Operation) = "delete" Then ' check operation type
-                        DeleteTxnRecordFromQB(tempItemFixedAsset.ListID, TableNameQB)
+                        DeleteListRecordFromQB(tempItemFixedAsset.ListID, TableNameQB)
                         requestID += 1
                     Else
                         If LCase(tempItemFixedAsset.Operation) = "add" Then
@@ -425,7 +425,7 @@ Partial Public Class ItemFixedAssets
                         ' qbItemFixedAsset.First throws if the walk produced no record. The inner
                         ' Catch then logs it against this record.
                         If gStatusSeverity <> "Error" And gResponse <> "" Then
-                            Call Me.WalkItemFixedAssetQueryRs(qbItemFixedAsset, gResponse, True, False)
+                            Call Me.WalkItemFixedAssetQueryRs(qbItemFixedAsset, gResponse, LCase(tempItemFixedAsset.Operation) = "add", LCase(tempItemFixedAsset.Operation) = "update")
                             ' A True result means the custom fields still differ after the add or
                             ' update, so a second request for the same ListID is sent.
                             If Me.UpdateCustomFields(tempItemFixedAsset, qbItemFixedAsset.First) = True Then
@@ -439,7 +439,7 @@ Partial Public Class ItemFixedAssets
                                     Continue For
                                 End If
                                 If gStatusSeverity <> "Error" And gResponse <> "" Then
-                                    Call Me.WalkItemFixedAssetQueryRs(qbItemFixedAsset, gResponse, True, False)
+                                    qbItemFixedAsset.Clear() : Call Me.WalkItemFixedAssetQueryRs(qbItemFixedAsset, gResponse, False, False)
                                 End If
                             End If
                             ' The caller's UserData, saved before the send, is copied onto the

@@ -126,7 +126,7 @@ Partial Public Class ItemFixedAssets
             Dim queue As New Queue(Of ItemFixedAsset)
 
 
-            gAmountRecordsPerQuery = MaxReturnedPerRequest
+            gTask.AmountRecordsPerQuery = MaxReturnedPerRequest
             ' The block size is stored globally before the first request so that later Continue
             ' calls use the same size.
             RaiseEvent StatusEvent("Querying QuickBooks")

@@ -252,7 +252,7 @@ Partial Public Class ItemPayments
                     'delete
                     If LCase(item.Operation) = "delete" Then
                         ' Deleted items never appear in the returned list.
-                        DeleteTxnRecordFromQB(item.ListID, TableNameQB)
+                        DeleteListRecordFromQB(item.ListID, TableNameQB)
                         requestID += 1
                         Continue For
                     End If
@@ -279,7 +279,7 @@ Partial Public Class ItemPayments
                     ' Only a response without Error severity is read back. The first record walked
                     ' from it is taken as the committed item.
                     If (gStatusSeverity <> "Error") And (gResponse <> "") Then
-                        WalkItemPaymentQueryRs(_ItemPaymentAfterCommit, gResponse, True, False)
+                        WalkItemPaymentQueryRs(_ItemPaymentAfterCommit, gResponse, LCase(item.Operation) = "add", LCase(item.Operation) = "update")
 
                         'Update custom fields - start
                         If UpdateCustomFields(item, _ItemPaymentAfterCommit.First()) Then
@@ -297,7 +297,7 @@ Partial Public Class ItemPayments
                             End If
 
                             If (gStatusSeverity <> "Error") And (gResponse <> "") Then
-                                WalkItemPaymentQueryRs(_ItemPaymentAfterCommit, gResponse, True, False)
+                                _ItemPaymentAfterCommit.Clear() : WalkItemPaymentQueryRs(_ItemPaymentAfterCommit, gResponse, False, False)
                             End If
                         End If
                         'Update custom fields - end
@@ -466,8 +466,8 @@ Partial Public Class ItemPayments
             itemPaymentQueue = New Queue(Of ItemPayment)()
 
             ' The block size is stored in a global, so it also applies to any later iterator
-            ' request that reads gAmountRecordsPerQuery.
-            gAmountRecordsPerQuery = MaxReturnedPerRequest
+            ' request that reads gTask.AmountRecordsPerQuery.
+            gTask.AmountRecordsPerQuery = MaxReturnedPerRequest
 
             RaiseEvent StatusEvent("Querying QuickBooks")
 

@@ -293,7 +293,7 @@ Partial Public Class ItemReceipts
                         Continue For
                     End If
                     If gStatusSeverity <> "Error" And gResponse <> "" Then
-                        WalkItemReceiptQueryRs(sendInvoiceList, gResponse, True, False)
+                        WalkItemReceiptQueryRs(sendInvoiceList, gResponse, LCase(tempItemReceipt.Operation) = "add", LCase(tempItemReceipt.Operation) = "update")
                         ' Custom fields are written against the TxnID from the response, because
                         ' an added receipt has no TxnID until the accounting package assigns one.
                         ' When any field request was sent, the receipt is queried again by TxnID.
@@ -306,7 +306,7 @@ Partial Public Class ItemReceipts
                                 Continue For
                             End If
                             If gStatusSeverity <> "Error" And gResponse <> "" Then
-                                WalkItemReceiptQueryRs(sendInvoiceList, gResponse, True, False)
+                                sendInvoiceList.Clear() : WalkItemReceiptQueryRs(sendInvoiceList, gResponse, False, False)
                             End If
                         End If
 

@@ -327,7 +327,7 @@ Partial Public Class ItemSalesTaxGroups
                     If LCase(taxGroup.Operation) = "delete" Then
 
                         ' Delete the Object but not quite as thorough.
-                        DeleteTxnRecordFromQB(taxGroup.ListID, TableNameQB)
+                        DeleteListRecordFromQB(taxGroup.ListID, TableNameQB)
                         cdtr = cdtr + 1
                         Continue For
 
@@ -347,7 +347,7 @@ Partial Public Class ItemSalesTaxGroups
                         Continue For
                     End If
                     If gStatusSeverity <> "Error" And gResponse <> "" Then
-                        WalkItemSalesTaxGroupQueryRs(tempItemSalesTaxGroupList, gResponse, True, False)
+                        WalkItemSalesTaxGroupQueryRs(tempItemSalesTaxGroupList, gResponse, LCase(taxGroup.Operation) = "add", LCase(taxGroup.Operation) = "update")
                         ' gUserData was captured before the send, so the caller's UserData goes
                         ' onto the record just parsed from the response.
                         tempItemSalesTaxGroupList.Item(tempItemSalesTaxGroupList.Count - 1).UserData = gUserData
@@ -499,7 +499,7 @@ Partial Public Class ItemSalesTaxGroups
             Dim QueueList As New Queue(Of ItemSalesTaxGroup)
 
             ' The batch size is stored in a shared global, not passed to the start call.
-            gAmountRecordsPerQuery = MaxReturnedPerRequest
+            gTask.AmountRecordsPerQuery = MaxReturnedPerRequest
             RaiseEvent StatusEvent("Querying QuickBooks")
             If gCancel Then
                 RaiseEvent CancelEvent()

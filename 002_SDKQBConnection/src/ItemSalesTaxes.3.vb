@@ -214,7 +214,7 @@ Partial Public Class ItemSalesTaxes
                     ' Operation is matched without regard to case. Any other value sends nothing,
                     ' so gResponse stays "" and the check below records an error.
                     If LCase(_tempItemSalesTax.Operation) = "delete" Then
-                        DeleteTxnRecordFromQB(_tempItemSalesTax.ListID, TableNameQB)
+                        DeleteListRecordFromQB(_tempItemSalesTax.ListID, TableNameQB)
                         ' Deletes add nothing to the returned list. The request ID still advances
                         ' so every record in the run gets its own ID.
                         _requestID += 1
@@ -235,7 +235,7 @@ Partial Public Class ItemSalesTaxes
                     End If
                     'Important: make sure the main object always has only one record:
                     If gStatusSeverity <> "Error" And gResponse <> "" Then
-                        WalkItemSalesTaxQueryRs(_listItemSalesTax, gResponse, True, False) 'QB response, Add record to List
+                        WalkItemSalesTaxQueryRs(_listItemSalesTax, gResponse, LCase(_tempItemSalesTax.Operation) = "add", LCase(_tempItemSalesTax.Operation) = "update") 'QB response, Add record to List
                         ' This puts the caller's UserData on the returned record so each result
                         ' can be matched to its input. If the walk added no record, the index is
                         ' -1 and the Catch records the error.
@@ -364,7 +364,7 @@ Partial Public Class ItemSalesTaxes
             Dim _listItemSalesTax = New List(Of ItemSalesTax)
             Dim _queueItemSalesTax = New Queue(Of ItemSalesTax)
             ' The block size is stored in the shared setting before the iterator starts.
-            gAmountRecordsPerQuery = MaxReturnedPerRequest
+            gTask.AmountRecordsPerQuery = MaxReturnedPerRequest
 
             RaiseEvent StatusEvent("Querying QuickBooks")
             If gCancel = True Then

@@ -222,7 +222,7 @@ Public Class ItemSubtotals
                     ' Operation is compared in lower case, so "Delete" and "DELETE" also match.
                     ' Deletes skip the response check below and add nothing to the returned list.
                     If LCase(TempItemSubtotal.Operation) = "delete" Then
-                        DeleteTxnRecordFromQB(TempItemSubtotal.ListID, TableNameQB)
+                        DeleteListRecordFromQB(TempItemSubtotal.ListID, TableNameQB)
                         requestID = requestID + 1
                         Continue For
                     End If
@@ -239,7 +239,7 @@ Public Class ItemSubtotals
                         Continue For
                     End If
                     If gStatusSeverity <> "Error" And gResponse <> "" Then
-                        WalkItemSubtotalQueryRs(UpdatedItemSubtotalList, gResponse, True)
+                        WalkItemSubtotalQueryRs(UpdatedItemSubtotalList, gResponse, LCase(TempItemSubtotal.Operation) = "add", LCase(TempItemSubtotal.Operation) = "update")
                         ' The walk appends the returned record last, so this index reaches it. If
                         ' the walk added nothing, index -1 throws and the record is recorded as an
                         ' error. UserData comes from the database row because the walk does not
@@ -415,7 +415,7 @@ TryToSendAgain:
             Dim temp As Queue(Of ItemSubtotal) = New Queue(Of ItemSubtotal)
 
             ' Sets the global block size used for this iterator run.
-            gAmountRecordsPerQuery = MaxReturnedPerRequest
+            gTask.AmountRecordsPerQuery = MaxReturnedPerRequest
 
             RaiseEvent StatusEvent("Querying QuickBooks")
 

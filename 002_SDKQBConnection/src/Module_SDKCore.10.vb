@@ -25,12 +25,10 @@ Partial Public Module Module_SDKCore
                 .CommandType = Data.CommandType.Text
                 .CommandText = mySQLText
                 .Parameters.Clear()
-                ' If both flags are set, the result text wins over NULL. The ListID updates read
-                ' the module flags, while the TxnID updates read gConfig directly, so changing one
-                ' does not change the other.
-                If gSetOperationFieldToResult Then
+                ' If both flags are set, the result text wins over NULL.
+                If gConfig.SetOperationFieldToResult Then
                     .Parameters.AddWithValue("@Operation", gOperationResult)
-                ElseIf gSetOperationFieldToNULL Then
+                ElseIf gConfig.SetOperationFieldToNULL Then
                     .Parameters.AddWithValue("@Operation", Convert.DBNull)
                 End If
 
@@ -67,9 +65,9 @@ Partial Public Module Module_SDKCore
                 .CommandType = Data.CommandType.Text
                 .CommandText = mySQLText
                 .Parameters.Clear()
-                If gSetOperationFieldToResult Then
+                If gConfig.SetOperationFieldToResult Then
                     .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Operation", gOperationResult))
-                ElseIf gSetOperationFieldToNULL Then
+                ElseIf gConfig.SetOperationFieldToNULL Then
                     .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Operation", Convert.DBNull))
                 End If
                 .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", _ListID))
@@ -93,9 +91,9 @@ Partial Public Module Module_SDKCore
                 .CommandType = Data.CommandType.Text
                 .CommandText = mySQLText
                 .Parameters.Clear()
-                If gSetOperationFieldToResult Then
+                If gConfig.SetOperationFieldToResult Then
                     .Parameters.AddWithValue("@Operation", gOperationResult)
-                ElseIf gSetOperationFieldToNULL Then
+                ElseIf gConfig.SetOperationFieldToNULL Then
                     .Parameters.AddWithValue("@Operation", Convert.DBNull)
                 End If
                 .Parameters.AddWithValue("@ListID", _ListID)
@@ -121,9 +119,9 @@ Partial Public Module Module_SDKCore
                 .CommandType = Data.CommandType.Text
                 .CommandText = mySQLText
                 .Parameters.Clear()
-                If gSetOperationFieldToResult Then
+                If gConfig.SetOperationFieldToResult Then
                     .Parameters.AddWithValue("@Operation", gOperationResult)
-                ElseIf gSetOperationFieldToNULL Then
+                ElseIf gConfig.SetOperationFieldToNULL Then
                     .Parameters.AddWithValue("@Operation", Convert.DBNull)
                 End If
                 .Parameters.AddWithValue("@ListID", _ListID)
@@ -182,8 +180,6 @@ Partial Public Module Module_SDKCore
                 .CommandType = Data.CommandType.Text
                 .CommandText = mySQLText
                 .Parameters.Clear()
-                ' These flags come from gConfig, not from gSetOperationFieldToResult and
-                ' gSetOperationFieldToNULL used by the ListID updates.
                 If gConfig.SetOperationFieldToResult Then
                     .Parameters.AddWithValue("@Operation", gOperationResult)
                 ElseIf gConfig.SetOperationFieldToNULL Then
@@ -232,6 +228,7 @@ Partial Public Module Module_SDKCore
     End Sub
     Private Sub SetOperationFieldTxnIDMySql(_tableName As String, _TxnID As String)
         Try
+            If _tableName = "check" Then _tableName = "`check`"
             Dim mySQLText As String
             mySQLText = "UPDATE " & _tableName & " Set Operation=@Operation  WHERE TxnID=@TxnID"
 

@@ -280,7 +280,7 @@ Partial Public Module Module_SDKCore
                 _table = _tableNameDB
             End If
 
-            Dim QueryString As String = "SELECT COUNT(*) FROM " & _table
+            Dim QueryString As String = "SELECT * FROM " & _table
             commandAccess = New OleDbCommand(QueryString, oConnAccess)
             dataReaderAccess = commandAccess.ExecuteReader
             Return dataReaderAccess
@@ -303,7 +303,7 @@ Partial Public Module Module_SDKCore
                 _table = _tableNameDB
             End If
 
-            Dim QueryString As String = "SELECT COUNT(*) FROM " & _table
+            Dim QueryString As String = "SELECT * FROM " & _table
             commandOracle = New OracleCommand(QueryString, oConnOracle)
             dataReaderOracle = commandOracle.ExecuteReader
             Return dataReaderOracle
@@ -326,7 +326,7 @@ Partial Public Module Module_SDKCore
                 _table = _tableNameDB
             End If
 
-            Dim QueryString As String = "SELECT COUNT(*) FROM " & _table
+            Dim QueryString As String = "SELECT * FROM " & _table
             commandMySQL = New MySqlCommand(QueryString, oConnMySQL)
             dataReaderMySql = commandMySQL.ExecuteReader
             Return dataReaderMySql

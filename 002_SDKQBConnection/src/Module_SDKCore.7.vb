@@ -381,6 +381,7 @@ Partial Public Module Module_SDKCore
 
             Dim sqlString As String
 
+            If _tableNameDB = "check" Then _tableNameDB = "`check`"
             sqlString = "DELETE FROM " & _tableNameDB
 
             commandMySQL = New MySql.Data.MySqlClient.MySqlCommand(sqlString, oConnMySQL)
@@ -410,6 +411,7 @@ Partial Public Module Module_SDKCore
 
             Dim sqlString As String
 
+            If _tableNameDB = "check" Then _tableNameDB = "checks"
             sqlString = "DELETE FROM " & _tableNameDB
 
             commandOracle = New Oracle.ManagedDataAccess.Client.OracleCommand(sqlString, oConnOracle)
@@ -439,6 +441,8 @@ Partial Public Module Module_SDKCore
 
             Dim sqlString As String
 
+            If _tableNameDB = "check" Then _tableNameDB = "[check]"
+            If _tableNameDB = "transaction" Then _tableNameDB = "[transaction]"
             sqlString = "DELETE FROM " & _tableNameDB
 
             commandSQL = New System.Data.SqlClient.SqlCommand(sqlString, oConnSQL)

@@ -118,9 +118,9 @@ Partial Public Module Module_SDKCore
             If gTable.HasDataExts Then
                 gXmlBuilder.CreateElement("OwnerID", "0") 'this will get extend data for all extensions we created
             End If
-            If gTable.TableNameEnumValue = qbTableName.Customer Then
+            If gTable.TableNameEnumValue = qbTableName.Currency Then
                 With gXmlBuilder
-                    ' For Customer, the reply is limited to these three fields.
+                    ' As in the populate query, Currency replies are limited to these three fields.
                     .CreateElement("IncludeRetElement", "ListID")
                     .CreateElement("IncludeRetElement", "FullName")
                     .CreateElement("IncludeRetElement", "Name")
@@ -452,6 +452,7 @@ Partial Public Module Module_SDKCore
         Try
             If gAppendData = "" Then Exit Sub
             If Not Regex.IsMatch(_tableName, "^\w+$") Then Exit Sub 'table name must be a plain identifier
+            If _tableName = "check" Then _tableName = "`check`" 'check is a reserved word in MySQL
             Dim intAffected As Integer = 0 'records affected
             Dim strupdate As String = "UPDATE " & _tableName & " Set LSData=@LSData" 'check that we have Data column for this table
             ' The command is kept in a module-level variable and replaced on each call.

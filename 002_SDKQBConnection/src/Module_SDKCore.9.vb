@@ -502,8 +502,8 @@ Partial Public Module Module_SDKCore
     Private Sub AppendEndQueryMySQL(_tableName As String)
         Try
             If gAppendData = "" Then Exit Sub
-            ' No table names are quoted or renamed for MySQL, so the table name is used exactly as
-            ' passed.
+            ' CHECK is a reserved word in MySQL, so that table name is quoted with backticks.
+            If _tableName = "check" Then _tableName = "`check`"
             Dim _executeString As String = "DELETE FROM " & _tableName & " WHERE LSData=@LSData"
             commandMySQL = New MySqlCommand(_executeString, oConnMySQL)
             With commandMySQL

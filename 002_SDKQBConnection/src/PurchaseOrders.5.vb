@@ -186,7 +186,7 @@ Partial Public Class PurchaseOrders
                     ' The status code has already been checked as 0 above, so this walks only
                     ' responses that are non-empty and not marked Error.
                     If gStatusSeverity <> "Error" And gResponse <> "" Then
-                        WalkPurchaseOrderQueryRs(retQBObject, gResponse, True, False)
+                        WalkPurchaseOrderQueryRs(retQBObject, gResponse, LCase(tempPurchaseOrder.Operation) = "add", LCase(tempPurchaseOrder.Operation) = "update")
                         ' This relies on the walk having appended at least one entry; if it
                         ' appended none, index -1 throws and the inner Catch records the order as
                         ' an error.
@@ -329,7 +329,7 @@ Partial Public Class PurchaseOrders
             Dim retQueueQBObject As New Queue(Of PurchaseOrder)
 
             ' Assign max records return to global variable to be assigned to the QB DataBase
-            gAmountRecordsPerQuery = MaxReturnedPerRequest
+            gTask.AmountRecordsPerQuery = MaxReturnedPerRequest
 
             RaiseEvent StatusEvent("Querying QuickBooks")
 

@@ -1940,10 +1940,10 @@ Public Class QBInterface
                 ' works here.
                 While oData.Read
                     errorItem = New ErrorClass
-                    If IsDBNull(oData("Time_Stamp")) Then
+                    If IsDBNull(oData("TimeCreated")) Then
                         errorItem.TimeCreated = ""
                     Else
-                        errorItem.TimeCreated = oData("TimeStamp")
+                        errorItem.TimeCreated = oData("TimeCreated")
                     End If
 
                     ' Null columns become empty strings, so every field of an ErrorClass is
@@ -1960,10 +1960,10 @@ Public Class QBInterface
                         errorItem.FunctionFail = oData("FunctionFail")
                     End If
 
-                    If IsDBNull(oData("Error_Message")) Then
+                    If IsDBNull(oData("ErrorMessage")) Then
                         errorItem.ErrorMessage = ""
                     Else
-                        errorItem.ErrorMessage = oData("Error_Message")
+                        errorItem.ErrorMessage = oData("ErrorMessage")
                     End If
 
                     errorList.Add(errorItem)

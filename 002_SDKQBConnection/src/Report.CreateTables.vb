@@ -5,7 +5,7 @@ Partial Public Class Report
     ''' <summary>
     ''' Column names of the report table, named the same way SendReportDataToDatabase* names them
     ''' in the INSERT: the ColType's description, or the column title where the ColType is None.
-    ''' RowCategory, RowDataType and RowDataValue follow the cell columns.
+    ''' RowCategory, RowDataType and RowDataValue are the last three columns WalkReportRet adds.
     ''' </summary>
     Private Function GetReportTableColumns() As List(Of String)
         Dim _columns As New List(Of String)
@@ -16,9 +16,6 @@ Partial Public Class Report
                 _columns.Add(CorrectFieldName(gEnum.GetQBEnumByEnumType(EnumType.qbReportColType).GetEnumDescriptionByCode(_col.colType), False))
             End If
         Next
-        _columns.Add("RowCategory")
-        _columns.Add("RowDataType")
-        _columns.Add("RowDataValue")
         Return _columns
     End Function
 

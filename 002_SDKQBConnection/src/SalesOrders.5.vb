@@ -208,7 +208,7 @@ Partial Public Class SalesOrders
                     'Walk through the response
                     If gResponse <> "" And gResponseQBError = "" And gStatusCode = "0" Then
                         If gStatusSeverity <> "Error" And gResponse <> "" Then
-                            WalkSalesOrderQueryRs(tSalesOrderList, gResponse, True, False)
+                            WalkSalesOrderQueryRs(tSalesOrderList, gResponse, LCase(tempSalesOrder.Operation) = "add", LCase(tempSalesOrder.Operation) = "update")
                             'Return the last added record with the update ID of the record inserted into QB
                             tSalesOrderList(tSalesOrderList.Count - 1).UserData = gUserData
                         End If
@@ -376,7 +376,7 @@ Partial Public Class SalesOrders
             Dim tempSalesOrderQueue As New Queue(Of SalesOrder)
 
             'Get the maximum number of returned records User selectable.
-            gAmountRecordsPerQuery = MaxReturnedPerRequest
+            gTask.AmountRecordsPerQuery = MaxReturnedPerRequest
 
             'Start Record Block
             RaiseEvent StatusEvent("Querying QuickBooks")

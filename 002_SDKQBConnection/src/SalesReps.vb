@@ -609,7 +609,7 @@ Public Class SalesReps
                     ' compares exact lowercase. A delete sends no Add or Mod request, so nothing
                     ' is walked or returned for it.
                     If LCase(tempSalesRep.Operation) = "delete" Then
-                        DeleteTxnRecordFromQB(tempSalesRep.ListID, TableNameQB)
+                        DeleteListRecordFromQB(tempSalesRep.ListID, TableNameQB)
                         requestID = requestID + 1
 
                         ' Continue For skips the shared increment below, so requestID is bumped
@@ -635,7 +635,7 @@ Public Class SalesReps
                         ' none of the three values sends nothing and leaves gResponse empty, so it
                         ' is recorded as failed.
                         If gStatusSeverity <> "Error" And gResponse <> "" Then
-                            WalkSalesRepQueryRs(tempSalesRepList, gResponse, True)
+                            WalkSalesRepQueryRs(tempSalesRepList, gResponse, LCase(tempSalesRep.Operation) = "add", LCase(tempSalesRep.Operation) = "update")
                             ' WalkSalesRepRet never reads UserData, so the value stored in
                             ' gUserData before the send is put back on the entry this response
                             ' just added, which is the last one in the list.

@@ -612,7 +612,7 @@ Public Class SalesTaxCodes
                     If LCase(_tempSalesTaxCode.Operation) = "delete" Then
                         ' A delete only advances RequestID. Its result is not checked here, and
                         ' the record never appears in the returned list.
-                        DeleteTxnRecordFromQB(_tempSalesTaxCode.ListID, TableNameQB)
+                        DeleteListRecordFromQB(_tempSalesTaxCode.ListID, TableNameQB)
                         RequestID = RequestID + 1
                         Continue For
                     End If
@@ -628,10 +628,10 @@ Public Class SalesTaxCodes
                         Continue For
                     End If
                     If gStatusSeverity <> "Error" And gResponse <> "" Then
-                        ' The walk looks for an add response and appends to tempSalesTaxCodeList.
+                        ' The walk reads the add or modify response and appends to tempSalesTaxCodeList.
                         ' The next line assumes it appended one record. With none appended, the
                         ' index is -1 and the inner Catch records the error for this ListID.
-                        WalkSalesTaxCodeQueryRs(tempSalesTaxCodeList, gResponse, True)
+                        WalkSalesTaxCodeQueryRs(tempSalesTaxCodeList, gResponse, LCase(_tempSalesTaxCode.Operation) = "add", LCase(_tempSalesTaxCode.Operation) = "update")
                         tempSalesTaxCodeList(tempSalesTaxCodeList.Count - 1).UserData = gUserData
                     End If
                     RequestID = RequestID + 1

@@ -79,7 +79,7 @@ Partial Public Class TimeTrackings
                     End If
 
                     If gStatusSeverity <> "Error" And gResponse <> "" Then
-                        WalkTimeTrackingQueryRs(tempTimeTrackingParsedList, gResponse, True, False)
+                        WalkTimeTrackingQueryRs(tempTimeTrackingParsedList, gResponse, LCase(tempTimeTracking.Operation) = "add", LCase(tempTimeTracking.Operation) = "update")
                     End If
 
                     ' First() throws if the response parsed to no records. The inner Catch then
@@ -196,7 +196,7 @@ Partial Public Class TimeTrackings
             Dim timeTrackingParsedList As New List(Of TimeTracking)
             Dim timeTrackingParsedQueue As New Queue(Of TimeTracking)
             
-            gAmountRecordsPerQuery = MaxReturnedPerRequest
+            gTask.AmountRecordsPerQuery = MaxReturnedPerRequest
             RaiseEvent StatusEvent("Querying QuickBooks")
 
             If gCancel Then

@@ -49,7 +49,7 @@ Partial Public Class Vendors
                     ' or delete sends nothing, leaves gResponse empty and is recorded as an error
                     ' below.
                     If LCase(_tempVendor.Operation) = "delete" Then
-                        DeleteTxnRecordFromQB(_tempVendor.ListID, TableNameQB)
+                        DeleteListRecordFromQB(_tempVendor.ListID, TableNameQB)
                         _requestId += 1
                         Continue For
                     Else
@@ -72,7 +72,7 @@ Partial Public Class Vendors
                     If Not gStatusSeverity = "Error" And gResponse <> "" Then
                         ' First throws if the response held no vendor; the per-item Catch records
                         ' that and moves on.
-                        WalkVendorQueryRs(_sentVendorList, gResponse, True, False)
+                        WalkVendorQueryRs(_sentVendorList, gResponse, LCase(_tempVendor.Operation) = "add", LCase(_tempVendor.Operation) = "update")
 
                         ' Custom fields are written only after the add or update, using the ListID
                         ' QuickBooks returned. The vendor is then read again by ListID so the
@@ -85,7 +85,7 @@ Partial Public Class Vendors
                                 Continue For
                             End If
                             If Not gStatusSeverity = "Error" And gResponse <> "" Then
-                                WalkVendorQueryRs(_sentVendorList, gResponse, True, False)
+                                _sentVendorList.Clear() : WalkVendorQueryRs(_sentVendorList, gResponse, False, False)
                             End If
                         End If 'end customfields
 
@@ -249,7 +249,7 @@ Start:          BuildXmlTableHeaderModRq(TableNameQB, _requestId)
 
             Dim _VendorList As New List(Of Vendor)
             Dim _tempVendorList As New Queue(Of Vendor)
-            gAmountRecordsPerQuery = MaxReturnedPerRequest
+            gTask.AmountRecordsPerQuery = MaxReturnedPerRequest
 
             RaiseEvent StatusEvent("Querying QuickBooks")
             If gCancel Then
