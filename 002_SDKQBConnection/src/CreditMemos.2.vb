@@ -269,7 +269,7 @@ Partial Public Class CreditMemos
                         Try
                             BuildXmlTableHeaderModRq("DataExt", count)
                             ' False means nothing is sent for this field, and nothing is stored.
-                            If Not (BuildDataExtMod(field, count, "", "", TableNameQB, txnID, "", "")) Then
+                            If Not (BuildDataExtMod(field, count, "", "", "", TableNameQB, txnID, "")) Then
                                 Continue For
                             End If
                             BuildXmlTableFooterModRq("DataExt")

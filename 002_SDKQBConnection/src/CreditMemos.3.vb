@@ -109,7 +109,7 @@ Partial Public Class CreditMemos
                             BuildXmlTableHeaderModRq("DataExt", reqId)
 
                             'Build the XML content based in your own sdk object.
-                            If BuildDataExtMod(myField, reqId, "", "", TableNameQB, myTxnId, "", "") = False Then Continue For
+                            If BuildDataExtMod(myField, reqId, "", "", "", TableNameQB, myTxnId, "") = False Then Continue For
 
                             'Build the footer and send the request to QuickBooks
                             BuildXmlTableFooterModRq("DataExt")

@@ -80,7 +80,7 @@ Public Class Database
                 'JET 4.0 engine
                 result = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & DbName
             Case DatabaseType.MySQL
-                result = "Data Source=" & DbServer & ";user Id=" & DbUser & ";Pwd=" & DbPassword
+                result = "Data Source=" & DbServer & ";Port=" & DbPort & ";user Id=" & DbUser & ";Pwd=" & DbPassword
             Case DatabaseType.Oracle
                 result = "Data Source=" & "(DESCRIPTION=" &
                             "(ADDRESS=(PROTOCOL=TCP)(HOST=" & DbServer & ")(PORT=" & DbPort & "))" &

@@ -31,7 +31,7 @@ Partial Public Class Employees
             For Each customfieldname As String In gCustomFieldList
                 Try
                     BuildXmlTableHeaderModRq("DataExt", customCounter)
-                    BuildDataExtMod(customfieldname, TableNameQB, _sentEmployee.ListID, "", "", "", "", "")
+                    If Not BuildDataExtMod(customfieldname, TableNameQB, _sentEmployee.ListID, "", "", "", "", "") Then Continue For
                     BuildXmlTableFooterModRq("DataExt")
                     gResponse = gXmlBuilder.NewSendRequest()
                     GetAttributesFromModRs("DataExt")

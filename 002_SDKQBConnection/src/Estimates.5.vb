@@ -409,7 +409,7 @@ Partial Public Class Estimates
             For Each myCustomField In gCustomFieldList
                 Try
                     BuildXmlTableHeaderModRq("DataExt", index)
-                    BuildDataExtMod(myCustomField, TableNameQB, _sentEstimate.TxnID, "", "", "", "", "")
+                    If Not BuildDataExtMod(myCustomField, TableNameQB, _sentEstimate.TxnID, "", "", "", "", "") Then Continue For
                     BuildXmlTableFooterModRq("DataExt")
                     gResponse = gXmlBuilder.NewSendRequest()
                     GetAttributesFromModRs("DataExt")

@@ -317,7 +317,7 @@ Partial Public Class Estimates
                             qbDBCounter = qbDBCounter + 1
 
                             BuildXmlTableHeaderModRq("DataExt", qbDBCounter)
-                            If BuildDataExtMod(item, qbDBCounter, "", "", TableNameQB, TxnID, "", "") = False Then
+                            If BuildDataExtMod(item, qbDBCounter, "", "", "", TableNameQB, TxnID, "") = False Then
                                 Continue For
                             End If
                             BuildXmlTableFooterModRq("DataExt")

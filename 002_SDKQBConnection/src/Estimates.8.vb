@@ -79,7 +79,7 @@ TryToSendAgain:
                             _requestID2 += 1
                             BuildXmlTableHeaderModRq("DataExt", _requestID2)
                             'ModRq does not support TxnLineID for lines. It is only used to modify header data.
-                            If Not BuildDataExtMod(customField, _requestID2, "", "", TableNameQB, tempTxnID, "", "") Then
+                            If Not BuildDataExtMod(customField, _requestID2, "", "", "", TableNameQB, tempTxnID, "") Then
                                 Continue For
                             End If
                             BuildXmlTableFooterModRq("DataExt")

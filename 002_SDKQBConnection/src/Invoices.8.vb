@@ -305,7 +305,7 @@ Partial Public Class Invoices
                             BuildXmlTableHeaderModRq("DataExt", _request)
                             ' When BuildDataExtMod returns False, that field sends no request and
                             ' adds nothing to the XML lists.
-                            If BuildDataExtMod(_customFieldElement, _request, "", "", TableNameQB, listId, "", "") Then
+                            If BuildDataExtMod(_customFieldElement, _request, "", "", "", TableNameQB, listId, "") Then
                                 BuildXmlTableFooterModRq("DataExt")
 
                                 'Send Custom record to Quickbooks and receive response

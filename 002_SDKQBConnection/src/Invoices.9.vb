@@ -99,7 +99,7 @@ modretry:
                         Try
                             xControlCount = xControlCount + 1
                             BuildXmlTableHeaderModRq("DataExt", xControlCount)
-                            If BuildDataExtMod(xCustomField, xControlCount, "", "", TableNameQB, xTxnID, "", "") Then
+                            If BuildDataExtMod(xCustomField, xControlCount, "", "", "", TableNameQB, xTxnID, "") Then
                                 BuildXmlTableFooterModRq("DataExt")
                                 gResponse = gXmlBuilder.NewSendRequest()
 

@@ -417,7 +417,7 @@ Partial Public Class ItemPayments
             For Each item As String In gCustomFieldList
                 Try
                     BuildXmlTableHeaderModRq("DataExt", requestID)
-                    BuildDataExtMod(item, TableNameQB, _sentItemPayment.ListID, "", "", "", "", "")
+                    If Not BuildDataExtMod(item, TableNameQB, _sentItemPayment.ListID, "", "", "", "", "") Then Continue For
                     BuildXmlTableFooterModRq("DataExt")
                     gResponse = gXmlBuilder.NewSendRequest()
                     GetAttributesFromModRs("DataExt")

@@ -423,7 +423,7 @@ Partial Public Class ItemReceipts
                 'build request
                 Try
                     BuildXmlTableHeaderModRq("DataExt", requestID)
-                    BuildDataExtMod(customField, TableNameQB, _sentItemReceipt.TxnID, "", "", "", "", "")
+                    If Not BuildDataExtMod(customField, TableNameQB, _sentItemReceipt.TxnID, "", "", "", "", "") Then Continue For
                     BuildXmlTableFooterModRq("DataExt")
 
                     gResponse = gXmlBuilder.NewSendRequest

@@ -446,6 +446,19 @@ Partial Public Module Module_SDKCore
     End Function
 
     ''' <summary>
+    ''' The form the handlers call with the owner's table and ID (and empty arguments) instead of a
+    ''' position. The position is the field's place in gCustomFieldList, as BuildDataExtAddLineRet
+    ''' finds it, and the ID is a TxnID when the catalogue holds the table as a transaction.
+    ''' </summary>
+    Public Function BuildDataExtMod(_customField As String, _tableName As String, _ID As String, ParamArray _emptyArguments() As String) As Boolean
+        Dim _table As SDKDatabase.QBTable = gTableList.GetTableList.Find(Function(t) t.TableNameQB = _tableName)
+        If _table IsNot Nothing AndAlso _table.IsTxn Then
+            Return BuildDataExtMod(_customField, gCustomFieldList.IndexOf(_customField) + 1, "", "", "", _tableName, _ID)
+        End If
+        Return BuildDataExtMod(_customField, gCustomFieldList.IndexOf(_customField) + 1, _tableName, _ID)
+    End Function
+
+    ''' <summary>
     ''' Always returns exactly 15 entries, one per argument. An empty argument becomes "Null" so
     ''' every value keeps its slot; passing only CustomField3 = "X" gives "Null", "Null", "X",
     ''' "Null" and so on up to 15. Each call replaces gCustomFieldList and returns that same list,

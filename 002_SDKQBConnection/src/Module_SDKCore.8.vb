@@ -118,14 +118,6 @@ Partial Public Module Module_SDKCore
             If gTable.HasDataExts Then
                 gXmlBuilder.CreateElement("OwnerID", "0") 'this will get extend data for all extensions we created
             End If
-            If gTable.TableNameEnumValue = qbTableName.Currency Then
-                With gXmlBuilder
-                    ' As in the populate query, Currency replies are limited to these three fields.
-                    .CreateElement("IncludeRetElement", "ListID")
-                    .CreateElement("IncludeRetElement", "FullName")
-                    .CreateElement("IncludeRetElement", "Name")
-                End With
-            End If
             ' The closing name must match the one opened above, or the request is malformed.
             gXmlBuilder.EndAggregate(_tableName & "QueryRq")
 

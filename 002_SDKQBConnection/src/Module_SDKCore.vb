@@ -65,6 +65,7 @@ Partial Public Module Module_SDKCore
     Public gSetOperationFieldToResult As Boolean
     Public gDatabaseDLL As New SDKDatabase.QcDatabase
 
+    Public appDataPath As String = Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData)
     Public gConfig As New Config
     Public gTask As New Task
     Public gEmail As New LSEmailNotification.LSEmail
@@ -108,7 +109,6 @@ Partial Public Module Module_SDKCore
     Public gCurrencyQueried As Boolean = False
     Public gSortRecordsBySeqNum As Boolean = True
     Public gAmountRecordsPerQuery As Integer = 100
-    Public appDataPath As String = Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData)
     Public gRecordSent As Integer = 0
     Public gOperationResult As String = ""
     Public gCustomFieldList As New List(Of String)

@@ -289,7 +289,7 @@ Partial Public Class PurchaseOrders
                                 BuildXmlTableHeaderModRq("DataExt", _requestIDCustomField)
                                 ' When BuildDataExtMod returns False, that field is skipped and
                                 ' nothing is sent or recorded for it.
-                                If BuildDataExtMod(_customFieldtemp, _requestIDCustomField, "", "", TableNameQB, _txnID, "", "") Then
+                                If BuildDataExtMod(_customFieldtemp, _requestIDCustomField, "", "", "", TableNameQB, _txnID, "") Then
                                     BuildXmlTableFooterModRq("DataExt")
 
                                     gResponse = gXmlBuilder.NewSendRequest

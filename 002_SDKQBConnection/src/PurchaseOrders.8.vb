@@ -75,7 +75,7 @@ resend:
                             _txnLineIDCount += 1
                             BuildXmlTableHeaderModRq("DataExt", _txnLineIDCount)
                             ' False skips this field with no request sent and no log entry.
-                            If Not BuildDataExtMod(customFieldItem, _txnLineIDCount, "", "", TableNameQB, _tempVendorTxnID, "", "") Then
+                            If Not BuildDataExtMod(customFieldItem, _txnLineIDCount, "", "", "", TableNameQB, _tempVendorTxnID, "") Then
                                 Continue For
                             End If
                             BuildXmlTableFooterModRq("DataExt")

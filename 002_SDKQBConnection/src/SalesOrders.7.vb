@@ -333,7 +333,7 @@ Partial Public Class SalesOrders
                             ' False means this field is skipped with no request sent. i has
                             ' already advanced, so the numbering can have gaps.
                             If Not BuildDataExtMod(CustomField, i,
-                                                  "", "", TableNameQB, tempTxnID, "", "") Then
+                                                  "", "", "", TableNameQB, tempTxnID, "") Then
                                 'Skip invalid dataExts and move to the next
                                 Continue For
                             End If

@@ -111,7 +111,7 @@ Partial Public Class SalesOrders
                             i = i + 1
                             BuildXmlTableHeaderModRq("DataExt", i)
                             ' A custom field is sent only when BuildDataExtMod returns True.
-                            If BuildDataExtMod(_sOpMultiCustomField, i, "", "", TableNameQB, _ID, "", "") Then
+                            If BuildDataExtMod(_sOpMultiCustomField, i, "", "", "", TableNameQB, _ID, "") Then
                                 BuildXmlTableFooterModRq("DataExt")
                                 gResponse = gXmlBuilder.NewSendRequest
                                 GetAttributesFromModRs("DataExt")

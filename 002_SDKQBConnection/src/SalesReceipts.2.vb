@@ -280,7 +280,7 @@ Partial Public Class SalesReceipts
                         For Each _tempCustomField As String In gCustomFieldList
                             Try
                                 BuildXmlTableHeaderModRq("DataExt", _RqNum)
-                                _BuildDataExtModReturn = BuildDataExtMod(_tempCustomField, _RqNum, "", "", TableNameQB, _TxnID, "", "")
+                                _BuildDataExtModReturn = BuildDataExtMod(_tempCustomField, _RqNum, "", "", "", TableNameQB, _TxnID, "")
 
                                 If _BuildDataExtModReturn = False Then
 

@@ -125,7 +125,7 @@ Partial Public Class SalesReceipts
                             ' logged, and the loop goes on with the next field.
                             BuildXmlTableHeaderModRq("DataExt", _count)
 
-                            If BuildDataExtMod(itm, _count, "", "", TableNameQB, _TxnID, "", "") Then
+                            If BuildDataExtMod(itm, _count, "", "", "", TableNameQB, _TxnID, "") Then
                                 BuildXmlTableFooterModRq("DataExt")
                                 gResponse = gXmlBuilder.NewSendRequest
                                 GetAttributesFromModRs("DataExt")

@@ -27,8 +27,8 @@ Public Class TaskStatus
     End Sub
 End Class
 ''' <summary>
-''' Holds the run statuses and keeps them in LSTaskStatuses.xml under appDataPath, the company name
-''' and the app name.
+''' Holds the run statuses and keeps them in LSTaskStatuses.xml beside the config file (appDataPath,
+''' the company app name and the app name).
 ''' </summary>
 Public Class TaskStatuses
     Public taskStatus As List(Of TaskStatus)
@@ -76,10 +76,10 @@ Public Class TaskStatuses
     ''' </summary>
     Public Sub Save()
         Try
-            Dim statusesPath As String = appDataPath & "\" & gCompanyName & "\" & gAppName & "\LSTaskStatuses.xml"
+            Dim statusesPath As String = appDataPath & "\" & gCompanyAppName & "\" & gAppName & "\LSTaskStatuses.xml"
             Dim settings As New Xml.XmlWriterSettings
             settings.Indent = True
-            If Not IO.Directory.Exists(appDataPath & "\" & gCompanyName & "\" & gAppName) Then IO.Directory.CreateDirectory(appDataPath & "\" & gCompanyName & "\" & gAppName)
+            If Not IO.Directory.Exists(appDataPath & "\" & gCompanyAppName & "\" & gAppName) Then IO.Directory.CreateDirectory(appDataPath & "\" & gCompanyAppName & "\" & gAppName)
             If IO.File.Exists(statusesPath) Then
                 ' The old file is gone from here on, so an error below leaves no file or only the
                 ' empty skeleton.
@@ -151,7 +151,7 @@ Public Class TaskStatuses
     ''' </summary>
     Public Sub Load()
         Try
-            Dim statusesPath As String = appDataPath & "\" & gCompanyName & "\" & gAppName & "\LSTaskStatuses.xml"
+            Dim statusesPath As String = appDataPath & "\" & gCompanyAppName & "\" & gAppName & "\LSTaskStatuses.xml"
             If IO.File.Exists(statusesPath) Then
                 Dim configDoc As XmlDocument
                 configDoc = New XmlDocument

@@ -199,7 +199,7 @@ Start:          BuildXmlTableHeaderModRq(TableNameQB, _requestId)
             For Each customField As String In gCustomFieldList
                 Try
                     BuildXmlTableHeaderModRq("DataExt", _requestId)
-                    BuildDataExtMod(customField, TableNameQB, _sentVendor.ListID, "", "", "", "", "")
+                    If Not BuildDataExtMod(customField, TableNameQB, _sentVendor.ListID, "", "", "", "", "") Then Continue For
                     BuildXmlTableFooterModRq("DataExt")
 
                     gResponse = gXmlBuilder.NewSendRequest

@@ -175,7 +175,7 @@ Public Class TestAppSDKQBConnection
             Dim _path As String = gConfig.configFilePathFolder 'this path is populated when the Config file is loaded. 
             ' The folder is opened in Explorer. Any failure shows the information message and is
             ' logged rather than shown as an error.
-            Process.Start("explorer.exe", _path)
+            Process.Start("explorer.exe", """" & _path & """")
         Catch ex As Exception
             MessageBox.Show("Logs folder hasn't been set yet.", gMyName, MessageBoxButtons.OK, MessageBoxIcon.Information)
             glog.LogEntry(gError, ex.Message, AppName, False)

@@ -1,0 +1,282 @@
+Imports MySql.Data.MySqlClient
+Imports SDKDatabase
+
+''' <summary>
+''' The sync jobs (Populate, RefreshFromQB, UpdateQB, record counts, latest date modified) through the
+''' MySQL path, on the local MariaDB (MYSQL_HOST, MYSQL_PORT, MYSQL_USER, MYSQL_PASSWORD) and a company
+''' file of the QuickBooks stand-in. Each test has its own company file and database.
+''' </summary>
+Public Class DatabaseJobsTests
+
+    Private Shared Function Setting(name As String, defaultValue As String) As String
+        Return If(Environment.GetEnvironmentVariable(name), defaultValue)
+    End Function
+
+    Private Shared Function ServerConnectionString() As String
+        Return "Data Source=" & Setting("MYSQL_HOST", "127.0.0.1") & ";Port=" & Setting("MYSQL_PORT", "3306") &
+            ";user Id=" & Setting("MYSQL_USER", "sdkqb") & ";Pwd=" & Setting("MYSQL_PASSWORD", "sdkqb_pw")
+    End Function
+
+    Private Shared Function Query(sql As String, database As String) As DataTable
+        Using connection As New MySqlConnection(ServerConnectionString() & ";database=" & database)
+            Dim table As New DataTable
+            Call New MySqlDataAdapter(sql, connection).Fill(table)
+            Return table
+        End Using
+    End Function
+
+    Private Shared Sub Execute(sql As String, database As String)
+        Using connection As New MySqlConnection(ServerConnectionString() & If(database = "", "", ";database=" & database))
+            connection.Open()
+            Call New MySqlCommand(sql, connection).ExecuteNonQuery()
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Makes the database with the library's tables, saves it as a Database entry of the config and opens it by
+    ''' name, as a caller does; the job globals start from their defaults.
+    ''' </summary>
+    Private Shared Sub OpenDatabase(database As String, Optional setOperationFieldToResult As Boolean = False)
+        Execute("DROP DATABASE IF EXISTS " & database, "")
+        Call New QcDatabase().CreateDatabase("", database, Enumerations.DatabaseType.MySQL, ServerConnectionString())
+        Dim config As New Config
+        config.databases.Add(database)
+        With config.databases.ItemExists(database)
+            .DbName = database
+            .DbType = Enumerations.DatabaseType.MySQL
+            .DbServer = Setting("MYSQL_HOST", "127.0.0.1")
+            .DbPort = Setting("MYSQL_PORT", "3306")
+            .DbUser = Setting("MYSQL_USER", "sdkqb")
+            .DbPassword = Setting("MYSQL_PASSWORD", "sdkqb_pw")
+        End With
+        config.SetOperationFieldToResult = setOperationFieldToResult
+        config.Save()
+        Dim message As String = ""
+        Assert.True(New QBInterface().OpenDatabaseConnectionByDBName(database, message), message)
+        gAppendData = ""
+        gSupportSubTablesPopulate = False
+        gCreateTablesFromScratch = False
+        gRefreshDatabase = False
+        gTask = New SDKQBConnection.Task
+    End Sub
+
+    Private Shared Function NewCompanyFile(ParamArray records As XElement()) As String
+        Dim companyFile As String = Path.Combine(Path.GetTempPath(), "sdksync-" & Guid.NewGuid().ToString("N") & ".qbw")
+        Call New XElement("QBCompanyFile", New XElement("CompanyRet", New XElement("CompanyName", "Sync")), records).Save(companyFile)
+        Return companyFile
+    End Function
+
+    Private Shared Function CustomerRet(listID As String, name As String, ParamArray more As XElement()) As XElement
+        Return New XElement("CustomerRet", New XElement("ListID", listID), New XElement("TimeCreated", "2024-01-02T10:00:00+00:00"),
+            New XElement("TimeModified", "2024-01-02T10:00:00+00:00"), New XElement("EditSequence", "1704189600"),
+            New XElement("Name", name), New XElement("FullName", name), New XElement("IsActive", "true"), New XElement("Sublevel", "0"), more)
+    End Function
+
+    Private Shared Sub Finish(companyFile As String, database As String)
+        CloseDatabaseConnectionModule()
+        If gConnected Then QBSession.Close()
+        File.Delete(companyFile)
+        Execute("DROP DATABASE IF EXISTS " & database, "")
+    End Sub
+
+    Private Shared Function CheckRet(txnID As String, refNumber As String) As XElement
+        Return New XElement("CheckRet", New XElement("TxnID", txnID), New XElement("TimeCreated", "2024-01-02T10:00:00+00:00"),
+            New XElement("TimeModified", "2024-01-02T10:00:00+00:00"), New XElement("EditSequence", "1704189600"),
+            New XElement("AccountRef", New XElement("ListID", "A1-1"), New XElement("FullName", "Bank")), New XElement("TxnDate", "2024-01-02"),
+            New XElement("Amount", "12.50"), New XElement("RefNumber", refNumber))
+    End Function
+
+    Private Shared Function Column(sql As String, database As String) As String()
+        Return Query(sql, database).Rows.Cast(Of DataRow).Select(Function(r) If(IsDBNull(r(0)), "NULL", CStr(r(0)))).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub Populate_UpdatesKnownCustomersAndInsertsNewOnes()
+        Dim database As String = "sdksync_populate"
+        Dim companyFile As String = NewCompanyFile(CustomerRet("10-1", "Joe Widgets"), CustomerRet("20-1", "Ann Bolts"))
+        Try
+            OpenDatabase(database)
+            Execute("INSERT INTO customer (ListID, Name) VALUES ('10-1', 'Joe'), ('99-1', 'Kept Ltd')", database)
+            QBSession.Open(companyFile)
+
+            Assert.True(New Customers().Populate())
+
+            Assert.Equal({"10-1 Joe Widgets 1", "20-1 Ann Bolts 1", "99-1 Kept Ltd"},
+                         Column("SELECT CONCAT_WS(' ', ListID, Name, IsActive) FROM customer ORDER BY ListID", database))
+        Finally
+            Finish(companyFile, database)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Populate_WithSubTables_WritesTheShipToAddresses()
+        Dim database As String = "sdksync_subtables"
+        Dim companyFile As String = NewCompanyFile(CustomerRet("10-1", "Joe Widgets",
+            New XElement("ShipToAddress", New XElement("Name", "Depot"), New XElement("Addr1", "1 Dock Rd"), New XElement("DefaultShipTo", "true"))))
+        Try
+            OpenDatabase(database)
+            gSupportSubTablesPopulate = True
+            QBSession.Open(companyFile)
+
+            Assert.True(New Customers().Populate())
+
+            Assert.Equal({"10-1 Depot 1 Dock Rd"}, Column("SELECT CONCAT_WS(' ', PARENT_IDKEY, Name, Addr1) FROM shiptoaddressret", database))
+        Finally
+            Finish(companyFile, database)
+        End Try
+    End Sub
+
+    ' "del" empties the table (or makes it anew, with gCreateTablesFromScratch) first; any other text is a marker:
+    ' the rows are marked, every record is inserted anew and the rows still marked are deleted.
+    <Theory>
+    <InlineData("del", False)>
+    <InlineData("del", True)>
+    <InlineData("run-7", False)>
+    Public Sub Populate_ReplacesTheRowsWithDelOrAMarker(appendData As String, fromScratch As Boolean)
+        Dim database As String = "sdksync_append"
+        Dim companyFile As String = NewCompanyFile(CustomerRet("10-1", "Joe Widgets"))
+        Try
+            OpenDatabase(database)
+            Execute("INSERT INTO customer (ListID, Name) VALUES ('10-1', 'Joe'), ('99-1', 'Gone Ltd')", database)
+            gAppendData = appendData
+            gCreateTablesFromScratch = fromScratch
+            QBSession.Open(companyFile)
+
+            Assert.True(New Customers().Populate())
+
+            Assert.Equal({"10-1 Joe Widgets"}, Column("SELECT CONCAT_WS(' ', ListID, Name) FROM customer", database))
+        Finally
+            Finish(companyFile, database)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub RefreshFromQB_WritesChangedCustomersAndRemovesDeletedOnes()
+        Dim database As String = "sdksync_refresh"
+        Dim changed As XElement = CustomerRet("20-1", "Ann Bolts Ltd")
+        changed.SetElementValue("TimeModified", "2024-03-01T10:00:00+00:00")
+        Dim companyFile As String = NewCompanyFile(CustomerRet("10-1", "Joe Widgets"), changed,
+            New XElement("ListDeletedRet", New XElement("ListDelType", "Customer"), New XElement("ListID", "30-1"),
+                         New XElement("TimeDeleted", "2024-03-01T10:00:00+00:00"), New XElement("FullName", "Old Nails")))
+        Try
+            OpenDatabase(database)
+            Execute("INSERT INTO customer (ListID, Name, TimeModified) VALUES ('10-1', 'Joe', '2024-01-02 10:00:00'), " &
+                    "('20-1', 'Ann Bolts', '2024-01-02 10:00:00'), ('30-1', 'Old Nails', '2024-01-02 10:00:00')", database)
+            Execute("INSERT INTO history (TableName, ModifiedDateTime) VALUES ('customer', '2024-02-01 00:00:00')", database)
+            QBSession.Open(companyFile)
+            Call New QBInterface().GetLatestDateModifiedTable("customer")
+
+            Assert.True(New Customers().RefreshFromQB())
+
+            Assert.Equal({"10-1 Joe 2024-01-02 10:00:00", "20-1 Ann Bolts Ltd 2024-03-01 10:00:00 1"},
+                         Column("SELECT CONCAT_WS(' ', ListID, Name, TimeModified, IsActive) FROM customer ORDER BY ListID", database))
+        Finally
+            Finish(companyFile, database)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub UpdateQB_SendsTheMarkedRowsAndSetsTheirOperationToTheResult()
+        Dim database As String = "sdksync_update"
+        Dim companyFile As String = NewCompanyFile(CustomerRet("10-1", "Joe Widgets"), CustomerRet("20-1", "Ann Bolts"))
+        Try
+            OpenDatabase(database, setOperationFieldToResult:=True)
+            QBSession.Open(companyFile)
+            Assert.True(New Customers().Populate())
+            Execute("UPDATE customer SET Name = 'Joe Widgets Ltd', Operation = 'update' WHERE ListID = '10-1'", database)
+            Execute("UPDATE customer SET Operation = 'delete' WHERE ListID = '20-1'", database)
+            Execute("INSERT INTO customer (ListID, Name, IsActive, Operation) VALUES ('new', 'Carl Nuts', 1, 'add')", database)
+            gRefreshDatabase = True
+            gCurrentTableNameDB = "customer"
+
+            Assert.True(New Customers().UpdateQB())
+
+            Assert.Equal({"Carl Nuts Added", "Joe Widgets Ltd Updated"},
+                         Column("SELECT CONCAT_WS(' ', Name, Operation) FROM customer ORDER BY Name", database))
+            Assert.DoesNotContain("new", Column("SELECT ListID FROM customer", database))
+            QBSession.Close()
+            Assert.Equal({"Carl Nuts", "Joe Widgets Ltd"},
+                         XElement.Load(companyFile).Elements("CustomerRet").Select(Function(c) c.Element("Name").Value).OrderBy(Function(n) n).ToArray())
+        Finally
+            Finish(companyFile, database)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub GetAddUpdateDeleteRecordCount_CountsTheRowsByOperation()
+        Dim database As String = "sdksync_counts"
+        Try
+            OpenDatabase(database)
+            Execute("INSERT INTO customer (ListID, Operation) VALUES ('1', 'add'), ('2', 'add'), ('3', 'update'), ('4', 'delete'), ('5', NULL)", database)
+            Execute("INSERT INTO `check` (TxnID, Operation) VALUES ('6', 'delete')", database)
+            Dim tables As New QBTables
+
+            Call New QBInterface().GetAddUpdateDeleteRecordCount(tables, gDatabaseSchema)
+
+            Dim customer As QBTable = tables.GetTableByTableNameDB("customer")
+            Assert.Equal({2, 1, 1}, {customer.InsertCount, customer.UpdateCount, customer.DeleteCount})
+            Assert.Equal(1, tables.GetTableByTableNameDB("check").DeleteCount)
+        Finally
+            Execute("DROP DATABASE IF EXISTS " & database, "")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub GetLatestDateModifiedTable_ReadsTheTablesRowOfTheHistory()
+        Dim database As String = "sdksync_history"
+        Try
+            OpenDatabase(database)
+            Execute("INSERT INTO history (TableName, ModifiedDateTime) VALUES ('invoice', '2024-05-06 07:08:09'), ('customer', '2024-02-01 12:30:00')", database)
+
+            Dim latest As Date = New QBInterface().GetLatestDateModifiedTable("customer")
+
+            Assert.Equal(New Date(2024, 2, 1, 12, 30, 0), latest)
+            Assert.Equal(latest, gLatestDatetime)
+        Finally
+            CloseDatabaseConnectionModule()
+            Execute("DROP DATABASE IF EXISTS " & database, "")
+        End Try
+    End Sub
+
+    ' check is a reserved word in MySQL: the append modes and the Operation update must quote it.
+    <Theory>
+    <InlineData("del")>
+    <InlineData("run-7")>
+    Public Sub CheckTable_PopulateReplacesTheRowsWithDelOrAMarker(appendData As String)
+        Dim database As String = "sdksync_check_append"
+        Dim companyFile As String = NewCompanyFile(CheckRet("C1-1", "101"))
+        Try
+            OpenDatabase(database)
+            Execute("INSERT INTO `check` (TxnID, RefNumber) VALUES ('C1-1', '100'), ('C9-1', '900')", database)
+            gAppendData = appendData
+            QBSession.Open(companyFile)
+
+            Assert.True(New Checks().Populate())
+
+            Assert.Equal({"C1-1 101"}, Column("SELECT CONCAT_WS(' ', TxnID, RefNumber) FROM `check`", database))
+        Finally
+            Finish(companyFile, database)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub CheckTable_UpdateQBSetsTheOperationToTheResult()
+        Dim database As String = "sdksync_check_update"
+        Dim companyFile As String = NewCompanyFile(CheckRet("C1-1", "101"))
+        Try
+            OpenDatabase(database, setOperationFieldToResult:=True)
+            QBSession.Open(companyFile)
+            Assert.True(New Checks().Populate())
+            Execute("UPDATE `check` SET RefNumber = '102', Operation = 'update'", database)
+            gRefreshDatabase = True
+            gCurrentTableNameDB = "check"
+
+            Assert.True(New Checks().UpdateQB())
+
+            Assert.Equal({"C1-1 102 Updated"}, Column("SELECT CONCAT_WS(' ', TxnID, RefNumber, Operation) FROM `check`", database))
+        Finally
+            Finish(companyFile, database)
+        End Try
+    End Sub
+
+End Class
