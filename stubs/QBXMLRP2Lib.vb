@@ -206,11 +206,12 @@ Namespace QBXMLRP2Lib
             Return Reply(rq, "0", "Status OK", New XElement(ret))
         End Function
 
-        ''' <summary>A copy of an Add/Mod element as stored: aggregates ...Add/...Mod become ...Ret, new lines get a TxnLineID.</summary>
+        ''' <summary>A copy of an Add/Mod element as stored: aggregates ...Add/...Mod (and Contacts, AdditionalNotes) become ...Ret, new lines get a TxnLineID.</summary>
         Private Shared Function AsRet(e As XElement) As XElement
             Dim name As String = e.Name.LocalName
             If Not e.HasElements Then Return New XElement(e)
             If name.EndsWith("Add") OrElse name.EndsWith("Mod") Then name = name.Substring(0, name.Length - 3) & "Ret"
+            If name = "Contacts" OrElse name = "AdditionalNotes" Then name &= "Ret"
             Dim r As New XElement(name, e.Attributes(), e.Elements().Select(AddressOf AsRet))
             If name.Contains("Line") AndAlso name.EndsWith("Ret") AndAlso (Field(r, "TxnLineID") = "" OrElse Field(r, "TxnLineID") = "-1") Then
                 r.Elements("TxnLineID").Remove()

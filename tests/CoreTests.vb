@@ -10,22 +10,6 @@ Imports SDKQBConnection
 <Collection("QuickBooks session")>
 Public Class CoreTests
 
-    Private Shared Sub OpenSession(companyFile As String)
-        gmyRqPro = New QBXMLRP2Lib.RequestProcessor2
-        gmyRqPro.OpenConnection2("", "Tests", QBXMLRP2Lib.QBXMLRPConnectionType.localQBD)
-        gTicket = gmyRqPro.BeginSession(companyFile, QBXMLRP2Lib.QBFileMode.qbFileOpenDoNotCare)
-        gCompanyPath = gmyRqPro.GetCurrentCompanyFileName(gTicket)
-        gConnected = True
-        gQBXmlVersion = gmyRqPro(gTicket).Last
-        gQBVersion = gmyRqPro.MajorVersion
-    End Sub
-
-    Private Shared Sub CloseSession()
-        gmyRqPro.EndSession(gTicket)
-        gmyRqPro.CloseConnection()
-        gConnected = False
-    End Sub
-
     Private Shared Function Query(request As String, element As String, value As String) As String
         Dim builder As New XMLBLDR
         builder.NewClear()
@@ -38,7 +22,7 @@ Public Class CoreTests
     <Fact>
     Public Sub NewSendRequestSendsAQueryAndGetAttributesReadsItsStatus()
         Dim companyFile As String = Path.Combine(Path.GetTempPath(), "coretests_" & Guid.NewGuid().ToString("N") & ".xml")
-        OpenSession(companyFile)
+        QBSession.Open(companyFile)
         Try
             gResponse = Query("CompanyQueryRq", "", "")
             GetAttributes("Company")
@@ -47,7 +31,7 @@ Public Class CoreTests
             Assert.Equal("Info", gStatusSeverity)
             Assert.Contains("<CompanyRet>", gResponse)
         Finally
-            CloseSession()
+            QBSession.Close()
             File.Delete(companyFile)
         End Try
     End Sub
@@ -55,7 +39,7 @@ Public Class CoreTests
     <Fact>
     Public Sub ValuesWithXmlCharactersAreEscapedSoQuickBooksCanReadTheRequest()
         Dim companyFile As String = Path.Combine(Path.GetTempPath(), "coretests_" & Guid.NewGuid().ToString("N") & ".xml")
-        OpenSession(companyFile)
+        QBSession.Open(companyFile)
         Try
             gResponse = Query("CustomerQueryRq", "FullName", "Smith & Sons <West>")
             GetAttributes("Customer")
@@ -63,7 +47,7 @@ Public Class CoreTests
             Assert.Equal("1", gStatusCode)
             Assert.Equal("A query request did not find a matching object in QuickBooks", gStatusMessage)
         Finally
-            CloseSession()
+            QBSession.Close()
             File.Delete(companyFile)
         End Try
     End Sub

@@ -11,13 +11,7 @@ Public Class PurchaseRecordTests
     <Fact>
     Public Sub VendorAndPurchaseOrderWithTwoLinesAreAddedAndReadBack()
         Dim companyFile As String = Path.Combine(Path.GetTempPath(), "purchasetests_" & Guid.NewGuid().ToString("N") & ".xml")
-        gmyRqPro = New QBXMLRP2Lib.RequestProcessor2
-        gmyRqPro.OpenConnection2("", "Tests", QBXMLRP2Lib.QBXMLRPConnectionType.localQBD)
-        gTicket = gmyRqPro.BeginSession(companyFile, QBXMLRP2Lib.QBFileMode.qbFileOpenDoNotCare)
-        gCompanyPath = gmyRqPro.GetCurrentCompanyFileName(gTicket)
-        gConnected = True
-        gQBXmlVersion = gmyRqPro(gTicket).Last
-        gQBVersion = gmyRqPro.MajorVersion
+        QBSession.Open(companyFile)
         Try
             Dim vendors As New Vendors
             Dim vendor As New Vendor With {.Name = "Acme Supply", .CompanyName = "Acme Supply Ltd", .Phone = "555-0100",
@@ -48,9 +42,7 @@ Public Class PurchaseRecordTests
             Assert.Equal({1.5D, 0.25D}, readOrder.purchaseOrderLineRetList.Select(Function(l) Decimal.Parse(l.Rate, Globalization.CultureInfo.InvariantCulture)))
             Assert.All(readOrder.purchaseOrderLineRetList, Sub(l) Assert.NotEqual("", l.TxnLineID))
         Finally
-            gmyRqPro.EndSession(gTicket)
-            gmyRqPro.CloseConnection()
-            gConnected = False
+            QBSession.Close()
             File.Delete(companyFile)
         End Try
     End Sub

@@ -8,27 +8,10 @@ Imports SDKQBConnection
 <Collection("QuickBooks session")>
 Public Class RecordTests
 
-    Private Shared Sub OpenSession(companyFile As String)
-        gmyRqPro = New QBXMLRP2Lib.RequestProcessor2
-        gmyRqPro.OpenConnection2("", "Tests", QBXMLRP2Lib.QBXMLRPConnectionType.localQBD)
-        gTicket = gmyRqPro.BeginSession(companyFile, QBXMLRP2Lib.QBFileMode.qbFileOpenDoNotCare)
-        gCompanyPath = gmyRqPro.GetCurrentCompanyFileName(gTicket)
-        gConnected = True
-        gQBXmlVersion = gmyRqPro(gTicket).Last
-        gQBVersion = gmyRqPro.MajorVersion
-    End Sub
-
-    Private Shared Sub CloseSession(companyFile As String)
-        gmyRqPro.EndSession(gTicket)
-        gmyRqPro.CloseConnection()
-        gConnected = False
-        File.Delete(companyFile)
-    End Sub
-
     <Fact>
     Public Sub CustomerWithJobInvoiceAndTimeTrackingAreAddedAndReadBack()
         Dim companyFile As String = Path.Combine(Path.GetTempPath(), "recordtests_" & Guid.NewGuid().ToString("N") & ".xml")
-        OpenSession(companyFile)
+        QBSession.Open(companyFile)
         Try
             Dim customers As New Customers
             Dim parent As New Customer With {.Name = "Abercrombie, Kristy", .CompanyName = "Abercrombie Kitchens", .BillAddress_Addr1 = "5647 Cypress Hill Rd",
@@ -84,7 +67,8 @@ Public Class RecordTests
             Assert.Equal("Cabinets", readEntry.Notes)
             Assert.Equal("Billable", readEntry.BillableStatus)
         Finally
-            CloseSession(companyFile)
+            QBSession.Close()
+            File.Delete(companyFile)
         End Try
     End Sub
 
@@ -95,7 +79,7 @@ Public Class RecordTests
     <Fact>
     Public Sub InvoiceUpdateChangesKeptLineAddsNewLineAndDropsTheOther()
         Dim companyFile As String = Path.Combine(Path.GetTempPath(), "recordtests_" & Guid.NewGuid().ToString("N") & ".xml")
-        OpenSession(companyFile)
+        QBSession.Open(companyFile)
         Try
             Dim invoices As New Invoices
             Dim invoice As New Invoice With {.CustomerRef_FullName = "Cook, Brian", .RefNumber = "112", .Operation = "Add"}
@@ -118,7 +102,8 @@ Public Class RecordTests
             Assert.Equal("12.50", read.invoiceLineRetList(1).Amount)
             Assert.NotEqual("-1", read.invoiceLineRetList(1).TxnLineID)
         Finally
-            CloseSession(companyFile)
+            QBSession.Close()
+            File.Delete(companyFile)
         End Try
     End Sub
 

@@ -313,7 +313,7 @@ Partial Public Class ItemReceipts
                             BuildXmlTableHeaderModRq("DataExt", customFieldNumber)
                             ' When this returns False the field is skipped, with nothing sent or
                             ' logged for it.
-                            If Not BuildDataExtMod(customField, customFieldNumber, "", "", "Item", _IDKEY, "", "") Then
+                            If Not BuildDataExtMod(customField, customFieldNumber, "", "", "", TableNameQB, _IDKEY, "") Then
                                 Continue For
                             End If
 

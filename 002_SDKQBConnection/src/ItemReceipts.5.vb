@@ -99,7 +99,7 @@ Partial Public Class ItemReceipts
 
                             ' Fields that BuildDataExtMod rejects are skipped without any
                             ' request being saved.
-                            If BuildDataExtMod(_fieldElement, _counterX, "", "", "Item", _txnID, "", "") = False Then
+                            If BuildDataExtMod(_fieldElement, _counterX, "", "", "", TableNameQB, _txnID, "") = False Then
                                 Continue For
                             End If
 

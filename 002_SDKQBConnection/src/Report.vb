@@ -142,7 +142,7 @@ Partial Public Class Report
         End Try
     End Function
     ''' <summary>
-    ''' Dispatches table creation by database type, and SQL Server Express shares the SQL Server
+    ''' Dispatches table creation by database type, and Azure shares the SQL Server
     ''' path. An unlisted type does nothing. Exceptions are logged and swallowed, so Populate still
     ''' goes on to send rows after a failed create.
     ''' </summary>
