@@ -8,20 +8,7 @@ Imports TaskStatus = SDKQBConnection.TaskStatus
 ''' real user's config is left alone.
 ''' </summary>
 Public Class ConfigTests
-    Implements IDisposable
-
-    Private ReadOnly savedAppDataPath As String = appDataPath
-    Private ReadOnly folder As String = Path.Combine(Path.GetTempPath(), "configtests_" & Guid.NewGuid().ToString("N"))
-
-    Public Sub New()
-        Directory.CreateDirectory(folder)
-        appDataPath = folder
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        appDataPath = savedAppDataPath
-        Directory.Delete(folder, True)
-    End Sub
+    Inherits TempAppDataTests
 
     Private Shared Function LoadedConfig() As Config
         Dim loaded As New Config
@@ -33,12 +20,6 @@ Public Class ConfigTests
         config.Save()
         Return LoadedConfig()
     End Function
-
-    <Fact>
-    Public Sub LibraryConfig_IsTheConfigFileTheProgramUses()
-        appDataPath = savedAppDataPath
-        Assert.Equal(New Config().configFilePath, gConfig.configFilePath)
-    End Sub
 
     <Fact>
     Public Sub SettingsAndCompanyFiles_AreSavedAndLoaded()

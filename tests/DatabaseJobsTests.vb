@@ -7,15 +7,7 @@ Imports SDKDatabase
 ''' file of the QuickBooks stand-in. Each test has its own company file and database.
 ''' </summary>
 Public Class DatabaseJobsTests
-
-    Private Shared Function Setting(name As String, defaultValue As String) As String
-        Return If(Environment.GetEnvironmentVariable(name), defaultValue)
-    End Function
-
-    Private Shared Function ServerConnectionString() As String
-        Return "Data Source=" & Setting("MYSQL_HOST", "127.0.0.1") & ";Port=" & Setting("MYSQL_PORT", "3306") &
-            ";user Id=" & Setting("MYSQL_USER", "sdkqb") & ";Pwd=" & Setting("MYSQL_PASSWORD", "sdkqb_pw")
-    End Function
+    Inherits TempAppDataTests
 
     Private Shared Function Query(sql As String, database As String) As DataTable
         Using connection As New MySqlConnection(ServerConnectionString() & ";database=" & database)

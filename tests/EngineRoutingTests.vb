@@ -9,15 +9,16 @@ Public Class EngineRoutingTests
 
     <Fact>
     Public Sub MySqlEntryFromTheConfigOpensAMySqlConnection()
-        Dim password As String = If(Environment.GetEnvironmentVariable("MYSQL_PASSWORD"), "sdkqb_pw")
+        Dim password As String = Setting("MYSQL_PASSWORD", "sdkqb_pw")
         Dim configFile As String = Path.GetTempFileName()
         File.WriteAllText(configFile, "<ConfigFile><Databases /></ConfigFile>")
         Dim saved As New Databases
         saved.Add("EngineRouting")
         With saved.ItemExists("EngineRouting")
             .DbType = Enumerations.DatabaseType.MySQL
-            .DbServer = If(Environment.GetEnvironmentVariable("MYSQL_HOST"), "127.0.0.1") & ";Port=" & If(Environment.GetEnvironmentVariable("MYSQL_PORT"), "3306")
-            .DbUser = If(Environment.GetEnvironmentVariable("MYSQL_USER"), "sdkqb")
+            .DbServer = Setting("MYSQL_HOST", "127.0.0.1")
+            .DbPort = Setting("MYSQL_PORT", "3306")
+            .DbUser = Setting("MYSQL_USER", "sdkqb")
             .DbPassword = password
             .DbName = "information_schema"
         End With

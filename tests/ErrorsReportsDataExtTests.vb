@@ -6,15 +6,7 @@ Imports SDKDatabase
 ''' MYSQL_USER, MYSQL_PASSWORD) and the QuickBooks stand-in, behind the licence check.
 ''' </summary>
 Public Class ErrorsReportsDataExtTests
-
-    Private Shared Function Setting(name As String, defaultValue As String) As String
-        Return If(Environment.GetEnvironmentVariable(name), defaultValue)
-    End Function
-
-    Private Shared Function ServerConnectionString() As String
-        Return "Data Source=" & Setting("MYSQL_HOST", "127.0.0.1") & ";Port=" & Setting("MYSQL_PORT", "3306") &
-            ";user Id=" & Setting("MYSQL_USER", "sdkqb") & ";Pwd=" & Setting("MYSQL_PASSWORD", "sdkqb_pw")
-    End Function
+    Inherits TempAppDataTests
 
     Private Shared Function Rows(sql As String, database As String) As List(Of Object())
         Dim result As New List(Of Object())

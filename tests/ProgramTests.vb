@@ -5,21 +5,9 @@
 ''' begin behind the licence check (QBSession) where the handler calls ConnectToQuickBooks.
 ''' </summary>
 Public Class ProgramTests
-    Implements IDisposable
+    Inherits TempAppDataTests
 
-    Private ReadOnly savedAppDataPath As String = appDataPath
-    Private ReadOnly folder As String = Path.Combine(Path.GetTempPath(), "programtests_" & Guid.NewGuid().ToString("N"))
     Private ReadOnly companyFile As String = Path.Combine(folder, "Rock Castle Construction.qbw")
-
-    Public Sub New()
-        Directory.CreateDirectory(folder)
-        appDataPath = folder
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        appDataPath = savedAppDataPath
-        Directory.Delete(folder, True)
-    End Sub
 
     ''' <summary>The form's gConfig after a saved config file holding one company file, as the rows show it.</summary>
     Private Function ConfigWithCompanyFile() As Config

@@ -6,16 +6,6 @@ Imports SDKDatabase
 ''' </summary>
 Public Class SDKDatabaseTests
 
-    Private Shared Function Setting(name As String, defaultValue As String) As String
-        Return If(Environment.GetEnvironmentVariable(name), defaultValue)
-    End Function
-
-    ' The form Database.ConnectionString gives for MySQL, with the port.
-    Private Shared Function ServerConnectionString(Optional password As String = Nothing) As String
-        Return "Data Source=" & Setting("MYSQL_HOST", "127.0.0.1") & ";Port=" & Setting("MYSQL_PORT", "3306") &
-            ";user Id=" & Setting("MYSQL_USER", "sdkqb") & ";Pwd=" & If(password, Setting("MYSQL_PASSWORD", "sdkqb_pw"))
-    End Function
-
     Private Shared Function Scalar(sql As String, Optional database As String = "") As Object
         Using connection As New MySqlConnection(ServerConnectionString() & If(database = "", "", ";database=" & database))
             connection.Open()
