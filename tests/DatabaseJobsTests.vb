@@ -17,30 +17,12 @@ Public Class DatabaseJobsTests
         End Using
     End Function
 
-    Private Shared Sub Execute(sql As String, database As String)
-        Using connection As New MySqlConnection(ServerConnectionString() & If(database = "", "", ";database=" & database))
-            connection.Open()
-            Call New MySqlCommand(sql, connection).ExecuteNonQuery()
-        End Using
-    End Sub
-
     ''' <summary>
     ''' Makes the database with the library's tables, saves it as a Database entry of the config and opens it by
     ''' name, as a caller does; the job globals start from their defaults.
     ''' </summary>
     Private Shared Sub OpenDatabase(database As String, Optional setOperationFieldToResult As Boolean = False)
-        Execute("DROP DATABASE IF EXISTS " & database, "")
-        Call New QcDatabase().CreateDatabase("", database, Enumerations.DatabaseType.MySQL, ServerConnectionString())
-        Dim config As New Config
-        config.databases.Add(database)
-        With config.databases.ItemExists(database)
-            .DbName = database
-            .DbType = Enumerations.DatabaseType.MySQL
-            .DbServer = Setting("MYSQL_HOST", "127.0.0.1")
-            .DbPort = Setting("MYSQL_PORT", "3306")
-            .DbUser = Setting("MYSQL_USER", "sdkqb")
-            .DbPassword = Setting("MYSQL_PASSWORD", "sdkqb_pw")
-        End With
+        Dim config As Config = NewDatabase(database)
         config.SetOperationFieldToResult = setOperationFieldToResult
         config.Save()
         Dim message As String = ""

@@ -23,10 +23,9 @@ Public Class ErrorsReportsDataExtTests
         Return result
     End Function
 
-    ''' <summary>A MySQL database of the table catalogue, as a caller points the library at it.</summary>
-    Private Shared Function NewDatabase(name As String) As Database
-        Call New QcDatabase().CreateDatabase("", name, Enumerations.DatabaseType.MySQL, ServerConnectionString(), True)
-        Return New Database With {.Name = name, .DbName = name, .DbType = Enumerations.DatabaseType.MySQL, .OverwriteConnectionString = ServerConnectionString()}
+    ''' <summary>A MySQL database of the table catalogue, saved in the config, as a caller points the library at it.</summary>
+    Private Shared Function DatabaseOfTheConfig(name As String) As Database
+        Return NewDatabase(name).databases.ItemExists(name)
     End Function
 
     Private Shared Sub DropDatabase(name As String)
@@ -44,14 +43,8 @@ Public Class ErrorsReportsDataExtTests
 
     <Fact>
     Public Sub ErrorTable_IsWrittenReadAndCleared()
-        Dim configFile As String = New Config().configFilePath
-        Dim keptConfig As String = If(File.Exists(configFile), File.ReadAllText(configFile), Nothing)
-        Dim database As Database = NewDatabase("sdkrep_errors")
+        NewDatabase("sdkrep_errors")
         Try
-            gConfig = New Config
-            gConfig.Load()
-            gConfig.databases.databases.Add(database)
-            gConfig.Save()
             Dim qb As New QBInterface
             Dim message As String = ""
             Assert.True(qb.OpenDatabaseConnectionByDBName("sdkrep_errors", message), message)
@@ -70,7 +63,6 @@ Public Class ErrorsReportsDataExtTests
         Finally
             CloseDatabaseConnectionModule()
             DropDatabase("sdkrep_errors")
-            If keptConfig Is Nothing Then File.Delete(configFile) Else File.WriteAllText(configFile, keptConfig)
         End Try
     End Sub
 
@@ -85,7 +77,7 @@ Public Class ErrorsReportsDataExtTests
             "<DataRow rowNumber=""2""><RowData rowType=""account"" value=""Sales"" /><ColData colID=""1"" value=""Sales"" /><ColData colID=""2"" value=""150.00"" /></DataRow>" &
             "<TotalRow rowNumber=""3""><ColData colID=""1"" value=""Net Income"" /><ColData colID=""2"" value=""150.00"" /></TotalRow>" &
             "</ReportData></ReportRet>")
-        gDatabaseSchema = NewDatabase("sdkrep_report")
+        gDatabaseSchema = DatabaseOfTheConfig("sdkrep_report")
         Try
             Assert.True(OpenDatabaseConnection())
             QBSession.Open(companyFile)
@@ -150,7 +142,7 @@ Public Class ErrorsReportsDataExtTests
     <Fact>
     Public Sub DataExtDefs_PopulateReadsTheDefinitionsAndRefreshWritesThem()
         Dim companyFile As String = NewCompanyFile(ColorDef)
-        gDatabaseSchema = NewDatabase("sdkrep_dataext")
+        gDatabaseSchema = DatabaseOfTheConfig("sdkrep_dataext")
         Try
             Assert.True(OpenDatabaseConnection())
             QBSession.Open(companyFile)
@@ -219,7 +211,7 @@ Public Class ErrorsReportsDataExtTests
     <Fact>
     Public Sub DataExt_TransactionAddedByUpdateQBGetsItsCustomField()
         Dim companyFile As String = NewCompanyFile(ColorDef.Replace("<AssignToObject>Vendor", "<AssignToObject>Estimate"))
-        gDatabaseSchema = NewDatabase("sdkrep_txnext")
+        gDatabaseSchema = DatabaseOfTheConfig("sdkrep_txnext")
         Try
             Assert.True(OpenDatabaseConnection())
             Using command As New MySqlCommand("INSERT INTO estimate (TxnID, CustomerRef_FullName, CustomField1, Operation) VALUES ('1', 'Joe Widgets', 'Color:Red', 'add')", oConnMySQL)

@@ -10,6 +10,7 @@ Public MustInherit Class TempAppDataTests
     Implements IDisposable
 
     Protected ReadOnly savedAppDataPath As String = appDataPath
+    Private ReadOnly savedConfig As Config = gConfig
     Protected ReadOnly folder As String = Path.Combine(Path.GetTempPath(), "sdkqbtests_" & Guid.NewGuid().ToString("N"))
 
     Public Sub New()
@@ -19,6 +20,7 @@ Public MustInherit Class TempAppDataTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         appDataPath = savedAppDataPath
+        gConfig = savedConfig
         Directory.Delete(folder, True)
     End Sub
 End Class
@@ -34,5 +36,30 @@ Public Module MySqlServer
     Public Function ServerConnectionString(Optional password As String = Nothing) As String
         Return "Data Source=" & Setting("MYSQL_HOST", "127.0.0.1") & ";Port=" & Setting("MYSQL_PORT", "3306") &
             ";user Id=" & Setting("MYSQL_USER", "sdkqb") & ";Pwd=" & If(password, Setting("MYSQL_PASSWORD", "sdkqb_pw"))
+    End Function
+
+    Public Sub Execute(sql As String, database As String)
+        Using connection As New MySql.Data.MySqlClient.MySqlConnection(ServerConnectionString() & If(database = "", "", ";database=" & database))
+            connection.Open()
+            Call New MySql.Data.MySqlClient.MySqlCommand(sql, connection).ExecuteNonQuery()
+        End Using
+    End Sub
+
+    ''' <summary>Makes the database with the library's tables (QcDatabase) and saves it as a Database entry of the config.</summary>
+    Public Function NewDatabase(database As String) As Config
+        Execute("DROP DATABASE IF EXISTS " & database, "")
+        Call New SDKDatabase.QcDatabase().CreateDatabase("", database, Enumerations.DatabaseType.MySQL, ServerConnectionString())
+        Dim config As New Config
+        config.databases.Add(database)
+        With config.databases.ItemExists(database)
+            .DbName = database
+            .DbType = Enumerations.DatabaseType.MySQL
+            .DbServer = Setting("MYSQL_HOST", "127.0.0.1")
+            .DbPort = Setting("MYSQL_PORT", "3306")
+            .DbUser = Setting("MYSQL_USER", "sdkqb")
+            .DbPassword = Setting("MYSQL_PASSWORD", "sdkqb_pw")
+        End With
+        config.Save()
+        Return config
     End Function
 End Module

@@ -1314,8 +1314,8 @@ Public Class QBInterface
             If Not Text.RegularExpressions.Regex.IsMatch(_tableName, "^\w+$") Then Return Nothing
             Dim strSql As String = ""
             Dim strTable As String = ""
-            ' check, transaction and currency are reserved words, so they are bracket-quoted.
-            ' Other names go in unquoted.
+            ' check, transaction and currency are reserved words, so they are bracket-quoted
+            ' (MySQL quotes them with backticks). Other names go in unquoted.
             If _tableName = "check" Or _tableName = "transaction" Or _tableName = "currency" Then strTable = "[" & _tableName & "]" Else strTable = _tableName
             strSql = "SELECT * FROM " & strTable
             ' The rows are copied into a DataTable, and that table is returned as Object.
@@ -1338,7 +1338,7 @@ Public Class QBInterface
                     dt.Load(dataReaderSql)
                 Case Enumerations.DatabaseType.MySQL
                     dataReaderMySql = Nothing
-                    commandMySQL = New MySql.Data.MySqlClient.MySqlCommand(strSql, oConnMySQL)
+                    commandMySQL = New MySql.Data.MySqlClient.MySqlCommand(strSql.Replace("[", "`").Replace("]", "`"), oConnMySQL)
                     dataReaderMySql = commandMySQL.ExecuteReader
                     dt.Load(dataReaderMySql)
                 Case Enumerations.DatabaseType.Oracle
@@ -1375,8 +1375,8 @@ Public Class QBInterface
                     If oConnAccess Is Nothing OrElse oConnAccess.State = ConnectionState.Closed Then
                         oConnAccess = New System.Data.OleDb.OleDbConnection(gDatabaseSchema.ConnectionString)
                         oConnAccess.Open()
-                        ' gConnectionString holds the configured string without any appended
-                        ' database part. ClearRecordsFromErrorTable later reads it.
+                        ' gConnectionString holds the string the connection was opened with.
+                        ' ClearRecordsFromErrorTable later reads it.
                         gConnectionString = gDatabaseSchema.ConnectionString
                     End If
                 Case Enumerations.DatabaseType.SQLServer
@@ -1386,7 +1386,7 @@ Public Class QBInterface
                         ' ConnectionString must already name the target.
                         oConnSQL = New System.Data.SqlClient.SqlConnection(gDatabaseSchema.ConnectionString & ";database=" & gDatabaseSchema.DbName)
                         oConnSQL.Open()
-                        gConnectionString = gDatabaseSchema.ConnectionString
+                        gConnectionString = gDatabaseSchema.ConnectionString & ";database=" & gDatabaseSchema.DbName
                     End If
                 Case Enumerations.DatabaseType.Azure
                     If oConnSQL.State = ConnectionState.Closed Then
@@ -1398,7 +1398,7 @@ Public Class QBInterface
                     If oConnMySQL.State = ConnectionState.Closed Then
                         oConnMySQL = New MySql.Data.MySqlClient.MySqlConnection(gDatabaseSchema.ConnectionString & ";database=" & gDatabaseSchema.DbName)
                         oConnMySQL.Open()
-                        gConnectionString = gDatabaseSchema.ConnectionString
+                        gConnectionString = gDatabaseSchema.ConnectionString & ";database=" & gDatabaseSchema.DbName
                     End If
                 Case Enumerations.DatabaseType.Oracle
                     If oConnOracle.State = ConnectionState.Closed Then
