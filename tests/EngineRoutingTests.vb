@@ -1,4 +1,3 @@
-Imports System.Data
 Imports SDKQBConnection
 
 ''' <summary>
