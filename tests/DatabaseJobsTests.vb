@@ -34,18 +34,6 @@ Public Class DatabaseJobsTests
         gTask = New SDKQBConnection.Task
     End Sub
 
-    Private Shared Function NewCompanyFile(ParamArray records As XElement()) As String
-        Dim companyFile As String = Path.Combine(Path.GetTempPath(), "sdksync-" & Guid.NewGuid().ToString("N") & ".qbw")
-        Call New XElement("QBCompanyFile", New XElement("CompanyRet", New XElement("CompanyName", "Sync")), records).Save(companyFile)
-        Return companyFile
-    End Function
-
-    Private Shared Function CustomerRet(listID As String, name As String, ParamArray more As XElement()) As XElement
-        Return New XElement("CustomerRet", New XElement("ListID", listID), New XElement("TimeCreated", "2024-01-02T10:00:00+00:00"),
-            New XElement("TimeModified", "2024-01-02T10:00:00+00:00"), New XElement("EditSequence", "1704189600"),
-            New XElement("Name", name), New XElement("FullName", name), New XElement("IsActive", "true"), New XElement("Sublevel", "0"), more)
-    End Function
-
     Private Shared Sub Finish(companyFile As String, database As String)
         CloseDatabaseConnectionModule()
         If gConnected Then QBSession.Close()
@@ -67,7 +55,7 @@ Public Class DatabaseJobsTests
     <Fact>
     Public Sub Populate_UpdatesKnownCustomersAndInsertsNewOnes()
         Dim database As String = "sdksync_populate"
-        Dim companyFile As String = NewCompanyFile(CustomerRet("10-1", "Joe Widgets"), CustomerRet("20-1", "Ann Bolts"))
+        Dim companyFile As String = NewCompanyFile("Sync", CustomerRet("10-1", "Joe Widgets"), CustomerRet("20-1", "Ann Bolts"))
         Try
             OpenDatabase(database)
             Execute("INSERT INTO customer (ListID, Name) VALUES ('10-1', 'Joe'), ('99-1', 'Kept Ltd')", database)
@@ -85,7 +73,7 @@ Public Class DatabaseJobsTests
     <Fact>
     Public Sub Populate_WithSubTables_WritesTheShipToAddresses()
         Dim database As String = "sdksync_subtables"
-        Dim companyFile As String = NewCompanyFile(CustomerRet("10-1", "Joe Widgets",
+        Dim companyFile As String = NewCompanyFile("Sync", CustomerRet("10-1", "Joe Widgets",
             New XElement("ShipToAddress", New XElement("Name", "Depot"), New XElement("Addr1", "1 Dock Rd"), New XElement("DefaultShipTo", "true"))))
         Try
             OpenDatabase(database)
@@ -108,7 +96,7 @@ Public Class DatabaseJobsTests
     <InlineData("run-7", False)>
     Public Sub Populate_ReplacesTheRowsWithDelOrAMarker(appendData As String, fromScratch As Boolean)
         Dim database As String = "sdksync_append"
-        Dim companyFile As String = NewCompanyFile(CustomerRet("10-1", "Joe Widgets"))
+        Dim companyFile As String = NewCompanyFile("Sync", CustomerRet("10-1", "Joe Widgets"))
         Try
             OpenDatabase(database)
             Execute("INSERT INTO customer (ListID, Name) VALUES ('10-1', 'Joe'), ('99-1', 'Gone Ltd')", database)
@@ -129,7 +117,7 @@ Public Class DatabaseJobsTests
         Dim database As String = "sdksync_refresh"
         Dim changed As XElement = CustomerRet("20-1", "Ann Bolts Ltd")
         changed.SetElementValue("TimeModified", "2024-03-01T10:00:00+00:00")
-        Dim companyFile As String = NewCompanyFile(CustomerRet("10-1", "Joe Widgets"), changed,
+        Dim companyFile As String = NewCompanyFile("Sync", CustomerRet("10-1", "Joe Widgets"), changed,
             New XElement("ListDeletedRet", New XElement("ListDelType", "Customer"), New XElement("ListID", "30-1"),
                          New XElement("TimeDeleted", "2024-03-01T10:00:00+00:00"), New XElement("FullName", "Old Nails")))
         Try
@@ -152,7 +140,7 @@ Public Class DatabaseJobsTests
     <Fact>
     Public Sub UpdateQB_SendsTheMarkedRowsAndSetsTheirOperationToTheResult()
         Dim database As String = "sdksync_update"
-        Dim companyFile As String = NewCompanyFile(CustomerRet("10-1", "Joe Widgets"), CustomerRet("20-1", "Ann Bolts"))
+        Dim companyFile As String = NewCompanyFile("Sync", CustomerRet("10-1", "Joe Widgets"), CustomerRet("20-1", "Ann Bolts"))
         Try
             OpenDatabase(database, setOperationFieldToResult:=True)
             QBSession.Open(companyFile)
@@ -218,7 +206,7 @@ Public Class DatabaseJobsTests
     <InlineData("run-7")>
     Public Sub CheckTable_PopulateReplacesTheRowsWithDelOrAMarker(appendData As String)
         Dim database As String = "sdksync_check_append"
-        Dim companyFile As String = NewCompanyFile(CheckRet("C1-1", "101"))
+        Dim companyFile As String = NewCompanyFile("Sync", CheckRet("C1-1", "101"))
         Try
             OpenDatabase(database)
             Execute("INSERT INTO `check` (TxnID, RefNumber) VALUES ('C1-1', '100'), ('C9-1', '900')", database)
@@ -236,7 +224,7 @@ Public Class DatabaseJobsTests
     <Fact>
     Public Sub CheckTable_UpdateQBSetsTheOperationToTheResult()
         Dim database As String = "sdksync_check_update"
-        Dim companyFile As String = NewCompanyFile(CheckRet("C1-1", "101"))
+        Dim companyFile As String = NewCompanyFile("Sync", CheckRet("C1-1", "101"))
         Try
             OpenDatabase(database, setOperationFieldToResult:=True)
             QBSession.Open(companyFile)

@@ -12,12 +12,7 @@ Public Class QBInterfaceTests
 
     ''' <summary>A company file of the stand-in with three customers, opened behind the licence check, and the database open by name.</summary>
     Private Shared Function OpenCustomerJob(qbi As QBInterface, database As String) As String
-        Dim companyFile As String = Path.Combine(Path.GetTempPath(), "sdkqbi_" & Guid.NewGuid().ToString("N") & ".qbw")
-        Call New XElement("QBCompanyFile", New XElement("CompanyRet", New XElement("CompanyName", "Events")),
-            {"10-1", "20-1", "30-1"}.Select(Function(id) New XElement("CustomerRet", New XElement("ListID", id),
-                New XElement("TimeCreated", "2024-01-02T10:00:00+00:00"), New XElement("TimeModified", "2024-01-02T10:00:00+00:00"),
-                New XElement("EditSequence", "1704189600"), New XElement("Name", "Customer " & id), New XElement("FullName", "Customer " & id),
-                New XElement("IsActive", "true"), New XElement("Sublevel", "0")))).Save(companyFile)
+        Dim companyFile As String = NewCompanyFile("Events", {"10-1", "20-1", "30-1"}.Select(Function(id) CustomerRet(id, "Customer " & id)).ToArray())
         NewDatabase(database)
         Dim message As String = ""
         Assert.True(qbi.OpenDatabaseConnectionByDBName(database, message), message)

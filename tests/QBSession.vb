@@ -20,4 +20,19 @@ Public Module QBSession
         Call New QBConnection().CloseConnection()
     End Sub
 
+    ''' <summary>A company file of the stand-in in the temp folder, holding the given records.</summary>
+    Public Function NewCompanyFile(companyName As String, ParamArray records As XElement()) As String
+        Dim companyFile As String = Path.Combine(Path.GetTempPath(), "sdkqb-company-" & Guid.NewGuid().ToString("N") & ".qbw")
+        Call New XElement("QBCompanyFile", New XElement("CompanyRet", New XElement("IsSampleCompany", "false"),
+                                                        New XElement("CompanyName", companyName)), records).Save(companyFile)
+        Return companyFile
+    End Function
+
+    ''' <summary>A stored customer as QuickBooks returns it.</summary>
+    Public Function CustomerRet(listID As String, name As String, ParamArray more As XElement()) As XElement
+        Return New XElement("CustomerRet", New XElement("ListID", listID), New XElement("TimeCreated", "2024-01-02T10:00:00+00:00"),
+            New XElement("TimeModified", "2024-01-02T10:00:00+00:00"), New XElement("EditSequence", "1704189600"),
+            New XElement("Name", name), New XElement("FullName", name), New XElement("IsActive", "true"), New XElement("Sublevel", "0"), more)
+    End Function
+
 End Module

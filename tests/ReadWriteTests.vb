@@ -8,13 +8,6 @@ Imports Enumerations
 <Collection("QuickBooks session")>
 Public Class ReadWriteTests
 
-    Private Shared Function NewCompanyFile(ParamArray records As XElement()) As String
-        Dim companyFile As String = Path.Combine(Path.GetTempPath(), "readwrite-" & Guid.NewGuid().ToString("N") & ".qbw")
-        Call New XElement("QBCompanyFile", New XElement("CompanyRet", New XElement("IsSampleCompany", "false"),
-                                                        New XElement("CompanyName", "Rock Castle Construction")), records).Save(companyFile)
-        Return companyFile
-    End Function
-
     Private Shared Function Ret(table As String, id As String, modified As String, ParamArray fields As Object()) As XElement
         Return New XElement(table & "Ret", New XElement(If(table = "Invoice", "TxnID", "ListID"), id), New XElement("TimeCreated", modified),
                             New XElement("TimeModified", modified), New XElement("EditSequence", "100"), fields)
@@ -35,7 +28,7 @@ Public Class ReadWriteTests
 
     ''' <summary>Five customers (one inactive), three classes, three invoices and a custom field for customers.</summary>
     Private Shared Function SampleCompanyFile() As String
-        Return NewCompanyFile(Named("Class", "K-1", "East", "2024-01-01T10:00:00+00:00"), Named("Class", "K-2", "West", "2024-01-01T10:00:00+00:00"),
+        Return NewCompanyFile("Rock Castle Construction", Named("Class", "K-1", "East", "2024-01-01T10:00:00+00:00"), Named("Class", "K-2", "West", "2024-01-01T10:00:00+00:00"),
                               Named("Class", "K-3", "East:North", "2024-01-01T10:00:00+00:00"),
                               Named("Customer", "C-1", "Abercrombie, Kristy", "2024-01-05T10:00:00+00:00", Ref("ClassRef", "K-1", "East")),
                               Named("Customer", "C-2", "Baker, Chris", "2024-02-10T10:00:00+00:00"),
@@ -241,7 +234,7 @@ Public Class ReadWriteTests
 
     <Fact>
     Public Sub AnEmptyCompanyGivesNoRecordsAndQuickBooksMessage()
-        Dim companyFile As String = NewCompanyFile()
+        Dim companyFile As String = NewCompanyFile("Rock Castle Construction")
         QBSession.Open(companyFile)
         Try
             Dim customers As New Customers
