@@ -169,7 +169,7 @@ Partial Public Class ARRefundCreditCards
                     SQLServerPopulate(_aRRefundCreditCardtList)
                 Case DatabaseType.Azure
                     SQLServerPopulate(_aRRefundCreditCardtList)
-                Case DatabaseType.MySQL
+                Case DatabaseType.MySql
                     MySQLServerPopulate(_aRRefundCreditCardtList)
                 Case DatabaseType.Oracle
                     OraclePopulate(_aRRefundCreditCardtList)

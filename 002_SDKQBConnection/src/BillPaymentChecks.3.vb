@@ -119,16 +119,16 @@ Partial Public Class BillPaymentChecks
         Try
             ' A database type not listed here refreshes nothing and raises no error.
             Select Case gDatabaseSchema.DbType
-                Case DatabaseType.Access
+                Case DatabaseType.ACCESS
                     AccessPopulate(_billPaymentCheckList)
                 Case DatabaseType.SQLServer
                     SQLServerPopulate(_billPaymentCheckList)
                 ' SQL Server and Azure use the same population routine.
                 Case DatabaseType.Azure
                     SQLServerPopulate(_billPaymentCheckList)
-                Case DatabaseType.MySQL
+                Case DatabaseType.MySql
                     MySQLServerPopulate(_billPaymentCheckList)
-                Case DatabaseType.Oracle
+                Case DatabaseType.ORACLE
                     OraclePopulate(_billPaymentCheckList)
             End Select
         Catch oEx As Exception

@@ -1,7 +1,7 @@
 Option Strict Off
 Option Explicit On
 
-Imports SDKQBConnection.GlobalVariable
+Imports SDKDatabase.GlobalVariable
 Imports System.Data.SqlClient
 Imports Oracle.ManagedDataAccess.Client
 Partial Public Class Checks

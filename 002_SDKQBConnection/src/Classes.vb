@@ -512,7 +512,7 @@ Public Class Classes
             Select Case gDatabaseSchema.DbType
                 Case Enumerations.DatabaseType.Access
                     AccessPopulate()
-                Case Enumerations.DatabaseType.SQLServer
+                Case Enumerations.DatabaseType.Sqlserver
                     SQLServerPopulate()
                 Case Enumerations.DatabaseType.Azure
                     SQLServerPopulate()

@@ -240,7 +240,7 @@ Public Class Company
             Select Case gDatabaseSchema.DbType
                 Case Enumerations.DatabaseType.Access
                     AccessPopulate()
-                Case Enumerations.DatabaseType.SQLServer
+                Case Enumerations.DatabaseType.SqlServer
                     SQLServerPopulate()
                 ' Azure uses the same writer as SQL Server.
                 Case Enumerations.DatabaseType.Azure

@@ -67,7 +67,7 @@ Public Class ComponentItemLineRet
             ' The description column is named Desc on Access, SQL Server and Azure but Description on
             ' MySQL and Oracle. On any other engine, Desc is left unchanged.
             Select Case gDatabaseSchema.DbType
-                Case Enumerations.DatabaseType.SQLServer
+                Case Enumerations.DatabaseType.SqlServer
                     If IsDBNull(dr("Desc")) Then
                         Desc = ""
                     Else

@@ -17,17 +17,17 @@ Partial Public Class CreditCardCredits
         Try
             ' A DbType matching none of these cases writes nothing and logs nothing.
             Select Case Module_SDKCore.gDatabaseSchema.DbType
-                Case Enumerations.DatabaseType.Access
+                Case Enumerations.DatabaseType.ACCESS
                     AccessPopulate(_creditCardCreditList)
 
                 Case Enumerations.DatabaseType.SQLServer,
                      Enumerations.DatabaseType.Azure
                     SQLServerPopulate(_creditCardCreditList)
 
-                Case Enumerations.DatabaseType.MySQL
+                Case Enumerations.DatabaseType.MYSQL
                     MySQLServerPopulate(_creditCardCreditList)
 
-                Case Enumerations.DatabaseType.Oracle
+                Case Enumerations.DatabaseType.ORACLE
                     OraclePopulate(_creditCardCreditList)
 
             End Select

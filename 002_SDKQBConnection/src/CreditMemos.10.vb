@@ -1,5 +1,5 @@
 Imports System
-Imports Enumerations
+Imports SDKQBConnection.Enumerations
 Imports QBFC13Lib
 Imports QuickBooks
 Imports Oracle.ManagedDataAccess.Client

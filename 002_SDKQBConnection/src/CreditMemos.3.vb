@@ -219,7 +219,7 @@ Partial Public Class CreditMemos
                 Case Enumerations.DatabaseType.Access
                     'Populate the credit memo table
                     AccessPopulate(_creditMemoList)
-                Case Enumerations.DatabaseType.SQLServer
+                Case Enumerations.DatabaseType.SqlServer
                     'Populate the credit memo table
                     SQLServerPopulate(_creditMemoList)
                 ' SQL Server and Azure share one writer.

@@ -1302,7 +1302,7 @@ intuitTID:
             ' no error.
             Select Case gDatabaseSchema.DbType
                 Case Enumerations.DatabaseType.Access : AccessPopulate()
-                Case Enumerations.DatabaseType.SQLServer : SQLServerPopulate()
+                Case Enumerations.DatabaseType.SqlServer : SQLServerPopulate()
                 Case Enumerations.DatabaseType.Azure : SQLServerPopulate()
                 Case Enumerations.DatabaseType.MySQL : MySQLServerPopulate()
                 Case Enumerations.DatabaseType.Oracle : OraclePopulate()

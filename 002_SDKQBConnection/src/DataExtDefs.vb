@@ -496,7 +496,7 @@ Public Class DataExtDefs
                     SQLServerPopulate()
                 Case DatabaseType.Azure
                     SQLServerPopulate()
-                Case DatabaseType.MySQL
+                Case DatabaseType.MySql
                     MySQLServerPopulate()
                 Case DatabaseType.Oracle
                     OraclePopulate()

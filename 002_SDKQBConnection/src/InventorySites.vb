@@ -581,16 +581,16 @@ Public Class InventorySites
         ' nothing. Exceptions are only logged; they do not reach NewError or the caller.
         Try
             Select Case gDatabaseSchema.DbType
-                Case Enumerations.DatabaseType.Access 'access             
+                Case Enumerations.DatabaseType.ACCESS 'access             
                     AccessPopulate()
-                Case Enumerations.DatabaseType.SQLServer 'sql server
+                Case Enumerations.DatabaseType.SQLSERVER 'sql server
                     SQLServerPopulate()
                 ' Azure takes the same path as SQL Server.
                 Case Enumerations.DatabaseType.Azure 'azure
                     SQLServerPopulate()
-                Case Enumerations.DatabaseType.MySQL 'MYSQL
+                Case Enumerations.DatabaseType.MYSQL 'MYSQL
                     MySQLServerPopulate()
-                Case Enumerations.DatabaseType.Oracle 'ORACLE
+                Case Enumerations.DatabaseType.ORACLE 'ORACLE
                     OraclePopulate()
             End Select
         Catch ex As Exception

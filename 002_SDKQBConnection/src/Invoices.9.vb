@@ -266,9 +266,9 @@ modretry:
                 Case DatabaseType.SQLServer
                     SQLServerPopulate(_invoiceList)
                 ' Azure uses the same SQL Server path.
-                Case DatabaseType.Azure
+                Case DatabaseType.azure
                     SQLServerPopulate(_invoiceList)
-                Case DatabaseType.MySQL
+                Case DatabaseType.mysql
                     MySQLServerPopulate(_invoiceList)
                 Case DatabaseType.Oracle
                     OraclePopulate(_invoiceList)

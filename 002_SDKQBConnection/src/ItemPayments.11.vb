@@ -1,6 +1,6 @@
 Imports System.Xml
 Imports SDKDatabase.SDKUtilities
-Imports Enumerations
+Imports SDKQBConnection.Enumerations
 
 Partial Public Class ItemPayments
 

@@ -201,7 +201,7 @@ GoBackItemPayment:
             Select Case gDatabaseSchema.DbType
                 Case DatabaseType.Access
                     AccessPopulate(_itemPaymentList)
-                Case DatabaseType.SQLServer
+                Case DatabaseType.SqlServer
                     SQLServerPopulate(_itemPaymentList)
                 Case DatabaseType.Azure
                     SQLServerPopulate(_itemPaymentList)

@@ -1,5 +1,5 @@
 Imports SDKDatabase.Properties
-Imports Enumerations
+Imports SDKQBConnection.Enumerations
 
 Partial Public Class ItemSalesTaxGroups
 

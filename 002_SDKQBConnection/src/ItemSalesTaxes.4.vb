@@ -2,7 +2,7 @@
 
 Imports System.Xml
 
-Imports Enumerations
+Imports SDKQBConnection.Enumerations
 
 #End Region
 

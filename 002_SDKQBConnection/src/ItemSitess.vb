@@ -736,7 +736,7 @@ Public Class ItemSitess
             Select Case gDatabaseSchema.DbType
                 Case Enumerations.DatabaseType.Access
                     AccessPopulate(_itemSitesList)
-                Case Enumerations.DatabaseType.SQLServer
+                Case Enumerations.DatabaseType.SqlServer
                     SQLServerPopulate(_itemSitesList)
                 Case Enumerations.DatabaseType.Azure
                     SQLServerPopulate(_itemSitesList)

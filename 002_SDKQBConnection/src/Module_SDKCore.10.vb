@@ -152,7 +152,7 @@ Partial Public Module Module_SDKCore
                     SetOperationFieldTxnIDSql(_tableName, _TxnID)
                 Case DatabaseType.Azure
                     SetOperationFieldTxnIDSql(_tableName, _TxnID)
-                Case DatabaseType.MySQL
+                Case DatabaseType.MYSQL
                     SetOperationFieldTxnIDMySql(_tableName, _TxnID)
                 Case DatabaseType.Oracle
                     SetOperationFieldTxnIDOracle(_tableName, _TxnID)

@@ -429,16 +429,16 @@ Partial Public Module Module_SDKCore
                 "WHENEVER WHERE WITH"
 
         Select Case gDatabaseSchema.DbType
-            Case Enumerations.DatabaseType.Access
+            Case Enumerations.DatabaseType.ACCESS
                 Return ReservedWord_Access.Contains(UCase(_nameCorrected))
-            Case Enumerations.DatabaseType.SQLServer
+            Case Enumerations.DatabaseType.SQLSERVER
                 Return ReservedWord.Contains(UCase(_nameCorrected))
             ' Azure shares the general list with SQL Server.
             Case Enumerations.DatabaseType.Azure
                 Return ReservedWord.Contains(UCase(_nameCorrected))
-            Case Enumerations.DatabaseType.MySQL
+            Case Enumerations.DatabaseType.MYSQL
                 Return ReservedWord_MySQL.Contains(UCase(_nameCorrected))
-            Case Enumerations.DatabaseType.Oracle
+            Case Enumerations.DatabaseType.ORACLE
                 Return ReservedWord_Oracle.Contains(UCase(_nameCorrected))
             ' For any other database type no name is treated as reserved, so no Col_ prefix is
             ' added.

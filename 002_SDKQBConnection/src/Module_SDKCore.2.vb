@@ -141,9 +141,9 @@ Partial Module Module_SDKCore
                     Return GetDataRecordsToAddByTableNameAccess(_tableNameDB)
                 Case DatabaseType.SQLServer, DatabaseType.Azure
                     Return GetDataRecordsToAddByTableNameSql(_tableNameDB)
-                Case DatabaseType.MySQL
+                Case DatabaseType.MYSQL
                     Return GetDataRecordsToAddByTableNameMySql(_tableNameDB)
-                Case DatabaseType.Oracle
+                Case DatabaseType.ORACLE
                     Return GetDataRecordsToAddByTableNameOracle(_tableNameDB)
                 Case Else
                     Return Nothing
@@ -281,9 +281,9 @@ Partial Module Module_SDKCore
                     Return GetDataRecordsToDeleteByTableNameAccess(_tableNameDB)
                 Case DatabaseType.SQLServer, DatabaseType.Azure
                     Return GetDataRecordsToDeleteByTableNameSql(_tableNameDB)
-                Case DatabaseType.MySQL
+                Case DatabaseType.MYSQL
                     Return GetDataRecordsToDeleteByTableNameMySql(_tableNameDB)
-                Case DatabaseType.Oracle
+                Case DatabaseType.ORACLE
                     Return GetDataRecordsToDeleteByTableNameOracle(_tableNameDB)
                 Case Else
                     Return Nothing
@@ -421,9 +421,9 @@ Partial Module Module_SDKCore
                     Return GetTableRecordFromDatabaseByListIDAccess(_tableNameDB, _ListID)
                 Case DatabaseType.SQLServer, DatabaseType.Azure
                     Return GetTableRecordFromDatabaseByListIDSql(_tableNameDB, _ListID)
-                Case DatabaseType.MySQL
+                Case DatabaseType.MYSQL
                     Return GetTableRecordFromDatabaseByListIDMySql(_tableNameDB, _ListID)
-                Case DatabaseType.Oracle
+                Case DatabaseType.ORACLE
                     Return GetTableRecordFromDatabaseByListIDOracle(_tableNameDB, _ListID)
                 Case Else
                     Return Nothing
@@ -537,9 +537,9 @@ Partial Module Module_SDKCore
                     Return GetTableRecordFromDatabaseByFullNameAccess(_tableNameDB, _FullName)
                 Case DatabaseType.SQLServer, DatabaseType.Azure
                     Return GetTableRecordFromDatabaseByFullNameSql(_tableNameDB, _FullName)
-                Case DatabaseType.MySQL
+                Case DatabaseType.MYSQL
                     Return GetTableRecordFromDatabaseByFullNameMySql(_tableNameDB, _FullName)
-                Case DatabaseType.Oracle
+                Case DatabaseType.ORACLE
                     Return GetTableRecordFromDatabaseByFullNameOracle(_tableNameDB, _FullName)
                 Case Else
                     Return Nothing

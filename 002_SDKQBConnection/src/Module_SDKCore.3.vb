@@ -116,13 +116,13 @@ Partial Public Module Module_SDKCore
             Select Case gDatabaseSchema.DbType
                 Case DatabaseType.Access
                     Return GetTableRecordFromDatabaseByTxnIDAccess(_tableNameDB, _TxnID)
-                Case DatabaseType.SQLServer
+                Case DatabaseType.SQLSERVER
                     Return GetTableRecordFromDatabaseByTxnIDSql(_tableNameDB, _TxnID)
                 Case DatabaseType.Azure
                     Return GetTableRecordFromDatabaseByTxnIDSql(_tableNameDB, _TxnID)
-                Case DatabaseType.MySQL
+                Case DatabaseType.MYSQL
                     Return GetTableRecordFromDatabaseByTxnIDMySql(_tableNameDB, _TxnID)
-                Case DatabaseType.Oracle
+                Case DatabaseType.ORACLE
                     Return GetTableRecordFromDatabaseByTxnIDOracle(_tableNameDB, _TxnID)
 
 
@@ -224,13 +224,13 @@ Partial Public Module Module_SDKCore
             Select Case gDatabaseSchema.DbType
                 Case DatabaseType.Access
                     Return GetDataRecordsByTableNameAccess(_tableNameDB)
-                Case DatabaseType.SQLServer
+                Case DatabaseType.SQLSERVER
                     Return GetDataRecordsByTableNameSql(_tableNameDB)
                 Case DatabaseType.Azure
                     Return GetDataRecordsByTableNameSql(_tableNameDB)
-                Case DatabaseType.MySQL
+                Case DatabaseType.MYSQL
                     Return GetDataRecordsByTableNameMySql(_tableNameDB)
-                Case DatabaseType.Oracle
+                Case DatabaseType.ORACLE
                     Return GetDataRecordsByTableNameOracle(_tableNameDB)
                 Case Else
             End Select
@@ -346,13 +346,13 @@ Partial Public Module Module_SDKCore
             Select Case gDatabaseSchema.DbType
                 Case DatabaseType.Access
                     Return GetDataRecordsByTableChildNameAccess(_tableNameDB, _PARENT_IDKEY)
-                Case DatabaseType.SQLServer
+                Case DatabaseType.SQLSERVER
                     Return GetDataRecordsByTableChildNameSql(_tableNameDB, _PARENT_IDKEY)
                 Case DatabaseType.Azure
                     Return GetDataRecordsByTableChildNameSql(_tableNameDB, _PARENT_IDKEY)
-                Case DatabaseType.MySQL
+                Case DatabaseType.MYSQL
                     Return GetDataRecordsByTableChildNameMySql(_tableNameDB, _PARENT_IDKEY)
-                Case DatabaseType.Oracle
+                Case DatabaseType.ORACLE
                     Return GetDataRecordsByTableChildNameOracle(_tableNameDB, _PARENT_IDKEY)
                 Case Else
 
@@ -456,13 +456,13 @@ Partial Public Module Module_SDKCore
             Select Case gDatabaseSchema.DbType
                 Case DatabaseType.Access
                     Return GetDataRecordsByTableChildNameGroupPARENTAccess(_tableNameDB, _GroupPARENT_IDKEY)
-                Case DatabaseType.SQLServer
+                Case DatabaseType.SQLSERVER
                     Return GetDataRecordsByTableChildNameGroupPARENTSql(_tableNameDB, _GroupPARENT_IDKEY)
                 Case DatabaseType.Azure
                     Return GetDataRecordsByTableChildNameGroupPARENTSql(_tableNameDB, _GroupPARENT_IDKEY)
-                Case DatabaseType.MySQL
+                Case DatabaseType.MYSQL
                     Return GetDataRecordsByTableChildNameGroupPARENTMySql(_tableNameDB, _GroupPARENT_IDKEY)
-                Case DatabaseType.Oracle
+                Case DatabaseType.ORACLE
                     Return GetDataRecordsByTableChildNameGroupPARENTOracle(_tableNameDB, _GroupPARENT_IDKEY)
                 Case Else
 

@@ -475,7 +475,7 @@ Partial Public Module Module_SDKCore
                     DeleteTxnRecordFromDBSql(_tableNameDB, _TxnID, _RecordDeleted)
                 Case DatabaseType.Azure
                     DeleteTxnRecordFromDBSql(_tableNameDB, _TxnID, _RecordDeleted)
-                Case DatabaseType.MySQL
+                Case DatabaseType.MySql
                     DeleteTxnRecordFromDBMySql(_tableNameDB, _TxnID, _RecordDeleted)
                 Case DatabaseType.Oracle
                     DeleteTxnRecordFromDBOracle(_tableNameDB, _TxnID, _RecordDeleted)
@@ -694,7 +694,7 @@ Partial Public Module Module_SDKCore
                     DeleteDataExtDefRecordFromDBSql(_tableNameDB, _DataExtID)
                 Case DatabaseType.Azure
                     DeleteDataExtDefRecordFromDBSql(_tableNameDB, _DataExtID)
-                Case DatabaseType.MySQL
+                Case DatabaseType.MySql
                     DeleteDataExtDefRecordFromDBMySql(_tableNameDB, _DataExtID)
                 Case DatabaseType.Oracle
                     DeleteDataExtDefRecordFromDBOracle(_tableNameDB, _DataExtID)

@@ -1,4 +1,4 @@
-Imports Enumerations
+Imports SDKQBConnection.Enumerations
 
 Partial Public Module Module_SDKCore
 
@@ -58,7 +58,7 @@ Partial Public Module Module_SDKCore
                     DeleteListRecordFromDBSql(_tableNameDB, _ListID, _RecordDeleted)
                 Case Enumerations.DatabaseType.Azure
                     DeleteListRecordFromDBSql(_tableNameDB, _ListID, _RecordDeleted)
-                Case Enumerations.DatabaseType.MySQL
+                Case Enumerations.DatabaseType.MySql
                     DeleteListRecordFromDBMySql(_tableNameDB, _ListID, _RecordDeleted)
                 Case Enumerations.DatabaseType.Oracle
                     DeleteListRecordFromDBOracle(_tableNameDB, _ListID, _RecordDeleted)
@@ -202,7 +202,7 @@ Partial Public Module Module_SDKCore
                     DeleteChildRecordFromDBSql(_tableNameDB, _PARENT_IDKEY)
                 Case Enumerations.DatabaseType.Azure
                     DeleteChildRecordFromDBSql(_tableNameDB, _PARENT_IDKEY)
-                Case Enumerations.DatabaseType.MySQL
+                Case Enumerations.DatabaseType.MySql
                     DeleteChildRecordFromDBMySql(_tableNameDB, _PARENT_IDKEY)
                 Case Enumerations.DatabaseType.Oracle
                     DeleteChildRecordFromDBOracle(_tableNameDB, _PARENT_IDKEY)
@@ -335,7 +335,7 @@ Partial Public Module Module_SDKCore
                     DeleteRecordFromDBSql(_tableNameDB, _LogError)
                 Case Enumerations.DatabaseType.Azure
                     DeleteRecordFromDBSql(_tableNameDB, _LogError)
-                Case Enumerations.DatabaseType.MySQL
+                Case Enumerations.DatabaseType.MySql
                     DeleteRecordFromDBMySql(_tableNameDB, _LogError)
                 Case Enumerations.DatabaseType.Oracle
                     DeleteRecordFromDBOracle(_tableNameDB, _LogError)

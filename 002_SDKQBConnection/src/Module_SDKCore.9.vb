@@ -20,9 +20,9 @@ Partial Public Module Module_SDKCore
                     ' Azure goes through the same SqlClient routine as SQL Server and
                     ' uses oConnSQL.
                     AppendStartQuerySqlChild(_tableName, _PARENT_IDKEY)
-                Case DatabaseType.SQLServer
+                Case DatabaseType.SqlServer
                     AppendStartQuerySqlChild(_tableName, _PARENT_IDKEY)
-                Case DatabaseType.MySQL
+                Case DatabaseType.MySql
                     AppendStartQueryMySqlChild(_tableName, _PARENT_IDKEY)
                 Case DatabaseType.Oracle
                     AppendStartQueryOracleChild(_tableName, _PARENT_IDKEY)
@@ -160,9 +160,9 @@ Partial Public Module Module_SDKCore
                     AppendStartQueryAccessChildGroup(_tableName, _GroupPARENT_IDKEY)
                 Case DatabaseType.Azure
                     AppendStartQuerySqlChildGroup(_tableName, _GroupPARENT_IDKEY)
-                Case DatabaseType.SQLServer
+                Case DatabaseType.SqlServer
                     AppendStartQuerySqlChildGroup(_tableName, _GroupPARENT_IDKEY)
-                Case DatabaseType.MySQL
+                Case DatabaseType.MySql
                     AppendStartQueryMySqlChildGroup(_tableName, _GroupPARENT_IDKEY)
                 Case DatabaseType.Oracle
                     AppendStartQueryOracleChildGroup(_tableName, _GroupPARENT_IDKEY)
@@ -289,9 +289,9 @@ Partial Public Module Module_SDKCore
                     AppendStartQueryAccessSubTableListID(_tableName, _ListID)
                 Case DatabaseType.Azure
                     AppendStartQuerySqlSubTableListID(_tableName, _ListID)
-                Case DatabaseType.SQLServer
+                Case DatabaseType.SqlServer
                     AppendStartQuerySqlSubTableListID(_tableName, _ListID)
-                Case DatabaseType.MySQL
+                Case DatabaseType.MySql
                     AppendStartQueryMySqlSubTableListID(_tableName, _ListID)
                 Case DatabaseType.Oracle
                     AppendStartQueryOracleSubTableListID(_tableName, _ListID)
@@ -422,9 +422,9 @@ Partial Public Module Module_SDKCore
                     AppendEndQueryAccess(_tableName)
                 Case DatabaseType.Azure
                     AppendEndQuerySql(_tableName)
-                Case DatabaseType.SQLServer
+                Case DatabaseType.SqlServer
                     AppendEndQuerySql(_tableName)
-                Case DatabaseType.MySQL
+                Case DatabaseType.MySql
                     AppendEndQueryMySQL(_tableName)
                 Case DatabaseType.Oracle
                     AppendEndQueryOracle(_tableName)
@@ -565,9 +565,9 @@ Partial Public Module Module_SDKCore
                     SetOperationFieldListIDAccess(_tableName, _ListID)
                 Case DatabaseType.Azure
                     SetOperationFieldListIDSql(_tableName, _ListID)
-                Case DatabaseType.SQLServer
+                Case DatabaseType.SqlServer
                     SetOperationFieldListIDSql(_tableName, _ListID)
-                Case DatabaseType.MySQL
+                Case DatabaseType.MySql
                     SetOperationFieldListIDMySql(_tableName, _ListID)
                 Case DatabaseType.Oracle
                     SetOperationFieldListIDOracle(_tableName, _ListID)

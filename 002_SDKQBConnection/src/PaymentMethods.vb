@@ -502,11 +502,11 @@ Public Class PaymentMethods
     Private Sub SendResponseToDatabase()
         Try
             Select Case gDatabaseSchema.DbType
-                Case DatabaseType.Access : AccessPopulate()
+                Case DatabaseType.ACCESS : AccessPopulate()
                 Case DatabaseType.SQLServer : SQLServerPopulate()
                 Case DatabaseType.Azure : SQLServerPopulate()
-                Case DatabaseType.MySQL : MySQLServerPopulate()
-                Case DatabaseType.Oracle : OraclePopulate()
+                Case DatabaseType.MYSQL : MySQLServerPopulate()
+                Case DatabaseType.ORACLE : OraclePopulate()
             End Select
         Catch ex As Exception
             glog.LogEntry(gError, "Error Sending PaymentMethod Response to database. " & ex.Message, gMyName)

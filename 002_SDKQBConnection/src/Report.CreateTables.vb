@@ -1,5 +1,4 @@
 Imports SDKQBConnection.Module_SDKCore
-Imports Enumerations
 
 Partial Public Class Report
     ''' <summary>

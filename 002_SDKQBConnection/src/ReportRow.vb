@@ -1,4 +1,4 @@
-Imports Enumerations
+Imports SDKQBConnection.Enumerations
 
 Public Class ReportRow
 

@@ -1,4 +1,4 @@
-Imports Enumerations
+Imports SDKQBConnection.Enumerations
 Partial Public Class SalesOrders
 
 #Region "DeclarationsQB"

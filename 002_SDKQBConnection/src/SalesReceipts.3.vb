@@ -1,4 +1,4 @@
-Imports Enumerations
+Imports SDKQBConnection.Enumerations
 
 Partial Public Class SalesReceipts
 #Region "GlobalVariable"
@@ -220,7 +220,7 @@ Partial Public Class SalesReceipts
                     SQLServerPopulate(_salesReceiptList)
                 Case Enumerations.DatabaseType.SQLServer  'MS SQL Server 
                     SQLServerPopulate(_salesReceiptList)
-                Case Enumerations.DatabaseType.MySQL  'MySQL Server
+                Case Enumerations.DatabaseType.mySQL  'MySQL Server
                     MySQLServerPopulate(_salesReceiptList)
                 Case Enumerations.DatabaseType.Oracle  'Oracle
                     OraclePopulate(_salesReceiptList)

@@ -1248,15 +1248,15 @@ Public Class SalesTaxCodes
             ' Azure shares the SQL Server writer. Any other DbType writes nothing and
             ' raises no error.
             Select Case gDatabaseSchema.DbType
-                Case DatabaseType.Access
+                Case DatabaseType.ACCESS
                     AccessPopulate()
-                Case DatabaseType.SQLServer
+                Case DatabaseType.SQLSERVER
                     SQLServerPopulate()
                 Case DatabaseType.Azure
                     SQLServerPopulate()
-                Case DatabaseType.MySQL
+                Case DatabaseType.MYSQL
                     MySQLServerPopulate()
-                Case DatabaseType.Oracle
+                Case DatabaseType.ORACLE
                     OraclePopulate()
             End Select
         Catch ex As Exception

@@ -475,7 +475,7 @@ Partial Public Class TimeTrackings
                     ' Only MySQL truncates Notes, to the first 999 characters: a 1200-character
                     ' note keeps characters 0 through 998. Other database types keep the full
                     ' text.
-                    If gDatabaseSchema.DbType = DatabaseType.MySQL Then
+                    If gDatabaseSchema.DbType = DatabaseType.MySql Then
                         If .Notes.Length > 999 Then .Notes = .Notes.Substring(0, 999)
                     End If
                 End If

@@ -335,15 +335,15 @@ Partial Public Class Transactions
     Private Sub SendResponseToDatabase(ByVal _transactionList As List(Of Transaction))
         Try
             Select Case gDatabaseSchema.DbType
-                Case DatabaseType.Access
+                Case DatabaseType.ACCESS
                     AccessPopulate(_transactionList)
-                Case DatabaseType.SQLServer
+                Case DatabaseType.SQLSERVER
                     SQLServerPopulate(_transactionList)
                 Case DatabaseType.Azure
                     SQLServerPopulate(_transactionList)
-                Case DatabaseType.MySQL
+                Case DatabaseType.MYSQL
                     MySQLServerPopulate(_transactionList)
-                Case DatabaseType.Oracle
+                Case DatabaseType.ORACLE
                     OraclePopulate(_transactionList)
             End Select
         Catch ex As Exception

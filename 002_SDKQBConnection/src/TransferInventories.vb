@@ -1021,7 +1021,7 @@ Public Class TransferInventories
             Select Case gDatabaseSchema.DbType
                 Case Enumerations.DatabaseType.Access
                     AccessPopulate(_transferInventoryList)
-                Case Enumerations.DatabaseType.SQLServer
+                Case Enumerations.DatabaseType.SqlServer
                     SQLServerPopulate(_transferInventoryList)
                 Case Enumerations.DatabaseType.Azure
                     SQLServerPopulate(_transferInventoryList)

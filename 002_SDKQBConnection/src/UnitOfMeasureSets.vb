@@ -548,7 +548,7 @@ Public Class UnitOfMeasureSets
                 Case Enumerations.DatabaseType.Access
                     AccessPopulate()
 
-                Case Enumerations.DatabaseType.SQLServer
+                Case Enumerations.DatabaseType.SqlServer
                     SQLServerPopulate()
 
                 Case Enumerations.DatabaseType.Azure

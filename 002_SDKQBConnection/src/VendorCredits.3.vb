@@ -16,12 +16,12 @@ Partial Public Class VendorCredits
             Select Case gDatabaseSchema.DbType
                 Case DatabaseType.Access
                     AccessPopulate(_vendorCreditList)
-                Case DatabaseType.SQLServer
+                Case DatabaseType.SqlServer
                     SQLServerPopulate(_vendorCreditList)
                 ' SQL Server and Azure load through the same routine.
                 Case DatabaseType.Azure
                     SQLServerPopulate(_vendorCreditList)
-                Case DatabaseType.MySQL
+                Case DatabaseType.MySql
                     MySQLServerPopulate(_vendorCreditList)
                 Case DatabaseType.Oracle
                     OraclePopulate(_vendorCreditList)
