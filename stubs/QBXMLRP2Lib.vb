@@ -304,7 +304,31 @@ Namespace QBXMLRP2Lib
                 If d.Value.Length <= 10 AndAlso Not isFrom Then at = at.AddDays(1).AddTicks(-1)
                 If If(isFrom, Date.Parse(value) < at, Date.Parse(value) > at) Then Return False
             Next
+            ' A DateMacro in a TxnDateRangeFilter or ModifiedDateRangeFilter stands for its days; a value qbXML doesn't know fails the request.
+            For Each macro In rq.Descendants("DateMacro")
+                Dim range As Date() = MacroRange(macro.Value)
+                If range Is Nothing Then Throw New COMException("QuickBooks found an error when parsing the provided XML text stream.")
+                Dim value As String = Field(r, If(macro.Parent.Name.LocalName.StartsWith("Modified"), "TimeModified", "TxnDate"))
+                If value <> "" AndAlso (Date.Parse(value).Date < range(0) OrElse Date.Parse(value).Date > range(1)) Then Return False
+            Next
             Return True
+        End Function
+
+        ''' <summary>The first and last day of a date macro (weeks start on Sunday; the fiscal year is the calendar year); Nothing for an unknown macro.</summary>
+        Private Shared Function MacroRange(macro As String) As Date()
+            Dim today As Date = Date.Today
+            If macro = "All" Then Return {Date.MinValue, Date.MaxValue.Date}
+            If macro = "Today" OrElse macro = "Yesterday" Then Return {today.AddDays(If(macro = "Today", 0, -1)), today.AddDays(If(macro = "Today", 0, -1))}
+            Dim m As Text.RegularExpressions.Match = Text.RegularExpressions.Regex.Match(macro, "^(Last|This|Next)(Week|FourWeeks|Month|CalendarQuarter|FiscalQuarter|CalendarYear|FiscalYear)(ToDate)?$")
+            If Not m.Success Then Return Nothing
+            Dim shift As Integer = Array.IndexOf({"Last", "This", "Next"}, m.Groups(1).Value) - 1
+            Dim unit As String = m.Groups(2).Value
+            Dim months As Integer = If(unit = "Month", 1, If(unit.EndsWith("Quarter"), 3, If(unit.EndsWith("Year"), 12, 0)))
+            Dim thisStart As Date = If(months = 0, today.AddDays(-today.DayOfWeek), New Date(today.Year, If(months = 12, 1, (today.Month - 1) \ months * months + 1), 1))
+            Dim first As Date = If(months = 0, thisStart.AddDays(7 * shift), thisStart.AddMonths(months * shift))
+            Dim last As Date = If(months = 0, first.AddDays(If(unit = "Week", 7, 28) - 1), first.AddMonths(months).AddDays(-1))
+            If m.Groups(3).Success Then last = first + (today - thisStart)
+            Return {first, last}
         End Function
 
         ''' <summary>True when a reference matches a filter's ListID, FullName, or ...WithChildren (the list record or one under it).</summary>

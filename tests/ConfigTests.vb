@@ -144,6 +144,13 @@ Public Class ConfigTests
         task.LastRunStatus = "Completed"
         task.LastRunDateTime = Date.Now.ToString()
         Assert.Equal(Date.Today.AddDays(1).AddHours(20.5).ToString(), task.GetNextRunDateTime())
+
+        Dim afterMidnight As New Task With {.RunTaskEvery = RunTaskEvery.RunDaily, .StartDate = Date.Today.ToString(), .StartTime = "12:15 AM"}
+        afterMidnight.CalculateStartTimeRun()
+        Assert.Equal(Date.Today.AddMinutes(15).ToString(), afterMidnight.GetNextRunDateTime())
+        Dim hour, minutes As Integer
+        Call New QBInterface().TimeSplitter("12:15 AM", hour, minutes)
+        Assert.Equal({0, 15}, {hour, minutes})
     End Sub
 
     <Fact>

@@ -147,13 +147,13 @@ Public Class DatabaseJobsTests
             Assert.True(New Customers().Populate())
             Execute("UPDATE customer SET Name = 'Joe Widgets Ltd', Operation = 'update' WHERE ListID = '10-1'", database)
             Execute("UPDATE customer SET Operation = 'delete' WHERE ListID = '20-1'", database)
-            Execute("INSERT INTO customer (ListID, Name, IsActive, Operation) VALUES ('new', 'Carl Nuts', 1, 'add')", database)
+            Execute("INSERT INTO customer (ListID, Name, IsActive, Operation) VALUES ('new', 'Carl Nuts', 1, 'add'), ('90-1', 'Gone Co', 1, 'delete')", database)
             gRefreshDatabase = True
             gCurrentTableNameDB = "customer"
 
             Assert.True(New Customers().UpdateQB())
 
-            Assert.Equal({"Carl Nuts Added", "Joe Widgets Ltd Updated"},
+            Assert.Equal({"Carl Nuts Added", "Gone Co Error", "Joe Widgets Ltd Updated"},
                          Column("SELECT CONCAT_WS(' ', Name, Operation) FROM customer ORDER BY Name", database))
             Assert.DoesNotContain("new", Column("SELECT ListID FROM customer", database))
             QBSession.Close()
@@ -230,12 +230,13 @@ Public Class DatabaseJobsTests
             QBSession.Open(companyFile)
             Assert.True(New Checks().Populate())
             Execute("UPDATE `check` SET RefNumber = '102', Operation = 'update'", database)
+            Execute("INSERT INTO `check` (TxnID, Operation) VALUES ('C9-9', 'delete')", database)
             gRefreshDatabase = True
             gCurrentTableNameDB = "check"
 
             Assert.True(New Checks().UpdateQB())
 
-            Assert.Equal({"C1-1 102 Updated"}, Column("SELECT CONCAT_WS(' ', TxnID, RefNumber, Operation) FROM `check`", database))
+            Assert.Equal({"C1-1 102 Updated", "C9-9 Error"}, Column("SELECT CONCAT_WS(' ', TxnID, RefNumber, Operation) FROM `check` ORDER BY TxnID", database))
         Finally
             Finish(companyFile, database)
         End Try

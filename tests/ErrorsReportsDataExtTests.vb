@@ -165,6 +165,32 @@ Public Class ErrorsReportsDataExtTests
     End Sub
 
     <Fact>
+    Public Sub DataExtDefs_UpdateQBSendsTheRowsMarkedAddAndDelete()
+        Dim companyFile As String = NewCompanyFile(ColorDef)
+        gDatabaseSchema = DatabaseOfTheConfig("sdkrep_defupdate")
+        Try
+            Assert.True(OpenDatabaseConnection())
+            Execute("INSERT INTO dataextdef (DataExtID, OwnerID, DataExtName, DataExtType, AssignToObject, Operation) VALUES " &
+                    "('7', '0', 'Color', 'STR255TYPE', 'Customer:Vendor:', 'delete'), ('1', '0', 'Size', 'STR255TYPE', 'Vendor:', 'add')", "sdkrep_defupdate")
+            QBSession.Open(companyFile)
+            gRefreshDatabase = True
+            gCurrentTableNameDB = "dataextdef"
+
+            Assert.True(New DataExtDefs().UpdateQB())
+            QBSession.Close()
+
+            Assert.Equal({"Size"}, System.Xml.Linq.XElement.Load(companyFile).Elements("DataExtDefRet").Select(Function(d) d.Element("DataExtName").Value))
+            Assert.Equal({"Size"}, Rows("SELECT DataExtName FROM dataextdef", "sdkrep_defupdate").Select(Function(r) CStr(r(0))))
+        Finally
+            gRefreshDatabase = False
+            QBSession.Close()
+            CloseDatabaseConnectionModule()
+            DropDatabase("sdkrep_defupdate")
+            File.Delete(companyFile)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub DataExt_CustomerCustomFieldIsAddedModifiedAndDeleted()
         Dim companyFile As String = NewCompanyFile(ColorDef)
         Dim printName As Boolean = gPrintCustomFieldName

@@ -82,6 +82,7 @@ Public Class ReadWriteTests
             Dim errorMsg As String = ""
             Assert.Equal({"Abbott, Ann", "Abercrombie, Kristy", "Baker, Chris", "Cook, Brian"}, Names(customers.GetAllCustomer(qbActiveStatus.ActiveOnly)))
             Assert.Equal({"Zed Old"}, Names(customers.GetAllCustomer(qbActiveStatus.InactiveOnly)))
+            Assert.Equal(5, customers.GetAllCustomer(qbActiveStatus.All).Count)
             Assert.Equal(2, customers.GetAllCustomer(qbActiveStatus.ActiveOnly, MaxReturned:=2).Count)
             Assert.Equal({"Baker, Chris", "Zed Old"}, Names(customers.GetCustomerByListIDs("C-2", New List(Of String) From {"C-5"})))
             Assert.Equal({"Cook, Brian"}, Names(customers.GetCustomerByFullNames("Cook, Brian")))
@@ -118,6 +119,21 @@ Public Class ReadWriteTests
             Assert.Equal({"1001", "2001"}, Refs(invoices.GetInvoiceByAccountListIDs("AR-1")))
             Assert.Equal({"1001", "1002"}, Refs(invoices.GetInvoiceByRefNumberMatch("100", qbMatchCriterion.StartsWith)))
             Assert.Equal({"1002", "2001"}, Refs(invoices.GetInvoiceByRefNumberRange("1002", "2001")))
+        Finally
+            Finish(companyFile)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub EstimatesAreReadByDateMacroAndPaidStatus()
+        Dim companyFile As String = NewCompanyFile("Rock Castle Construction",
+            New XElement("EstimateRet", New XElement("TxnID", "E-1"), New XElement("TxnDate", Date.Today.ToString("yyyy-MM-dd")), New XElement("RefNumber", "E1")),
+            New XElement("EstimateRet", New XElement("TxnID", "E-2"), New XElement("TxnDate", "2024-03-10"), New XElement("RefNumber", "E2")))
+        QBSession.Open(companyFile)
+        Try
+            Dim estimates As New Estimates
+            Assert.Equal({"E1"}, estimates.GetEstimateTxnDateMacro(qbDateMacro.Today).Select(Function(e) e.RefNumber))
+            Assert.Equal({"E1"}, estimates.GetEstimateTxnDateRange(#1/1/2025#, Date.Today, PaidStatus:=qbPaidStatus.NotPaidOnly).Select(Function(e) e.RefNumber))
         Finally
             Finish(companyFile)
         End Try

@@ -85,45 +85,46 @@ Namespace Global.Enumerations
 
     ''' <summary>
     ''' The lookup tables of QBEnumerations, one per enum below; each member is named as its enum.
+    ''' Callers pass some by number (qbDateMacro 0, qbPaidStatus 39), so the numbers must not move.
     ''' </summary>
     Public Enum EnumType
-        qbAccountType
-        qbAccountTypeFilter
-        qbActiveStatus
-        qbBudgetCriterion
-        qbDateMacro
-        qbEntityTypeFilter
-        qbIncludeAccounts
-        qbIncludeColumn
-        qbItemTypeFilter
-        qbMatchCriterion
-        qbOperator
-        qbPaidStatus
-        qbReportAsOf
-        qbReportBasis
-        qbReportCalendar
-        qbReportColType
-        qbReportDateMacro
-        qbReportDetailLevelFilter
-        qbReportName
-        qbReportPostingStatusFilter
-        qbReportType
-        qbReturnColumnsRows
-        qbRowCategory
-        qbRowType
-        qbSummarizeBudgetColumnsBy
-        qbSummarizeBudgetRowsBy
-        qbSummarizeColumnsRowsBy
-        qbTransactionPaidStatus
-        qbTxnTypeFilter
-        DaysOfTheWeek
+        qbDateMacro = 0
+        qbAccountType = 1
+        qbAccountTypeFilter = 2
+        qbActiveStatus = 3
+        qbBudgetCriterion = 4
+        qbEntityTypeFilter = 5
+        qbIncludeAccounts = 6
+        qbIncludeColumn = 7
+        qbItemTypeFilter = 8
+        qbMatchCriterion = 9
+        qbOperator = 10
+        qbReportAsOf = 11
+        qbReportBasis = 12
+        qbReportCalendar = 13
+        qbReportColType = 14
+        qbReportDateMacro = 15
+        qbReportDetailLevelFilter = 16
+        qbReportName = 17
+        qbReportPostingStatusFilter = 18
+        qbReportType = 19
+        qbReturnColumnsRows = 20
+        qbRowCategory = 21
+        qbRowType = 22
+        qbSummarizeBudgetColumnsBy = 23
+        qbSummarizeBudgetRowsBy = 24
+        qbSummarizeColumnsRowsBy = 25
+        qbTransactionPaidStatus = 26
+        qbTxnTypeFilter = 27
+        DaysOfTheWeek = 28
+        qbPaidStatus = 39
     End Enum
 
-    ''' <summary>All (0) sends no PaidStatus element.</summary>
+    ''' <summary>All (1) sends no PaidStatus element.</summary>
     Public Enum qbPaidStatus
-        All = 0
-        PaidOnly = 1
-        NotPaidOnly = 2
+        All = 1
+        PaidOnly = 2
+        NotPaidOnly = 3
     End Enum
 
     ''' <summary>The not-set value (0) sends no TransactionPaidStatusFilter.</summary>
@@ -134,7 +135,7 @@ Namespace Global.Enumerations
         Closed = 3
     End Enum
 
-    ''' <summary>All (0) sends no ActiveStatus element.</summary>
+    ''' <summary>The ActiveStatus filter of list queries; All is sent as it stands.</summary>
     Public Enum qbActiveStatus
         All = 0
         ActiveOnly = 1

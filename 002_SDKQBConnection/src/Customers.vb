@@ -168,7 +168,7 @@ Partial Public Class Customers
             With gXmlBuilder
                 .NewClear()
                 .OpenAggregateOnly("CustomerQueryRq")
-                If ActiveStatus <> Enumerations.qbActiveStatus.All Then .CreateElement("ActiveStatus", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbActiveStatus).GetEnumXMLtagByCode(ActiveStatus))
+                .CreateElement("ActiveStatus", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbActiveStatus).GetEnumXMLtagByCode(ActiveStatus))
                 If MaxReturned > 0 Then .CreateElement("MaxReturned", MaxReturned)
                 ' The filter is written only when the operator is not zero and Balance is
                 ' non-empty. Decimal.Parse uses the current culture and throws on text such as

@@ -273,6 +273,24 @@ Public Class DataExtDefs
                 End While
                 dataReaderObject.Close()
             End If
+            dataReaderObject = GetDataRecordsToAddByTableName(TableNameDB)
+            If dataReaderObject IsNot Nothing Then
+                While dataReaderObject.Read
+                    Dim currentDataExtDef = New DataExtDef()
+                    currentDataExtDef.SetDataFromDB(dataReaderObject)
+                    dataExtDefList.Add(currentDataExtDef)
+                End While
+                dataReaderObject.Close()
+            End If
+            dataReaderObject = GetDataRecordsToDeleteByTableName(TableNameDB)
+            If dataReaderObject IsNot Nothing Then
+                While dataReaderObject.Read
+                    Dim currentDataExtDef = New DataExtDef()
+                    currentDataExtDef.SetDataFromDB(dataReaderObject)
+                    dataExtDefList.Add(currentDataExtDef)
+                End While
+                dataReaderObject.Close()
+            End If
 
 
             If gCancel = True Then
@@ -403,7 +421,7 @@ Public Class DataExtDefs
                         RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
 
                     If gRefreshDatabase = True Then
-                        DeleteDataExtDefRecordFromQB(_tempDataExtDef.DataExtName) 'Delete record that was originally added to the QuickBooks file via shell. We do this so we have a blank db record to work with.
+                        DeleteDataExtDefRecordFromDB(TableNameDB, _tempDataExtDef.DataExtID) 'Delete the database row the definition came from; the added definition is written in its place below.
                         ' Reassigning dataExtDefList does not disturb UpdateQB's For Each, which
                         ' keeps enumerating the list it started with. The new list will hold only
                         ' the definition returned by the add.

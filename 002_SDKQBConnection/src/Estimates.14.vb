@@ -63,6 +63,7 @@ Partial Public Class Estimates
                     If Not EstimateRet.SelectSingleNode("./TemplateRef/FullName") Is Nothing Then .TemplateRef_FullName = EstimateRet.SelectSingleNode("./TemplateRef/FullName").InnerText
                 End If
                 If Not EstimateRet.SelectSingleNode("./TxnDate") Is Nothing Then .TxnDate = EstimateRet.SelectSingleNode("./TxnDate").InnerText
+                If Not EstimateRet.SelectSingleNode("./RefNumber") Is Nothing Then .RefNumber = EstimateRet.SelectSingleNode("./RefNumber").InnerText
                 If Not EstimateRet.SelectSingleNode("./BillAddress") Is Nothing Then
                     If Not EstimateRet.SelectSingleNode("./BillAddress/Addr1") Is Nothing Then .BillAddress_Addr1 = EstimateRet.SelectSingleNode("./BillAddress/Addr1").InnerText
                     If Not EstimateRet.SelectSingleNode("./BillAddress/Addr2") Is Nothing Then .BillAddress_Addr2 = EstimateRet.SelectSingleNode("./BillAddress/Addr2").InnerText

@@ -151,10 +151,8 @@ Partial Public Class ItemFixedAssets
             With gXmlBuilder
                 .NewClear()
                 .OpenAggregateOnly("ItemFixedAssetQueryRq", "", "", "")
-                ' qbAll sends no ActiveStatus element at all.
-                If ActiveStatus <> qbActiveStatus.All Then
-                    .CreateElement("ActiveStatus", gEnum.GetQBEnumByEnumType(EnumType.qbActiveStatus).GetEnumXMLtagByCode(ActiveStatus))
-                End If
+                ' ActiveStatus goes for All too: left out, QuickBooks answers active records only.
+                .CreateElement("ActiveStatus", gEnum.GetQBEnumByEnumType(EnumType.qbActiveStatus).GetEnumXMLtagByCode(ActiveStatus))
                 ' A MaxReturned of zero or less sends no limit element.
                 If MaxReturned > 0 Then
                     .CreateElement("MaxReturned", MaxReturned)

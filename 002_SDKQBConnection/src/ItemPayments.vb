@@ -171,9 +171,8 @@ Partial Public Class ItemPayments
                 .NewClear()
 
                 .OpenAggregateOnly("ItemPaymentQueryRq", "", "", "")
-                ' Both is expressed by leaving ActiveStatus out, because an absent filter returns
-                ' active and inactive records alike.
-                If ActiveStatus <> Enumerations.qbActiveStatus.All Then .CreateElement("ActiveStatus", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbActiveStatus).GetEnumXMLtagByCode(ActiveStatus)) 'is more efficient.. more targeted
+                ' ActiveStatus goes for All too: left out, QuickBooks answers active records only.
+                .CreateElement("ActiveStatus", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbActiveStatus).GetEnumXMLtagByCode(ActiveStatus)) 'is more efficient.. more targeted
 
 
                 ' A MaxReturned of zero or less writes no element, so the result is not capped.

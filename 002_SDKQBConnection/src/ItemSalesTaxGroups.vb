@@ -183,8 +183,8 @@ Partial Public Class ItemSalesTaxGroups
             With gXmlBuilder
                 .NewClear()
                 .OpenAggregateOnly("ItemSalesTaxGroupQueryRq", "", "", "")
-                ' All sends no ActiveStatus element; other values are turned into their qbXML tag.
-                If ActiveStatus <> qbActiveStatus.All Then .CreateElement("ActiveStatus", gEnum.GetQBEnumByEnumType(EnumType.qbActiveStatus).GetEnumXMLtagByCode(ActiveStatus))
+                ' ActiveStatus goes for All too: left out, QuickBooks answers active records only.
+                .CreateElement("ActiveStatus", gEnum.GetQBEnumByEnumType(EnumType.qbActiveStatus).GetEnumXMLtagByCode(ActiveStatus))
                 ' Zero or a negative value sends no MaxReturned, so the result is not capped.
                 If MaxReturned > 0 Then .CreateElement("MaxReturned", MaxReturned)
                 ' OwnerID 0 asks QuickBooks to return the public custom fields with each item.

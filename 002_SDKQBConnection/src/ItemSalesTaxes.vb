@@ -137,11 +137,8 @@ Partial Public Class ItemSalesTaxes
                 .NewClear()
                 'declare in QBSDK as:              <!ELEMENT ItemSalesTaxQueryRq ((ListID | FullName)*, MetaData?, OwnerID*)>
                 .OpenAggregateOnly("ItemSalesTaxQueryRq", "", "", "")
-                ' All sends no ActiveStatus element. Any other value is translated through
-                ' the active-status enum table into its XML tag.
-                If Not ActiveStatus = qbActiveStatus.All Then
-                    .CreateElement("ActiveStatus", gEnum.GetQBEnumByEnumType(EnumType.qbActiveStatus).GetEnumXMLtagByCode(CInt(ActiveStatus)))
-                End If
+                ' ActiveStatus goes for All too: left out, QuickBooks answers active records only.
+                .CreateElement("ActiveStatus", gEnum.GetQBEnumByEnumType(EnumType.qbActiveStatus).GetEnumXMLtagByCode(CInt(ActiveStatus)))
 
                 ' A MaxReturned of 0 or less writes no limit element.
                 If MaxReturned > 0 Then

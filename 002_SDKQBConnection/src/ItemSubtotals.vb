@@ -117,8 +117,8 @@ Public Class ItemSubtotals
             With gXmlBuilder
                 .NewClear() 'clear
                 .OpenAggregateOnly("ItemSubtotalQueryRq") ' open the query aggregate
-                ' With All the element is left out and the package applies its own default.
-                If ActiveStatus <> qbActiveStatus.All Then .CreateElement("ActiveStatus", gEnum.GetQBEnumByEnumType(EnumType.qbActiveStatus).GetEnumXMLtagByCode(ActiveStatus))
+                ' ActiveStatus goes for All too: left out, QuickBooks answers active records only.
+                .CreateElement("ActiveStatus", gEnum.GetQBEnumByEnumType(EnumType.qbActiveStatus).GetEnumXMLtagByCode(ActiveStatus))
                 ' MaxReturned of 0 or below sends no limit.
                 If MaxReturned > 0 Then .CreateElement("MaxReturned", CStr(MaxReturned))
                 .CreateElement("OwnerID", "0")

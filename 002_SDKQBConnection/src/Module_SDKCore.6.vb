@@ -61,6 +61,13 @@ Partial Public Module Module_SDKCore
             If gResponse <> "" Then
                 GetAttributesFromDeleteTxnRq()
             End If
+            ' gOperationResult, which a failed delete writes to the row, gets the QuickBooks error
+            ' text when there is one, and the severity otherwise.
+            If gResponseQBError <> "" Then
+                gOperationResult = gResponseQBError
+            Else
+                gOperationResult = gStatusSeverity
+            End If
 
         Catch ex As Exception
             glog.LogEntry(gError, "Error deleting record from QuickBooks. Table: " & _tableNameQB & ". " & ex.Message, gMyName, False)
@@ -90,6 +97,13 @@ Partial Public Module Module_SDKCore
             ' An empty reply skips parsing, so the status globals keep their previous values.
             If gResponse <> "" Then
                 GetAttributesFromDeleteListRq()
+            End If
+            ' gOperationResult, which a failed delete writes to the row, gets the QuickBooks error
+            ' text when there is one, and the severity otherwise.
+            If gResponseQBError <> "" Then
+                gOperationResult = gResponseQBError
+            Else
+                gOperationResult = gStatusSeverity
             End If
 
         Catch ex As Exception

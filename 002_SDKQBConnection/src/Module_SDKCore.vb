@@ -170,6 +170,8 @@ Partial Public Module Module_SDKCore
             If array(1) = "PM" And _hour < 12 Then
                 _hour = _hour + 12
             End If
+            ' 12 AM is hour 0.
+            If array(1) = "AM" And _hour = 12 Then _hour = 0
         Catch ex As Exception
             glog.LogEntry(gError, ex.Message & ". Method: TimeSplitter", gMyName, False)
             ' Any malformed input, such as a missing ":" or meridiem, falls back to the current

@@ -1847,6 +1847,8 @@ Public Class QBInterface
             If s(1) = "PM" And _hour < 12 Then
                 _hour = _hour + 12
             End If
+            ' 12 AM is hour 0.
+            If s(1) = "AM" And _hour = 12 Then _hour = 0
         Catch ex As Exception
             glog.LogEntry(gError, ex.Message & ". Method: TimeSplitter", gMyName, False)
             ' On any parse failure the current hour and minute are returned, so callers still get

@@ -113,9 +113,10 @@ Public Module XMLBuilder
 
         ''' <summary>
         ''' Sends the request over the open session and returns QuickBooks' response. On a failure
-        ''' the message goes to gResponseQBError and "" is returned.
+        ''' the message goes to gResponseQBError (emptied by each send) and "" is returned.
         ''' </summary>
         Public Function NewSendRequest() As String
+            gResponseQBError = ""
             Try
                 Return gmyRqPro.ProcessRequest(gTicket, GetXmlRequest())
             Catch ex As Exception
