@@ -1,5 +1,3 @@
-Imports SDKQBConnection
-
 ''' <summary>
 ''' A MySQL database entry of the config, saved and loaded back, is opened through the MySQL client
 ''' by OpenDatabaseConnection (the local MariaDB).

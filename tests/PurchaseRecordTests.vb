@@ -1,5 +1,3 @@
-Imports SDKQBConnection
-
 ''' <summary>
 ''' Purchase-side records through the handlers against the QuickBooks stand-in. The test begins
 ''' behind the licence check: it opens a session on the stand-in and sets the session globals as

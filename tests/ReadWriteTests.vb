@@ -178,8 +178,15 @@ Public Class ReadWriteTests
             Dim customer As Customer = customers.UpdateQuickBooks(New Customer With {.Name = "Duncan, Dave", .CustomField1 = "Colour:Blue", .Operation = "add"}).Single()
             Assert.Equal("Colour:Blue", customer.CustomField1)
             customer.CustomField1 = "Colour:Green"
+            customer.Name = "Duncan, David"
             customer.Operation = "update"
-            Assert.Equal("Colour:Green", customers.UpdateQuickBooks(customer).Single().CustomField1)
+            Dim modified As Customer = customers.UpdateQuickBooks(customer).Single()
+            Assert.Equal({"Colour:Green", "Duncan, David"}, {modified.CustomField1, modified.FullName})
+            customers.UpdateQuickBooks(New Customer With {.Name = "Family Room", .ParentRef_FullName = "Duncan, David", .JobStatus = "InProgress", .JobStartDate = "2021-11-01",
+                                                          .Phone = "415-555-6579", .BillAddress_Addr1 = "5647 Cypress Hill Rd", .Operation = "add"})
+            Dim job As Customer = customers.GetCustomerByFullNames("Duncan, David:Family Room").Single()
+            Assert.Equal({customer.ListID, "InProgress", "2021-11-01", "415-555-6579", "5647 Cypress Hill Rd"},
+                         {job.ParentRef_ListID, job.JobStatus, job.JobStartDate, job.Phone, job.BillAddress_Addr1})
 
             Dim vendors As New Vendors
             Dim vendor As Vendor = vendors.UpdateQuickBooks(New Vendor With {.Name = "Acme", .Operation = "add"}).Single()
@@ -200,6 +207,18 @@ Public Class ReadWriteTests
             invoice.Operation = "update"
             Dim updated As Invoice = invoices.UpdateQuickBooks(invoice).Single()
             Assert.Equal({"Revised", "Updated"}, {updated.Memo, updated.Operation})
+            Dim newInvoice As New Invoice With {.CustomerRef_FullName = "Duncan, David:Family Room", .Memo = "Family room work", .Operation = "add"}
+            newInvoice.invoiceLineRetList.Add(New InvoiceLineRet With {.ItemRef_FullName = "Installation", .Desc = "Install cabinets", .Quantity = "2", .Rate = "35"})
+            newInvoice.invoiceLineRetList.Add(New InvoiceLineRet With {.ItemRef_FullName = "Repairs", .Amount = "15"})
+            Dim lines As List(Of InvoiceLineRet) = invoices.GetInvoiceByTxnIDs(invoices.UpdateQuickBooks(newInvoice).Single().TxnID, IncludeLineItems:=True).Single().invoiceLineRetList
+            Assert.Equal({"Install cabinets", "2", "35.00", "15.00"}, {lines(0).Desc, lines(0).Quantity, lines(0).Rate, lines(1).Amount})
+            Assert.All(lines, Sub(l) Assert.NotEqual("", l.TxnLineID))
+
+            Dim timeTrackings As New TimeTrackings
+            Dim entry As TimeTracking = timeTrackings.UpdateQuickBooks(New TimeTracking With {.TxnDate = "2021-11-08", .EntityRef_FullName = "Dan T. Miller", .CustomerRef_FullName = "Duncan, David:Family Room",
+                                                                   .Duration = "PT2H30M", .Notes = "Cabinets", .BillableStatus = "Billable", .Operation = "add"}).Single()
+            Dim readEntry As TimeTracking = timeTrackings.GetTimeTrackingByTxnIDs(entry.TxnID).Single()
+            Assert.Equal({"Duncan, David:Family Room", "Cabinets", "Billable"}, {readEntry.CustomerRef_FullName, readEntry.Notes, readEntry.BillableStatus})
         Finally
             Finish(companyFile)
         End Try
@@ -215,11 +234,12 @@ Public Class ReadWriteTests
             invoices.UpdateQuickBooks(New Invoice With {.TxnID = "T-2", .Operation = "delete"})
             Dim customers As New Customers
             customers.UpdateQuickBooks(New Customer With {.ListID = "C-4", .Operation = "delete"})
+            Assert.True(customers.DeleteCustomerFromQuickBooksByListID("C-3"))
             QBSession.Close()
 
             QBSession.Open(companyFile)
             Assert.Equal({"T-3"}, invoices.GetAllInvoice().Select(Function(i) i.TxnID))
-            Assert.Equal({"Abercrombie, Kristy", "Baker, Chris", "Cook, Brian"}, Names(customers.GetAllCustomer(qbActiveStatus.ActiveOnly)))
+            Assert.Equal({"Abercrombie, Kristy", "Baker, Chris"}, Names(customers.GetAllCustomer(qbActiveStatus.ActiveOnly)))
         Finally
             Finish(companyFile)
         End Try

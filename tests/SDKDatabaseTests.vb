@@ -6,26 +6,29 @@ Imports SDKDatabase
 ''' </summary>
 Public Class SDKDatabaseTests
 
-    Private Shared Function Scalar(sql As String, Optional database As String = "") As Object
+    ''' <summary>The first value a query gives; value, when given, is its @value parameter.</summary>
+    Private Shared Function Scalar(sql As String, Optional database As String = "", Optional value As Object = Nothing) As Object
         Using connection As New MySqlConnection(ServerConnectionString() & If(database = "", "", ";database=" & database))
             connection.Open()
             Using command As New MySqlCommand(sql, connection)
+                If value IsNot Nothing Then command.Parameters.AddWithValue("@value", value)
                 Return command.ExecuteScalar()
             End Using
         End Using
     End Function
 
-    Private Shared Sub Execute(sql As String, Optional database As String = "")
+    Private Shared Sub Execute(sql As String, Optional database As String = "", Optional value As Object = Nothing)
         Using connection As New MySqlConnection(ServerConnectionString() & If(database = "", "", ";database=" & database))
             connection.Open()
             Using command As New MySqlCommand(sql, connection)
+                If value IsNot Nothing Then command.Parameters.AddWithValue("@value", value)
                 command.ExecuteNonQuery()
             End Using
         End Using
     End Sub
 
     Private Shared Function TableCount(database As String) As Long
-        Return CLng(Scalar("SELECT COUNT(*) FROM information_schema.tables WHERE table_schema = '" & database & "'"))
+        Return CLng(Scalar("SELECT COUNT(*) FROM information_schema.tables WHERE table_schema = @value", value:=database))
     End Function
 
     <Fact>
@@ -56,7 +59,7 @@ Public Class SDKDatabaseTests
 
         Assert.Equal(CLng(New QBTables().GetTableList.Count), TableCount(database))
         ' Booleans come back as Boolean and the wide tables take their long strings.
-        Execute("INSERT INTO customer (ListID, IsActive, Notes) VALUES ('1', 1, '" & New String("n"c, 3000) & "')", database)
+        Execute("INSERT INTO customer (ListID, IsActive, Notes) VALUES ('1', 1, @value)", database, New String("n"c, 3000))
         Assert.IsType(Of Boolean)(Scalar("SELECT IsActive FROM customer", database))
         Execute("INSERT INTO `check` (TxnID, Operation) VALUES ('2', 'add')", database)
         Assert.Equal(1L, CLng(Scalar("SELECT COUNT(*) FROM `check` WHERE Operation = 'add'", database)))
@@ -72,7 +75,7 @@ Public Class SDKDatabaseTests
 
         Call New QcDatabase().CreateDatabase("", database, Enumerations.DatabaseType.MySQL, ServerConnectionString(), True)
 
-        Assert.Equal(0L, CLng(Scalar("SELECT COUNT(*) FROM information_schema.tables WHERE table_schema = '" & database & "' AND table_name = 'leftover'")))
+        Assert.Equal(0L, CLng(Scalar("SELECT COUNT(*) FROM information_schema.tables WHERE table_schema = @value AND table_name = 'leftover'", value:=database)))
         Assert.Equal(CLng(New QBTables().GetTableList.Count), TableCount(database))
         Execute("DROP DATABASE " & database)
     End Sub
@@ -113,7 +116,7 @@ Public Class SDKDatabaseTests
 
         Assert.True(New QcDatabase().DropMySQLDatabase(database, ServerConnectionString()))
 
-        Assert.Equal(0L, CLng(Scalar("SELECT COUNT(*) FROM information_schema.schemata WHERE schema_name = '" & database & "'")))
+        Assert.Equal(0L, CLng(Scalar("SELECT COUNT(*) FROM information_schema.schemata WHERE schema_name = @value", value:=database)))
         Assert.False(New QcDatabase().DropMySQLDatabase(database, ServerConnectionString()))
     End Sub
 

@@ -143,8 +143,8 @@ Partial Public Class Customers
 
 
     ''' <summary>
-    ''' Omitted or default arguments add no filter element: All, a MaxReturned of zero
-    ''' or less, a None operator, or an empty Balance.
+    ''' Omitted or default arguments add no filter element: a MaxReturned of zero
+    ''' or less, a None operator, or an empty Balance. ActiveStatus is always sent.
     ''' </summary>
     Public Function GetAllCustomer(Optional ActiveStatus As Enumerations.qbActiveStatus = Enumerations.qbActiveStatus.All,
                                    Optional ByVal MaxReturned As Integer = 0,

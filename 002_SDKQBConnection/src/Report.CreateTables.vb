@@ -44,7 +44,9 @@ Partial Public Class Report
     End Sub
 
     Private Sub CreateReportTableSqlServer()
-        RecreateReportTable(New SqlClient.SqlCommand With {.Connection = oConnSQL}, "IF OBJECT_ID('" & DatabaseTableName & "', 'U') IS NOT NULL DROP TABLE " & DatabaseTableName, "NVARCHAR(MAX)")
+        Dim _command As New SqlClient.SqlCommand With {.Connection = oConnSQL}
+        _command.Parameters.AddWithValue("@tableName", DatabaseTableName)
+        RecreateReportTable(_command, "IF OBJECT_ID(@tableName, 'U') IS NOT NULL DROP TABLE " & DatabaseTableName, "NVARCHAR(MAX)")
     End Sub
 
     Private Sub CreateReportTableMySQLServer()
