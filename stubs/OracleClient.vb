@@ -34,9 +34,6 @@ Namespace Oracle.ManagedDataAccess.Client
         Public Property ParameterName As String
         Public Property Value As Object
 
-        Public Sub New()
-        End Sub
-
         Public Sub New(parameterName As String, value As Object)
             Me.ParameterName = parameterName
             Me.Value = value
@@ -94,9 +91,6 @@ Namespace Oracle.ManagedDataAccess.Client
     ' No command runs, so no reader is ever made; the type is here for the declarations that name it.
     Public Class OracleDataReader
         Implements IDisposable
-
-        Private Sub New()
-        End Sub
 
         Public Function Read() As Boolean
             Return False

@@ -11,13 +11,10 @@ Imports System.Runtime.InteropServices
 Namespace QBXMLRP2Lib
 
     Public Enum QBXMLRPConnectionType
-        unknown = 0
         localQBD = 1
     End Enum
 
     Public Enum QBFileMode
-        qbFileOpenSingleUser = 0
-        qbFileOpenMultiUser = 1
         qbFileOpenDoNotCare = 2
     End Enum
 

@@ -279,10 +279,6 @@ Namespace Global.Enumerations
     End Enum
 #End Region
 
-    Public Enum qbEvent
-        None = 0
-    End Enum
-
 #Region "Reports"
     Public Enum qbReportByGroup
         AccountantAndTaxes

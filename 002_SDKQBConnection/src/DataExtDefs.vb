@@ -264,7 +264,9 @@ Public Class DataExtDefs
 
             dataExtDefList = New List(Of DataExtDef)
 
-            dataReaderObject = GetDataRecordsToUpdateByTableName(TableNameDB)
+            ' The rows marked update, then add, then delete, one reader at a time.
+            For Each getRecords As Func(Of String, Object) In New Func(Of String, Object)() {AddressOf GetDataRecordsToUpdateByTableName, AddressOf GetDataRecordsToAddByTableName, AddressOf GetDataRecordsToDeleteByTableName}
+            dataReaderObject = getRecords(TableNameDB)
             If dataReaderObject IsNot Nothing Then
                 While dataReaderObject.Read
                     Dim currentDataExtDef = New DataExtDef()
@@ -273,24 +275,7 @@ Public Class DataExtDefs
                 End While
                 dataReaderObject.Close()
             End If
-            dataReaderObject = GetDataRecordsToAddByTableName(TableNameDB)
-            If dataReaderObject IsNot Nothing Then
-                While dataReaderObject.Read
-                    Dim currentDataExtDef = New DataExtDef()
-                    currentDataExtDef.SetDataFromDB(dataReaderObject)
-                    dataExtDefList.Add(currentDataExtDef)
-                End While
-                dataReaderObject.Close()
-            End If
-            dataReaderObject = GetDataRecordsToDeleteByTableName(TableNameDB)
-            If dataReaderObject IsNot Nothing Then
-                While dataReaderObject.Read
-                    Dim currentDataExtDef = New DataExtDef()
-                    currentDataExtDef.SetDataFromDB(dataReaderObject)
-                    dataExtDefList.Add(currentDataExtDef)
-                End While
-                dataReaderObject.Close()
-            End If
+            Next
 
 
             If gCancel = True Then

@@ -3,8 +3,6 @@
 ''' </summary>
 Public Class StandardTerms
 
-    Public Const TableNameDB As String = "standardterms"
-
     Public ListID As String = ""
     Public TimeCreated As String = ""
     Public TimeModified As String = ""
