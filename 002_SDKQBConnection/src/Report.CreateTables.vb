@@ -1,5 +1,3 @@
-Imports SDKQBConnection.Module_SDKCore
-
 Partial Public Class Report
     ''' <summary>
     ''' Column names of the report table, named the same way SendReportDataToDatabase* names them
