@@ -306,7 +306,9 @@ Namespace QBXMLRP2Lib
                 Dim range As Date() = MacroRange(macro.Value)
                 If range Is Nothing Then Throw New COMException("QuickBooks found an error when parsing the provided XML text stream.")
                 Dim value As String = Field(r, If(macro.Parent.Name.LocalName.StartsWith("Modified"), "TimeModified", "TxnDate"))
-                If value <> "" AndAlso (Date.Parse(value).Date < range(0) OrElse Date.Parse(value).Date > range(1)) Then Return False
+                If value = "" Then Continue For
+                Dim day As Date = Date.Parse(value).Date
+                If day < range(0) OrElse day > range(1) Then Return False
             Next
             Return True
         End Function
@@ -315,7 +317,8 @@ Namespace QBXMLRP2Lib
         Private Shared Function MacroRange(macro As String) As Date()
             Dim today As Date = Date.Today
             If macro = "All" Then Return {Date.MinValue, Date.MaxValue.Date}
-            If macro = "Today" OrElse macro = "Yesterday" Then Return {today.AddDays(If(macro = "Today", 0, -1)), today.AddDays(If(macro = "Today", 0, -1))}
+            If macro = "Today" Then Return {today, today}
+            If macro = "Yesterday" Then Return {today.AddDays(-1), today.AddDays(-1)}
             Dim m As Text.RegularExpressions.Match = Text.RegularExpressions.Regex.Match(macro, "^(Last|This|Next)(Week|FourWeeks|Month|CalendarQuarter|FiscalQuarter|CalendarYear|FiscalYear)(ToDate)?$")
             If Not m.Success Then Return Nothing
             Dim shift As Integer = Array.IndexOf({"Last", "This", "Next"}, m.Groups(1).Value) - 1
