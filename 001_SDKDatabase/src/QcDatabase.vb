@@ -369,6 +369,8 @@ ErrHand:
             End If
         End If
 
+        oConnSQL.Close()
+        oConnMySQL.Close()
         Globals_SDKDB.gLog.LogEntry(Globals_SDKDB.gError, "CreateDataBase" & Err.Description, "SDKDatabase", False)
     End Sub
 
