@@ -50,6 +50,7 @@ Partial Public Class ARRefundCreditCards
                     ' COUNT(*) always returns a number, 0 when no row matches, so the result is
                     ' never Nothing.
                     lRowAdded = commandOracle.ExecuteScalar()
+                    commandOracle.Dispose()
                 End If
 
                 ' lRowAdded is an Object, so this comparison is late-bound on the boxed count and
@@ -369,6 +370,7 @@ Partial Public Class ARRefundCreditCards
                         ' text is "UPDATE arrefundcreditcard Set TimeCreated
                         ' =:TimeCreated,TotalAmount=:TotalAmount,LSData=:LSData WHERE
                         ' TxnID=:TxnID", with the four parameters added in that same order.
+                        strSQLInsert = strSQLInsert.Replace("Set ,", "Set ")
                         .CommandText = strSQLInsert
                     End With
 
@@ -752,6 +754,8 @@ Partial Public Class ARRefundCreditCards
                 ' A failed record is both logged and recorded through NewError, then the loop
                 ' moves on. Records already written earlier in the loop are not touched.
                 NewError(TableNameQB, "Populating Oracle ", ex.Message, aRRefundCreditCard.TxnID, Nothing)
+            Finally
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
             End Try
         Next
 
@@ -922,6 +926,8 @@ Partial Public Class ARRefundCreditCards
                     ' continues with the next line of the same parent.
                     glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" + appliedToTxnRet.TxnID + ". " & strSQLInsert & " " & ex.Message, gMyName, False)
                     NewError("AppliedToTxnRet", "Populating Oracle ", ex.Message, appliedToTxnRet.TxnID, Nothing)
+                Finally
+                    If commandOracle IsNot Nothing Then commandOracle.Dispose()
                 End Try
             Next
         Next
