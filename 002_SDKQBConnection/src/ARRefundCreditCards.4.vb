@@ -333,6 +333,7 @@ Partial Public Class ARRefundCreditCards
             End If
             If Not OpenDatabaseConnection() Then
                 glog.LogEntry(gError, "Error Populating " & TableNameQB & " Table. NO database connection.", gMyName, False)
+                RecordsThread.Abort()
                 RaiseEvent CancelEvent()
                 Return False
             End If
@@ -349,8 +350,12 @@ Partial Public Class ARRefundCreditCards
                 End If
 
                 ' Continue Do jumps to the Loop While test with temp unchanged, so this keeps
-                ' polling until the worker enqueues a batch or cancel is set.
+                ' polling until the worker enqueues a batch, cancel is set or the worker has stopped.
                 If mARRefundCreditCardParsedQueue.Count = 0 Then
+                    If Not RecordsThread.IsAlive AndAlso mARRefundCreditCardParsedQueue.Count = 0 Then
+                        glog.LogEntry(gError, "Populate Block MultiThreat " & TableNameQB & "  Table. Record retrieval stopped before all records were received.", gMyName, False)
+                        Return False
+                    End If
                     Continue Do
                 End If
                 RaiseEvent StatusEvent("Sending records to database")
