@@ -175,10 +175,10 @@ Partial Public Class ARRefundCreditCards
                     OraclePopulate(_aRRefundCreditCardtList)
             End Select
         Catch ex As Exception
-            ' Write failures are only logged, not added to the error list, and the caller still
-            ' marks the record as added.
+            ' Write failures are logged and added to the error list.
             glog.LogEntry(gError, "Error Sending ARRefundCreditCard Response to database. " _
                                                                     & ex.Message, gMyName, False)
+            NewError(TableNameQB, "SendResponseToDatabase", ex.Message, "", Nothing)
         End Try
     End Sub
 
