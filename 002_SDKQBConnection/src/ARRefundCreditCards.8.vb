@@ -386,6 +386,7 @@ Partial Public Class ARRefundCreditCards
                         ' With only TimeCreated and RefNumber filled in, the text becomes "UPDATE
                         ' arrefundcreditcard Set TimeCreated
                         ' =@TimeCreated,RefNumber=@RefNumber,LSData=@LSData WHERE TxnID=@TxnID".
+                        commandText = commandText.Replace("Set ,", "Set ")
                         .CommandText = commandText
                     End With
                     ' No transaction is attached to this command, so each record is committed on
