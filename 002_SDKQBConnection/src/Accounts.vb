@@ -1218,6 +1218,7 @@ Public Class Accounts
             dataReaderObject = GetDataRecordsToAddByTableName(TableNameDB)
 
             If gCancel Then
+                If dataReaderObject IsNot Nothing Then dataReaderObject.Close()
                 RaiseEvent CancelEvent()
                 Return False
             End If
