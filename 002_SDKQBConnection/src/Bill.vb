@@ -174,6 +174,11 @@ Public Class Bill
             Else
                 Memo = dr("Memo")
             End If
+            If IsDBNull(dr("IsTaxIncluded")) Then
+                IsTaxIncluded = ""
+            Else
+                IsTaxIncluded = dr("IsTaxIncluded")
+            End If
             If IsDBNull(dr("SalesTaxCodeRef_ListID")) Then
                 SalesTaxCodeRef_ListID = ""
             Else
