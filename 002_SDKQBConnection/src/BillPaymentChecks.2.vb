@@ -249,9 +249,13 @@ Partial Public Class BillPaymentChecks
                 Call BuildXmlTableHeaderAddRq(TableNameQB, _requestID)
 
 
-                ' A non-empty result from BuildXml_AddRq ends this add with no request sent and
-                ' nothing logged.
-                If _tempBillPaymentCheck.BuildXml_AddRq <> "" Then
+                ' A non-empty result from BuildXml_AddRq ends this add with no request sent. That
+                ' text is recorded as the response; BuildXml_AddRq has logged and recorded the error.
+                _xmlResponseResult = _tempBillPaymentCheck.BuildXml_AddRq
+                If _xmlResponseResult <> "" Then
+                    gRequestXmlList.Add(Tuple.Create(_tempBillPaymentCheck.TxnID, gXmlBuilder.GetXmlRequest))
+                    gResponseXmlList.Add(Tuple.Create(_tempBillPaymentCheck.TxnID, _xmlResponseResult))
+                    RaiseEvent StatusEvent("Error parsing record from database...")
                     Exit Sub
                 End If
 
