@@ -40,6 +40,7 @@ Partial Public Class BillPaymentChecks
                 ' keeps its initial 0, and every record goes down the INSERT branch.
                 If gSupportUserDataField Or gAppendData = "" Then
                     filter = "SELECT COUNT(*) FROM billpaymentcheck WHERE TxnID = @TxnID"
+                    If commandAccess IsNot Nothing Then commandAccess.Dispose()
                     commandAccess = New OleDbCommand(filter, oConnAccess)
                     commandAccess.Parameters.AddWithValue("@TxnID", a.TxnID)
                     Count = commandAccess.ExecuteScalar
@@ -60,6 +61,7 @@ Partial Public Class BillPaymentChecks
                     ' billpaymentcheck Set TimeCreated=@TimeCreated,Amount=@Amount,LSData=@LSData
                     ' WHERE TxnID=@TxnID", and the parameters are the date, 12.50D, "" and the
                     ' TxnID, in that order.
+                    If commandAccess IsNot Nothing Then commandAccess.Dispose()
                     commandAccess = New OleDbCommand
                     With commandAccess
 
@@ -246,6 +248,7 @@ Partial Public Class BillPaymentChecks
 
                         .Connection = oConnAccess
                         .CommandType = CommandType.Text
+                        sql = sql.Replace("Set ,", "Set ")
                         .CommandText = sql
 
                     End With
@@ -262,6 +265,7 @@ Partial Public Class BillPaymentChecks
 
                     sql = "INSERT INTO billpaymentcheck ( "
 
+                    If commandAccess IsNot Nothing Then commandAccess.Dispose()
                     commandAccess = New OleDbCommand
                     With commandAccess
 
@@ -532,6 +536,7 @@ Partial Public Class BillPaymentChecks
                             ' no comma.
                             sql = "INSERT INTO appliedtotxnret ( "
 
+                            If commandAccess IsNot Nothing Then commandAccess.Dispose()
                             commandAccess = New OleDbCommand
                             With commandAccess
 
