@@ -247,6 +247,7 @@ Partial Public Class BillPaymentChecks
                             .Parameters.AddWithValue("@TxnID", paymentCheck.TxnID)
                             sqlstmt = sqlstmt + " WHERE TxnID=@TxnID"
                         End If
+                        sqlstmt = sqlstmt.Replace("Set ,", "Set ")
 
                         .Connection = oConnMySQL
                         .CommandType = CommandType.Text
