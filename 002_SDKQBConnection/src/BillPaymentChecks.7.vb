@@ -47,6 +47,7 @@ Partial Public Class BillPaymentChecks
                     ' goes down the insert path.
                     commandOracle.Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TxnID", If(BillPaymentCheck.TxnID, "")))
                     RecordCount = commandOracle.ExecuteScalar
+                    commandOracle.Dispose()
                 End If
 
                 ' A nonzero count updates the row. Any other count inserts, so the table is
@@ -189,6 +190,7 @@ Partial Public Class BillPaymentChecks
                         ' holds. The insert path never lists this column.
                         .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("LSData", ""))
                         sqlcmd += ",LSData=:LSData"
+                        sqlcmd = sqlcmd.Replace("Set ,", "Set ")
 
                         If BillPaymentCheck.UserData <> "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("UserData", BillPaymentCheck.UserData))
@@ -413,6 +415,8 @@ Partial Public Class BillPaymentChecks
                 ' TxnID. The outer loop then continues, so one bad record does not stop the batch.
                 glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & BillPaymentCheck.TxnID & ". " & sqlcmd & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating Oracle  db", ex.Message, BillPaymentCheck.TxnID, Nothing)
+            Finally
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
             End Try
 
         Next
@@ -562,6 +566,8 @@ Partial Public Class BillPaymentChecks
                             ' and the PARENT_IDKEY value it contains.
                             glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & appliedToTxnRet.TxnID & ". " & sqlcmd & " " & ex.Message, gMyName, False)
                             NewError("AppliedToTxnRet", "Populating Oracle  db", ex.Message, appliedToTxnRet.TxnID, Nothing)
+                        Finally
+                            If commandOracle IsNot Nothing Then commandOracle.Dispose()
                         End Try
 
                     Next
