@@ -47,7 +47,7 @@ Partial Public Class BillPaymentChecks
                 '4) check status
                 If Convert.ToInt32(gStatusCode) >= 0 Then
                     '5) Process Nodes
-                    Dim dataRowList As XmlNodeList = gResponseNode.SelectNodes("//BillPaymentCheckRet")
+                    Dim dataRowList As XmlNodeList = gResponseNode.SelectNodes("./BillPaymentCheckRet")
                     For N As Integer = 0 To dataRowList.Count - 1
                         ' Cancel is checked once per record. Records already appended stay in the
                         ' list.
