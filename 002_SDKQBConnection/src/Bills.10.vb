@@ -57,6 +57,7 @@ Partial Public Class Bills
                     ' commandOracle is declared outside this method and replaced with a new
                     ' command for every statement. Parameters from an earlier statement are
                     ' therefore never bound again.
+                    If commandOracle IsNot Nothing Then commandOracle.Dispose()
                     commandOracle = New OracleCommand(sql, oConnOracle)
                     ' The parameter name carries no colon. The colon belongs only to the
                     ' placeholder in the SQL text.
@@ -78,6 +79,7 @@ Partial Public Class Bills
                     ' and the parameter names do not decide which value goes where. Every If block
                     ' adds its parameter and its SQL text together, so move a block as a whole or
                     ' the values land in the wrong columns.
+                    If commandOracle IsNot Nothing Then commandOracle.Dispose()
                     commandOracle = New OracleCommand
                     With commandOracle
                         .Parameters.Clear()
@@ -309,6 +311,7 @@ Partial Public Class Bills
                         ' =:TimeCreated,TxnNumber=:TxnNumber,LSData=:LSData WHERE TxnID=:TxnID".
                         ' Its parameters are bound in that same order: TimeCreated, TxnNumber,
                         ' LSData, TxnID.
+                        updateSQL = updateSQL.Replace("Set ,", "Set ")
                         .CommandText = updateSQL
 
                     End With
@@ -328,6 +331,7 @@ Partial Public Class Bills
                     ' variable whichever branch ran.
                     updateSQL = "INSERT INTO bill ( "
 
+                    If commandOracle IsNot Nothing Then commandOracle.Dispose()
                     commandOracle = New OracleCommand
                     With commandOracle
                         .Parameters.Clear()
@@ -631,6 +635,7 @@ Partial Public Class Bills
 
                             updateSQL = "INSERT INTO linkedtxnret ( "
 
+                            If commandOracle IsNot Nothing Then commandOracle.Dispose()
                             commandOracle = New OracleCommand
                             With commandOracle
                                 .Parameters.Clear()
@@ -726,6 +731,7 @@ Partial Public Class Bills
 
                             updateSQL = "INSERT INTO expenselineret ( "
 
+                            If commandOracle IsNot Nothing Then commandOracle.Dispose()
                             commandOracle = New OracleCommand
                             With commandOracle
                                 .Parameters.Clear()
@@ -957,6 +963,7 @@ Partial Public Class Bills
 
                             updateSQL = "INSERT INTO itemlineret ( "
 
+                            If commandOracle IsNot Nothing Then commandOracle.Dispose()
                             commandOracle = New OracleCommand
                             With commandOracle
                                 .Parameters.Clear()
@@ -1281,6 +1288,7 @@ Partial Public Class Bills
 
                             updateSQL = "INSERT INTO itemgrouplineret ( "
 
+                            If commandOracle IsNot Nothing Then commandOracle.Dispose()
                             commandOracle = New OracleCommand
                             With commandOracle
                                 .Parameters.Clear()
@@ -1484,6 +1492,7 @@ Partial Public Class Bills
 
                                 updateSQL = "INSERT INTO itemlineret ( "
 
+                                If commandOracle IsNot Nothing Then commandOracle.Dispose()
                                 commandOracle = New OracleCommand
                                 With commandOracle
                                     .Parameters.Clear()
