@@ -158,6 +158,7 @@ Partial Public Class Bills
             If FromTxnDate >= ToTxnDate Then
                 errorMsg = "Error: FromModifiedDate cannot be bigger or equal than ToModifiedDate"
                 RaiseEvent ErrorEvent("Bill table: Error: FromModifiedDate cannot be bigger or equal than ToModifiedDate")
+                Return New List(Of Bill)
 
             End If
 
@@ -456,7 +457,7 @@ Partial Public Class Bills
 
             Dim FullNamesList As New List(Of String)
             If IsNothing(FullNames) = False Then
-                FullNamesList = FullNames
+                FullNamesList = New List(Of String)(FullNames)
             End If
 
             ' The single FullName goes after any names already in FullNames. A Nothing FullName is
