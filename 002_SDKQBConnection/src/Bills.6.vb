@@ -183,6 +183,7 @@ Partial Public Class Bills
             blnReturn = True
 
         Catch ex As Exception
+            If dataReaderObject IsNot Nothing AndAlso Not dataReaderObject.IsClosed Then dataReaderObject.Close()
             glog.LogEntry(gError, "Error Updating QuickBooks Bill table. " & ex.Message, gMyName, False)
             NewError(TableNameQB, "UpdateQB", ex.Message, "", Nothing)
             blnReturn = False
@@ -344,7 +345,7 @@ Partial Public Class Bills
                     End If
                 End If
             Else
-                gRequestXmlList.Add(Tuple.Create(_tempBill.TxnID, gXmlBuilder.GetXmlRequest))
+                gRequestXmlList.Add(Tuple.Create(_tempBill.TxnID, ""))
                 gResponseXmlList.Add(Tuple.Create(_tempBill.TxnID, checkString))
 
                 glog.LogEntry(gError, "Bill table. TxnID: " & _tempBill.TxnID & ". Error . " & checkString, gMyName, False)
@@ -443,7 +444,7 @@ Partial Public Class Bills
                 End If
             Else
                 'Log
-                gRequestXmlList.Add(Tuple.Create(_tempBill.TxnID, gXmlBuilder.GetXmlRequest))
+                gRequestXmlList.Add(Tuple.Create(_tempBill.TxnID, ""))
                 gResponseXmlList.Add(Tuple.Create(_tempBill.TxnID, checkStringActual))
 
                 glog.LogEntry(gError, "Bill table. TxnID: " & _tempBill.TxnID & ". Error . " & checkStringActual, gMyName, False)
