@@ -299,6 +299,7 @@ Partial Public Class Bills
                         End If
 
                         'execute update
+                        query = query.Replace("UPDATE bill Set ,", "UPDATE bill Set ")
                         .Connection = oConnSQL
                         ' The statement runs as plain text with named parameters, not as a stored
                         ' procedure.
