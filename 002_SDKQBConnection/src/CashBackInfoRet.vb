@@ -76,7 +76,7 @@ Public Class CashBackInfoRet
 
         Catch ex As Exception
             gLog.LogEntry(gError, ex.Message & ". Method: SetDataFromDB. CashBackInfoRet", gMyName, False)
-            NewError(TableNameQB, TableNameQB, ex.Message, "", Nothing)
+            NewError(TableNameQB, "SetDataFromDB", ex.Message, "", Nothing)
         End Try
     End Sub
 
@@ -136,6 +136,9 @@ Public Class CashBackInfoRet
         Try
             With gXmlBuilder
                 .OpenAggregateOnly("CashBackInfoMod", "", "", "")
+                If TxnLineID <> "" Then
+                    .CreateElement("TxnLineID", TxnLineID)
+                End If
 
                 ' The AccountRef, Memo and Amount rules match the add request.
                 If AccountRef_ListID <> "" Or AccountRef_FullName <> "" Then
