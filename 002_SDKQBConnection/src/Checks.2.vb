@@ -373,7 +373,7 @@ Partial Public Class Checks
             Else
                 ' When validation fails nothing is sent, and the validation text is stored in
                 ' place of a response.
-                gRequestXmlList.Add(Tuple.Create(_tempCheck.TxnID, gXmlBuilder.GetXmlRequest))
+                gRequestXmlList.Add(Tuple.Create(_tempCheck.TxnID, ""))
                 gResponseXmlList.Add(Tuple.Create(_tempCheck.TxnID, attrValidateCheck))
                 glog.LogEntry(gError, "Check table. TxnID: " & _tempCheck.TxnID & ". Error . " & attrValidateCheck, gMyName)
                 NewError(TableNameQB, "AddRecords", attrValidateCheck, gIDKEYUpdating)
