@@ -77,8 +77,8 @@ Partial Public Class Checks
 
                         Else
 
-                            ' A non-empty result from BuildXml_ModRq leaves without storing the
-                            ' request, logging or raising RecordEvent.
+                            ' BuildXml_ModRq has already logged and recorded its error. A non-empty
+                            ' result leaves without storing the request or raising RecordEvent.
                             Exit Sub
 
                         End If
@@ -155,7 +155,7 @@ Partial Public Class Checks
                     'store the information processed
                     'in the list of request/response, this is a generic code, gRequestXMLList storage the xml for the request
                     'the code associates a key with the list in case we need some input from the user about the update
-                    gRequestXmlList.Add(Tuple.Create(_tempCheck.TxnID, gXmlBuilder.GetXmlRequest)) 'store the request
+                    gRequestXmlList.Add(Tuple.Create(_tempCheck.TxnID, "")) 'store the request
                     ' The validation message takes the place of a QuickBooks response, which keeps
                     ' the two lists paired.
                     gResponseXmlList.Add(Tuple.Create(_tempCheck.TxnID, strCheckErrorMsg)) 'store the response
