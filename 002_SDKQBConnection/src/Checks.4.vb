@@ -57,6 +57,7 @@ Partial Public Class Checks
                     ' carries a value.
                     commandAccess.Parameters.AddWithValue("@TxnID", If(os.TxnID, ""))
                     iRow = commandAccess.ExecuteScalar()
+                    commandAccess.Dispose()
                 End If
 
                 ' Any count above 0 means the TxnID is already stored, so the check is updated in
@@ -146,11 +147,9 @@ Partial Public Class Checks
 
                         sVariableName = "Amount"
                         If os.Amount <> "" Then
-                            ' Convert.ToDecimal also uses the current culture. Under a culture
-                            ' with "," as the decimal separator and "." as the group separator,
-                            ' "12.50" reads as 1250, not 12.5. The culture of the running process
-                            ' therefore decides the stored amount.
-                            .Parameters.AddWithValue("@" & sVariableName, Convert.ToDecimal(os.Amount))
+                            ' Convert.ToDecimal reads the amount with the invariant culture, so
+                            ' "12.50" reads as 12.5 whatever the culture of the running process.
+                            .Parameters.AddWithValue("@" & sVariableName, Convert.ToDecimal(os.Amount, System.Globalization.CultureInfo.InvariantCulture))
                             sInsert = sInsert & ",Amount=@" & sVariableName
                         End If
 
@@ -169,14 +168,14 @@ Partial Public Class Checks
                         sVariableName = "ExchangeRate"
                         If os.ExchangeRate <> "" Then
                             ' ExchangeRate and AmountInHomeCurrency go through the same
-                            ' culture-dependent conversion as Amount.
-                            .Parameters.AddWithValue("@" & sVariableName, Convert.ToDecimal(os.ExchangeRate))
+                            ' invariant-culture conversion as Amount.
+                            .Parameters.AddWithValue("@" & sVariableName, Convert.ToDecimal(os.ExchangeRate, System.Globalization.CultureInfo.InvariantCulture))
                             sInsert = sInsert & ",ExchangeRate=@" & sVariableName
                         End If
 
                         sVariableName = "AmountInHomeCurrency"
                         If os.AmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@" & sVariableName, Convert.ToDecimal(os.AmountInHomeCurrency))
+                            .Parameters.AddWithValue("@" & sVariableName, Convert.ToDecimal(os.AmountInHomeCurrency, System.Globalization.CultureInfo.InvariantCulture))
                             sInsert = sInsert & ",AmountInHomeCurrency=@" & sVariableName
                         End If
 
@@ -416,7 +415,7 @@ Partial Public Class Checks
 
                         sVariableName = "Amount"
                         If os.Amount <> "" Then
-                            .Parameters.AddWithValue("@" & sVariableName, Convert.ToDecimal(os.Amount))
+                            .Parameters.AddWithValue("@" & sVariableName, Convert.ToDecimal(os.Amount, System.Globalization.CultureInfo.InvariantCulture))
                             s1 = s1 & "," & sVariableName
                             sValue = sValue & ",@" & sVariableName
                         End If
@@ -437,14 +436,14 @@ Partial Public Class Checks
 
                         sVariableName = "ExchangeRate"
                         If os.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@" & sVariableName, Convert.ToDecimal(os.ExchangeRate))
+                            .Parameters.AddWithValue("@" & sVariableName, Convert.ToDecimal(os.ExchangeRate, System.Globalization.CultureInfo.InvariantCulture))
                             s1 = s1 & "," & sVariableName
                             sValue = sValue & ",@" & sVariableName
                         End If
 
                         sVariableName = "AmountInHomeCurrency"
                         If os.AmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@" & sVariableName, Convert.ToDecimal(os.AmountInHomeCurrency))
+                            .Parameters.AddWithValue("@" & sVariableName, Convert.ToDecimal(os.AmountInHomeCurrency, System.Globalization.CultureInfo.InvariantCulture))
                             s1 = s1 & "," & sVariableName
                             sValue = sValue & ",@" & sVariableName
                         End If
@@ -588,6 +587,7 @@ Partial Public Class Checks
             Catch ex As Exception
                 ' Concatenating a Nothing TxnID gives "", so the log line still forms. The entry
                 ' holds the statement text and the exception message.
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
                 glog.LogEntry(gError, "Error Populating Access db. TxnID:" & os.TxnID & ". " & sInsert & " " & ex.Message, gMyName, False)
                 ' The failure is also recorded through NewError against TableNameQB and the
                 ' check's TxnID, and then the loop continues with the next check.
@@ -711,6 +711,7 @@ Partial Public Class Checks
                             commandAccess.Dispose()
 
                         Catch ex As Exception
+                            If commandAccess IsNot Nothing Then commandAccess.Dispose()
                             ' The log and NewError use the linked entry's TxnID, not the parent
                             ' check's.
                             glog.LogEntry(gError, "Error Populating Access db. TxnID:" & oLinked.TxnID & ". " & sInsert & " " & ex.Message, gMyName, False)
@@ -774,8 +775,7 @@ Partial Public Class Checks
 
                                 sVariableName = "Amount"
                                 If oExpenseLineRet.Amount <> "" Then
-                                    ' The expense amount uses the same culture-dependent decimal
-                                    ' conversion as the check amount.
+                                    ' The expense amount is converted with the current culture.
                                     .Parameters.AddWithValue("@" & sVariableName, Convert.ToDecimal(oExpenseLineRet.Amount))
                                     s1 = s1 & "," & sVariableName
                                     sValue = sValue & ",@" & sVariableName
@@ -982,6 +982,7 @@ Partial Public Class Checks
                             commandAccess.Dispose()
 
                         Catch ex As Exception
+                            If commandAccess IsNot Nothing Then commandAccess.Dispose()
                             ' Expense rows are logged and reported by TxnLineID, because each row
                             ' is keyed by its line rather than by the check.
                             glog.LogEntry(gError, "Error Populating Access db. TxnLineID:" & oExpenseLineRet.TxnLineID & ". " & sInsert & " " & ex.Message, gMyName, False)
@@ -1351,6 +1352,7 @@ Partial Public Class Checks
                             commandAccess.Dispose()
 
                         Catch ex As Exception
+                            If commandAccess IsNot Nothing Then commandAccess.Dispose()
                             glog.LogEntry(gError, "Error Populating Access db. TxnLineID:" & oItemLineRet.TxnLineID & ". " & sInsert & " " & ex.Message, gMyName, False)
                             NewError("ItemLineRet", "Populating Access", ex.Message, oItemLineRet.TxnLineID)
                         End Try
@@ -1943,6 +1945,7 @@ Partial Public Class Checks
                                 commandAccess.Dispose()
                             Next
                         Catch ex As Exception
+                            If commandAccess IsNot Nothing Then commandAccess.Dispose()
                             ' The TxnLineID logged here is always the group's, even when a nested
                             ' line failed. In that case sInsert holds the failing nested
                             ' statement.
