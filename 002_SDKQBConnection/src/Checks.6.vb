@@ -53,6 +53,7 @@ Partial Public Class Checks
                     ' sends the check to the update path, and because the update matches on TxnID,
                     ' a TxnID stored twice has both rows updated.
                     iRecordCount = commandMySQL.ExecuteScalar()
+                    commandMySQL.Dispose()
                 End If
 
                 'Update Query
@@ -119,10 +120,9 @@ Partial Public Class Checks
                         End If
                         If objCheck.Amount <> "" Then
                             ' Converting to Decimal before AddWithValue makes the connector send a
-                            ' numeric value rather than text. The current culture sets the decimal
-                            ' separator, so "1234.50" reads as 1234.50 only where "." is that
-                            ' separator.
-                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(objCheck.Amount))
+                            ' numeric value rather than text. The invariant culture reads "." as the
+                            ' decimal separator, so "1234.50" reads as 1234.50 on any machine.
+                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(objCheck.Amount, System.Globalization.CultureInfo.InvariantCulture))
                             sqlQuery_insert = sqlQuery_insert & ",Amount=@Amount"
                         End If
                         If objCheck.CurrencyRef_ListID <> "" Then
@@ -134,12 +134,12 @@ Partial Public Class Checks
                             sqlQuery_insert = sqlQuery_insert & ",CurrencyRef_FullName=@CurrencyRef_FullName"
                         End If
                         If objCheck.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(objCheck.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(objCheck.ExchangeRate, System.Globalization.CultureInfo.InvariantCulture))
                             sqlQuery_insert = sqlQuery_insert & ",ExchangeRate=@ExchangeRate"
                         End If
 
                         If objCheck.AmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@AmountInHomeCurrency", Convert.ToDecimal(objCheck.AmountInHomeCurrency))
+                            .Parameters.AddWithValue("@AmountInHomeCurrency", Convert.ToDecimal(objCheck.AmountInHomeCurrency, System.Globalization.CultureInfo.InvariantCulture))
                             sqlQuery_insert = sqlQuery_insert & ",AmountInHomeCurrency=@AmountInHomeCurrency"
                         End If
 
@@ -310,7 +310,7 @@ Partial Public Class Checks
                             sqlQuery_value = sqlQuery_value & ",@TxnDate"
                         End If
                         If objCheck.Amount <> "" Then
-                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(objCheck.Amount))
+                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(objCheck.Amount, System.Globalization.CultureInfo.InvariantCulture))
                             sqlQuery_column = sqlQuery_column & ",Amount"
                             sqlQuery_value = sqlQuery_value & ",@Amount"
                         End If
@@ -325,13 +325,13 @@ Partial Public Class Checks
                             sqlQuery_value = sqlQuery_value & ",@CurrencyRef_FullName"
                         End If
                         If objCheck.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(objCheck.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(objCheck.ExchangeRate, System.Globalization.CultureInfo.InvariantCulture))
                             sqlQuery_column = sqlQuery_column & ",ExchangeRate"
                             sqlQuery_value = sqlQuery_value & ",@ExchangeRate"
                         End If
 
                         If objCheck.AmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@AmountInHomeCurrency", Convert.ToDecimal(objCheck.AmountInHomeCurrency))
+                            .Parameters.AddWithValue("@AmountInHomeCurrency", Convert.ToDecimal(objCheck.AmountInHomeCurrency, System.Globalization.CultureInfo.InvariantCulture))
                             sqlQuery_column = sqlQuery_column & ",AmountInHomeCurrency"
                             sqlQuery_value = sqlQuery_value & ",@AmountInHomeCurrency"
                         End If
@@ -441,6 +441,7 @@ Partial Public Class Checks
                 End If
 
             Catch ex As Exception
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 ' The log line carries the statement text with parameter names, not their values.
                 ' If a conversion threw while the statement was being built, this is the partly
                 ' built statement. If the count query threw, it is still the statement built for
@@ -549,6 +550,7 @@ Partial Public Class Checks
                             commandMySQL.ExecuteNonQuery()
                             commandMySQL.Dispose()
                         Catch ex As Exception
+                            If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                             ' The TxnID logged here is the linked transaction's own, not the
                             ' check's.
                             glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & objLinkedTxn.TxnID & ". " & sqlQuery_insert & " " & ex.Message, gMyName, False)
@@ -760,10 +762,11 @@ Partial Public Class Checks
                             commandMySQL.ExecuteNonQuery()
                             commandMySQL.Dispose()
                         Catch ex As Exception
+                            If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                             glog.LogEntry(gError, "Error Populating MySQL server db. TxnLineID:" & objExpenseLineRet.TxnLineID & ". " & sqlQuery_insert & " " & ex.Message, gMyName, False)
-                            ' The error record for an expense line is filed with an empty ID. Its
-                            ' TxnLineID appears only in the log entry above.
-                            NewError("ExpenseLineRet", "Populating MySQL server db", ex.Message, "", Nothing)
+                            ' The error record for an expense line is filed with its TxnLineID,
+                            ' the same ID shown in the log entry above.
+                            NewError("ExpenseLineRet", "Populating MySQL server db", ex.Message, objExpenseLineRet.TxnLineID, Nothing)
                         End Try
                     Next
                 End If
@@ -1052,8 +1055,9 @@ Partial Public Class Checks
                             commandMySQL.ExecuteNonQuery()
                             commandMySQL.Dispose()
                         Catch ex As Exception
+                            If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                             glog.LogEntry(gError, "Error Populating MySQL server db. TxnLineID:" & objItemLineRet.TxnLineID & ". " & sqlQuery_insert & " " & ex.Message, gMyName, False)
-                            ' Unlike the expense-line error above, this error record carries the
+                            ' Like the expense-line error above, this error record carries the
                             ' line's TxnLineID.
                             NewError("ItemLineRet", "Populating MySQL server db", ex.Message, objItemLineRet.TxnLineID, Nothing)
                         End Try
@@ -1527,6 +1531,7 @@ Partial Public Class Checks
                                 commandMySQL.Dispose()
                             Next
                         Catch ex As Exception
+                            If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                             ' This entry uses the group's TxnLineID even when a nested item line
                             ' failed. Only the statement text in the log shows which table the
                             ' failure came from.
