@@ -65,6 +65,7 @@ Partial Public Class Checks
                     ' sends the check to the update branch. More than one row with the same TxnID
                     ' still produces one UPDATE, which sets them all.
                     CtrTest = commandOracle.ExecuteScalar
+                    commandOracle.Dispose()
                 End If
 
 
@@ -130,11 +131,10 @@ Partial Public Class Checks
                             insertcommand = insertcommand & ",TxnDate=:TxnDate"
                         End If
                         If iCheck.Amount <> "" Then
-                            ' Convert.ToDecimal also uses the current culture. Under a culture
-                            ' whose decimal mark is a comma, "12.50" does not read as 12.5. Text
-                            ' that cannot be parsed throws, and the whole check is skipped through
-                            ' the Catch below.
-                            .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(iCheck.Amount)))
+                            ' Convert.ToDecimal reads the amount with the invariant culture, so a
+                            ' dot is always the decimal mark. Text that cannot be parsed throws,
+                            ' and the whole check is skipped through the Catch below.
+                            .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(iCheck.Amount, System.Globalization.CultureInfo.InvariantCulture)))
                             insertcommand = insertcommand & ",Amount=:Amount"
                         End If
                         If iCheck.CurrencyRef_ListID <> "" Then
@@ -146,11 +146,11 @@ Partial Public Class Checks
                             insertcommand = insertcommand & ",CurrencyRef_FullName=:CurrencyRef_FullName"
                         End If
                         If iCheck.ExchangeRate <> "" Then
-                            .Parameters.Add(New OracleParameter("ExchangeRate", Convert.ToDecimal(iCheck.ExchangeRate)))
+                            .Parameters.Add(New OracleParameter("ExchangeRate", Convert.ToDecimal(iCheck.ExchangeRate, System.Globalization.CultureInfo.InvariantCulture)))
                             insertcommand = insertcommand & ",ExchangeRate=:ExchangeRate"
                         End If
                         If iCheck.AmountInHomeCurrency <> "" Then
-                            .Parameters.Add(New OracleParameter("AmountInHomeCurrency", Convert.ToDecimal(iCheck.AmountInHomeCurrency)))
+                            .Parameters.Add(New OracleParameter("AmountInHomeCurrency", Convert.ToDecimal(iCheck.AmountInHomeCurrency, System.Globalization.CultureInfo.InvariantCulture)))
                             insertcommand = insertcommand & ",AmountInHomeCurrency=:AmountInHomeCurrency"
                         End If
                         If iCheck.Memo <> "" Then
@@ -332,7 +332,7 @@ Partial Public Class Checks
                             ValCmd = ValCmd & ",:TxnDate"
                         End If
                         If iCheck.Amount <> "" Then
-                            .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(iCheck.Amount)))
+                            .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(iCheck.Amount, System.Globalization.CultureInfo.InvariantCulture)))
                             ColCmd = ColCmd & ",Amount"
                             ValCmd = ValCmd & ",:Amount"
                         End If
@@ -347,12 +347,12 @@ Partial Public Class Checks
                             ValCmd = ValCmd & ",:CurrencyRef_FullName"
                         End If
                         If iCheck.ExchangeRate <> "" Then
-                            .Parameters.Add(New OracleParameter("ExchangeRate", Convert.ToDecimal(iCheck.ExchangeRate)))
+                            .Parameters.Add(New OracleParameter("ExchangeRate", Convert.ToDecimal(iCheck.ExchangeRate, System.Globalization.CultureInfo.InvariantCulture)))
                             ColCmd = ColCmd & ",ExchangeRate"
                             ValCmd = ValCmd & ",:ExchangeRate"
                         End If
                         If iCheck.AmountInHomeCurrency <> "" Then
-                            .Parameters.Add(New OracleParameter("AmountInHomeCurrency", Convert.ToDecimal(iCheck.AmountInHomeCurrency)))
+                            .Parameters.Add(New OracleParameter("AmountInHomeCurrency", Convert.ToDecimal(iCheck.AmountInHomeCurrency, System.Globalization.CultureInfo.InvariantCulture)))
                             ColCmd = ColCmd & ",AmountInHomeCurrency"
                             ValCmd = ValCmd & ",:AmountInHomeCurrency"
                         End If
@@ -469,6 +469,7 @@ Partial Public Class Checks
                 ' touched for a failed check. The logged SQL is the last statement built. When the
                 ' failure happens before a new statement is started, for example in the count
                 ' query, that text belongs to an earlier check.
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
                 glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & iCheck.TxnID & ". " & insertcommand & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating Oracle  db", ex.Message, iCheck.TxnID, Nothing)
 
@@ -584,6 +585,7 @@ Partial Public Class Checks
                         Catch ex As Exception
                             ' The log and NewError carry the linked transaction's TxnID, so to
                             ' trace a failure back to its check you need PARENT_IDKEY.
+                            If commandOracle IsNot Nothing Then commandOracle.Dispose()
                             glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & iCheckLinkedTxn.TxnID & ". " & insertcommand & " " & ex.Message, gMyName, False)
                             NewError("LinkedTxn", "Populating Oracle  db", ex.Message, iCheckLinkedTxn.TxnID, Nothing)
 
@@ -799,6 +801,7 @@ Partial Public Class Checks
                         Catch ex As Exception
                             ' Errors are keyed by the expense line's TxnLineID. The loop continues
                             ' with the next line of the same check.
+                            If commandOracle IsNot Nothing Then commandOracle.Dispose()
                             glog.LogEntry(gError, "Error Populating Oracle  db. TxnLineID:" & iexpenseLineRet.TxnLineID & ". " & insertcommand & " " & ex.Message, gMyName, False)
                             NewError("ExpenseLineRet", "Populating Oracle  db", ex.Message, iexpenseLineRet.TxnLineID, Nothing)
 
@@ -1088,6 +1091,7 @@ Partial Public Class Checks
                         Catch ex As Exception
                             ' A failed item line is logged under its own TxnLineID, and the
                             ' remaining lines of the check are still written.
+                            If commandOracle IsNot Nothing Then commandOracle.Dispose()
                             glog.LogEntry(gError, "Error Populating Oracle  db. TxnLineID:" & itemLineRet.TxnLineID & ". " & insertcommand & " " & ex.Message, gMyName, False)
                             NewError("ItemLineRet", "Populating Oracle  db", ex.Message, itemLineRet.TxnLineID, Nothing)
 
@@ -1559,6 +1563,7 @@ Partial Public Class Checks
                             ' reported here under the group line's TxnLineID with the table name
                             ' "ItemGroupLine". The logged SQL is the last statement built, which
                             ' may be a nested item line insert.
+                            If commandOracle IsNot Nothing Then commandOracle.Dispose()
                             glog.LogEntry(gError, "Error Populating Oracle  db. TxnLineID:" & itemGroupLineRet.TxnLineID & ". " & insertcommand & " " & ex.Message, gMyName, False)
                             NewError("ItemGroupLine", "Populating Oracle  db", ex.Message, itemGroupLineRet.TxnLineID, Nothing)
 
