@@ -509,7 +509,7 @@ Partial Public Class Checks
                                 ' Each nested line gets the check's TxnID as PARENT_IDKEY, the
                                 ' same as a top-level item line. Only the group's own
                                 ' itemLineRetList tells whether a line came from a group.
-                                pItemLineRet.GroupPARENT_IDKEY = pItemLineRet.TxnLineID
+                                pItemLineRet.GroupPARENT_IDKEY = pItemGroupLineRet.TxnLineID
                                 ' SeqNum starts again at 1 in every group and is separate from
                                 ' top-level item lines. For example, two groups holding 3 and 2
                                 ' lines number them 1, 2, 3 and then 1, 2.
