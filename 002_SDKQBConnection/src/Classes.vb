@@ -10,6 +10,10 @@ Public Class Classes
     ''' always read from it.
     ''' </summary>
     Public qbclassList As New List(Of QBClass)
+    ''' <summary>
+    ''' True only while Populate writes to a table it has just cleared.
+    ''' </summary>
+    Private TableCleared As Boolean = False
     Public Const TableNameQB As String = "Class"
     Public Const TableNameDB As String = "class"
     Public Const EnumTableName As Enumerations.qbTableName = Enumerations.qbTableName.Class_
@@ -140,7 +144,9 @@ Public Class Classes
                         RaiseEvent CancelEvent()
                         Return False
                     End If
+                    TableCleared = (gAppendData = "del")
                     SendResponseToDatabase()
+                    TableCleared = False
                     AppendEndQuery(TableNameDB)
                     Return True
                 End If
@@ -550,7 +556,7 @@ Public Class Classes
                 RaiseEvent StatusEvent("Sending to database: Class")
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
                 'check for record existing
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                If gSupportUserDataField = True Or gAppendData = "" Or (gAppendData = "del" And Not TableCleared) Then
                     tempSQL = "SELECT COUNT(*) FROM class WHERE ListID = @ListID"
                     commandAccess = New OleDb.OleDbCommand(tempSQL, oConnAccess)
                     commandAccess.Parameters.AddWithValue("@ListID", element.ListID)
@@ -729,7 +735,7 @@ Public Class Classes
                 RaiseEvent StatusEvent("Sending to database: Class")
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
                 'check for record existing
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                If gSupportUserDataField = True Or gAppendData = "" Or (gAppendData = "del" And Not TableCleared) Then
                     tempSQL = "SELECT COUNT(*) FROM class WHERE ListID = @ListID"
                     commandSQL = New SqlClient.SqlCommand(tempSQL, oConnSQL)
                     commandSQL.Parameters.AddWithValue("@ListID", element.ListID)
@@ -892,7 +898,7 @@ Public Class Classes
                 RaiseEvent StatusEvent("Sending to database: Class")
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
                 'check for record existing
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                If gSupportUserDataField = True Or gAppendData = "" Or (gAppendData = "del" And Not TableCleared) Then
                     tempSQL = "SELECT COUNT(*) FROM class WHERE ListID = @ListID"
                     commandMySQL = New MySql.Data.MySqlClient.MySqlCommand(tempSQL, oConnMySQL)
                     commandMySQL.Parameters.AddWithValue("@ListID", element.ListID)
@@ -1055,7 +1061,7 @@ Public Class Classes
                 RaiseEvent StatusEvent("Sending to database: Class")
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
                 'check for record existing
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                If gSupportUserDataField = True Or gAppendData = "" Or (gAppendData = "del" And Not TableCleared) Then
                     tempSQL = "SELECT COUNT(*) FROM class WHERE ListID = :ListID"
                     commandOracle = New Oracle.ManagedDataAccess.Client.OracleCommand(tempSQL, oConnOracle)
                     commandOracle.Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", element.ListID))
