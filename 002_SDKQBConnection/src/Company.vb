@@ -1622,10 +1622,17 @@ Public Class Company
 
 
             Dim prefAccountantCopy As XmlNode = CompanyRet.SelectSingleNode("./AccountantCopy")
-            ' Only presence is tested and the element's content is never read. Any AccountantCopy
-            ' element, whatever it holds, yields "True".
+            ' The element's AccountantCopyExists value, or its own text when that child is absent,
+            ' decides the flag. Only a "false" value yields "False"; a missing element also yields
+            ' "False".
             If prefAccountantCopy IsNot Nothing Then
-                AccountantCopy = "True"
+                Dim prefAccountantCopyExists As XmlNode = prefAccountantCopy.SelectSingleNode("./AccountantCopyExists")
+                Dim sAccountantCopy As String = If(prefAccountantCopyExists IsNot Nothing, prefAccountantCopyExists.InnerText, prefAccountantCopy.InnerText)
+                If String.Equals(sAccountantCopy.Trim(), "false", StringComparison.OrdinalIgnoreCase) Then
+                    AccountantCopy = "False"
+                Else
+                    AccountantCopy = "True"
+                End If
             Else
                 AccountantCopy = "False"
             End If
