@@ -260,7 +260,7 @@ Public Class CreditCardCharge
                 Me.UserData = dr("UserData")
 
             End If
-            If IsDBNull(LCase(dr("Operation"))) Then
+            If IsDBNull(dr("Operation")) Then
                 Me.Operation = ""
 
             Else
