@@ -52,6 +52,7 @@ Partial Public Class CreditCardCharges
                     ' that empty key.
                     commandAccess.Parameters.AddWithValue("@TxnID", If(qbTran.TxnID, ""))
                     iCount = commandAccess.ExecuteScalar
+                    commandAccess.Dispose()
                 End If
 
                 ' COUNT(*) returns 0 or more. A count of 2 or more also takes this path, and the
@@ -191,10 +192,8 @@ Partial Public Class CreditCardCharges
                         ' after every SET parameter because its placeholder is the last one in the
                         ' text. If this block moved above the SET blocks, each value would bind to
                         ' the wrong column.
-                        If qbTran.TxnID <> "" Then
-                            .Parameters.AddWithValue("@TxnID", qbTran.TxnID)
-                            sSqlCmd += " WHERE TxnID=@TxnID"
-                        End If
+                        .Parameters.AddWithValue("@TxnID", If(qbTran.TxnID, ""))
+                        sSqlCmd += " WHERE TxnID=@TxnID"
 
                         .Connection = oConnAccess
                         .CommandType = CommandType.Text
@@ -367,6 +366,7 @@ Partial Public Class CreditCardCharges
                 ' leaves its row as it was.
                 glog.LogEntry(gError, "Error Populating Access db. TxnID:" & qbTran.TxnID & ". " & sSqlCmd & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating Access", ex.Message, qbTran.TxnID)
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
             End Try
         Next qbTran
 
@@ -591,6 +591,7 @@ Partial Public Class CreditCardCharges
                             ' lines.
                             glog.LogEntry(gError, "Error Populating Access db. TxnLineID:" & keylineitem.TxnLineID & ". " & sSqlCmd & " " & ex.Message, gMyName, False)
                             NewError("ExpenseLineRet", "Populating Access", ex.Message, keylineitem.TxnLineID)
+                            If commandAccess IsNot Nothing Then commandAccess.Dispose()
                         End Try
                     Next keylineitem
                 End If
@@ -883,6 +884,7 @@ Partial Public Class CreditCardCharges
                         Catch ex As Exception
                             glog.LogEntry(gError, "Error Populating Access db. TxnLineID:" & keylineitem.TxnLineID & ". " & sSqlCmd & " " & ex.Message, gMyName, False)
                             NewError("ItemLineRet", "Populating Access", ex.Message, keylineitem.TxnLineID)
+                            If commandAccess IsNot Nothing Then commandAccess.Dispose()
                         End Try
                     Next keylineitem
                 End If
@@ -1356,6 +1358,7 @@ Partial Public Class CreditCardCharges
                             ' always the group's TxnLineID.
                             glog.LogEntry(gError, "Error Populating Access db. TxnLineID:" & keylineitem.TxnLineID & ". " & sSqlCmd & " " & ex.Message, gMyName, False)
                             NewError("ItemGroupLine", "Populating Access", ex.Message, keylineitem.TxnLineID)
+                            If commandAccess IsNot Nothing Then commandAccess.Dispose()
                         End Try
                     Next keylineitem
                 End If
