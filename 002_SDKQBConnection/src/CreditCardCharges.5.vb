@@ -182,10 +182,8 @@ Partial Public Class CreditCardCharges
                             sqlquery = sqlquery & ",UserData=@UserData"
                         End If
                         ' The row is matched on the same TxnID value the existence check counted.
-                        If qbCreditCardCharge.TxnID <> "" Then
-                            .Parameters.AddWithValue("@TxnID", qbCreditCardCharge.TxnID)
-                            sqlquery = sqlquery & " WHERE TxnID=@TxnID"
-                        End If
+                        .Parameters.AddWithValue("@TxnID", If(qbCreditCardCharge.TxnID, ""))
+                        sqlquery = sqlquery & " WHERE TxnID=@TxnID"
                         .Connection = oConnSQL
                         .CommandType = CommandType.Text
                         .CommandText = sqlquery
