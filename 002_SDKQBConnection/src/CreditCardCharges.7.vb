@@ -52,6 +52,7 @@ Partial Public Class CreditCardCharges
                     commandOracle = New OracleCommand(Query, oConnOracle)
                     commandOracle.Parameters.Add(New OracleParameter("TxnID", oCreditCardCharge.TxnID))
                     count = commandOracle.ExecuteScalar
+                    commandOracle.Dispose()
 
                 End If
 
@@ -184,10 +185,8 @@ Partial Public Class CreditCardCharges
                         ' The WHERE clause must stay the last text appended, and its parameter
                         ' the last one added, to keep the positional binding in step with the
                         ' placeholders.
-                        If Not oCreditCardCharge.TxnID = "" Then
-                            .Parameters.Add(New OracleParameter("TxnID", oCreditCardCharge.TxnID))
-                            commandText_Renamed = commandText_Renamed & " WHERE TxnID=:TxnID"
-                        End If
+                        .Parameters.Add(New OracleParameter("TxnID", oCreditCardCharge.TxnID))
+                        commandText_Renamed = commandText_Renamed & " WHERE TxnID=:TxnID"
 
                         .Connection = oConnOracle
                         .CommandType = CommandType.Text
@@ -197,8 +196,11 @@ Partial Public Class CreditCardCharges
                     ' gRowsUpdated moves only after ExecuteNonQuery returns, so a failed
                     ' UPDATE is never counted. It counts statements, not rows: one UPDATE
                     ' matching several rows adds 1.
-                    commandOracle.ExecuteNonQuery()
-                    commandOracle.Dispose()
+                    Try
+                        commandOracle.ExecuteNonQuery()
+                    Finally
+                        commandOracle.Dispose()
+                    End Try
                     GlobalVariable.gRowsUpdated += 1
 
                 Else
@@ -341,8 +343,11 @@ Partial Public Class CreditCardCharges
                         .CommandText = commandText_Renamed
                     End With
 
-                    commandOracle.ExecuteNonQuery()
-                    commandOracle.Dispose()
+                    Try
+                        commandOracle.ExecuteNonQuery()
+                    Finally
+                        commandOracle.Dispose()
+                    End Try
                     ' gRowsAdded moves only after a successful INSERT, so it never counts a
                     ' failed insert.
                     GlobalVariable.gRowsAdded += 1
