@@ -626,7 +626,7 @@ Partial Public Class CreditCardCharges
                                 ' like direct item lines. What ties them to their group is their
                                 ' place in s3.itemLineRetList.
                                 ILR2.PARENT_IDKEY = v.TxnID
-                                ILR2.GroupPARENT_IDKEY = ILR2.TxnLineID
+                                ILR2.GroupPARENT_IDKEY = s3.TxnLineID
                                 ' SeqNum counts position within this group only.
                                 ILR2.SeqNum = i2 + 1
                                 ' Added to the group's list only after all of this line's fields
