@@ -67,6 +67,7 @@ Partial Public Class CreditCardCredits
                         commandOracle.Parameters.Add(New Global.Oracle.ManagedDataAccess.Client.OracleParameter("TxnID", objCreditCardCredit.TxnID))
 
                         iCount = commandOracle.ExecuteScalar()
+                        commandOracle.Dispose()
                     End If
                     ' COUNT(*) can be more than 1 if the table holds the TxnID twice. Any count
                     ' above 0 takes the update path, and the UPDATE then changes every row with
@@ -365,6 +366,9 @@ Partial Public Class CreditCardCredits
                         gRowsAdded += 1
                     End If
                 Catch ex As Exception
+                    If commandOracle IsNot Nothing Then
+                        commandOracle.Dispose()
+                    End If
                     ' The log entry carries the TxnID, the statement text as it stood at the
                     ' failure, and the exception message. NewError records the message again under
                     ' TableNameQB. After that, the loop carries on with the next record.
