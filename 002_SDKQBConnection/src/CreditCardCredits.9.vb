@@ -782,7 +782,7 @@ Partial Public Class CreditCardCredits
                                 ' the group. The tie to the group comes from the line being added
                                 ' to itemGroupLineRet.itemLineRetList.
                                 itemLineRet.PARENT_IDKEY = creditCardCredit.TxnID
-                                itemLineRet.GroupPARENT_IDKEY = itemLineRet.TxnLineID
+                                itemLineRet.GroupPARENT_IDKEY = itemGroupLineRet.TxnLineID
                                 ' SeqNum restarts at 1 in every group; for example, the second
                                 ' line of any group gets 2. It is unique only together with the
                                 ' group it belongs to.
