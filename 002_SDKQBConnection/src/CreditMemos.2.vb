@@ -235,21 +235,6 @@ Partial Public Class CreditMemos
                     gRecordAdded = gRecordAdded + 1
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
 
-                    'refreshing the database
-                    If gRefreshDatabase Then
-                        ' The local row under the old TxnID is removed here, and a row is written
-                        ' back only by the refresh below. If that refresh query fails, the memo
-                        ' has no local row.
-                        DeleteTxnRecordFromDB(TableNameDB, _tempCreditMemo.TxnID, False)
-                        DeleteChildRecordFromDB("linkedtxnret", _tempCreditMemo.TxnID)
-                        DeleteChildRecordFromDB("creditmemolineret", _tempCreditMemo.TxnID)
-                        DeleteChildRecordFromDB("creditmemolinegroupret", _tempCreditMemo.TxnID)
-                        For Each _creditMemoLineGroupRet In _tempCreditMemo.creditMemoLineGroupRetList
-                            DeleteChildRecordFromDB("creditmemolineret", _creditMemoLineGroupRet.TxnLineID)
-                        Next
-                        RaiseEvent StatusEvent("Record deleted on the database...")
-                    End If
-
                     'parsing the response
                     creditMemoList = New List(Of CreditMemo)
                     WalkCreditMemoQueryRs(creditMemoList, gResponse, True, False)
@@ -292,8 +277,8 @@ Partial Public Class CreditMemos
                             count = count + 1
                         Catch ex As Exception
 
-                            NewError(TableNameQB, "AddRecords", gStatusMessage & ". Custom Field: " & field, gIDKEYUpdating, Nothing)
-                            glog.LogEntry(gError, "Error modifying record. Table: CreditMemo. " & gStatusMessage & ". Custom Field: " & field, gMyName, False)
+                            NewError(TableNameQB, "AddRecords", ex.Message & ". Custom Field: " & field, gIDKEYUpdating, Nothing)
+                            glog.LogEntry(gError, "Error modifying record. Table: CreditMemo. " & ex.Message & ". Custom Field: " & field, gMyName, False)
                             count = count + 1
                         End Try
                     Next
@@ -312,6 +297,17 @@ Partial Public Class CreditMemos
                             ' UpdateQB.
                             creditMemoList.First.UserData = gUserData
 
+                            ' The local row under the old TxnID is removed only once the refresh
+                            ' has returned the record to write back.
+                            DeleteTxnRecordFromDB(TableNameDB, _tempCreditMemo.TxnID, False)
+                            DeleteChildRecordFromDB("linkedtxnret", _tempCreditMemo.TxnID)
+                            DeleteChildRecordFromDB("creditmemolineret", _tempCreditMemo.TxnID)
+                            DeleteChildRecordFromDB("creditmemolinegroupret", _tempCreditMemo.TxnID)
+                            For Each _creditMemoLineGroupRet In _tempCreditMemo.creditMemoLineGroupRetList
+                                DeleteChildRecordFromDB("creditmemolineret", _creditMemoLineGroupRet.TxnLineID)
+                            Next
+                            RaiseEvent StatusEvent("Record deleted on the database...")
+
                             'sending to the database
                             SendResponseToDatabase(creditMemoList)
                             gOperationResult = "Added"
@@ -322,11 +318,14 @@ Partial Public Class CreditMemos
                             RaiseEvent StatusEvent("Record refreshed on the database...")
                         Else
                             ' This message only adds a warning. The error is logged either way.
-                            If gStatusMessage = "A query request didn't find a matching object in QuickBooks" Then
+                            If gStatusMessage = "A query request did not find a matching object in QuickBooks" Then
                                 glog.LogEntry(gWarning, "CreditMemo is empty or not supported for your version of QuickBooks. " & gStatusMessage, gMyName, False)
                             End If
                             glog.LogEntry(gError, "Error Populating  CreditMemo   Table. " & gStatusMessage, gMyName, False)
                             NewError(TableNameQB, "Populating", gStatusMessage, gIDKEYUpdating, Nothing)
+                            ' The memo is in QuickBooks now; the row kept under the local TxnID is
+                            ' marked so that it is not added again.
+                            SetOperationFieldTxnID(TableNameDB, _tempCreditMemo.TxnID)
                         End If
                     Else
                         glog.LogEntry(gWarning, "This task only updates to QuickBooks. Database won't be refreshed", gMyName, False)
