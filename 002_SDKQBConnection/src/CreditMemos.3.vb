@@ -130,8 +130,8 @@ Partial Public Class CreditMemos
                             gResponseXmlList.Add(Tuple.Create(myTxnId, gResponse & gResponseQBError))
 
                         Catch ex As Exception
-                            NewError(TableNameQB, "ModRecords", gStatusMessage & ". Custom Field: " & myField, gIDKEYUpdating, Nothing)
-                            glog.LogEntry(gError, "Error modifying record. Table: CreditMemo. " & gStatusMessage & ". Custom Field: " & myField, gMyName, False)
+                            NewError(TableNameQB, "ModRecords", ex.Message & ". Custom Field: " & myField, gIDKEYUpdating, Nothing)
+                            glog.LogEntry(gError, "Error modifying record. Table: CreditMemo. " & ex.Message & ". Custom Field: " & myField, gMyName, False)
                             ' reqId was already raised at the top of the iteration, so a failure
                             ' skips a number. If field 2 fails, the next field is sent with ID 4.
                             reqId = reqId + 1
@@ -235,9 +235,10 @@ Partial Public Class CreditMemos
             End Select
 
         Catch ex As Exception
-            ' Failures here are only logged, so the caller still marks the row and reports it as
-            ' refreshed.
+            ' Failures here are logged and passed on to the caller, so the row is not marked or
+            ' reported as refreshed.
             glog.LogEntry(gError, "Error Sending CreditMemo Response to database. " & ex.Message, gMyName, False)
+            Throw
         End Try
 
     End Sub
