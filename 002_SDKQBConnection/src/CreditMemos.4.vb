@@ -1,4 +1,5 @@
 Imports System.Data.OleDb
+Imports System.Globalization
 
 Partial Public Class CreditMemos
 
@@ -71,6 +72,7 @@ Partial Public Class CreditMemos
                     ' into it.
                     commandAccess.Parameters.AddWithValue("@TxnID", creditMemoItem.TxnID)
                     loopCount = commandAccess.ExecuteScalar()
+                    commandAccess.Dispose()
                 End If
 
                 'First test to see if the record already exists.
@@ -94,11 +96,11 @@ Partial Public Class CreditMemos
                             ' the Nth parameter always fills the Nth placeholder. Moving a clause
                             ' without moving its AddWithValue, or the reverse, puts values into
                             ' the wrong columns without raising any error. Convert.ToDateTime
-                            ' reads the text with the current culture and throws FormatException
+                            ' reads the text with the invariant culture and throws FormatException
                             ' on text it cannot parse. That exception goes to the Catch below, so
                             ' the whole UPDATE for this memo is skipped and its stored row stays
                             ' as it was.
-                            .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(creditMemoItem.TimeCreated))
+                            .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(creditMemoItem.TimeCreated, CultureInfo.InvariantCulture))
                             ' This is the only SET clause written without a leading comma, and
                             ' every clause after it starts with ",". Example: a memo with only
                             ' TimeCreated, RefNumber and TxnID filled gives "UPDATE creditmemo Set
@@ -109,7 +111,7 @@ Partial Public Class CreditMemos
                         End If
 
                         If creditMemoItem.TimeModified <> "" Then
-                            .Parameters.AddWithValue("@TimeModified", Convert.ToDateTime(creditMemoItem.TimeModified))
+                            .Parameters.AddWithValue("@TimeModified", Convert.ToDateTime(creditMemoItem.TimeModified, CultureInfo.InvariantCulture))
                             SQLInsert &= ",TimeModified=@TimeModified"
                         End If
 
@@ -167,7 +169,7 @@ Partial Public Class CreditMemos
                         End If
 
                         If creditMemoItem.TxnDate <> "" Then
-                            .Parameters.AddWithValue("@TxnDate", Convert.ToDateTime(creditMemoItem.TxnDate))
+                            .Parameters.AddWithValue("@TxnDate", Convert.ToDateTime(creditMemoItem.TxnDate, CultureInfo.InvariantCulture))
                             SQLInsert &= ",TxnDate=@TxnDate"
                         End If
 
@@ -300,7 +302,7 @@ Partial Public Class CreditMemos
                         End If
 
                         If creditMemoItem.DueDate <> "" Then
-                            .Parameters.AddWithValue("@DueDate", Convert.ToDateTime(creditMemoItem.DueDate))
+                            .Parameters.AddWithValue("@DueDate", Convert.ToDateTime(creditMemoItem.DueDate, CultureInfo.InvariantCulture))
                             SQLInsert &= ",DueDate=@DueDate"
                         End If
 
@@ -320,7 +322,7 @@ Partial Public Class CreditMemos
                         End If
 
                         If creditMemoItem.ShipDate <> "" Then
-                            .Parameters.AddWithValue("@ShipDate", Convert.ToDateTime(creditMemoItem.ShipDate))
+                            .Parameters.AddWithValue("@ShipDate", Convert.ToDateTime(creditMemoItem.ShipDate, CultureInfo.InvariantCulture))
                             SQLInsert &= ",ShipDate=@ShipDate"
                         End If
 
@@ -335,11 +337,11 @@ Partial Public Class CreditMemos
                         End If
 
                         If creditMemoItem.Subtotal <> "" Then
-                            ' Convert.ToDecimal reads the text with the current culture, so the
-                            ' source's decimal separator has to match the culture the program runs
-                            ' under. Decimal keeps the exact digits given: "19.99" is stored as
+                            ' Convert.ToDecimal reads the text with the invariant culture, so the
+                            ' point is the decimal separator whatever the regional settings.
+                            ' Decimal keeps the exact digits given: "19.99" is stored as
                             ' 19.99, with no binary rounding.
-                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(creditMemoItem.Subtotal))
+                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(creditMemoItem.Subtotal, CultureInfo.InvariantCulture))
                             SQLInsert &= ",Subtotal=@Subtotal"
                         End If
 
@@ -356,22 +358,22 @@ Partial Public Class CreditMemos
                         If creditMemoItem.SalesTaxPercentage <> "" Then
                             ' The percentage is stored as the number in the text with no scaling.
                             ' "7.5" is stored as 7.5, not 0.075.
-                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(creditMemoItem.SalesTaxPercentage))
+                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(creditMemoItem.SalesTaxPercentage, CultureInfo.InvariantCulture))
                             SQLInsert &= ",SalesTaxPercentage=@SalesTaxPercentage"
                         End If
 
                         If creditMemoItem.SalesTaxTotal <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(creditMemoItem.SalesTaxTotal))
+                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(creditMemoItem.SalesTaxTotal, CultureInfo.InvariantCulture))
                             SQLInsert &= ",SalesTaxTotal=@SalesTaxTotal"
                         End If
 
                         If creditMemoItem.TotalAmount <> "" Then
-                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(creditMemoItem.TotalAmount))
+                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(creditMemoItem.TotalAmount, CultureInfo.InvariantCulture))
                             SQLInsert &= ",TotalAmount=@TotalAmount"
                         End If
 
                         If creditMemoItem.CreditRemaining <> "" Then
-                            .Parameters.AddWithValue("@CreditRemaining", Convert.ToDecimal(creditMemoItem.CreditRemaining))
+                            .Parameters.AddWithValue("@CreditRemaining", Convert.ToDecimal(creditMemoItem.CreditRemaining, CultureInfo.InvariantCulture))
                             SQLInsert &= ",CreditRemaining=@CreditRemaining"
                         End If
 
@@ -386,12 +388,12 @@ Partial Public Class CreditMemos
                         End If
 
                         If creditMemoItem.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(creditMemoItem.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(creditMemoItem.ExchangeRate, CultureInfo.InvariantCulture))
                             SQLInsert &= ",ExchangeRate=@ExchangeRate"
                         End If
 
                         If creditMemoItem.CreditRemainingInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@CreditRemainingInHomeCurrency", Convert.ToDecimal(creditMemoItem.CreditRemainingInHomeCurrency))
+                            .Parameters.AddWithValue("@CreditRemainingInHomeCurrency", Convert.ToDecimal(creditMemoItem.CreditRemainingInHomeCurrency, CultureInfo.InvariantCulture))
                             SQLInsert &= ",CreditRemainingInHomeCurrency=@CreditRemainingInHomeCurrency"
                         End If
 
@@ -589,13 +591,13 @@ Partial Public Class CreditMemos
                         End If
 
                         If creditMemoItem.TimeCreated <> "" Then
-                            .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(creditMemoItem.TimeCreated))
+                            .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(creditMemoItem.TimeCreated, CultureInfo.InvariantCulture))
                             firstpart &= ",TimeCreated"
                             secondpart &= ",@TimeCreated"
                         End If
 
                         If creditMemoItem.TimeModified <> "" Then
-                            .Parameters.AddWithValue("@TimeModified", Convert.ToDateTime(creditMemoItem.TimeModified))
+                            .Parameters.AddWithValue("@TimeModified", Convert.ToDateTime(creditMemoItem.TimeModified, CultureInfo.InvariantCulture))
                             firstpart &= ",TimeModified"
                             secondpart &= ",@TimeModified"
                         End If
@@ -661,7 +663,7 @@ Partial Public Class CreditMemos
                         End If
 
                         If creditMemoItem.TxnDate <> "" Then
-                            .Parameters.AddWithValue("@TxnDate", Convert.ToDateTime(creditMemoItem.TxnDate))
+                            .Parameters.AddWithValue("@TxnDate", Convert.ToDateTime(creditMemoItem.TxnDate, CultureInfo.InvariantCulture))
                             firstpart &= ",TxnDate"
                             secondpart &= ",@TxnDate"
                         End If
@@ -817,7 +819,7 @@ Partial Public Class CreditMemos
                         End If
 
                         If creditMemoItem.DueDate <> "" Then
-                            .Parameters.AddWithValue("@DueDate", Convert.ToDateTime(creditMemoItem.DueDate))
+                            .Parameters.AddWithValue("@DueDate", Convert.ToDateTime(creditMemoItem.DueDate, CultureInfo.InvariantCulture))
                             firstpart &= ",DueDate"
                             secondpart &= ",@DueDate"
                         End If
@@ -841,7 +843,7 @@ Partial Public Class CreditMemos
                         End If
 
                         If creditMemoItem.ShipDate <> "" Then
-                            .Parameters.AddWithValue("@ShipDate", Convert.ToDateTime(creditMemoItem.ShipDate))
+                            .Parameters.AddWithValue("@ShipDate", Convert.ToDateTime(creditMemoItem.ShipDate, CultureInfo.InvariantCulture))
                             firstpart &= ",ShipDate"
                             secondpart &= ",@ShipDate"
                         End If
@@ -859,7 +861,7 @@ Partial Public Class CreditMemos
                         End If
 
                         If creditMemoItem.Subtotal <> "" Then
-                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(creditMemoItem.Subtotal))
+                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(creditMemoItem.Subtotal, CultureInfo.InvariantCulture))
                             firstpart &= ",Subtotal"
                             secondpart &= ",@Subtotal"
                         End If
@@ -877,25 +879,25 @@ Partial Public Class CreditMemos
                         End If
 
                         If creditMemoItem.SalesTaxPercentage <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(creditMemoItem.SalesTaxPercentage))
+                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(creditMemoItem.SalesTaxPercentage, CultureInfo.InvariantCulture))
                             firstpart &= ",SalesTaxPercentage"
                             secondpart &= ",@SalesTaxPercentage"
                         End If
 
                         If creditMemoItem.SalesTaxTotal <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(creditMemoItem.SalesTaxTotal))
+                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(creditMemoItem.SalesTaxTotal, CultureInfo.InvariantCulture))
                             firstpart &= ",SalesTaxTotal"
                             secondpart &= ",@SalesTaxTotal"
                         End If
 
                         If creditMemoItem.TotalAmount <> "" Then
-                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(creditMemoItem.TotalAmount))
+                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(creditMemoItem.TotalAmount, CultureInfo.InvariantCulture))
                             firstpart &= ",TotalAmount"
                             secondpart &= ",@TotalAmount"
                         End If
 
                         If creditMemoItem.CreditRemaining <> "" Then
-                            .Parameters.AddWithValue("@CreditRemaining", Convert.ToDecimal(creditMemoItem.CreditRemaining))
+                            .Parameters.AddWithValue("@CreditRemaining", Convert.ToDecimal(creditMemoItem.CreditRemaining, CultureInfo.InvariantCulture))
                             firstpart &= ",CreditRemaining"
                             secondpart &= ",@CreditRemaining"
                         End If
@@ -913,13 +915,13 @@ Partial Public Class CreditMemos
                         End If
 
                         If creditMemoItem.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(creditMemoItem.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(creditMemoItem.ExchangeRate, CultureInfo.InvariantCulture))
                             firstpart &= ",ExchangeRate"
                             secondpart &= ",@ExchangeRate"
                         End If
 
                         If creditMemoItem.CreditRemainingInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@CreditRemainingInHomeCurrency", Convert.ToDecimal(creditMemoItem.CreditRemainingInHomeCurrency))
+                            .Parameters.AddWithValue("@CreditRemainingInHomeCurrency", Convert.ToDecimal(creditMemoItem.CreditRemainingInHomeCurrency, CultureInfo.InvariantCulture))
                             firstpart &= ",CreditRemainingInHomeCurrency"
                             secondpart &= ",@CreditRemainingInHomeCurrency"
                         End If
@@ -1098,6 +1100,7 @@ Partial Public Class CreditMemos
 
 
             Catch ex As Exception
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
                 ' The logged SQL contains parameter placeholders, not values, so the TxnID in the
                 ' message is what identifies the record. After logging, the loop moves on to the
                 ' next memo.
@@ -1165,9 +1168,9 @@ Partial Public Class CreditMemos
                                 End If
 
                                 If linkedTxnItem.TxnDate <> "" Then
-                                    ' The same culture-dependent date parsing applies here. A
+                                    ' The same invariant-culture date parsing applies here. A
                                     ' failure stops the rest of this memo's linked rows.
-                                    .Parameters.AddWithValue("@TxnDate", Convert.ToDateTime(linkedTxnItem.TxnDate))
+                                    .Parameters.AddWithValue("@TxnDate", Convert.ToDateTime(linkedTxnItem.TxnDate, CultureInfo.InvariantCulture))
                                     firstpart &= ",TxnDate"
                                     secondpart &= ",@TxnDate"
                                 End If
@@ -1185,7 +1188,7 @@ Partial Public Class CreditMemos
                                 End If
 
                                 If linkedTxnItem.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(linkedTxnItem.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(linkedTxnItem.Amount, CultureInfo.InvariantCulture))
                                     firstpart &= ",Amount"
                                     secondpart &= ",@Amount"
                                 End If
@@ -1219,6 +1222,7 @@ Partial Public Class CreditMemos
 
                         Next
                     Catch ex As Exception
+                        If commandAccess IsNot Nothing Then commandAccess.Dispose()
                         ' A failure stops only the remaining linked rows of this memo. Rows
                         ' already inserted for this memo stay, and the loop continues with the
                         ' next memo.
@@ -1288,7 +1292,7 @@ Partial Public Class CreditMemos
                                 If creditMemoLineRetItem.Quantity <> "" Then
                                     ' Quantity is parsed as Decimal, so fractional quantities such
                                     ' as "2.5" are kept exactly.
-                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(creditMemoLineRetItem.Quantity))
+                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(creditMemoLineRetItem.Quantity, CultureInfo.InvariantCulture))
                                     firstpart &= ",Quantity"
                                     secondpart &= ",@Quantity"
                                 End If
@@ -1312,7 +1316,7 @@ Partial Public Class CreditMemos
                                 End If
 
                                 If creditMemoLineRetItem.Rate <> "" Then
-                                    .Parameters.AddWithValue("@Rate", Convert.ToDecimal(creditMemoLineRetItem.Rate))
+                                    .Parameters.AddWithValue("@Rate", Convert.ToDecimal(creditMemoLineRetItem.Rate, CultureInfo.InvariantCulture))
                                     firstpart &= ",Rate"
                                     secondpart &= ",@Rate"
                                 End If
@@ -1320,7 +1324,7 @@ Partial Public Class CreditMemos
                                 If creditMemoLineRetItem.RatePercent <> "" Then
                                     ' RatePercent is stored as given with no scaling. "10" is
                                     ' stored as 10.
-                                    .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(creditMemoLineRetItem.RatePercent))
+                                    .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(creditMemoLineRetItem.RatePercent, CultureInfo.InvariantCulture))
                                     firstpart &= ",RatePercent"
                                     secondpart &= ",@RatePercent"
                                 End If
@@ -1338,13 +1342,13 @@ Partial Public Class CreditMemos
                                 End If
 
                                 If creditMemoLineRetItem.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(creditMemoLineRetItem.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(creditMemoLineRetItem.Amount, CultureInfo.InvariantCulture))
                                     firstpart &= ",Amount"
                                     secondpart &= ",@Amount"
                                 End If
 
                                 If creditMemoLineRetItem.TaxAmount <> "" Then
-                                    .Parameters.AddWithValue("@TaxAmount", Convert.ToDecimal(creditMemoLineRetItem.TaxAmount))
+                                    .Parameters.AddWithValue("@TaxAmount", Convert.ToDecimal(creditMemoLineRetItem.TaxAmount, CultureInfo.InvariantCulture))
                                     firstpart &= ",TaxAmount"
                                     secondpart &= ",@TaxAmount"
                                 End If
@@ -1386,7 +1390,7 @@ Partial Public Class CreditMemos
                                 End If
 
                                 If creditMemoLineRetItem.ServiceDate <> "" Then
-                                    .Parameters.AddWithValue("@ServiceDate", Convert.ToDateTime(creditMemoLineRetItem.ServiceDate))
+                                    .Parameters.AddWithValue("@ServiceDate", Convert.ToDateTime(creditMemoLineRetItem.ServiceDate, CultureInfo.InvariantCulture))
                                     firstpart &= ",ServiceDate"
                                     secondpart &= ",@ServiceDate"
                                 End If
@@ -1548,8 +1552,8 @@ Partial Public Class CreditMemos
 
                                 If creditMemoLineRetItem.CCTRI_TxnAuthorizationTime <> "" Then
                                     ' The authorization time goes through the same
-                                    ' culture-dependent Convert.ToDateTime as the other dates.
-                                    .Parameters.AddWithValue("@CCTRI_TxnAuthorizationTime", Convert.ToDateTime(creditMemoLineRetItem.CCTRI_TxnAuthorizationTime))
+                                    ' invariant-culture Convert.ToDateTime as the other dates.
+                                    .Parameters.AddWithValue("@CCTRI_TxnAuthorizationTime", Convert.ToDateTime(creditMemoLineRetItem.CCTRI_TxnAuthorizationTime, CultureInfo.InvariantCulture))
                                     firstpart &= ",CCTRI_TxnAuthorizationTime"
                                     secondpart &= ",@CCTRI_TxnAuthorizationTime"
                                 End If
@@ -1692,6 +1696,7 @@ Partial Public Class CreditMemos
 
                         Next
                     Catch ex As Exception
+                        If commandAccess IsNot Nothing Then commandAccess.Dispose()
                         ' A failure stops the rest of this memo's lines. Lines already inserted
                         ' for this memo stay, and the next memo continues.
                         glog.LogEntry(gError, "Error Populating Access db. " & "TxnID:" & creditMemoItem.TxnID & ". " & SQLInsert & " " & ex.Message, gMyName, False)
@@ -1755,7 +1760,7 @@ Partial Public Class CreditMemos
                                 End If
 
                                 If CreditMemoLineGroupItem.Quantity <> "" Then
-                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(CreditMemoLineGroupItem.Quantity))
+                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(CreditMemoLineGroupItem.Quantity, CultureInfo.InvariantCulture))
                                     firstpart &= ",Quantity"
                                     secondpart &= ",@Quantity"
                                 End If
@@ -1769,13 +1774,13 @@ Partial Public Class CreditMemos
                                 End If
 
                                 If CreditMemoLineGroupItem.TotalAmount <> "" Then
-                                    .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(CreditMemoLineGroupItem.TotalAmount))
+                                    .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(CreditMemoLineGroupItem.TotalAmount, CultureInfo.InvariantCulture))
                                     firstpart &= ",TotalAmount"
                                     secondpart &= ",@TotalAmount"
                                 End If
 
                                 If CreditMemoLineGroupItem.ServiceDate <> "" Then
-                                    .Parameters.AddWithValue("@ServiceDate", Convert.ToDateTime(CreditMemoLineGroupItem.ServiceDate))
+                                    .Parameters.AddWithValue("@ServiceDate", Convert.ToDateTime(CreditMemoLineGroupItem.ServiceDate, CultureInfo.InvariantCulture))
                                     firstpart &= ",ServiceDate"
                                     secondpart &= ",@ServiceDate"
                                 End If
@@ -1963,7 +1968,7 @@ Partial Public Class CreditMemos
                                     End If
 
                                     If creditMemoLineRetItem.Quantity <> "" Then
-                                        .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(creditMemoLineRetItem.Quantity))
+                                        .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(creditMemoLineRetItem.Quantity, CultureInfo.InvariantCulture))
                                         firstpart &= ",Quantity"
                                         secondpart &= ",@Quantity"
                                     End If
@@ -1987,13 +1992,13 @@ Partial Public Class CreditMemos
                                     End If
 
                                     If creditMemoLineRetItem.Rate <> "" Then
-                                        .Parameters.AddWithValue("@Rate", Convert.ToDecimal(creditMemoLineRetItem.Rate))
+                                        .Parameters.AddWithValue("@Rate", Convert.ToDecimal(creditMemoLineRetItem.Rate, CultureInfo.InvariantCulture))
                                         firstpart &= ",Rate"
                                         secondpart &= ",@Rate"
                                     End If
 
                                     If creditMemoLineRetItem.RatePercent <> "" Then
-                                        .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(creditMemoLineRetItem.RatePercent))
+                                        .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(creditMemoLineRetItem.RatePercent, CultureInfo.InvariantCulture))
                                         firstpart &= ",RatePercent"
                                         secondpart &= ",@RatePercent"
                                     End If
@@ -2011,13 +2016,13 @@ Partial Public Class CreditMemos
                                     End If
 
                                     If creditMemoLineRetItem.Amount <> "" Then
-                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(creditMemoLineRetItem.Amount))
+                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(creditMemoLineRetItem.Amount, CultureInfo.InvariantCulture))
                                         firstpart &= ",Amount"
                                         secondpart &= ",@Amount"
                                     End If
 
                                     If creditMemoLineRetItem.TaxAmount <> "" Then
-                                        .Parameters.AddWithValue("@TaxAmount", Convert.ToDecimal(creditMemoLineRetItem.TaxAmount))
+                                        .Parameters.AddWithValue("@TaxAmount", Convert.ToDecimal(creditMemoLineRetItem.TaxAmount, CultureInfo.InvariantCulture))
                                         firstpart &= ",TaxAmount"
                                         secondpart &= ",@TaxAmount"
                                     End If
@@ -2059,7 +2064,7 @@ Partial Public Class CreditMemos
                                     End If
 
                                     If creditMemoLineRetItem.ServiceDate <> "" Then
-                                        .Parameters.AddWithValue("@ServiceDate", Convert.ToDateTime(creditMemoLineRetItem.ServiceDate))
+                                        .Parameters.AddWithValue("@ServiceDate", Convert.ToDateTime(creditMemoLineRetItem.ServiceDate, CultureInfo.InvariantCulture))
                                         firstpart &= ",ServiceDate"
                                         secondpart &= ",@ServiceDate"
                                     End If
@@ -2215,7 +2220,7 @@ Partial Public Class CreditMemos
                                     End If
 
                                     If creditMemoLineRetItem.CCTRI_TxnAuthorizationTime <> "" Then
-                                        .Parameters.AddWithValue("@CCTRI_TxnAuthorizationTime", Convert.ToDateTime(creditMemoLineRetItem.CCTRI_TxnAuthorizationTime))
+                                        .Parameters.AddWithValue("@CCTRI_TxnAuthorizationTime", Convert.ToDateTime(creditMemoLineRetItem.CCTRI_TxnAuthorizationTime, CultureInfo.InvariantCulture))
                                         firstpart &= ",CCTRI_TxnAuthorizationTime"
                                         secondpart &= ",@CCTRI_TxnAuthorizationTime"
                                     End If
@@ -2355,6 +2360,7 @@ Partial Public Class CreditMemos
 
                         Next
                     Catch ex As Exception
+                        If commandAccess IsNot Nothing Then commandAccess.Dispose()
                         ' A failure anywhere in a group or in its lines stops the rest of this
                         ' memo's groups. Groups and lines already inserted stay, and the next memo
                         ' continues.
