@@ -1,6 +1,8 @@
 Option Strict Off
 Option Explicit On
 
+Imports System.Globalization
+
 Partial Public Class CreditMemos
 
 
@@ -75,6 +77,7 @@ Partial Public Class CreditMemos
                     ' "".
                     commandSQL.Parameters.AddWithValue("@TxnID", If(oItem.TxnID, ""))
                     iDBCount = commandSQL.ExecuteScalar
+                    commandSQL.Dispose()
                 End If
 
 
@@ -98,18 +101,18 @@ Partial Public Class CreditMemos
                         ' TimeCreated is non-empty. Keep this block first, or move the comma
                         ' handling, when adding or reordering columns.
                         If oItem.TimeCreated <> "" Then
-                            ' Convert.ToDateTime parses with the current culture, so the accepted
-                            ' text forms depend on the machine's regional settings. A timestamp
+                            ' Convert.ToDateTime parses with the invariant culture, so the accepted
+                            ' text forms do not depend on the machine's regional settings. A timestamp
                             ' that carries a UTC offset comes back converted to the machine's
                             ' local time, so the stored value can differ from the text by that
                             ' offset. AddWithValue sends a DateTime as SQL datetime, whose range
                             ' is narrower than .NET's.
-                            .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(oItem.TimeCreated))
+                            .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(oItem.TimeCreated, CultureInfo.InvariantCulture))
                             sSQLCmd = sSQLCmd & "TimeCreated=@TimeCreated"
                         End If
 
                         If oItem.TimeModified <> "" Then
-                            .Parameters.AddWithValue("@TimeModified", Convert.ToDateTime(oItem.TimeModified))
+                            .Parameters.AddWithValue("@TimeModified", Convert.ToDateTime(oItem.TimeModified, CultureInfo.InvariantCulture))
                             sSQLCmd = sSQLCmd & ",TimeModified=@TimeModified"
                         End If
 
@@ -169,7 +172,7 @@ Partial Public Class CreditMemos
                         End If
 
                         If oItem.TxnDate <> "" Then
-                            .Parameters.AddWithValue("@TxnDate", Convert.ToDateTime(oItem.TxnDate))
+                            .Parameters.AddWithValue("@TxnDate", Convert.ToDateTime(oItem.TxnDate, CultureInfo.InvariantCulture))
                             sSQLCmd = sSQLCmd & ",TxnDate=@TxnDate"
                         End If
 
@@ -302,7 +305,7 @@ Partial Public Class CreditMemos
                         End If
 
                         If oItem.DueDate <> "" Then
-                            .Parameters.AddWithValue("@DueDate", Convert.ToDateTime(oItem.DueDate))
+                            .Parameters.AddWithValue("@DueDate", Convert.ToDateTime(oItem.DueDate, CultureInfo.InvariantCulture))
                             sSQLCmd = sSQLCmd & ",DueDate=@DueDate"
                         End If
 
@@ -322,7 +325,7 @@ Partial Public Class CreditMemos
                         End If
 
                         If oItem.ShipDate <> "" Then
-                            .Parameters.AddWithValue("@ShipDate", Convert.ToDateTime(oItem.ShipDate))
+                            .Parameters.AddWithValue("@ShipDate", Convert.ToDateTime(oItem.ShipDate, CultureInfo.InvariantCulture))
                             sSQLCmd = sSQLCmd & ",ShipDate=@ShipDate"
                         End If
 
@@ -337,11 +340,11 @@ Partial Public Class CreditMemos
                         End If
 
                         If oItem.Subtotal <> "" Then
-                            ' Convert.ToDecimal also uses the current culture's decimal and group
-                            ' separators. For example, "12.50" is read as 12.50 under a culture
-                            ' that uses "." as the decimal point. AddWithValue sends the result as
+                            ' Convert.ToDecimal also uses the invariant culture's decimal and group
+                            ' separators. For example, "12.50" is read as 12.50 whatever the
+                            ' machine's regional settings. AddWithValue sends the result as
                             ' SQL decimal.
-                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(oItem.Subtotal))
+                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(oItem.Subtotal, CultureInfo.InvariantCulture))
                             sSQLCmd = sSQLCmd & ",Subtotal=@Subtotal"
                         End If
 
@@ -356,22 +359,22 @@ Partial Public Class CreditMemos
                         End If
 
                         If oItem.SalesTaxPercentage <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(oItem.SalesTaxPercentage))
+                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(oItem.SalesTaxPercentage, CultureInfo.InvariantCulture))
                             sSQLCmd = sSQLCmd & ",SalesTaxPercentage=@SalesTaxPercentage"
                         End If
 
                         If oItem.SalesTaxTotal <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(oItem.SalesTaxTotal))
+                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(oItem.SalesTaxTotal, CultureInfo.InvariantCulture))
                             sSQLCmd = sSQLCmd & ",SalesTaxTotal=@SalesTaxTotal"
                         End If
 
                         If oItem.TotalAmount <> "" Then
-                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(oItem.TotalAmount))
+                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(oItem.TotalAmount, CultureInfo.InvariantCulture))
                             sSQLCmd = sSQLCmd & ",TotalAmount=@TotalAmount"
                         End If
 
                         If oItem.CreditRemaining <> "" Then
-                            .Parameters.AddWithValue("@CreditRemaining", Convert.ToDecimal(oItem.CreditRemaining))
+                            .Parameters.AddWithValue("@CreditRemaining", Convert.ToDecimal(oItem.CreditRemaining, CultureInfo.InvariantCulture))
                             sSQLCmd = sSQLCmd & ",CreditRemaining=@CreditRemaining"
                         End If
 
@@ -386,12 +389,12 @@ Partial Public Class CreditMemos
                         End If
 
                         If oItem.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(oItem.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(oItem.ExchangeRate, CultureInfo.InvariantCulture))
                             sSQLCmd = sSQLCmd & ",ExchangeRate=@ExchangeRate"
                         End If
 
                         If oItem.CreditRemainingInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@CreditRemainingInHomeCurrency", Convert.ToDecimal(oItem.CreditRemainingInHomeCurrency))
+                            .Parameters.AddWithValue("@CreditRemainingInHomeCurrency", Convert.ToDecimal(oItem.CreditRemainingInHomeCurrency, CultureInfo.InvariantCulture))
                             sSQLCmd = sSQLCmd & ",CreditRemainingInHomeCurrency=@CreditRemainingInHomeCurrency"
                         End If
 
@@ -551,7 +554,8 @@ Partial Public Class CreditMemos
                         .CommandType = CommandType.Text
                         .CommandText = sSQLCmd
                     End With
-                    ' Dispose is called only after a successful execute.
+                    ' Dispose is called here after a successful execute, or in the Catch below
+                    ' when the record fails.
                     commandSQL.ExecuteNonQuery()
                     commandSQL.Dispose()
 
@@ -583,13 +587,13 @@ Partial Public Class CreditMemos
                         ' An empty field is left out of the INSERT entirely, so the new row gets
                         ' whatever the table supplies for that column rather than an empty string.
                         If oItem.TimeCreated <> "" Then
-                            .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(oItem.TimeCreated))
+                            .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(oItem.TimeCreated, CultureInfo.InvariantCulture))
                             sSQLFields = sSQLFields & ",TimeCreated"
                             sSQLData = sSQLData & ",@TimeCreated"
                         End If
 
                         If oItem.TimeModified <> "" Then
-                            .Parameters.AddWithValue("@TimeModified", Convert.ToDateTime(oItem.TimeModified))
+                            .Parameters.AddWithValue("@TimeModified", Convert.ToDateTime(oItem.TimeModified, CultureInfo.InvariantCulture))
                             sSQLFields = sSQLFields & ",TimeModified"
                             sSQLData = sSQLData & ",@TimeModified"
                         End If
@@ -655,7 +659,7 @@ Partial Public Class CreditMemos
                         End If
 
                         If oItem.TxnDate <> "" Then
-                            .Parameters.AddWithValue("@TxnDate", Convert.ToDateTime(oItem.TxnDate))
+                            .Parameters.AddWithValue("@TxnDate", Convert.ToDateTime(oItem.TxnDate, CultureInfo.InvariantCulture))
                             sSQLFields = sSQLFields & ",TxnDate"
                             sSQLData = sSQLData & ",@TxnDate"
                         End If
@@ -811,7 +815,7 @@ Partial Public Class CreditMemos
                         End If
 
                         If oItem.DueDate <> "" Then
-                            .Parameters.AddWithValue("@DueDate", Convert.ToDateTime(oItem.DueDate))
+                            .Parameters.AddWithValue("@DueDate", Convert.ToDateTime(oItem.DueDate, CultureInfo.InvariantCulture))
                             sSQLFields = sSQLFields & ",DueDate"
                             sSQLData = sSQLData & ",@DueDate"
                         End If
@@ -835,7 +839,7 @@ Partial Public Class CreditMemos
                         End If
 
                         If oItem.ShipDate <> "" Then
-                            .Parameters.AddWithValue("@ShipDate", Convert.ToDateTime(oItem.ShipDate))
+                            .Parameters.AddWithValue("@ShipDate", Convert.ToDateTime(oItem.ShipDate, CultureInfo.InvariantCulture))
                             sSQLFields = sSQLFields & ",ShipDate"
                             sSQLData = sSQLData & ",@ShipDate"
                         End If
@@ -853,7 +857,7 @@ Partial Public Class CreditMemos
                         End If
 
                         If oItem.Subtotal <> "" Then
-                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(oItem.Subtotal))
+                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(oItem.Subtotal, CultureInfo.InvariantCulture))
                             sSQLFields = sSQLFields & ",Subtotal"
                             sSQLData = sSQLData & ",@Subtotal"
                         End If
@@ -871,25 +875,25 @@ Partial Public Class CreditMemos
                         End If
 
                         If oItem.SalesTaxPercentage <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(oItem.SalesTaxPercentage))
+                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(oItem.SalesTaxPercentage, CultureInfo.InvariantCulture))
                             sSQLFields = sSQLFields & ",SalesTaxPercentage"
                             sSQLData = sSQLData & ",@SalesTaxPercentage"
                         End If
 
                         If oItem.SalesTaxTotal <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(oItem.SalesTaxTotal))
+                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(oItem.SalesTaxTotal, CultureInfo.InvariantCulture))
                             sSQLFields = sSQLFields & ",SalesTaxTotal"
                             sSQLData = sSQLData & ",@SalesTaxTotal"
                         End If
 
                         If oItem.TotalAmount <> "" Then
-                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(oItem.TotalAmount))
+                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(oItem.TotalAmount, CultureInfo.InvariantCulture))
                             sSQLFields = sSQLFields & ",TotalAmount"
                             sSQLData = sSQLData & ",@TotalAmount"
                         End If
 
                         If oItem.CreditRemaining <> "" Then
-                            .Parameters.AddWithValue("@CreditRemaining", Convert.ToDecimal(oItem.CreditRemaining))
+                            .Parameters.AddWithValue("@CreditRemaining", Convert.ToDecimal(oItem.CreditRemaining, CultureInfo.InvariantCulture))
                             sSQLFields = sSQLFields & ",CreditRemaining"
                             sSQLData = sSQLData & ",@CreditRemaining"
                         End If
@@ -907,13 +911,13 @@ Partial Public Class CreditMemos
                         End If
 
                         If oItem.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(oItem.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(oItem.ExchangeRate, CultureInfo.InvariantCulture))
                             sSQLFields = sSQLFields & ",ExchangeRate"
                             sSQLData = sSQLData & ",@ExchangeRate"
                         End If
 
                         If oItem.CreditRemainingInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@CreditRemainingInHomeCurrency", Convert.ToDecimal(oItem.CreditRemainingInHomeCurrency))
+                            .Parameters.AddWithValue("@CreditRemainingInHomeCurrency", Convert.ToDecimal(oItem.CreditRemainingInHomeCurrency, CultureInfo.InvariantCulture))
                             sSQLFields = sSQLFields & ",CreditRemainingInHomeCurrency"
                             sSQLData = sSQLData & ",@CreditRemainingInHomeCurrency"
                         End If
@@ -1097,6 +1101,7 @@ Partial Public Class CreditMemos
 
 
             Catch ex As Exception
+                If commandSQL IsNot Nothing Then commandSQL.Dispose()
                 glog.LogEntry(gError, "Error Populating Sql Server db. TxnID:" & oItem.TxnID & ". " & sSQLCmd & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating Sql Server db", ex.Message, "", Nothing)
             End Try
@@ -1175,7 +1180,7 @@ Partial Public Class CreditMemos
                                 End If
 
                                 If oItem.TxnDate <> "" Then
-                                    .Parameters.AddWithValue("@TxnDate", Convert.ToDateTime(oItem.TxnDate))
+                                    .Parameters.AddWithValue("@TxnDate", Convert.ToDateTime(oItem.TxnDate, CultureInfo.InvariantCulture))
                                     sSQLFields = sSQLFields & ",TxnDate"
                                     sSQLData = sSQLData & ",@TxnDate"
                                 End If
@@ -1193,7 +1198,7 @@ Partial Public Class CreditMemos
                                 End If
 
                                 If oItem.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(oItem.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(oItem.Amount, CultureInfo.InvariantCulture))
                                     sSQLFields = sSQLFields & ",Amount"
                                     sSQLData = sSQLData & ",@Amount"
                                 End If
@@ -1312,7 +1317,7 @@ Partial Public Class CreditMemos
                                 End If
 
                                 If oItem.Quantity <> "" Then
-                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(oItem.Quantity))
+                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(oItem.Quantity, CultureInfo.InvariantCulture))
                                     sSQLFields = sSQLFields & ",Quantity"
                                     sSQLData = sSQLData & ",@Quantity"
                                 End If
@@ -1336,13 +1341,13 @@ Partial Public Class CreditMemos
                                 End If
 
                                 If oItem.Rate <> "" Then
-                                    .Parameters.AddWithValue("@Rate", Convert.ToDecimal(oItem.Rate))
+                                    .Parameters.AddWithValue("@Rate", Convert.ToDecimal(oItem.Rate, CultureInfo.InvariantCulture))
                                     sSQLFields = sSQLFields & ",Rate"
                                     sSQLData = sSQLData & ",@Rate"
                                 End If
 
                                 If oItem.RatePercent <> "" Then
-                                    .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(oItem.RatePercent))
+                                    .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(oItem.RatePercent, CultureInfo.InvariantCulture))
                                     sSQLFields = sSQLFields & ",RatePercent"
                                     sSQLData = sSQLData & ",@RatePercent"
                                 End If
@@ -1360,13 +1365,13 @@ Partial Public Class CreditMemos
                                 End If
 
                                 If oItem.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(oItem.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(oItem.Amount, CultureInfo.InvariantCulture))
                                     sSQLFields = sSQLFields & ",Amount"
                                     sSQLData = sSQLData & ",@Amount"
                                 End If
 
                                 If oItem.TaxAmount <> "" Then
-                                    .Parameters.AddWithValue("@TaxAmount", Convert.ToDecimal(oItem.TaxAmount))
+                                    .Parameters.AddWithValue("@TaxAmount", Convert.ToDecimal(oItem.TaxAmount, CultureInfo.InvariantCulture))
                                     sSQLFields = sSQLFields & ",TaxAmount"
                                     sSQLData = sSQLData & ",@TaxAmount"
                                 End If
@@ -1408,7 +1413,7 @@ Partial Public Class CreditMemos
                                 End If
 
                                 If oItem.ServiceDate <> "" Then
-                                    .Parameters.AddWithValue("@ServiceDate", Convert.ToDateTime(oItem.ServiceDate))
+                                    .Parameters.AddWithValue("@ServiceDate", Convert.ToDateTime(oItem.ServiceDate, CultureInfo.InvariantCulture))
                                     sSQLFields = sSQLFields & ",ServiceDate"
                                     sSQLData = sSQLData & ",@ServiceDate"
                                 End If
@@ -1569,7 +1574,7 @@ Partial Public Class CreditMemos
                                 If oItem.CCTRI_TxnAuthorizationTime <> "" Then
                                     ' This authorization time is converted with the same culture
                                     ' and offset rules as the main record's dates.
-                                    .Parameters.AddWithValue("@CCTRI_TxnAuthorizationTime", Convert.ToDateTime(oItem.CCTRI_TxnAuthorizationTime))
+                                    .Parameters.AddWithValue("@CCTRI_TxnAuthorizationTime", Convert.ToDateTime(oItem.CCTRI_TxnAuthorizationTime, CultureInfo.InvariantCulture))
                                     sSQLFields = sSQLFields & ",CCTRI_TxnAuthorizationTime"
                                     sSQLData = sSQLData & ",@CCTRI_TxnAuthorizationTime"
                                 End If
@@ -1786,7 +1791,7 @@ Partial Public Class CreditMemos
                                 End If
 
                                 If oItem.Quantity <> "" Then
-                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(oItem.Quantity))
+                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(oItem.Quantity, CultureInfo.InvariantCulture))
                                     sSQLFields = sSQLFields & ",Quantity"
                                     sSQLData = sSQLData & ",@Quantity"
                                 End If
@@ -1801,13 +1806,13 @@ Partial Public Class CreditMemos
                                 End If
 
                                 If oItem.TotalAmount <> "" Then
-                                    .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(oItem.TotalAmount))
+                                    .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(oItem.TotalAmount, CultureInfo.InvariantCulture))
                                     sSQLFields = sSQLFields & ",TotalAmount"
                                     sSQLData = sSQLData & ",@TotalAmount"
                                 End If
 
                                 If oItem.ServiceDate <> "" Then
-                                    .Parameters.AddWithValue("@ServiceDate", Convert.ToDateTime(oItem.ServiceDate))
+                                    .Parameters.AddWithValue("@ServiceDate", Convert.ToDateTime(oItem.ServiceDate, CultureInfo.InvariantCulture))
                                     sSQLFields = sSQLFields & ",ServiceDate"
                                     sSQLData = sSQLData & ",@ServiceDate"
                                 End If
@@ -1992,7 +1997,7 @@ Partial Public Class CreditMemos
                                     End If
 
                                     If oItemLine.Quantity <> "" Then
-                                        .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(oItemLine.Quantity))
+                                        .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(oItemLine.Quantity, CultureInfo.InvariantCulture))
                                         sSQLFields = sSQLFields & ",Quantity"
                                         sSQLData = sSQLData & ",@Quantity"
                                     End If
@@ -2016,13 +2021,13 @@ Partial Public Class CreditMemos
                                     End If
 
                                     If oItemLine.Rate <> "" Then
-                                        .Parameters.AddWithValue("@Rate", Convert.ToDecimal(oItemLine.Rate))
+                                        .Parameters.AddWithValue("@Rate", Convert.ToDecimal(oItemLine.Rate, CultureInfo.InvariantCulture))
                                         sSQLFields = sSQLFields & ",Rate"
                                         sSQLData = sSQLData & ",@Rate"
                                     End If
 
                                     If oItemLine.RatePercent <> "" Then
-                                        .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(oItemLine.RatePercent))
+                                        .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(oItemLine.RatePercent, CultureInfo.InvariantCulture))
                                         sSQLFields = sSQLFields & ",RatePercent"
                                         sSQLData = sSQLData & ",@RatePercent"
                                     End If
@@ -2040,13 +2045,13 @@ Partial Public Class CreditMemos
                                     End If
 
                                     If oItemLine.Amount <> "" Then
-                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(oItemLine.Amount))
+                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(oItemLine.Amount, CultureInfo.InvariantCulture))
                                         sSQLFields = sSQLFields & ",Amount"
                                         sSQLData = sSQLData & ",@Amount"
                                     End If
 
                                     If oItemLine.TaxAmount <> "" Then
-                                        .Parameters.AddWithValue("@TaxAmount", Convert.ToDecimal(oItemLine.TaxAmount))
+                                        .Parameters.AddWithValue("@TaxAmount", Convert.ToDecimal(oItemLine.TaxAmount, CultureInfo.InvariantCulture))
                                         sSQLFields = sSQLFields & ",TaxAmount"
                                         sSQLData = sSQLData & ",@TaxAmount"
                                     End If
@@ -2088,7 +2093,7 @@ Partial Public Class CreditMemos
                                     End If
 
                                     If oItemLine.ServiceDate <> "" Then
-                                        .Parameters.AddWithValue("@ServiceDate", Convert.ToDateTime(oItemLine.ServiceDate))
+                                        .Parameters.AddWithValue("@ServiceDate", Convert.ToDateTime(oItemLine.ServiceDate, CultureInfo.InvariantCulture))
                                         sSQLFields = sSQLFields & ",ServiceDate"
                                         sSQLData = sSQLData & ",@ServiceDate"
                                     End If
@@ -2244,7 +2249,7 @@ Partial Public Class CreditMemos
                                     End If
 
                                     If oItemLine.CCTRI_TxnAuthorizationTime <> "" Then
-                                        .Parameters.AddWithValue("@CCTRI_TxnAuthorizationTime", Convert.ToDateTime(oItemLine.CCTRI_TxnAuthorizationTime))
+                                        .Parameters.AddWithValue("@CCTRI_TxnAuthorizationTime", Convert.ToDateTime(oItemLine.CCTRI_TxnAuthorizationTime, CultureInfo.InvariantCulture))
                                         sSQLFields = sSQLFields & ",CCTRI_TxnAuthorizationTime"
                                         sSQLData = sSQLData & ",@CCTRI_TxnAuthorizationTime"
                                     End If
