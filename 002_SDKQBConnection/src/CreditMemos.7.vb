@@ -1,5 +1,6 @@
 Imports System.Data.SqlClient
 Imports Oracle.ManagedDataAccess.Client
+Imports System.Globalization
 Partial Public Class CreditMemos
 #Region "Populate Database"
 
@@ -58,6 +59,7 @@ Partial Public Class CreditMemos
                         ' Returns the single COUNT(*) value. If this call throws, strSQL is still
                         ' empty, so the log entry for this memo carries no statement text.
                         lngResult = commandOracle.ExecuteScalar()
+                        commandOracle.Dispose()
                     End If
                     ' A count above zero takes the update path and zero takes the insert path. The
                     ' match is on TxnID alone, so when more than one row carries that TxnID, the
@@ -78,13 +80,13 @@ Partial Public Class CreditMemos
                             ' it takes whatever the table gives a missing column. The same rule
                             ' applies to every field in every statement below.
                             If oCreditMemo.TimeCreated <> "" Then
-                                ' Convert.ToDateTime parses with the current thread culture. A
+                                ' Convert.ToDateTime parses with the invariant culture. A
                                 ' string it cannot parse throws FormatException, which abandons
                                 ' this memo's header write and goes to the Catch, so no header
                                 ' data for this memo is written. This applies to every
                                 ' Convert.ToDateTime in this method; in the child passes, the
                                 ' failure also ends the rest of that memo's list.
-                                .Parameters.Add(New OracleParameter("TimeCreated", Convert.ToDateTime(oCreditMemo.TimeCreated)))
+                                .Parameters.Add(New OracleParameter("TimeCreated", Convert.ToDateTime(oCreditMemo.TimeCreated, CultureInfo.InvariantCulture)))
                                 ' TimeCreated is the only SET item without a leading comma. Every
                                 ' later item starts with one, so the text is well formed only when
                                 ' TimeCreated is the first item present. Example with TimeCreated
@@ -94,7 +96,7 @@ Partial Public Class CreditMemos
                                 strSQL &= "TimeCreated=:TimeCreated"
                             End If
                             If oCreditMemo.TimeModified <> "" Then
-                                .Parameters.Add(New OracleParameter("TimeModified", Convert.ToDateTime(oCreditMemo.TimeModified)))
+                                .Parameters.Add(New OracleParameter("TimeModified", Convert.ToDateTime(oCreditMemo.TimeModified, CultureInfo.InvariantCulture)))
                                 strSQL &= ",TimeModified=:TimeModified"
                             End If
                             If oCreditMemo.EditSequence <> "" Then
@@ -138,7 +140,7 @@ Partial Public Class CreditMemos
                                 strSQL &= ",TemplateRef_FullName=:TemplateRef_FullName"
                             End If
                             If oCreditMemo.TxnDate <> "" Then
-                                .Parameters.Add(New OracleParameter("TxnDate", Convert.ToDateTime(oCreditMemo.TxnDate)))
+                                .Parameters.Add(New OracleParameter("TxnDate", Convert.ToDateTime(oCreditMemo.TxnDate, CultureInfo.InvariantCulture)))
                                 strSQL &= ",TxnDate=:TxnDate"
                             End If
                             If oCreditMemo.RefNumber <> "" Then
@@ -245,7 +247,7 @@ Partial Public Class CreditMemos
                                 strSQL &= ",TermsRef_FullName=:TermsRef_FullName"
                             End If
                             If oCreditMemo.DueDate <> "" Then
-                                .Parameters.Add(New OracleParameter("DueDate", Convert.ToDateTime(oCreditMemo.DueDate)))
+                                .Parameters.Add(New OracleParameter("DueDate", Convert.ToDateTime(oCreditMemo.DueDate, CultureInfo.InvariantCulture)))
                                 strSQL &= ",DueDate=:DueDate"
                             End If
                             If oCreditMemo.SalesRepRef_ListID <> "" Then
@@ -261,7 +263,7 @@ Partial Public Class CreditMemos
                                 strSQL &= ",FOB=:FOB"
                             End If
                             If oCreditMemo.ShipDate <> "" Then
-                                .Parameters.Add(New OracleParameter("ShipDate", Convert.ToDateTime(oCreditMemo.ShipDate)))
+                                .Parameters.Add(New OracleParameter("ShipDate", Convert.ToDateTime(oCreditMemo.ShipDate, CultureInfo.InvariantCulture)))
                                 strSQL &= ",ShipDate=:ShipDate"
                             End If
                             If oCreditMemo.ShipMethodRef_ListID <> "" Then
@@ -273,13 +275,10 @@ Partial Public Class CreditMemos
                                 strSQL &= ",ShipMethodRef_FullName=:ShipMethodRef_FullName"
                             End If
                             If oCreditMemo.Subtotal <> "" Then
-                                ' Convert.ToDecimal also parses with the current culture, so the
-                                ' decimal separator in the source string must match that culture.
-                                ' For example, "12.50" parses as 12.50 where the point is the
-                                ' decimal separator, but may be misread or rejected where the
-                                ' comma is. This applies to every Convert.ToDecimal in this
-                                ' method.
-                                .Parameters.Add(New OracleParameter("Subtotal", Convert.ToDecimal(oCreditMemo.Subtotal)))
+                                ' Convert.ToDecimal also parses with the invariant culture, so
+                                ' "12.50" parses as 12.50 whatever the regional settings. This
+                                ' applies to every Convert.ToDecimal in this method.
+                                .Parameters.Add(New OracleParameter("Subtotal", Convert.ToDecimal(oCreditMemo.Subtotal, CultureInfo.InvariantCulture)))
                                 strSQL &= ",Subtotal=:Subtotal"
                             End If
                             If oCreditMemo.ItemSalesTaxRef_ListID <> "" Then
@@ -291,19 +290,19 @@ Partial Public Class CreditMemos
                                 strSQL &= ",ItemSalesTaxRef_FullName=:ItemSalesTaxRef_FullName"
                             End If
                             If oCreditMemo.SalesTaxPercentage <> "" Then
-                                .Parameters.Add(New OracleParameter("SalesTaxPercentage", Convert.ToDecimal(oCreditMemo.SalesTaxPercentage)))
+                                .Parameters.Add(New OracleParameter("SalesTaxPercentage", Convert.ToDecimal(oCreditMemo.SalesTaxPercentage, CultureInfo.InvariantCulture)))
                                 strSQL &= ",SalesTaxPercentage=:SalesTaxPercentage"
                             End If
                             If oCreditMemo.SalesTaxTotal <> "" Then
-                                .Parameters.Add(New OracleParameter("SalesTaxTotal", Convert.ToDecimal(oCreditMemo.SalesTaxTotal)))
+                                .Parameters.Add(New OracleParameter("SalesTaxTotal", Convert.ToDecimal(oCreditMemo.SalesTaxTotal, CultureInfo.InvariantCulture)))
                                 strSQL &= ",SalesTaxTotal=:SalesTaxTotal"
                             End If
                             If oCreditMemo.TotalAmount <> "" Then
-                                .Parameters.Add(New OracleParameter("TotalAmount", Convert.ToDecimal(oCreditMemo.TotalAmount)))
+                                .Parameters.Add(New OracleParameter("TotalAmount", Convert.ToDecimal(oCreditMemo.TotalAmount, CultureInfo.InvariantCulture)))
                                 strSQL &= ",TotalAmount=:TotalAmount"
                             End If
                             If oCreditMemo.CreditRemaining <> "" Then
-                                .Parameters.Add(New OracleParameter("CreditRemaining", Convert.ToDecimal(oCreditMemo.CreditRemaining)))
+                                .Parameters.Add(New OracleParameter("CreditRemaining", Convert.ToDecimal(oCreditMemo.CreditRemaining, CultureInfo.InvariantCulture)))
                                 strSQL &= ",CreditRemaining=:CreditRemaining"
                             End If
                             If oCreditMemo.CurrencyRef_ListID <> "" Then
@@ -315,11 +314,11 @@ Partial Public Class CreditMemos
                                 strSQL &= ",CurrencyRef_FullName=:CurrencyRef_FullName"
                             End If
                             If oCreditMemo.ExchangeRate <> "" Then
-                                .Parameters.Add(New OracleParameter("ExchangeRate", Convert.ToDecimal(oCreditMemo.ExchangeRate)))
+                                .Parameters.Add(New OracleParameter("ExchangeRate", Convert.ToDecimal(oCreditMemo.ExchangeRate, CultureInfo.InvariantCulture)))
                                 strSQL &= ",ExchangeRate=:ExchangeRate"
                             End If
                             If oCreditMemo.CreditRemainingInHomeCurrency <> "" Then
-                                .Parameters.Add(New OracleParameter("CreditRemainingInHomeCurrency", Convert.ToDecimal(oCreditMemo.CreditRemainingInHomeCurrency)))
+                                .Parameters.Add(New OracleParameter("CreditRemainingInHomeCurrency", Convert.ToDecimal(oCreditMemo.CreditRemainingInHomeCurrency, CultureInfo.InvariantCulture)))
                                 strSQL &= ",CreditRemainingInHomeCurrency=:CreditRemainingInHomeCurrency"
                             End If
                             If oCreditMemo.Memo <> "" Then
@@ -472,12 +471,12 @@ Partial Public Class CreditMemos
                                 strSQLValues &= ":TxnID"
                             End If
                             If oCreditMemo.TimeCreated <> "" Then
-                                .Parameters.Add(New OracleParameter("TimeCreated", Convert.ToDateTime(oCreditMemo.TimeCreated)))
+                                .Parameters.Add(New OracleParameter("TimeCreated", Convert.ToDateTime(oCreditMemo.TimeCreated, CultureInfo.InvariantCulture)))
                                 strSQLColumn &= ",TimeCreated"
                                 strSQLValues &= ",:TimeCreated"
                             End If
                             If oCreditMemo.TimeModified <> "" Then
-                                .Parameters.Add(New OracleParameter("TimeModified", Convert.ToDateTime(oCreditMemo.TimeModified)))
+                                .Parameters.Add(New OracleParameter("TimeModified", Convert.ToDateTime(oCreditMemo.TimeModified, CultureInfo.InvariantCulture)))
                                 strSQLColumn &= ",TimeModified"
                                 strSQLValues &= ",:TimeModified"
                             End If
@@ -532,7 +531,7 @@ Partial Public Class CreditMemos
                                 strSQLValues &= ",:TemplateRef_FullName"
                             End If
                             If oCreditMemo.TxnDate <> "" Then
-                                .Parameters.Add(New OracleParameter("TxnDate", Convert.ToDateTime(oCreditMemo.TxnDate)))
+                                .Parameters.Add(New OracleParameter("TxnDate", Convert.ToDateTime(oCreditMemo.TxnDate, CultureInfo.InvariantCulture)))
                                 strSQLColumn &= ",TxnDate"
                                 strSQLValues &= ",:TxnDate"
                             End If
@@ -662,7 +661,7 @@ Partial Public Class CreditMemos
                                 strSQLValues &= ",:TermsRef_FullName"
                             End If
                             If oCreditMemo.DueDate <> "" Then
-                                .Parameters.Add(New OracleParameter("DueDate", Convert.ToDateTime(oCreditMemo.DueDate)))
+                                .Parameters.Add(New OracleParameter("DueDate", Convert.ToDateTime(oCreditMemo.DueDate, CultureInfo.InvariantCulture)))
                                 strSQLColumn &= ",DueDate"
                                 strSQLValues &= ",:DueDate"
                             End If
@@ -682,7 +681,7 @@ Partial Public Class CreditMemos
                                 strSQLValues &= ",:FOB"
                             End If
                             If oCreditMemo.ShipDate <> "" Then
-                                .Parameters.Add(New OracleParameter("ShipDate", Convert.ToDateTime(oCreditMemo.ShipDate)))
+                                .Parameters.Add(New OracleParameter("ShipDate", Convert.ToDateTime(oCreditMemo.ShipDate, CultureInfo.InvariantCulture)))
                                 strSQLColumn &= ",ShipDate"
                                 strSQLValues &= ",:ShipDate"
                             End If
@@ -697,7 +696,7 @@ Partial Public Class CreditMemos
                                 strSQLValues &= ",:ShipMethodRef_FullName"
                             End If
                             If oCreditMemo.Subtotal <> "" Then
-                                .Parameters.Add(New OracleParameter("Subtotal", Convert.ToDecimal(oCreditMemo.Subtotal)))
+                                .Parameters.Add(New OracleParameter("Subtotal", Convert.ToDecimal(oCreditMemo.Subtotal, CultureInfo.InvariantCulture)))
                                 strSQLColumn &= ",Subtotal"
                                 strSQLValues &= ",:Subtotal"
                             End If
@@ -712,22 +711,22 @@ Partial Public Class CreditMemos
                                 strSQLValues &= ",:ItemSalesTaxRef_FullName"
                             End If
                             If oCreditMemo.SalesTaxPercentage <> "" Then
-                                .Parameters.Add(New OracleParameter("SalesTaxPercentage", Convert.ToDecimal(oCreditMemo.SalesTaxPercentage)))
+                                .Parameters.Add(New OracleParameter("SalesTaxPercentage", Convert.ToDecimal(oCreditMemo.SalesTaxPercentage, CultureInfo.InvariantCulture)))
                                 strSQLColumn &= ",SalesTaxPercentage"
                                 strSQLValues &= ",:SalesTaxPercentage"
                             End If
                             If oCreditMemo.SalesTaxTotal <> "" Then
-                                .Parameters.Add(New OracleParameter("SalesTaxTotal", Convert.ToDecimal(oCreditMemo.SalesTaxTotal)))
+                                .Parameters.Add(New OracleParameter("SalesTaxTotal", Convert.ToDecimal(oCreditMemo.SalesTaxTotal, CultureInfo.InvariantCulture)))
                                 strSQLColumn &= ",SalesTaxTotal"
                                 strSQLValues &= ",:SalesTaxTotal"
                             End If
                             If oCreditMemo.TotalAmount <> "" Then
-                                .Parameters.Add(New OracleParameter("TotalAmount", Convert.ToDecimal(oCreditMemo.TotalAmount)))
+                                .Parameters.Add(New OracleParameter("TotalAmount", Convert.ToDecimal(oCreditMemo.TotalAmount, CultureInfo.InvariantCulture)))
                                 strSQLColumn &= ",TotalAmount"
                                 strSQLValues &= ",:TotalAmount"
                             End If
                             If oCreditMemo.CreditRemaining <> "" Then
-                                .Parameters.Add(New OracleParameter("CreditRemaining", Convert.ToDecimal(oCreditMemo.CreditRemaining)))
+                                .Parameters.Add(New OracleParameter("CreditRemaining", Convert.ToDecimal(oCreditMemo.CreditRemaining, CultureInfo.InvariantCulture)))
                                 strSQLColumn &= ",CreditRemaining"
                                 strSQLValues &= ",:CreditRemaining"
                             End If
@@ -742,12 +741,12 @@ Partial Public Class CreditMemos
                                 strSQLValues &= ",:CurrencyRef_FullName"
                             End If
                             If oCreditMemo.ExchangeRate <> "" Then
-                                .Parameters.Add(New OracleParameter("ExchangeRate", Convert.ToDecimal(oCreditMemo.ExchangeRate)))
+                                .Parameters.Add(New OracleParameter("ExchangeRate", Convert.ToDecimal(oCreditMemo.ExchangeRate, CultureInfo.InvariantCulture)))
                                 strSQLColumn &= ",ExchangeRate"
                                 strSQLValues &= ",:ExchangeRate"
                             End If
                             If oCreditMemo.CreditRemainingInHomeCurrency <> "" Then
-                                .Parameters.Add(New OracleParameter("CreditRemainingInHomeCurrency", Convert.ToDecimal(oCreditMemo.CreditRemainingInHomeCurrency)))
+                                .Parameters.Add(New OracleParameter("CreditRemainingInHomeCurrency", Convert.ToDecimal(oCreditMemo.CreditRemainingInHomeCurrency, CultureInfo.InvariantCulture)))
                                 strSQLColumn &= ",CreditRemainingInHomeCurrency"
                                 strSQLValues &= ",:CreditRemainingInHomeCurrency"
                             End If
@@ -897,6 +896,7 @@ Partial Public Class CreditMemos
                         GlobalVariable.gRowsAdded += 1
                     End If
                 Catch ex As Exception
+                    If commandOracle IsNot Nothing Then commandOracle.Dispose()
                     ' The logged text is the SQL with its placeholders, not the bound values.
                     ' strSQL is the last statement built for this memo; it is empty when the
                     ' failure came before any statement text was started.
@@ -967,7 +967,7 @@ Partial Public Class CreditMemos
                                 strSQLValues &= ",:TxnType"
                             End If
                             If oLinkedTxn.TxnDate <> "" Then
-                                .Parameters.Add(New OracleParameter("TxnDate", Convert.ToDateTime(oLinkedTxn.TxnDate)))
+                                .Parameters.Add(New OracleParameter("TxnDate", Convert.ToDateTime(oLinkedTxn.TxnDate, CultureInfo.InvariantCulture)))
                                 strSQLColumn &= ",TxnDate"
                                 strSQLValues &= ",:TxnDate"
                             End If
@@ -982,7 +982,7 @@ Partial Public Class CreditMemos
                                 strSQLValues &= ",:LinkType"
                             End If
                             If oLinkedTxn.Amount <> "" Then
-                                .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(oLinkedTxn.Amount)))
+                                .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(oLinkedTxn.Amount, CultureInfo.InvariantCulture)))
                                 strSQLColumn &= ",Amount"
                                 strSQLValues &= ",:Amount"
                             End If
@@ -1009,6 +1009,7 @@ Partial Public Class CreditMemos
                         commandOracle.Dispose()
                     Next
                 Catch ex As Exception
+                    If commandOracle IsNot Nothing Then commandOracle.Dispose()
                     glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & oCreditMemo.TxnID & ". " & strSQL & " " & ex.Message, gMyName, False)
                     NewError(TableNameQB, "Populating Oracle  db", ex.Message, "")
                 End Try
@@ -1071,7 +1072,7 @@ Partial Public Class CreditMemos
                                 strSQLValues &= ",:Description"
                             End If
                             If oCreditMemoLineRet.Quantity <> "" Then
-                                .Parameters.Add(New OracleParameter("Quantity", Convert.ToDecimal(oCreditMemoLineRet.Quantity)))
+                                .Parameters.Add(New OracleParameter("Quantity", Convert.ToDecimal(oCreditMemoLineRet.Quantity, CultureInfo.InvariantCulture)))
                                 strSQLColumn &= ",Quantity"
                                 strSQLValues &= ",:Quantity"
                             End If
@@ -1091,12 +1092,12 @@ Partial Public Class CreditMemos
                                 strSQLValues &= ",:OverrideUOMSetRef_FullName"
                             End If
                             If oCreditMemoLineRet.Rate <> "" Then
-                                .Parameters.Add(New OracleParameter("Rate", Convert.ToDecimal(oCreditMemoLineRet.Rate)))
+                                .Parameters.Add(New OracleParameter("Rate", Convert.ToDecimal(oCreditMemoLineRet.Rate, CultureInfo.InvariantCulture)))
                                 strSQLColumn &= ",Rate"
                                 strSQLValues &= ",:Rate"
                             End If
                             If oCreditMemoLineRet.RatePercent <> "" Then
-                                .Parameters.Add(New OracleParameter("RatePercent", Convert.ToDecimal(oCreditMemoLineRet.RatePercent)))
+                                .Parameters.Add(New OracleParameter("RatePercent", Convert.ToDecimal(oCreditMemoLineRet.RatePercent, CultureInfo.InvariantCulture)))
                                 strSQLColumn &= ",RatePercent"
                                 strSQLValues &= ",:RatePercent"
                             End If
@@ -1111,12 +1112,12 @@ Partial Public Class CreditMemos
                                 strSQLValues &= ",:ClassRef_FullName"
                             End If
                             If oCreditMemoLineRet.Amount <> "" Then
-                                .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(oCreditMemoLineRet.Amount)))
+                                .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(oCreditMemoLineRet.Amount, CultureInfo.InvariantCulture)))
                                 strSQLColumn &= ",Amount"
                                 strSQLValues &= ",:Amount"
                             End If
                             If oCreditMemoLineRet.TaxAmount <> "" Then
-                                .Parameters.Add(New OracleParameter("TaxAmount", Convert.ToDecimal(oCreditMemoLineRet.TaxAmount)))
+                                .Parameters.Add(New OracleParameter("TaxAmount", Convert.ToDecimal(oCreditMemoLineRet.TaxAmount, CultureInfo.InvariantCulture)))
                                 strSQLColumn &= ",TaxAmount"
                                 strSQLValues &= ",:TaxAmount"
                             End If
@@ -1151,7 +1152,7 @@ Partial Public Class CreditMemos
                                 strSQLValues &= ",:LotNumber"
                             End If
                             If oCreditMemoLineRet.ServiceDate <> "" Then
-                                .Parameters.Add(New OracleParameter("ServiceDate", Convert.ToDateTime(oCreditMemoLineRet.ServiceDate)))
+                                .Parameters.Add(New OracleParameter("ServiceDate", Convert.ToDateTime(oCreditMemoLineRet.ServiceDate, CultureInfo.InvariantCulture)))
                                 strSQLColumn &= ",ServiceDate"
                                 strSQLValues &= ",:ServiceDate"
                             End If
@@ -1286,7 +1287,7 @@ Partial Public Class CreditMemos
                                 ' The only date among the card fields. It is parsed like the other
                                 ' dates, so an unparseable value ends the rest of this memo's line
                                 ' list.
-                                .Parameters.Add(New OracleParameter("CCTRI_TxnAuthorizationTime", Convert.ToDateTime(oCreditMemoLineRet.CCTRI_TxnAuthorizationTime)))
+                                .Parameters.Add(New OracleParameter("CCTRI_TxnAuthorizationTime", Convert.ToDateTime(oCreditMemoLineRet.CCTRI_TxnAuthorizationTime, CultureInfo.InvariantCulture)))
                                 strSQLColumn &= ",CCTRI_TxnAuthorizationTime"
                                 strSQLValues &= ",:CCTRI_TxnAuthorizationTime"
                             End If
@@ -1402,6 +1403,7 @@ Partial Public Class CreditMemos
                         commandOracle.Dispose()
                     Next
                 Catch ex As Exception
+                    If commandOracle IsNot Nothing Then commandOracle.Dispose()
                     glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & oCreditMemo.TxnID & ". " & strSQL & " " & ex.Message, gMyName, False)
                     NewError(TableNameQB, "Populating Oracle  db", ex.Message, "")
                 End Try
@@ -1455,7 +1457,7 @@ Partial Public Class CreditMemos
                                 strSQLValues &= ",:Description"
                             End If
                             If oCreditMemoLineGroupRet.Quantity <> "" Then
-                                .Parameters.Add(New OracleParameter("Quantity", Convert.ToDecimal(oCreditMemoLineGroupRet.Quantity)))
+                                .Parameters.Add(New OracleParameter("Quantity", Convert.ToDecimal(oCreditMemoLineGroupRet.Quantity, CultureInfo.InvariantCulture)))
                                 strSQLColumn &= ",Quantity"
                                 strSQLValues &= ",:Quantity"
                             End If
@@ -1465,12 +1467,12 @@ Partial Public Class CreditMemos
                                 strSQLValues &= ",:IsPrintItemsInGroup"
                             End If
                             If oCreditMemoLineGroupRet.TotalAmount <> "" Then
-                                .Parameters.Add(New OracleParameter("TotalAmount", Convert.ToDecimal(oCreditMemoLineGroupRet.TotalAmount)))
+                                .Parameters.Add(New OracleParameter("TotalAmount", Convert.ToDecimal(oCreditMemoLineGroupRet.TotalAmount, CultureInfo.InvariantCulture)))
                                 strSQLColumn &= ",TotalAmount"
                                 strSQLValues &= ",:TotalAmount"
                             End If
                             If oCreditMemoLineGroupRet.ServiceDate <> "" Then
-                                .Parameters.Add(New OracleParameter("ServiceDate", Convert.ToDateTime(oCreditMemoLineGroupRet.ServiceDate)))
+                                .Parameters.Add(New OracleParameter("ServiceDate", Convert.ToDateTime(oCreditMemoLineGroupRet.ServiceDate, CultureInfo.InvariantCulture)))
                                 strSQLColumn &= ",ServiceDate"
                                 strSQLValues &= ",:ServiceDate"
                             End If
@@ -1627,7 +1629,7 @@ Partial Public Class CreditMemos
                                     strSQLValues &= ",:Description"
                                 End If
                                 If oCreditMemoLineRet.Quantity <> "" Then
-                                    .Parameters.Add(New OracleParameter("Quantity", Convert.ToDecimal(oCreditMemoLineRet.Quantity)))
+                                    .Parameters.Add(New OracleParameter("Quantity", Convert.ToDecimal(oCreditMemoLineRet.Quantity, CultureInfo.InvariantCulture)))
                                     strSQLColumn &= ",Quantity"
                                     strSQLValues &= ",:Quantity"
                                 End If
@@ -1647,12 +1649,12 @@ Partial Public Class CreditMemos
                                     strSQLValues &= ",:OverrideUOMSetRef_FullName"
                                 End If
                                 If oCreditMemoLineRet.Rate <> "" Then
-                                    .Parameters.Add(New OracleParameter("Rate", Convert.ToDecimal(oCreditMemoLineRet.Rate)))
+                                    .Parameters.Add(New OracleParameter("Rate", Convert.ToDecimal(oCreditMemoLineRet.Rate, CultureInfo.InvariantCulture)))
                                     strSQLColumn &= ",Rate"
                                     strSQLValues &= ",:Rate"
                                 End If
                                 If oCreditMemoLineRet.RatePercent <> "" Then
-                                    .Parameters.Add(New OracleParameter("RatePercent", Convert.ToDecimal(oCreditMemoLineRet.RatePercent)))
+                                    .Parameters.Add(New OracleParameter("RatePercent", Convert.ToDecimal(oCreditMemoLineRet.RatePercent, CultureInfo.InvariantCulture)))
                                     strSQLColumn &= ",RatePercent"
                                     strSQLValues &= ",:RatePercent"
                                 End If
@@ -1667,12 +1669,12 @@ Partial Public Class CreditMemos
                                     strSQLValues &= ",:ClassRef_FullName"
                                 End If
                                 If oCreditMemoLineRet.Amount <> "" Then
-                                    .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(oCreditMemoLineRet.Amount)))
+                                    .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(oCreditMemoLineRet.Amount, CultureInfo.InvariantCulture)))
                                     strSQLColumn &= ",Amount"
                                     strSQLValues &= ",:Amount"
                                 End If
                                 If oCreditMemoLineRet.TaxAmount <> "" Then
-                                    .Parameters.Add(New OracleParameter("TaxAmount", Convert.ToDecimal(oCreditMemoLineRet.TaxAmount)))
+                                    .Parameters.Add(New OracleParameter("TaxAmount", Convert.ToDecimal(oCreditMemoLineRet.TaxAmount, CultureInfo.InvariantCulture)))
                                     strSQLColumn &= ",TaxAmount"
                                     strSQLValues &= ",:TaxAmount"
                                 End If
@@ -1707,7 +1709,7 @@ Partial Public Class CreditMemos
                                     strSQLValues &= ",:LotNumber"
                                 End If
                                 If oCreditMemoLineRet.ServiceDate <> "" Then
-                                    .Parameters.Add(New OracleParameter("ServiceDate", Convert.ToDateTime(oCreditMemoLineRet.ServiceDate)))
+                                    .Parameters.Add(New OracleParameter("ServiceDate", Convert.ToDateTime(oCreditMemoLineRet.ServiceDate, CultureInfo.InvariantCulture)))
                                     strSQLColumn &= ",ServiceDate"
                                     strSQLValues &= ",:ServiceDate"
                                 End If
@@ -1837,7 +1839,7 @@ Partial Public Class CreditMemos
                                     strSQLValues &= ",:CCTRI_PaymentStatus"
                                 End If
                                 If oCreditMemoLineRet.CCTRI_TxnAuthorizationTime <> "" Then
-                                    .Parameters.Add(New OracleParameter("CCTRI_TxnAuthorizationTime", Convert.ToDateTime(oCreditMemoLineRet.CCTRI_TxnAuthorizationTime)))
+                                    .Parameters.Add(New OracleParameter("CCTRI_TxnAuthorizationTime", Convert.ToDateTime(oCreditMemoLineRet.CCTRI_TxnAuthorizationTime, CultureInfo.InvariantCulture)))
                                     strSQLColumn &= ",CCTRI_TxnAuthorizationTime"
                                     strSQLValues &= ",:CCTRI_TxnAuthorizationTime"
                                 End If
@@ -1952,6 +1954,7 @@ Partial Public Class CreditMemos
                         'END INSIDE THIS SubTable is another SubTable
                     Next
                 Catch ex As Exception
+                    If commandOracle IsNot Nothing Then commandOracle.Dispose()
                     ' strSQL holds the last statement built, which may be a nested line's INSERT
                     ' rather than the group's.
                     glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & oCreditMemo.TxnID & ". " & strSQL & " " & ex.Message, gMyName, False)
