@@ -23,6 +23,8 @@ Public Class CustomerTypes
     ''' each UpdateQB.
     ''' </summary>
     Public customerTypeListToUpd As List(Of CustomerType)
+    ' Set while RefreshFromQB writes rows, so the ListID lookup runs even in delete append mode.
+    Private mRefreshing As Boolean = False
     Public Const TableNameQB As String = "CustomerType"
     Public Const TableNameDB As String = "customertype"
     Public Const EnumTableName As Enumerations.qbTableName = 16
@@ -225,7 +227,9 @@ Public Class CustomerTypes
                 gRecordSent = 0
 
                 'Send response and UserData to database
+                mRefreshing = True
                 SendResponseToDatabase()
+                mRefreshing = False
 
                 Return True
             End If
@@ -553,7 +557,7 @@ Public Class CustomerTypes
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
                 'New custom UserData field: 2.1.0.17 enabled Show UserData option
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     Sql = "SELECT COUNT(*) FROM customertype WHERE ListID = @ListID"
                     commandAccess = New OleDbCommand(Sql, oConnAccess)
                     commandAccess.Parameters.AddWithValue("@ListID", If(_tempCustomerType.ListID, ""))
@@ -725,7 +729,7 @@ Public Class CustomerTypes
 
 
                 'New custom UserData field: 2.1.0.17 enabled Show UserData option
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     Sql = "SELECT COUNT(*) FROM customertype WHERE ListID = @ListID"
                     commandSQL = New SqlCommand(Sql, oConnSQL)
                     commandSQL.Parameters.AddWithValue("@ListID", If(_tempCustomerType.ListID, ""))
@@ -879,7 +883,7 @@ Public Class CustomerTypes
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
                 'New custom UserData field: 2.1.0.17 enabled Show UserData option
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     Sql = "SELECT COUNT(*) FROM customertype WHERE ListID = @ListID"
                     commandMySQL = New MySql.Data.MySqlClient.MySqlCommand(Sql, oConnMySQL)
                     commandMySQL.Parameters.AddWithValue("@ListID", If(_tempCustomerType.ListID, ""))
@@ -1033,7 +1037,7 @@ Public Class CustomerTypes
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
                 'New custom UserData field: 2.1.0.17 enabled Show UserData option
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     ' Oracle uses the :name placeholder form rather than @name.
                     Sql = "SELECT COUNT(*) FROM customertype WHERE ListID = :ListID"
                     commandOracle = New OracleCommand(Sql, oConnOracle)
