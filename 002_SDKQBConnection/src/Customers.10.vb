@@ -43,6 +43,7 @@ Partial Public Class Customers
                     commandOracle = New OracleCommand(sSQLCmd, oConnOracle)
                     commandOracle.Parameters.Add(New OracleParameter("ListID", oRecord.ListID))
                     sID = commandOracle.ExecuteScalar()
+                    commandOracle.Dispose()
                 End If
                 ' COUNT(*) comes back boxed in an Object, and this comparison is resolved
                 ' late-bound at run time. Any count above zero takes the UPDATE path. A count of 2
@@ -507,6 +508,7 @@ Partial Public Class Customers
                         ' names LSData, so a new row gets the table's default for it.
                         .Parameters.Add(New OracleParameter("LSData", ""))
                         sSQLIndex = sSQLIndex & ",LSData=:LSData"
+                        sSQLIndex = sSQLIndex.Replace("UPDATE customer Set ,", "UPDATE customer Set ")
                         ' UserData is only written when non-empty. A stored value therefore
                         ' survives an update whose record carries none.
                         If oRecord.UserData <> "" Then
@@ -517,10 +519,8 @@ Partial Public Class Customers
                         ' text. Under positional binding its value must also be the final
                         ' parameter. Any new SET field must be inserted above this block, never
                         ' below it.
-                        If oRecord.ListID <> "" Then
-                            .Parameters.Add(New OracleParameter("ListID", oRecord.ListID))
-                            sSQLIndex = sSQLIndex & " WHERE ListID=:ListID"
-                        End If
+                        .Parameters.Add(New OracleParameter("ListID", If(oRecord.ListID, "")))
+                        sSQLIndex = sSQLIndex & " WHERE ListID=:ListID"
 
                         ' The connection and text are attached only after every parameter and SQL
                         ' piece is built. The shared oConnOracle must already be open, because
@@ -533,6 +533,7 @@ Partial Public Class Customers
                     ' or a constraint violation, goes to the Catch below, and this customer is not
                     ' counted as updated.
                     commandOracle.ExecuteNonQuery()
+                    commandOracle.Dispose()
                     ' Counts UPDATE statements that ran without error, not rows affected. The
                     ' return value of ExecuteNonQuery is ignored, so an update that matched no row
                     ' still adds one.
@@ -1106,6 +1107,7 @@ Partial Public Class Customers
                         .CommandText = sSQLIndex
                     End With
                     commandOracle.ExecuteNonQuery()
+                    commandOracle.Dispose()
                     ' Counts INSERT statements that completed. A failed insert never reaches this
                     ' line.
                     gRowsAdded = gRowsAdded + 1
@@ -1249,6 +1251,8 @@ Partial Public Class Customers
                                 ' Example with Name, City and SeqNum set: INSERT INTO
                                 ' shiptoaddressret ( Name,City,SeqNum ) VALUES (
                                 ' :Name,:City,:SeqNum ).
+                                sSQLFields = sSQLFields.TrimStart(","c)
+                                sSQLValues = sSQLValues.TrimStart(","c)
                                 sSQLIndex = sSQLIndex & sSQLFields & " ) VALUES ( " & sSQLValues & " )"
                                 .Connection = oConnOracle
                                 .CommandType = CommandType.Text
@@ -1257,6 +1261,7 @@ Partial Public Class Customers
                             ' Each ship-to entry is its own statement. A list of 3 entries means 3
                             ' INSERTs after the delete.
                             commandOracle.ExecuteNonQuery()
+                            commandOracle.Dispose()
                         Next
                     Catch ex As Exception
                         ' One failing ship-to row stops the rest of this customer's list. The next
@@ -1329,6 +1334,7 @@ Partial Public Class Customers
                                 .CommandText = sSQLIndex
                             End With
                             commandOracle.ExecuteNonQuery()
+                            commandOracle.Dispose()
                         Next
 
                     Catch ex As Exception
@@ -1444,6 +1450,7 @@ Partial Public Class Customers
                             ' The contact row is inserted before its own additional contacts, so
                             ' the nested rows always follow a contact row from this run.
                             commandOracle.ExecuteNonQuery()
+                            commandOracle.Dispose()
 
                             ' do the additional contacts list
 
@@ -1494,6 +1501,7 @@ Partial Public Class Customers
                                     .CommandText = sSQLIndex
                                 End With
                                 commandOracle.ExecuteNonQuery()
+                                commandOracle.Dispose()
                             Next
 
                         Next
@@ -1571,6 +1579,7 @@ Partial Public Class Customers
                                 .CommandText = sSQLIndex
                             End With
                             commandOracle.ExecuteNonQuery()
+                            commandOracle.Dispose()
                         Next
                     Catch ex As Exception
                         ' One failing note stops the rest of this customer's notes. Later
