@@ -162,8 +162,8 @@ Partial Public Class Customers
 
     End Function
     ''' <summary>
-    ''' Returns True only when the delete reports status code "0". Only the no-connection path sets
-    ''' errorMsg, and the other failures raise ErrorEvent instead.
+    ''' Returns True only when the delete reports status code "0". Only the no-connection path and
+    ''' an exception set errorMsg, and the other failures raise ErrorEvent instead.
     ''' </summary>
     Public Function DeleteCustomerFromQuickBooksByListID(ByVal ListID As String, Optional ByRef errorMsg As String = "") As Boolean
         Try
@@ -197,7 +197,9 @@ Partial Public Class Customers
             End If
 
         Catch ex As Exception
-            ' An exception returns False without raising ErrorEvent and without setting errorMsg.
+            ' An exception sets errorMsg, raises ErrorEvent and returns False.
+            errorMsg = "Customer table. ErrorExceptionMessage: " & ex.Message
+            RaiseEvent ErrorEvent("Customer table. ErrorExceptionMessage: " & ex.Message)
             Return False
         End Try
 
