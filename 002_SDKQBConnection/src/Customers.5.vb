@@ -41,10 +41,9 @@ Partial Public Class Customers
                                       gMyName)
                     End If
                 Catch ex As Exception
-                    NewError(TableNameQB, "AddRecords", gStatusMessage + ". Custom Field: " + data, gIDKEYUpdating, Nothing)
-                    glog.LogEntry(gError, "Error modifying record. Table: Customer. " + gStatusMessage + ". Custom Field: " & data,
+                    NewError(TableNameQB, "AddRecords", ex.Message + ". Custom Field: " + data, gIDKEYUpdating, Nothing)
+                    glog.LogEntry(gError, "Error modifying record. Table: Customer. " + ex.Message + ". Custom Field: " & data,
                                   gMyName)
-                    counter += 1
                 End Try
             Next
             Return True
@@ -63,7 +62,7 @@ Partial Public Class Customers
         'Add Data Ext
         Try
             Dim oldData As New List(Of String)
-            ' oldData is indexed 0-based by counter before counter is raised. The two lists must
+            ' oldData is indexed 0-based by counter - 1 once counter is raised. The two lists must
             ' therefore list the fields in the same order, or changes land on the wrong field.
             oldData = CustomFieldsListCopier(_sentCustomer.CustomField1, _sentCustomer.CustomField2,
                                                      _sentCustomer.CustomField3, _sentCustomer.CustomField4,
@@ -84,13 +83,12 @@ Partial Public Class Customers
 
             For Each data As String In gCustomFieldList
                 Try
-                    If data = oldData(counter) Then
-                        counter += 1
+                    counter += 1
+                    If data = oldData(counter - 1) Then
                         ' An unchanged field still advances the counter, which keeps the field
                         ' numbers aligned with their positions.
                         Continue For
                     End If
-                    counter += 1
                     ' The literal text "Null" marks a custom field to be removed. It gets a delete
                     ' request instead of a modify request, and the matching footer and response
                     ' parser are chosen the same way below.
@@ -119,10 +117,9 @@ Partial Public Class Customers
                                       gMyName)
                     End If
                 Catch ex As Exception
-                    NewError(TableNameQB, "ModRecords", gStatusMessage + ". Custom Field: " + data, gIDKEYUpdating, Nothing)
-                    glog.LogEntry(gError, "Error modifying record. Table: Customer. " + gStatusMessage + ". Custom Field: " & data,
+                    NewError(TableNameQB, "ModRecords", ex.Message + ". Custom Field: " + data, gIDKEYUpdating, Nothing)
+                    glog.LogEntry(gError, "Error modifying record. Table: Customer. " + ex.Message + ". Custom Field: " & data,
                                   gMyName)
-                    counter += 1
                 End Try
             Next
             Return True
