@@ -16,6 +16,7 @@ Partial Public Class Customers
         ' Taken before the querier thread starts, so this holds the value gtotalRecord had before
         ' the first response arrived.
         Dim maxReturned As Integer = gtotalRecord
+        Dim mThreadQuerier As Thread = Nothing
         Try
             mResponseQueue = New Queue(Of String)
             mRecordCount = 0
@@ -28,7 +29,7 @@ Partial Public Class Customers
             End If
             ' The querier starts before the tables are reset, so the QuickBooks query overlaps the
             ' table work below.
-            Dim mThreadQuerier As New Thread(AddressOf GetRecordsFromQb)
+            mThreadQuerier = New Thread(AddressOf GetRecordsFromQb)
             mThreadQuerier.Start()
             ' With "del", the customer and ship-to address tables are either recreated or emptied
             ' before any rows are written.
@@ -41,18 +42,22 @@ Partial Public Class Customers
             End If
             If OpenDatabaseConnection() = False Then
                 glog.LogEntry(gError, "Error Populating Customer Table. NO database connection.", gMyName, False)
+                mThreadQuerier.Abort()
                 RaiseEvent CancelEvent()
                 Return False
             End If
             AppendStartQuery(TableNameDB)
-            ' Polls the parsed queue without sleeping. Leaving the loop needs either a cancel or
-            ' enough blocks to use up maxReturned.
+            ' Polls the parsed queue without sleeping. Leaving the loop needs a cancel, enough
+            ' blocks to use up maxReturned, or the querier thread ending with nothing left queued.
             Do While True
                 If gCancel = True Then
                     ' Aborting the querier lands in its catch, which returns silently because of
                     ' the abort message or gCancel.
                     mThreadQuerier.Abort()
                     RaiseEvent CancelEvent()
+                    Return False
+                End If
+                If Not mThreadQuerier.IsAlive AndAlso mCustomerParsedQueue.Count = 0 Then
                     Return False
                 End If
                 If mCustomerParsedQueue.Count > 0 Then
@@ -79,6 +84,7 @@ Partial Public Class Customers
             AppendEndQuery(TableNameDB)
             Return True
         Catch ex As Exception
+            If mThreadQuerier IsNot Nothing Then mThreadQuerier.Abort()
             glog.LogEntry(gError, "Populate Block MultiThreat Customer  Table. " & ex.Message, gMyName, False)
             NewError(TableNameQB, "PopulateBlockMultiThreat", ex.Message, "", Nothing)
             TraceErrorSave(TableNameQB, "")
