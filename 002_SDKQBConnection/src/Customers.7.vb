@@ -231,10 +231,10 @@ Partial Public Class Customers
                             _requestIDXml += 1
                         Catch ex As Exception
                             'Add error
-                            Call NewError(TableNameQB, "AddRecords", gStatusMessage & ". Custom Field: " & _customField, gIDKEYUpdating, Nothing)
+                            Call NewError(TableNameQB, "AddRecords", ex.Message & ". Custom Field: " & _customField, gIDKEYUpdating, Nothing)
 
                             'Write to logfile
-                            glog.LogEntry(gError, "Error modifying record. Table: Customer. " & gStatusMessage & ". Custom Field: " & _customField, gMyName, False)
+                            glog.LogEntry(gError, "Error modifying record. Table: Customer. " & ex.Message & ". Custom Field: " & _customField, gMyName, False)
                             ' The ID advances even after an exception, so the next field gets a
                             ' new one.
                             _requestIDXml += 1
@@ -275,7 +275,7 @@ Partial Public Class Customers
                         Else
                             ' The warning fires only on an exact match of this message text. The
                             ' error is logged and recorded either way.
-                            If gStatusMessage = "A query request didn't find a matching object in QuickBooks" Then
+                            If gStatusMessage = "A query request did not find a matching object in QuickBooks" Then
                                 glog.LogEntry(gWarning, "Customer is empty or not supported for your version of QuickBooks. " & gStatusMessage, gMyName, False)
                             End If
                             'Write to logfile
@@ -454,9 +454,9 @@ Partial Public Class Customers
                         Catch ex As Exception
 
                             'Add error
-                            Call NewError(TableNameQB, "ModRecords", gStatusMessage & ". Custom Field: " & _customField, gIDKEYUpdating, Nothing)
+                            Call NewError(TableNameQB, "ModRecords", ex.Message & ". Custom Field: " & _customField, gIDKEYUpdating, Nothing)
                             'Write to logfile
-                            glog.LogEntry(gError, "Error modifying record. Table: Customer. " & gStatusMessage & ". Custom Field: " & _customField, gMyName, False)
+                            glog.LogEntry(gError, "Error modifying record. Table: Customer. " & ex.Message & ". Custom Field: " & _customField, gMyName, False)
                             _requestIDXml += 1
                         End Try
 
@@ -498,7 +498,7 @@ Partial Public Class Customers
                         GlobalVariable.gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempListID, gXmlBuilder.GetXmlRequest))
                         GlobalVariable.gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempListID, gResponse + gResponseQBError))
                     Else
-                        ' Exact text match again, and this text differs from the one checked in
+                        ' Exact text match again, with the same text as the one checked in
                         ' AddRecords. The error is logged and recorded either way.
                         If gStatusMessage = "A query request did not find a matching object in QuickBooks" Then
                             glog.LogEntry(gWarning, "Customer is empty or not supported for your version of QuickBooks. " & gStatusMessage, gMyName, False)
