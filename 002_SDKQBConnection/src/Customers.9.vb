@@ -72,6 +72,7 @@ Partial Public Class Customers
                     ' closes it; a closed connection throws, and that only fails this customer
                     ' inside the Try.
                     iCount = commandSQL.ExecuteScalar
+                    commandSQL.Dispose()
                 End If
 
                 ' Any count above zero takes the update path, including a ListID stored more than
@@ -529,6 +530,7 @@ Partial Public Class Customers
                         ' column's default.
                         .Parameters.AddWithValue("@LSData", "")
                         sSQLCmd = sSQLCmd & ",LSData=@LSData"
+                        sSQLCmd = sSQLCmd.Replace("UPDATE customer Set ,", "UPDATE customer Set ")
 
                         ' UserData is written only when it is non-empty, so an existing stored
                         ' value survives a blank.
@@ -539,10 +541,8 @@ Partial Public Class Customers
                         ' The WHERE clause is appended after every SET item. Any new SET item must
                         ' be added above this block, or it lands after the WHERE and breaks the
                         ' statement.
-                        If cust.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", cust.ListID)
-                            sSQLCmd = sSQLCmd & " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(cust.ListID, ""))
+                        sSQLCmd = sSQLCmd & " WHERE ListID=@ListID"
 
                         ' Connection, command type and text are set only after the statement is
                         ' complete. oConnSQL is a shared connection used by every command in this
@@ -1268,6 +1268,8 @@ Partial Public Class Customers
                                     sSQLvalues = sSQLvalues & ",@SeqNum"
                                 End If
 
+                                sSQLfields = sSQLfields.TrimStart(","c)
+                                sSQLvalues = sSQLvalues.TrimStart(","c)
                                 ' Example with Name, City and SeqNum 2: "INSERT INTO
                                 ' shiptoaddressret ( Name,City,SeqNum ) VALUES (
                                 ' @Name,@City,@SeqNum )".
