@@ -105,7 +105,7 @@ Public Class Database
 
     Public Function ConnectionStringForDisplay() As String
         If Len(OverwriteConnectionString) > 0 Then
-            Return OverwriteConnectionString
+            Return System.Text.RegularExpressions.Regex.Replace(OverwriteConnectionString, "((?:Password|Pwd)\s*=)[^;]*", "$1*********", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
         End If
 
         If DbType = DatabaseType.Access Then
