@@ -79,6 +79,12 @@ Public Class Databases
                 ' Get the Databases section
                 Dim databasesSection As XmlNode = doc.DocumentElement.SelectSingleNode("/ConfigFile/Databases")
 
+                ' Remove the existing Database entries before writing the current list
+                Dim oldEntries As XmlNodeList = databasesSection.SelectNodes("Database")
+                For idx As Integer = oldEntries.Count - 1 To 0 Step -1
+                    databasesSection.RemoveChild(oldEntries(idx))
+                Next
+
 
                 For Each dt As Database In databases
                     ' Section for each Database
