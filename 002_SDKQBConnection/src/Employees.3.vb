@@ -7,7 +7,7 @@ Partial Public Class Employees
 
     ''' <summary>
     ''' Pushes the custom field values of _sendEmployee to QuickBooks against the ListID of
-    ''' _sentEmployee. It returns False only if building the list throws before any request is sent.
+    ''' _sentEmployee. It returns False if building the list throws or no field is updated.
     ''' </summary>
     Private Function UpdateCustomFields(_sendEmployee As Employee, _sentEmployee As Employee) As Boolean
 
@@ -36,12 +36,13 @@ Partial Public Class Employees
                     gResponse = gXmlBuilder.NewSendRequest()
                     GetAttributesFromModRs("DataExt")
                     If gStatusSeverity = "Error" Then
-                        NewError(TableNameQB, "UpdateCustomFields", gStatusSeverity, _sendEmployee.ListID, errorList)
+                        NewError(TableNameQB, "UpdateCustomFields", gStatusMessage, _sendEmployee.ListID, errorList)
+                    Else
+                        updateSuccess = True
                     End If
                     ' The result is True once any field's request returns without an exception. A
-                    ' response with Error severity is logged but still counts, and the loop
+                    ' response with Error severity is logged and does not count, and the loop
                     ' carries on with the next field.
-                    updateSuccess = True
                     customCounter += 1
 
                 Catch ex As Exception
