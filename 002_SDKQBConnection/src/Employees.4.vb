@@ -119,8 +119,8 @@ Partial Public Class Employees
                             gResponseXmlList.Add(Tuple.Create(_createListId, gResponse & gResponseQBError))
                             _tempCount += 1
                         Catch ex As Exception
-                            NewError(TableNameQB, "AddRecords", gStatusMessage & ". Custom Field: " & _field, gIDKEYUpdating, Nothing)
-                            glog.LogEntry(gError, "Error modifying record. Table: Employee. " & gStatusMessage & ". Custom Field: " & _field, gMyName, False)
+                            NewError(TableNameQB, "AddRecords", ex.Message & ". Custom Field: " & _field, gIDKEYUpdating, Nothing)
+                            glog.LogEntry(gError, "Error modifying record. Table: Employee. " & ex.Message & ". Custom Field: " & _field, gMyName, False)
                             _tempCount += 1
                             Continue For
                         End Try
@@ -141,7 +141,7 @@ Partial Public Class Employees
                             SetOperationFieldListID(TableNameDB, employeeList.First.ListID)
                             RaiseEvent StatusEvent("Record refreshed on the database...")
                         Else
-                            If gStatusMessage = "A query request didn't find a matching object in QuickBooks" Then
+                            If gStatusMessage = "A query request did not find a matching object in QuickBooks" Then
                                 glog.LogEntry(gWarning, "Employee is empty or not supported for your version of QuickBooks. " & gStatusMessage, gMyName, False)
                             End If
                             glog.LogEntry(gError, "Error Populating  Employee   Table. " & gStatusMessage, gMyName, False)
@@ -244,8 +244,8 @@ Partial Public Class Employees
                             gResponseXmlList.Add(Tuple.Create(_editedListId, gResponse & gResponseQBError))
                             _tempCount += 1
                         Catch ex As Exception
-                            NewError(TableNameQB, "ModRecords", gStatusMessage & ". Custom Field: " & _field, gIDKEYUpdating, Nothing)
-                            glog.LogEntry(gError, "Error modifying record. Table: Employee. " & gStatusMessage & ". Custom Field: " & _field, gMyName, False)
+                            NewError(TableNameQB, "ModRecords", ex.Message & ". Custom Field: " & _field, gIDKEYUpdating, Nothing)
+                            glog.LogEntry(gError, "Error modifying record. Table: Employee. " & ex.Message & ". Custom Field: " & _field, gMyName, False)
                             _tempCount += 1
                             Continue For
                         End Try
