@@ -58,6 +58,7 @@ Partial Public Class Employees
                     ' COUNT(*) comes back as a boxed Integer. The comparison below is late-bound
                     ' because cnt is an Object.
                     cnt = commandSQL.ExecuteScalar()
+                    commandSQL.Dispose()
                 End If
 
                 ' Any count above zero takes the update path, including a duplicate ListID. The
@@ -566,6 +567,7 @@ Partial Public Class Employees
                         ' sets it.
                         .Parameters.AddWithValue("@LSData", "")
                         strSQL = strSQL & ",LSData=@LSData"
+                        strSQL = strSQL.Replace("UPDATE employee Set ,", "UPDATE employee Set ")
 
                         If _employee.UserData <> "" Then
                             .Parameters.AddWithValue("@UserData", _employee.UserData)
@@ -1494,6 +1496,8 @@ Partial Public Class Employees
                                 ' With a wage ListID and a rate set, this gives "INSERT INTO
                                 ' earningsret ( PayrollItemWageRef_ListID,Rate ) VALUES (
                                 ' @PayrollItemWageRef_ListID,@Rate )".
+                                paramList = paramList.TrimStart(","c)
+                                paramValues = paramValues.TrimStart(","c)
                                 strSQL = strSQL + paramList + " ) VALUES ( " + paramValues + " )"
 
                                 .Connection = oConnSQL
