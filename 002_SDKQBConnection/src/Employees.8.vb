@@ -59,6 +59,7 @@ Partial Public Class Employees
                ' command is separate.
                commandOracle.Parameters.Add(New OracleParameter("ListID", objemployee.ListID))
                salesrepcount = commandOracle.ExecuteScalar
+               commandOracle.Dispose()
             End If
 
             ' Any count above zero means the ListID is already stored. Duplicates still take the
@@ -461,6 +462,7 @@ Partial Public Class Employees
                   ' Oracle stores an empty string as NULL, so every update sets LSData to NULL.
                   .Parameters.Add(New OracleParameter("LSData", ""))
                   sqlquery = sqlquery & ",LSData=:LSData"
+                  sqlquery = sqlquery.Replace("UPDATE employee Set ,", "UPDATE employee Set ")
                   ' UserData is overwritten only when a value came in. An empty value keeps what
                   ' is stored.
                   If objemployee.UserData <> "" Then
@@ -1006,6 +1008,7 @@ Partial Public Class Employees
             End If
 
          Catch ex As Exception
+            If commandOracle IsNot Nothing Then commandOracle.Dispose()
             ' The logged statement holds placeholders only, so field values such as SSN do not
             ' appear in the log. The ListID is written out in full.
             glog.LogEntry(gError, "Error Populating Oracle  db. ListID:" & objemployee.ListID & ". " & sqlquery & " " & ex.Message, gMyName, False)
@@ -1101,6 +1104,7 @@ Partial Public Class Employees
                      commandOracle.Dispose()
                   Next
                Catch ex As Exception
+                  If commandOracle IsNot Nothing Then commandOracle.Dispose()
                   ' The logged statement is the contact INSERT that was being built when the
                   ' failure happened.
                   glog.LogEntry(gError, "Error Populating Oracle  db. ListID:" & objemployee.ListID & ". " & sqlquery & " " & ex.Message, gMyName, False)
@@ -1189,6 +1193,7 @@ Partial Public Class Employees
                      commandOracle.Dispose()
                   Next
                Catch ex As Exception
+                  If commandOracle IsNot Nothing Then commandOracle.Dispose()
                   ' The failure is logged with the employee's ListID and the note INSERT being
                   ' built, and the next employee is processed.
                   glog.LogEntry(gError, "Error Populating Oracle  db. ListID:" & objemployee.ListID & ". " & sqlquery & " " & ex.Message, gMyName, False)
@@ -1270,6 +1275,8 @@ Partial Public Class Employees
                         ' With a wage ListID, a Rate and a SeqNum, this gives "INSERT INTO
                         ' earningsret ( PayrollItemWageRef_ListID,Rate,SeqNum ) VALUES (
                         ' :PayrollItemWageRef_ListID,:Rate,:SeqNum )".
+                        sqlcolumns = sqlcolumns.TrimStart(","c)
+                        sqlvalues = sqlvalues.TrimStart(","c)
                         sqlquery = sqlquery & sqlcolumns & " ) VALUES ( " & sqlvalues & " )"
 
                         .Connection = oConnOracle
@@ -1282,6 +1289,7 @@ Partial Public Class Employees
 
                   Next
                Catch ex As Exception
+                  If commandOracle IsNot Nothing Then commandOracle.Dispose()
                   ' The failure is logged with the employee's ListID and the earnings INSERT being
                   ' built, and the next employee is processed.
                   glog.LogEntry(gError, "Error Populating Oracle  db. ListID:" & objemployee.ListID & ". " & sqlquery & " " & ex.Message, gMyName, False)
