@@ -125,9 +125,9 @@ Partial Public Class Employees
 
             Dim sendList As New List(Of String)
 
-            ' sendList now refers to the caller's FullNames list, so the FullName added below is
-            ' appended to that same list and stays in it after this call returns.
-            If Not IsNothing(FullNames) Then sendList = FullNames
+            ' sendList now holds a copy of the caller's FullNames list, so the FullName added below
+            ' does not change the caller's list.
+            If Not IsNothing(FullNames) Then sendList = New List(Of String)(FullNames)
             ' When both FullName and FullNames are Nothing, no FullName element is written and the
             ' request is limited only by ActiveStatus and MaxReturned.
             If Not IsNothing(FullName) Then sendList.Add(FullName)
