@@ -44,6 +44,7 @@ Partial Public Class Estimates
                     ' parameter whose Value is Nothing as not supplied.
                     commandSQL.Parameters.AddWithValue("@TxnID", If(qbEstimate.TxnID, ""))
                     iExist = commandSQL.ExecuteScalar
+                    commandSQL.Dispose()
                 End If
 
 
@@ -328,6 +329,21 @@ Partial Public Class Estimates
                         If qbEstimate.ExternalGUID <> "" Then
                             .Parameters.AddWithValue("@ExternalGUID", qbEstimate.ExternalGUID)
                             isql = isql & ",ExternalGUID=@ExternalGUID"
+                        End If
+
+                        If qbEstimate.CustSalesTaxCodeRef_ListID <> "" Then
+                            .Parameters.AddWithValue("@CustSalesTaxCodeRef_ListID", qbEstimate.CustSalesTaxCodeRef_ListID)
+                            isql = isql & ",CustSalesTaxCodeRef_ListID=@CustSalesTaxCodeRef_ListID"
+                        End If
+
+                        If qbEstimate.CustSalesTaxCodeRef_FullName <> "" Then
+                            .Parameters.AddWithValue("@CustSalesTaxCodeRef_FullName", qbEstimate.CustSalesTaxCodeRef_FullName)
+                            isql = isql & ",CustSalesTaxCodeRef_FullName=@CustSalesTaxCodeRef_FullName"
+                        End If
+
+                        If qbEstimate.Other <> "" Then
+                            .Parameters.AddWithValue("@Other", qbEstimate.Other)
+                            isql = isql & ",Other=@Other"
                         End If
 
                         If qbEstimate.CustomField1 <> "" Then
@@ -781,9 +797,6 @@ Partial Public Class Estimates
                             iSQLValue = iSQLValue & ",@ExternalGUID"
                         End If
 
-                        ' CustSalesTaxCodeRef_ListID, CustSalesTaxCodeRef_FullName and Other are
-                        ' written only on insert. The update path leaves them as they were first
-                        ' stored.
                         If qbEstimate.CustSalesTaxCodeRef_ListID <> "" Then
                             .Parameters.AddWithValue("@CustSalesTaxCodeRef_ListID", qbEstimate.CustSalesTaxCodeRef_ListID)
                             iSQLInsert = iSQLInsert & ",CustSalesTaxCodeRef_ListID"
@@ -1347,7 +1360,7 @@ Partial Public Class Estimates
             ' EstimateLineGroupRet
             For Each qbEstimate In _estimateList
                 ' Runs last among the child passes. It writes group rows and the lines inside each
-                ' group, relying on the line pass having already cleared estimatelineret.
+                ' group, relying on estimatelineret having been cleared by the line pass or below.
                 If qbEstimate.estimateLineGroupRetList.Count > 0 Then
                     Try
                         'for user cancel
@@ -1356,19 +1369,23 @@ Partial Public Class Estimates
                             Exit Sub
                         End If
 
-                        ' Clears only estimatelinegroupret for this TxnID. Lines inside the groups
-                        ' are not removed here.
+                        ' Clears estimatelinegroupret for this TxnID. Lines inside the groups are
+                        ' removed here only when the line pass skipped this estimate.
                         DeleteChildRecordFromDB("estimatelinegroupret", qbEstimate.TxnID)
+                        If qbEstimate.estimateLineRetList.Count = 0 Then
+                            DeleteChildRecordFromDB("estimatelineret", qbEstimate.TxnID)
+                        End If
                         RaiseEvent StatusEvent("Sending to database: EstimateLineGroupRet")
                         Dim iCount As Long = 0
                         Dim iTotal As Long = qbEstimate.estimateLineGroupRetList.Count
+                        For Each qbEstimateLineGroupRet In qbEstimate.estimateLineGroupRetList
+                            iTotal = iTotal + qbEstimateLineGroupRet.estimateLineRetList.Count
+                        Next
 
                         For Each qbEstimateLineGroupRet In qbEstimate.estimateLineGroupRetList
                             iCount = iCount + 1
-                            ' iTotal counts only the groups, but iCount also advances for each
-                            ' line inside a group, so iCount can pass iTotal. For two groups of
-                            ' three lines each, the reported counts run from 1 to 8 against a
-                            ' total of 2.
+                            ' iCount advances for each group and for each line inside a group,
+                            ' and iTotal counts both.
                             RaiseEvent RecordEvent(iCount, iTotal)
                             iSQLInsert = ""
                             iSQLValue = ""
