@@ -58,6 +58,7 @@ Partial Public Class Estimates
                     commandMySQL.Parameters.AddWithValue("@TxnID", qp.TxnID)
 
                     SqlValue = commandMySQL.ExecuteScalar()
+                    commandMySQL.Dispose()
 
                 End If
 
@@ -377,10 +378,24 @@ Partial Public Class Estimates
                             sSQLCmd = sSQLCmd & ",ExternalGUID=@ExternalGUID"
                         End If
 
-                        ' The UPDATE does not write CustSalesTaxCodeRef_ListID,
-                        ' CustSalesTaxCodeRef_FullName or Other, though the INSERT below does. For
-                        ' an existing row, those columns keep the values they were given when the
-                        ' row was first inserted.
+                        ' The UPDATE writes CustSalesTaxCodeRef_ListID,
+                        ' CustSalesTaxCodeRef_FullName and Other, as the INSERT below does. For
+                        ' an existing row, a blank value leaves those columns as they are.
+                        If qp.CustSalesTaxCodeRef_ListID <> "" Then
+                            .Parameters.AddWithValue("@CustSalesTaxCodeRef_ListID", qp.CustSalesTaxCodeRef_ListID)
+                            sSQLCmd = sSQLCmd & ",CustSalesTaxCodeRef_ListID=@CustSalesTaxCodeRef_ListID"
+                        End If
+
+                        If qp.CustSalesTaxCodeRef_FullName <> "" Then
+                            .Parameters.AddWithValue("@CustSalesTaxCodeRef_FullName", qp.CustSalesTaxCodeRef_FullName)
+                            sSQLCmd = sSQLCmd & ",CustSalesTaxCodeRef_FullName=@CustSalesTaxCodeRef_FullName"
+                        End If
+
+                        If qp.Other <> "" Then
+                            .Parameters.AddWithValue("@Other", qp.Other)
+                            sSQLCmd = sSQLCmd & ",Other=@Other"
+                        End If
+
                         If qp.CustomField1 <> "" Then
                             .Parameters.AddWithValue("@CustomField1", qp.CustomField1)
                             sSQLCmd = sSQLCmd & ",CustomField1=@CustomField1"
@@ -1500,19 +1515,27 @@ Partial Public Class Estimates
                         'Delete all records before save
                         DeleteChildRecordFromDB("estimatelinegroupret", qp.TxnID)
 
-                        ' Only estimatelinegroupret is cleared here. The member lines written
-                        ' below go into estimatelineret without a delete in this pass.
+                        ' estimatelineret is cleared here only when the line pass skipped this
+                        ' estimate, before the member lines below are written into it.
+                        If qp.estimateLineRetList.Count = 0 Then
+                            DeleteChildRecordFromDB("estimatelineret", qp.TxnID)
+                        End If
                         RaiseEvent StatusEvent("Sending to database: " & "EstimateLineGroupRet")
 
                         ' Shared by the group rows and their member lines for this estimate, and
                         ' restarted at 0 for each estimate.
                         Dim rIndex As Long = 0
 
+                        Dim rTotal As Long = qp.estimateLineGroupRetList.Count
+                        For Each qpg In qp.estimateLineGroupRetList
+                            rTotal = rTotal + qpg.estimateLineRetList.Count
+                        Next
+
                         For Each qpd In qp.estimateLineGroupRetList
 
                             rIndex = rIndex + 1
 
-                            RaiseEvent RecordEvent(rIndex, qp.estimateLineGroupRetList.Count)
+                            RaiseEvent RecordEvent(rIndex, rTotal)
 
                             sqlSelectString = ""
                             sqlValuesString = ""
@@ -1720,7 +1743,7 @@ Partial Public Class Estimates
                                 ' per group and once per member line.
                                 rIndex = rIndex + 1
 
-                                RaiseEvent RecordEvent(rIndex, qp.estimateLineGroupRetList.Count)
+                                RaiseEvent RecordEvent(rIndex, rTotal)
 
                                 sqlSelectString = ""
                                 sqlValuesString = ""
