@@ -26,6 +26,7 @@ Partial Public Class Estimates
                     commandOracle = New Oracle.ManagedDataAccess.Client.OracleCommand(strOraSQLTest, oConnOracle)
                     commandOracle.Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TxnID", pEstimateRet.TxnID))
                     lcount = commandOracle.ExecuteScalar()
+                    commandOracle.Dispose()
                 End If
 
 
@@ -314,6 +315,21 @@ Partial Public Class Estimates
                         If pEstimateRet.ExternalGUID <> "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ExternalGUID", pEstimateRet.ExternalGUID))
                             strOraSQL += ",ExternalGUID=:ExternalGUID"
+                        End If
+
+                        If pEstimateRet.CustSalesTaxCodeRef_ListID <> "" Then
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("CustSalesTaxCodeRef_ListID", pEstimateRet.CustSalesTaxCodeRef_ListID))
+                            strOraSQL += ",CustSalesTaxCodeRef_ListID=:CustSalesTaxCodeRef_ListID"
+                        End If
+
+                        If pEstimateRet.CustSalesTaxCodeRef_FullName <> "" Then
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("CustSalesTaxCodeRef_FullName", pEstimateRet.CustSalesTaxCodeRef_FullName))
+                            strOraSQL += ",CustSalesTaxCodeRef_FullName=:CustSalesTaxCodeRef_FullName"
+                        End If
+
+                        If pEstimateRet.Other <> "" Then
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Other", pEstimateRet.Other))
+                            strOraSQL += ",Other=:Other"
                         End If
 
                         If pEstimateRet.CustomField1 <> "" Then
@@ -880,8 +896,11 @@ Partial Public Class Estimates
                         .CommandType = CommandType.Text
                         .CommandText = strOraSQL
                     End With
-                    commandOracle.ExecuteNonQuery()
-                    commandOracle.Dispose()
+                    Try
+                        commandOracle.ExecuteNonQuery()
+                    Finally
+                        commandOracle.Dispose()
+                    End Try
                     gRowsAdded += 1
                 End If
             Catch ex As Exception
@@ -1235,10 +1254,16 @@ Partial Public Class Estimates
                         End If
 
                         DeleteChildRecordFromDB("estimatelinegroupret", pEstimateRet.TxnID)
+                        If pEstimateRet.estimateLineRetList.Count = 0 Then
+                            DeleteChildRecordFromDB("estimatelineret", pEstimateRet.TxnID)
+                        End If
 
                         RaiseEvent StatusEvent("Sending to database: " + "EstimateLineGroupRet")
                         Dim i1 As Long = 0
                         Dim j1 As Long = pEstimateRet.estimateLineGroupRetList.Count
+                        For Each cGroupRet As EstimateLineGroupRet In pEstimateRet.estimateLineGroupRetList
+                            j1 += cGroupRet.estimateLineRetList.Count
+                        Next
                         For Each cEstimateRet As EstimateLineGroupRet In pEstimateRet.estimateLineGroupRetList
                             i1 = i1 + 1
                             RaiseEvent RecordEvent(i1, j1)
