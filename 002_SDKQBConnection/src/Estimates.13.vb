@@ -44,7 +44,7 @@ Partial Public Class Estimates
                 ' A negative status adds nothing. A non-numeric status throws and ends up in the
                 ' Catch.
                 If Convert.ToInt32(gStatusCode) >= 0 Then
-                    xNl2 = gResponseNode.SelectNodes("//EstimateRet")
+                    xNl2 = gResponseNode.SelectNodes(".//EstimateRet")
                     For i = 0 To xNl2.Count - 1
                         ' Cancelling mid-loop keeps the estimates already added to the list.
                         If gCancel Then
