@@ -147,6 +147,7 @@ Partial Public Class Estimates
             If FromTxnDate >= ToTxnDate Then
                 errorMsg = "Error: FromModifiedDate cannot be bigger or equal than ToModifiedDate"
                 RaiseEvent ErrorEvent("Estimate table: Error: FromModifiedDate cannot be bigger or equal than ToModifiedDate")
+                Return New List(Of Estimate)
             End If
 
             estimateList = New List(Of Estimate)
@@ -366,7 +367,7 @@ Partial Public Class Estimates
 
             Dim tmpListIDs = New List(Of String)
 
-            If Not IsNothing(ListIDs) Then tmpListIDs = ListIDs
+            If Not IsNothing(ListIDs) Then tmpListIDs = New List(Of String)(ListIDs)
 
             ' A Nothing ListID is skipped. An empty string is still sent as a ListID element.
             If Not IsNothing(ListID) Then tmpListIDs.Add(ListID)
@@ -474,7 +475,7 @@ Partial Public Class Estimates
 
             Dim tmpFullNames = New List(Of String)
 
-            If Not IsNothing(FullNames) Then tmpFullNames = FullNames
+            If Not IsNothing(FullNames) Then tmpFullNames = New List(Of String)(FullNames)
 
             ' A Nothing FullName is skipped. An empty string is still sent as a FullName element.
             If Not IsNothing(FullName) Then tmpFullNames.Add(FullName)
