@@ -171,6 +171,10 @@ Partial Public Class Estimates
 
                 .OpenAggregateOnly("EstimateQueryRq", "", "", "")
 
+                If MaxReturned > 0 Then
+                    .CreateElement("MaxReturned", MaxReturned)
+                End If
+
                 'group: RefNumberFilter
 
                 .OpenAggregateOnly("RefNumberFilter", "", "", "")
@@ -184,11 +188,6 @@ Partial Public Class Estimates
                 .CreateElement("RefNumber", RefNumber)
 
                 .EndAggregate("RefNumberFilter")
-
-
-                If MaxReturned > 0 Then
-                    .CreateElement("MaxReturned", MaxReturned)
-                End If
 
                 'group: RefNumberFilter
 
@@ -290,6 +289,10 @@ Partial Public Class Estimates
 
                 .OpenAggregateOnly("EstimateQueryRq", "", "", "")
 
+                If MaxReturned > 0 Then
+                    .CreateElement("MaxReturned", MaxReturned)
+                End If
+
                 'group: RefNumberRangeFilter
 
                 .OpenAggregateOnly("RefNumberRangeFilter", "", "", "")
@@ -302,11 +305,6 @@ Partial Public Class Estimates
                 .EndAggregate("RefNumberRangeFilter")
 
                 'group: RefNumberRangeFilter
-
-
-                If MaxReturned > 0 Then
-                    .CreateElement("MaxReturned", MaxReturned)
-                End If
 
 
                 'Get line items
@@ -421,6 +419,7 @@ Partial Public Class Estimates
             Return False
 
         Catch ex As Exception
+            RaiseEvent ErrorEvent("Estimate table. ErrorExceptionMessage: " & ex.Message)
             Return False
         End Try
 
