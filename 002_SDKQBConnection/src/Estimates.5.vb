@@ -147,6 +147,7 @@ Partial Public Class Estimates
             .Memo = _Memo
             .CustomerMsgRef_ListID = _CustomerMsgRef_ListID
             .CustomerMsgRef_FullName = _CustomerMsgRef_FullName
+            .IsToBeEmailed = _IsToBeEmailed
             .IsTaxIncluded = _IsTaxIncluded
             .CustSalesTaxCodeRef_ListID = _CustSalesTaxCodeRef_ListID
             .CustSalesTaxCodeRef_FullName = _CustSalesTaxCodeRef_FullName
@@ -211,9 +212,7 @@ Partial Public Class Estimates
 
             Dim tempList As New List(Of Estimate)
 
-            ' This aliases the caller's list rather than copying it, so adding _Estimate on the
-            ' next line also appends it to the caller's list.
-            If Not IsNothing(_EstimateList) Then tempList = _EstimateList
+            If Not IsNothing(_EstimateList) Then tempList = New List(Of Estimate)(_EstimateList)
             If Not IsNothing(_Estimate) Then tempList.Add(_Estimate)
 
             For Each tempEstimate In tempList
