@@ -174,6 +174,7 @@ Partial Public Class Estimates
         ' The count is captured before the reader thread starts, because that thread overwrites
         ' gtotalRecord.
         Dim totalRecordsReadFromQB As Integer = gtotalRecord
+        Dim recordsReaFromQbThread As Thread = Nothing
         Try
             'release memory from quickbook record queue 
             mResponseQueue = New Queue(Of String)
@@ -184,7 +185,7 @@ Partial Public Class Estimates
                 RaiseEvent CancelEvent()
                 Return False
             End If
-            Dim recordsReaFromQbThread As New Thread(AddressOf GetRecordsFromQb)
+            recordsReaFromQbThread = New Thread(AddressOf GetRecordsFromQb)
             recordsReaFromQbThread.Start()
             ' The table is cleared while the reader thread is already querying QuickBooks.
             If gAppendData = "del" And gCreateTablesFromScratch = True Then
@@ -193,6 +194,7 @@ Partial Public Class Estimates
                 DeleteRecordFromDB(TableNameDB, True)
             End If
             If Not (OpenDatabaseConnection()) Then
+                recordsReaFromQbThread.Abort()
                 glog.LogEntry(gError, "Error Populating Estimate Table. NO database connection.", gMyName, False)
                 RaiseEvent CancelEvent()
                 Return False
@@ -206,9 +208,17 @@ Partial Public Class Estimates
                     RaiseEvent CancelEvent()
                     Return False
                 End If
-                ' The loop returns to the cancel check without waiting, so cancellation is still
-                ' seen while no block is ready.
+                ' While no block is ready the loop waits briefly and returns to the cancel check,
+                ' so cancellation is still seen. Once the reader has ended with nothing left to
+                ' write, the loop ends; a reader that failed before reading every record ends the
+                ' load without the end query.
                 If mEstimateParsedQueue.Count = 0 Then
+                    If Not recordsReaFromQbThread.IsAlive AndAlso mEstimateParsedQueue.Count = 0 Then
+                        If mRecordCount >= gtotalRecord Then Exit Do
+                        glog.LogEntry(gError, "Populate Block MultiThreat Estimate  Table. Reader stopped before all records were read.", gMyName, False)
+                        Return False
+                    End If
+                    Thread.Sleep(10)
                     Continue Do
                 End If
                 RaiseEvent StatusEvent("Sending records to database")
@@ -232,6 +242,9 @@ Partial Public Class Estimates
             AppendEndQuery(TableNameDB)
             Return True
         Catch ex As Exception
+            If recordsReaFromQbThread IsNot Nothing Then
+                recordsReaFromQbThread.Abort()
+            End If
             glog.LogEntry(gError, "Populate Block MultiThreat Estimate  Table. " + ex.Message, gMyName, False)
             NewError(TableNameQB, "PopulateBlockMultiThreat", ex.Message, "", Nothing)
             TraceErrorSave(TableNameQB, "")
