@@ -139,6 +139,7 @@ Partial Public Class Estimates
             TraceUpdateSave(TableNameQB)
             Return True
         Catch ex As Exception
+            If dataReaderObject IsNot Nothing AndAlso Not dataReaderObject.IsClosed Then dataReaderObject.Close()
             glog.LogEntry(gError, "Error Updating QuickBooks Estimate table. " & ex.Message, gMyName, False)
             NewError(TableNameQB, "UpdateQB", ex.Message, "", Nothing)
             Return False
@@ -234,9 +235,11 @@ Partial Public Class Estimates
                 'Creates and adds Row.
                 ErrorString = _tempEstimate.BuildXml_AddRq
 
-                ' Returns without sending the request and without recording an error or request
-                ' log entry.
+                ' Returns without sending the request and without a request log entry. The error
+                ' is recorded.
                 If ErrorString <> "" Then
+                    glog.LogEntry(gError, "Estimate table. TxnID: " & _tempEstimate.TxnID & ". Error . " & ErrorString, gMyName, False)
+                    NewError(TableNameQB, "AddRecords", ErrorString, gIDKEYUpdating, Nothing)
                     Exit Sub
                 End If
 
@@ -340,9 +343,8 @@ Partial Public Class Estimates
                             gResponseXmlList.Add(Tuple.Create(TxnID, gResponse & gResponseQBError))
 
                         Catch ex As Exception
-                            NewError(TableNameQB, "AddRecords", gStatusMessage & ". Custom Field: " & item, gIDKEYUpdating, Nothing)
-                            glog.LogEntry(gError, "Error modifying record. Table: Estimate. " & gStatusMessage & ". Custom Field: " & item, gMyName, False)
-                            qbDBCounter = qbDBCounter + 1
+                            NewError(TableNameQB, "AddRecords", ex.Message & ". Custom Field: " & item, gIDKEYUpdating, Nothing)
+                            glog.LogEntry(gError, "Error modifying record. Table: Estimate. " & ex.Message & ". Custom Field: " & item, gMyName, False)
                             Continue For
                         End Try
 
@@ -397,7 +399,7 @@ Partial Public Class Estimates
 
             Else
                 'Error parsing record
-                gRequestXmlList.Add(Tuple.Create(_tempEstimate.TxnID, gXmlBuilder.GetXmlRequest))
+                gRequestXmlList.Add(Tuple.Create(_tempEstimate.TxnID, ""))
                 ' The response log holds the validation message in place of a QuickBooks reply.
                 gResponseXmlList.Add(Tuple.Create(_tempEstimate.TxnID, ErrorString))
                 glog.LogEntry(gError, "Estimate table. TxnID: " & _tempEstimate.TxnID & ". Error . " & ErrorString, gMyName, False)
