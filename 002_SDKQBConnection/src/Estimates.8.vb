@@ -33,9 +33,14 @@ Partial Public Class Estimates
 TryToSendAgain:
 
                 BuildXmlTableHeaderModRq(TableNameQB, _requestID)
-                ' A non-empty result ends the method without logging, raising an error or
-                ' recording any request or response.
-                If _tempEstimate.BuildXml_ModRq <> "" Then
+                ' A non-empty result is logged and recorded as an error, then ends the method.
+                tempErrorString = _tempEstimate.BuildXml_ModRq
+                If tempErrorString <> "" Then
+                    glog.LogEntry(gError, "Estimate table. TxnID: " & _tempEstimate.TxnID & ". Error . " & tempErrorString, gMyName, False)
+                    NewError(TableNameQB, "ModRecords", tempErrorString, gIDKEYUpdating, Nothing)
+                    gOperationResult = tempErrorString
+                    SetOperationFieldTxnID(TableNameDB, _tempEstimate.TxnID)
+                    RaiseEvent StatusEvent("Error parsing record from database...")
                     Exit Sub
                 End If
                 BuildXmlTableFooterModRq(TableNameQB)
@@ -96,10 +101,8 @@ TryToSendAgain:
                             GlobalVariable.gRequestXmlList.Add(Tuple.Create(Of String, String)(tempTxnID, gXmlBuilder.GetXmlRequest))
                             GlobalVariable.gResponseXmlList.Add(Tuple.Create(Of String, String)(tempTxnID, gResponse & gResponseQBError))
                         Catch ex As Exception
-                            NewError(TableNameQB, "ModRecords", gStatusMessage & ". Custom Field: " & customField, gIDKEYUpdating, Nothing)
-                            glog.LogEntry(gError, "Error modifying record. Table: Estimate. " & gStatusMessage & ". Custom Field: " & customField, gMyName, False)
-                            ' The next field's ID skips one after an exception.
-                            _requestID2 += 1
+                            NewError(TableNameQB, "ModRecords", ex.Message & ". Custom Field: " & customField, gIDKEYUpdating, Nothing)
+                            glog.LogEntry(gError, "Error modifying record. Table: Estimate. " & ex.Message & ". Custom Field: " & customField, gMyName, False)
                         End Try
                     Next
 
@@ -144,7 +147,7 @@ TryToSendAgain:
                     RaiseEvent StatusEvent("Error modifying record from QuickBooks...")
                 End If
             Else
-                GlobalVariable.gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempEstimate.TxnID, gXmlBuilder.GetXmlRequest))
+                GlobalVariable.gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempEstimate.TxnID, ""))
                 ' No modify request was sent, so the validation message is stored as the response.
                 GlobalVariable.gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempEstimate.TxnID, tempErrorString))
                 glog.LogEntry(gError, "Estimate table. TxnID: " & _tempEstimate.TxnID & ". Error . " & tempErrorString, gMyName, False)
@@ -162,8 +165,7 @@ TryToSendAgain:
 #Region "Response To database"
 
     ''' <summary>
-    ''' A DbType not listed here writes nothing. Errors are only logged and not rethrown, so the
-    ''' caller still reports the record as updated.
+    ''' A DbType not listed here writes nothing. Errors are logged and rethrown to the caller.
     ''' </summary>
     Private Sub SendResponseToDatabase(_estimateList As List(Of Estimate))
         Try
@@ -181,6 +183,7 @@ TryToSendAgain:
             End Select
         Catch ex As Exception
             glog.LogEntry(gError, "Error Sending Estimate Response to database. " & ex.Message, gMyName, False)
+            Throw
         End Try
     End Sub
 
