@@ -49,6 +49,7 @@ Partial Public Class Estimates
                     ' value.
                     commandAccess.Parameters.AddWithValue("@TxnID", If(dataRecord.TxnID, ""))
                     _id = commandAccess.ExecuteScalar
+                    commandAccess.Dispose()
                 End If
 
 
@@ -306,6 +307,18 @@ Partial Public Class Estimates
                         If dataRecord.ExternalGUID <> "" Then
                             .Parameters.AddWithValue("@ExternalGUID", dataRecord.ExternalGUID)
                             SQLStmt = SQLStmt & ",ExternalGUID=@ExternalGUID"
+                        End If
+                        If dataRecord.CustSalesTaxCodeRef_ListID <> "" Then
+                            .Parameters.AddWithValue("@CustSalesTaxCodeRef_ListID", dataRecord.CustSalesTaxCodeRef_ListID)
+                            SQLStmt = SQLStmt & ",CustSalesTaxCodeRef_ListID=@CustSalesTaxCodeRef_ListID"
+                        End If
+                        If dataRecord.CustSalesTaxCodeRef_FullName <> "" Then
+                            .Parameters.AddWithValue("@CustSalesTaxCodeRef_FullName", dataRecord.CustSalesTaxCodeRef_FullName)
+                            SQLStmt = SQLStmt & ",CustSalesTaxCodeRef_FullName=@CustSalesTaxCodeRef_FullName"
+                        End If
+                        If dataRecord.Other <> "" Then
+                            .Parameters.AddWithValue("@Other", dataRecord.Other)
+                            SQLStmt = SQLStmt & ",Other=@Other"
                         End If
                         If dataRecord.CustomField1 <> "" Then
                             .Parameters.AddWithValue("@CustomField1", dataRecord.CustomField1)
@@ -1227,15 +1240,22 @@ Partial Public Class Estimates
                             Exit Sub
                         End If
 
-                        ' Only the group table is cleared here. The member lines inserted below go
-                        ' to estimatelineret, which this call does not name.
+                        ' The group table is cleared here. The member lines inserted below go to
+                        ' estimatelineret, which is cleared here only when the line pass above did
+                        ' not already clear it for this estimate.
                         Call DeleteChildRecordFromDB("estimatelinegroupret", dataRecord.TxnID)
+                        If dataRecord.estimateLineRetList.Count = 0 Then
+                            Call DeleteChildRecordFromDB("estimatelineret", dataRecord.TxnID)
+                        End If
 
                         RaiseEvent StatusEvent("Sending to database: EstimateLineGroupRet")
 
                         iCounter = 0
                         Dim listCount As Long
                         listCount = dataRecord.estimateLineGroupRetList.Count
+                        For Each dataComponentRecord As EstimateLineGroupRet In dataRecord.estimateLineGroupRetList
+                            listCount = listCount + dataComponentRecord.estimateLineRetList.Count
+                        Next
 
                         For Each dataComponentRecord As EstimateLineGroupRet In dataRecord.estimateLineGroupRetList
 
