@@ -279,7 +279,7 @@ Partial Public Class Estimates
 
             ' The single TxnID goes after the entries of TxnIDs. A Nothing TxnID is skipped.
             Dim uIDs As New List(Of String)
-            If Not IsNothing(TxnIDs) Then uIDs = TxnIDs
+            If Not IsNothing(TxnIDs) Then uIDs.AddRange(TxnIDs)
             If Not IsNothing(TxnID) Then uIDs.Add(TxnID)
 
             gXmlBuilder = New XMLBLDR
@@ -383,7 +383,7 @@ Partial Public Class Estimates
 
             ' RefNumber goes after the entries of RefNumbers. A Nothing RefNumber is skipped.
             Dim uIDs As New List(Of String)
-            If Not IsNothing(RefNumbers) Then uIDs = RefNumbers
+            If Not IsNothing(RefNumbers) Then uIDs.AddRange(RefNumbers)
             If Not IsNothing(RefNumber) Then uIDs.Add(RefNumber)
 
             gXmlBuilder = New XMLBLDR
