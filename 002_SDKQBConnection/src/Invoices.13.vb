@@ -52,6 +52,7 @@ Partial Public Class Invoices
                         ' The count comes back boxed in an Object, so the comparison that follows
                         ' is resolved at run time.
                         found = commandOracle.ExecuteScalar
+                        commandOracle.Dispose()
                     End If
                     ' Any count above zero takes the update path, including a TxnID stored more
                     ' than once. The UPDATE then changes every row with that TxnID.
@@ -930,6 +931,7 @@ Partial Public Class Invoices
                 ' The TxnID goes into the log text so the failing invoice can be found. The error
                 ' is also recorded through NewError, and the loop continues with the next invoice.
                 ' Nothing this method already ran for the invoice is undone.
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
                 glog.LogEntry(gError, "Error Populating Oracle db. TxnID:" & invT1.TxnID & ". " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating Oracle db", ex.Message, "", Nothing)
             End Try
@@ -1033,6 +1035,7 @@ Partial Public Class Invoices
                     Catch ex As Exception
                         ' A failure stops only the remaining linked rows of this invoice. The next
                         ' invoice still gets its own delete and inserts.
+                        If commandOracle IsNot Nothing Then commandOracle.Dispose()
                         glog.LogEntry(gError, "Error Populating Oracle db. TxnID:" & invT2.TxnID & ". " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle db", ex.Message, "", Nothing)
                     End Try
@@ -1319,6 +1322,7 @@ Partial Public Class Invoices
                     Catch ex As Exception
                         ' The error entry names the invoice, not the line. The lines of this
                         ' invoice that follow the failing one are not inserted.
+                        If commandOracle IsNot Nothing Then commandOracle.Dispose()
                         glog.LogEntry(gError, "Error Populating Oracle db. TxnID:" & invT3.TxnID & ". " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle db", ex.Message, "", Nothing)
                     End Try
@@ -1767,6 +1771,7 @@ Partial Public Class Invoices
                     Catch ex As Exception
                         ' One error entry per invoice in this pass, whether the group row or one
                         ' of its nested lines failed.
+                        If commandOracle IsNot Nothing Then commandOracle.Dispose()
                         glog.LogEntry(gError, "Error Populating Oracle db. TxnID:" & invT4.TxnID & ". " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle db", ex.Message, "", Nothing)
                     End Try
