@@ -384,7 +384,7 @@ Partial Public Class Invoices
             ' and a Nothing ListIDs leaves only ListID.
             Dim values As New List(Of String)
             If Not IsNothing(ListIDs) Then
-                values = ListIDs
+                values = New List(Of String)(ListIDs)
             End If
 
             If Not IsNothing(ListID) Then
@@ -535,7 +535,7 @@ Partial Public Class Invoices
 
             Dim values As New List(Of String)
             If Not IsNothing(FullNames) Then
-                values = FullNames
+                values = New List(Of String)(FullNames)
             End If
 
             ' A Nothing FullName adds no element; FullNames entries come before it.
