@@ -130,12 +130,17 @@ TryAgain:
                     tempCustomFieldsStringList = New List(Of String)
                     ' invoiceTempList holds the invoice queried before the modify, so the
                     ' comparison is against the values as they were before this update.
-                    tempCustomFieldsStringList = CustomFieldsListCopier(invoiceTempList.First.CustomField1, invoiceTempList.First.CustomField2, invoiceTempList.First.CustomField3,
+                    If invoiceTempList.Count > 0 Then
+                        tempCustomFieldsStringList = CustomFieldsListCopier(invoiceTempList.First.CustomField1, invoiceTempList.First.CustomField2, invoiceTempList.First.CustomField3,
                                                                         invoiceTempList.First.CustomField4, invoiceTempList.First.CustomField5, invoiceTempList.First.CustomField6,
                                                                         invoiceTempList.First.CustomField7, invoiceTempList.First.CustomField8, invoiceTempList.First.CustomField9,
                                                                         invoiceTempList.First.CustomField10, invoiceTempList.First.CustomField11, invoiceTempList.First.CustomField12,
                                                                         invoiceTempList.First.CustomField13, invoiceTempList.First.CustomField14, invoiceTempList.First.CustomField15)
+                    Else
+                        tempCustomFieldsStringList = CustomFieldsListCopier("", "", "", "", "", "", "", "", "", "", "", "", "", "", "")
+                    End If
                     For Each customField In gCustomFieldList
+                        Dim headerFieldStart As Integer = customFieldsCounter2
                         Try
                             ' Fields are compared by position with the values queried before the
                             ' modify. An unchanged field sends nothing, "Null" sends a delete, and
@@ -183,9 +188,9 @@ TryAgain:
                             GlobalVariable.gRequestXmlList.Add(Tuple.Create(tempID, gXmlBuilder.GetXmlRequest))
                             GlobalVariable.gResponseXmlList.Add(Tuple.Create(tempID, gResponse & gResponseQBError))
                         Catch ex As Exception
-                            NewError(TableNameQB, "ModRecords", gStatusMessage & ". Custom Field: " & customField, gIDKEYUpdating, Nothing)
-                            glog.LogEntry(gError, "Error modifying record. Table: Invoice. " & gStatusMessage & ". Custom Field: " & customField, gMyName, False)
-                            customFieldsCounter2 += 1
+                            NewError(TableNameQB, "ModRecords", ex.Message & ". Custom Field: " & customField, gIDKEYUpdating, Nothing)
+                            glog.LogEntry(gError, "Error modifying record. Table: Invoice. " & ex.Message & ". Custom Field: " & customField, gMyName, False)
+                            customFieldsCounter2 = headerFieldStart + 1
                         End Try
                     Next
 
@@ -236,6 +241,7 @@ TryAgain:
                                 ' its own set of custom fields.
                                 customFieldsCounter2 = 0
                                 For Each customField In gCustomFieldList
+                                    Dim lineFieldStart As Integer = customFieldsCounter2
                                     Try
 
                                         ' A new line has no stored custom fields, so a "Null"
@@ -310,9 +316,9 @@ TryAgain:
                                         GlobalVariable.gRequestXmlList.Add(Tuple.Create(tempID, gXmlBuilder.GetXmlRequest))
                                         GlobalVariable.gResponseXmlList.Add(Tuple.Create(tempID, gResponse & gResponseQBError))
                                     Catch ex As Exception
-                                        NewError(TableNameQB, "ModRecords", gStatusMessage & ". Custom Field: " & customField, gIDKEYUpdating, Nothing)
-                                        glog.LogEntry(gError, "Error modifying record. Table: Invoice. " & gStatusMessage & ". TxnLineID: " & invoiceLine.TxnLineID & ". Custom Field: " & customField, gMyName, False)
-                                        customFieldsCounter2 += 1
+                                        NewError(TableNameQB, "ModRecords", ex.Message & ". Custom Field: " & customField, gIDKEYUpdating, Nothing)
+                                        glog.LogEntry(gError, "Error modifying record. Table: Invoice. " & ex.Message & ". TxnLineID: " & invoiceLine.TxnLineID & ". Custom Field: " & customField, gMyName, False)
+                                        customFieldsCounter2 = lineFieldStart + 1
                                     End Try
                                 Next
                             Next
@@ -338,6 +344,7 @@ TryAgain:
             End If
 
         Catch ex As Exception
+            _tempInvoice.Operation = "Error"
             NewError(TableNameQB, "UpdateRecords", ex.Message, _tempInvoice.TxnID, errorList)
         End Try
 
@@ -378,11 +385,10 @@ TryAgain:
                         End If
 
                     Catch ex As Exception
-                        NewError(TableNameQB, "AddRecords", gStatusMessage & ". Custom Field: " & customField, gIDKEYUpdating, Nothing)
-                        glog.LogEntry(gError, "Error modifying record. Table: Invoice. " & gStatusMessage & ". Custom Field: " & customField, gMyName, False)
+                        NewError(TableNameQB, "AddRecords", ex.Message & ". Custom Field: " & customField, gIDKEYUpdating, Nothing)
+                        glog.LogEntry(gError, "Error modifying record. Table: Invoice. " & ex.Message & ". Custom Field: " & customField, gMyName, False)
                         ' A failure on one field is logged and the remaining fields are still
                         ' processed.
-                        customFields += 1
                     End Try
                 Next
 
