@@ -180,6 +180,7 @@ Partial Public Class Invoices
         'for gtotalRecord parts.
         Dim lTotalRecVariable As String = ""
         Dim lTotalRecordNumber As Integer = gtotalRecord
+        Dim lQueuePopulator As System.Threading.Thread = Nothing
         Try
             mResponseQueue = New Queue(Of String)
             mRecordCount = 0
@@ -193,7 +194,7 @@ Partial Public Class Invoices
 
             ' The producer starts before the tables are reset, so the first request to QuickBooks
             ' overlaps the create or delete work.
-            Dim lQueuePopulator As New System.Threading.Thread(AddressOf GetRecordsFromQb)
+            lQueuePopulator = New System.Threading.Thread(AddressOf GetRecordsFromQb)
             lQueuePopulator.Start()
             ' In "del" mode the invoice table and both line tables are rebuilt or emptied
             ' together, so no line rows are left without their invoice.
@@ -209,6 +210,11 @@ Partial Public Class Invoices
 
             If Not OpenDatabaseConnection() Then
                 glog.LogEntry(gError, "Error Populating Invoice Table. NO database connection.", gMyName, False)
+                Try
+                    lQueuePopulator.Abort()
+                Catch ex As Exception
+
+                End Try
                 RaiseEvent CancelEvent()
                 Return False
             End If
@@ -226,9 +232,18 @@ Partial Public Class Invoices
                     Return False
                 End If
 
-                ' Spins until the producer has parsed a batch. Cancellation is still checked on
-                ' every pass.
-                If mInvoiceParsedQueue.Count = 0 Then Continue Do
+                ' Waits until the producer has parsed a batch, and leaves the loop once the
+                ' producer has ended with nothing left to write; a producer that failed before
+                ' reading every record ends the load without the end query. Cancellation is still
+                ' checked on every pass.
+                If mInvoiceParsedQueue.Count = 0 Then
+                    If Not lQueuePopulator.IsAlive AndAlso mInvoiceParsedQueue.Count = 0 Then
+                        If mRecordCount < gtotalRecord Then Return False
+                        Exit Do
+                    End If
+                    Sleep(10)
+                    Continue Do
+                End If
                 RaiseEvent StatusEvent("Sending records to database")
                 If gCancel Then
                     Try
@@ -256,6 +271,12 @@ Partial Public Class Invoices
             Return True
         Catch ex As Exception
             'errors caught here are true errors and require fixing
+            If lQueuePopulator IsNot Nothing Then
+                Try
+                    lQueuePopulator.Abort()
+                Catch
+                End Try
+            End If
             glog.LogEntry(gError, "Populate Block MultiThreat Invoice  Table. " & ex.Message, gMyName, False)
             NewError(TableNameQB, "PopulateBlockMultiThreat", ex.Message, "", Nothing)
             TraceErrorSave(TableNameQB, "")
