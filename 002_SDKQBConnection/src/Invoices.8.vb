@@ -229,9 +229,12 @@ Partial Public Class Invoices
                 BuildXmlTableHeaderAddRq(TableNameQB, _requestID)
 
                 ' A non-empty result from BuildXml_AddRq ends the add before any request is sent.
-                If _tempInvoice.BuildXml_AddRq <> "" Then
+                Dim buildResult As String = _tempInvoice.BuildXml_AddRq
+                If buildResult <> "" Then
 
                     'A checking before sending
+                    glog.LogEntry(gError, "Invoice table. TxnID: " + _tempInvoice.TxnID + ". Error . " + buildResult, gMyName)
+                    NewError(TableNameQB, "AddRecords", buildResult, gIDKEYUpdating)
                     Exit Sub
                 End If
 
@@ -294,8 +297,7 @@ Partial Public Class Invoices
                                           _tempInvoice.CustomField13, _tempInvoice.CustomField14, _tempInvoice.CustomField15)
 
                     ' Each custom field goes as its own DataExtMod request. _request is raised
-                    ' before the header and again after a sent request, so the ids run 1, 3, 5 for
-                    ' three fields.
+                    ' before the header, so the ids run 1, 2, 3 for three fields.
                     Dim _request As Integer = 0
                     For Each _customFieldElement In gCustomFieldList
                         Try
@@ -319,13 +321,11 @@ Partial Public Class Invoices
 
                                 gRequestXmlList.Add(Tuple.Create(listId, gXmlBuilder.GetXmlRequest()))
                                 gResponseXmlList.Add(Tuple.Create(listId, gResponse + gResponseQBError))
-                                _request += 1
                             End If
 
                         Catch ex As Exception
-                            NewError(TableNameQB, "AddRecords", gStatusMessage + ". Custom Field: " + _customFieldElement, gIDKEYUpdating)
-                            glog.LogEntry(gError, "Error modifying record. Table: Invoice. " + gStatusMessage + ". Custom Field: " + _customFieldElement, gMyName)
-                            _request += 1
+                            NewError(TableNameQB, "AddRecords", ex.Message + ". Custom Field: " + _customFieldElement, gIDKEYUpdating)
+                            glog.LogEntry(gError, "Error modifying record. Table: Invoice. " + ex.Message + ". Custom Field: " + _customFieldElement, gMyName)
 
                         End Try
                     Next
@@ -370,7 +370,7 @@ Partial Public Class Invoices
 
                 End If
             Else
-                gRequestXmlList.Add(Tuple.Create(_tempInvoice.TxnID, gXmlBuilder.GetXmlRequest()))
+                gRequestXmlList.Add(Tuple.Create(_tempInvoice.TxnID, ""))
                 ' The response entry holds the validation message in place of a QuickBooks reply.
                 gResponseXmlList.Add(Tuple.Create(_tempInvoice.TxnID, checkString))
                 glog.LogEntry(gError, "Invoice table. TxnID: " + _tempInvoice.TxnID + ". Error . " + checkString, gMyName)
