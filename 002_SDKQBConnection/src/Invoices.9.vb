@@ -41,9 +41,14 @@ Partial Public Class Invoices
 modretry:
 
                 BuildXmlTableHeaderModRq(TableNameQB, _requestID)
-                ' A non-empty return from BuildXml_ModRq ends the method with nothing sent, logged
-                ' or recorded for this invoice.
-                If _tempInvoice.BuildXml_ModRq() <> "" Then
+                ' A non-empty return from BuildXml_ModRq is logged and recorded, and ends the
+                ' method with nothing sent for this invoice.
+                xError = _tempInvoice.BuildXml_ModRq()
+                If xError <> "" Then
+                    glog.LogEntry(gError, "Invoice table. TxnID: " & _tempInvoice.TxnID & ". Error . " & xError, gMyName, False)
+                    Call NewError(TableNameQB, "ModRecords", xError, gIDKEYUpdating)
+                    gOperationResult = xError
+                    SetOperationFieldTxnID(TableNameDB, _tempInvoice.TxnID)
                     Exit Sub
                 End If
                 BuildXmlTableFooterModRq(TableNameQB)
@@ -90,10 +95,7 @@ modretry:
                                       _tempInvoice.CustomField10, _tempInvoice.CustomField11, _tempInvoice.CustomField12,
                                       _tempInvoice.CustomField13, _tempInvoice.CustomField14, _tempInvoice.CustomField15)
 
-                    ' Each custom field gets its own request ID. A field that is sent or that
-                    ' throws advances the counter twice, and one that BuildDataExtMod rejects
-                    ' advances it once. For three fields that all send, the IDs are 1, 3 and 5. If
-                    ' the first is rejected, they are 1, 2 and 4.
+                    ' Each custom field gets its own request ID, its position 1 to 15 in the list.
                     Dim xControlCount = 0 'Used to control-break the RqId.
                     For Each xCustomField In gCustomFieldList
                         Try
@@ -116,14 +118,12 @@ modretry:
 
                                 gRequestXmlList.Add(Tuple.Create(xTxnID, gXmlBuilder.GetXmlRequest))
                                 gResponseXmlList.Add(Tuple.Create(xTxnID, gResponse & gResponseQBError))
-                                xControlCount = xControlCount + 1
                             End If
                         Catch ex As Exception
-                            Call NewError(TableNameQB, "ModRecords", gStatusMessage & ". Custom Field: " & xCustomField,
+                            Call NewError(TableNameQB, "ModRecords", ex.Message & ". Custom Field: " & xCustomField,
                                           gIDKEYUpdating)
-                            glog.LogEntry(gError, "Error modifying record. Table: Invoice. " & gStatusMessage & ". Custom Field: " & xCustomField,
+                            glog.LogEntry(gError, "Error modifying record. Table: Invoice. " & ex.Message & ". Custom Field: " & xCustomField,
                                           gMyName, False)
-                            xControlCount = xControlCount + 1
                             Continue For
 
                         End Try
@@ -173,9 +173,8 @@ modretry:
                 End If
 
             Else
-                ' Nothing was built for this invoice, so the request logged here is whatever the
-                ' XML builder last held.
-                gRequestXmlList.Add(Tuple.Create(_tempInvoice.TxnID, gXmlBuilder.GetXmlRequest))
+                ' Nothing was built for this invoice, so an empty request is logged.
+                gRequestXmlList.Add(Tuple.Create(_tempInvoice.TxnID, ""))
                 gResponseXmlList.Add(Tuple.Create(_tempInvoice.TxnID, xError))
 
                 glog.LogEntry(gError, "Invoice table. TxnID: " & _tempInvoice.TxnID & ". Error . " & xError, gMyName, False)
