@@ -308,9 +308,9 @@ Partial Public Class Invoices
             ''start of request list value
             Dim ListValue As New List(Of String)
             If Not IsNothing(TxnIDs) Then
-                ' ListValue becomes the caller's own TxnIDs list, not a copy, so the TxnID added
-                ' below also ends up in the list the caller passed in.
-                ListValue = TxnIDs
+                ' ListValue is a copy of the caller's TxnIDs list, so the TxnID added below does
+                ' not change the list the caller passed in.
+                ListValue = New List(Of String)(TxnIDs)
             End If
             ' Only Nothing is skipped. An empty string is still sent as a TxnID element. When both
             ' arguments are Nothing, no TxnID element is written at all.
@@ -411,9 +411,9 @@ Partial Public Class Invoices
             ''start of request list value
             Dim ListValue As New List(Of String)
             If Not IsNothing(RefNumbers) Then
-                ' ListValue becomes the caller's own RefNumbers list, not a copy, so the RefNumber
-                ' added below also ends up in the list the caller passed in.
-                ListValue = RefNumbers
+                ' ListValue is a copy of the caller's RefNumbers list, so the RefNumber added
+                ' below does not change the list the caller passed in.
+                ListValue = New List(Of String)(RefNumbers)
             End If
             ' Only Nothing is skipped. An empty string is still sent as a RefNumber. When both
             ' arguments are Nothing, no ref number element is written.
