@@ -88,7 +88,7 @@ Partial Public Class ItemFixedAssets
                     ' A field that QuickBooks rejects is logged, and the remaining fields are
                     ' still sent.
                     If gStatusSeverity = "Error" Then
-                        NewError(TableNameQB, "UpdateCustomFields", gStatusSeverity, _sendItemFixedAsset.ListID, errorList)
+                        NewError(TableNameQB, "UpdateCustomFields", gStatusMessage, _sendItemFixedAsset.ListID, errorList)
                     End If
 
                     ' Set after each field request that did not throw, whatever severity
@@ -428,6 +428,7 @@ Partial Public Class ItemFixedAssets
 
         Dim ID As String = ""
         Dim unTotalRecord As Integer
+        Dim MultiThread As Thread = Nothing
         ' A local copy of the total is counted down per block. The reader thread overwrites the
         ' global total.
         unTotalRecord = gtotalRecord
@@ -447,7 +448,7 @@ Partial Public Class ItemFixedAssets
 
             ' QuickBooks reading runs on its own thread, started before the table is reset.
             ' Responses can build up while the database is being prepared.
-            Dim MultiThread As New Thread(AddressOf GetRecordsFromQb)
+            MultiThread = New Thread(AddressOf GetRecordsFromQb)
 
             MultiThread.Start()
 
@@ -460,6 +461,7 @@ Partial Public Class ItemFixedAssets
 
             If Not OpenDatabaseConnection() Then
                 glog.LogEntry(gError, "Error Populating ItemFixedAsset Table. NO database connection.", gMyName)
+                MultiThread.Abort()
                 RaiseEvent CancelEvent()
                 Return False
             End If
@@ -479,6 +481,11 @@ Partial Public Class ItemFixedAssets
                 ' An empty queue means the reader has not produced the next block yet, so the loop
                 ' checks again without counting anything.
                 If mItemFixedAssetParsedQueue.Count = 0 Then
+                    If Not MultiThread.IsAlive AndAlso mItemFixedAssetParsedQueue.Count = 0 Then
+                        glog.LogEntry(gError, "Error Populating ItemFixedAsset Table. QuickBooks reading stopped before all records were received.", gMyName)
+                        Return False
+                    End If
+                    Thread.Sleep(100)
                     Continue Do
                 End If
 
@@ -506,6 +513,7 @@ Partial Public Class ItemFixedAssets
             Return True
 
         Catch ex As Exception
+            If MultiThread IsNot Nothing Then MultiThread.Abort()
             glog.LogEntry(gError, "Populate Block MultiThreat ItemFixedAsset  Table. " & ex.Message, gMyName)
             NewError(TableNameQB, "PopulateBlockMultiThreat", ex.Message)
             TraceErrorSave(TableNameQB)
@@ -548,7 +556,7 @@ Partial Public Class ItemFixedAssets
 
                 If gCancel Then Exit Sub
                 'Wait with somme records left
-                While mResponseQueue.Count > 10
+                While mItemFixedAssetParsedQueue.Count > 10
                     Thread.Sleep(100)
                 End While
 
