@@ -40,12 +40,6 @@ Partial Public Class ItemFixedAssets
                 If gStatusSeverity <> "Error" And gResponse <> "" Then
                     gRecordAdded += 1
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
-                    If gRefreshDatabase = True Then
-                        ' The row is deleted under its local ListID because the refreshed row
-                        ' written later carries the ListID returned by QuickBooks.
-                        DeleteListRecordFromDB(TableNameDB, _tempItemFixedAsset.ListID)
-                        RaiseEvent StatusEvent("Record deleted on the database...")
-                    End If
                     itemFixedAssetList = New List(Of ItemFixedAsset)
                     ' The Add response is parsed to get the ListID that QuickBooks assigned. The
                     ' custom-field requests and the refresh below must use that ID, not the local
@@ -79,8 +73,8 @@ Partial Public Class ItemFixedAssets
                                 RequestID_AddCustomField += 1
                             End If
                         Catch ex As Exception
-                            NewError(TableNameQB, "AddRecords", gStatusMessage & ". Custom Field: " & customfieldvar, gIDKEYUpdating)
-                            glog.LogEntry(gError, "Error modifying record. Table: ItemFixedAsset. " & gStatusMessage & ". Custom Field: " & customfieldvar, gMyName)
+                            NewError(TableNameQB, "AddRecords", ex.Message & ". Custom Field: " & customfieldvar, gIDKEYUpdating)
+                            glog.LogEntry(gError, "Error modifying record. Table: ItemFixedAsset. " & ex.Message & ". Custom Field: " & customfieldvar, gMyName)
                             RequestID_AddCustomField += 1
                         End Try
                     Next
@@ -96,6 +90,10 @@ Partial Public Class ItemFixedAssets
                             ' The refreshed record takes gUserData before it is written to the
                             ' database.
                             itemFixedAssetList.First().UserData = gUserData
+                            ' The row is deleted under its local ListID because the refreshed row
+                            ' written next carries the ListID returned by QuickBooks.
+                            DeleteListRecordFromDB(TableNameDB, _tempItemFixedAsset.ListID)
+                            RaiseEvent StatusEvent("Record deleted on the database...")
                             SendResponseToDatabase(itemFixedAssetList)
                             gOperationResult = "Added"
                             ' The operation field is keyed by the new ListID, because the row
@@ -103,7 +101,7 @@ Partial Public Class ItemFixedAssets
                             SetOperationFieldListID(TableNameDB, itemFixedAssetList.First().ListID)
                             RaiseEvent StatusEvent("Record refreshed on the database...")
                         Else
-                            If gStatusMessage = "A query request didn't find a matching object in QuickBooks" Then
+                            If gStatusMessage = "A query request did not find a matching object in QuickBooks" Then
                                 glog.LogEntry(gWarning, "ItemFixedAsset is empty or not supported for your version of QuickBooks. " & gStatusMessage, gMyName)
                             End If
                             glog.LogEntry(gError, "Error Populating  ItemFixedAsset   Table. " & gStatusMessage, gMyName)
@@ -203,8 +201,8 @@ Partial Public Class ItemFixedAssets
                                 RequestID_AddCustomField += 1
                             End If
                         Catch ex As Exception
-                            NewError(TableNameQB, "ModRecords", gStatusMessage & ". Custom Field: " & customfieldvar, gIDKEYUpdating)
-                            glog.LogEntry(gError, "Error modifying record. Table: ItemFixedAsset. " & gStatusMessage & ". Custom Field: " & customfieldvar, gMyName)
+                            NewError(TableNameQB, "ModRecords", ex.Message & ". Custom Field: " & customfieldvar, gIDKEYUpdating)
+                            glog.LogEntry(gError, "Error modifying record. Table: ItemFixedAsset. " & ex.Message & ". Custom Field: " & customfieldvar, gMyName)
                             RequestID_AddCustomField += 1
                         End Try
                     Next
