@@ -33,6 +33,7 @@ Partial Public Class ItemFixedAssets
                     commandAccess = New OleDbCommand(sqlCheck, oConnAccess)
                     commandAccess.Parameters.AddWithValue("@ListID", sINF.ListID)
                     gUpdateCount = commandAccess.ExecuteScalar()
+                    commandAccess.Dispose()
                 End If
                 ' Any count above zero selects the update path.
                 If gUpdateCount > 0 Then
@@ -207,6 +208,7 @@ Partial Public Class ItemFixedAssets
                     gRowsAdded += 1
                 End If
             Catch ex As Exception
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
                 ' A failed conversion or statement is logged and the loop moves on to the next
                 ' record; nothing is retried. sql1 holds only the text built before the failure.
                 ' For example, it is just "INSERT INTO itemfixedasset ( " when a conversion throws
@@ -252,6 +254,7 @@ Partial Public Class ItemFixedAssets
                 commandAccess.ExecuteNonQuery()
                 commandAccess.Dispose()
             Catch ex As Exception
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
                 ' Same handling as the first pass: the error is logged with the statement text
                 ' built so far, and the next record is processed.
                 glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & sINF.ListID & ". " & sql1 & " " & ex.Message, gMyName, False)
