@@ -61,6 +61,7 @@ Partial Public Class ItemFixedAssets
                     ' COUNT(*) comes back as a boxed Integer, so iCount holds 0 or more after this
                     ' call.
                     iCount = commandSQL.ExecuteScalar
+                    commandSQL.Dispose()
                 End If
 
 
@@ -297,6 +298,7 @@ Partial Public Class ItemFixedAssets
                         ' before. The insert branch leaves this column out.
                         .Parameters.AddWithValue("@LSData", "")
                         sSQLCmd = sSQLCmd & ",LSData=@LSData"
+                        sSQLCmd = sSQLCmd.Replace("Set ,", "Set ")
                         ' UserData is written only when non-empty, so an existing value survives a
                         ' record that has none.
                         If oItemFixedAsset.UserData <> "" Then
