@@ -105,6 +105,7 @@ Public Class ItemInventoryAssemblyLineRet
 
         Try
             With gXmlBuilder
+                Dim QuantityQB As String = If(Me.Quantity <> "", .QBFormatDecimal(Decimal.Parse(Me.Quantity)), "")
                 .OpenAggregateOnly(TableNameQB, "", "", "")
                 ' With neither ListID nor FullName set, the ItemInventoryRef aggregate is left out
                 ' entirely instead of being written empty.
@@ -122,9 +123,9 @@ Public Class ItemInventoryAssemblyLineRet
                 End If
                 If Me.Quantity <> "" Then
                     ' Decimal.Parse uses the current culture, and a Quantity that isn't a valid
-                    ' decimal throws here and goes to the outer catch, which logs it and records a
-                    ' NewError.
-                    .CreateElement("Quantity", .QBFormatDecimal(Decimal.Parse(Me.Quantity)))
+                    ' decimal throws before the aggregate is opened and goes to the outer catch,
+                    ' which logs it and records a NewError.
+                    .CreateElement("Quantity", QuantityQB)
                 End If
                 .EndAggregate(TableNameQB)
             End With
@@ -141,6 +142,7 @@ Public Class ItemInventoryAssemblyLineRet
 
         Try
             With gXmlBuilder
+                Dim QuantityQB As String = If(Me.Quantity <> "", .QBFormatDecimal(Decimal.Parse(Me.Quantity)), "")
                 .OpenAggregateOnly(TableNameQB, "", "", "")
                 If Me.ItemInventoryRef_ListID <> "" Or Me.ItemInventoryRef_FullName <> "" Then
                     .OpenAggregateOnly("ItemInventoryRef", "", "", "")
@@ -153,7 +155,7 @@ Public Class ItemInventoryAssemblyLineRet
                     .EndAggregate("ItemInventoryRef")
                 End If
                 If Me.Quantity <> "" Then
-                    .CreateElement("Quantity", .QBFormatDecimal(Decimal.Parse(Me.Quantity)))
+                    .CreateElement("Quantity", QuantityQB)
                 End If
                 .EndAggregate(TableNameQB)
             End With
