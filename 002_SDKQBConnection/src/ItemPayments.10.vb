@@ -51,6 +51,7 @@ Partial Public Class ItemPayments
                     commandOracle = New OracleCommand(selectCMD, oConnOracle)
                     commandOracle.Parameters.Add(New OracleParameter("ListID", ip.ListID))
                     returnCount = commandOracle.ExecuteScalar()
+                    commandOracle.Dispose()
                 End If
 
                 ' returnCount is an Object holding whatever ExecuteScalar returned, so this is a
@@ -204,6 +205,7 @@ Partial Public Class ItemPayments
                             .Parameters.Add(New OracleParameter("ListID", ip.ListID))
                             insertCMD += " WHERE ListID=:ListID"
                         End If
+                        insertCMD = insertCMD.Replace("Set ,", "Set ")
 
                         .Connection = oConnOracle
                         .CommandType = CommandType.Text
@@ -404,6 +406,7 @@ Partial Public Class ItemPayments
             Catch ex As Exception
                 ' The logged SQL is the text built so far, with placeholders only. Parameter
                 ' values do not appear in the log.
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
                 glog.LogEntry(gError, "Error Populating Oracle  db. ListID:" & ip.ListID & ". " & insertCMD & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating Oracle  db", ex.Message, "", Nothing)
             End Try
@@ -471,6 +474,7 @@ Partial Public Class ItemPayments
                 commandOracle.Dispose()
             Catch ex As Exception
 
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
                 glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & ip.ListID & ". " & insertCMD & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
             End Try
