@@ -304,6 +304,7 @@ Partial Public Class ItemPayments
     Private Function PopulateBlockMultiThreat()
 
         Dim lastIteratorId As String = ""
+        Dim firstQueue As Thread = Nothing
         ' Captured before the thread starts, because GetRecordsFromQb overwrites gtotalRecord.
         Dim originalTotalRecord As Integer = gtotalRecord
 
@@ -320,7 +321,7 @@ Partial Public Class ItemPayments
                 Return False
             End If
 
-            Dim firstQueue = New Thread(AddressOf GetRecordsFromQb)
+            firstQueue = New Thread(AddressOf GetRecordsFromQb)
 
             firstQueue.Start()
 
@@ -334,6 +335,7 @@ Partial Public Class ItemPayments
 
             If Not OpenDatabaseConnection() Then
                 glog.LogEntry(gError, "Error Populating ItemPayment Table. NO database connection.", gMyName, False)
+                firstQueue.Abort()
                 RaiseEvent CancelEvent()
                 Return False
             End If
@@ -355,6 +357,11 @@ Partial Public Class ItemPayments
                 End If
 
                 If mItemPaymentParsedQueue.Count = 0 Then
+                    If Not firstQueue.IsAlive AndAlso mItemPaymentParsedQueue.Count = 0 Then
+                        glog.LogEntry(gError, "Populate Block MultiThreat ItemPayment  Table. QuickBooks fetch ended before all blocks were received.", gMyName, False)
+                        Return False
+                    End If
+                    Threading.Thread.Sleep(100)
                     Continue While
                 End If
 
@@ -386,6 +393,9 @@ Partial Public Class ItemPayments
             Return True
 
         Catch ex As Exception
+            If firstQueue IsNot Nothing AndAlso firstQueue.IsAlive Then
+                firstQueue.Abort()
+            End If
             glog.LogEntry(gError, "Populate Block MultiThreat ItemPayment  Table. " & ex.Message, gMyName, False)
 
             NewError(TableNameQB, "PopulateBlockMultiThreat", ex.Message, "", Nothing)
@@ -430,7 +440,7 @@ Partial Public Class ItemPayments
                     Exit Sub
                 End If
 
-                While mResponseQueue.Count > 10
+                While mItemPaymentParsedQueue.Count > 10
                     Threading.Thread.Sleep(100)
                 End While
 
