@@ -294,14 +294,6 @@ Partial Public Class ItemPayments
 
                         gRecordAdded = gRecordAdded + 1
                         RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
-                        If gRefreshDatabase = True Then
-                            Dim inUse As Boolean = False
-                            ' The database row is removed before the re-query below writes the
-                            ' QuickBooks copy back, so the database ends with the row under the
-                            ' ListID that QuickBooks assigned rather than the row it came from.
-                            DeleteListRecordFromDB(TableNameDB, _tempItemPayment.ListID, inUse)
-                            RaiseEvent StatusEvent("Record deleted on the database...")
-                        End If
                         itemPaymentList = New List(Of ItemPayment)
                         ' The add response itself is walked to read the ListID that QuickBooks
                         ' assigned; the custom fields and the re-query below are keyed on it.
@@ -333,8 +325,8 @@ Partial Public Class ItemPayments
                                 gResponseXmlList.Add(Tuple.Create(_gListID, gResponse & gResponseQBError))
                                 dextRequestID = dextRequestID + 1
                             Catch ex As Exception
-                                NewError(TableNameQB, "AddRecords", gStatusMessage & ". Custom Field: " & _gDestString, gIDKEYUpdating, Nothing)
-                                glog.LogEntry(gError, "Error modifying record. Table: ItemPayment. " & gStatusMessage & ". Custom Field: " & _gDestString, gMyName, False)
+                                NewError(TableNameQB, "AddRecords", ex.Message & ". Custom Field: " & _gDestString, gIDKEYUpdating, Nothing)
+                                glog.LogEntry(gError, "Error modifying record. Table: ItemPayment. " & ex.Message & ". Custom Field: " & _gDestString, gMyName, False)
                                 dextRequestID = dextRequestID + 1
                             End Try
                         Next
@@ -351,12 +343,19 @@ Partial Public Class ItemPayments
                                 ' UserData is copied from gUserData, set from the queued row in
                                 ' UpdateQB, so the refreshed row keeps it.
                                 itemPaymentList.First.UserData = gUserData
+                                Dim inUse As Boolean = False
+                                ' The database row is removed once the re-query has succeeded, just
+                                ' before the QuickBooks copy is written back, so the database ends with
+                                ' the row under the ListID that QuickBooks assigned rather than the
+                                ' row it came from.
+                                DeleteListRecordFromDB(TableNameDB, _tempItemPayment.ListID, inUse)
+                                RaiseEvent StatusEvent("Record deleted on the database...")
                                 SendResponseToDatabase(itemPaymentList)
                                 gOperationResult = "Added"
                                 SetOperationFieldListID(TableNameDB, itemPaymentList.First.ListID)
                                 RaiseEvent StatusEvent("Record refreshed on the database...")
                             Else
-                                If gStatusMessage = "A query request didn't find a matching object in QuickBooks" Then
+                                If gStatusMessage = "A query request did not find a matching object in QuickBooks" Then
                                     glog.LogEntry(gWarning, "ItemPayment is empty or not supported for your version of QuickBooks. " & gStatusMessage, gMyName, False)
 
 
