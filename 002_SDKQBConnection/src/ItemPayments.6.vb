@@ -39,8 +39,8 @@ Partial Public Class ItemPayments
 GoBackItemPayment:
                     BuildXmlTableHeaderModRq(TableNameQB, _requestID)
 
-                    ' A non-empty result ends the method with nothing sent, logged, counted or
-                    ' added to the XML lists.
+                    ' A non-empty result, already logged and recorded by BuildXml_ModRq, ends the
+                    ' method with nothing sent, counted or added to the XML lists.
                     If _tempItemPayment.BuildXml_ModRq <> "" Then
                         Exit Sub
                     End If
@@ -121,8 +121,8 @@ GoBackItemPayment:
 
                                 dataExtNumber = dataExtNumber + 1
                             Catch ex As Exception
-                                NewError(TableNameQB, "ModRecords", gStatusMessage & ". Custom Field: " & customFieldItem, gIDKEYUpdating)
-                                glog.LogEntry(gError, "Error modifying record. Table: ItemPayment. " & gStatusMessage & ". Custom Field: " & customFieldItem, gMyName)
+                                NewError(TableNameQB, "ModRecords", ex.Message & ". Custom Field: " & customFieldItem, gIDKEYUpdating)
+                                glog.LogEntry(gError, "Error modifying record. Table: ItemPayment. " & ex.Message & ". Custom Field: " & customFieldItem, gMyName)
                                 dataExtNumber = dataExtNumber + 1
                             End Try
                         Next
