@@ -54,6 +54,7 @@ Partial Public Class ItemPayments
                     commandAccess.Parameters.AddWithValue("@ListID", If(itemPayment.ListID, ""))
 
                     checkRows = commandAccess.ExecuteScalar()
+                    commandAccess.Dispose()
                 End If
                 If checkRows > 0 Then 'record exists or we're appending data, update the record
                     Sql = "UPDATE itempayment" & " Set "
@@ -70,7 +71,7 @@ Partial Public Class ItemPayments
                         ' logs the record and moves on.
                         If itemPayment.TimeCreated <> "" Then
                             .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(itemPayment.TimeCreated))
-                            Sql = Sql & "TimeCreated=@TimeCreated"
+                            Sql = Sql & ",TimeCreated=@TimeCreated"
                         End If
 
                         If itemPayment.TimeModified <> "" Then
@@ -220,6 +221,7 @@ Partial Public Class ItemPayments
                         ' holds.
                         .Parameters.AddWithValue("@LSData", "")
                         Sql = Sql & ",LSData=@LSData"
+                        Sql = Sql.Replace(" Set ,", " Set ")
 
                         If itemPayment.UserData <> "" Then
                             .Parameters.AddWithValue("@UserData", itemPayment.UserData)
@@ -228,10 +230,8 @@ Partial Public Class ItemPayments
 
                         ' Added after every SET parameter so that its position matches the WHERE
                         ' placeholder at the end of Sql.
-                        If itemPayment.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", itemPayment.ListID)
-                            Sql = Sql & " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(itemPayment.ListID, ""))
+                        Sql = Sql & " WHERE ListID=@ListID"
 
                         .Connection = oConnAccess
                         .CommandType = CommandType.Text
@@ -446,7 +446,7 @@ Partial Public Class ItemPayments
                         ' record with only ListID and Name gives INSERT INTO itempayment (
                         ' ListID,Name ) VALUES ( @ListID,@Name ) with two parameters in that
                         ' order.
-                        Sql = Sql & SSql & " ) VALUES ( " & VSql & " )"
+                        Sql = Sql & SSql.TrimStart(","c) & " ) VALUES ( " & VSql.TrimStart(","c) & " )"
                         .Connection = oConnAccess
                         .CommandType = CommandType.Text
                         .CommandText = Sql
@@ -462,6 +462,7 @@ Partial Public Class ItemPayments
                 ' The loop then carries on with the next record.
                 glog.LogEntry(gError, "Error Populating Access db. " & "ListID:" & itemPayment.ListID & ". " & Sql & " " & e.Message, gMyName, False)
                 NewError(TableNameQB, "Populating Access", e.Message, "", Nothing)
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
             End Try
         Next
 
@@ -534,6 +535,7 @@ Partial Public Class ItemPayments
                 ' Failures are logged per record and the pass continues with the next record.
                 glog.LogEntry(gError, "Error Populating MySQL server db. " & "ListID:" & itemPayment.ListID & ". " & Sql & " " & e.Message, gMyName, False)
                 NewError(TableNameQB, "Populating MySQL server db", e.Message, "", Nothing)
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
             End Try
         Next
 
