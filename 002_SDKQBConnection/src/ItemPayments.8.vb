@@ -42,6 +42,7 @@ Partial Public Class ItemPayments
                     ' A Nothing ListID is sent as an empty string, so the query still runs.
                     commandSQL.Parameters.AddWithValue("@ListID", If(itemPayment.ListID, ""))
                     rowcount = commandSQL.ExecuteScalar()
+                    commandSQL.Dispose()
                 End If
 
                 ' A count above zero takes the UPDATE path. Otherwise the item is inserted.
