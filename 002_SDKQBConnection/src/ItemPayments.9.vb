@@ -47,6 +47,7 @@ Partial Public Class ItemPayments
                     commandMySQL = New MySqlCommand(sqlquery, oConnMySQL)
                     commandMySQL.Parameters.AddWithValue("@ListID", itemPayment.ListID)
                     count = commandMySQL.ExecuteScalar()
+                    commandMySQL.Dispose()
                 End If
 
                 ' count is an Object holding the scalar returned for COUNT(*), so this comparison
@@ -68,8 +69,8 @@ Partial Public Class ItemPayments
                             ' is skipped with no row written.
                             .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(itemPayment.TimeCreated))
                             ' TimeCreated is the only SET fragment with no leading comma, and
-                            ' every later fragment starts with ",". So the statement is well
-                            ' formed only when TimeCreated is present. Example: with TimeCreated
+                            ' every later fragment starts with ",". When TimeCreated is absent,
+                            ' the leading comma is removed once the list is built. Example: with TimeCreated
                             ' and Name set it becomes "UPDATE itempayment Set
                             ' TimeCreated=@TimeCreated,Name=@Name,LSData=@LSData WHERE
                             ' ListID=@ListID".
@@ -203,6 +204,7 @@ Partial Public Class ItemPayments
                             .Parameters.AddWithValue("@ListID", itemPayment.ListID)
                             sqlscript = sqlscript & " WHERE ListID=@ListID"
                         End If
+                        sqlscript = sqlscript.Replace("UPDATE itempayment Set ,", "UPDATE itempayment Set ")
 
                         .Connection = oConnMySQL
                         .CommandType = CommandType.Text
@@ -407,6 +409,8 @@ Partial Public Class ItemPayments
                 ' the loop moves on to the next item instead of stopping.
                 glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & itemPayment.ListID & ". " & sqlscript & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
+            Finally
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
             End Try
         Next
 
