@@ -39,7 +39,7 @@ Partial Public Class ItemReceipts
                 'Check the status code of the response to ensure that no error occurred
                 If Convert.ToInt32(gStatusCode) >= 0 Then
                     'Get the list of Item Receipts returned
-                    Dim ItemReceiptList As XmlNodeList = gResponseNode.SelectNodes("//ItemReceiptRet")
+                    Dim ItemReceiptList As XmlNodeList = gResponseNode.SelectNodes("ItemReceiptRet")
                     For i As Integer = 0 To ItemReceiptList.Count - 1
                         ' Cancelling mid-loop keeps the receipts already added.
                         If gCancel = True Then Exit Sub
