@@ -553,7 +553,7 @@ Partial Public Class ItemReceipts
                                         ' PARENT_IDKEY, the same key that top-level item lines
                                         ' carry.
                                         .PARENT_IDKEY = iItemReceipt.TxnID
-                                        .GroupPARENT_IDKEY = iItemLineRet.TxnLineID
+                                        .GroupPARENT_IDKEY = iItemGroupLineRet.TxnLineID
 
                                         ' Numbering restarts for each group. A receipt with two
                                         ' groups of three lines each gives 1, 2, 3 inside both
