@@ -98,7 +98,7 @@ Partial Public Class ItemReceipts
 
             ' gError is cleared so that only an error from this delete is detected.
             gError = ""
-            DeleteListRecordFromQB(ListID, TableNameQB)
+            DeleteTxnRecordFromQB(ListID, TableNameQB)
 
             If gError <> "" Then
                 RaiseEvent ErrorEvent("ItemReceipt table: Error: " & gError & ". StatusMessage: " & gStatusMessage)
@@ -120,7 +120,9 @@ Partial Public Class ItemReceipts
             End If
 
         Catch ex As Exception
-            ' Exceptions return False without setting errorMsg or raising ErrorEvent.
+            ' Exceptions set errorMsg, raise ErrorEvent and return False.
+            errorMsg = "ItemReceipt table. ErrorExceptionMessage: " & ex.Message
+            RaiseEvent ErrorEvent("ItemReceipt table. ErrorExceptionMessage: " & ex.Message)
             Return False
         End Try
     End Function
@@ -430,7 +432,7 @@ Partial Public Class ItemReceipts
                     GetAttributesFromModRs("DataExt")
                     ' An error response is recorded, but customFieldSet still becomes True, so the
                     ' caller re-queries even when every field failed.
-                    If gStatusSeverity = "Error" Then NewError(TableNameQB, "UpdateCustomFields", gStatusSeverity, _sendItemReceipt.TxnID, errorList)
+                    If gStatusSeverity = "Error" Then NewError(TableNameQB, "UpdateCustomFields", gStatusMessage, _sentItemReceipt.TxnID, errorList)
                     customFieldSet = True
                     requestID += 1
                 Catch ex As Exception
