@@ -133,6 +133,7 @@ Partial Public Class ItemReceipts
         ' Keeps its own copy of the count from Populate because the background thread overwrites
         ' gtotalRecord with the iterator's total.
         Dim totalRecord As Integer = gtotalRecord
+        Dim t As Thread = Nothing
 
         Try
             mResponseQueue = New Queue(Of String)
@@ -146,7 +147,7 @@ Partial Public Class ItemReceipts
             End If
 
             'Start thread to populate responses
-            Dim t As New Thread(AddressOf GetRecordsFromQb)
+            t = New Thread(AddressOf GetRecordsFromQb)
             t.Start()
 
             ' Create a table in the database if needed
@@ -158,6 +159,7 @@ Partial Public Class ItemReceipts
 
             If OpenDatabaseConnection() = False Then
                 glog.LogEntry(gError, "Error Populating ItemReceipt Table. NO database connection.", gMyName, False)
+                t.Abort()
                 RaiseEvent CancelEvent()
                 Return False
             End If
@@ -200,6 +202,7 @@ Partial Public Class ItemReceipts
             Return True
 
         Catch ex As Exception
+            If t IsNot Nothing Then t.Abort()
             glog.LogEntry(gError, "Populate Block MultiThreat ItemReceipt  Table. " & ex.Message, gMyName, False)
             NewError(TableNameQB, "PopulateBlockMultiThreat", ex.Message, "", Nothing)
             TraceErrorSave(TableNameQB, "")
