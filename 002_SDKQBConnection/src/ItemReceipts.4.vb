@@ -256,7 +256,8 @@ Partial Public Class ItemReceipts
             _checkBeforeSend = _tempItemReceipt.CheckBeforeSend_AddRq()
             If _checkBeforeSend = "" Then
                 BuildXmlTableHeaderAddRq(TableNameQB, _requestID)
-                ' A non-empty result ends the add here, with nothing sent and nothing logged.
+                ' A non-empty result ends the add here, with nothing sent. BuildXml_AddRq has
+                ' already logged and recorded the error.
                 If _tempItemReceipt.BuildXml_AddRq <> "" Then
                     Exit Sub
                 End If
@@ -382,7 +383,7 @@ Partial Public Class ItemReceipts
 
                 End If
             Else
-                gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempItemReceipt.TxnID, gXmlBuilder.GetXmlRequest))
+                gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempItemReceipt.TxnID, ""))
                 gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempItemReceipt.TxnID, _checkBeforeSend))
                 glog.LogEntry(gError, "ItemReceipt table. TxnID: " & _tempItemReceipt.TxnID & ". " & "Error . " & _checkBeforeSend, gMyName, False)
                 NewError(TableNameQB, "AddRecords", _checkBeforeSend, gIDKEYUpdating, Nothing)
