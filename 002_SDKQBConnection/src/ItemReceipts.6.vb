@@ -15,6 +15,7 @@ Partial Public Class ItemReceipts
         ' Holds the ExecuteScalar result as Object, so the "> 0" test below is evaluated
         ' late-bound. It starts at 0, which leads to the insert branch.
         Dim recCount As Object = 0
+        Dim failedReceipts As New List(Of ItemReceipt)
 
         ' Each receipt has its own Try, so one bad record is logged and skipped without stopping
         ' the rest of the list.
@@ -47,6 +48,7 @@ Partial Public Class ItemReceipts
                     commandAccess = New OleDb.OleDbCommand(sdq, oConnAccess)
                     commandAccess.Parameters.AddWithValue("@TxnID", _mItemReceipt.TxnID)
                     recCount = commandAccess.ExecuteScalar()
+                    commandAccess.Dispose()
                 End If
 
                 ' Any existing row means update in place, so the row is never deleted and
@@ -108,10 +110,10 @@ Partial Public Class ItemReceipts
                             sd = sd & ",TxnDate=@TxnDate"
                         End If
                         If Not _mItemReceipt.TotalAmount = "" Then
-                            ' Convert.ToDecimal also parses by the current culture's decimal
-                            ' separator. The same parsing applies to ExchangeRate and
-                            ' TotalAmountInHomeCurrency below.
-                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(_mItemReceipt.TotalAmount))
+                            ' Convert.ToDecimal parses TotalAmount with the invariant culture, so
+                            ' a dot is always the decimal mark. ExchangeRate and
+                            ' TotalAmountInHomeCurrency below parse by the current culture.
+                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(_mItemReceipt.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                             sd = sd & ",TotalAmount=@TotalAmount"
                         End If
                         If Not _mItemReceipt.CurrencyRef_ListID = "" Then
@@ -238,6 +240,7 @@ Partial Public Class ItemReceipts
                             .Parameters.AddWithValue("@UserData", _mItemReceipt.UserData)
                             sd = sd & ",UserData=@UserData"
                         End If
+                        sd = sd.Replace("UPDATE itemreceipt Set ,", "UPDATE itemreceipt Set ")
                         ' The TxnID parameter must be added last because its placeholder sits in
                         ' the trailing WHERE clause. Example: a receipt with only TimeCreated,
                         ' TxnDate and TxnID set gives "UPDATE itemreceipt Set
@@ -329,7 +332,7 @@ Partial Public Class ItemReceipts
                             values = values & ",@TxnDate"
                         End If
                         If Not _mItemReceipt.TotalAmount = "" Then
-                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(_mItemReceipt.TotalAmount))
+                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(_mItemReceipt.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                             fields = fields & ",TotalAmount"
                             values = values & ",@TotalAmount"
                         End If
@@ -494,6 +497,10 @@ Partial Public Class ItemReceipts
 
 
             Catch ex As Exception
+                failedReceipts.Add(_mItemReceipt)
+                If commandAccess IsNot Nothing Then
+                    commandAccess.Dispose()
+                End If
                 ' The log line carries the TxnID, the SQL text built so far and the exception
                 ' message, so the failing statement can be replayed. NewError records the failure
                 ' separately under TableNameQB.
@@ -1509,7 +1516,9 @@ Partial Public Class ItemReceipts
 
         'Lets do the Item table
         For Each _mItemReceipt As ItemReceipt In _itemReceipList
-            ' The index pass runs for every receipt whether or not child tables were populated.
+            ' The index pass runs whether or not child tables were populated. It skips a receipt
+            ' whose header write failed above.
+            If failedReceipts.Contains(_mItemReceipt) Then Continue For
             Try
                 ' The status event is raised before the cancel check, so a cancel still reports
                 ' this stage once.
