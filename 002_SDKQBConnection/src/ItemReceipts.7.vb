@@ -1,5 +1,6 @@
 #Region "Imports"
 Imports System.Data.SqlClient
+Imports System.Globalization
 #End Region
 
 Partial Public Class ItemReceipts
@@ -25,6 +26,7 @@ Partial Public Class ItemReceipts
         ' receipt that reaches the test below without a check having run goes to the insert
         ' branch.
         Dim rowCount As Object = 0
+        Dim failedReceipts As New List(Of ItemReceipt)
 
         Try
 
@@ -68,6 +70,7 @@ Partial Public Class ItemReceipts
                         ' rejects the command because the parameter was not supplied.
                         commandSQL.Parameters.AddWithValue("@TxnID", If(item.TxnID, ""))
                         rowCount = commandSQL.ExecuteScalar()
+                        commandSQL.Dispose()
 
                     End If
 
@@ -144,11 +147,10 @@ Partial Public Class ItemReceipts
                             End If
 
                             If item.TotalAmount <> "" Then
-                                ' Convert.ToDecimal parses with the current culture. For example,
-                                ' "1,234.50" reads as 1234.50 where the comma groups thousands,
-                                ' and fails or reads differently where the comma is the decimal
-                                ' mark.
-                                .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(item.TotalAmount))
+                                ' Convert.ToDecimal parses with the invariant culture, so a dot is
+                                ' always the decimal mark and "1,234.50" reads as 1234.50 on any
+                                ' machine.
+                                .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(item.TotalAmount, CultureInfo.InvariantCulture))
                                 commandUpdate &= ",TotalAmount=@TotalAmount"
                             End If
 
@@ -302,6 +304,7 @@ Partial Public Class ItemReceipts
                             ' new rows get the column's table default.
                             .Parameters.AddWithValue("@LSData", "")
                             commandUpdate &= ",LSData=@LSData"
+                            commandUpdate = commandUpdate.Replace("UPDATE itemreceipt Set ,", "UPDATE itemreceipt Set ")
 
                             ' UserData is set only when non-empty, so a blank UserData keeps
                             ' whatever was stored earlier.
@@ -416,7 +419,7 @@ Partial Public Class ItemReceipts
                             End If
 
                             If item.TotalAmount <> "" Then
-                                .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(item.TotalAmount))
+                                .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(item.TotalAmount, CultureInfo.InvariantCulture))
                                 commandInsert &= ",TotalAmount"
                                 commandValue &= ",@TotalAmount"
                             End If
@@ -617,6 +620,8 @@ Partial Public Class ItemReceipts
                     ' not the parameter values, which live only in the command's Parameters.
                     ' NewError records the failure against TableNameQB. The loop then moves on to
                     ' the next receipt, so one bad receipt never stops the batch.
+                    failedReceipts.Add(item)
+                    If commandSQL IsNot Nothing Then commandSQL.Dispose()
                     glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & item.TxnID & ". " & commandUpdate & " " & ex.Message, gMyName, False)
                     NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
                 End Try
@@ -1862,11 +1867,12 @@ Partial Public Class ItemReceipts
                 Next
             End If
 
-            ' The index pass always runs, even when gSupportSubTablesPopulate is off. It also runs
-            ' for a receipt whose header insert or update failed above, because each pass loops
-            ' over the whole list again. A cancel in any earlier pass exits the method before this
-            ' point, so no index rows are written for any receipt.
+            ' The index pass always runs, even when gSupportSubTablesPopulate is off. It skips a
+            ' receipt whose header insert or update failed above. A cancel in any earlier pass
+            ' exits the method before this point, so no index rows are written for any receipt.
             For Each item As ItemReceipt In _itemReceipList
+
+                If failedReceipts.Contains(item) Then Continue For
 
                 Try
 
