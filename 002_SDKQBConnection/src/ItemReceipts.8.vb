@@ -28,6 +28,7 @@ Partial Public Class ItemReceipts
         ' under Option Strict Off. It is declared outside the loop, so a receipt whose existence
         ' check is skipped sees the value left by the previous receipt, or 0 for the first one.
         Dim iRecCount As Object = 0
+        Dim failedReceipts As New List(Of ItemReceipt)
 
         ' Each receipt has its own Try, so a parse or database error on one receipt is logged and
         ' the loop continues with the next.
@@ -59,6 +60,7 @@ Partial Public Class ItemReceipts
                     commandMySQL = New MySqlCommand(sSQLString, oConnMySQL)
                     commandMySQL.Parameters.AddWithValue("@TxnID", itemReceip.TxnID)
                     iRecCount = commandMySQL.ExecuteScalar()
+                    commandMySQL.Dispose()
                 End If
 
                 ' Any count above zero takes the update path, so every row sharing this TxnID
@@ -131,10 +133,9 @@ Partial Public Class ItemReceipts
                         End If
 
                         If itemReceip.TotalAmount <> "" Then
-                            ' Convert.ToDecimal reads the text with the current culture. "12.50"
-                            ' becomes 12.5 where "." is the decimal separator, but may be read as
-                            ' 1250 where "." is the group separator.
-                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(itemReceip.TotalAmount))
+                            ' Convert.ToDecimal reads the text with the invariant culture, so
+                            ' "12.50" becomes 12.5 on any machine.
+                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(itemReceip.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                             sSubSQLString = sSubSQLString & ",TotalAmount=@TotalAmount"
                         End If
 
@@ -280,6 +281,7 @@ Partial Public Class ItemReceipts
                         ' before. The insert path never names this column.
                         .Parameters.AddWithValue("@LSData", "")
                         sSubSQLString = sSubSQLString & ",LSData=@LSData"
+                        sSubSQLString = sSubSQLString.Replace("Set ,", "Set ")
 
                         If itemReceip.UserData <> "" Then
                             .Parameters.AddWithValue("@UserData", itemReceip.UserData)
@@ -396,7 +398,7 @@ Partial Public Class ItemReceipts
                         End If
 
                         If itemReceip.TotalAmount <> "" Then
-                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(itemReceip.TotalAmount))
+                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(itemReceip.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                             sColList = sColList & ",TotalAmount"
                             sValueList = sValueList & ",@TotalAmount"
                         End If
@@ -590,6 +592,8 @@ Partial Public Class ItemReceipts
                     GlobalVariable.gRowsAdded = GlobalVariable.gRowsAdded + 1
                 End If
             Catch ex As Exception
+                failedReceipts.Add(itemReceip)
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 ' The logged text is the SQL with @ placeholders, not the values. The receipt can
                 ' be traced through the TxnID in the message.
                 glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & itemReceip.TxnID & ". " & sSubSQLString & " " & ex.Message, gMyName, False)
@@ -1785,9 +1789,10 @@ Partial Public Class ItemReceipts
             Next
         End If                                                                              ' for line item stuff for ItemReceipt.
 
-        ' The items pass runs for every receipt, whether or not gSupportSubTablesPopulate is set
-        ' and whether or not the header write above succeeded.
+        ' The items pass runs whether or not gSupportSubTablesPopulate is set. It skips a
+        ' receipt whose header write above failed.
         For Each itemReceip As ItemReceipt In _itemReceipList
+            If failedReceipts.Contains(itemReceip) Then Continue For
             Try
                 RaiseEvent StatusEvent("Sending to database: Item")
 
