@@ -12,6 +12,7 @@ Partial Public Class ItemReceipts
         ' ExecuteScalar last returned. It is typed Object because ExecuteScalar returns its result
         ' boxed.
         Dim count As Object = 0
+        Dim failedReceipts As New List(Of ItemReceipt)
         Try
             ' Each receipt has its own Try. A parse or database error on one header is logged and
             ' the loop moves on to the next receipt, instead of ending the whole run.
@@ -49,6 +50,7 @@ Partial Public Class ItemReceipts
                         ' COUNT(*) always returns exactly one row, so ExecuteScalar yields a
                         ' number even when no receipt matches. In that case the number is zero.
                         count = commandOracle.ExecuteScalar()
+                        commandOracle.Dispose()
                     End If
                     ' A positive count means a row with this TxnID already exists, so the header
                     ' is updated in place. Otherwise a new row is inserted. This comparison is
@@ -69,8 +71,8 @@ Partial Public Class ItemReceipts
                             ' Only non-empty source fields reach the SET list. A field that
                             ' arrives empty leaves the stored column unchanged rather than
                             ' clearing it. The update therefore merges into the existing row
-                            ' instead of replacing it. Each later field starts with a comma, which
-                            ' relies on this first assignment being present.
+                            ' instead of replacing it. Each later field starts with a comma; the
+                            ' comma left when this first assignment is absent is removed below.
                             If Not oitemReceip.TimeCreated = "" Then
                                 ' Convert.ToDateTime parses with the current culture. Text it
                                 ' cannot read throws, and the Catch below then abandons this
@@ -122,12 +124,12 @@ Partial Public Class ItemReceipts
                                 ssql &= ",TxnDate=:TxnDate"
                             End If
                             ' Amounts are parsed to Decimal before binding, so the database
-                            ' receives a number rather than text. A value that does not parse
-                            ' under the current culture throws, and the whole statement for this
-                            ' receipt is skipped.
+                            ' receives a number rather than text. TotalAmount is parsed with the
+                            ' invariant culture; a value that does not parse throws, and the
+                            ' whole statement for this receipt is skipped.
                             If Not oitemReceip.TotalAmount = "" Then
                                 .Parameters.Add(New OracleParameter("TotalAmount",
-                                    Convert.ToDecimal(oitemReceip.TotalAmount)))
+                                    Convert.ToDecimal(oitemReceip.TotalAmount, Globalization.CultureInfo.InvariantCulture)))
                                 ssql &= ",TotalAmount=:TotalAmount"
                             End If
                             If Not oitemReceip.CurrencyRef_ListID = "" Then
@@ -274,6 +276,7 @@ Partial Public Class ItemReceipts
                             ' without an emptiness check.
                             .Parameters.Add(New OracleParameter("LSData", ""))
                             ssql &= ",LSData=:LSData"
+                            ssql = ssql.Replace("UPDATE itemreceipt Set ,", "UPDATE itemreceipt Set ")
                             If Not oitemReceip.UserData = "" Then
                                 .Parameters.Add(New OracleParameter("UserData",
                                     oitemReceip.UserData))
@@ -382,7 +385,7 @@ Partial Public Class ItemReceipts
                             End If
                             If Not oitemReceip.TotalAmount = "" Then
                                 .Parameters.Add(New OracleParameter("TotalAmount",
-                                    Convert.ToDecimal(oitemReceip.TotalAmount)))
+                                    Convert.ToDecimal(oitemReceip.TotalAmount, Globalization.CultureInfo.InvariantCulture)))
                                 lfields &= ",TotalAmount"
                                 lvalues &= ",:TotalAmount"
                             End If
@@ -578,6 +581,8 @@ Partial Public Class ItemReceipts
                     ' while the statement was still being assembled, for example during a date
                     ' parse, the text is partial. If it happened before assembly began, the text
                     ' may be empty, because ssql is reset at the top of each receipt.
+                    failedReceipts.Add(oitemReceip)
+                    If commandOracle IsNot Nothing Then commandOracle.Dispose()
                     glog.LogEntry(gError, "Error Populating Oracle db. TxnID:" + oitemReceip.TxnID + ". " + ssql + " " + ex.Message, gMyName, False)
                     ' Besides the log entry, the error is recorded against TableNameQB. The
                     ' failing receipt is identified only in the log line above, not in this
@@ -1740,10 +1745,11 @@ Partial Public Class ItemReceipts
                 End If
             Next
         End If
-        ' The items index is written for every receipt regardless of gSupportSubTablesPopulate. It
-        ' also runs for receipts whose header failed earlier.
+        ' The items index is written regardless of gSupportSubTablesPopulate. It skips receipts
+        ' whose header failed earlier.
         Try
             For Each itemReceip As ItemReceipt In _itemReceipList
+                If failedReceipts.Contains(itemReceip) Then Continue For
                 Try
                     RaiseEvent StatusEvent("Sending to database: Item")
                     ' This is the last cancel point. A cancel here leaves all headers and child
