@@ -72,6 +72,21 @@ Public Class ItemSalesTax
             Else
                 IsActive = dr("IsActive")
             End If
+            If IsDBNull(dr("ClassRef_ListID")) Then
+                ClassRef_ListID = ""
+            Else
+                ClassRef_ListID = dr("ClassRef_ListID")
+            End If
+            If IsDBNull(dr("ClassRef_FullName")) Then
+                ClassRef_FullName = ""
+            Else
+                ClassRef_FullName = dr("ClassRef_FullName")
+            End If
+            If IsDBNull(dr("ItemDesc")) Then
+                ItemDesc = ""
+            Else
+                ItemDesc = dr("ItemDesc")
+            End If
             If IsDBNull(dr("IsUsedOnPurchaseTransaction")) Then
                 IsUsedOnPurchaseTransaction = ""
             Else
