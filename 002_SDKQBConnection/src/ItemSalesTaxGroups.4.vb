@@ -247,6 +247,7 @@ Partial Public Class ItemSalesTaxGroups
       ' This keeps a local copy of the total because GetRecordsFromQb overwrites gtotalRecord on
       ' the other thread once its first block arrives.
       Dim _gtotalRecord As Integer = gtotalRecord
+      Dim GetRecordsFromQbThread As Thread = Nothing
       Try
          mResponseQueue = New Queue(Of String)
          mRecordCount = 0
@@ -256,7 +257,7 @@ Partial Public Class ItemSalesTaxGroups
             RaiseEvent CancelEvent()
             Return False
          End If
-         Dim GetRecordsFromQbThread As New Thread(AddressOf GetRecordsFromQb)
+         GetRecordsFromQbThread = New Thread(AddressOf GetRecordsFromQb)
          ' The fetch thread starts before the table is recreated or cleared, so querying overlaps
          ' the database preparation.
          GetRecordsFromQbThread.Start()
@@ -268,6 +269,7 @@ Partial Public Class ItemSalesTaxGroups
          End If
          If OpenDatabaseConnection() = False Then
             glog.LogEntry(gError, "Error Populating " & "ItemSalesTaxGroup" & " Table. NO database connection.", gMyName, False)
+            GetRecordsFromQbThread.Abort()
             RaiseEvent CancelEvent()
             Return False
          End If
@@ -279,8 +281,12 @@ Partial Public Class ItemSalesTaxGroups
                Return False
             End If
             ' No parsed block is ready yet, so the loop checks again until the fetch thread
-            ' enqueues one.
+            ' enqueues one or ends.
             If mItemSalesTaxGroupParsedQueue.Count = 0 Then
+               If Not GetRecordsFromQbThread.IsAlive AndAlso mItemSalesTaxGroupParsedQueue.Count = 0 Then
+                  Return False
+               End If
+               Thread.Sleep(100)
                Continue Do
             End If
             RaiseEvent StatusEvent("Sending records to database")
@@ -310,6 +316,7 @@ Partial Public Class ItemSalesTaxGroups
 
          NewError(TableNameQB, "PopulateBlockMultiThreat", ex.Message, "", Nothing)
          TraceErrorSave(TableNameQB, "")
+         If GetRecordsFromQbThread IsNot Nothing Then GetRecordsFromQbThread.Abort()
          Return False
       End Try
    End Function
@@ -344,9 +351,9 @@ Partial Public Class ItemSalesTaxGroups
             If gCancel Then
                Exit Sub
             End If
-            ' Fetching pauses while more than 10 raw responses are waiting in the queue, checking
+            ' Fetching pauses while more than 10 parsed blocks are waiting in the queue, checking
             ' again every 100 ms.
-            Do While mResponseQueue.Count > 10
+            Do While mItemSalesTaxGroupParsedQueue.Count > 10
                Thread.Sleep(100)
             Loop
             GetRecordAndDataStart(TableNameQB, qbTableName.ItemSalesTaxGroup, False, gIteratorID)
