@@ -321,7 +321,8 @@ Partial Public Class ItemSalesTaxGroups
                 'Add the element to the list / AddXMLRequest
                 BuildXmlTableHeaderAddRq(TableNameQB, _requestID)
 
-                If _tempItemSalesTaxGroup.BuildXml_AddRq() = "" Then
+                Dim _tempBuildXmlRq As String = _tempItemSalesTaxGroup.BuildXml_AddRq()
+                If _tempBuildXmlRq = "" Then
 
                     BuildXmlTableFooterAddRq(TableNameQB)
 
@@ -386,6 +387,10 @@ Partial Public Class ItemSalesTaxGroups
                         SetOperationFieldListID(TableNameDB, _tempItemSalesTaxGroup.ListID)
                         RaiseEvent StatusEvent("Error adding record from QuickBooks...")
                     End If
+                Else
+                    gRequestXmlList.Add(Tuple.Create(_tempItemSalesTaxGroup.ListID, gXmlBuilder.GetXmlRequest()))
+                    gResponseXmlList.Add(Tuple.Create(_tempItemSalesTaxGroup.ListID, _tempBuildXmlRq))
+                    RaiseEvent StatusEvent("Error parsing record from database...")
                 End If
 
             Else
