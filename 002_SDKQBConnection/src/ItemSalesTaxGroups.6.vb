@@ -30,7 +30,11 @@ Partial Public Class ItemSalesTaxGroups
                 Do
                     Call BuildXmlTableHeaderModRq(TableNameQB, _requestID)
                     'We add here the element to be modified
-                    If _tempItemSalesTaxGroup.BuildXml_ModRq() <> "" Then
+                    ErrMsg = _tempItemSalesTaxGroup.BuildXml_ModRq()
+                    If ErrMsg <> "" Then
+                        gRequestXmlList.Add(Tuple.Create(_tempItemSalesTaxGroup.ListID, gXmlBuilder.GetXmlRequest()))
+                        gResponseXmlList.Add(Tuple.Create(_tempItemSalesTaxGroup.ListID, ErrMsg))
+                        RaiseEvent StatusEvent("Error parsing record from database...")
                         Exit Sub
                     End If
                     Call BuildXmlTableFooterModRq(TableNameQB)
@@ -185,6 +189,7 @@ Partial Public Class ItemSalesTaxGroups
                     ' the record goes to INSERT.
                     commandAccess.Parameters.AddWithValue("@ListID", If(_del.ListID, ""))
                     recordNumber = commandAccess.ExecuteScalar
+                    commandAccess.Dispose()
                 End If
 
                 If recordNumber > 0 Then
