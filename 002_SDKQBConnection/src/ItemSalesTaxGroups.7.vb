@@ -42,6 +42,7 @@ Partial Public Class ItemSalesTaxGroups
                         commandSQL = New SqlCommand(sqlcmdSub2, oConnSQL)
                         commandSQL.Parameters.AddWithValue("@ListID", element.ListID)
                         myCount = commandSQL.ExecuteScalar
+                        commandSQL.Dispose()
                     End If
 
                     ' If the count query was skipped, myCount still holds the previous group's
@@ -108,6 +109,7 @@ Partial Public Class ItemSalesTaxGroups
                             '.AddWithValue allow Null, .Add(x)=0
                             .Parameters.AddWithValue("@LSData", "")
                             sqlcmd = sqlcmd & ",LSData=@LSData"
+                            sqlcmd = sqlcmd.Replace("Set ,", "Set ")
 
                             If element.UserData <> "" Then
                                 '.AddWithValue allow Null, .Add(x)=0
