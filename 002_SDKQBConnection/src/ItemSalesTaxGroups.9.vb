@@ -37,6 +37,7 @@ Partial Public Class ItemSalesTaxGroups
                         commandOracle = New Oracle.ManagedDataAccess.Client.OracleCommand(Query, oConnOracle)
                         commandOracle.Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", ItemSalesTaxGroup.ListID))
                         Count = commandOracle.ExecuteScalar
+                        commandOracle.Dispose()
                     End If
                     If Count > 0 Then
                         ' Oracle.ManagedDataAccess binds parameters by position unless BindByName
@@ -174,6 +175,8 @@ Partial Public Class ItemSalesTaxGroups
                 ' parse ends up here too.
                 glog.LogEntry(gError, "Error Populating Oracle  db. ListID:" + ItemSalesTaxGroup.ListID + ". " + SQLcmd + " " + ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating Oracle  db", ex.Message, "", Nothing)
+            Finally
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
             End Try
         Next
 
@@ -248,6 +251,8 @@ Partial Public Class ItemSalesTaxGroups
                         ' are kept and the remaining children of that group are skipped.
                         glog.LogEntry(gError, "Error Populating Oracle  db. ListID:" + ItemSalesTaxGroup.ListID + ". " + SQLcmd + " " + ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle  db", ex.Message, "", Nothing)
+                    Finally
+                        If commandOracle IsNot Nothing Then commandOracle.Dispose()
                     End Try
                 End If
             Next
@@ -315,6 +320,8 @@ Partial Public Class ItemSalesTaxGroups
             Catch ex As Exception
                 glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" + ItemSalesTaxGroup.ListID + ". " + SQLcmd + " " + ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
+            Finally
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
             End Try
         Next
 
