@@ -316,6 +316,7 @@ Partial Public Class ARRefundCreditCards
                         End If
                         .Connection = oConnAccess
                         .CommandType = CommandType.Text
+                        Sql = Sql.Replace("Set ,", "Set ")
                         .CommandText = Sql
 
                     End With

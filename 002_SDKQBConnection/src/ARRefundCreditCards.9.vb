@@ -320,6 +320,7 @@ Partial Public Class ARRefundCreditCards
 
                         .Connection = oConnMySQL
                         .CommandType = CommandType.Text
+                        sqlcmd = sqlcmd.Replace("Set ,", "Set ")
                         .CommandText = sqlcmd
                     End With
 
