@@ -264,6 +264,7 @@ Partial Public Class BillPaymentChecks
 
                         .Connection = oConnSQL
                         .CommandType = CommandType.Text
+                        insertSQL = insertSQL.Replace("Set ,", "Set ")
                         .CommandText = insertSQL
                     End With
 
