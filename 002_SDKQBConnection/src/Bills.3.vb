@@ -223,9 +223,7 @@ Partial Public Class Bills
 
             Dim sListIDs As New List(Of String)
             If Not IsNothing(ListIDs) Then
-                ' The caller's own list is used rather than a copy, so ListID is appended to it
-                ' and stays there after the call. Passing the same list twice adds ListID twice.
-                sListIDs = ListIDs
+                sListIDs = New List(Of String)(ListIDs)
             End If
 
             ' A Nothing ListID is skipped, but an empty string is still sent as a ListID element.
@@ -318,9 +316,7 @@ Partial Public Class Bills
 
             Dim sFullNames As New List(Of String)
             If Not IsNothing(FullNames) Then
-                ' The caller's list is used rather than a copy, so FullName is appended to it and
-                ' remains after the call returns.
-                sFullNames = FullNames
+                sFullNames = New List(Of String)(FullNames)
             End If
 
             ' A Nothing FullName is skipped. With no names at all, AccountFilter is sent empty.

@@ -285,6 +285,7 @@ Partial Public Class Bills
 
                         .Connection = oConnAccess
                         .CommandType = CommandType.Text
+                        SQLcmddetail = SQLcmddetail.Replace("Set ,", "Set ")
                         .CommandText = SQLcmddetail
                     End With
                     commandAccess.ExecuteNonQuery()

@@ -256,6 +256,7 @@ Partial Public Class Bills
                         ' oConnMySQL must already be open when this method is called.
                         .Connection = oConnMySQL
                         .CommandType = CommandType.Text
+                        sqlString = sqlString.Replace("Set ,", "Set ")
                         .CommandText = sqlString
                     End With
 

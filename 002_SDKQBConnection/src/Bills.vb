@@ -244,9 +244,7 @@ Partial Public Class Bills
 
             'if user sends some Bills then these will be used, if none then all Bill will be retrieved
             Dim argTxnIDs As New List(Of String)
-            ' This makes argTxnIDs point at the caller's list rather than a copy. The Add below
-            ' therefore appends TxnID to the caller's own list, and it stays there after the call.
-            If Not IsNothing(TxnIDs) Then argTxnIDs = TxnIDs
+            If Not IsNothing(TxnIDs) Then argTxnIDs = New List(Of String)(TxnIDs)
             If Not IsNothing(TxnID) Then argTxnIDs.Add(TxnID)
 
             gXmlBuilder = New XMLBLDR
@@ -336,9 +334,7 @@ Partial Public Class Bills
 
             'if user sends some Bills then these will be used, if none then all Bill will be retrieved
             Dim argRefNumbers As New List(Of String)
-            ' When RefNumbers is given, RefNumber is appended to the caller's own list, which
-            ' keeps the extra entry after the call.
-            If Not IsNothing(RefNumbers) Then argRefNumbers = RefNumbers
+            If Not IsNothing(RefNumbers) Then argRefNumbers = New List(Of String)(RefNumbers)
             If Not IsNothing(RefNumber) Then argRefNumbers.Add(RefNumber)
 
             gXmlBuilder = New XMLBLDR
