@@ -56,6 +56,7 @@ Partial Public Class Checks
 					' COUNT(*) comes back as an int object and is taken into RecordExist by
 					' late-bound conversion under Option Strict Off.
 					RecordExist = commandSQL.ExecuteScalar()
+					commandSQL.Dispose()
 				End If
 
 				' Any positive count takes the UPDATE path. This includes a TxnID stored more than
@@ -133,9 +134,9 @@ Partial Public Class Checks
 						End If
 
 						If obj.Amount <> "" Then
-							' Convert.ToDecimal reads the current culture. Where the comma is the
-							' decimal mark, "12.50" parses as 1250 and "12,50" as 12.5.
-							.Parameters.AddWithValue("@Amount", Convert.ToDecimal(obj.Amount))
+							' Convert.ToDecimal reads the invariant culture, so "12.50" parses as
+							' 12.5 whatever the decimal mark of the machine.
+							.Parameters.AddWithValue("@Amount", Convert.ToDecimal(obj.Amount, System.Globalization.CultureInfo.InvariantCulture))
 							setValue += ",Amount=@Amount"
 						End If
 
@@ -150,12 +151,12 @@ Partial Public Class Checks
 						End If
 
 						If obj.ExchangeRate <> "" Then
-							.Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(obj.ExchangeRate))
+							.Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(obj.ExchangeRate, System.Globalization.CultureInfo.InvariantCulture))
 							setValue += ",ExchangeRate=@ExchangeRate"
 						End If
 
 						If obj.AmountInHomeCurrency <> "" Then
-							.Parameters.AddWithValue("@AmountInHomeCurrency", Convert.ToDecimal(obj.AmountInHomeCurrency))
+							.Parameters.AddWithValue("@AmountInHomeCurrency", Convert.ToDecimal(obj.AmountInHomeCurrency, System.Globalization.CultureInfo.InvariantCulture))
 							setValue += ",AmountInHomeCurrency=@AmountInHomeCurrency"
 						End If
 
@@ -360,7 +361,7 @@ Partial Public Class Checks
 						End If
 
 						If obj.Amount <> "" Then
-							.Parameters.AddWithValue("@Amount", Convert.ToDecimal(obj.Amount))
+							.Parameters.AddWithValue("@Amount", Convert.ToDecimal(obj.Amount, System.Globalization.CultureInfo.InvariantCulture))
 							FieldName += ",Amount"
 							FieldValue += ",@Amount"
 						End If
@@ -378,13 +379,13 @@ Partial Public Class Checks
 						End If
 
 						If obj.ExchangeRate <> "" Then
-							.Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(obj.ExchangeRate))
+							.Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(obj.ExchangeRate, System.Globalization.CultureInfo.InvariantCulture))
 							FieldName += ",ExchangeRate"
 							FieldValue += ",@ExchangeRate"
 						End If
 
 						If obj.AmountInHomeCurrency <> "" Then
-							.Parameters.AddWithValue("@AmountInHomeCurrency", Convert.ToDecimal(obj.AmountInHomeCurrency))
+							.Parameters.AddWithValue("@AmountInHomeCurrency", Convert.ToDecimal(obj.AmountInHomeCurrency, System.Globalization.CultureInfo.InvariantCulture))
 							FieldName += ",AmountInHomeCurrency"
 							FieldValue += ",@AmountInHomeCurrency"
 						End If
@@ -509,6 +510,7 @@ Partial Public Class Checks
 
 				End If
 			Catch ex As Exception
+				If commandSQL IsNot Nothing Then commandSQL.Dispose()
 				' After logging, the loop continues with the next check. For failures while
 				' building or running the UPDATE or INSERT, setValue holds that statement's text
 				' as far as it was built.
@@ -622,6 +624,7 @@ Partial Public Class Checks
 							commandSQL.Dispose()
 
 						Catch ex As Exception
+							If commandSQL IsNot Nothing Then commandSQL.Dispose()
 							' The failure is logged under LinkedTxn with the linked transaction's
 							' own TxnID, not the check's TxnID.
 							glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & objSub.TxnID & ". " & setValue & " " & ex.Message, gMyName, False)
@@ -851,6 +854,7 @@ Partial Public Class Checks
 							commandSQL.Dispose()
 
 						Catch ex As Exception
+							If commandSQL IsNot Nothing Then commandSQL.Dispose()
 							' The failure is logged under ExpenseLineRet with the expense line's
 							' TxnLineID.
 							glog.LogEntry(gError, "Error Populating Sql server db. TxnLineID:" & objSub.TxnLineID & ". " & setValue & " " & ex.Message, gMyName, False)
@@ -1167,6 +1171,7 @@ Partial Public Class Checks
 							commandSQL.Dispose()
 
 						Catch ex As Exception
+							If commandSQL IsNot Nothing Then commandSQL.Dispose()
 							glog.LogEntry(gError, "Error Populating Sql server db. TxnLineID:" & objSub.TxnLineID & ". " & setValue & " " & ex.Message, gMyName, False)
 							' The failure is logged under ItemLineRet with the item line's
 							' TxnLineID.
@@ -1689,6 +1694,7 @@ Partial Public Class Checks
 							Next
 
 						Catch ex As Exception
+							If commandSQL IsNot Nothing Then commandSQL.Dispose()
 							glog.LogEntry(gError, "Error Populating Sql server db. TxnLineID:" & objSub.TxnLineID & ". " & setValue & " " & ex.Message, gMyName, False)
 							NewError("ItemGroupLine", "Populating Sql server db", ex.Message, objSub.TxnLineID)
 						End Try
