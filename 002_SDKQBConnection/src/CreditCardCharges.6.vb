@@ -190,13 +190,9 @@ Partial Public Class CreditCardCharges
                             strInsert = strInsert & ",UserData=@UserData"
                         End If
 
-                        ' The WHERE clause is added only for a non-empty TxnID. The update relies
-                        ' on TxnID to narrow it to this charge's row, so TxnID must be filled
-                        ' before this point.
-                        If oMySQLCreditCardCharge.TxnID <> "" Then
-                            .Parameters.AddWithValue("@TxnID", oMySQLCreditCardCharge.TxnID)
-                            strInsert = strInsert & " WHERE TxnID=@TxnID"
-                        End If
+                        ' The row is matched on the same TxnID value the existence check counted.
+                        .Parameters.AddWithValue("@TxnID", If(oMySQLCreditCardCharge.TxnID, ""))
+                        strInsert = strInsert & " WHERE TxnID=@TxnID"
 
                         ' The command runs on the shared oConnMySQL, which must already be open. A
                         ' closed connection makes every ExecuteNonQuery throw, so every charge
