@@ -6,6 +6,7 @@ Imports MySql.Data.MySqlClient
 Imports Oracle.ManagedDataAccess.Client
 Imports QBFC16Lib
 Imports SDKDatabase
+Imports System.Globalization
 
 Partial Public Class CreditMemos
 #Region "Process Response"
@@ -61,6 +62,7 @@ Partial Public Class CreditMemos
 					' always carries a string value.
 					commandMySQL.Parameters.AddWithValue("@TxnID", If(creditMemo.TxnID, ""))
 					count = commandMySQL.ExecuteScalar
+					commandMySQL.Dispose()
 				End If
 
 				' A count above zero means a header row with this TxnID is already stored, so it
@@ -81,15 +83,15 @@ Partial Public Class CreditMemos
 						' statement text is well formed only when TimeCreated is non-empty. Any
 						' column added ahead of this one has to take over the comma-free form.
 						If creditMemo.TimeCreated <> "" Then
-							' Convert.ToDateTime parses with the current culture, so the text must
+							' Convert.ToDateTime parses with the invariant culture, so the text must
 							' be in a form that culture accepts. Text it cannot read throws
 							' FormatException, which lands in the Catch and skips this memo's
 							' header entirely.
-							.Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(creditMemo.TimeCreated))
+							.Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(creditMemo.TimeCreated, CultureInfo.InvariantCulture))
 							sSQLBuild = sSQLBuild & "TimeCreated=@TimeCreated"
 						End If
 						If creditMemo.TimeModified <> "" Then
-							.Parameters.AddWithValue("@TimeModified", Convert.ToDateTime(creditMemo.TimeModified))
+							.Parameters.AddWithValue("@TimeModified", Convert.ToDateTime(creditMemo.TimeModified, CultureInfo.InvariantCulture))
 							sSQLBuild = sSQLBuild & ",TimeModified=@TimeModified"
 						End If
 						If creditMemo.EditSequence <> "" Then
@@ -136,7 +138,7 @@ Partial Public Class CreditMemos
 							sSQLBuild = sSQLBuild & ",TemplateRef_FullName=@TemplateRef_FullName"
 						End If
 						If creditMemo.TxnDate <> "" Then
-							.Parameters.AddWithValue("@TxnDate", Convert.ToDateTime(creditMemo.TxnDate))
+							.Parameters.AddWithValue("@TxnDate", Convert.ToDateTime(creditMemo.TxnDate, CultureInfo.InvariantCulture))
 							sSQLBuild = sSQLBuild & ",TxnDate=@TxnDate"
 						End If
 						If creditMemo.RefNumber <> "" Then
@@ -243,7 +245,7 @@ Partial Public Class CreditMemos
 							sSQLBuild = sSQLBuild & ",TermsRef_FullName=@TermsRef_FullName"
 						End If
 						If creditMemo.DueDate <> "" Then
-							.Parameters.AddWithValue("@DueDate", Convert.ToDateTime(creditMemo.DueDate))
+							.Parameters.AddWithValue("@DueDate", Convert.ToDateTime(creditMemo.DueDate, CultureInfo.InvariantCulture))
 							sSQLBuild = sSQLBuild & ",DueDate=@DueDate"
 						End If
 						If creditMemo.SalesRepRef_ListID <> "" Then
@@ -259,7 +261,7 @@ Partial Public Class CreditMemos
 							sSQLBuild = sSQLBuild & ",FOB=@FOB"
 						End If
 						If creditMemo.ShipDate <> "" Then
-							.Parameters.AddWithValue("@ShipDate", Convert.ToDateTime(creditMemo.ShipDate))
+							.Parameters.AddWithValue("@ShipDate", Convert.ToDateTime(creditMemo.ShipDate, CultureInfo.InvariantCulture))
 							sSQLBuild = sSQLBuild & ",ShipDate=@ShipDate"
 						End If
 						If creditMemo.ShipMethodRef_ListID <> "" Then
@@ -271,10 +273,9 @@ Partial Public Class CreditMemos
 							sSQLBuild = sSQLBuild & ",ShipMethodRef_FullName=@ShipMethodRef_FullName"
 						End If
 						If creditMemo.Subtotal <> "" Then
-							' Convert.ToDecimal also uses the current culture. Under en-US "12.5"
-							' becomes 12.5. Under a culture that uses the period as a group
-							' separator, such as de-DE, the same text is read as 125.
-							.Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(creditMemo.Subtotal))
+							' Convert.ToDecimal also uses the invariant culture, so "12.5" becomes
+							' 12.5 whatever the regional settings.
+							.Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(creditMemo.Subtotal, CultureInfo.InvariantCulture))
 							sSQLBuild = sSQLBuild & ",Subtotal=@Subtotal"
 						End If
 						If creditMemo.ItemSalesTaxRef_ListID <> "" Then
@@ -286,19 +287,19 @@ Partial Public Class CreditMemos
 							sSQLBuild = sSQLBuild & ",ItemSalesTaxRef_FullName=@ItemSalesTaxRef_FullName"
 						End If
 						If creditMemo.SalesTaxPercentage <> "" Then
-							.Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(creditMemo.SalesTaxPercentage))
+							.Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(creditMemo.SalesTaxPercentage, CultureInfo.InvariantCulture))
 							sSQLBuild = sSQLBuild & ",SalesTaxPercentage=@SalesTaxPercentage"
 						End If
 						If creditMemo.SalesTaxTotal <> "" Then
-							.Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(creditMemo.SalesTaxTotal))
+							.Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(creditMemo.SalesTaxTotal, CultureInfo.InvariantCulture))
 							sSQLBuild = sSQLBuild & ",SalesTaxTotal=@SalesTaxTotal"
 						End If
 						If creditMemo.TotalAmount <> "" Then
-							.Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(creditMemo.TotalAmount))
+							.Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(creditMemo.TotalAmount, CultureInfo.InvariantCulture))
 							sSQLBuild = sSQLBuild & ",TotalAmount=@TotalAmount"
 						End If
 						If creditMemo.CreditRemaining <> "" Then
-							.Parameters.AddWithValue("@CreditRemaining", Convert.ToDecimal(creditMemo.CreditRemaining))
+							.Parameters.AddWithValue("@CreditRemaining", Convert.ToDecimal(creditMemo.CreditRemaining, CultureInfo.InvariantCulture))
 							sSQLBuild = sSQLBuild & ",CreditRemaining=@CreditRemaining"
 						End If
 						If creditMemo.CurrencyRef_ListID <> "" Then
@@ -310,11 +311,11 @@ Partial Public Class CreditMemos
 							sSQLBuild = sSQLBuild & ",CurrencyRef_FullName=@CurrencyRef_FullName"
 						End If
 						If creditMemo.ExchangeRate <> "" Then
-							.Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(creditMemo.ExchangeRate))
+							.Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(creditMemo.ExchangeRate, CultureInfo.InvariantCulture))
 							sSQLBuild = sSQLBuild & ",ExchangeRate=@ExchangeRate"
 						End If
 						If creditMemo.CreditRemainingInHomeCurrency <> "" Then
-							.Parameters.AddWithValue("@CreditRemainingInHomeCurrency", Convert.ToDecimal(creditMemo.CreditRemainingInHomeCurrency))
+							.Parameters.AddWithValue("@CreditRemainingInHomeCurrency", Convert.ToDecimal(creditMemo.CreditRemainingInHomeCurrency, CultureInfo.InvariantCulture))
 							sSQLBuild = sSQLBuild & ",CreditRemainingInHomeCurrency=@CreditRemainingInHomeCurrency"
 						End If
 						If creditMemo.Memo <> "" Then
@@ -463,12 +464,12 @@ Partial Public Class CreditMemos
 							sValueBuild = sValueBuild & "@TxnID"
 						End If
 						If creditMemo.TimeCreated <> "" Then
-							.Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(creditMemo.TimeCreated))
+							.Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(creditMemo.TimeCreated, CultureInfo.InvariantCulture))
 							sValueInsert = sValueInsert & ",TimeCreated"
 							sValueBuild = sValueBuild & ",@TimeCreated"
 						End If
 						If creditMemo.TimeModified <> "" Then
-							.Parameters.AddWithValue("@TimeModified", Convert.ToDateTime(creditMemo.TimeModified))
+							.Parameters.AddWithValue("@TimeModified", Convert.ToDateTime(creditMemo.TimeModified, CultureInfo.InvariantCulture))
 							sValueInsert = sValueInsert & ",TimeModified"
 							sValueBuild = sValueBuild & ",@TimeModified"
 						End If
@@ -526,7 +527,7 @@ Partial Public Class CreditMemos
 							sValueBuild = sValueBuild & ",@TemplateRef_FullName"
 						End If
 						If creditMemo.TxnDate <> "" Then
-							.Parameters.AddWithValue("@TxnDate", Convert.ToDateTime(creditMemo.TxnDate))
+							.Parameters.AddWithValue("@TxnDate", Convert.ToDateTime(creditMemo.TxnDate, CultureInfo.InvariantCulture))
 							sValueInsert = sValueInsert & ",TxnDate"
 							sValueBuild = sValueBuild & ",@TxnDate"
 						End If
@@ -656,7 +657,7 @@ Partial Public Class CreditMemos
 							sValueBuild = sValueBuild & ",@TermsRef_FullName"
 						End If
 						If creditMemo.DueDate <> "" Then
-							.Parameters.AddWithValue("@DueDate", Convert.ToDateTime(creditMemo.DueDate))
+							.Parameters.AddWithValue("@DueDate", Convert.ToDateTime(creditMemo.DueDate, CultureInfo.InvariantCulture))
 							sValueInsert = sValueInsert & ",DueDate"
 							sValueBuild = sValueBuild & ",@DueDate"
 						End If
@@ -676,7 +677,7 @@ Partial Public Class CreditMemos
 							sValueBuild = sValueBuild & ",@FOB"
 						End If
 						If creditMemo.ShipDate <> "" Then
-							.Parameters.AddWithValue("@ShipDate", Convert.ToDateTime(creditMemo.ShipDate))
+							.Parameters.AddWithValue("@ShipDate", Convert.ToDateTime(creditMemo.ShipDate, CultureInfo.InvariantCulture))
 							sValueInsert = sValueInsert & ",ShipDate"
 							sValueBuild = sValueBuild & ",@ShipDate"
 						End If
@@ -691,7 +692,7 @@ Partial Public Class CreditMemos
 							sValueBuild = sValueBuild & ",@ShipMethodRef_FullName"
 						End If
 						If creditMemo.Subtotal <> "" Then
-							.Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(creditMemo.Subtotal))
+							.Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(creditMemo.Subtotal, CultureInfo.InvariantCulture))
 							sValueInsert = sValueInsert & ",Subtotal"
 							sValueBuild = sValueBuild & ",@Subtotal"
 						End If
@@ -706,22 +707,22 @@ Partial Public Class CreditMemos
 							sValueBuild = sValueBuild & ",@ItemSalesTaxRef_FullName"
 						End If
 						If creditMemo.SalesTaxPercentage <> "" Then
-							.Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(creditMemo.SalesTaxPercentage))
+							.Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(creditMemo.SalesTaxPercentage, CultureInfo.InvariantCulture))
 							sValueInsert = sValueInsert & ",SalesTaxPercentage"
 							sValueBuild = sValueBuild & ",@SalesTaxPercentage"
 						End If
 						If creditMemo.SalesTaxTotal <> "" Then
-							.Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(creditMemo.SalesTaxTotal))
+							.Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(creditMemo.SalesTaxTotal, CultureInfo.InvariantCulture))
 							sValueInsert = sValueInsert & ",SalesTaxTotal"
 							sValueBuild = sValueBuild & ",@SalesTaxTotal"
 						End If
 						If creditMemo.TotalAmount <> "" Then
-							.Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(creditMemo.TotalAmount))
+							.Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(creditMemo.TotalAmount, CultureInfo.InvariantCulture))
 							sValueInsert = sValueInsert & ",TotalAmount"
 							sValueBuild = sValueBuild & ",@TotalAmount"
 						End If
 						If creditMemo.CreditRemaining <> "" Then
-							.Parameters.AddWithValue("@CreditRemaining", Convert.ToDecimal(creditMemo.CreditRemaining))
+							.Parameters.AddWithValue("@CreditRemaining", Convert.ToDecimal(creditMemo.CreditRemaining, CultureInfo.InvariantCulture))
 							sValueInsert = sValueInsert & ",CreditRemaining"
 							sValueBuild = sValueBuild & ",@CreditRemaining"
 						End If
@@ -736,12 +737,12 @@ Partial Public Class CreditMemos
 							sValueBuild = sValueBuild & ",@CurrencyRef_FullName"
 						End If
 						If creditMemo.ExchangeRate <> "" Then
-							.Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(creditMemo.ExchangeRate))
+							.Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(creditMemo.ExchangeRate, CultureInfo.InvariantCulture))
 							sValueInsert = sValueInsert & ",ExchangeRate"
 							sValueBuild = sValueBuild & ",@ExchangeRate"
 						End If
 						If creditMemo.CreditRemainingInHomeCurrency <> "" Then
-							.Parameters.AddWithValue("@CreditRemainingInHomeCurrency", Convert.ToDecimal(creditMemo.CreditRemainingInHomeCurrency))
+							.Parameters.AddWithValue("@CreditRemainingInHomeCurrency", Convert.ToDecimal(creditMemo.CreditRemainingInHomeCurrency, CultureInfo.InvariantCulture))
 							sValueInsert = sValueInsert & ",CreditRemainingInHomeCurrency"
 							sValueBuild = sValueBuild & ",@CreditRemainingInHomeCurrency"
 						End If
@@ -892,6 +893,7 @@ Partial Public Class CreditMemos
 					GlobalVariable.gRowsAdded = GlobalVariable.gRowsAdded + 1
 				End If
 			Catch ex As Exception
+				If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
 				' The log line carries the TxnID and the statement text with its placeholders, not
 				' the values bound to them. NewError records the failure against TableNameQB.
 				' Neither rethrows, so the caller sees no exception from this memo.
@@ -956,7 +958,7 @@ Partial Public Class CreditMemos
 									sValueBuild = sValueBuild & ",@TxnType"
 								End If
 								If LinkedTxn.TxnDate <> "" Then
-									.Parameters.AddWithValue("@TxnDate", Convert.ToDateTime(LinkedTxn.TxnDate))
+									.Parameters.AddWithValue("@TxnDate", Convert.ToDateTime(LinkedTxn.TxnDate, CultureInfo.InvariantCulture))
 									sValueInsert = sValueInsert & ",TxnDate"
 									sValueBuild = sValueBuild & ",@TxnDate"
 								End If
@@ -971,7 +973,7 @@ Partial Public Class CreditMemos
 									sValueBuild = sValueBuild & ",@LinkType"
 								End If
 								If LinkedTxn.Amount <> "" Then
-									.Parameters.AddWithValue("@Amount", Convert.ToDecimal(LinkedTxn.Amount))
+									.Parameters.AddWithValue("@Amount", Convert.ToDecimal(LinkedTxn.Amount, CultureInfo.InvariantCulture))
 									sValueInsert = sValueInsert & ",Amount"
 									sValueBuild = sValueBuild & ",@Amount"
 								End If
@@ -1004,6 +1006,7 @@ Partial Public Class CreditMemos
 							commandMySQL.Dispose()
 						Next
 					Catch ex As Exception
+						If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
 						' The TxnID logged here is the memo's, not the linked transaction's, and
 						' the statement text is the one that failed.
 						glog.LogEntry(gError, "Error Populating MySQL Server db. TxnID:" & creditMemo.TxnID & ". " & sSQLBuild & " " & ex.Message, gMyName, False)
@@ -1067,7 +1070,7 @@ Partial Public Class CreditMemos
 									sValueBuild = sValueBuild & ",@Description"
 								End If
 								If CreditMemoLineRet.Quantity <> "" Then
-									.Parameters.AddWithValue("@Quantity", Convert.ToDecimal(CreditMemoLineRet.Quantity))
+									.Parameters.AddWithValue("@Quantity", Convert.ToDecimal(CreditMemoLineRet.Quantity, CultureInfo.InvariantCulture))
 									sValueInsert = sValueInsert & ",Quantity"
 									sValueBuild = sValueBuild & ",@Quantity"
 								End If
@@ -1087,12 +1090,12 @@ Partial Public Class CreditMemos
 									sValueBuild = sValueBuild & ",@OverrideUOMSetRef_FullName"
 								End If
 								If CreditMemoLineRet.Rate <> "" Then
-									.Parameters.AddWithValue("@Rate", Convert.ToDecimal(CreditMemoLineRet.Rate))
+									.Parameters.AddWithValue("@Rate", Convert.ToDecimal(CreditMemoLineRet.Rate, CultureInfo.InvariantCulture))
 									sValueInsert = sValueInsert & ",Rate"
 									sValueBuild = sValueBuild & ",@Rate"
 								End If
 								If CreditMemoLineRet.RatePercent <> "" Then
-									.Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(CreditMemoLineRet.RatePercent))
+									.Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(CreditMemoLineRet.RatePercent, CultureInfo.InvariantCulture))
 									sValueInsert = sValueInsert & ",RatePercent"
 									sValueBuild = sValueBuild & ",@RatePercent"
 								End If
@@ -1107,12 +1110,12 @@ Partial Public Class CreditMemos
 									sValueBuild = sValueBuild & ",@ClassRef_FullName"
 								End If
 								If CreditMemoLineRet.Amount <> "" Then
-									.Parameters.AddWithValue("@Amount", Convert.ToDecimal(CreditMemoLineRet.Amount))
+									.Parameters.AddWithValue("@Amount", Convert.ToDecimal(CreditMemoLineRet.Amount, CultureInfo.InvariantCulture))
 									sValueInsert = sValueInsert & ",Amount"
 									sValueBuild = sValueBuild & ",@Amount"
 								End If
 								If CreditMemoLineRet.TaxAmount <> "" Then
-									.Parameters.AddWithValue("@TaxAmount", Convert.ToDecimal(CreditMemoLineRet.TaxAmount))
+									.Parameters.AddWithValue("@TaxAmount", Convert.ToDecimal(CreditMemoLineRet.TaxAmount, CultureInfo.InvariantCulture))
 									sValueInsert = sValueInsert & ",TaxAmount"
 									sValueBuild = sValueBuild & ",@TaxAmount"
 								End If
@@ -1147,7 +1150,7 @@ Partial Public Class CreditMemos
 									sValueBuild = sValueBuild & ",@LotNumber"
 								End If
 								If CreditMemoLineRet.ServiceDate <> "" Then
-									.Parameters.AddWithValue("@ServiceDate", Convert.ToDateTime(CreditMemoLineRet.ServiceDate))
+									.Parameters.AddWithValue("@ServiceDate", Convert.ToDateTime(CreditMemoLineRet.ServiceDate, CultureInfo.InvariantCulture))
 									sValueInsert = sValueInsert & ",ServiceDate"
 									sValueBuild = sValueBuild & ",@ServiceDate"
 								End If
@@ -1283,10 +1286,10 @@ Partial Public Class CreditMemos
 									sValueBuild = sValueBuild & ",@CCTRI_PaymentStatus"
 								End If
 								If CreditMemoLineRet.CCTRI_TxnAuthorizationTime <> "" Then
-									' The authorization time is parsed with the current culture,
+									' The authorization time is parsed with the invariant culture,
 									' like every other date in this method. Unreadable text throws
 									' and skips the rest of this memo's lines.
-									.Parameters.AddWithValue("@CCTRI_TxnAuthorizationTime", Convert.ToDateTime(CreditMemoLineRet.CCTRI_TxnAuthorizationTime))
+									.Parameters.AddWithValue("@CCTRI_TxnAuthorizationTime", Convert.ToDateTime(CreditMemoLineRet.CCTRI_TxnAuthorizationTime, CultureInfo.InvariantCulture))
 									sValueInsert = sValueInsert & ",CCTRI_TxnAuthorizationTime"
 									sValueBuild = sValueBuild & ",@CCTRI_TxnAuthorizationTime"
 								End If
@@ -1405,6 +1408,7 @@ Partial Public Class CreditMemos
 							commandMySQL.Dispose()
 						Next
 					Catch ex As Exception
+						If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
 						' A failure on any line stops this memo's remaining lines. Lines already
 						' inserted, and the delete before them, stand.
 						glog.LogEntry(gError, "Error Populating MySQL Server db. TxnID:" & CreditMemo.TxnID & ". " & sSQLBuild & " " & ex.Message, gMyName, False)
@@ -1473,9 +1477,8 @@ Partial Public Class CreditMemos
 								End If
 								If CreditMemoLineGroupRet.Quantity <> "" Then
 									' Quantity and TotalAmount are parsed as Decimal with the
-									' current culture, so the same text can give different values
-									' under different regional settings.
-									.Parameters.AddWithValue("@Quantity", Convert.ToDecimal(CreditMemoLineGroupRet.Quantity))
+									' invariant culture.
+									.Parameters.AddWithValue("@Quantity", Convert.ToDecimal(CreditMemoLineGroupRet.Quantity, CultureInfo.InvariantCulture))
 									sValueInsert = sValueInsert & ",Quantity"
 									sValueBuild = sValueBuild & ",@Quantity"
 								End If
@@ -1488,12 +1491,12 @@ Partial Public Class CreditMemos
 									sValueBuild = sValueBuild & ",@IsPrintItemsInGroup"
 								End If
 								If CreditMemoLineGroupRet.TotalAmount <> "" Then
-									.Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(CreditMemoLineGroupRet.TotalAmount))
+									.Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(CreditMemoLineGroupRet.TotalAmount, CultureInfo.InvariantCulture))
 									sValueInsert = sValueInsert & ",TotalAmount"
 									sValueBuild = sValueBuild & ",@TotalAmount"
 								End If
 								If CreditMemoLineGroupRet.ServiceDate <> "" Then
-									.Parameters.AddWithValue("@ServiceDate", Convert.ToDateTime(CreditMemoLineGroupRet.ServiceDate))
+									.Parameters.AddWithValue("@ServiceDate", Convert.ToDateTime(CreditMemoLineGroupRet.ServiceDate, CultureInfo.InvariantCulture))
 									sValueInsert = sValueInsert & ",ServiceDate"
 									sValueBuild = sValueBuild & ",@ServiceDate"
 								End If
@@ -1651,7 +1654,7 @@ Partial Public Class CreditMemos
 										sValueBuild = sValueBuild & ",@Description"
 									End If
 									If CreditMemoLineRet.Quantity <> "" Then
-										.Parameters.AddWithValue("@Quantity", Convert.ToDecimal(CreditMemoLineRet.Quantity))
+										.Parameters.AddWithValue("@Quantity", Convert.ToDecimal(CreditMemoLineRet.Quantity, CultureInfo.InvariantCulture))
 										sValueInsert = sValueInsert & ",Quantity"
 										sValueBuild = sValueBuild & ",@Quantity"
 									End If
@@ -1671,12 +1674,12 @@ Partial Public Class CreditMemos
 										sValueBuild = sValueBuild & ",@OverrideUOMSetRef_FullName"
 									End If
 									If CreditMemoLineRet.Rate <> "" Then
-										.Parameters.AddWithValue("@Rate", Convert.ToDecimal(CreditMemoLineRet.Rate))
+										.Parameters.AddWithValue("@Rate", Convert.ToDecimal(CreditMemoLineRet.Rate, CultureInfo.InvariantCulture))
 										sValueInsert = sValueInsert & ",Rate"
 										sValueBuild = sValueBuild & ",@Rate"
 									End If
 									If CreditMemoLineRet.RatePercent <> "" Then
-										.Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(CreditMemoLineRet.RatePercent))
+										.Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(CreditMemoLineRet.RatePercent, CultureInfo.InvariantCulture))
 										sValueInsert = sValueInsert & ",RatePercent"
 										sValueBuild = sValueBuild & ",@RatePercent"
 									End If
@@ -1691,12 +1694,12 @@ Partial Public Class CreditMemos
 										sValueBuild = sValueBuild & ",@ClassRef_FullName"
 									End If
 									If CreditMemoLineRet.Amount <> "" Then
-										.Parameters.AddWithValue("@Amount", Convert.ToDecimal(CreditMemoLineRet.Amount))
+										.Parameters.AddWithValue("@Amount", Convert.ToDecimal(CreditMemoLineRet.Amount, CultureInfo.InvariantCulture))
 										sValueInsert = sValueInsert & ",Amount"
 										sValueBuild = sValueBuild & ",@Amount"
 									End If
 									If CreditMemoLineRet.TaxAmount <> "" Then
-										.Parameters.AddWithValue("@TaxAmount", Convert.ToDecimal(CreditMemoLineRet.TaxAmount))
+										.Parameters.AddWithValue("@TaxAmount", Convert.ToDecimal(CreditMemoLineRet.TaxAmount, CultureInfo.InvariantCulture))
 										sValueInsert = sValueInsert & ",TaxAmount"
 										sValueBuild = sValueBuild & ",@TaxAmount"
 									End If
@@ -1731,7 +1734,7 @@ Partial Public Class CreditMemos
 										sValueBuild = sValueBuild & ",@LotNumber"
 									End If
 									If CreditMemoLineRet.ServiceDate <> "" Then
-										.Parameters.AddWithValue("@ServiceDate", Convert.ToDateTime(CreditMemoLineRet.ServiceDate))
+										.Parameters.AddWithValue("@ServiceDate", Convert.ToDateTime(CreditMemoLineRet.ServiceDate, CultureInfo.InvariantCulture))
 										sValueInsert = sValueInsert & ",ServiceDate"
 										sValueBuild = sValueBuild & ",@ServiceDate"
 									End If
@@ -1861,7 +1864,7 @@ Partial Public Class CreditMemos
 										sValueBuild = sValueBuild & ",@CCTRI_PaymentStatus"
 									End If
 									If CreditMemoLineRet.CCTRI_TxnAuthorizationTime <> "" Then
-										.Parameters.AddWithValue("@CCTRI_TxnAuthorizationTime", Convert.ToDateTime(CreditMemoLineRet.CCTRI_TxnAuthorizationTime))
+										.Parameters.AddWithValue("@CCTRI_TxnAuthorizationTime", Convert.ToDateTime(CreditMemoLineRet.CCTRI_TxnAuthorizationTime, CultureInfo.InvariantCulture))
 										sValueInsert = sValueInsert & ",CCTRI_TxnAuthorizationTime"
 										sValueBuild = sValueBuild & ",@CCTRI_TxnAuthorizationTime"
 									End If
@@ -1975,6 +1978,7 @@ Partial Public Class CreditMemos
 							Next
 						Next
 					Catch ex As Exception
+						If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
 						' One Try covers all groups of this memo and their nested lines, so a
 						' failure in any of them skips every later group and nested line of this
 						' memo. Groups and lines already written stay in place.
