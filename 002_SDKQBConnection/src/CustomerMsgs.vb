@@ -367,8 +367,8 @@ Public Class CustomerMsgs
             If errorTuple = "" Then
                 BuildXmlTableHeaderAddRq(TableNameQB, _requestID)
 
-                ' A non-empty result from BuildXml_AddRq ends this record here: nothing is sent,
-                ' logged or counted.
+                ' A non-empty result from BuildXml_AddRq ends this record here: nothing is sent
+                ' or counted. BuildXml_AddRq has already logged and recorded the error.
                 If _tempCustomerMsg.BuildXml_AddRq <> "" Then
                     Return
                 End If
