@@ -52,6 +52,7 @@ Partial Public Class Customers
                     ' ExecuteScalar needs oConnAccess to be open when it is called. It returns the
                     ' COUNT(*) result boxed as an Object.
                     recCount = commandAccess.ExecuteScalar()
+                    commandAccess.Dispose()
                 End If
 
                 ' recCount is an Object, so this comparison compiles only with Option Strict Off
@@ -613,6 +614,7 @@ Partial Public Class Customers
                         ' get the table's default instead.
                         .Parameters.AddWithValue("@LSData", "")
                         sqlCmd += ",LSData=@LSData"
+                        sqlCmd = sqlCmd.Replace("UPDATE customer Set ,", "UPDATE customer Set ")
 
                         ' UserData is written only when it is non-empty. Unlike LSData, it is
                         ' never cleared by an update.
@@ -626,10 +628,8 @@ Partial Public Class Customers
                         ' the text, after the SET list. With positional binding, adding it earlier
                         ' would feed the ListID value into whichever SET column sits at that
                         ' position.
-                        If f_Customer.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", f_Customer.ListID)
-                            sqlCmd += " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(f_Customer.ListID, ""))
+                        sqlCmd += " WHERE ListID=@ListID"
 
                         ' Nothing runs until ExecuteNonQuery, so attaching the connection after
                         ' the parameters does not matter. Only the final CommandText and parameter
@@ -1480,6 +1480,8 @@ Partial Public Class Customers
 
                                 ' For example, an address with Name and City only gives "INSERT
                                 ' INTO shiptoaddressret ( Name,City ) VALUES ( @Name,@City )".
+                                sqlcmd1 = sqlcmd1.TrimStart(","c)
+                                sqlcmd2 = sqlcmd2.TrimStart(","c)
                                 sqlCmd += sqlcmd1 & " ) VALUES ( " + sqlcmd2 + " )"
                                 .Connection = oConnAccess
                                 .CommandType = CommandType.Text

@@ -57,6 +57,7 @@ Partial Public Class Customers
                     ' COUNT(*) comes back boxed in an Object, and the comparison below works on it
                     ' through late binding.
                     returnscalar = commandMySQL.ExecuteScalar()
+                    commandMySQL.Dispose()
                 End If
 
                 ' Any count above zero takes the update path. If two rows share a ListID, the
@@ -521,6 +522,7 @@ Partial Public Class Customers
                         ' source holds. The insert branch never sets it.
                         .Parameters.AddWithValue("@LSData", "")
                         InsertSQL = InsertSQL & ",LSData=@LSData"
+                        InsertSQL = InsertSQL.Replace("UPDATE customer Set ,", "UPDATE customer Set ")
 
                         ' UserData is written only when it is non-empty, so an existing stored
                         ' value survives an empty one.
@@ -530,10 +532,8 @@ Partial Public Class Customers
                         End If
 
                         ' The row is matched on ListID, the same key the count query used.
-                        If customerRet.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", customerRet.ListID)
-                            InsertSQL = InsertSQL & " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(customerRet.ListID, ""))
+                        InsertSQL = InsertSQL & " WHERE ListID=@ListID"
 
                         .Connection = oConnMySQL
                         .CommandType = CommandType.Text
@@ -1271,6 +1271,8 @@ Partial Public Class Customers
                             ' For example, an address with Name, City and SeqNum 0 gives "INSERT
                             ' INTO shiptoaddressret ( Name,City,SeqNum ) VALUES (
                             ' @Name,@City,@SeqNum )".
+                            sqlstmtFields = sqlstmtFields.TrimStart(","c)
+                            sqlstmtValues = sqlstmtValues.TrimStart(","c)
                             InsertSQL = InsertSQL & sqlstmtFields & " ) VALUES ( " & sqlstmtValues & " )"
 
                             .Connection = oConnMySQL
