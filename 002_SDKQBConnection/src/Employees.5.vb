@@ -66,6 +66,7 @@ Partial Public Class Employees
                     ' COUNT(*) always returns a single row, so result is a number here: 0 when no
                     ' row with this ListID is stored.
                     result = commandAccess.ExecuteScalar
+                    commandAccess.Dispose()
 
                 End If
 
@@ -567,6 +568,7 @@ Partial Public Class Employees
                         ' stored there before. The insert path leaves this column out.
                         .Parameters.AddWithValue("@LSData", "")
                         dynamicSQLstring = dynamicSQLstring & ",LSData=@LSData"
+                        dynamicSQLstring = dynamicSQLstring.Replace("UPDATE employee Set ,", "UPDATE employee Set ")
 
                         If myEmployee.UserData <> "" Then
                             .Parameters.AddWithValue("@UserData", myEmployee.UserData)
@@ -1506,6 +1508,8 @@ Partial Public Class Employees
                                     valueString = valueString & ",@SeqNum"
                                 End If
 
+                                SQLstring = SQLstring.TrimStart(","c)
+                                valueString = valueString.TrimStart(","c)
                                 dynamicSQLstring = dynamicSQLstring & SQLstring & " ) VALUES ( " & valueString & " )"
                                 .Connection = oConnAccess
                                 .CommandType = CommandType.Text

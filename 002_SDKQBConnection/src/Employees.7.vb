@@ -53,6 +53,7 @@ Partial Public Class Employees
                     commandMySQL = New MySql.Data.MySqlClient.MySqlCommand(MySQLSelect, oConnMySQL)
                     commandMySQL.Parameters.AddWithValue("@ListID", _employee.ListID)
                     RecordCount = commandMySQL.ExecuteScalar()
+                    commandMySQL.Dispose()
                 End If
 
                 ' A count above one still takes this branch, and the WHERE clause then changes
@@ -562,6 +563,7 @@ Partial Public Class Employees
                         .Parameters.AddWithValue("@LSData", "")
 
                         MySQLQuery += ",LSData=@LSData"
+                        MySQLQuery = MySQLQuery.Replace("UPDATE employee Set ,", "UPDATE employee Set ")
                         If _employee.UserData <> "" Then
                             .Parameters.AddWithValue("@UserData", _employee.UserData)
                             MySQLQuery += ",UserData=@UserData"
@@ -1467,6 +1469,8 @@ Partial Public Class Employees
                                 ' earningsret ( PayrollItemWageRef_ListID,Rate ) VALUES (
                                 ' @PayrollItemWageRef_ListID,@Rate )", with @Rate bound as the
                                 ' decimal 15.25 under a culture that uses a period separator.
+                                FieldNames = FieldNames.TrimStart(","c)
+                                FieldValues = FieldValues.TrimStart(","c)
                                 MySQLQuery += FieldNames & " ) VALUES ( " & FieldValues & " )"
 
                                 .Connection = oConnMySQL
