@@ -206,10 +206,7 @@ Partial Public Class Estimates
             End If
 
             Dim ListIDs2 As New List(Of String)
-            ' When ListIDs is given, ListIDs2 is that same list object, not a copy, so the Add
-            ' below also appends ListID to the caller's list, and a list reused across calls keeps
-            ' growing.
-            If Not IsNothing(ListIDs) Then ListIDs2 = ListIDs
+            If Not IsNothing(ListIDs) Then ListIDs2 = New List(Of String)(ListIDs)
             ' ListID goes last, after the listed IDs, and duplicates are sent as given. If both
             ' ListID and ListIDs are Nothing, AccountFilter is written with no ListID children.
             If Not IsNothing(ListID) Then ListIDs2.Add(ListID)
@@ -292,10 +289,7 @@ Partial Public Class Estimates
             End If
 
             Dim FullNames2 As New List(Of String)
-            ' When FullNames is given, FullNames2 is that same list object, not a copy, so the Add
-            ' below also appends FullName to the caller's list, and a list reused across calls
-            ' keeps growing.
-            If Not IsNothing(FullNames) Then FullNames2 = FullNames
+            If Not IsNothing(FullNames) Then FullNames2 = New List(Of String)(FullNames)
             If Not IsNothing(FullName) Then FullNames2.Add(FullName)
 
             gXmlBuilder = New XMLBLDR
