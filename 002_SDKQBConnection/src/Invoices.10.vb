@@ -50,6 +50,7 @@ Partial Public Class Invoices
                     ' Any count above 0 takes the update branch. If several rows share this
                     ' TxnID, the single UPDATE below changes all of them.
                     iCount = commandAccess.ExecuteScalar()
+                    commandAccess.Dispose()
                 End If
                 'RECORD EXIST
                 If iCount > 0 Then

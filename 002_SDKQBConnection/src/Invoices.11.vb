@@ -57,6 +57,7 @@ Partial Public Class Invoices
                     ' ExecuteScalar returns the COUNT(*) value boxed as an Integer, and count
                     ' keeps it until the next record's check.
                     count = commandSQL.ExecuteScalar()
+                    commandSQL.Dispose()
                 End If
                 ' count holds the boxed Integer from ExecuteScalar and is compared late-bound
                 ' against 0. Any existing row with this TxnID selects UPDATE, including

@@ -59,6 +59,7 @@ Partial Public Class Invoices
                     ' MySQL returns COUNT(*) as a 64-bit integer inside an Object. The > 0 test
                     ' below compares it through late binding.
                     RecCount = commandMySQL.ExecuteScalar()
+                    commandMySQL.Dispose()
                 End If
 
                 ' Only the count chooses the path. When the lookup was skipped, the invoice is

@@ -33,14 +33,13 @@ Partial Public Class Invoices
             Dim cnNodeCount As Integer = getInvoiceNodes.Count()
 
             If cnNodeCount > 0 Then
-                ' Only the first response element is kept, but the "//InvoiceRet" search starts at
-                ' the document root, so it collects every InvoiceRet in the response.
+                ' Only the first response element is kept, and only its InvoiceRet nodes are read.
                 gResponseNode = getInvoiceNodes.Item(0)
 
                 'gResponseNode = node atInvoiceQueryRs
                 If Convert.ToInt32(gStatusCode) >= 0 Then
                     'Get child node list
-                    Dim getInvoiceList As XmlNodeList = gResponseNode.SelectNodes("//" & "InvoiceRet")
+                    Dim getInvoiceList As XmlNodeList = gResponseNode.SelectNodes(".//" & "InvoiceRet")
 
                     'Loop through the InvoiceRet nodes
                     For countd As Integer = 0 To getInvoiceList.Count - 1

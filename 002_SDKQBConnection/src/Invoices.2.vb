@@ -394,10 +394,7 @@ Partial Public Class Invoices
 
             Dim Lists As New List(Of String)
             If Not IsNothing(ListIDs) Then
-                ' Lists becomes the caller's own ListIDs list, not a copy, so adding ListID below
-                ' appends it to the list the caller passed in. Passing that same list again sends
-                ' the earlier ListID a second time.
-                Lists = ListIDs
+                Lists = New List(Of String)(ListIDs)
             End If
             ' Only Nothing is skipped; an empty string is added and sent as an empty ListID. If
             ' ListID and ListIDs are both Nothing, EntityFilter goes out with no child elements.
@@ -506,9 +503,7 @@ Partial Public Class Invoices
 
             Dim Lists As New List(Of String)
             If Not IsNothing(FullNames) Then
-                ' As in GetInvoiceByEntityListIDs, Lists is the caller's FullNames list itself, so
-                ' adding FullName below changes the caller's list.
-                Lists = FullNames
+                Lists = New List(Of String)(FullNames)
             End If
             ' Same rule for names: an empty FullName is still sent, and with both arguments
             ' Nothing the EntityFilter aggregate has no children.

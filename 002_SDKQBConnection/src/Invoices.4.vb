@@ -157,6 +157,7 @@ Partial Public Class Invoices
         .NewClear()
 
         .OpenAggregateOnly("InvoiceQueryRq", "", "", "")
+        If MaxReturned > 0 Then .CreateElement("MaxReturned", CStr(MaxReturned))
 
         .OpenAggregateOnly("RefNumberFilter", "", "", "")
         ' MatchCriterion is required inside RefNumberFilter, so it is always written, and it comes
@@ -166,7 +167,6 @@ Partial Public Class Invoices
         .EndAggregate("RefNumberFilter")
 
 
-        If MaxReturned > 0 Then .CreateElement("MaxReturned", CStr(MaxReturned))
         If IncludeLineItems = True Then .CreateElement("IncludeLineItems", "1")  'Optional Boolean
         If IncludeLinkedTxns = True Then .CreateElement("IncludeLinkedTxns", "1")  'Optional Boolean
         If PaidStatus <> Enumerations.qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbPaidStatus).GetEnumXMLtagByCode(CInt(PaidStatus)))
@@ -248,6 +248,7 @@ Partial Public Class Invoices
         .NewClear()
 
         .OpenAggregateOnly("InvoiceQueryRq", "", "", "")
+        If MaxReturned > 0 Then .CreateElement("MaxReturned", CStr(MaxReturned))
 
         .OpenAggregateOnly("RefNumberRangeFilter", "", "", "")
         ' Both bounds are always written, even when the caller passes an empty string.
@@ -256,7 +257,6 @@ Partial Public Class Invoices
         .EndAggregate("RefNumberRangeFilter")
 
 
-        If MaxReturned > 0 Then .CreateElement("MaxReturned", CStr(MaxReturned))
         If IncludeLineItems = True Then .CreateElement("IncludeLineItems", "1")  'Optional Boolean
         If IncludeLinkedTxns = True Then .CreateElement("IncludeLinkedTxns", "1")  'Optional Boolean
         If PaidStatus <> Enumerations.qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbPaidStatus).GetEnumXMLtagByCode(CInt(PaidStatus)))

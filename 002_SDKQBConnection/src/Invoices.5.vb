@@ -233,9 +233,7 @@ Partial Public Class Invoices
             Dim requestID As Integer = 1
             Dim tempListAdded As List(Of Invoice)
             Dim listToProcess = New List(Of Invoice)
-            ' When a list is passed, this is the caller's own list, not a copy, so adding _Invoice
-            ' below also appends it to the caller's list.
-            If Not IsNothing(_InvoiceList) Then listToProcess = _InvoiceList
+            If Not IsNothing(_InvoiceList) Then listToProcess = New List(Of Invoice)(_InvoiceList)
             ' When both arguments are given, _Invoice is processed last.
             If Not IsNothing(_Invoice) Then listToProcess.Add(_Invoice)
 
