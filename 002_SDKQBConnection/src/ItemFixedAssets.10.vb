@@ -57,6 +57,7 @@ Partial Public Class ItemFixedAssets
                     commandOracle = New OracleCommand(querystring, oConnOracle)
                     commandOracle.Parameters.Add(New OracleParameter("ListID", assetItem.ListID))
                     result = commandOracle.ExecuteScalar()
+                    commandOracle.Dispose()
                 End If
 
                 ' result holds the COUNT(*) of rows with this ListID. Any count above zero takes

@@ -55,6 +55,7 @@ Partial Public Class ItemFixedAssets
                     ' COUNT(*) comes back boxed in an Object, so the comparison with 0 below is
                     ' resolved at run time.
                     iCommand = commandMySQL.ExecuteScalar()
+                    commandMySQL.Dispose()
                 End If
                 'If the record already exists, update the record otherwise insert the record.
 
