@@ -424,7 +424,7 @@ Partial Public Class ItemPayments
 
                     ' An Error severity is logged, but the remaining custom fields are still sent.
                     If (gStatusSeverity = "Error") Then
-                        NewError(TableNameQB, "UpdateCustomFields", gStatusSeverity, _sendItemPayment.ListID, errorList)
+                        NewError(TableNameQB, "UpdateCustomFields", gStatusMessage, _sendItemPayment.ListID, errorList)
                     End If
 
                     ' This is set even when the response severity was Error. True only means that
