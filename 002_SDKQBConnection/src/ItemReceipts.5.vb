@@ -34,8 +34,8 @@ Partial Public Class ItemReceipts
                 Do While True
                     BuildXmlTableHeaderModRq(ItemReceipts.TableNameQB, _requestID)
 
-                    ' A non-empty result from BuildXml_ModRq returns at once, with no log,
-                    ' error or saved request.
+                    ' A non-empty result from BuildXml_ModRq returns at once, with no saved
+                    ' request. BuildXml_ModRq has already logged and recorded the error.
                     If _tempItemReceipt.BuildXml_ModRq() <> "" Then
                         Return
                     End If
@@ -171,7 +171,7 @@ Partial Public Class ItemReceipts
             Else
                 ' Validation failed, so nothing was sent. The error text is saved as the
                 ' response.
-                gRequestXmlList.Add(Tuple.Create(_tempItemReceipt.TxnID, gXmlBuilder.GetXmlRequest()))
+                gRequestXmlList.Add(Tuple.Create(_tempItemReceipt.TxnID, ""))
                 gResponseXmlList.Add(Tuple.Create(_tempItemReceipt.TxnID, _errorText))
 
                 glog.LogEntry(gError, "ItemReceipt table. TxnID: " & _tempItemReceipt.TxnID & ". Error . " & _errorText, gMyName)
