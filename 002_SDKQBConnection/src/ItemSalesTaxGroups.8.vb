@@ -44,6 +44,7 @@ Partial Public Class ItemSalesTaxGroups
                     commandMySQL = New MySqlCommand(objectMySQLCmd, oConnMySQL)
                     commandMySQL.Parameters.AddWithValue("@ListID", _itemSalesTaxGroup.ListID)
                     RecCount = commandMySQL.ExecuteScalar()
+                    commandMySQL.Dispose()
                 End If
 
                 ' RecCount holds whatever ExecuteScalar returned, compared late-bound with 0. Any
