@@ -88,6 +88,26 @@ Public Class DatabaseJobsTests
         End Try
     End Sub
 
+    ' A customer stored without TimeCreated is updated too: the SET list then starts at TimeModified.
+    <Fact>
+    Public Sub Populate_UpdatesAKnownCustomerThatHasNoTimeCreated()
+        Dim database As String = "sdksync_no_timecreated"
+        Dim joe As XElement = CustomerRet("10-1", "Joe Widgets")
+        joe.Element("TimeCreated").Remove()
+        Dim companyFile As String = NewCompanyFile("Sync", joe)
+        Try
+            OpenDatabase(database)
+            Execute("INSERT INTO customer (ListID, Name) VALUES ('10-1', 'Joe')", database)
+            QBSession.Open(companyFile)
+
+            Assert.True(New Customers().Populate())
+
+            Assert.Equal({"10-1 Joe Widgets"}, Column("SELECT CONCAT_WS(' ', ListID, Name) FROM customer", database))
+        Finally
+            Finish(companyFile, database)
+        End Try
+    End Sub
+
     ' "del" empties the table (or makes it anew, with gCreateTablesFromScratch) first; any other text is a marker:
     ' the rows are marked, every record is inserted anew and the rows still marked are deleted.
     <Theory>
@@ -137,6 +157,29 @@ Public Class DatabaseJobsTests
         End Try
     End Sub
 
+    ' A refresh has no marker pass, so a row it brings again is updated even while an append marker is set.
+    <Fact>
+    Public Sub RefreshFromQB_UpdatesAKnownCustomerTypeWithAMarkerSet()
+        Dim database As String = "sdksync_refresh_marker"
+        Dim companyFile As String = NewCompanyFile("Sync", New XElement("CustomerTypeRet", New XElement("ListID", "CT-1"),
+            New XElement("TimeCreated", "2024-01-02T10:00:00+00:00"), New XElement("TimeModified", "2024-03-01T10:00:00+00:00"),
+            New XElement("EditSequence", "1709287200"), New XElement("Name", "Retail"), New XElement("FullName", "Retail"), New XElement("IsActive", "true")))
+        Try
+            OpenDatabase(database)
+            Execute("INSERT INTO customertype (ListID, Name, TimeModified) VALUES ('CT-1', 'Shop', '2024-01-02 10:00:00')", database)
+            Execute("INSERT INTO history (TableName, ModifiedDateTime) VALUES ('customertype', '2024-02-01 00:00:00')", database)
+            gAppendData = "run-7"
+            QBSession.Open(companyFile)
+            Call New QBInterface().GetLatestDateModifiedTable("customertype")
+
+            Assert.True(New CustomerTypes().RefreshFromQB())
+
+            Assert.Equal({"CT-1 Retail"}, Column("SELECT CONCAT_WS(' ', ListID, Name) FROM customertype", database))
+        Finally
+            Finish(companyFile, database)
+        End Try
+    End Sub
+
     <Fact>
     Public Sub UpdateQB_SendsTheMarkedRowsAndSetsTheirOperationToTheResult()
         Dim database As String = "sdksync_update"
@@ -159,6 +202,49 @@ Public Class DatabaseJobsTests
             QBSession.Close()
             Assert.Equal({"Carl Nuts", "Joe Widgets Ltd"},
                          XElement.Load(companyFile).Elements("CustomerRet").Select(Function(c) c.Element("Name").Value).OrderBy(Function(n) n).ToArray())
+        Finally
+            Finish(companyFile, database)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub UpdateQB_InDelMode_RefreshesTheModifiedClassInItsOwnRow()
+        Dim database As String = "sdksync_class_del"
+        Dim companyFile As String = NewCompanyFile("Sync", New XElement("ClassRet", New XElement("ListID", "K1-1"),
+            New XElement("TimeCreated", "2024-01-02T10:00:00+00:00"), New XElement("TimeModified", "2024-01-02T10:00:00+00:00"),
+            New XElement("EditSequence", "1704189600"), New XElement("Name", "Walls"), New XElement("FullName", "Walls"),
+            New XElement("IsActive", "true"), New XElement("Sublevel", "0")))
+        Try
+            OpenDatabase(database)
+            gAppendData = "del"
+            QBSession.Open(companyFile)
+            Assert.True(New Classes().Populate())
+            Execute("UPDATE class SET Name = 'Roofs', Operation = 'update' WHERE ListID = 'K1-1'", database)
+            gRefreshDatabase = True
+            gCurrentTableNameDB = "class"
+
+            Assert.True(New Classes().UpdateQB())
+
+            Assert.Equal({"K1-1 Roofs"}, Column("SELECT CONCAT_WS(' ', ListID, Name) FROM class", database))
+        Finally
+            Finish(companyFile, database)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Populate_StoresTheCompanysAccountantCopyFlagAsQuickBooksSendsIt()
+        Dim database As String = "sdksync_company"
+        Dim companyFile As String = NewCompanyFile("Sync")
+        Dim company As XElement = XElement.Load(companyFile)
+        company.Element("CompanyRet").Add(New XElement("AccountantCopy", New XElement("AccountantCopyExists", "false")))
+        company.Save(companyFile)
+        Try
+            OpenDatabase(database)
+            QBSession.Open(companyFile)
+
+            Assert.True(New Company().Populate())
+
+            Assert.Equal({"Sync 0"}, Column("SELECT CONCAT_WS(' ', CompanyName, AccountantCopy) FROM company", database))
         Finally
             Finish(companyFile, database)
         End Try
@@ -221,6 +307,56 @@ Public Class DatabaseJobsTests
         End Try
     End Sub
 
+    ' QuickBooks writes amounts with a dot whatever the culture of the machine, and a line of an item group is
+    ' tied to the group's line.
+    <Fact>
+    Public Sub CheckTable_PopulateWithSubTablesStoresTheAmountAndTheGroupOfTheLines()
+        Dim database As String = "sdksync_check_lines"
+        Dim check As XElement = CheckRet("C1-1", "101")
+        check.Add(New XElement("ItemGroupLineRet", New XElement("TxnLineID", "G1-1"),
+            New XElement("ItemGroupRef", New XElement("ListID", "IG-1"), New XElement("FullName", "Kit")), New XElement("Quantity", "1"),
+            New XElement("ItemLineRet", New XElement("TxnLineID", "L1-1"), New XElement("ItemRef", New XElement("FullName", "Bolt")), New XElement("Quantity", "2"))))
+        Dim companyFile As String = NewCompanyFile("Sync", check)
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Try
+            OpenDatabase(database)
+            gSupportSubTablesPopulate = True
+            QBSession.Open(companyFile)
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+
+            Assert.True(New Checks().Populate())
+
+            Assert.Equal({"C1-1 12.50000"}, Column("SELECT CONCAT_WS(' ', TxnID, Amount) FROM `check`", database))
+            Assert.Equal({"L1-1 C1-1 G1-1"}, Column("SELECT CONCAT_WS(' ', TxnLineID, PARENT_IDKEY, GroupPARENT_IDKEY) FROM itemlineret", database))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+            Finish(companyFile, database)
+        End Try
+    End Sub
+
+    ' QuickBooks sends amounts with a point, whatever the regional settings of the machine.
+    <Fact>
+    Public Sub CreditMemoTable_PopulateStoresTheAmountsUnderACommaDecimalCulture()
+        Dim database As String = "sdksync_creditmemo_culture"
+        Dim companyFile As String = NewCompanyFile("Sync", New XElement("CreditMemoRet", New XElement("TxnID", "M1-1"),
+            New XElement("TimeCreated", "2024-01-02T10:00:00+00:00"), New XElement("TimeModified", "2024-01-02T10:00:00+00:00"),
+            New XElement("EditSequence", "1704189600"), New XElement("TxnDate", "2024-01-02"), New XElement("Subtotal", "12.50")))
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Try
+            OpenDatabase(database)
+            QBSession.Open(companyFile)
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+
+            Assert.True(New CreditMemos().Populate())
+
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+            Assert.Equal({"M1-1 12.50000"}, Column("SELECT CONCAT_WS(' ', TxnID, Subtotal) FROM creditmemo", database))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+            Finish(companyFile, database)
+        End Try
+    End Sub
+
     <Fact>
     Public Sub CheckTable_UpdateQBSetsTheOperationToTheResult()
         Dim database As String = "sdksync_check_update"
@@ -238,6 +374,85 @@ Public Class DatabaseJobsTests
 
             Assert.Equal({"C1-1 102 Updated", "C9-9 Error"}, Column("SELECT CONCAT_WS(' ', TxnID, RefNumber, Operation) FROM `check` ORDER BY TxnID", database))
         Finally
+            Finish(companyFile, database)
+        End Try
+    End Sub
+
+    ' An estimate already stored is written again with UPDATE: Other must be written, and the stored lines of an
+    ' estimate that has only a group must be replaced, not kept beside the new ones.
+    <Fact>
+    Public Sub EstimatePopulate_UpdatesOtherAndReplacesTheGroupLines()
+        Dim database As String = "sdksync_estimate"
+        Dim companyFile As String = NewCompanyFile("Sync", New XElement("EstimateRet", New XElement("TxnID", "E1-1"),
+            New XElement("TimeCreated", "2024-01-02T10:00:00+00:00"), New XElement("TimeModified", "2024-01-02T10:00:00+00:00"),
+            New XElement("CustomerRef", New XElement("FullName", "Joe Widgets")), New XElement("RefNumber", "E1"), New XElement("Other", "New"),
+            New XElement("EstimateLineGroupRet", New XElement("TxnLineID", "G1"), New XElement("ItemGroupRef", New XElement("FullName", "Kit")),
+                New XElement("EstimateLineRet", New XElement("TxnLineID", "L1"), New XElement("ItemRef", New XElement("FullName", "Bolt"))))))
+        Try
+            OpenDatabase(database)
+            gSupportSubTablesPopulate = True
+            Execute("INSERT INTO estimate (TxnID, RefNumber, Other) VALUES ('E1-1', 'E1', 'Old')", database)
+            Execute("INSERT INTO estimatelineret (TxnLineID, ItemRef_FullName, PARENT_IDKEY, GroupPARENT_IDKEY) VALUES ('L1', 'Bolt', 'E1-1', 'G1')", database)
+            QBSession.Open(companyFile)
+
+            Assert.True(New Estimates().Populate())
+
+            Assert.Equal({"E1-1 New"}, Column("SELECT CONCAT_WS(' ', TxnID, Other) FROM estimate", database))
+            Assert.Equal({"L1 Bolt"}, Column("SELECT CONCAT_WS(' ', TxnLineID, ItemRef_FullName) FROM estimatelineret", database))
+        Finally
+            Finish(companyFile, database)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ItemSalesTaxTable_UpdateQBSendsTheDescriptionAndClass()
+        Dim database As String = "sdksync_salestax_update"
+        Dim companyFile As String = NewCompanyFile("Sync", New XElement("ItemSalesTaxRet", New XElement("ListID", "S1-1"),
+            New XElement("TimeCreated", "2024-01-02T10:00:00+00:00"), New XElement("TimeModified", "2024-01-02T10:00:00+00:00"),
+            New XElement("EditSequence", "1704189600"), New XElement("Name", "State Tax"), New XElement("IsActive", "true"), New XElement("TaxRate", "7.5")))
+        Try
+            OpenDatabase(database)
+            QBSession.Open(companyFile)
+            Assert.True(New ItemSalesTaxes().Populate())
+            Execute("UPDATE itemsalestax SET ItemDesc = 'State sales tax', ClassRef_FullName = 'East', Operation = 'update'", database)
+            gCurrentTableNameDB = "itemsalestax"
+
+            Assert.True(New ItemSalesTaxes().UpdateQB())
+
+            QBSession.Close()
+            Dim stored As XElement = XElement.Load(companyFile).Element("ItemSalesTaxRet")
+            Assert.Equal("State sales tax", CStr(stored.Element("ItemDesc")))
+            Assert.Equal("East", CStr(stored.Element("ClassRef")?.Element("FullName")))
+        Finally
+            Finish(companyFile, database)
+        End Try
+    End Sub
+
+    ' qbXML amounts always have a dot, whatever the culture of the machine, and a line of an item group is tied to
+    ' the group's line.
+    <Fact>
+    Public Sub ItemReceiptTable_PopulateWithSubTablesStoresTheTotalAmountAndTheGroupOfTheLines()
+        Dim database As String = "sdksync_itemreceipt"
+        Dim companyFile As String = NewCompanyFile("Sync", New XElement("ItemReceiptRet", New XElement("TxnID", "R1-1"),
+            New XElement("TimeCreated", "2024-01-02T10:00:00+00:00"), New XElement("TimeModified", "2024-01-02T10:00:00+00:00"),
+            New XElement("EditSequence", "1704189600"), New XElement("VendorRef", New XElement("ListID", "V1-1")), New XElement("TxnDate", "2024-01-02"),
+            New XElement("TotalAmount", "12.50"),
+            New XElement("ItemGroupLineRet", New XElement("TxnLineID", "G1-1"), New XElement("ItemGroupRef", New XElement("FullName", "Kit")),
+                New XElement("ItemLineRet", New XElement("TxnLineID", "L1-1"), New XElement("ItemRef", New XElement("FullName", "Bolt"))))))
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Try
+            OpenDatabase(database)
+            gSupportSubTablesPopulate = True
+            QBSession.Open(companyFile)
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+
+            Assert.True(New ItemReceipts().Populate())
+
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+            Assert.Equal({"R1-1 12.50000"}, Column("SELECT CONCAT_WS(' ', TxnID, TotalAmount) FROM itemreceipt", database))
+            Assert.Equal({"L1-1 R1-1 G1-1"}, Column("SELECT CONCAT_WS(' ', TxnLineID, PARENT_IDKEY, GroupPARENT_IDKEY) FROM itemlineret", database))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
             Finish(companyFile, database)
         End Try
     End Sub

@@ -263,4 +263,37 @@ Public Class ErrorsReportsDataExtTests
         End Try
     End Sub
 
+    ''' <summary>With positions (no names in the values), an invoice's second custom field goes to the second definition.</summary>
+    <Fact>
+    Public Sub DataExt_InvoiceAddedByUpdateQBGetsItsCustomFieldsByPosition()
+        Dim sizeDef As String = ColorDef.Replace("<DataExtID>7</DataExtID><DataExtName>Color", "<DataExtID>8</DataExtID><DataExtName>Size")
+        Dim companyFile As String = NewCompanyFile((ColorDef & sizeDef).Replace("<AssignToObject>Vendor", "<AssignToObject>Invoice"))
+        Dim printName As Boolean = gPrintCustomFieldName
+        gDatabaseSchema = DatabaseOfTheConfig("sdkrep_invoiceext")
+        Try
+            gPrintCustomFieldName = False
+            Assert.True(OpenDatabaseConnection())
+            Using command As New MySqlCommand("INSERT INTO invoice (TxnID, CustomerRef_FullName, CustomField1, CustomField2, Operation) VALUES ('1', 'Joe Widgets', 'Red', 'Large', 'add')", oConnMySQL)
+                command.ExecuteNonQuery()
+                command.CommandText = "INSERT INTO invoicelineret (PARENT_IDKEY, ItemRef_FullName, Amount) VALUES ('1', 'Widget', 10)"
+                command.ExecuteNonQuery()
+            End Using
+            QBSession.Open(companyFile)
+            GetDataExtDefFromQB()
+            gCurrentTableNameDB = "invoice"
+
+            Assert.True(New Invoices().UpdateQB())
+            QBSession.Close()
+
+            Dim exts = System.Xml.Linq.XElement.Load(companyFile).Element("InvoiceRet").Elements("DataExtRet")
+            Assert.Equal({"Color Red", "Size Large"}, exts.Select(Function(e) e.Element("DataExtName").Value & " " & e.Element("DataExtValue").Value).OrderBy(Function(v) v).ToArray())
+        Finally
+            gPrintCustomFieldName = printName
+            QBSession.Close()
+            CloseDatabaseConnectionModule()
+            DropDatabase("sdkrep_invoiceext")
+            File.Delete(companyFile)
+        End Try
+    End Sub
+
 End Class

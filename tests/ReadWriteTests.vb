@@ -227,6 +227,9 @@ Public Class ReadWriteTests
     <Fact>
     Public Sub RecordsAreDeleted()
         Dim companyFile As String = SampleCompanyFile()
+        Dim company As XElement = XElement.Load(companyFile)
+        company.Add(New XElement("ItemReceiptRet", New XElement("TxnID", "R-1"), New XElement("TxnDate", "2024-01-12")))
+        company.Save(companyFile)
         QBSession.Open(companyFile)
         Try
             Dim invoices As New Invoices
@@ -235,7 +238,9 @@ Public Class ReadWriteTests
             Dim customers As New Customers
             customers.UpdateQuickBooks(New Customer With {.ListID = "C-4", .Operation = "delete"})
             Assert.True(customers.DeleteCustomerFromQuickBooksByListID("C-3"))
+            Assert.True(New ItemReceipts().DeleteItemReceiptFromQuickBooksByListID("R-1"))
             QBSession.Close()
+            Assert.Empty(XElement.Load(companyFile).Elements("ItemReceiptRet"))
 
             QBSession.Open(companyFile)
             Assert.Equal({"T-3"}, invoices.GetAllInvoice().Select(Function(i) i.TxnID))
