@@ -135,9 +135,9 @@ Partial Public Class ARRefundCreditCards
                         End If
 
                         If aRRefundCreditCard.TotalAmount <> "" Then
-                            ' Convert.ToDecimal also uses the current culture, so whether "12.50"
-                            ' parses depends on the decimal separator in effect.
-                            .Parameters.Add(New OracleClient.OracleParameter("TotalAmount", Convert.ToDecimal(aRRefundCreditCard.TotalAmount)))
+                            ' Convert.ToDecimal uses the invariant culture, so "12.50" parses
+                            ' the same whatever the machine's decimal separator.
+                            .Parameters.Add(New OracleClient.OracleParameter("TotalAmount", Convert.ToDecimal(aRRefundCreditCard.TotalAmount, Globalization.CultureInfo.InvariantCulture)))
                             strSQLInsert = strSQLInsert + ",TotalAmount=:TotalAmount"
                         End If
 
@@ -322,12 +322,12 @@ Partial Public Class ARRefundCreditCards
                         End If
 
                         If aRRefundCreditCard.TotalAmountInHomeCurrency <> "" Then
-                            .Parameters.Add(New OracleClient.OracleParameter("TotalAmountInHomeCurrency", Convert.ToDecimal(aRRefundCreditCard.TotalAmountInHomeCurrency)))
+                            .Parameters.Add(New OracleClient.OracleParameter("TotalAmountInHomeCurrency", Convert.ToDecimal(aRRefundCreditCard.TotalAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture)))
                             strSQLInsert = strSQLInsert + ",TotalAmountInHomeCurrency=:TotalAmountInHomeCurrency"
                         End If
 
                         If aRRefundCreditCard.ExchangeRate <> "" Then
-                            .Parameters.Add(New OracleClient.OracleParameter("ExchangeRate", Convert.ToDecimal(aRRefundCreditCard.ExchangeRate)))
+                            .Parameters.Add(New OracleClient.OracleParameter("ExchangeRate", Convert.ToDecimal(aRRefundCreditCard.ExchangeRate, Globalization.CultureInfo.InvariantCulture)))
                             strSQLInsert = strSQLInsert + ",ExchangeRate=:ExchangeRate"
                         End If
 
@@ -359,10 +359,8 @@ Partial Public Class ARRefundCreditCards
 
                         ' The WHERE clause and its parameter come last, so the TxnID placeholder
                         ' is also the last positional parameter.
-                        If aRRefundCreditCard.TxnID <> "" Then
-                            .Parameters.Add(New OracleClient.OracleParameter("TxnID", aRRefundCreditCard.TxnID))
-                            strSQLInsert = strSQLInsert + " WHERE TxnID=:TxnID"
-                        End If
+                        .Parameters.Add(New OracleClient.OracleParameter("TxnID", If(aRRefundCreditCard.TxnID, "")))
+                        strSQLInsert = strSQLInsert + " WHERE TxnID=:TxnID"
 
                         .Connection = oConnOracle
                         .CommandType = CommandType.Text
@@ -472,7 +470,7 @@ Partial Public Class ARRefundCreditCards
                         End If
 
                         If aRRefundCreditCard.TotalAmount <> "" Then
-                            .Parameters.Add(New OracleClient.OracleParameter("TotalAmount", Convert.ToDecimal(aRRefundCreditCard.TotalAmount)))
+                            .Parameters.Add(New OracleClient.OracleParameter("TotalAmount", Convert.ToDecimal(aRRefundCreditCard.TotalAmount, Globalization.CultureInfo.InvariantCulture)))
                             strSQLInsertCol = strSQLInsertCol + ",TotalAmount"
                             strSQLInsertVal = strSQLInsertVal + ",:TotalAmount"
                         End If
@@ -694,13 +692,13 @@ Partial Public Class ARRefundCreditCards
                         End If
 
                         If aRRefundCreditCard.TotalAmountInHomeCurrency <> "" Then
-                            .Parameters.Add(New OracleClient.OracleParameter("TotalAmountInHomeCurrency", Convert.ToDecimal(aRRefundCreditCard.TotalAmountInHomeCurrency)))
+                            .Parameters.Add(New OracleClient.OracleParameter("TotalAmountInHomeCurrency", Convert.ToDecimal(aRRefundCreditCard.TotalAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture)))
                             strSQLInsertCol = strSQLInsertCol + ",TotalAmountInHomeCurrency"
                             strSQLInsertVal = strSQLInsertVal + ",:TotalAmountInHomeCurrency"
                         End If
 
                         If aRRefundCreditCard.ExchangeRate <> "" Then
-                            .Parameters.Add(New OracleClient.OracleParameter("ExchangeRate", Convert.ToDecimal(aRRefundCreditCard.ExchangeRate)))
+                            .Parameters.Add(New OracleClient.OracleParameter("ExchangeRate", Convert.ToDecimal(aRRefundCreditCard.ExchangeRate, Globalization.CultureInfo.InvariantCulture)))
                             strSQLInsertCol = strSQLInsertCol + ",ExchangeRate"
                             strSQLInsertVal = strSQLInsertVal + ",:ExchangeRate"
                         End If
@@ -834,37 +832,37 @@ Partial Public Class ARRefundCreditCards
                         End If
 
                         If appliedToTxnRet.BalanceRemaining <> "" Then
-                            .Parameters.Add(New OracleClient.OracleParameter("BalanceRemaining", Convert.ToDecimal(appliedToTxnRet.BalanceRemaining)))
+                            .Parameters.Add(New OracleClient.OracleParameter("BalanceRemaining", Convert.ToDecimal(appliedToTxnRet.BalanceRemaining, Globalization.CultureInfo.InvariantCulture)))
                             strSQLInsertCol = strSQLInsertCol + ",BalanceRemaining"
                             strSQLInsertVal = strSQLInsertVal + ",:BalanceRemaining"
                         End If
 
                         If appliedToTxnRet.CreditRemaining <> "" Then
-                            .Parameters.Add(New OracleClient.OracleParameter("CreditRemaining", Convert.ToDecimal(appliedToTxnRet.CreditRemaining)))
+                            .Parameters.Add(New OracleClient.OracleParameter("CreditRemaining", Convert.ToDecimal(appliedToTxnRet.CreditRemaining, Globalization.CultureInfo.InvariantCulture)))
                             strSQLInsertCol = strSQLInsertCol + ",CreditRemaining"
                             strSQLInsertVal = strSQLInsertVal + ",:CreditRemaining"
                         End If
 
                         If appliedToTxnRet.CreditRemainingInHomeCurrency <> "" Then
-                            .Parameters.Add(New OracleClient.OracleParameter("CreditRemainingInHomeCurrency", Convert.ToDecimal(appliedToTxnRet.CreditRemainingInHomeCurrency)))
+                            .Parameters.Add(New OracleClient.OracleParameter("CreditRemainingInHomeCurrency", Convert.ToDecimal(appliedToTxnRet.CreditRemainingInHomeCurrency, Globalization.CultureInfo.InvariantCulture)))
                             strSQLInsertCol = strSQLInsertCol + ",CreditRemainingInHomeCurrency"
                             strSQLInsertVal = strSQLInsertVal + ",:CreditRemainingInHomeCurrency"
                         End If
 
                         If appliedToTxnRet.RefundAmountInHomeCurrency <> "" Then
-                            .Parameters.Add(New OracleClient.OracleParameter("RefundAmountInHomeCurrency", Convert.ToDecimal(appliedToTxnRet.RefundAmountInHomeCurrency)))
+                            .Parameters.Add(New OracleClient.OracleParameter("RefundAmountInHomeCurrency", Convert.ToDecimal(appliedToTxnRet.RefundAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture)))
                             strSQLInsertCol = strSQLInsertCol + ",RefundAmountInHomeCurrency"
                             strSQLInsertVal = strSQLInsertVal + ",:RefundAmountInHomeCurrency"
                         End If
 
                         If appliedToTxnRet.Amount <> "" Then
-                            .Parameters.Add(New OracleClient.OracleParameter("Amount", Convert.ToDecimal(appliedToTxnRet.Amount)))
+                            .Parameters.Add(New OracleClient.OracleParameter("Amount", Convert.ToDecimal(appliedToTxnRet.Amount, Globalization.CultureInfo.InvariantCulture)))
                             strSQLInsertCol = strSQLInsertCol + ",Amount"
                             strSQLInsertVal = strSQLInsertVal + ",:Amount"
                         End If
 
                         If appliedToTxnRet.DiscountAmount <> "" Then
-                            .Parameters.Add(New OracleClient.OracleParameter("DiscountAmount", Convert.ToDecimal(appliedToTxnRet.DiscountAmount)))
+                            .Parameters.Add(New OracleClient.OracleParameter("DiscountAmount", Convert.ToDecimal(appliedToTxnRet.DiscountAmount, Globalization.CultureInfo.InvariantCulture)))
                             strSQLInsertCol = strSQLInsertCol + ",DiscountAmount"
                             strSQLInsertVal = strSQLInsertVal + ",:DiscountAmount"
                         End If

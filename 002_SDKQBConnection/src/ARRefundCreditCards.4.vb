@@ -310,6 +310,7 @@ Partial Public Class ARRefundCreditCards
     Private Function PopulateBlockMultiThreat()
         Dim StrippedResponse As String = ""
         Dim temp As Integer = gtotalRecord
+        Dim RecordsThread As Thread = Nothing
 
         Try
             mResponseQueue = New Queue(Of String)
@@ -322,7 +323,7 @@ Partial Public Class ARRefundCreditCards
                 Return False
             End If
 
-            Dim RecordsThread As New Thread(AddressOf GetRecordsFromQb)
+            RecordsThread = New Thread(AddressOf GetRecordsFromQb)
             RecordsThread.Start()
 
             'When Append unchecked in settings, No delete should take place
@@ -350,12 +351,15 @@ Partial Public Class ARRefundCreditCards
                 End If
 
                 ' Continue Do jumps to the Loop While test with temp unchanged, so this keeps
-                ' polling until the worker enqueues a batch, cancel is set or the worker has stopped.
+                ' polling, with a short wait, until the worker enqueues a batch, cancel is set or
+                ' the worker has stopped. A worker that read every record ends the loop normally.
                 If mARRefundCreditCardParsedQueue.Count = 0 Then
                     If Not RecordsThread.IsAlive AndAlso mARRefundCreditCardParsedQueue.Count = 0 Then
+                        If mRecordCount >= gtotalRecord Then Exit Do
                         glog.LogEntry(gError, "Populate Block MultiThreat " & TableNameQB & "  Table. Record retrieval stopped before all records were received.", gMyName, False)
                         Return False
                     End If
+                    Thread.Sleep(10)
                     Continue Do
                 End If
                 RaiseEvent StatusEvent("Sending records to database")
@@ -377,6 +381,9 @@ Partial Public Class ARRefundCreditCards
             Return True
 
         Catch ex As Exception
+            If RecordsThread IsNot Nothing Then
+                RecordsThread.Abort()
+            End If
             glog.LogEntry(gError, "Populate Block MultiThreat " & TableNameQB & "  Table. " & ex.Message, gMyName, False)
             NewError(TableNameQB, "PopulateBlockMultiThreat", ex.Message, "", Nothing)
             TraceErrorSave(TableNameQB, "")
@@ -412,8 +419,8 @@ Partial Public Class ARRefundCreditCards
                 If gCancel Then
                     Return
                 End If
-                ' Waits in 100 ms steps while more than 10 raw responses are queued.
-                Do While mResponseQueue.Count > 10
+                ' Waits in 100 ms steps while more than 10 parsed batches are queued.
+                Do While mARRefundCreditCardParsedQueue.Count > 10
                     Thread.Sleep(100)
                 Loop
 

@@ -133,7 +133,7 @@ Partial Public Class ARRefundCreditCards
                 'error while parsing data
 
                 'new error
-                gRequestXmlList.Add(Tuple.Create(_tempARRefundCreditCard.TxnID, gXmlBuilder.GetXmlRequest))
+                gRequestXmlList.Add(Tuple.Create(_tempARRefundCreditCard.TxnID, ""))
                 ' The check error goes in the response list, so each TxnID still gets both
                 ' entries.
                 gResponseXmlList.Add(Tuple.Create(_tempARRefundCreditCard.TxnID, retError))

@@ -45,6 +45,7 @@ Partial Public Class ARRefundCreditCards
                     ' COUNT(*) always returns one row, so after this call cntRec is a number: 0
                     ' when no row has this TxnID.
                     cntRec = commandAccess.ExecuteScalar()
+                    commandAccess.Dispose()
                 End If
 
                 ' Any positive count takes the update path, and the statement updates every row
@@ -124,9 +125,9 @@ Partial Public Class ARRefundCreditCards
                         End If
                         If p.TotalAmount <> "" Then
                             ' Convert.ToDecimal reads the decimal and group separators from the
-                            ' current culture, so the text must be formatted for the culture the
-                            ' program runs under.
-                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(p.TotalAmount))
+                            ' invariant culture, so QuickBooks' dot decimal reads the same on any
+                            ' machine.
+                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(p.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                             Sql = Sql & ",TotalAmount=@TotalAmount"
                         End If
                         If p.Address_Addr1 <> "" Then
@@ -279,11 +280,11 @@ Partial Public Class ARRefundCreditCards
                             Sql = Sql & ",CCTRI_ClientTransID=@CCTRI_ClientTransID"
                         End If
                         If p.TotalAmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(p.TotalAmountInHomeCurrency))
+                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(p.TotalAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             Sql = Sql & ",TotalAmountInHomeCurrency=@TotalAmountInHomeCurrency"
                         End If
                         If p.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(p.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(p.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             Sql = Sql & ",ExchangeRate=@ExchangeRate"
                         End If
                         If p.CurrencyRef_ListID <> "" Then
@@ -310,10 +311,8 @@ Partial Public Class ARRefundCreditCards
                         End If
                         ' Added after every SET parameter so that, with positional binding, it
                         ' lines up with the WHERE placeholder rather than with a SET item.
-                        If p.TxnID <> "" Then
-                            .Parameters.AddWithValue("@TxnID", p.TxnID)
-                            Sql = Sql & " WHERE TxnID=@TxnID"
-                        End If
+                        .Parameters.AddWithValue("@TxnID", If(p.TxnID, ""))
+                        Sql = Sql & " WHERE TxnID=@TxnID"
                         .Connection = oConnAccess
                         .CommandType = CommandType.Text
                         Sql = Sql.Replace("Set ,", "Set ")
@@ -409,7 +408,7 @@ Partial Public Class ARRefundCreditCards
                             sSqlValues = sSqlValues & ",@RefNumber"
                         End If
                         If p.TotalAmount <> "" Then
-                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(p.TotalAmount))
+                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(p.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                             sSqlFields = sSqlFields & ",TotalAmount"
                             sSqlValues = sSqlValues & ",@TotalAmount"
                         End If
@@ -594,12 +593,12 @@ Partial Public Class ARRefundCreditCards
                             sSqlValues = sSqlValues & ",@CCTRI_ClientTransID"
                         End If
                         If p.TotalAmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(p.TotalAmountInHomeCurrency))
+                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(p.TotalAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             sSqlFields = sSqlFields & ",TotalAmountInHomeCurrency"
                             sSqlValues = sSqlValues & ",@TotalAmountInHomeCurrency"
                         End If
                         If p.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(p.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(p.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             sSqlFields = sSqlFields & ",ExchangeRate"
                             sSqlValues = sSqlValues & ",@ExchangeRate"
                         End If
@@ -636,6 +635,7 @@ Partial Public Class ARRefundCreditCards
                     GlobalVariable.gRowsAdded = GlobalVariable.gRowsAdded + 1
                 End If
             Catch ex As Exception
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
                 ' Sql holds whatever had been built when the exception struck. That is the full
                 ' statement if execution failed, a partial one if a conversion failed, or the
                 ' previous record's statement if the count query failed (empty for the first
@@ -705,32 +705,32 @@ Partial Public Class ARRefundCreditCards
                                     sSqlValues = sSqlValues & ",@RefNumber"
                                 End If
                                 If subp.BalanceRemaining <> "" Then
-                                    .Parameters.AddWithValue("@BalanceRemaining", Convert.ToDecimal(subp.BalanceRemaining))
+                                    .Parameters.AddWithValue("@BalanceRemaining", Convert.ToDecimal(subp.BalanceRemaining, Globalization.CultureInfo.InvariantCulture))
                                     sSqlFields = sSqlFields & ",BalanceRemaining"
                                     sSqlValues = sSqlValues & ",@BalanceRemaining"
                                 End If
                                 If subp.CreditRemaining <> "" Then
-                                    .Parameters.AddWithValue("@CreditRemaining", Convert.ToDecimal(subp.CreditRemaining))
+                                    .Parameters.AddWithValue("@CreditRemaining", Convert.ToDecimal(subp.CreditRemaining, Globalization.CultureInfo.InvariantCulture))
                                     sSqlFields = sSqlFields & ",CreditRemaining"
                                     sSqlValues = sSqlValues & ",@CreditRemaining"
                                 End If
                                 If subp.CreditRemainingInHomeCurrency <> "" Then
-                                    .Parameters.AddWithValue("@CreditRemainingInHomeCurrency", Convert.ToDecimal(subp.CreditRemainingInHomeCurrency))
+                                    .Parameters.AddWithValue("@CreditRemainingInHomeCurrency", Convert.ToDecimal(subp.CreditRemainingInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                                     sSqlFields = sSqlFields & ",CreditRemainingInHomeCurrency"
                                     sSqlValues = sSqlValues & ",@CreditRemainingInHomeCurrency"
                                 End If
                                 If subp.RefundAmountInHomeCurrency <> "" Then
-                                    .Parameters.AddWithValue("@RefundAmountInHomeCurrency", Convert.ToDecimal(subp.RefundAmountInHomeCurrency))
+                                    .Parameters.AddWithValue("@RefundAmountInHomeCurrency", Convert.ToDecimal(subp.RefundAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                                     sSqlFields = sSqlFields & ",RefundAmountInHomeCurrency"
                                     sSqlValues = sSqlValues & ",@RefundAmountInHomeCurrency"
                                 End If
                                 If subp.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(subp.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(subp.Amount, Globalization.CultureInfo.InvariantCulture))
                                     sSqlFields = sSqlFields & ",Amount"
                                     sSqlValues = sSqlValues & ",@Amount"
                                 End If
                                 If subp.DiscountAmount <> "" Then
-                                    .Parameters.AddWithValue("@DiscountAmount", Convert.ToDecimal(subp.DiscountAmount))
+                                    .Parameters.AddWithValue("@DiscountAmount", Convert.ToDecimal(subp.DiscountAmount, Globalization.CultureInfo.InvariantCulture))
                                     sSqlFields = sSqlFields & ",DiscountAmount"
                                     sSqlValues = sSqlValues & ",@DiscountAmount"
                                 End If
@@ -775,6 +775,7 @@ Partial Public Class ARRefundCreditCards
                             ' Child inserts are not counted in gRowsAdded or gRowsUpdated.
                             commandAccess.ExecuteNonQuery()
                         Catch ex As Exception
+                            If commandAccess IsNot Nothing Then commandAccess.Dispose()
                             ' Logged under the child row's own TxnID, not the refund's.
                             glog.LogEntry(gError, "Error Populating Access db. TxnID:" & subp.TxnID & ". " & Sql & " " & ex.Message, gMyName, False)
                             NewError("AppliedToTxnRet", "Populating Access", ex.Message, subp.TxnID, Nothing)

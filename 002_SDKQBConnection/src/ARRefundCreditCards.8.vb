@@ -54,6 +54,7 @@ Partial Public Class ARRefundCreditCards
                     ' COUNT(*) always returns one non-NULL value, so a TxnID with no stored row
                     ' gives 0 here.
                     recordCount = commandSQL.ExecuteScalar
+                    commandSQL.Dispose()
                 End If
 
                 ' recordCount is an Object holding the Int32 from COUNT(*), so this comparison is
@@ -146,9 +147,9 @@ Partial Public Class ARRefundCreditCards
                         If record.TotalAmount <> "" Then
                             ' Amounts are converted to Decimal before binding, so AddWithValue
                             ' sends a decimal parameter rather than text. The parse follows the
-                            ' current culture's decimal separator, so "1,50" and "1.50" can read
-                            ' differently on different machines.
-                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(record.TotalAmount))
+                            ' invariant culture's decimal separator, so "1.50" reads the same on
+                            ' every machine.
+                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(record.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                             commandText += ",TotalAmount=@TotalAmount"
                         End If
 
@@ -337,14 +338,14 @@ Partial Public Class ARRefundCreditCards
                         End If
 
                         If record.TotalAmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(record.TotalAmountInHomeCurrency))
+                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(record.TotalAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             commandText += ",TotalAmountInHomeCurrency=@TotalAmountInHomeCurrency"
                         End If
 
                         If record.ExchangeRate <> "" Then
                             ' The exchange rate is bound as Decimal, like the amounts, so it keeps
                             ' its exact digits rather than passing through a floating-point type.
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(record.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(record.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             commandText += ",ExchangeRate=@ExchangeRate"
                         End If
 
@@ -374,12 +375,10 @@ Partial Public Class ARRefundCreditCards
 
 
                         'WHERE
-                        If record.TxnID <> "" Then
-                            ' The row is matched on the same TxnID that the count lookup used
-                            ' above.
-                            .Parameters.AddWithValue("@TxnID", record.TxnID)
-                            commandText += " WHERE TxnID=@TxnID"
-                        End If
+                        ' The row is matched on the same TxnID that the count lookup used
+                        ' above.
+                        .Parameters.AddWithValue("@TxnID", If(record.TxnID, ""))
+                        commandText += " WHERE TxnID=@TxnID"
 
                         .Connection = oConnSQL
                         .CommandType = CommandType.Text
@@ -489,7 +488,7 @@ Partial Public Class ARRefundCreditCards
                         End If
 
                         If record.TotalAmount <> "" Then
-                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(record.TotalAmount))
+                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(record.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                             fieldString += ",TotalAmount"
                             valueString += ",@TotalAmount"
                         End If
@@ -711,13 +710,13 @@ Partial Public Class ARRefundCreditCards
                         End If
 
                         If record.TotalAmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(record.TotalAmountInHomeCurrency))
+                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(record.TotalAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             fieldString += ",TotalAmountInHomeCurrency"
                             valueString += ",@TotalAmountInHomeCurrency"
                         End If
 
                         If record.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(record.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(record.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             fieldString += ",ExchangeRate"
                             valueString += ",@ExchangeRate"
                         End If
@@ -762,6 +761,7 @@ Partial Public Class ARRefundCreditCards
                     GlobalVariable.gRowsAdded += 1
                 End If
             Catch ex As Exception
+                If commandSQL IsNot Nothing Then commandSQL.Dispose()
                 ' The Try covers one record, so a failure is logged and the loop moves on to the
                 ' next record. commandText holds only the @ placeholders, not the bound values, so
                 ' the logged statement shows column names without their data. If the failure comes
@@ -843,37 +843,37 @@ Partial Public Class ARRefundCreditCards
                                 End If
 
                                 If appliedToTxnRet.BalanceRemaining <> "" Then
-                                    .Parameters.AddWithValue("@BalanceRemaining", Convert.ToDecimal(appliedToTxnRet.BalanceRemaining))
+                                    .Parameters.AddWithValue("@BalanceRemaining", Convert.ToDecimal(appliedToTxnRet.BalanceRemaining, Globalization.CultureInfo.InvariantCulture))
                                     fieldString += ",BalanceRemaining"
                                     valueString += ",@BalanceRemaining"
                                 End If
 
                                 If appliedToTxnRet.CreditRemaining <> "" Then
-                                    .Parameters.AddWithValue("@CreditRemaining", Convert.ToDecimal(appliedToTxnRet.CreditRemaining))
+                                    .Parameters.AddWithValue("@CreditRemaining", Convert.ToDecimal(appliedToTxnRet.CreditRemaining, Globalization.CultureInfo.InvariantCulture))
                                     fieldString += ",CreditRemaining"
                                     valueString += ",@CreditRemaining"
                                 End If
 
                                 If appliedToTxnRet.CreditRemainingInHomeCurrency <> "" Then
-                                    .Parameters.AddWithValue("@CreditRemainingInHomeCurrency", Convert.ToDecimal(appliedToTxnRet.CreditRemainingInHomeCurrency))
+                                    .Parameters.AddWithValue("@CreditRemainingInHomeCurrency", Convert.ToDecimal(appliedToTxnRet.CreditRemainingInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                                     fieldString += ",CreditRemainingInHomeCurrency"
                                     valueString += ",@CreditRemainingInHomeCurrency"
                                 End If
 
                                 If appliedToTxnRet.RefundAmountInHomeCurrency <> "" Then
-                                    .Parameters.AddWithValue("@RefundAmountInHomeCurrency", Convert.ToDecimal(appliedToTxnRet.RefundAmountInHomeCurrency))
+                                    .Parameters.AddWithValue("@RefundAmountInHomeCurrency", Convert.ToDecimal(appliedToTxnRet.RefundAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                                     fieldString += ",RefundAmountInHomeCurrency"
                                     valueString += ",@RefundAmountInHomeCurrency"
                                 End If
 
                                 If appliedToTxnRet.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(appliedToTxnRet.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(appliedToTxnRet.Amount, Globalization.CultureInfo.InvariantCulture))
                                     fieldString += ",Amount"
                                     valueString += ",@Amount"
                                 End If
 
                                 If appliedToTxnRet.DiscountAmount <> "" Then
-                                    .Parameters.AddWithValue("@DiscountAmount", Convert.ToDecimal(appliedToTxnRet.DiscountAmount))
+                                    .Parameters.AddWithValue("@DiscountAmount", Convert.ToDecimal(appliedToTxnRet.DiscountAmount, Globalization.CultureInfo.InvariantCulture))
                                     fieldString += ",DiscountAmount"
                                     valueString += ",@DiscountAmount"
                                 End If
@@ -928,6 +928,7 @@ Partial Public Class ARRefundCreditCards
                             ' count refund rows only.
                             commandSQL.ExecuteNonQuery()
                         Catch ex As Exception
+                            If commandSQL IsNot Nothing Then commandSQL.Dispose()
                             ' Failures here are logged with the entry's TxnID and filed under
                             ' "AppliedToTxnRet". The refund's TxnID does not appear in this entry.
                             glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & appliedToTxnRet.TxnID & ". " & commandText & " " & ex.Message, gMyName, False)

@@ -57,6 +57,7 @@ Partial Public Class ARRefundCreditCards
                     ' For COUNT(*), Connector/NET returns a 64-bit integer, so any number of
                     ' matching rows above zero selects the update path.
                     errornum = commandMySQL.ExecuteScalar()
+                    commandMySQL.Dispose()
                 End If
 
 
@@ -128,9 +129,9 @@ Partial Public Class ARRefundCreditCards
                             sqlcmd = sqlcmd & ",RefNumber=@RefNumber"
                         End If
                         If cust.TotalAmount <> "" Then
-                            ' Convert.ToDecimal also uses the current culture, so the decimal
-                            ' separator in the source text must match it.
-                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(cust.TotalAmount))
+                            ' Convert.ToDecimal uses the invariant culture, so the dot decimal
+                            ' separator in the source text reads the same on any machine.
+                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(cust.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                             sqlcmd = sqlcmd & ",TotalAmount=@TotalAmount"
                         End If
                         If cust.Address_Addr1 <> "" Then
@@ -280,11 +281,11 @@ Partial Public Class ARRefundCreditCards
                             sqlcmd = sqlcmd & ",CCTRI_ClientTransID=@CCTRI_ClientTransID"
                         End If
                         If cust.TotalAmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(cust.TotalAmountInHomeCurrency))
+                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(cust.TotalAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             sqlcmd = sqlcmd & ",TotalAmountInHomeCurrency=@TotalAmountInHomeCurrency"
                         End If
                         If cust.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(cust.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(cust.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             sqlcmd = sqlcmd & ",ExchangeRate=@ExchangeRate"
                         End If
                         If cust.CurrencyRef_ListID <> "" Then
@@ -313,10 +314,8 @@ Partial Public Class ARRefundCreditCards
 
                         ' TxnID is the match key, the same value the COUNT lookup used. It is the
                         ' last clause appended, after every SET item.
-                        If cust.TxnID <> "" Then
-                            .Parameters.AddWithValue("@TxnID", cust.TxnID)
-                            sqlcmd = sqlcmd & " WHERE TxnID=@TxnID"
-                        End If
+                        .Parameters.AddWithValue("@TxnID", If(cust.TxnID, ""))
+                        sqlcmd = sqlcmd & " WHERE TxnID=@TxnID"
 
                         .Connection = oConnMySQL
                         .CommandType = CommandType.Text
@@ -415,7 +414,7 @@ Partial Public Class ARRefundCreditCards
                             sqlcmdvalue = sqlcmdvalue & ",@RefNumber"
                         End If
                         If cust.TotalAmount <> "" Then
-                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(cust.TotalAmount))
+                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(cust.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                             sqlSubcmd = sqlSubcmd & ",TotalAmount"
                             sqlcmdvalue = sqlcmdvalue & ",@TotalAmount"
                         End If
@@ -600,12 +599,12 @@ Partial Public Class ARRefundCreditCards
                             sqlcmdvalue = sqlcmdvalue & ",@CCTRI_ClientTransID"
                         End If
                         If cust.TotalAmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(cust.TotalAmountInHomeCurrency))
+                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(cust.TotalAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             sqlSubcmd = sqlSubcmd & ",TotalAmountInHomeCurrency"
                             sqlcmdvalue = sqlcmdvalue & ",@TotalAmountInHomeCurrency"
                         End If
                         If cust.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(cust.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(cust.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             sqlSubcmd = sqlSubcmd & ",ExchangeRate"
                             sqlcmdvalue = sqlcmdvalue & ",@ExchangeRate"
                         End If
@@ -647,6 +646,7 @@ Partial Public Class ARRefundCreditCards
                 End If
 
             Catch ex As Exception
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 ' The logged text carries the statement with its placeholders, not the parameter
                 ' values. If the COUNT lookup itself threw, sqlcmd still holds the statement built
                 ' for an earlier record.
@@ -724,32 +724,32 @@ Partial Public Class ARRefundCreditCards
                                     sqlcmdvalue = sqlcmdvalue & ",@RefNumber"
                                 End If
                                 If appliedToTxnChild.BalanceRemaining <> "" Then
-                                    .Parameters.AddWithValue("@BalanceRemaining", Convert.ToDecimal(appliedToTxnChild.BalanceRemaining))
+                                    .Parameters.AddWithValue("@BalanceRemaining", Convert.ToDecimal(appliedToTxnChild.BalanceRemaining, Globalization.CultureInfo.InvariantCulture))
                                     sqlSubcmd = sqlSubcmd & ",BalanceRemaining"
                                     sqlcmdvalue = sqlcmdvalue & ",@BalanceRemaining"
                                 End If
                                 If appliedToTxnChild.CreditRemaining <> "" Then
-                                    .Parameters.AddWithValue("@CreditRemaining", Convert.ToDecimal(appliedToTxnChild.CreditRemaining))
+                                    .Parameters.AddWithValue("@CreditRemaining", Convert.ToDecimal(appliedToTxnChild.CreditRemaining, Globalization.CultureInfo.InvariantCulture))
                                     sqlSubcmd = sqlSubcmd & ",CreditRemaining"
                                     sqlcmdvalue = sqlcmdvalue & ",@CreditRemaining"
                                 End If
                                 If appliedToTxnChild.CreditRemainingInHomeCurrency <> "" Then
-                                    .Parameters.AddWithValue("@CreditRemainingInHomeCurrency", Convert.ToDecimal(appliedToTxnChild.CreditRemainingInHomeCurrency))
+                                    .Parameters.AddWithValue("@CreditRemainingInHomeCurrency", Convert.ToDecimal(appliedToTxnChild.CreditRemainingInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                                     sqlSubcmd = sqlSubcmd & ",CreditRemainingInHomeCurrency"
                                     sqlcmdvalue = sqlcmdvalue & ",@CreditRemainingInHomeCurrency"
                                 End If
                                 If appliedToTxnChild.RefundAmountInHomeCurrency <> "" Then
-                                    .Parameters.AddWithValue("@RefundAmountInHomeCurrency", Convert.ToDecimal(appliedToTxnChild.RefundAmountInHomeCurrency))
+                                    .Parameters.AddWithValue("@RefundAmountInHomeCurrency", Convert.ToDecimal(appliedToTxnChild.RefundAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                                     sqlSubcmd = sqlSubcmd & ",RefundAmountInHomeCurrency"
                                     sqlcmdvalue = sqlcmdvalue & ",@RefundAmountInHomeCurrency"
                                 End If
                                 If appliedToTxnChild.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(appliedToTxnChild.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(appliedToTxnChild.Amount, Globalization.CultureInfo.InvariantCulture))
                                     sqlSubcmd = sqlSubcmd & ",Amount"
                                     sqlcmdvalue = sqlcmdvalue & ",@Amount"
                                 End If
                                 If appliedToTxnChild.DiscountAmount <> "" Then
-                                    .Parameters.AddWithValue("@DiscountAmount", Convert.ToDecimal(appliedToTxnChild.DiscountAmount))
+                                    .Parameters.AddWithValue("@DiscountAmount", Convert.ToDecimal(appliedToTxnChild.DiscountAmount, Globalization.CultureInfo.InvariantCulture))
                                     sqlSubcmd = sqlSubcmd & ",DiscountAmount"
                                     sqlcmdvalue = sqlcmdvalue & ",@DiscountAmount"
                                 End If
@@ -805,6 +805,7 @@ Partial Public Class ARRefundCreditCards
 
 
                         Catch ex As Exception
+                            If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                             ' The log and the error entry carry the child's own TxnID, not the
                             ' TxnID of the refund being processed. A failed child does not stop
                             ' the remaining children of the same parent.
