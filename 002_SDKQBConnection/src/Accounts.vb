@@ -211,11 +211,11 @@ Public Class Accounts
                 Return New List(Of Account)
             End If
             Dim _orderList As New List(Of String)
-            ' The caller's list is used itself, so ListID is appended to it. Only Nothing is
-            ' skipped: an empty string is still sent, and duplicates are not removed. With both
+            ' A copy of the caller's list is used, so ListID is not appended to it. Only Nothing
+            ' is skipped: an empty string is still sent, and duplicates are not removed. With both
             ' arguments missing, the request carries no ListID element at all.
             If Not IsNothing(ListIDs) Then
-                _orderList = ListIDs
+                _orderList = New List(Of String)(ListIDs)
             End If
             If Not IsNothing(ListID) Then
                 _orderList.Add(ListID)
@@ -283,10 +283,10 @@ Public Class Accounts
                 Return New List(Of Account)
             End If
             Dim _orderList As New List(Of String)
-            ' As with ListIDs, the caller's FullNames list gets FullName appended to it. An empty
-            ' name is still sent, and duplicates are kept.
+            ' As with ListIDs, a copy of the caller's FullNames list gets FullName appended. An
+            ' empty name is still sent, and duplicates are kept.
             If Not IsNothing(FullNames) Then
-                _orderList = FullNames
+                _orderList = New List(Of String)(FullNames)
             End If
             If Not IsNothing(FullName) Then
                 _orderList.Add(FullName)
@@ -783,10 +783,10 @@ Public Class Accounts
             ' whether it succeeded, failed or was a delete.
             Dim _requestID As Integer = 1
             Dim _accountListtoUpdate As New List(Of Account)
-            ' The caller's list is used itself, so _Account is appended to it, and it is processed
-            ' last.
+            ' A copy of the caller's list is used, so _Account is not appended to it; it is
+            ' processed last.
             If Not IsNothing(_AccountList) Then
-                _accountListtoUpdate = _AccountList
+                _accountListtoUpdate = New List(Of Account)(_AccountList)
             End If
             If Not IsNothing(_Account) Then
                 _accountListtoUpdate.Add(_Account)
@@ -1420,9 +1420,9 @@ Public Class Accounts
                 End If
 
             Else
-                ' No request was built for this record, so the trace gets whatever the builder
-                ' last held, paired with the validation message.
-                gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempAccount.ListID, gXmlBuilder.GetXmlRequest))
+                ' No request was built for this record, so the trace gets an empty request,
+                ' paired with the validation message.
+                gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempAccount.ListID, ""))
                 gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempAccount.ListID, _errormsg))
                 glog.LogEntry(gError, "Account table. ListID: " & _tempAccount.ListID & ". Error . " & _errormsg, gMyName)
                 NewError(TableNameQB, "AddRecords", _errormsg, gIDKEYUpdating)
@@ -1510,7 +1510,7 @@ Public Class Accounts
                     RaiseEvent StatusEvent("Error modifying record from QuickBooks...")
                 End If
             Else
-                gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempAccount.ListID, gXmlBuilder.GetXmlRequest))
+                gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempAccount.ListID, ""))
                 gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempAccount.ListID, _errormsg))
                 glog.LogEntry(gError, "Account table. ListID: " & _tempAccount.ListID & ". Error . " & _errormsg, gMyName)
                 NewError(TableNameQB, "ModRecords", _errormsg, gIDKEYUpdating)
@@ -1543,6 +1543,7 @@ Public Class Accounts
             End Select
         Catch ex As Exception
             glog.LogEntry(gError, "Error Sending Account Response to database. " & ex.Message, gMyName)
+            NewError(TableNameQB, "SendResponseToDatabase", ex.Message, "")
         End Try
     End Sub
     ''' <summary>
@@ -1658,13 +1659,13 @@ Public Class Accounts
                             _sqlCommand += ",[Desc]=@FooDesc"
                         End If
                         If _temp.Balance <> "" Then
-                            ' Convert.ToDecimal reads the text with the current culture's number
+                            ' Convert.ToDecimal reads the text with the invariant culture's number
                             ' format.
-                            .Parameters.AddWithValue("@Balance", Convert.ToDecimal(_temp.Balance))
+                            .Parameters.AddWithValue("@Balance", Convert.ToDecimal(_temp.Balance, Globalization.CultureInfo.InvariantCulture))
                             _sqlCommand += ",Balance=@Balance"
                         End If
                         If _temp.TotalBalance <> "" Then
-                            .Parameters.AddWithValue("@TotalBalance", Convert.ToDecimal(_temp.TotalBalance))
+                            .Parameters.AddWithValue("@TotalBalance", Convert.ToDecimal(_temp.TotalBalance, Globalization.CultureInfo.InvariantCulture))
                             _sqlCommand += ",TotalBalance=@TotalBalance"
                         End If
                         If _temp.CashFlowClassification <> "" Then
@@ -1712,10 +1713,9 @@ Public Class Accounts
                             .Parameters.AddWithValue("@UserData", _temp.UserData)
                             _sqlCommand += ",UserData=@UserData"
                         End If
-                        If _temp.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", _temp.ListID)
-                            _sqlCommand += " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(_temp.ListID, ""))
+                        _sqlCommand += " WHERE ListID=@ListID"
+                        _sqlCommand = _sqlCommand.Replace("UPDATE account Set ,", "UPDATE account Set ")
 
                         .Connection = oConnAccess
                         .CommandType = CommandType.Text
@@ -1806,12 +1806,12 @@ Public Class Accounts
                             _sqlValues += ",@FooDesc"
                         End If
                         If _temp.Balance <> "" Then
-                            .Parameters.AddWithValue("@Balance", Convert.ToDecimal(_temp.Balance))
+                            .Parameters.AddWithValue("@Balance", Convert.ToDecimal(_temp.Balance, Globalization.CultureInfo.InvariantCulture))
                             _sqlFields += ",Balance"
                             _sqlValues += ",@Balance"
                         End If
                         If _temp.TotalBalance <> "" Then
-                            .Parameters.AddWithValue("@TotalBalance", Convert.ToDecimal(_temp.TotalBalance))
+                            .Parameters.AddWithValue("@TotalBalance", Convert.ToDecimal(_temp.TotalBalance, Globalization.CultureInfo.InvariantCulture))
                             _sqlFields += ",TotalBalance"
                             _sqlValues += ",@TotalBalance"
                         End If
@@ -1973,11 +1973,11 @@ Public Class Accounts
                             _sqlCommand += ",[Desc]=@FooDesc"
                         End If
                         If _temp.Balance <> "" Then
-                            .Parameters.AddWithValue("@Balance", Convert.ToDecimal(_temp.Balance))
+                            .Parameters.AddWithValue("@Balance", Convert.ToDecimal(_temp.Balance, Globalization.CultureInfo.InvariantCulture))
                             _sqlCommand += ",Balance=@Balance"
                         End If
                         If _temp.TotalBalance <> "" Then
-                            .Parameters.AddWithValue("@TotalBalance", Convert.ToDecimal(_temp.TotalBalance))
+                            .Parameters.AddWithValue("@TotalBalance", Convert.ToDecimal(_temp.TotalBalance, Globalization.CultureInfo.InvariantCulture))
                             _sqlCommand += ",TotalBalance=@TotalBalance"
                         End If
                         If _temp.CashFlowClassification <> "" Then
@@ -2022,10 +2022,9 @@ Public Class Accounts
                             .Parameters.AddWithValue("@UserData", _temp.UserData)
                             _sqlCommand += ",UserData=@UserData"
                         End If
-                        If _temp.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", _temp.ListID)
-                            _sqlCommand += " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(_temp.ListID, ""))
+                        _sqlCommand += " WHERE ListID=@ListID"
+                        _sqlCommand = _sqlCommand.Replace("UPDATE account Set ,", "UPDATE account Set ")
 
                         .Connection = oConnSQL
                         .CommandType = CommandType.Text
@@ -2114,12 +2113,12 @@ Public Class Accounts
                             _sqlValues += ",@FooDesc"
                         End If
                         If _temp.Balance <> "" Then
-                            .Parameters.AddWithValue("@Balance", Convert.ToDecimal(_temp.Balance))
+                            .Parameters.AddWithValue("@Balance", Convert.ToDecimal(_temp.Balance, Globalization.CultureInfo.InvariantCulture))
                             _sqlFields += ",Balance"
                             _sqlValues += ",@Balance"
                         End If
                         If _temp.TotalBalance <> "" Then
-                            .Parameters.AddWithValue("@TotalBalance", Convert.ToDecimal(_temp.TotalBalance))
+                            .Parameters.AddWithValue("@TotalBalance", Convert.ToDecimal(_temp.TotalBalance, Globalization.CultureInfo.InvariantCulture))
                             _sqlFields += ",TotalBalance"
                             _sqlValues += ",@TotalBalance"
                         End If
@@ -2275,11 +2274,11 @@ Public Class Accounts
                             _sqlCommand += ",Description=@Description"
                         End If
                         If _temp.Balance <> "" Then
-                            .Parameters.AddWithValue("@Balance", Convert.ToDecimal(_temp.Balance))
+                            .Parameters.AddWithValue("@Balance", Convert.ToDecimal(_temp.Balance, Globalization.CultureInfo.InvariantCulture))
                             _sqlCommand += ",Balance=@Balance"
                         End If
                         If _temp.TotalBalance <> "" Then
-                            .Parameters.AddWithValue("@TotalBalance", Convert.ToDecimal(_temp.TotalBalance))
+                            .Parameters.AddWithValue("@TotalBalance", Convert.ToDecimal(_temp.TotalBalance, Globalization.CultureInfo.InvariantCulture))
                             _sqlCommand += ",TotalBalance=@TotalBalance"
                         End If
                         If _temp.CashFlowClassification <> "" Then
@@ -2324,10 +2323,9 @@ Public Class Accounts
                             .Parameters.AddWithValue("@UserData", _temp.UserData)
                             _sqlCommand += ",UserData=@UserData"
                         End If
-                        If _temp.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", _temp.ListID)
-                            _sqlCommand += " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(_temp.ListID, ""))
+                        _sqlCommand += " WHERE ListID=@ListID"
+                        _sqlCommand = _sqlCommand.Replace("UPDATE account Set ,", "UPDATE account Set ")
                         .Connection = oConnMySQL
                         .CommandType = CommandType.Text
                         .CommandText = _sqlCommand
@@ -2413,12 +2411,12 @@ Public Class Accounts
                             _sqlValues += ",@Description"
                         End If
                         If _temp.Balance <> "" Then
-                            .Parameters.AddWithValue("@Balance", Convert.ToDecimal(_temp.Balance))
+                            .Parameters.AddWithValue("@Balance", Convert.ToDecimal(_temp.Balance, Globalization.CultureInfo.InvariantCulture))
                             _sqlFields += ",Balance"
                             _sqlValues += ",@Balance"
                         End If
                         If _temp.TotalBalance <> "" Then
-                            .Parameters.AddWithValue("@TotalBalance", Convert.ToDecimal(_temp.TotalBalance))
+                            .Parameters.AddWithValue("@TotalBalance", Convert.ToDecimal(_temp.TotalBalance, Globalization.CultureInfo.InvariantCulture))
                             _sqlFields += ",TotalBalance"
                             _sqlValues += ",@TotalBalance"
                         End If
@@ -2581,11 +2579,11 @@ Public Class Accounts
                         If _temp.Balance <> "" Then
                             ' Balances are still converted with Convert.ToDecimal, so text that is
                             ' not a number fails the row here, as it does for the other databases.
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Balance", Convert.ToDecimal(_temp.Balance)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Balance", Convert.ToDecimal(_temp.Balance, Globalization.CultureInfo.InvariantCulture)))
                             _sqlCommand += ",Balance=:Balance"
                         End If
                         If _temp.TotalBalance <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TotalBalance", Convert.ToDecimal(_temp.TotalBalance)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TotalBalance", Convert.ToDecimal(_temp.TotalBalance, Globalization.CultureInfo.InvariantCulture)))
                             _sqlCommand += ",TotalBalance=:TotalBalance"
                         End If
                         If _temp.CashFlowClassification <> "" Then
@@ -2630,10 +2628,9 @@ Public Class Accounts
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("UserData", _temp.UserData))
                             _sqlCommand += ",UserData=:UserData"
                         End If
-                        If _temp.ListID <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", _temp.ListID))
-                            _sqlCommand += " WHERE ListID=:ListID"
-                        End If
+                        .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", If(_temp.ListID, "")))
+                        _sqlCommand += " WHERE ListID=:ListID"
+                        _sqlCommand = _sqlCommand.Replace("UPDATE account Set ,", "UPDATE account Set ")
                         .Connection = oConnOracle
                         .CommandType = CommandType.Text
                         .CommandText = _sqlCommand
@@ -2719,12 +2716,12 @@ Public Class Accounts
                             _sqlValues += ",:Description"
                         End If
                         If _temp.Balance <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Balance", Convert.ToDecimal(_temp.Balance)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Balance", Convert.ToDecimal(_temp.Balance, Globalization.CultureInfo.InvariantCulture)))
                             _sqlFields += ",Balance"
                             _sqlValues += ",:Balance"
                         End If
                         If _temp.TotalBalance <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TotalBalance", Convert.ToDecimal(_temp.TotalBalance)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TotalBalance", Convert.ToDecimal(_temp.TotalBalance, Globalization.CultureInfo.InvariantCulture)))
                             _sqlFields += ",TotalBalance"
                             _sqlValues += ",:TotalBalance"
                         End If
