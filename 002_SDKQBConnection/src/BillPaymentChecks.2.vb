@@ -313,7 +313,7 @@ Partial Public Class BillPaymentChecks
                     RaiseEvent StatusEvent("Error adding record from QuickBooks...")
                 End If
             Else
-                gRequestXmlList.Add(Tuple.Create(_tempBillPaymentCheck.TxnID, gXmlBuilder.GetXmlRequest))
+                gRequestXmlList.Add(Tuple.Create(_tempBillPaymentCheck.TxnID, ""))
                 gResponseXmlList.Add(Tuple.Create(_tempBillPaymentCheck.TxnID, _xmlResponseResult))
                 glog.LogEntry(gError, "BillPaymentCheck table. TxnID: " + _tempBillPaymentCheck.TxnID + ". Error . " + _xmlResponseResult, gMyName, False)
                 NewError(TableNameQB, "AddRecords", _xmlResponseResult, gIDKEYUpdating, Nothing)

@@ -98,7 +98,7 @@ Partial Public Class BillPaymentChecks
                     RaiseEvent StatusEvent("Error modifying record from QuickBooks...")
                 End If
             Else
-                gRequestXmlList.Add(Tuple.Create(_tempBillPaymentCheck.TxnID, gXmlBuilder.GetXmlRequest))
+                gRequestXmlList.Add(Tuple.Create(_tempBillPaymentCheck.TxnID, ""))
                 gResponseXmlList.Add(Tuple.Create(_tempBillPaymentCheck.TxnID, parsingErrorMessage))
                 glog.LogEntry(gError, "BillPaymentCheck table. TxnID: " & _tempBillPaymentCheck.TxnID & ". " & "Error . " & parsingErrorMessage, gMyName, False)
                 NewError(TableNameQB, "ModRecords", parsingErrorMessage, gIDKEYUpdating, Nothing)
@@ -132,8 +132,9 @@ Partial Public Class BillPaymentChecks
                     OraclePopulate(_billPaymentCheckList)
             End Select
         Catch oEx As Exception
-            ' Only logged here, so ModRecords still reports the record as "Updated".
+            ' Logged and added to the error list.
             glog.LogEntry(gError, "Error Sending BillPaymentCheck Response to database. " & oEx.Message, gMyName, False)
+            NewError(TableNameQB, "SendResponseToDatabase", oEx.Message, "", Nothing)
         End Try
     End Sub
 

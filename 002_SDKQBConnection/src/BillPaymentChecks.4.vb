@@ -130,7 +130,7 @@ Partial Public Class BillPaymentChecks
                         End If
 
                         If a.Amount <> "" Then
-                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(a.Amount))
+                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(a.Amount, Globalization.CultureInfo.InvariantCulture))
                             sql = sql & ",Amount=@Amount"
                         End If
 
@@ -145,12 +145,12 @@ Partial Public Class BillPaymentChecks
                         End If
 
                         If a.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(a.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(a.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             sql = sql & ",ExchangeRate=@ExchangeRate"
                         End If
 
                         If a.AmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@AmountInHomeCurrency", Convert.ToDecimal(a.AmountInHomeCurrency))
+                            .Parameters.AddWithValue("@AmountInHomeCurrency", Convert.ToDecimal(a.AmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             sql = sql & ",AmountInHomeCurrency=@AmountInHomeCurrency"
                         End If
 
@@ -241,10 +241,8 @@ Partial Public Class BillPaymentChecks
 
                         ' The WHERE clause is appended last, so @TxnID has to be the last
                         ' parameter added to match its placeholder.
-                        If a.TxnID <> "" Then
-                            .Parameters.AddWithValue("@TxnID", a.TxnID)
-                            sql = sql & " WHERE TxnID=@TxnID"
-                        End If
+                        .Parameters.AddWithValue("@TxnID", If(a.TxnID, ""))
+                        sql = sql & " WHERE TxnID=@TxnID"
 
                         .Connection = oConnAccess
                         .CommandType = CommandType.Text
@@ -347,7 +345,7 @@ Partial Public Class BillPaymentChecks
                         End If
 
                         If a.Amount <> "" Then
-                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(a.Amount))
+                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(a.Amount, Globalization.CultureInfo.InvariantCulture))
                             sqlc = sqlc & ",Amount"
                             sqlv = sqlv & ",@Amount"
                         End If
@@ -365,13 +363,13 @@ Partial Public Class BillPaymentChecks
                         End If
 
                         If a.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(a.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(a.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             sqlc = sqlc & ",ExchangeRate"
                             sqlv = sqlv & ",@ExchangeRate"
                         End If
 
                         If a.AmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@AmountInHomeCurrency", Convert.ToDecimal(a.AmountInHomeCurrency))
+                            .Parameters.AddWithValue("@AmountInHomeCurrency", Convert.ToDecimal(a.AmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             sqlc = sqlc & ",AmountInHomeCurrency"
                             sqlv = sqlv & ",@AmountInHomeCurrency"
                         End If
@@ -567,37 +565,37 @@ Partial Public Class BillPaymentChecks
                                 End If
 
                                 If z.BalanceRemaining <> "" Then
-                                    .Parameters.AddWithValue("@BalanceRemaining", Convert.ToDecimal(z.BalanceRemaining))
+                                    .Parameters.AddWithValue("@BalanceRemaining", Convert.ToDecimal(z.BalanceRemaining, Globalization.CultureInfo.InvariantCulture))
                                     sqlc = sqlc & ",BalanceRemaining"
                                     sqlv = sqlv & ",@BalanceRemaining"
                                 End If
 
                                 If z.CreditRemaining <> "" Then
-                                    .Parameters.AddWithValue("@CreditRemaining", Convert.ToDecimal(z.CreditRemaining))
+                                    .Parameters.AddWithValue("@CreditRemaining", Convert.ToDecimal(z.CreditRemaining, Globalization.CultureInfo.InvariantCulture))
                                     sqlc = sqlc & ",CreditRemaining"
                                     sqlv = sqlv & ",@CreditRemaining"
                                 End If
 
                                 If z.CreditRemainingInHomeCurrency <> "" Then
-                                    .Parameters.AddWithValue("@CreditRemainingInHomeCurrency", Convert.ToDecimal(z.CreditRemainingInHomeCurrency))
+                                    .Parameters.AddWithValue("@CreditRemainingInHomeCurrency", Convert.ToDecimal(z.CreditRemainingInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                                     sqlc = sqlc & ",CreditRemainingInHomeCurrency"
                                     sqlv = sqlv & ",@CreditRemainingInHomeCurrency"
                                 End If
 
                                 If z.RefundAmountInHomeCurrency <> "" Then
-                                    .Parameters.AddWithValue("@RefundAmountInHomeCurrency", Convert.ToDecimal(z.RefundAmountInHomeCurrency))
+                                    .Parameters.AddWithValue("@RefundAmountInHomeCurrency", Convert.ToDecimal(z.RefundAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                                     sqlc = sqlc & ",RefundAmountInHomeCurrency"
                                     sqlv = sqlv & ",@RefundAmountInHomeCurrency"
                                 End If
 
                                 If z.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(z.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(z.Amount, Globalization.CultureInfo.InvariantCulture))
                                     sqlc = sqlc & ",Amount"
                                     sqlv = sqlv & ",@Amount"
                                 End If
 
                                 If z.DiscountAmount <> "" Then
-                                    .Parameters.AddWithValue("@DiscountAmount", Convert.ToDecimal(z.DiscountAmount))
+                                    .Parameters.AddWithValue("@DiscountAmount", Convert.ToDecimal(z.DiscountAmount, Globalization.CultureInfo.InvariantCulture))
                                     sqlc = sqlc & ",DiscountAmount"
                                     sqlv = sqlv & ",@DiscountAmount"
                                 End If

@@ -144,9 +144,9 @@ Partial Public Class BillPaymentChecks
 
                         If (_billPaymentCheck.Amount <> "") Then
                             ' Convert.ToDecimal takes its decimal and group separators from the
-                            ' current culture, so the same text can read differently on machines
+                            ' invariant culture, so the same text reads the same on machines
                             ' with different regional settings.
-                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(_billPaymentCheck.Amount))
+                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(_billPaymentCheck.Amount, Globalization.CultureInfo.InvariantCulture))
                             insertSQL = insertSQL & ",Amount=@Amount"
                         End If
 
@@ -161,12 +161,12 @@ Partial Public Class BillPaymentChecks
                         End If
 
                         If (_billPaymentCheck.ExchangeRate <> "") Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(_billPaymentCheck.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(_billPaymentCheck.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             insertSQL = insertSQL & ",ExchangeRate=@ExchangeRate"
                         End If
 
                         If (_billPaymentCheck.AmountInHomeCurrency <> "") Then
-                            .Parameters.AddWithValue("@AmountInHomeCurrency", Convert.ToDecimal(_billPaymentCheck.AmountInHomeCurrency))
+                            .Parameters.AddWithValue("@AmountInHomeCurrency", Convert.ToDecimal(_billPaymentCheck.AmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             insertSQL = insertSQL & ",AmountInHomeCurrency=@AmountInHomeCurrency"
                         End If
 
@@ -257,10 +257,8 @@ Partial Public Class BillPaymentChecks
 
                         ' The WHERE clause keys on the same TxnID the existence query counted, so
                         ' the update touches exactly the rows that were found.
-                        If (_billPaymentCheck.TxnID <> "") Then
-                            .Parameters.AddWithValue("@TxnID", _billPaymentCheck.TxnID)
-                            insertSQL = insertSQL & " WHERE TxnID=@TxnID"
-                        End If
+                        .Parameters.AddWithValue("@TxnID", If(_billPaymentCheck.TxnID, ""))
+                        insertSQL = insertSQL & " WHERE TxnID=@TxnID"
 
                         .Connection = oConnSQL
                         .CommandType = CommandType.Text
@@ -362,7 +360,7 @@ Partial Public Class BillPaymentChecks
                         End If
 
                         If (_billPaymentCheck.Amount <> "") Then
-                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(_billPaymentCheck.Amount))
+                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(_billPaymentCheck.Amount, Globalization.CultureInfo.InvariantCulture))
                             insertStr1 = insertStr1 & ",Amount"
                             insertStr2 = insertStr2 & ",@Amount"
                         End If
@@ -380,13 +378,13 @@ Partial Public Class BillPaymentChecks
                         End If
 
                         If (_billPaymentCheck.ExchangeRate <> "") Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(_billPaymentCheck.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(_billPaymentCheck.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             insertStr1 = insertStr1 & ",ExchangeRate"
                             insertStr2 = insertStr2 & ",@ExchangeRate"
                         End If
 
                         If (_billPaymentCheck.AmountInHomeCurrency <> "") Then
-                            .Parameters.AddWithValue("@AmountInHomeCurrency", Convert.ToDecimal(_billPaymentCheck.AmountInHomeCurrency))
+                            .Parameters.AddWithValue("@AmountInHomeCurrency", Convert.ToDecimal(_billPaymentCheck.AmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             insertStr1 = insertStr1 & ",AmountInHomeCurrency"
                             insertStr2 = insertStr2 & ",@AmountInHomeCurrency"
                         End If
@@ -571,37 +569,37 @@ Partial Public Class BillPaymentChecks
                                 End If
 
                                 If (appliedTotxnRetChild.BalanceRemaining <> "") Then
-                                    .Parameters.AddWithValue("@BalanceRemaining", Convert.ToDecimal(appliedTotxnRetChild.BalanceRemaining))
+                                    .Parameters.AddWithValue("@BalanceRemaining", Convert.ToDecimal(appliedTotxnRetChild.BalanceRemaining, Globalization.CultureInfo.InvariantCulture))
                                     insertStr1 = insertStr1 & ",BalanceRemaining"
                                     insertStr2 = insertStr2 & ",@BalanceRemaining"
                                 End If
 
                                 If (appliedTotxnRetChild.CreditRemaining <> "") Then
-                                    .Parameters.AddWithValue("@CreditRemaining", Convert.ToDecimal(appliedTotxnRetChild.CreditRemaining))
+                                    .Parameters.AddWithValue("@CreditRemaining", Convert.ToDecimal(appliedTotxnRetChild.CreditRemaining, Globalization.CultureInfo.InvariantCulture))
                                     insertStr1 = insertStr1 & ",CreditRemaining"
                                     insertStr2 = insertStr2 & ",@CreditRemaining"
                                 End If
 
                                 If (appliedTotxnRetChild.CreditRemainingInHomeCurrency <> "") Then
-                                    .Parameters.AddWithValue("@CreditRemainingInHomeCurrency", Convert.ToDecimal(appliedTotxnRetChild.CreditRemainingInHomeCurrency))
+                                    .Parameters.AddWithValue("@CreditRemainingInHomeCurrency", Convert.ToDecimal(appliedTotxnRetChild.CreditRemainingInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                                     insertStr1 = insertStr1 & ",CreditRemainingInHomeCurrency"
                                     insertStr2 = insertStr2 & ",@CreditRemainingInHomeCurrency"
                                 End If
 
                                 If (appliedTotxnRetChild.RefundAmountInHomeCurrency <> "") Then
-                                    .Parameters.AddWithValue("@RefundAmountInHomeCurrency", Convert.ToDecimal(appliedTotxnRetChild.RefundAmountInHomeCurrency))
+                                    .Parameters.AddWithValue("@RefundAmountInHomeCurrency", Convert.ToDecimal(appliedTotxnRetChild.RefundAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                                     insertStr1 = insertStr1 & ",RefundAmountInHomeCurrency"
                                     insertStr2 = insertStr2 & ",@RefundAmountInHomeCurrency"
                                 End If
 
                                 If (appliedTotxnRetChild.Amount <> "") Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(appliedTotxnRetChild.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(appliedTotxnRetChild.Amount, Globalization.CultureInfo.InvariantCulture))
                                     insertStr1 = insertStr1 & ",Amount"
                                     insertStr2 = insertStr2 & ",@Amount"
                                 End If
 
                                 If (appliedTotxnRetChild.DiscountAmount <> "") Then
-                                    .Parameters.AddWithValue("@DiscountAmount", Convert.ToDecimal(appliedTotxnRetChild.DiscountAmount))
+                                    .Parameters.AddWithValue("@DiscountAmount", Convert.ToDecimal(appliedTotxnRetChild.DiscountAmount, Globalization.CultureInfo.InvariantCulture))
                                     insertStr1 = insertStr1 & ",DiscountAmount"
                                     insertStr2 = insertStr2 & ",@DiscountAmount"
                                 End If

@@ -128,9 +128,9 @@ Partial Public Class BillPaymentChecks
                         End If
                         'Amount
                         If paymentCheck.Amount <> "" Then
-                            ' Convert.ToDecimal also uses the current culture, so the decimal
-                            ' separator in the text must match it or the row fails.
-                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(paymentCheck.Amount))
+                            ' Convert.ToDecimal uses the invariant culture, so a dot is always the
+                            ' decimal separator; text it cannot parse fails the row.
+                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(paymentCheck.Amount, Globalization.CultureInfo.InvariantCulture))
                             sqlstmt = sqlstmt + ",Amount=@Amount"
                         End If
                         'CurrencyRef_ListID
@@ -145,12 +145,12 @@ Partial Public Class BillPaymentChecks
                         End If
                         'ExchangeRate
                         If paymentCheck.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(paymentCheck.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(paymentCheck.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             sqlstmt = sqlstmt + ",ExchangeRate=@ExchangeRate"
                         End If
                         'AmountInHomeCurrency
                         If paymentCheck.AmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@AmountInHomeCurrency", Convert.ToDecimal(paymentCheck.AmountInHomeCurrency))
+                            .Parameters.AddWithValue("@AmountInHomeCurrency", Convert.ToDecimal(paymentCheck.AmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             sqlstmt = sqlstmt + ",AmountInHomeCurrency=@AmountInHomeCurrency"
                         End If
                         'RefNumber
@@ -243,10 +243,8 @@ Partial Public Class BillPaymentChecks
                         '##################################################################################################################################################
                         'UPDATE WHERE
                         '##################################################################################################################################################
-                        If paymentCheck.TxnID <> "" Then
-                            .Parameters.AddWithValue("@TxnID", paymentCheck.TxnID)
-                            sqlstmt = sqlstmt + " WHERE TxnID=@TxnID"
-                        End If
+                        .Parameters.AddWithValue("@TxnID", If(paymentCheck.TxnID, ""))
+                        sqlstmt = sqlstmt + " WHERE TxnID=@TxnID"
                         sqlstmt = sqlstmt.Replace("Set ,", "Set ")
 
                         .Connection = oConnMySQL
@@ -345,7 +343,7 @@ Partial Public Class BillPaymentChecks
                         End If
                         'Amount
                         If paymentCheck.Amount <> "" Then
-                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(paymentCheck.Amount))
+                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(paymentCheck.Amount, Globalization.CultureInfo.InvariantCulture))
                             sqlValue = sqlValue + ",Amount"
                             sqlValue2 = sqlValue2 + ",@Amount"
                         End If
@@ -363,13 +361,13 @@ Partial Public Class BillPaymentChecks
                         End If
                         'ExchangeRate
                         If paymentCheck.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(paymentCheck.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(paymentCheck.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             sqlValue = sqlValue + ",ExchangeRate"
                             sqlValue2 = sqlValue2 + ",@ExchangeRate"
                         End If
                         'AmountInHomeCurrency
                         If paymentCheck.AmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@AmountInHomeCurrency", Convert.ToDecimal(paymentCheck.AmountInHomeCurrency))
+                            .Parameters.AddWithValue("@AmountInHomeCurrency", Convert.ToDecimal(paymentCheck.AmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             sqlValue = sqlValue + ",AmountInHomeCurrency"
                             sqlValue2 = sqlValue2 + ",@AmountInHomeCurrency"
                         End If
@@ -571,37 +569,37 @@ Partial Public Class BillPaymentChecks
                                 End If
                                 'BalanceRemaining
                                 If appliedTxn.BalanceRemaining <> "" Then
-                                    .Parameters.AddWithValue("@BalanceRemaining", Convert.ToDecimal(appliedTxn.BalanceRemaining))
+                                    .Parameters.AddWithValue("@BalanceRemaining", Convert.ToDecimal(appliedTxn.BalanceRemaining, Globalization.CultureInfo.InvariantCulture))
                                     sqlValue = sqlValue + ",BalanceRemaining"
                                     sqlValue2 = sqlValue2 + ",@BalanceRemaining"
                                 End If
                                 'CreditRemaining
                                 If appliedTxn.CreditRemaining <> "" Then
-                                    .Parameters.AddWithValue("@CreditRemaining", Convert.ToDecimal(appliedTxn.CreditRemaining))
+                                    .Parameters.AddWithValue("@CreditRemaining", Convert.ToDecimal(appliedTxn.CreditRemaining, Globalization.CultureInfo.InvariantCulture))
                                     sqlValue = sqlValue + ",CreditRemaining"
                                     sqlValue2 = sqlValue2 + ",@CreditRemaining"
                                 End If
                                 'CreditRemainingInHomeCurrency
                                 If appliedTxn.CreditRemainingInHomeCurrency <> "" Then
-                                    .Parameters.AddWithValue("@CreditRemainingInHomeCurrency", Convert.ToDecimal(appliedTxn.CreditRemainingInHomeCurrency))
+                                    .Parameters.AddWithValue("@CreditRemainingInHomeCurrency", Convert.ToDecimal(appliedTxn.CreditRemainingInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                                     sqlValue = sqlValue + ",CreditRemainingInHomeCurrency"
                                     sqlValue2 = sqlValue2 + ",@CreditRemainingInHomeCurrency"
                                 End If
                                 'RefundAmountInHomeCurrency
                                 If appliedTxn.RefundAmountInHomeCurrency <> "" Then
-                                    .Parameters.AddWithValue("@RefundAmountInHomeCurrency", Convert.ToDecimal(appliedTxn.RefundAmountInHomeCurrency))
+                                    .Parameters.AddWithValue("@RefundAmountInHomeCurrency", Convert.ToDecimal(appliedTxn.RefundAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                                     sqlValue = sqlValue + ",RefundAmountInHomeCurrency"
                                     sqlValue2 = sqlValue2 + ",@RefundAmountInHomeCurrency"
                                 End If
                                 'Amount
                                 If appliedTxn.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(appliedTxn.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(appliedTxn.Amount, Globalization.CultureInfo.InvariantCulture))
                                     sqlValue = sqlValue + ",Amount"
                                     sqlValue2 = sqlValue2 + ",@Amount"
                                 End If
                                 'DiscountAmount
                                 If appliedTxn.DiscountAmount <> "" Then
-                                    .Parameters.AddWithValue("@DiscountAmount", Convert.ToDecimal(appliedTxn.DiscountAmount))
+                                    .Parameters.AddWithValue("@DiscountAmount", Convert.ToDecimal(appliedTxn.DiscountAmount, Globalization.CultureInfo.InvariantCulture))
                                     sqlValue = sqlValue + ",DiscountAmount"
                                     sqlValue2 = sqlValue2 + ",@DiscountAmount"
                                 End If

@@ -64,9 +64,10 @@ Partial Public Class BillPaymentChecks
                         ' update, an empty source value leaves the stored column unchanged rather
                         ' than clearing it.
                         If BillPaymentCheck.TimeCreated <> "" Then
-                            ' Convert.ToDateTime and Convert.ToDecimal parse with the current
-                            ' culture. Text they cannot parse throws, which skips this record and
-                            ' goes straight to the Catch, with no database call made.
+                            ' Convert.ToDateTime parses with the current culture and
+                            ' Convert.ToDecimal with the invariant culture. Text they cannot parse
+                            ' throws, which skips this record and goes straight to the Catch, with
+                            ' no database call made.
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TimeCreated", Convert.ToDateTime(BillPaymentCheck.TimeCreated)))
                             sqlcmd += "TimeCreated=:TimeCreated"
                         End If
@@ -111,7 +112,7 @@ Partial Public Class BillPaymentChecks
                             sqlcmd += ",BankAccountRef_FullName=:BankAccountRef_FullName"
                         End If
                         If BillPaymentCheck.Amount <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Amount", Convert.ToDecimal(BillPaymentCheck.Amount)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Amount", Convert.ToDecimal(BillPaymentCheck.Amount, Globalization.CultureInfo.InvariantCulture)))
                             sqlcmd += ",Amount=:Amount"
                         End If
                         If BillPaymentCheck.CurrencyRef_ListID <> "" Then
@@ -123,11 +124,11 @@ Partial Public Class BillPaymentChecks
                             sqlcmd += ",CurrencyRef_FullName=:CurrencyRef_FullName"
                         End If
                         If BillPaymentCheck.ExchangeRate <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ExchangeRate", Convert.ToDecimal(BillPaymentCheck.ExchangeRate)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ExchangeRate", Convert.ToDecimal(BillPaymentCheck.ExchangeRate, Globalization.CultureInfo.InvariantCulture)))
                             sqlcmd += ",ExchangeRate=:ExchangeRate"
                         End If
                         If BillPaymentCheck.AmountInHomeCurrency <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("AmountInHomeCurrency", Convert.ToDecimal(BillPaymentCheck.AmountInHomeCurrency)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("AmountInHomeCurrency", Convert.ToDecimal(BillPaymentCheck.AmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture)))
                             sqlcmd += ",AmountInHomeCurrency=:AmountInHomeCurrency"
                         End If
                         If BillPaymentCheck.RefNumber <> "" Then
@@ -200,10 +201,8 @@ Partial Public Class BillPaymentChecks
                         ' TxnID is added last because its placeholder sits last, in the WHERE
                         ' clause. Moving this block above the SET columns would bind the key to
                         ' the first SET column.
-                        If BillPaymentCheck.TxnID <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TxnID", BillPaymentCheck.TxnID))
-                            sqlcmd += " WHERE TxnID=:TxnID"
-                        End If
+                        .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TxnID", If(BillPaymentCheck.TxnID, "")))
+                        sqlcmd += " WHERE TxnID=:TxnID"
 
                         .Connection = oConnOracle
                         .CommandType = CommandType.Text
@@ -296,7 +295,7 @@ Partial Public Class BillPaymentChecks
                             SQLValues += ",:BankAccountRef_FullName"
                         End If
                         If BillPaymentCheck.Amount <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Amount", Convert.ToDecimal(BillPaymentCheck.Amount)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Amount", Convert.ToDecimal(BillPaymentCheck.Amount, Globalization.CultureInfo.InvariantCulture)))
                             SQLcolumns += ",Amount"
                             SQLValues += ",:Amount"
                         End If
@@ -311,12 +310,12 @@ Partial Public Class BillPaymentChecks
                             SQLValues += ",:CurrencyRef_FullName"
                         End If
                         If BillPaymentCheck.ExchangeRate <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ExchangeRate", Convert.ToDecimal(BillPaymentCheck.ExchangeRate)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ExchangeRate", Convert.ToDecimal(BillPaymentCheck.ExchangeRate, Globalization.CultureInfo.InvariantCulture)))
                             SQLcolumns += ",ExchangeRate"
                             SQLValues += ",:ExchangeRate"
                         End If
                         If BillPaymentCheck.AmountInHomeCurrency <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("AmountInHomeCurrency", Convert.ToDecimal(BillPaymentCheck.AmountInHomeCurrency)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("AmountInHomeCurrency", Convert.ToDecimal(BillPaymentCheck.AmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture)))
                             SQLcolumns += ",AmountInHomeCurrency"
                             SQLValues += ",:AmountInHomeCurrency"
                         End If
@@ -476,7 +475,7 @@ Partial Public Class BillPaymentChecks
                                 End If
                                 If appliedToTxnRet.TxnDate <> "" Then
                                     ' The date and decimal fields here go through the same
-                                    ' culture-dependent conversions as the parent. A parse failure
+                                    ' conversions as the parent. A parse failure
                                     ' lands in the Catch below for this row only.
                                     .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TxnDate", Convert.ToDateTime(appliedToTxnRet.TxnDate)))
                                     SQLcolumns += ",TxnDate"
@@ -488,32 +487,32 @@ Partial Public Class BillPaymentChecks
                                     SQLValues += ",:RefNumber"
                                 End If
                                 If appliedToTxnRet.BalanceRemaining <> "" Then
-                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("BalanceRemaining", Convert.ToDecimal(appliedToTxnRet.BalanceRemaining)))
+                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("BalanceRemaining", Convert.ToDecimal(appliedToTxnRet.BalanceRemaining, Globalization.CultureInfo.InvariantCulture)))
                                     SQLcolumns += ",BalanceRemaining"
                                     SQLValues += ",:BalanceRemaining"
                                 End If
                                 If appliedToTxnRet.CreditRemaining <> "" Then
-                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("CreditRemaining", Convert.ToDecimal(appliedToTxnRet.CreditRemaining)))
+                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("CreditRemaining", Convert.ToDecimal(appliedToTxnRet.CreditRemaining, Globalization.CultureInfo.InvariantCulture)))
                                     SQLcolumns += ",CreditRemaining"
                                     SQLValues += ",:CreditRemaining"
                                 End If
                                 If appliedToTxnRet.CreditRemainingInHomeCurrency <> "" Then
-                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("CreditRemainingInHomeCurrency", Convert.ToDecimal(appliedToTxnRet.CreditRemainingInHomeCurrency)))
+                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("CreditRemainingInHomeCurrency", Convert.ToDecimal(appliedToTxnRet.CreditRemainingInHomeCurrency, Globalization.CultureInfo.InvariantCulture)))
                                     SQLcolumns += ",CreditRemainingInHomeCurrency"
                                     SQLValues += ",:CreditRemainingInHomeCurrency"
                                 End If
                                 If appliedToTxnRet.RefundAmountInHomeCurrency <> "" Then
-                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("RefundAmountInHomeCurrency", Convert.ToDecimal(appliedToTxnRet.RefundAmountInHomeCurrency)))
+                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("RefundAmountInHomeCurrency", Convert.ToDecimal(appliedToTxnRet.RefundAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture)))
                                     SQLcolumns += ",RefundAmountInHomeCurrency"
                                     SQLValues += ",:RefundAmountInHomeCurrency"
                                 End If
                                 If appliedToTxnRet.Amount <> "" Then
-                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Amount", Convert.ToDecimal(appliedToTxnRet.Amount)))
+                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Amount", Convert.ToDecimal(appliedToTxnRet.Amount, Globalization.CultureInfo.InvariantCulture)))
                                     SQLcolumns += ",Amount"
                                     SQLValues += ",:Amount"
                                 End If
                                 If appliedToTxnRet.DiscountAmount <> "" Then
-                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("DiscountAmount", Convert.ToDecimal(appliedToTxnRet.DiscountAmount)))
+                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("DiscountAmount", Convert.ToDecimal(appliedToTxnRet.DiscountAmount, Globalization.CultureInfo.InvariantCulture)))
                                     SQLcolumns += ",DiscountAmount"
                                     SQLValues += ",:DiscountAmount"
                                 End If

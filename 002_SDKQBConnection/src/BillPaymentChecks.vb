@@ -124,6 +124,7 @@ Partial Public Class BillPaymentChecks
     Private Function PopulateBlockMultiThreat()
         Dim objectInError As String = ""
         Dim intTotalRecordCount As Integer = gtotalRecord
+        Dim t As Threading.Thread = Nothing
         Try
             mResponseQueue = New Queue(Of String)
             mRecordCount = 0
@@ -136,7 +137,7 @@ Partial Public Class BillPaymentChecks
 
             ' Starts fetching before the table is cleared or recreated and before the connection
             ' opens, so that setup overlaps with the first request.
-            Dim t As New Threading.Thread(AddressOf GetRecordsFromQb)
+            t = New Threading.Thread(AddressOf GetRecordsFromQb)
             t.Start()
 
             If gAppendData = "del" And gCreateTablesFromScratch Then
@@ -145,6 +146,7 @@ Partial Public Class BillPaymentChecks
                 DeleteRecordFromDB(TableNameDB, True)
             End If
             If Not OpenDatabaseConnection() Then
+                t.Abort()
                 glog.LogEntry(gError, "Error Populating BillPaymentCheck Table. NO database connection.", gMyName, False)
                 RaiseEvent CancelEvent()
                 Return False
@@ -159,8 +161,16 @@ Partial Public Class BillPaymentChecks
                     RaiseEvent CancelEvent()
                     Return False
                 End If
-                ' Loops again without waiting until the fetch thread has queued a parsed batch.
+                ' Waits briefly until the fetch thread has queued a parsed batch. Once the fetch
+                ' thread has ended with nothing left to write, the loop ends; a fetch that failed
+                ' before reading every record ends the load without the end query.
                 If mBillPaymentCheckParsedQueue.Count = 0 Then
+                    If Not t.IsAlive AndAlso mBillPaymentCheckParsedQueue.Count = 0 Then
+                        If mRecordCount >= gtotalRecord Then Exit While
+                        glog.LogEntry(gError, "Populate Block MultiThreat BillPaymentCheck  Table. Fetch stopped before all records were read.", gMyName, False)
+                        Return False
+                    End If
+                    Threading.Thread.Sleep(10)
                     Continue While
                 End If
                 RaiseEvent StatusEvent("Sending records to database")
@@ -183,6 +193,9 @@ Partial Public Class BillPaymentChecks
             AppendEndQuery(TableNameDB)
             Return True
         Catch ex As Exception
+            If t IsNot Nothing Then
+                t.Abort()
+            End If
             glog.LogEntry(gError, "Populate Block MultiThreat BillPaymentCheck  Table. " & ex.Message, gMyName, False)
             NewError(TableNameQB, "PopulateBlockMultiThreat", ex.Message, "", Nothing)
             TraceErrorSave(TableNameQB, "")
@@ -212,7 +225,7 @@ Partial Public Class BillPaymentChecks
             If gCancel Then Exit Sub
             While mRecordCount < gtotalRecord
                 If gCancel Then Exit Sub
-                While mResponseQueue.Count > 10
+                While mBillPaymentCheckParsedQueue.Count > 10
                     System.Threading.Thread.Sleep(100)
                 End While
                 GetRecordAndDataStart(TableNameQB, EnumTableName, False, gIteratorID)
