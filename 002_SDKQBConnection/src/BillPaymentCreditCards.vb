@@ -180,6 +180,7 @@ Public Class BillPaymentCreditCards
         ' GetRecordsFromQb later overwrites gtotalRecord from the iterator's own numbers, but the
         ' stop condition of this loop keeps using the count-query figure.
         Dim lastTotalRecord As Integer = gtotalRecord
+        Dim newThread As Thread = Nothing
         Try
             mResponseQueue = New Queue(Of String)
             mRecordCount = 0
@@ -194,7 +195,7 @@ Public Class BillPaymentCreditCards
             'Cancel here
             'Here we are having an iterator type based query with multi threading
             '    We are going get the data from the responses on its own thread
-            Dim newThread As New Thread(AddressOf GetRecordsFromQb)
+            newThread = New Thread(AddressOf GetRecordsFromQb)
             ' The producer starts fetching before the table is dropped or emptied. Nothing it
             ' parses is written until the loop below, so the old rows are always cleared before
             ' the first new row goes in.
@@ -208,6 +209,7 @@ Public Class BillPaymentCreditCards
             End If
 
             If OpenDatabaseConnection() = False Then
+                newThread.Abort()
                 glog.LogEntry(gError, "Error Populating " & TableNameQB & " Table. NO database connection.", gMyName)
                 RaiseEvent CancelEvent()
                 Return False
@@ -222,9 +224,19 @@ Public Class BillPaymentCreditCards
                     RaiseEvent CancelEvent()
                     Return False
                 End If
-                ' Polls until the producer has put its next parsed block on the queue. gCancel is
-                ' checked on every pass, so a cancel still ends the wait.
-                If mBillPaymentCreditCardParsedQueue.Count = 0 Then Continue Do
+                ' Polls with a short wait until the producer has put its next parsed block on the
+                ' queue. gCancel is checked on every pass, so a cancel still ends the wait. Once the
+                ' producer has ended with nothing left to write, the loop ends; a producer that
+                ' failed before reading every record ends the load without the end query.
+                If mBillPaymentCreditCardParsedQueue.Count = 0 Then
+                    If Not newThread.IsAlive AndAlso mBillPaymentCreditCardParsedQueue.Count = 0 Then
+                        If mRecordCount >= gtotalRecord Then Exit Do
+                        glog.LogEntry(gError, "Populate Block MultiThreat " & TableNameQB & "  Table. Producer stopped before all records were read.", gMyName)
+                        Return False
+                    End If
+                    Thread.Sleep(10)
+                    Continue Do
+                End If
                 RaiseEvent StatusEvent("Sending records to database")
                 If gCancel Then
                     newThread.Abort()
@@ -245,6 +257,9 @@ Public Class BillPaymentCreditCards
             AppendEndQuery(TableNameDB)
             Return True
         Catch ex As Exception
+            If newThread IsNot Nothing Then
+                newThread.Abort()
+            End If
             glog.LogEntry(gError, "Populate Block MultiThreat " & TableNameQB & "  Table. " & ex.Message, gMyName)
             NewError(TableNameQB, "PopulateBlockMultiThreat", ex.Message, "")
             TraceErrorSave(TableNameQB, "")
@@ -291,7 +306,7 @@ Public Class BillPaymentCreditCards
                 If gCancel Then
                     Return
                 End If
-                Do While mResponseQueue.Count > 10
+                Do While mBillPaymentCreditCardParsedQueue.Count > 10
                     Thread.Sleep(100)
                 Loop
                 GetRecordAndDataStart(TableNameQB, qbTableName.BillPaymentCreditCard, False, gIteratorID)
@@ -845,7 +860,7 @@ Public Class BillPaymentCreditCards
                     End If
                 End If
             Else
-                gRequestXmlList.Add(New Tuple(Of String, String)(_tempBillPaymentCreditCard.TxnID, gXmlBuilder.GetXmlRequest()))
+                gRequestXmlList.Add(New Tuple(Of String, String)(_tempBillPaymentCreditCard.TxnID, ""))
                 ' The validation message takes the place of a QB response in the response list.
                 gResponseXmlList.Add(New Tuple(Of String, String)(_tempBillPaymentCreditCard.TxnID, vError))
                 glog.LogEntry(gError, TableNameQB & " table. TxnID: " & _tempBillPaymentCreditCard.TxnID & ". Error . " & vError, gMyName)
@@ -881,6 +896,7 @@ Public Class BillPaymentCreditCards
         Catch ex As Exception
             glog.LogEntry(gError, "Error Sending " & _
                        TableNameQB & " Response to database. " & ex.Message, gMyName)
+            NewError(TableNameQB, "SendResponseToDatabase", ex.Message, "")
         End Try
     End Sub
 
@@ -986,7 +1002,7 @@ Public Class BillPaymentCreditCards
                             UpdateSQL = UpdateSQL & ",CreditCardAccountRef_FullName=@CreditCardAccountRef_FullName"
                         End If
                         If vbillPaymentCreditCard.Amount <> "" Then
-                            .Parameters.AddWithValue("@Amount", System.Convert.ToDecimal(vbillPaymentCreditCard.Amount))
+                            .Parameters.AddWithValue("@Amount", System.Convert.ToDecimal(vbillPaymentCreditCard.Amount, Globalization.CultureInfo.InvariantCulture))
                             UpdateSQL = UpdateSQL & ",Amount=@Amount"
                         End If
                         If vbillPaymentCreditCard.CurrencyRef_ListID <> "" Then
@@ -998,11 +1014,11 @@ Public Class BillPaymentCreditCards
                             UpdateSQL = UpdateSQL & ",CurrencyRef_FullName=@CurrencyRef_FullName"
                         End If
                         If vbillPaymentCreditCard.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", System.Convert.ToDecimal(vbillPaymentCreditCard.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", System.Convert.ToDecimal(vbillPaymentCreditCard.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             UpdateSQL = UpdateSQL & ",ExchangeRate=@ExchangeRate"
                         End If
                         If vbillPaymentCreditCard.AmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@AmountInHomeCurrency", System.Convert.ToDecimal(vbillPaymentCreditCard.AmountInHomeCurrency))
+                            .Parameters.AddWithValue("@AmountInHomeCurrency", System.Convert.ToDecimal(vbillPaymentCreditCard.AmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             UpdateSQL = UpdateSQL & ",AmountInHomeCurrency=@AmountInHomeCurrency"
                         End If
                         If vbillPaymentCreditCard.RefNumber <> "" Then
@@ -1033,10 +1049,9 @@ Public Class BillPaymentCreditCards
                             .Parameters.AddWithValue("@UserData", vbillPaymentCreditCard.UserData)
                             UpdateSQL = UpdateSQL & ",UserData=@UserData"
                         End If
-                        If vbillPaymentCreditCard.TxnID <> "" Then
-                            .Parameters.AddWithValue("@TxnID", vbillPaymentCreditCard.TxnID)
-                            UpdateSQL = UpdateSQL & " WHERE TxnID=@TxnID"
-                        End If
+                        .Parameters.AddWithValue("@TxnID", If(vbillPaymentCreditCard.TxnID, ""))
+                        UpdateSQL = UpdateSQL & " WHERE TxnID=@TxnID"
+                        UpdateSQL = UpdateSQL.Replace("UPDATE billpaymentcreditcard Set ,", "UPDATE billpaymentcreditcard Set ")
                         .Connection = oConnAccess
                         .CommandType = CommandType.Text
                         .CommandText = UpdateSQL
@@ -1113,7 +1128,7 @@ Public Class BillPaymentCreditCards
                             InsertSQLB = InsertSQLB & ",@CreditCardAccountRef_FullName"
                         End If
                         If vbillPaymentCreditCard.Amount <> "" Then
-                            .Parameters.AddWithValue("@Amount", System.Convert.ToDecimal(vbillPaymentCreditCard.Amount))
+                            .Parameters.AddWithValue("@Amount", System.Convert.ToDecimal(vbillPaymentCreditCard.Amount, Globalization.CultureInfo.InvariantCulture))
                             InsertSQLA = InsertSQLA & ",Amount"
                             InsertSQLB = InsertSQLB & ",@Amount"
                         End If
@@ -1128,12 +1143,12 @@ Public Class BillPaymentCreditCards
                             InsertSQLB = InsertSQLB & ",@CurrencyRef_FullName"
                         End If
                         If vbillPaymentCreditCard.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", System.Convert.ToDecimal(vbillPaymentCreditCard.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", System.Convert.ToDecimal(vbillPaymentCreditCard.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             InsertSQLA = InsertSQLA & ",ExchangeRate"
                             InsertSQLB = InsertSQLB & ",@ExchangeRate"
                         End If
                         If vbillPaymentCreditCard.AmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@AmountInHomeCurrency", System.Convert.ToDecimal(vbillPaymentCreditCard.AmountInHomeCurrency))
+                            .Parameters.AddWithValue("@AmountInHomeCurrency", System.Convert.ToDecimal(vbillPaymentCreditCard.AmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             InsertSQLA = InsertSQLA & ",AmountInHomeCurrency"
                             InsertSQLB = InsertSQLB & ",@AmountInHomeCurrency"
                         End If
@@ -1225,32 +1240,32 @@ Public Class BillPaymentCreditCards
                                     InsertSQLB = InsertSQLB & ",@RefNumber"
                                 End If
                                 If vappliedToTxnRet.BalanceRemaining <> "" Then
-                                    .Parameters.AddWithValue("@BalanceRemaining", System.Convert.ToDecimal(vappliedToTxnRet.BalanceRemaining))
+                                    .Parameters.AddWithValue("@BalanceRemaining", System.Convert.ToDecimal(vappliedToTxnRet.BalanceRemaining, Globalization.CultureInfo.InvariantCulture))
                                     InsertSQLA = InsertSQLA & ",BalanceRemaining"
                                     InsertSQLB = InsertSQLB & ",@BalanceRemaining"
                                 End If
                                 If vappliedToTxnRet.CreditRemaining <> "" Then
-                                    .Parameters.AddWithValue("@CreditRemaining", System.Convert.ToDecimal(vappliedToTxnRet.CreditRemaining))
+                                    .Parameters.AddWithValue("@CreditRemaining", System.Convert.ToDecimal(vappliedToTxnRet.CreditRemaining, Globalization.CultureInfo.InvariantCulture))
                                     InsertSQLA = InsertSQLA & ",CreditRemaining"
                                     InsertSQLB = InsertSQLB & ",@CreditRemaining"
                                 End If
                                 If vappliedToTxnRet.CreditRemainingInHomeCurrency <> "" Then
-                                    .Parameters.AddWithValue("@CreditRemainingInHomeCurrency", System.Convert.ToDecimal(vappliedToTxnRet.CreditRemainingInHomeCurrency))
+                                    .Parameters.AddWithValue("@CreditRemainingInHomeCurrency", System.Convert.ToDecimal(vappliedToTxnRet.CreditRemainingInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                                     InsertSQLA = InsertSQLA & ",CreditRemainingInHomeCurrency"
                                     InsertSQLB = InsertSQLB & ",@CreditRemainingInHomeCurrency"
                                 End If
                                 If vappliedToTxnRet.RefundAmountInHomeCurrency <> "" Then
-                                    .Parameters.AddWithValue("@RefundAmountInHomeCurrency", System.Convert.ToDecimal(vappliedToTxnRet.RefundAmountInHomeCurrency))
+                                    .Parameters.AddWithValue("@RefundAmountInHomeCurrency", System.Convert.ToDecimal(vappliedToTxnRet.RefundAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                                     InsertSQLA = InsertSQLA & ",RefundAmountInHomeCurrency"
                                     InsertSQLB = InsertSQLB & ",@RefundAmountInHomeCurrency"
                                 End If
                                 If vappliedToTxnRet.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", System.Convert.ToDecimal(vappliedToTxnRet.Amount))
+                                    .Parameters.AddWithValue("@Amount", System.Convert.ToDecimal(vappliedToTxnRet.Amount, Globalization.CultureInfo.InvariantCulture))
                                     InsertSQLA = InsertSQLA & ",Amount"
                                     InsertSQLB = InsertSQLB & ",@Amount"
                                 End If
                                 If vappliedToTxnRet.DiscountAmount <> "" Then
-                                    .Parameters.AddWithValue("@DiscountAmount", System.Convert.ToDecimal(vappliedToTxnRet.DiscountAmount))
+                                    .Parameters.AddWithValue("@DiscountAmount", System.Convert.ToDecimal(vappliedToTxnRet.DiscountAmount, Globalization.CultureInfo.InvariantCulture))
                                     InsertSQLA = InsertSQLA & ",DiscountAmount"
                                     InsertSQLB = InsertSQLB & ",@DiscountAmount"
                                 End If
@@ -1391,7 +1406,7 @@ Public Class BillPaymentCreditCards
                             UpdateSQL = UpdateSQL & ",CreditCardAccountRef_FullName=@CreditCardAccountRef_FullName"
                         End If
                         If vbillPaymentCreditCard.Amount <> "" Then
-                            .Parameters.AddWithValue("@Amount", System.Convert.ToDecimal(vbillPaymentCreditCard.Amount))
+                            .Parameters.AddWithValue("@Amount", System.Convert.ToDecimal(vbillPaymentCreditCard.Amount, Globalization.CultureInfo.InvariantCulture))
                             UpdateSQL = UpdateSQL & ",Amount=@Amount"
                         End If
                         If vbillPaymentCreditCard.CurrencyRef_ListID <> "" Then
@@ -1403,11 +1418,11 @@ Public Class BillPaymentCreditCards
                             UpdateSQL = UpdateSQL & ",CurrencyRef_FullName=@CurrencyRef_FullName"
                         End If
                         If vbillPaymentCreditCard.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", System.Convert.ToDecimal(vbillPaymentCreditCard.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", System.Convert.ToDecimal(vbillPaymentCreditCard.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             UpdateSQL = UpdateSQL & ",ExchangeRate=@ExchangeRate"
                         End If
                         If vbillPaymentCreditCard.AmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@AmountInHomeCurrency", System.Convert.ToDecimal(vbillPaymentCreditCard.AmountInHomeCurrency))
+                            .Parameters.AddWithValue("@AmountInHomeCurrency", System.Convert.ToDecimal(vbillPaymentCreditCard.AmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             UpdateSQL = UpdateSQL & ",AmountInHomeCurrency=@AmountInHomeCurrency"
                         End If
                         If vbillPaymentCreditCard.RefNumber <> "" Then
@@ -1430,10 +1445,9 @@ Public Class BillPaymentCreditCards
                             .Parameters.AddWithValue("@UserData", vbillPaymentCreditCard.UserData)
                             UpdateSQL = UpdateSQL & ",UserData=@UserData"
                         End If
-                        If vbillPaymentCreditCard.TxnID <> "" Then
-                            .Parameters.AddWithValue("@TxnID", vbillPaymentCreditCard.TxnID)
-                            UpdateSQL = UpdateSQL & " WHERE TxnID=@TxnID"
-                        End If
+                        .Parameters.AddWithValue("@TxnID", If(vbillPaymentCreditCard.TxnID, ""))
+                        UpdateSQL = UpdateSQL & " WHERE TxnID=@TxnID"
+                        UpdateSQL = UpdateSQL.Replace("UPDATE billpaymentcreditcard Set ,", "UPDATE billpaymentcreditcard Set ")
                         .Connection = oConnSQL
                         .CommandType = CommandType.Text
                         .CommandText = UpdateSQL
@@ -1508,7 +1522,7 @@ Public Class BillPaymentCreditCards
                             InsertSQLB = InsertSQLB & ",@CreditCardAccountRef_FullName"
                         End If
                         If vbillPaymentCreditCard.Amount <> "" Then
-                            .Parameters.AddWithValue("@Amount", System.Convert.ToDecimal(vbillPaymentCreditCard.Amount))
+                            .Parameters.AddWithValue("@Amount", System.Convert.ToDecimal(vbillPaymentCreditCard.Amount, Globalization.CultureInfo.InvariantCulture))
                             InsertSQLA = InsertSQLA & ",Amount"
                             InsertSQLB = InsertSQLB & ",@Amount"
                         End If
@@ -1523,12 +1537,12 @@ Public Class BillPaymentCreditCards
                             InsertSQLB = InsertSQLB & ",@CurrencyRef_FullName"
                         End If
                         If vbillPaymentCreditCard.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", System.Convert.ToDecimal(vbillPaymentCreditCard.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", System.Convert.ToDecimal(vbillPaymentCreditCard.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             InsertSQLA = InsertSQLA & ",ExchangeRate"
                             InsertSQLB = InsertSQLB & ",@ExchangeRate"
                         End If
                         If vbillPaymentCreditCard.AmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@AmountInHomeCurrency", System.Convert.ToDecimal(vbillPaymentCreditCard.AmountInHomeCurrency))
+                            .Parameters.AddWithValue("@AmountInHomeCurrency", System.Convert.ToDecimal(vbillPaymentCreditCard.AmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             InsertSQLA = InsertSQLA & ",AmountInHomeCurrency"
                             InsertSQLB = InsertSQLB & ",@AmountInHomeCurrency"
                         End If
@@ -1610,32 +1624,32 @@ Public Class BillPaymentCreditCards
                                     InsertSQLB = InsertSQLB & ",@RefNumber"
                                 End If
                                 If vappliedToTxnRet.BalanceRemaining <> "" Then
-                                    .Parameters.AddWithValue("@BalanceRemaining", System.Convert.ToDecimal(vappliedToTxnRet.BalanceRemaining))
+                                    .Parameters.AddWithValue("@BalanceRemaining", System.Convert.ToDecimal(vappliedToTxnRet.BalanceRemaining, Globalization.CultureInfo.InvariantCulture))
                                     InsertSQLA = InsertSQLA & ",BalanceRemaining"
                                     InsertSQLB = InsertSQLB & ",@BalanceRemaining"
                                 End If
                                 If vappliedToTxnRet.CreditRemaining <> "" Then
-                                    .Parameters.AddWithValue("@CreditRemaining", System.Convert.ToDecimal(vappliedToTxnRet.CreditRemaining))
+                                    .Parameters.AddWithValue("@CreditRemaining", System.Convert.ToDecimal(vappliedToTxnRet.CreditRemaining, Globalization.CultureInfo.InvariantCulture))
                                     InsertSQLA = InsertSQLA & ",CreditRemaining"
                                     InsertSQLB = InsertSQLB & ",@CreditRemaining"
                                 End If
                                 If vappliedToTxnRet.CreditRemainingInHomeCurrency <> "" Then
-                                    .Parameters.AddWithValue("@CreditRemainingInHomeCurrency", System.Convert.ToDecimal(vappliedToTxnRet.CreditRemainingInHomeCurrency))
+                                    .Parameters.AddWithValue("@CreditRemainingInHomeCurrency", System.Convert.ToDecimal(vappliedToTxnRet.CreditRemainingInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                                     InsertSQLA = InsertSQLA & ",CreditRemainingInHomeCurrency"
                                     InsertSQLB = InsertSQLB & ",@CreditRemainingInHomeCurrency"
                                 End If
                                 If vappliedToTxnRet.RefundAmountInHomeCurrency <> "" Then
-                                    .Parameters.AddWithValue("@RefundAmountInHomeCurrency", System.Convert.ToDecimal(vappliedToTxnRet.RefundAmountInHomeCurrency))
+                                    .Parameters.AddWithValue("@RefundAmountInHomeCurrency", System.Convert.ToDecimal(vappliedToTxnRet.RefundAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                                     InsertSQLA = InsertSQLA & ",RefundAmountInHomeCurrency"
                                     InsertSQLB = InsertSQLB & ",@RefundAmountInHomeCurrency"
                                 End If
                                 If vappliedToTxnRet.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", System.Convert.ToDecimal(vappliedToTxnRet.Amount))
+                                    .Parameters.AddWithValue("@Amount", System.Convert.ToDecimal(vappliedToTxnRet.Amount, Globalization.CultureInfo.InvariantCulture))
                                     InsertSQLA = InsertSQLA & ",Amount"
                                     InsertSQLB = InsertSQLB & ",@Amount"
                                 End If
                                 If vappliedToTxnRet.DiscountAmount <> "" Then
-                                    .Parameters.AddWithValue("@DiscountAmount", System.Convert.ToDecimal(vappliedToTxnRet.DiscountAmount))
+                                    .Parameters.AddWithValue("@DiscountAmount", System.Convert.ToDecimal(vappliedToTxnRet.DiscountAmount, Globalization.CultureInfo.InvariantCulture))
                                     InsertSQLA = InsertSQLA & ",DiscountAmount"
                                     InsertSQLB = InsertSQLB & ",@DiscountAmount"
                                 End If
@@ -1772,7 +1786,7 @@ Public Class BillPaymentCreditCards
                             UpdateSQL = UpdateSQL & ",CreditCardAccountRef_FullName=@CreditCardAccountRef_FullName"
                         End If
                         If vbillPaymentCreditCard.Amount <> "" Then
-                            .Parameters.AddWithValue("@Amount", System.Convert.ToDecimal(vbillPaymentCreditCard.Amount))
+                            .Parameters.AddWithValue("@Amount", System.Convert.ToDecimal(vbillPaymentCreditCard.Amount, Globalization.CultureInfo.InvariantCulture))
                             UpdateSQL = UpdateSQL & ",Amount=@Amount"
                         End If
                         If vbillPaymentCreditCard.CurrencyRef_ListID <> "" Then
@@ -1784,11 +1798,11 @@ Public Class BillPaymentCreditCards
                             UpdateSQL = UpdateSQL & ",CurrencyRef_FullName=@CurrencyRef_FullName"
                         End If
                         If vbillPaymentCreditCard.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", System.Convert.ToDecimal(vbillPaymentCreditCard.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", System.Convert.ToDecimal(vbillPaymentCreditCard.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             UpdateSQL = UpdateSQL & ",ExchangeRate=@ExchangeRate"
                         End If
                         If vbillPaymentCreditCard.AmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@AmountInHomeCurrency", System.Convert.ToDecimal(vbillPaymentCreditCard.AmountInHomeCurrency))
+                            .Parameters.AddWithValue("@AmountInHomeCurrency", System.Convert.ToDecimal(vbillPaymentCreditCard.AmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             UpdateSQL = UpdateSQL & ",AmountInHomeCurrency=@AmountInHomeCurrency"
                         End If
                         If vbillPaymentCreditCard.RefNumber <> "" Then
@@ -1809,10 +1823,9 @@ Public Class BillPaymentCreditCards
                             .Parameters.AddWithValue("@UserData", vbillPaymentCreditCard.UserData)
                             UpdateSQL = UpdateSQL & ",UserData=@UserData"
                         End If
-                        If vbillPaymentCreditCard.TxnID <> "" Then
-                            .Parameters.AddWithValue("@TxnID", vbillPaymentCreditCard.TxnID)
-                            UpdateSQL = UpdateSQL & " WHERE TxnID=@TxnID"
-                        End If
+                        .Parameters.AddWithValue("@TxnID", If(vbillPaymentCreditCard.TxnID, ""))
+                        UpdateSQL = UpdateSQL & " WHERE TxnID=@TxnID"
+                        UpdateSQL = UpdateSQL.Replace("UPDATE billpaymentcreditcard Set ,", "UPDATE billpaymentcreditcard Set ")
                         .Connection = oConnMySQL
                         .CommandType = CommandType.Text
                         .CommandText = UpdateSQL
@@ -1887,7 +1900,7 @@ Public Class BillPaymentCreditCards
                             InsertSQLB = InsertSQLB & ",@CreditCardAccountRef_FullName"
                         End If
                         If vbillPaymentCreditCard.Amount <> "" Then
-                            .Parameters.AddWithValue("@Amount", System.Convert.ToDecimal(vbillPaymentCreditCard.Amount))
+                            .Parameters.AddWithValue("@Amount", System.Convert.ToDecimal(vbillPaymentCreditCard.Amount, Globalization.CultureInfo.InvariantCulture))
                             InsertSQLA = InsertSQLA & ",Amount"
                             InsertSQLB = InsertSQLB & ",@Amount"
                         End If
@@ -1902,12 +1915,12 @@ Public Class BillPaymentCreditCards
                             InsertSQLB = InsertSQLB & ",@CurrencyRef_FullName"
                         End If
                         If vbillPaymentCreditCard.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", System.Convert.ToDecimal(vbillPaymentCreditCard.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", System.Convert.ToDecimal(vbillPaymentCreditCard.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             InsertSQLA = InsertSQLA & ",ExchangeRate"
                             InsertSQLB = InsertSQLB & ",@ExchangeRate"
                         End If
                         If vbillPaymentCreditCard.AmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@AmountInHomeCurrency", System.Convert.ToDecimal(vbillPaymentCreditCard.AmountInHomeCurrency))
+                            .Parameters.AddWithValue("@AmountInHomeCurrency", System.Convert.ToDecimal(vbillPaymentCreditCard.AmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             InsertSQLA = InsertSQLA & ",AmountInHomeCurrency"
                             InsertSQLB = InsertSQLB & ",@AmountInHomeCurrency"
                         End If
@@ -1989,32 +2002,32 @@ Public Class BillPaymentCreditCards
                                     InsertSQLB = InsertSQLB & ",@RefNumber"
                                 End If
                                 If vappliedToTxnRet.BalanceRemaining <> "" Then
-                                    .Parameters.AddWithValue("@BalanceRemaining", System.Convert.ToDecimal(vappliedToTxnRet.BalanceRemaining))
+                                    .Parameters.AddWithValue("@BalanceRemaining", System.Convert.ToDecimal(vappliedToTxnRet.BalanceRemaining, Globalization.CultureInfo.InvariantCulture))
                                     InsertSQLA = InsertSQLA & ",BalanceRemaining"
                                     InsertSQLB = InsertSQLB & ",@BalanceRemaining"
                                 End If
                                 If vappliedToTxnRet.CreditRemaining <> "" Then
-                                    .Parameters.AddWithValue("@CreditRemaining", System.Convert.ToDecimal(vappliedToTxnRet.CreditRemaining))
+                                    .Parameters.AddWithValue("@CreditRemaining", System.Convert.ToDecimal(vappliedToTxnRet.CreditRemaining, Globalization.CultureInfo.InvariantCulture))
                                     InsertSQLA = InsertSQLA & ",CreditRemaining"
                                     InsertSQLB = InsertSQLB & ",@CreditRemaining"
                                 End If
                                 If vappliedToTxnRet.CreditRemainingInHomeCurrency <> "" Then
-                                    .Parameters.AddWithValue("@CreditRemainingInHomeCurrency", System.Convert.ToDecimal(vappliedToTxnRet.CreditRemainingInHomeCurrency))
+                                    .Parameters.AddWithValue("@CreditRemainingInHomeCurrency", System.Convert.ToDecimal(vappliedToTxnRet.CreditRemainingInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                                     InsertSQLA = InsertSQLA & ",CreditRemainingInHomeCurrency"
                                     InsertSQLB = InsertSQLB & ",@CreditRemainingInHomeCurrency"
                                 End If
                                 If vappliedToTxnRet.RefundAmountInHomeCurrency <> "" Then
-                                    .Parameters.AddWithValue("@RefundAmountInHomeCurrency", System.Convert.ToDecimal(vappliedToTxnRet.RefundAmountInHomeCurrency))
+                                    .Parameters.AddWithValue("@RefundAmountInHomeCurrency", System.Convert.ToDecimal(vappliedToTxnRet.RefundAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                                     InsertSQLA = InsertSQLA & ",RefundAmountInHomeCurrency"
                                     InsertSQLB = InsertSQLB & ",@RefundAmountInHomeCurrency"
                                 End If
                                 If vappliedToTxnRet.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", System.Convert.ToDecimal(vappliedToTxnRet.Amount))
+                                    .Parameters.AddWithValue("@Amount", System.Convert.ToDecimal(vappliedToTxnRet.Amount, Globalization.CultureInfo.InvariantCulture))
                                     InsertSQLA = InsertSQLA & ",Amount"
                                     InsertSQLB = InsertSQLB & ",@Amount"
                                 End If
                                 If vappliedToTxnRet.DiscountAmount <> "" Then
-                                    .Parameters.AddWithValue("@DiscountAmount", System.Convert.ToDecimal(vappliedToTxnRet.DiscountAmount))
+                                    .Parameters.AddWithValue("@DiscountAmount", System.Convert.ToDecimal(vappliedToTxnRet.DiscountAmount, Globalization.CultureInfo.InvariantCulture))
                                     InsertSQLA = InsertSQLA & ",DiscountAmount"
                                     InsertSQLB = InsertSQLB & ",@DiscountAmount"
                                 End If
@@ -2158,7 +2171,7 @@ Public Class BillPaymentCreditCards
                             UpdateSQL = UpdateSQL & ",CreditCardAccountRef_FullName=:CreditCardAccountRef_FullName"
                         End If
                         If vbillPaymentCreditCard.Amount <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Amount", System.Convert.ToDecimal(vbillPaymentCreditCard.Amount)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Amount", System.Convert.ToDecimal(vbillPaymentCreditCard.Amount, Globalization.CultureInfo.InvariantCulture)))
                             UpdateSQL = UpdateSQL & ",Amount=:Amount"
                         End If
                         If vbillPaymentCreditCard.CurrencyRef_ListID <> "" Then
@@ -2170,11 +2183,11 @@ Public Class BillPaymentCreditCards
                             UpdateSQL = UpdateSQL & ",CurrencyRef_FullName=:CurrencyRef_FullName"
                         End If
                         If vbillPaymentCreditCard.ExchangeRate <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ExchangeRate", System.Convert.ToDecimal(vbillPaymentCreditCard.ExchangeRate)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ExchangeRate", System.Convert.ToDecimal(vbillPaymentCreditCard.ExchangeRate, Globalization.CultureInfo.InvariantCulture)))
                             UpdateSQL = UpdateSQL & ",ExchangeRate=:ExchangeRate"
                         End If
                         If vbillPaymentCreditCard.AmountInHomeCurrency <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("AmountInHomeCurrency", System.Convert.ToDecimal(vbillPaymentCreditCard.AmountInHomeCurrency)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("AmountInHomeCurrency", System.Convert.ToDecimal(vbillPaymentCreditCard.AmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture)))
                             UpdateSQL = UpdateSQL & ",AmountInHomeCurrency=:AmountInHomeCurrency"
                         End If
                         If vbillPaymentCreditCard.RefNumber <> "" Then
@@ -2195,10 +2208,9 @@ Public Class BillPaymentCreditCards
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("UserData", vbillPaymentCreditCard.UserData))
                             UpdateSQL = UpdateSQL & ",UserData=:UserData"
                         End If
-                        If vbillPaymentCreditCard.TxnID <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TxnID", vbillPaymentCreditCard.TxnID))
-                            UpdateSQL = UpdateSQL & " WHERE TxnID=:TxnID"
-                        End If
+                        .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TxnID", If(vbillPaymentCreditCard.TxnID, "")))
+                        UpdateSQL = UpdateSQL & " WHERE TxnID=:TxnID"
+                        UpdateSQL = UpdateSQL.Replace("UPDATE billpaymentcreditcard Set ,", "UPDATE billpaymentcreditcard Set ")
                         .Connection = oConnOracle
                         .CommandType = CommandType.Text
                         .CommandText = UpdateSQL
@@ -2273,7 +2285,7 @@ Public Class BillPaymentCreditCards
                             InsertSQLB = InsertSQLB & ",:CreditCardAccountRef_FullName"
                         End If
                         If vbillPaymentCreditCard.Amount <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Amount", System.Convert.ToDecimal(vbillPaymentCreditCard.Amount)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Amount", System.Convert.ToDecimal(vbillPaymentCreditCard.Amount, Globalization.CultureInfo.InvariantCulture)))
                             InsertSQLA = InsertSQLA & ",Amount"
                             InsertSQLB = InsertSQLB & ",:Amount"
                         End If
@@ -2288,12 +2300,12 @@ Public Class BillPaymentCreditCards
                             InsertSQLB = InsertSQLB & ",:CurrencyRef_FullName"
                         End If
                         If vbillPaymentCreditCard.ExchangeRate <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ExchangeRate", System.Convert.ToDecimal(vbillPaymentCreditCard.ExchangeRate)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ExchangeRate", System.Convert.ToDecimal(vbillPaymentCreditCard.ExchangeRate, Globalization.CultureInfo.InvariantCulture)))
                             InsertSQLA = InsertSQLA & ",ExchangeRate"
                             InsertSQLB = InsertSQLB & ",:ExchangeRate"
                         End If
                         If vbillPaymentCreditCard.AmountInHomeCurrency <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("AmountInHomeCurrency", System.Convert.ToDecimal(vbillPaymentCreditCard.AmountInHomeCurrency)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("AmountInHomeCurrency", System.Convert.ToDecimal(vbillPaymentCreditCard.AmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture)))
                             InsertSQLA = InsertSQLA & ",AmountInHomeCurrency"
                             InsertSQLB = InsertSQLB & ",:AmountInHomeCurrency"
                         End If
@@ -2375,32 +2387,32 @@ Public Class BillPaymentCreditCards
                                     InsertSQLB = InsertSQLB & ",:RefNumber"
                                 End If
                                 If vappliedToTxnRet.BalanceRemaining <> "" Then
-                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("BalanceRemaining", System.Convert.ToDecimal(vappliedToTxnRet.BalanceRemaining)))
+                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("BalanceRemaining", System.Convert.ToDecimal(vappliedToTxnRet.BalanceRemaining, Globalization.CultureInfo.InvariantCulture)))
                                     InsertSQLA = InsertSQLA & ",BalanceRemaining"
                                     InsertSQLB = InsertSQLB & ",:BalanceRemaining"
                                 End If
                                 If vappliedToTxnRet.CreditRemaining <> "" Then
-                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("CreditRemaining", System.Convert.ToDecimal(vappliedToTxnRet.CreditRemaining)))
+                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("CreditRemaining", System.Convert.ToDecimal(vappliedToTxnRet.CreditRemaining, Globalization.CultureInfo.InvariantCulture)))
                                     InsertSQLA = InsertSQLA & ",CreditRemaining"
                                     InsertSQLB = InsertSQLB & ",:CreditRemaining"
                                 End If
                                 If vappliedToTxnRet.CreditRemainingInHomeCurrency <> "" Then
-                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("CreditRemainingInHomeCurrency", System.Convert.ToDecimal(vappliedToTxnRet.CreditRemainingInHomeCurrency)))
+                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("CreditRemainingInHomeCurrency", System.Convert.ToDecimal(vappliedToTxnRet.CreditRemainingInHomeCurrency, Globalization.CultureInfo.InvariantCulture)))
                                     InsertSQLA = InsertSQLA & ",CreditRemainingInHomeCurrency"
                                     InsertSQLB = InsertSQLB & ",:CreditRemainingInHomeCurrency"
                                 End If
                                 If vappliedToTxnRet.RefundAmountInHomeCurrency <> "" Then
-                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("RefundAmountInHomeCurrency", System.Convert.ToDecimal(vappliedToTxnRet.RefundAmountInHomeCurrency)))
+                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("RefundAmountInHomeCurrency", System.Convert.ToDecimal(vappliedToTxnRet.RefundAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture)))
                                     InsertSQLA = InsertSQLA & ",RefundAmountInHomeCurrency"
                                     InsertSQLB = InsertSQLB & ",:RefundAmountInHomeCurrency"
                                 End If
                                 If vappliedToTxnRet.Amount <> "" Then
-                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Amount", System.Convert.ToDecimal(vappliedToTxnRet.Amount)))
+                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Amount", System.Convert.ToDecimal(vappliedToTxnRet.Amount, Globalization.CultureInfo.InvariantCulture)))
                                     InsertSQLA = InsertSQLA & ",Amount"
                                     InsertSQLB = InsertSQLB & ",:Amount"
                                 End If
                                 If vappliedToTxnRet.DiscountAmount <> "" Then
-                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("DiscountAmount", System.Convert.ToDecimal(vappliedToTxnRet.DiscountAmount)))
+                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("DiscountAmount", System.Convert.ToDecimal(vappliedToTxnRet.DiscountAmount, Globalization.CultureInfo.InvariantCulture)))
                                     InsertSQLA = InsertSQLA & ",DiscountAmount"
                                     InsertSQLB = InsertSQLB & ",:DiscountAmount"
                                 End If
