@@ -451,7 +451,7 @@ Public Class BillingRates
             Else
                 ' The validation message takes the place of a reply, so the request and reply
                 ' lists still hold one pair for this record.
-                gRequestXmlList.Add(Tuple.Create(_tempBillingRate.ListID, gXmlBuilder.GetXmlRequest))
+                gRequestXmlList.Add(Tuple.Create(_tempBillingRate.ListID, ""))
                 gResponseXmlList.Add(Tuple.Create(_tempBillingRate.ListID, _tempMsg))
 
                 glog.LogEntry(gError, "BillingRate table. ListID: " & _tempBillingRate.ListID & ". Error . " & _tempMsg, gMyName)
@@ -485,9 +485,10 @@ Public Class BillingRates
             End Select
 
         Catch ex As Exception
-            ' A failure at this level is only logged. Per-row failures are already logged and
-            ' recorded inside each routine.
+            ' A failure at this level is logged and added to the error list. Per-row failures are
+            ' already logged and recorded inside each routine.
             glog.LogEntry(gError, "Error Sending BillingRate Response to database. " & ex.Message, gMyName)
+            NewError(TableNameQB, "SendResponseToDatabase", ex.Message, "", Nothing)
         End Try
     End Sub
     '************************************************************************************************
@@ -527,6 +528,7 @@ Public Class BillingRates
                     ' carries a value.
                     commandAccess.Parameters.AddWithValue("@ListID", If(_billingRateItem.ListID, ""))
                     _Count = commandAccess.ExecuteScalar()
+                    commandAccess.Dispose()
                 End If
 
                 'Check to see if record exist in the database
@@ -544,9 +546,10 @@ Public Class BillingRates
                         ' list rather than written, so a blank field from QuickBooks leaves the
                         ' stored column as it was.
                         If _billingRateItem.TimeCreated <> "" Then
-                            ' Convert.ToDateTime and Convert.ToDecimal parse with the current
-                            ' culture. A value they reject throws, and the rate is logged with the
-                            ' statement text built up to that point.
+                            ' Convert.ToDateTime parses with the current culture and
+                            ' Convert.ToDecimal with the invariant culture. A value they reject
+                            ' throws, and the rate is logged with the statement text built up to
+                            ' that point.
                             .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(_billingRateItem.TimeCreated))
                             _sqlCommand = _sqlCommand + "TimeCreated =@TimeCreated"
                         End If
@@ -567,22 +570,21 @@ Public Class BillingRates
                             _sqlCommand = _sqlCommand + ",BillingRateType=@BillingRateType"
                         End If
                         If _billingRateItem.FixedBillingRate <> "" Then
-                            .Parameters.AddWithValue("@FixedBillingRate", Convert.ToDecimal(_billingRateItem.FixedBillingRate))
+                            .Parameters.AddWithValue("@FixedBillingRate", Convert.ToDecimal(_billingRateItem.FixedBillingRate, Globalization.CultureInfo.InvariantCulture))
                             _sqlCommand = _sqlCommand + ",FixedBillingRate=@FixedBillingRate"
                         End If
                         ' LSData is cleared on every update but is never part of the insert.
                         .Parameters.AddWithValue("@LSData", "")
                         _sqlCommand = _sqlCommand + ",LSData=@LSData"
+                        _sqlCommand = _sqlCommand.Replace("UPDATE billingrate Set ,", "UPDATE billingrate Set ")
                         ' UserData is written only when it is non-empty. WalkBillingRateRet never
                         ' fills it, so updates from QuickBooks data leave the stored value alone.
                         If _billingRateItem.UserData <> "" Then
                             .Parameters.AddWithValue("@UserData", _billingRateItem.UserData)
                             _sqlCommand = _sqlCommand + ",UserData=@UserData"
                         End If
-                        If _billingRateItem.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", _billingRateItem.ListID)
-                            _sqlCommand = _sqlCommand + " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(_billingRateItem.ListID, ""))
+                        _sqlCommand = _sqlCommand + " WHERE ListID=@ListID"
                         .Connection = oConnAccess
                         .CommandType = Data.CommandType.Text
                         .CommandText = _sqlCommand
@@ -631,7 +633,7 @@ Public Class BillingRates
                             _sqlCommandFieldValue = _sqlCommandFieldValue + ",@BillingRateType"
                         End If
                         If _billingRateItem.FixedBillingRate <> "" Then
-                            .Parameters.AddWithValue("@FixedBillingRate", Convert.ToDecimal(_billingRateItem.FixedBillingRate))
+                            .Parameters.AddWithValue("@FixedBillingRate", Convert.ToDecimal(_billingRateItem.FixedBillingRate, Globalization.CultureInfo.InvariantCulture))
                             _sqlCommandField = _sqlCommandField + ",FixedBillingRate"
                             _sqlCommandFieldValue = _sqlCommandFieldValue + ",@FixedBillingRate"
                         End If
@@ -642,7 +644,7 @@ Public Class BillingRates
                         End If
                         ' For example, with only ListID and Name set this yields INSERT INTO
                         ' billingrate ( ListID,Name ) VALUES ( @ListID,@Name ).
-                        _sqlCommand = _sqlCommand & _sqlCommandField & " ) VALUES ( " & _sqlCommandFieldValue & " )"
+                        _sqlCommand = _sqlCommand & _sqlCommandField.TrimStart(","c) & " ) VALUES ( " & _sqlCommandFieldValue.TrimStart(","c) & " )"
                         .Connection = oConnAccess
                         .CommandType = Data.CommandType.Text
                         .CommandText = _sqlCommand
@@ -652,6 +654,7 @@ Public Class BillingRates
                     gRowsAdded = gRowsAdded + 1
                 End If
             Catch ex As Exception
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
                 glog.LogEntry(gError, "Error Populating Access db. ListID:" & _billingRateItem.ListID & ". " & _sqlCommand & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating Access", ex.Message, _billingRateItem.ListID)
             End Try
@@ -701,17 +704,17 @@ Public Class BillingRates
                                     _sqlCommandFieldValue = _sqlCommandFieldValue + ",@ItemRef_FullName"
                                 End If
                                 If itemRef.CustomRate <> "" Then
-                                    .Parameters.AddWithValue("@CustomRate", Convert.ToDecimal(itemRef.CustomRate))
+                                    .Parameters.AddWithValue("@CustomRate", Convert.ToDecimal(itemRef.CustomRate, Globalization.CultureInfo.InvariantCulture))
                                     _sqlCommandField = _sqlCommandField + ",CustomRate"
                                     _sqlCommandFieldValue = _sqlCommandFieldValue + ",@CustomRate"
                                 End If
                                 If itemRef.CustomRatePercent <> "" Then
-                                    .Parameters.AddWithValue("@CustomRatePercent", Convert.ToDecimal(itemRef.CustomRatePercent))
+                                    .Parameters.AddWithValue("@CustomRatePercent", Convert.ToDecimal(itemRef.CustomRatePercent, Globalization.CultureInfo.InvariantCulture))
                                     _sqlCommandField = _sqlCommandField + ",CustomRatePercent"
                                     _sqlCommandFieldValue = _sqlCommandFieldValue + ",@CustomRatePercent"
                                 End If
                                 If itemRef.AdjustPercentage <> "" Then
-                                    .Parameters.AddWithValue("@AdjustPercentage", Convert.ToDecimal(itemRef.AdjustPercentage))
+                                    .Parameters.AddWithValue("@AdjustPercentage", Convert.ToDecimal(itemRef.AdjustPercentage, Globalization.CultureInfo.InvariantCulture))
                                     _sqlCommandField = _sqlCommandField + ",AdjustPercentage"
                                     _sqlCommandFieldValue = _sqlCommandFieldValue + ",@AdjustPercentage"
                                 End If
@@ -731,7 +734,7 @@ Public Class BillingRates
                                     _sqlCommandFieldValue = _sqlCommandFieldValue + ",@SeqNum"
                                 End If
 
-                                _sqlCommand = _sqlCommand & _sqlCommandField & " ) VALUES ( " & _sqlCommandFieldValue & " )"
+                                _sqlCommand = _sqlCommand & _sqlCommandField.TrimStart(","c) & " ) VALUES ( " & _sqlCommandFieldValue.TrimStart(","c) & " )"
                                 .Connection = oConnAccess
                                 .CommandType = Data.CommandType.Text
                                 .CommandText = _sqlCommand
@@ -739,8 +742,9 @@ Public Class BillingRates
                             'Execute Access command
                             commandAccess.ExecuteNonQuery()
                         Catch ex As Exception
+                            If commandAccess IsNot Nothing Then commandAccess.Dispose()
                             glog.LogEntry(gError, "Error Populating Access db. ListID:" & _billingRateItem.ListID & ". " & _sqlCommand & " " & ex.Message, gMyName)
-                            NewError("BillingRatePerItemRet", "Populating Access", ex.Message, "")
+                            NewError("BillingRatePerItemRet", "Populating Access", ex.Message, _billingRateItem.ListID)
                         End Try
                     Next
                 End If
@@ -775,6 +779,7 @@ Public Class BillingRates
                     commandSQL = New System.Data.SqlClient.SqlCommand(_sqlCommandSelect, oConnSQL)
                     commandSQL.Parameters.AddWithValue("@ListID", If(_billingRateItem.ListID, ""))
                     _Count = commandSQL.ExecuteScalar()
+                    commandSQL.Dispose()
                 End If
 
                 'Check to see if record exist in the database
@@ -806,19 +811,18 @@ Public Class BillingRates
                             _sqlCommand = _sqlCommand + ",BillingRateType=@BillingRateType"
                         End If
                         If _billingRateItem.FixedBillingRate <> "" Then
-                            .Parameters.AddWithValue("@FixedBillingRate", Convert.ToDecimal(_billingRateItem.FixedBillingRate))
+                            .Parameters.AddWithValue("@FixedBillingRate", Convert.ToDecimal(_billingRateItem.FixedBillingRate, Globalization.CultureInfo.InvariantCulture))
                             _sqlCommand = _sqlCommand + ",FixedBillingRate=@FixedBillingRate"
                         End If
                         .Parameters.AddWithValue("@LSData", "")
                         _sqlCommand = _sqlCommand + ",LSData=@LSData"
+                        _sqlCommand = _sqlCommand.Replace("UPDATE billingrate Set ,", "UPDATE billingrate Set ")
                         If _billingRateItem.UserData <> "" Then
                             .Parameters.AddWithValue("@UserData", _billingRateItem.UserData)
                             _sqlCommand = _sqlCommand + ",UserData=@UserData"
                         End If
-                        If _billingRateItem.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", _billingRateItem.ListID)
-                            _sqlCommand = _sqlCommand + " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(_billingRateItem.ListID, ""))
+                        _sqlCommand = _sqlCommand + " WHERE ListID=@ListID"
                         .Connection = oConnSQL
                         .CommandType = Data.CommandType.Text
                         .CommandText = _sqlCommand
@@ -864,7 +868,7 @@ Public Class BillingRates
                             _sqlCommandFieldValue = _sqlCommandFieldValue + ",@BillingRateType"
                         End If
                         If _billingRateItem.FixedBillingRate <> "" Then
-                            .Parameters.AddWithValue("@FixedBillingRate", Convert.ToDecimal(_billingRateItem.FixedBillingRate))
+                            .Parameters.AddWithValue("@FixedBillingRate", Convert.ToDecimal(_billingRateItem.FixedBillingRate, Globalization.CultureInfo.InvariantCulture))
                             _sqlCommandField = _sqlCommandField + ",FixedBillingRate"
                             _sqlCommandFieldValue = _sqlCommandFieldValue + ",@FixedBillingRate"
                         End If
@@ -873,7 +877,7 @@ Public Class BillingRates
                             _sqlCommandField = _sqlCommandField + ",UserData"
                             _sqlCommandFieldValue = _sqlCommandFieldValue + ",@UserData"
                         End If
-                        _sqlCommand = _sqlCommand & _sqlCommandField & " ) VALUES ( " & _sqlCommandFieldValue & " )"
+                        _sqlCommand = _sqlCommand & _sqlCommandField.TrimStart(","c) & " ) VALUES ( " & _sqlCommandFieldValue.TrimStart(","c) & " )"
                         .Connection = oConnSQL
                         .CommandType = Data.CommandType.Text
                         .CommandText = _sqlCommand
@@ -883,6 +887,7 @@ Public Class BillingRates
                     gRowsAdded = gRowsAdded + 1
                 End If
             Catch ex As Exception
+                If commandSQL IsNot Nothing Then commandSQL.Dispose()
                 glog.LogEntry(gError, "Error Populating Sql server db. ListID:" & _billingRateItem.ListID & ". " & _sqlCommand & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating Sql server db", ex.Message, _billingRateItem.ListID)
             End Try
@@ -925,17 +930,17 @@ Public Class BillingRates
                                     _sqlCommandFieldValue = _sqlCommandFieldValue + ",@ItemRef_FullName"
                                 End If
                                 If itemRef.CustomRate <> "" Then
-                                    .Parameters.AddWithValue("@CustomRate", Convert.ToDecimal(itemRef.CustomRate))
+                                    .Parameters.AddWithValue("@CustomRate", Convert.ToDecimal(itemRef.CustomRate, Globalization.CultureInfo.InvariantCulture))
                                     _sqlCommandField = _sqlCommandField + ",CustomRate"
                                     _sqlCommandFieldValue = _sqlCommandFieldValue + ",@CustomRate"
                                 End If
                                 If itemRef.CustomRatePercent <> "" Then
-                                    .Parameters.AddWithValue("@CustomRatePercent", Convert.ToDecimal(itemRef.CustomRatePercent))
+                                    .Parameters.AddWithValue("@CustomRatePercent", Convert.ToDecimal(itemRef.CustomRatePercent, Globalization.CultureInfo.InvariantCulture))
                                     _sqlCommandField = _sqlCommandField + ",CustomRatePercent"
                                     _sqlCommandFieldValue = _sqlCommandFieldValue + ",@CustomRatePercent"
                                 End If
                                 If itemRef.AdjustPercentage <> "" Then
-                                    .Parameters.AddWithValue("@AdjustPercentage", Convert.ToDecimal(itemRef.AdjustPercentage))
+                                    .Parameters.AddWithValue("@AdjustPercentage", Convert.ToDecimal(itemRef.AdjustPercentage, Globalization.CultureInfo.InvariantCulture))
                                     _sqlCommandField = _sqlCommandField + ",AdjustPercentage"
                                     _sqlCommandFieldValue = _sqlCommandFieldValue + ",@AdjustPercentage"
                                 End If
@@ -955,7 +960,7 @@ Public Class BillingRates
                                     _sqlCommandFieldValue = _sqlCommandFieldValue + ",@SeqNum"
                                 End If
 
-                                _sqlCommand = _sqlCommand & _sqlCommandField & " ) VALUES ( " & _sqlCommandFieldValue & " )"
+                                _sqlCommand = _sqlCommand & _sqlCommandField.TrimStart(","c) & " ) VALUES ( " & _sqlCommandFieldValue.TrimStart(","c) & " )"
                                 .Connection = oConnSQL
                                 .CommandType = Data.CommandType.Text
                                 .CommandText = _sqlCommand
@@ -963,8 +968,9 @@ Public Class BillingRates
                             'Execute SQL command
                             commandSQL.ExecuteNonQuery()
                         Catch ex As Exception
+                            If commandSQL IsNot Nothing Then commandSQL.Dispose()
                             glog.LogEntry(gError, "Error Populating Sql server db. ListID:" & _billingRateItem.ListID & ". " & _sqlCommand & " " & ex.Message, gMyName)
-                            NewError("BillingRatePerItemRet", "Populating Sql server db", ex.Message, "")
+                            NewError("BillingRatePerItemRet", "Populating Sql server db", ex.Message, _billingRateItem.ListID)
                         End Try
                     Next
                 End If
@@ -1000,6 +1006,7 @@ Public Class BillingRates
                     commandMySQL = New MySqlCommand(_sqlCommandSelect, oConnMySQL)
                     commandMySQL.Parameters.AddWithValue("@ListID", If(_billingRateItem.ListID, ""))
                     _Count = commandMySQL.ExecuteScalar()
+                    commandMySQL.Dispose()
                 End If
 
                 'Check to see if record exist in the database
@@ -1029,19 +1036,18 @@ Public Class BillingRates
                             _sqlCommand = _sqlCommand + ",BillingRateType=@BillingRateType"
                         End If
                         If _billingRateItem.FixedBillingRate <> "" Then
-                            .Parameters.AddWithValue("@FixedBillingRate", Convert.ToDecimal(_billingRateItem.FixedBillingRate))
+                            .Parameters.AddWithValue("@FixedBillingRate", Convert.ToDecimal(_billingRateItem.FixedBillingRate, Globalization.CultureInfo.InvariantCulture))
                             _sqlCommand = _sqlCommand + ",FixedBillingRate=@FixedBillingRate"
                         End If
                         .Parameters.AddWithValue("@LSData", "")
                         _sqlCommand = _sqlCommand + ",LSData=@LSData"
+                        _sqlCommand = _sqlCommand.Replace("UPDATE billingrate Set ,", "UPDATE billingrate Set ")
                         If _billingRateItem.UserData <> "" Then
                             .Parameters.AddWithValue("@UserData", _billingRateItem.UserData)
                             _sqlCommand = _sqlCommand + ",UserData=@UserData"
                         End If
-                        If _billingRateItem.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", _billingRateItem.ListID)
-                            _sqlCommand = _sqlCommand + " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(_billingRateItem.ListID, ""))
+                        _sqlCommand = _sqlCommand + " WHERE ListID=@ListID"
                         .Connection = oConnMySQL
                         .CommandType = Data.CommandType.Text
                         .CommandText = _sqlCommand
@@ -1087,7 +1093,7 @@ Public Class BillingRates
                             _sqlCommandFieldValue = _sqlCommandFieldValue + ",@BillingRateType"
                         End If
                         If _billingRateItem.FixedBillingRate <> "" Then
-                            .Parameters.AddWithValue("@FixedBillingRate", Convert.ToDecimal(_billingRateItem.FixedBillingRate))
+                            .Parameters.AddWithValue("@FixedBillingRate", Convert.ToDecimal(_billingRateItem.FixedBillingRate, Globalization.CultureInfo.InvariantCulture))
                             _sqlCommandField = _sqlCommandField + ",FixedBillingRate"
                             _sqlCommandFieldValue = _sqlCommandFieldValue + ",@FixedBillingRate"
                         End If
@@ -1096,7 +1102,7 @@ Public Class BillingRates
                             _sqlCommandField = _sqlCommandField + ",UserData"
                             _sqlCommandFieldValue = _sqlCommandFieldValue + ",@UserData"
                         End If
-                        _sqlCommand = _sqlCommand & _sqlCommandField & " ) VALUES ( " & _sqlCommandFieldValue & " )"
+                        _sqlCommand = _sqlCommand & _sqlCommandField.TrimStart(","c) & " ) VALUES ( " & _sqlCommandFieldValue.TrimStart(","c) & " )"
                         .Connection = oConnMySQL
                         .CommandType = Data.CommandType.Text
                         .CommandText = _sqlCommand
@@ -1106,6 +1112,7 @@ Public Class BillingRates
                     gRowsAdded = gRowsAdded + 1
                 End If
             Catch ex As Exception
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & _billingRateItem.ListID & ". " & _sqlCommand & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating MySQL server db", ex.Message, _billingRateItem.ListID)
             End Try
@@ -1147,17 +1154,17 @@ Public Class BillingRates
                                     _sqlCommandFieldValue = _sqlCommandFieldValue + ",@ItemRef_FullName"
                                 End If
                                 If itemRef.CustomRate <> "" Then
-                                    .Parameters.AddWithValue("@CustomRate", Convert.ToDecimal(itemRef.CustomRate))
+                                    .Parameters.AddWithValue("@CustomRate", Convert.ToDecimal(itemRef.CustomRate, Globalization.CultureInfo.InvariantCulture))
                                     _sqlCommandField = _sqlCommandField + ",CustomRate"
                                     _sqlCommandFieldValue = _sqlCommandFieldValue + ",@CustomRate"
                                 End If
                                 If itemRef.CustomRatePercent <> "" Then
-                                    .Parameters.AddWithValue("@CustomRatePercent", Convert.ToDecimal(itemRef.CustomRatePercent))
+                                    .Parameters.AddWithValue("@CustomRatePercent", Convert.ToDecimal(itemRef.CustomRatePercent, Globalization.CultureInfo.InvariantCulture))
                                     _sqlCommandField = _sqlCommandField + ",CustomRatePercent"
                                     _sqlCommandFieldValue = _sqlCommandFieldValue + ",@CustomRatePercent"
                                 End If
                                 If itemRef.AdjustPercentage <> "" Then
-                                    .Parameters.AddWithValue("@AdjustPercentage", Convert.ToDecimal(itemRef.AdjustPercentage))
+                                    .Parameters.AddWithValue("@AdjustPercentage", Convert.ToDecimal(itemRef.AdjustPercentage, Globalization.CultureInfo.InvariantCulture))
                                     _sqlCommandField = _sqlCommandField + ",AdjustPercentage"
                                     _sqlCommandFieldValue = _sqlCommandFieldValue + ",@AdjustPercentage"
                                 End If
@@ -1177,7 +1184,7 @@ Public Class BillingRates
                                     _sqlCommandFieldValue = _sqlCommandFieldValue + ",@SeqNum"
                                 End If
 
-                                _sqlCommand = _sqlCommand & _sqlCommandField & " ) VALUES ( " & _sqlCommandFieldValue & " )"
+                                _sqlCommand = _sqlCommand & _sqlCommandField.TrimStart(","c) & " ) VALUES ( " & _sqlCommandFieldValue.TrimStart(","c) & " )"
                                 .Connection = oConnMySQL
                                 .CommandType = Data.CommandType.Text
                                 .CommandText = _sqlCommand
@@ -1185,6 +1192,7 @@ Public Class BillingRates
                             'Execute SQL command
                             commandMySQL.ExecuteNonQuery()
                         Catch ex As Exception
+                            If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                             glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & _billingRateItem.ListID & ". " & _sqlCommand & " " & ex.Message, gMyName)
                             NewError("BillingRatePerItemRet", "Populating MySQL server db", ex.Message, _billingRateItem.ListID)
                         End Try
@@ -1224,6 +1232,7 @@ Public Class BillingRates
                     commandOracle = New Oracle.ManagedDataAccess.Client.OracleCommand(_sqlCommandSelect, oConnOracle)
                     commandOracle.Parameters.Add(New OracleParameter("ListID", If(_billingRateItem.ListID, "")))
                     _Count = commandOracle.ExecuteScalar()
+                    commandOracle.Dispose()
                 End If
 
                 'Check to see if record exist in the database
@@ -1257,19 +1266,18 @@ Public Class BillingRates
                             _sqlCommand = _sqlCommand + ",BillingRateType=:BillingRateType"
                         End If
                         If _billingRateItem.FixedBillingRate <> "" Then
-                            .Parameters.Add(New OracleParameter("FixedBillingRate", Convert.ToDecimal(_billingRateItem.FixedBillingRate)))
+                            .Parameters.Add(New OracleParameter("FixedBillingRate", Convert.ToDecimal(_billingRateItem.FixedBillingRate, Globalization.CultureInfo.InvariantCulture)))
                             _sqlCommand = _sqlCommand + ",FixedBillingRate=:FixedBillingRate"
                         End If
                         .Parameters.Add(New OracleParameter("LSData", ""))
                         _sqlCommand = _sqlCommand + ",LSData=:LSData"
+                        _sqlCommand = _sqlCommand.Replace("UPDATE billingrate Set ,", "UPDATE billingrate Set ")
                         If _billingRateItem.UserData <> "" Then
                             .Parameters.Add(New OracleParameter("UserData", _billingRateItem.UserData))
                             _sqlCommand = _sqlCommand + ",UserData=:UserData"
                         End If
-                        If _billingRateItem.ListID <> "" Then
-                            .Parameters.Add(New OracleParameter("ListID", _billingRateItem.ListID))
-                            _sqlCommand = _sqlCommand + " WHERE ListID=:ListID"
-                        End If
+                        .Parameters.Add(New OracleParameter("ListID", If(_billingRateItem.ListID, "")))
+                        _sqlCommand = _sqlCommand + " WHERE ListID=:ListID"
                         .Connection = oConnOracle
                         .CommandType = Data.CommandType.Text
                         .CommandText = _sqlCommand
@@ -1315,7 +1323,7 @@ Public Class BillingRates
                             _sqlCommandFieldValue = _sqlCommandFieldValue + ",:BillingRateType"
                         End If
                         If _billingRateItem.FixedBillingRate <> "" Then
-                            .Parameters.Add(New OracleParameter("FixedBillingRate", Convert.ToDecimal(_billingRateItem.FixedBillingRate)))
+                            .Parameters.Add(New OracleParameter("FixedBillingRate", Convert.ToDecimal(_billingRateItem.FixedBillingRate, Globalization.CultureInfo.InvariantCulture)))
                             _sqlCommandField = _sqlCommandField + ",FixedBillingRate"
                             _sqlCommandFieldValue = _sqlCommandFieldValue + ",:FixedBillingRate"
                         End If
@@ -1324,7 +1332,7 @@ Public Class BillingRates
                             _sqlCommandField = _sqlCommandField + ",UserData"
                             _sqlCommandFieldValue = _sqlCommandFieldValue + ",:UserData"
                         End If
-                        _sqlCommand = _sqlCommand & _sqlCommandField & " ) VALUES ( " & _sqlCommandFieldValue & " )"
+                        _sqlCommand = _sqlCommand & _sqlCommandField.TrimStart(","c) & " ) VALUES ( " & _sqlCommandFieldValue.TrimStart(","c) & " )"
                         .Connection = oConnOracle
                         .CommandType = Data.CommandType.Text
                         .CommandText = _sqlCommand
@@ -1334,6 +1342,7 @@ Public Class BillingRates
                     gRowsAdded = gRowsAdded + 1
                 End If
             Catch ex As Exception
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
                 glog.LogEntry(gError, "Error Populating Oracle  db. ListID:" & _billingRateItem.ListID & ". " & _sqlCommand & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating Oracle  db", ex.Message, _billingRateItem.ListID)
             End Try
@@ -1374,17 +1383,17 @@ Public Class BillingRates
                                     _sqlCommandFieldValue = _sqlCommandFieldValue + ",:ItemRef_FullName"
                                 End If
                                 If itemRef.CustomRate <> "" Then
-                                    .Parameters.Add(New OracleParameter("CustomRate", Convert.ToDecimal(itemRef.CustomRate)))
+                                    .Parameters.Add(New OracleParameter("CustomRate", Convert.ToDecimal(itemRef.CustomRate, Globalization.CultureInfo.InvariantCulture)))
                                     _sqlCommandField = _sqlCommandField + ",CustomRate"
                                     _sqlCommandFieldValue = _sqlCommandFieldValue + ",:CustomRate"
                                 End If
                                 If itemRef.CustomRatePercent <> "" Then
-                                    .Parameters.Add(New OracleParameter("CustomRatePercent", Convert.ToDecimal(itemRef.CustomRatePercent)))
+                                    .Parameters.Add(New OracleParameter("CustomRatePercent", Convert.ToDecimal(itemRef.CustomRatePercent, Globalization.CultureInfo.InvariantCulture)))
                                     _sqlCommandField = _sqlCommandField + ",CustomRatePercent"
                                     _sqlCommandFieldValue = _sqlCommandFieldValue + ",:CustomRatePercent"
                                 End If
                                 If itemRef.AdjustPercentage <> "" Then
-                                    .Parameters.Add(New OracleParameter("AdjustPercentage", Convert.ToDecimal(itemRef.AdjustPercentage)))
+                                    .Parameters.Add(New OracleParameter("AdjustPercentage", Convert.ToDecimal(itemRef.AdjustPercentage, Globalization.CultureInfo.InvariantCulture)))
                                     _sqlCommandField = _sqlCommandField + ",AdjustPercentage"
                                     _sqlCommandFieldValue = _sqlCommandFieldValue + ",:AdjustPercentage"
                                 End If
@@ -1406,7 +1415,7 @@ Public Class BillingRates
                                     _sqlCommandFieldValue = _sqlCommandFieldValue + ",:SeqNum"
                                 End If
 
-                                _sqlCommand = _sqlCommand & _sqlCommandField & " ) VALUES ( " & _sqlCommandFieldValue & " )"
+                                _sqlCommand = _sqlCommand & _sqlCommandField.TrimStart(","c) & " ) VALUES ( " & _sqlCommandFieldValue.TrimStart(","c) & " )"
                                 .Connection = oConnOracle
                                 .CommandType = Data.CommandType.Text
                                 .CommandText = _sqlCommand
@@ -1414,6 +1423,7 @@ Public Class BillingRates
                             'Execute Oracle command
                             commandOracle.ExecuteNonQuery()
                         Catch ex As Exception
+                            If commandOracle IsNot Nothing Then commandOracle.Dispose()
                             glog.LogEntry(gError, "Error Populating Oracle  db. ListID:" & _billingRateItem.ListID & ". " & _sqlCommand & " " & ex.Message, gMyName)
                             NewError("BillingRatePerItemRet", "Populating Oracle  db", ex.Message, _billingRateItem.ListID)
                         End Try
