@@ -192,11 +192,11 @@ Partial Public Class Bills
                         End If
 
                         If bl.AmountDue <> "" Then
-                            ' Convert.ToDecimal parses with the current culture, so the text must
-                            ' use that culture's decimal and group separators. Text it cannot read
-                            ' throws FormatException before ExecuteNonQuery, and nothing is
-                            ' written for this bill.
-                            .Parameters.Add(New OracleParameter("AmountDue", Convert.ToDecimal(bl.AmountDue)))
+                            ' Convert.ToDecimal parses with the invariant culture, so a dot is
+                            ' always the decimal separator. Text it cannot read throws
+                            ' FormatException before ExecuteNonQuery, and nothing is written for
+                            ' this bill.
+                            .Parameters.Add(New OracleParameter("AmountDue", Convert.ToDecimal(bl.AmountDue, Globalization.CultureInfo.InvariantCulture)))
                             updateSQL &= ",AmountDue=:AmountDue"
                         End If
 
@@ -211,9 +211,9 @@ Partial Public Class Bills
                         End If
 
                         If bl.ExchangeRate <> "" Then
-                            ' ExchangeRate goes through the same culture-dependent decimal parsing
+                            ' ExchangeRate goes through the same invariant-culture decimal parsing
                             ' as the amounts, and it throws on text that cannot be read.
-                            .Parameters.Add(New OracleParameter("ExchangeRate", Convert.ToDecimal(bl.ExchangeRate)))
+                            .Parameters.Add(New OracleParameter("ExchangeRate", Convert.ToDecimal(bl.ExchangeRate, Globalization.CultureInfo.InvariantCulture)))
                             updateSQL &= ",ExchangeRate=:ExchangeRate"
                         End If
 
@@ -231,7 +231,7 @@ Partial Public Class Bills
                         End If
 
                         If bl.AmountDueInHomeCurrency <> "" Then
-                            .Parameters.Add(New OracleParameter("AmountDueInHomeCurrency", Convert.ToDecimal(bl.AmountDueInHomeCurrency)))
+                            .Parameters.Add(New OracleParameter("AmountDueInHomeCurrency", Convert.ToDecimal(bl.AmountDueInHomeCurrency, Globalization.CultureInfo.InvariantCulture)))
                             updateSQL &= ",AmountDueInHomeCurrency=:AmountDueInHomeCurrency"
                         End If
 
@@ -276,7 +276,7 @@ Partial Public Class Bills
                         End If
 
                         If bl.OpenAmount <> "" Then
-                            .Parameters.Add(New OracleParameter("OpenAmount", Convert.ToDecimal(bl.OpenAmount)))
+                            .Parameters.Add(New OracleParameter("OpenAmount", Convert.ToDecimal(bl.OpenAmount, Globalization.CultureInfo.InvariantCulture)))
                             updateSQL &= ",OpenAmount=:OpenAmount"
                         End If
 
@@ -299,10 +299,8 @@ Partial Public Class Bills
                         ' TxnID is bound last because its placeholder is the last one in the
                         ' statement, inside the WHERE clause. Positional binding needs the two to
                         ' line up, so keep this block at the end.
-                        If bl.TxnID <> "" Then
-                            .Parameters.Add(New OracleParameter("TxnID", bl.TxnID))
-                            updateSQL &= " WHERE TxnID=:TxnID"
-                        End If
+                        .Parameters.Add(New OracleParameter("TxnID", If(bl.TxnID, "")))
+                        updateSQL &= " WHERE TxnID=:TxnID"
 
                         .Connection = oConnOracle
                         .CommandType = CommandType.Text
@@ -405,7 +403,7 @@ Partial Public Class Bills
                         End If
 
                         If bl.AmountDue <> "" Then
-                            .Parameters.Add(New OracleParameter("AmountDue", Convert.ToDecimal(bl.AmountDue)))
+                            .Parameters.Add(New OracleParameter("AmountDue", Convert.ToDecimal(bl.AmountDue, Globalization.CultureInfo.InvariantCulture)))
                             insertFieldsSQL &= ",AmountDue"
                             insertValuesSQL &= ",:AmountDue"
                         End If
@@ -423,7 +421,7 @@ Partial Public Class Bills
                         End If
 
                         If bl.ExchangeRate <> "" Then
-                            .Parameters.Add(New OracleParameter("ExchangeRate", Convert.ToDecimal(bl.ExchangeRate)))
+                            .Parameters.Add(New OracleParameter("ExchangeRate", Convert.ToDecimal(bl.ExchangeRate, Globalization.CultureInfo.InvariantCulture)))
                             insertFieldsSQL &= ",ExchangeRate"
                             insertValuesSQL &= ",:ExchangeRate"
                         End If
@@ -441,7 +439,7 @@ Partial Public Class Bills
                         End If
 
                         If bl.AmountDueInHomeCurrency <> "" Then
-                            .Parameters.Add(New OracleParameter("AmountDueInHomeCurrency", Convert.ToDecimal(bl.AmountDueInHomeCurrency)))
+                            .Parameters.Add(New OracleParameter("AmountDueInHomeCurrency", Convert.ToDecimal(bl.AmountDueInHomeCurrency, Globalization.CultureInfo.InvariantCulture)))
                             insertFieldsSQL &= ",AmountDueInHomeCurrency"
                             insertValuesSQL &= ",:AmountDueInHomeCurrency"
                         End If
@@ -559,7 +557,7 @@ Partial Public Class Bills
                         End If
 
                         If bl.OpenAmount <> "" Then
-                            .Parameters.Add(New OracleParameter("OpenAmount", Convert.ToDecimal(bl.OpenAmount)))
+                            .Parameters.Add(New OracleParameter("OpenAmount", Convert.ToDecimal(bl.OpenAmount, Globalization.CultureInfo.InvariantCulture)))
                             insertFieldsSQL &= ",OpenAmount"
                             insertValuesSQL &= ",:OpenAmount"
                         End If
@@ -580,7 +578,7 @@ Partial Public Class Bills
                         ' Example: with only TxnID and TimeCreated set, the statement is "INSERT
                         ' INTO bill ( TxnID,TimeCreated ) VALUES ( :TxnID,:TimeCreated )". Columns
                         ' left out get their column default, or NULL where none is defined.
-                        updateSQL = updateSQL & insertFieldsSQL & " ) " & "VALUES ( " & insertValuesSQL & " )"
+                        updateSQL = updateSQL & insertFieldsSQL.TrimStart(","c) & " ) " & "VALUES ( " & insertValuesSQL.TrimStart(","c) & " )"
                         .Connection = oConnOracle
                         .CommandType = CommandType.Text
                         .CommandText = updateSQL
@@ -673,7 +671,7 @@ Partial Public Class Bills
                                 End If
 
                                 If objlinkedTxn.Amount <> "" Then
-                                    .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(objlinkedTxn.Amount)))
+                                    .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(objlinkedTxn.Amount, Globalization.CultureInfo.InvariantCulture)))
                                     insertFieldsSQL &= ",Amount"
                                     insertValuesSQL &= ",:Amount"
                                 End If
@@ -696,7 +694,7 @@ Partial Public Class Bills
                                 End If
 
 
-                                updateSQL = updateSQL & insertFieldsSQL & " ) " & "VALUES ( " & insertValuesSQL & " )"
+                                updateSQL = updateSQL & insertFieldsSQL.TrimStart(","c) & " ) " & "VALUES ( " & insertValuesSQL.TrimStart(","c) & " )"
                                 .Connection = oConnOracle
                                 .CommandType = CommandType.Text
                                 .CommandText = updateSQL
@@ -757,7 +755,7 @@ Partial Public Class Bills
                                 End If
 
                                 If objexpenseLineRet.Amount <> "" Then
-                                    .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(objexpenseLineRet.Amount)))
+                                    .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(objexpenseLineRet.Amount, Globalization.CultureInfo.InvariantCulture)))
                                     insertFieldsSQL &= ",Amount"
                                     insertValuesSQL &= ",:Amount"
                                 End If
@@ -925,7 +923,7 @@ Partial Public Class Bills
                                 End If
 
 
-                                updateSQL = updateSQL & insertFieldsSQL & " ) " & "VALUES ( " & insertValuesSQL & " )"
+                                updateSQL = updateSQL & insertFieldsSQL.TrimStart(","c) & " ) " & "VALUES ( " & insertValuesSQL.TrimStart(","c) & " )"
                                 .Connection = oConnOracle
                                 .CommandType = CommandType.Text
                                 .CommandText = updateSQL
@@ -1047,7 +1045,7 @@ Partial Public Class Bills
                                 End If
 
                                 If objitemLineRet.Quantity <> "" Then
-                                    .Parameters.Add(New OracleParameter("Quantity", Convert.ToDecimal(objitemLineRet.Quantity)))
+                                    .Parameters.Add(New OracleParameter("Quantity", Convert.ToDecimal(objitemLineRet.Quantity, Globalization.CultureInfo.InvariantCulture)))
                                     insertFieldsSQL &= ",Quantity"
                                     insertValuesSQL &= ",:Quantity"
                                 End If
@@ -1071,13 +1069,13 @@ Partial Public Class Bills
                                 End If
 
                                 If objitemLineRet.Cost <> "" Then
-                                    .Parameters.Add(New OracleParameter("Cost", Convert.ToDecimal(objitemLineRet.Cost)))
+                                    .Parameters.Add(New OracleParameter("Cost", Convert.ToDecimal(objitemLineRet.Cost, Globalization.CultureInfo.InvariantCulture)))
                                     insertFieldsSQL &= ",Cost"
                                     insertValuesSQL &= ",:Cost"
                                 End If
 
                                 If objitemLineRet.Amount <> "" Then
-                                    .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(objitemLineRet.Amount)))
+                                    .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(objitemLineRet.Amount, Globalization.CultureInfo.InvariantCulture)))
                                     insertFieldsSQL &= ",Amount"
                                     insertValuesSQL &= ",:Amount"
                                 End If
@@ -1248,7 +1246,7 @@ Partial Public Class Bills
                                 ' is "INSERT INTO itemlineret ( TxnLineID,Quantity,Amount ) VALUES
                                 ' ( :TxnLineID,:Quantity,:Amount )". The values are bound in that
                                 ' order.
-                                updateSQL = updateSQL & insertFieldsSQL & " ) " & "VALUES ( " & insertValuesSQL & " )"
+                                updateSQL = updateSQL & insertFieldsSQL.TrimStart(","c) & " ) " & "VALUES ( " & insertValuesSQL.TrimStart(","c) & " )"
                                 .Connection = oConnOracle
                                 .CommandType = CommandType.Text
                                 .CommandText = updateSQL
@@ -1331,7 +1329,7 @@ Partial Public Class Bills
                                 End If
 
                                 If objitemGroupLine.Quantity <> "" Then
-                                    .Parameters.Add(New OracleParameter("Quantity", Convert.ToDecimal(objitemGroupLine.Quantity)))
+                                    .Parameters.Add(New OracleParameter("Quantity", Convert.ToDecimal(objitemGroupLine.Quantity, Globalization.CultureInfo.InvariantCulture)))
                                     insertFieldsSQL &= ",Quantity"
                                     insertValuesSQL &= ",:Quantity"
                                 End If
@@ -1354,11 +1352,11 @@ Partial Public Class Bills
                                     insertValuesSQL &= ",:OverrideUOMSetRef_FullName"
                                 End If
 
-                                ' TotalAmount is parsed as a decimal with the current culture.
+                                ' TotalAmount is parsed as a decimal with the invariant culture.
                                 ' Text that cannot be read throws and skips this group line and
                                 ' its nested lines.
                                 If objitemGroupLine.TotalAmount <> "" Then
-                                    .Parameters.Add(New OracleParameter("TotalAmount", Convert.ToDecimal(objitemGroupLine.TotalAmount)))
+                                    .Parameters.Add(New OracleParameter("TotalAmount", Convert.ToDecimal(objitemGroupLine.TotalAmount, Globalization.CultureInfo.InvariantCulture)))
                                     insertFieldsSQL &= ",TotalAmount"
                                     insertValuesSQL &= ",:TotalAmount"
                                 End If
@@ -1467,7 +1465,7 @@ Partial Public Class Bills
                                 End If
 
 
-                                updateSQL = updateSQL & insertFieldsSQL & " ) " & "VALUES ( " & insertValuesSQL & " )"
+                                updateSQL = updateSQL & insertFieldsSQL.TrimStart(","c) & " ) " & "VALUES ( " & insertValuesSQL.TrimStart(","c) & " )"
                                 .Connection = oConnOracle
                                 .CommandType = CommandType.Text
                                 .CommandText = updateSQL
@@ -1573,7 +1571,7 @@ Partial Public Class Bills
                                     End If
 
                                     If objItem1.Quantity <> "" Then
-                                        .Parameters.Add(New OracleParameter("Quantity", Convert.ToDecimal(objItem1.Quantity)))
+                                        .Parameters.Add(New OracleParameter("Quantity", Convert.ToDecimal(objItem1.Quantity, Globalization.CultureInfo.InvariantCulture)))
                                         insertFieldsSQL &= ",Quantity"
                                         insertValuesSQL &= ",:Quantity"
                                     End If
@@ -1597,13 +1595,13 @@ Partial Public Class Bills
                                     End If
 
                                     If objItem1.Cost <> "" Then
-                                        .Parameters.Add(New OracleParameter("Cost", Convert.ToDecimal(objItem1.Cost)))
+                                        .Parameters.Add(New OracleParameter("Cost", Convert.ToDecimal(objItem1.Cost, Globalization.CultureInfo.InvariantCulture)))
                                         insertFieldsSQL &= ",Cost"
                                         insertValuesSQL &= ",:Cost"
                                     End If
 
                                     If objItem1.Amount <> "" Then
-                                        .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(objItem1.Amount)))
+                                        .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(objItem1.Amount, Globalization.CultureInfo.InvariantCulture)))
                                         insertFieldsSQL &= ",Amount"
                                         insertValuesSQL &= ",:Amount"
                                     End If
@@ -1770,7 +1768,7 @@ Partial Public Class Bills
                                         insertValuesSQL &= ",:SeqNum"
                                     End If
 
-                                    updateSQL = updateSQL & insertFieldsSQL & " ) " & "VALUES ( " & insertValuesSQL & " )"
+                                    updateSQL = updateSQL & insertFieldsSQL.TrimStart(","c) & " ) " & "VALUES ( " & insertValuesSQL.TrimStart(","c) & " )"
                                     .Connection = oConnOracle
                                     .CommandType = CommandType.Text
                                     .CommandText = updateSQL

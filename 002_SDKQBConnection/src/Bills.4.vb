@@ -289,9 +289,7 @@ Partial Public Class Bills
             ' failures, so it follows the bill's place in the list. The third bill is sent with 3.
             RequestID = 1
             Dim _listToUse As New List(Of Bill)
-            ' The caller's own list is used as it is. When both arguments are given, _Bill is
-            ' added to that list and is still there after the call.
-            If Not IsNothing(_BillList) Then _listToUse = _BillList
+            If Not IsNothing(_BillList) Then _listToUse = New List(Of Bill)(_BillList)
             If Not IsNothing(_Bill) Then _listToUse.Add(_Bill)
             For Each _tempBill In _listToUse
                 Try

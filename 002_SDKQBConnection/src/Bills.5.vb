@@ -210,6 +210,7 @@ Partial Public Class Bills
         ' Captured before the fetch thread starts, because that thread overwrites gtotalRecord
         ' with its own estimate.
         Dim TotalRecordExpected As Integer = gtotalRecord
+        Dim GetRecordsThread As Thread = Nothing
         Try
 
 
@@ -227,7 +228,7 @@ Partial Public Class Bills
 
             ' Pages are fetched and parsed on this thread while the caller clears the table and
             ' writes pages. The two sides share mBillParsedQueue, with one parsed list per page.
-            Dim GetRecordsThread As New Thread(AddressOf GetRecordsFromQb)
+            GetRecordsThread = New Thread(AddressOf GetRecordsFromQb)
             GetRecordsThread.Start()
 
             If gAppendData = "del" And gCreateTablesFromScratch = True Then
@@ -239,6 +240,7 @@ Partial Public Class Bills
             End If
             If Not OpenDatabaseConnection() Then
                 glog.LogEntry(gError, "Error Populating " & TableNameQB & " Table. NO database connection.", gMyName, False)
+                GetRecordsThread.Abort()
 
                 RaiseEvent CancelEvent()
                 Return False
@@ -256,9 +258,17 @@ Partial Public Class Bills
                     Return False
                 End If
 
-                ' Spins until the fetch thread has queued a parsed page. Cancel is checked on
-                ' every pass so the wait can still be stopped.
+                ' Waits briefly until the fetch thread has queued a parsed page. Cancel is checked
+                ' on every pass so the wait can still be stopped. Once the fetch thread has ended
+                ' with nothing left to write, the loop ends; a fetch that failed before reading
+                ' every record ends the load without the end query.
                 If mBillParsedQueue.Count = 0 Then
+                    If Not GetRecordsThread.IsAlive AndAlso mBillParsedQueue.Count = 0 Then
+                        If mRecordCount >= gtotalRecord Then Exit Do
+                        glog.LogEntry(gError, "Populate Block MultiThreat " & TableNameQB & "  Table. Fetch stopped before all records were read.", gMyName, False)
+                        Return False
+                    End If
+                    Thread.Sleep(10)
                     Continue Do
                 End If
 
@@ -289,6 +299,9 @@ Partial Public Class Bills
             Return True
 
         Catch ex As Exception
+            If GetRecordsThread IsNot Nothing Then
+                GetRecordsThread.Abort()
+            End If
             glog.LogEntry(gError, "Populate Block MultiThreat " & TableNameQB & "  Table. " & ex.Message, gMyName, False)
             NewError(TableNameQB, NameOf(PopulateBlockMultiThreat), ex.Message, "", Nothing)
 
@@ -330,7 +343,7 @@ Partial Public Class Bills
                     Exit Sub
                 End If
 
-                Do While mResponseQueue.Count > 10
+                Do While mBillParsedQueue.Count > 10
                     Thread.Sleep(100)
                 Loop
 

@@ -46,6 +46,7 @@ Partial Public Class Bills
                     ' If() turns a Nothing TxnID into "", so the parameter always carries a value.
                     commandAccess.Parameters.AddWithValue("@TxnID", If(tmpBill.TxnID, ""))
                     iCount = commandAccess.ExecuteScalar
+                    commandAccess.Dispose()
                 End If
 
                 'should have existing TxnID, we assume that is the case
@@ -173,10 +174,9 @@ Partial Public Class Bills
                         End If
 
                         If tmpBill.AmountDue <> "" Then
-                            ' Convert.ToDecimal uses the current culture. "12.50" gives 12.5 where
-                            ' "." is the decimal separator, but 1250 where "." is a group
-                            ' separator.
-                            .Parameters.AddWithValue("@AmountDue", Convert.ToDecimal(tmpBill.AmountDue))
+                            ' Convert.ToDecimal uses the invariant culture, so "12.50" gives 12.5
+                            ' whatever the machine's regional settings.
+                            .Parameters.AddWithValue("@AmountDue", Convert.ToDecimal(tmpBill.AmountDue, Globalization.CultureInfo.InvariantCulture))
                             SQLcmddetail = SQLcmddetail & ",AmountDue=@AmountDue"
                         End If
 
@@ -191,7 +191,7 @@ Partial Public Class Bills
                         End If
 
                         If tmpBill.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(tmpBill.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(tmpBill.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             SQLcmddetail = SQLcmddetail & ",ExchangeRate=@ExchangeRate"
                         End If
 
@@ -208,7 +208,7 @@ Partial Public Class Bills
                         End If
 
                         If tmpBill.AmountDueInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@AmountDueInHomeCurrency", Convert.ToDecimal(tmpBill.AmountDueInHomeCurrency))
+                            .Parameters.AddWithValue("@AmountDueInHomeCurrency", Convert.ToDecimal(tmpBill.AmountDueInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             SQLcmddetail = SQLcmddetail & ",AmountDueInHomeCurrency=@AmountDueInHomeCurrency"
                         End If
 
@@ -256,7 +256,7 @@ Partial Public Class Bills
                         End If
 
                         If tmpBill.OpenAmount <> "" Then
-                            .Parameters.AddWithValue("@OpenAmount", Convert.ToDecimal(tmpBill.OpenAmount))
+                            .Parameters.AddWithValue("@OpenAmount", Convert.ToDecimal(tmpBill.OpenAmount, Globalization.CultureInfo.InvariantCulture))
                             SQLcmddetail = SQLcmddetail & ",OpenAmount=@OpenAmount"
                         End If
 
@@ -278,10 +278,8 @@ Partial Public Class Bills
                         ' The TxnID parameter is added last to line up with the WHERE placeholder
                         ' at the end of the text. Binding is positional, so it must follow every
                         ' SET value.
-                        If tmpBill.TxnID <> "" Then
-                            .Parameters.AddWithValue("@TxnID", tmpBill.TxnID)
-                            SQLcmddetail = SQLcmddetail & " WHERE TxnID=@TxnID"
-                        End If
+                        .Parameters.AddWithValue("@TxnID", If(tmpBill.TxnID, ""))
+                        SQLcmddetail = SQLcmddetail & " WHERE TxnID=@TxnID"
 
                         .Connection = oConnAccess
                         .CommandType = CommandType.Text
@@ -372,7 +370,7 @@ Partial Public Class Bills
                         End If
 
                         If tmpBill.AmountDue <> "" Then
-                            .Parameters.AddWithValue("@AmountDue", Convert.ToDecimal(tmpBill.AmountDue))
+                            .Parameters.AddWithValue("@AmountDue", Convert.ToDecimal(tmpBill.AmountDue, Globalization.CultureInfo.InvariantCulture))
                             SQLcmdfld = SQLcmdfld & ",AmountDue"
                             SQLcmdval = SQLcmdval & ",@AmountDue"
                         End If
@@ -390,7 +388,7 @@ Partial Public Class Bills
                         End If
 
                         If tmpBill.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(tmpBill.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(tmpBill.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             SQLcmdfld = SQLcmdfld & ",ExchangeRate"
                             SQLcmdval = SQLcmdval & ",@ExchangeRate"
                         End If
@@ -408,7 +406,7 @@ Partial Public Class Bills
                         End If
 
                         If tmpBill.AmountDueInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@AmountDueInHomeCurrency", Convert.ToDecimal(tmpBill.AmountDueInHomeCurrency))
+                            .Parameters.AddWithValue("@AmountDueInHomeCurrency", Convert.ToDecimal(tmpBill.AmountDueInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             SQLcmdfld = SQLcmdfld & ",AmountDueInHomeCurrency"
                             SQLcmdval = SQLcmdval & ",@AmountDueInHomeCurrency"
                         End If
@@ -526,7 +524,7 @@ Partial Public Class Bills
                         End If
 
                         If tmpBill.OpenAmount <> "" Then
-                            .Parameters.AddWithValue("@OpenAmount", Convert.ToDecimal(tmpBill.OpenAmount))
+                            .Parameters.AddWithValue("@OpenAmount", Convert.ToDecimal(tmpBill.OpenAmount, Globalization.CultureInfo.InvariantCulture))
                             SQLcmdfld = SQLcmdfld & ",OpenAmount"
                             SQLcmdval = SQLcmdval & ",@OpenAmount"
                         End If
@@ -545,7 +543,7 @@ Partial Public Class Bills
 
                         ' With only TxnID and TimeCreated set, this yields "INSERT INTO bill (
                         ' TxnID,TimeCreated ) VALUES ( @TxnID,@TimeCreated )".
-                        SQLcmddetail = SQLcmddetail & SQLcmdfld & " ) " & "VALUES" & " ( " & SQLcmdval & " )"
+                        SQLcmddetail = SQLcmddetail & SQLcmdfld.TrimStart(","c) & " ) " & "VALUES" & " ( " & SQLcmdval.TrimStart(","c) & " )"
                         .Connection = oConnAccess
                         .CommandType = CommandType.Text
                         .CommandText = SQLcmddetail
@@ -554,6 +552,7 @@ Partial Public Class Bills
                     GlobalVariable.gRowsAdded += 1
                 End If
             Catch ex As Exception
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
                 ' Logs the SQL text with its placeholders, not the bound values, then records the
                 ' error against the bill's TxnID. The loop continues with the next bill.
                 glog.LogEntry(gError, "Error Populating Access db. TxnID:" & tmpBill.TxnID & ". " & SQLcmddetail & " " & ex.Message, gMyName, False)
@@ -632,7 +631,7 @@ Partial Public Class Bills
                                 End If
 
                                 If tmpDetail.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(tmpDetail.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(tmpDetail.Amount, Globalization.CultureInfo.InvariantCulture))
                                     SQLcmdfld = SQLcmdfld & ",Amount"
                                     SQLcmdval = SQLcmdval & ",@Amount"
                                 End If
@@ -656,13 +655,14 @@ Partial Public Class Bills
 
                                 ' With only TxnID and Amount set, this yields "INSERT INTO
                                 ' linkedtxnret ( TxnID,Amount ) VALUES ( @TxnID,@Amount )".
-                                SQLcmddetail = SQLcmddetail & SQLcmdfld & " ) " & "VALUES" & " ( " & SQLcmdval & " )"
+                                SQLcmddetail = SQLcmddetail & SQLcmdfld.TrimStart(","c) & " ) " & "VALUES" & " ( " & SQLcmdval.TrimStart(","c) & " )"
                                 .Connection = oConnAccess
                                 .CommandType = CommandType.Text
                                 .CommandText = SQLcmddetail
                             End With
                             commandAccess.ExecuteNonQuery()
                         Catch ex As Exception
+                            If commandAccess IsNot Nothing Then commandAccess.Dispose()
                             ' A failing row is logged under its own TxnID, and the remaining rows
                             ' of this bill are still attempted.
                             glog.LogEntry(gError, "Error Populating Access db. TxnID:" & tmpDetail.TxnID & ". " & SQLcmddetail & " " & ex.Message, gMyName, False)
@@ -718,7 +718,7 @@ Partial Public Class Bills
                                 End If
 
                                 If tmpDetail.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(tmpDetail.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(tmpDetail.Amount, Globalization.CultureInfo.InvariantCulture))
                                     SQLcmdfld = SQLcmdfld & ",Amount"
                                     SQLcmdval = SQLcmdval & ",@Amount"
                                 End If
@@ -888,13 +888,14 @@ Partial Public Class Bills
                                     SQLcmdval = SQLcmdval & ",@SeqNum"
                                 End If
 
-                                SQLcmddetail = SQLcmddetail & SQLcmdfld & " ) " & "VALUES" & " ( " & SQLcmdval & " )"
+                                SQLcmddetail = SQLcmddetail & SQLcmdfld.TrimStart(","c) & " ) " & "VALUES" & " ( " & SQLcmdval.TrimStart(","c) & " )"
                                 .Connection = oConnAccess
                                 .CommandType = CommandType.Text
                                 .CommandText = SQLcmddetail
                             End With
                             commandAccess.ExecuteNonQuery()
                         Catch ex As Exception
+                            If commandAccess IsNot Nothing Then commandAccess.Dispose()
                             ' The failing expense line is recorded under its TxnLineID, and the
                             ' bill's remaining lines are still attempted.
                             glog.LogEntry(gError, "Error Populating Access db. TxnLineID:" & tmpDetail.TxnLineID & ". " & SQLcmddetail & " " & ex.Message, gMyName, False)
@@ -1005,7 +1006,7 @@ Partial Public Class Bills
                                 End If
 
                                 If tmpDetail.Quantity <> "" Then
-                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(tmpDetail.Quantity))
+                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(tmpDetail.Quantity, Globalization.CultureInfo.InvariantCulture))
                                     SQLcmdfld = SQLcmdfld & ",Quantity"
                                     SQLcmdval = SQLcmdval & ",@Quantity"
                                 End If
@@ -1029,13 +1030,13 @@ Partial Public Class Bills
                                 End If
 
                                 If tmpDetail.Cost <> "" Then
-                                    .Parameters.AddWithValue("@Cost", Convert.ToDecimal(tmpDetail.Cost))
+                                    .Parameters.AddWithValue("@Cost", Convert.ToDecimal(tmpDetail.Cost, Globalization.CultureInfo.InvariantCulture))
                                     SQLcmdfld = SQLcmdfld & ",Cost"
                                     SQLcmdval = SQLcmdval & ",@Cost"
                                 End If
 
                                 If tmpDetail.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(tmpDetail.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(tmpDetail.Amount, Globalization.CultureInfo.InvariantCulture))
                                     SQLcmdfld = SQLcmdfld & ",Amount"
                                     SQLcmdval = SQLcmdval & ",@Amount"
                                 End If
@@ -1205,13 +1206,14 @@ Partial Public Class Bills
                                     SQLcmdval = SQLcmdval & ",@SeqNum"
                                 End If
 
-                                SQLcmddetail = SQLcmddetail & SQLcmdfld & " ) " & "VALUES" & " ( " & SQLcmdval & " )"
+                                SQLcmddetail = SQLcmddetail & SQLcmdfld.TrimStart(","c) & " ) " & "VALUES" & " ( " & SQLcmdval.TrimStart(","c) & " )"
                                 .Connection = oConnAccess
                                 .CommandType = CommandType.Text
                                 .CommandText = SQLcmddetail
                             End With
                             commandAccess.ExecuteNonQuery()
                         Catch ex As Exception
+                            If commandAccess IsNot Nothing Then commandAccess.Dispose()
                             ' The failing item line is recorded under its TxnLineID, and the
                             ' bill's remaining lines are still attempted.
                             glog.LogEntry(gError, "Error Populating Access db. TxnLineID:" & tmpDetail.TxnLineID & ". " & SQLcmddetail & " " & ex.Message, gMyName, False)
@@ -1284,7 +1286,7 @@ Partial Public Class Bills
                                 End If
 
                                 If tmpDetail.Quantity <> "" Then
-                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(tmpDetail.Quantity))
+                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(tmpDetail.Quantity, Globalization.CultureInfo.InvariantCulture))
                                     SQLcmdfld = SQLcmdfld & ",Quantity"
                                     SQLcmdval = SQLcmdval & ",@Quantity"
                                 End If
@@ -1308,7 +1310,7 @@ Partial Public Class Bills
                                 End If
 
                                 If tmpDetail.TotalAmount <> "" Then
-                                    .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(tmpDetail.TotalAmount))
+                                    .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(tmpDetail.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                                     SQLcmdfld = SQLcmdfld & ",TotalAmount"
                                     SQLcmdval = SQLcmdval & ",@TotalAmount"
                                 End If
@@ -1418,7 +1420,7 @@ Partial Public Class Bills
                                     SQLcmdval = SQLcmdval & ",@SeqNum"
                                 End If
 
-                                SQLcmddetail = SQLcmddetail & SQLcmdfld & " ) " & "VALUES" & " ( " & SQLcmdval & " )"
+                                SQLcmddetail = SQLcmddetail & SQLcmdfld.TrimStart(","c) & " ) " & "VALUES" & " ( " & SQLcmdval.TrimStart(","c) & " )"
                                 .Connection = oConnAccess
                                 .CommandType = CommandType.Text
                                 .CommandText = SQLcmddetail
@@ -1518,7 +1520,7 @@ Partial Public Class Bills
                                     End If
 
                                     If tmpDetail2.Quantity <> "" Then
-                                        .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(tmpDetail2.Quantity))
+                                        .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(tmpDetail2.Quantity, Globalization.CultureInfo.InvariantCulture))
                                         SQLcmdfld = SQLcmdfld & ",Quantity"
                                         SQLcmdval = SQLcmdval & ",@Quantity"
                                     End If
@@ -1542,13 +1544,13 @@ Partial Public Class Bills
                                     End If
 
                                     If tmpDetail2.Cost <> "" Then
-                                        .Parameters.AddWithValue("@Cost", Convert.ToDecimal(tmpDetail2.Cost))
+                                        .Parameters.AddWithValue("@Cost", Convert.ToDecimal(tmpDetail2.Cost, Globalization.CultureInfo.InvariantCulture))
                                         SQLcmdfld = SQLcmdfld & ",Cost"
                                         SQLcmdval = SQLcmdval & ",@Cost"
                                     End If
 
                                     If tmpDetail2.Amount <> "" Then
-                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(tmpDetail2.Amount))
+                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(tmpDetail2.Amount, Globalization.CultureInfo.InvariantCulture))
                                         SQLcmdfld = SQLcmdfld & ",Amount"
                                         SQLcmdval = SQLcmdval & ",@Amount"
                                     End If
@@ -1719,7 +1721,7 @@ Partial Public Class Bills
                                         SQLcmdval = SQLcmdval & ",@SeqNum"
                                     End If
 
-                                    SQLcmddetail = SQLcmddetail & SQLcmdfld & " ) " & "VALUES" & " ( " & SQLcmdval & " )"
+                                    SQLcmddetail = SQLcmddetail & SQLcmdfld.TrimStart(","c) & " ) " & "VALUES" & " ( " & SQLcmdval.TrimStart(","c) & " )"
                                     .Connection = oConnAccess
                                     .CommandType = CommandType.Text
                                     .CommandText = SQLcmddetail
@@ -1729,6 +1731,7 @@ Partial Public Class Bills
                             Next 'ItemLineRet
 
                         Catch ex As Exception
+                            If commandAccess IsNot Nothing Then commandAccess.Dispose()
                             ' SQLcmddetail holds the last statement built. That may be a nested
                             ' item line rather than the group row, while the error is recorded
                             ' under the group's TxnLineID.

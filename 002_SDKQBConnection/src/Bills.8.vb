@@ -56,6 +56,7 @@ Partial Public Class Bills
                     ' NVarChar.
                     commandSQL.Parameters.AddWithValue("@TxnID", oBill.TxnID)
                     vnum = commandSQL.ExecuteScalar
+                    commandSQL.Dispose()
                 End If
 
                 ' vnum holds the COUNT(*) result boxed as an Int32 and is compared late-bound. A
@@ -186,10 +187,10 @@ Partial Public Class Bills
                         End If
 
                         If oBill.AmountDue <> "" Then
-                            ' Convert.ToDecimal also uses the current culture, so the decimal
-                            ' separator in the text must match it. For example, "12.50" reads as
-                            ' 12.5 under a culture whose separator is ".".
-                            .Parameters.AddWithValue("@AmountDue", Convert.ToDecimal(oBill.AmountDue))
+                            ' Convert.ToDecimal uses the invariant culture, so the decimal
+                            ' separator is always ".". For example, "12.50" reads as 12.5 on any
+                            ' machine.
+                            .Parameters.AddWithValue("@AmountDue", Convert.ToDecimal(oBill.AmountDue, Globalization.CultureInfo.InvariantCulture))
                             query = query & ",AmountDue=@AmountDue"
                         End If
 
@@ -204,7 +205,7 @@ Partial Public Class Bills
                         End If
 
                         If oBill.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(oBill.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(oBill.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             query = query & ",ExchangeRate=@ExchangeRate"
                         End If
 
@@ -223,7 +224,7 @@ Partial Public Class Bills
 
 
                         If oBill.AmountDueInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@AmountDueInHomeCurrency", Convert.ToDecimal(oBill.AmountDueInHomeCurrency))
+                            .Parameters.AddWithValue("@AmountDueInHomeCurrency", Convert.ToDecimal(oBill.AmountDueInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             query = query & ",AmountDueInHomeCurrency=@AmountDueInHomeCurrency"
                         End If
 
@@ -271,7 +272,7 @@ Partial Public Class Bills
                         End If
 
                         If oBill.OpenAmount <> "" Then
-                            .Parameters.AddWithValue("@OpenAmount", Convert.ToDecimal(oBill.OpenAmount))
+                            .Parameters.AddWithValue("@OpenAmount", Convert.ToDecimal(oBill.OpenAmount, Globalization.CultureInfo.InvariantCulture))
                             query = query & ",OpenAmount=@OpenAmount"
                         End If
 
@@ -293,10 +294,8 @@ Partial Public Class Bills
 
                         ' The WHERE clause goes after all SET items so that it closes the
                         ' statement. It uses the same TxnID that drove the existence check.
-                        If oBill.TxnID <> "" Then
-                            .Parameters.AddWithValue("@TxnID", oBill.TxnID)
-                            query = query & " WHERE TxnID=@TxnID"
-                        End If
+                        .Parameters.AddWithValue("@TxnID", If(oBill.TxnID, ""))
+                        query = query & " WHERE TxnID=@TxnID"
 
                         'execute update
                         query = query.Replace("UPDATE bill Set ,", "UPDATE bill Set ")
@@ -399,7 +398,7 @@ Partial Public Class Bills
                         End If
 
                         If oBill.AmountDue <> "" Then
-                            .Parameters.AddWithValue("@AmountDue", Convert.ToDecimal(oBill.AmountDue))
+                            .Parameters.AddWithValue("@AmountDue", Convert.ToDecimal(oBill.AmountDue, Globalization.CultureInfo.InvariantCulture))
                             vfields = vfields & ",AmountDue"
                             vvalues = vvalues & ",@AmountDue"
                         End If
@@ -417,7 +416,7 @@ Partial Public Class Bills
                         End If
 
                         If oBill.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(oBill.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(oBill.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             vfields = vfields & ",ExchangeRate"
                             vvalues = vvalues & ",@ExchangeRate"
                         End If
@@ -436,7 +435,7 @@ Partial Public Class Bills
 
 
                         If oBill.AmountDueInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@AmountDueInHomeCurrency", Convert.ToDecimal(oBill.AmountDueInHomeCurrency))
+                            .Parameters.AddWithValue("@AmountDueInHomeCurrency", Convert.ToDecimal(oBill.AmountDueInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             vfields = vfields & ",AmountDueInHomeCurrency"
                             vvalues = vvalues & ",@AmountDueInHomeCurrency"
                         End If
@@ -557,7 +556,7 @@ Partial Public Class Bills
 
 
                         If oBill.OpenAmount <> "" Then
-                            .Parameters.AddWithValue("@OpenAmount", Convert.ToDecimal(oBill.OpenAmount))
+                            .Parameters.AddWithValue("@OpenAmount", Convert.ToDecimal(oBill.OpenAmount, Globalization.CultureInfo.InvariantCulture))
                             vfields = vfields & ",OpenAmount"
                             vvalues = vvalues & ",@OpenAmount"
                         End If
@@ -578,7 +577,7 @@ Partial Public Class Bills
                         ' The statement text is assembled only here, after every parameter has
                         ' been added. A conversion failure above throws before this line, so in
                         ' that case the logged query is just "INSERT INTO bill ( ".
-                        query = query & vfields & " ) " & "VALUES ( " & vvalues & " )"
+                        query = query & vfields.TrimStart(","c) & " ) " & "VALUES ( " & vvalues.TrimStart(","c) & " )"
 
                         'execute insert
                         .Connection = oConnSQL
@@ -596,6 +595,7 @@ Partial Public Class Bills
                 End If
 
             Catch ex As Exception
+                If commandSQL IsNot Nothing Then commandSQL.Dispose()
                 ' The log line carries the statement text but not the parameter values. Depending
                 ' on where the failure happened, query holds the existence SELECT, a partly built
                 ' UPDATE, or the full statement.
@@ -692,7 +692,7 @@ Partial Public Class Bills
                                 End If
 
                                 If LinkedTxn.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(LinkedTxn.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(LinkedTxn.Amount, Globalization.CultureInfo.InvariantCulture))
                                     vfields = vfields & ",Amount"
                                     vvalues = vvalues & ",@Amount"
                                 End If
@@ -718,7 +718,7 @@ Partial Public Class Bills
 
                                 ' Built after every parameter, so a conversion failure above
                                 ' leaves query as "INSERT INTO linkedtxnret ( " in the log.
-                                query = query & vfields & " ) " & "VALUES ( " & vvalues & " )"
+                                query = query & vfields.TrimStart(","c) & " ) " & "VALUES ( " & vvalues.TrimStart(","c) & " )"
 
                                 'execute insert
                                 .Connection = oConnSQL
@@ -727,6 +727,7 @@ Partial Public Class Bills
                             End With
                             commandSQL.ExecuteNonQuery()
                         Catch ex As Exception
+                            If commandSQL IsNot Nothing Then commandSQL.Dispose()
                             ' Logged under the linked line's TxnID with the name LinkedTxn, so the
                             ' error can be told apart from bill-level errors.
                             glog.LogEntry(gError, "Error Populating Sql Server db. TxnID:" & LinkedTxn.TxnID & ". " & query & " " & ex.Message, gMyName, False)
@@ -803,9 +804,9 @@ Partial Public Class Bills
                                 End If
 
                                 If ExpenseLineRet.Amount <> "" Then
-                                    ' Parsed with the current culture, and failure throws into
+                                    ' Parsed with the invariant culture, and failure throws into
                                     ' this line's Catch.
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(ExpenseLineRet.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(ExpenseLineRet.Amount, Globalization.CultureInfo.InvariantCulture))
                                     vfields = vfields & ",Amount"
                                     vvalues = vvalues & ",@Amount"
                                 End If
@@ -984,7 +985,7 @@ Partial Public Class Bills
 
                                 ' Assembled only after all parameters, so a failed conversion logs
                                 ' just the INSERT prefix.
-                                query = query & vfields & " ) " & "VALUES ( " & vvalues & " )"
+                                query = query & vfields.TrimStart(","c) & " ) " & "VALUES ( " & vvalues.TrimStart(","c) & " )"
 
                                 'execute insert
                                 .Connection = oConnSQL
@@ -993,6 +994,7 @@ Partial Public Class Bills
                             End With
                             commandSQL.ExecuteNonQuery()
                         Catch ex As Exception
+                            If commandSQL IsNot Nothing Then commandSQL.Dispose()
                             ' Logged under the expense line's TxnLineID with the name
                             ' ExpenseLineRet.
                             glog.LogEntry(gError, "Error Populating Sql Server db. TxnLineID:" & ExpenseLineRet.TxnLineID & ". " & query & " " & ex.Message, gMyName, False)
@@ -1126,9 +1128,9 @@ Partial Public Class Bills
 
 
                                 If ItemLineRet.Quantity <> "" Then
-                                    ' Quantity is parsed as a Decimal with the current culture, so
+                                    ' Quantity is parsed as a Decimal with the invariant culture, so
                                     ' fractional quantities are kept.
-                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(ItemLineRet.Quantity))
+                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(ItemLineRet.Quantity, Globalization.CultureInfo.InvariantCulture))
                                     vfields = vfields & ",Quantity"
                                     vvalues = vvalues & ",@Quantity"
                                 End If
@@ -1154,13 +1156,13 @@ Partial Public Class Bills
                                 If ItemLineRet.Cost <> "" Then
                                     ' Cost and Amount are parsed separately. Neither is derived
                                     ' from Quantity here.
-                                    .Parameters.AddWithValue("@Cost", Convert.ToDecimal(ItemLineRet.Cost))
+                                    .Parameters.AddWithValue("@Cost", Convert.ToDecimal(ItemLineRet.Cost, Globalization.CultureInfo.InvariantCulture))
                                     vfields = vfields & ",Cost"
                                     vvalues = vvalues & ",@Cost"
                                 End If
 
                                 If ItemLineRet.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(ItemLineRet.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(ItemLineRet.Amount, Globalization.CultureInfo.InvariantCulture))
                                     vfields = vfields & ",Amount"
                                     vvalues = vvalues & ",@Amount"
                                 End If
@@ -1335,7 +1337,7 @@ Partial Public Class Bills
 
                                 ' Assembled only after all parameters, so a conversion failure
                                 ' logs only "INSERT INTO itemlineret ( ".
-                                query = query & vfields & " ) " & "VALUES ( " & vvalues & " )"
+                                query = query & vfields.TrimStart(","c) & " ) " & "VALUES ( " & vvalues.TrimStart(","c) & " )"
 
                                 'execute insert
                                 .Connection = oConnSQL
@@ -1344,6 +1346,7 @@ Partial Public Class Bills
                             End With
                             commandSQL.ExecuteNonQuery()
                         Catch ex As Exception
+                            If commandSQL IsNot Nothing Then commandSQL.Dispose()
                             ' Logged under the item line's TxnLineID with the name ItemLineRet.
                             glog.LogEntry(gError, "Error Populating Sql Server db. TxnLineID:" & ItemLineRet.TxnLineID & ". " & query & " " & ex.Message, gMyName, False)
                             'add sql error
@@ -1439,9 +1442,9 @@ Partial Public Class Bills
                                 End If
 
                                 If ItemGroupLineRet.Quantity <> "" Then
-                                    ' Parsed as a Decimal with the current culture, and a failure
+                                    ' Parsed as a Decimal with the invariant culture, and a failure
                                     ' throws into this group's Catch.
-                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(ItemGroupLineRet.Quantity))
+                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(ItemGroupLineRet.Quantity, Globalization.CultureInfo.InvariantCulture))
                                     vfields = vfields & ",Quantity"
                                     vvalues = vvalues & ",@Quantity"
                                 End If
@@ -1467,7 +1470,7 @@ Partial Public Class Bills
                                 If ItemGroupLineRet.TotalAmount <> "" Then
                                     ' TotalAmount is written as received and is not summed from
                                     ' the nested lines.
-                                    .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(ItemGroupLineRet.TotalAmount))
+                                    .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(ItemGroupLineRet.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                                     vfields = vfields & ",TotalAmount"
                                     vvalues = vvalues & ",@TotalAmount"
                                 End If
@@ -1578,7 +1581,7 @@ Partial Public Class Bills
                                 End If
 
                                 ' Assembled only after all parameters are added.
-                                query = query & vfields & " ) " & "VALUES ( " & vvalues & " )"
+                                query = query & vfields.TrimStart(","c) & " ) " & "VALUES ( " & vvalues.TrimStart(","c) & " )"
 
                                 'execute insert
                                 .Connection = oConnSQL
@@ -1695,9 +1698,9 @@ Partial Public Class Bills
 
 
                                     If ItemLineRet.Quantity <> "" Then
-                                        ' A culture-dependent Decimal parse. A failure here ends
+                                        ' An invariant-culture Decimal parse. A failure here ends
                                         ' this group's remaining nested inserts.
-                                        .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(ItemLineRet.Quantity))
+                                        .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(ItemLineRet.Quantity, Globalization.CultureInfo.InvariantCulture))
                                         vfields = vfields & ",Quantity"
                                         vvalues = vvalues & ",@Quantity"
                                     End If
@@ -1721,13 +1724,13 @@ Partial Public Class Bills
                                     End If
 
                                     If ItemLineRet.Cost <> "" Then
-                                        .Parameters.AddWithValue("@Cost", Convert.ToDecimal(ItemLineRet.Cost))
+                                        .Parameters.AddWithValue("@Cost", Convert.ToDecimal(ItemLineRet.Cost, Globalization.CultureInfo.InvariantCulture))
                                         vfields = vfields & ",Cost"
                                         vvalues = vvalues & ",@Cost"
                                     End If
 
                                     If ItemLineRet.Amount <> "" Then
-                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(ItemLineRet.Amount))
+                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(ItemLineRet.Amount, Globalization.CultureInfo.InvariantCulture))
                                         vfields = vfields & ",Amount"
                                         vvalues = vvalues & ",@Amount"
                                     End If
@@ -1904,7 +1907,7 @@ Partial Public Class Bills
 
                                     ' Assembled only after all parameters, so a conversion failure
                                     ' logs the INSERT prefix.
-                                    query = query & vfields & " ) " & "VALUES ( " & vvalues & " )"
+                                    query = query & vfields.TrimStart(","c) & " ) " & "VALUES ( " & vvalues.TrimStart(","c) & " )"
 
                                     'execute insert
                                     .Connection = oConnSQL
@@ -1917,6 +1920,7 @@ Partial Public Class Bills
                             Next
 
                         Catch ex As Exception
+                            If commandSQL IsNot Nothing Then commandSQL.Dispose()
                             ' The log carries the group's TxnLineID even when a nested item line
                             ' failed, and query then holds the nested statement.
                             glog.LogEntry(gError, "Error Populating Sql Server db. TxnLineID:" & ItemGroupLineRet.TxnLineID & ". " & query & " " & ex.Message, gMyName, False)

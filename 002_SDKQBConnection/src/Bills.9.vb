@@ -51,6 +51,7 @@ Partial Public Class Bills
                     ' taken for an empty key.
                     commandMySQL.Parameters.AddWithValue("@TxnID", oBill.TxnID)
                     iCnt = commandMySQL.ExecuteScalar()
+                    commandMySQL.Dispose()
                 End If
 
                 ' iCnt is an Object because ExecuteScalar returns one, so this comparison is
@@ -159,10 +160,10 @@ Partial Public Class Bills
                             sqlString = sqlString & ",DueDate=@DueDate"
                         End If
                         If oBill.AmountDue <> "" Then
-                            ' Convert.ToDecimal also uses the current culture, so the decimal
-                            ' separator in the source text has to match it. A value such as "abc"
+                            ' Convert.ToDecimal uses the invariant culture, so the decimal
+                            ' separator in the source text is always ".". A value such as "abc"
                             ' throws FormatException and the bill is skipped.
-                            .Parameters.AddWithValue("@AmountDue", Convert.ToDecimal(oBill.AmountDue))
+                            .Parameters.AddWithValue("@AmountDue", Convert.ToDecimal(oBill.AmountDue, Globalization.CultureInfo.InvariantCulture))
                             sqlString = sqlString & ",AmountDue=@AmountDue"
                         End If
                         If oBill.CurrencyRef_ListID <> "" Then
@@ -174,7 +175,7 @@ Partial Public Class Bills
                             sqlString = sqlString & ",CurrencyRef_FullName=@CurrencyRef_FullName"
                         End If
                         If oBill.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(oBill.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(oBill.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             sqlString = sqlString & ",ExchangeRate=@ExchangeRate"
                         End If
                         If oBill.ClearExpenseLines <> "" Then
@@ -190,7 +191,7 @@ Partial Public Class Bills
                             sqlString = sqlString & ",ClearItemLines=@ClearItemLines"
                         End If
                         If oBill.AmountDueInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@AmountDueInHomeCurrency", Convert.ToDecimal(oBill.AmountDueInHomeCurrency))
+                            .Parameters.AddWithValue("@AmountDueInHomeCurrency", Convert.ToDecimal(oBill.AmountDueInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             sqlString = sqlString & ",AmountDueInHomeCurrency=@AmountDueInHomeCurrency"
                         End If
                         If oBill.RefNumber <> "" Then
@@ -226,7 +227,7 @@ Partial Public Class Bills
                             sqlString = sqlString & ",IsPaid=@IsPaid"
                         End If
                         If oBill.OpenAmount <> "" Then
-                            .Parameters.AddWithValue("@OpenAmount", Convert.ToDecimal(oBill.OpenAmount))
+                            .Parameters.AddWithValue("@OpenAmount", Convert.ToDecimal(oBill.OpenAmount, Globalization.CultureInfo.InvariantCulture))
                             sqlString = sqlString & ",OpenAmount=@OpenAmount"
                         End If
                         If oBill.ExternalGUID <> "" Then
@@ -249,10 +250,8 @@ Partial Public Class Bills
                         ' must be added above this block. Example with TimeCreated, Memo and TxnID
                         ' set: "UPDATE bill Set TimeCreated
                         ' =@TimeCreated,Memo=@Memo,LSData=@LSData WHERE TxnID=@TxnID".
-                        If oBill.TxnID <> "" Then
-                            .Parameters.AddWithValue("@TxnID", oBill.TxnID)
-                            sqlString = sqlString & " WHERE TxnID=@TxnID"
-                        End If
+                        .Parameters.AddWithValue("@TxnID", If(oBill.TxnID, ""))
+                        sqlString = sqlString & " WHERE TxnID=@TxnID"
                         ' oConnMySQL must already be open when this method is called.
                         .Connection = oConnMySQL
                         .CommandType = CommandType.Text
@@ -278,9 +277,9 @@ Partial Public Class Bills
                     With commandMySQL
                         .Parameters.Clear()
 
-                        ' TxnID is the only column added without a leading comma, so the column
-                        ' and value lists are only well formed when TxnID is non-empty and stays
-                        ' first.
+                        ' TxnID is the only column added without a leading comma, so it stays
+                        ' first; the comma left in front when TxnID is empty is trimmed when the
+                        ' statement is built.
                         If oBill.TxnID <> "" Then
                             .Parameters.AddWithValue("@TxnID", oBill.TxnID)
                             sqlStringC = sqlStringC & "TxnID"
@@ -337,7 +336,7 @@ Partial Public Class Bills
                             sqlValuesC = sqlValuesC & ",@DueDate"
                         End If
                         If oBill.AmountDue <> "" Then
-                            .Parameters.AddWithValue("@AmountDue", Convert.ToDecimal(oBill.AmountDue))
+                            .Parameters.AddWithValue("@AmountDue", Convert.ToDecimal(oBill.AmountDue, Globalization.CultureInfo.InvariantCulture))
                             sqlStringC = sqlStringC & ",AmountDue"
                             sqlValuesC = sqlValuesC & ",@AmountDue"
                         End If
@@ -352,7 +351,7 @@ Partial Public Class Bills
                             sqlValuesC = sqlValuesC & ",@CurrencyRef_FullName"
                         End If
                         If oBill.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(oBill.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(oBill.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             sqlStringC = sqlStringC & ",ExchangeRate"
                             sqlValuesC = sqlValuesC & ",@ExchangeRate"
                         End If
@@ -367,7 +366,7 @@ Partial Public Class Bills
                             sqlValuesC = sqlValuesC & ",@ClearItemLines"
                         End If
                         If oBill.AmountDueInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@AmountDueInHomeCurrency", Convert.ToDecimal(oBill.AmountDueInHomeCurrency))
+                            .Parameters.AddWithValue("@AmountDueInHomeCurrency", Convert.ToDecimal(oBill.AmountDueInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             sqlStringC = sqlStringC & ",AmountDueInHomeCurrency"
                             sqlValuesC = sqlValuesC & ",@AmountDueInHomeCurrency"
                         End If
@@ -463,7 +462,7 @@ Partial Public Class Bills
                             sqlValuesC = sqlValuesC & ",@VendorAddress_Note"
                         End If
                         If oBill.OpenAmount <> "" Then
-                            .Parameters.AddWithValue("@OpenAmount", Convert.ToDecimal(oBill.OpenAmount))
+                            .Parameters.AddWithValue("@OpenAmount", Convert.ToDecimal(oBill.OpenAmount, Globalization.CultureInfo.InvariantCulture))
                             sqlStringC = sqlStringC & ",OpenAmount"
                             sqlValuesC = sqlValuesC & ",@OpenAmount"
                         End If
@@ -488,7 +487,7 @@ Partial Public Class Bills
                         ' per column. With only TxnID and Memo set this gives "INSERT INTO bill (
                         ' TxnID,Memo ) VALUES ( @TxnID,@Memo )". Column order itself does not
                         ' matter because values are bound by name.
-                        sqlString = sqlString & sqlStringC & " ) VALUES ( " & sqlValuesC & " )"
+                        sqlString = sqlString & sqlStringC.TrimStart(","c) & " ) VALUES ( " & sqlValuesC.TrimStart(","c) & " )"
                         .Connection = oConnMySQL
                         .CommandType = CommandType.Text
                         .CommandText = sqlString
@@ -501,6 +500,7 @@ Partial Public Class Bills
                 End If
 
             Catch ex As Exception
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 ' A failure anywhere in this bill skips the bill and moves on to the next one.
                 ' Failures include the lookup, a conversion or the statement itself. gRowsAdded
                 ' and gRowsUpdated are not incremented. sqlString holds the text as far as it got:
@@ -583,7 +583,7 @@ Partial Public Class Bills
                                     sqlValuesC = sqlValuesC & ",@LinkType"
                                 End If
                                 If lObj.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(lObj.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(lObj.Amount, Globalization.CultureInfo.InvariantCulture))
                                     sqlStringC = sqlStringC & ",Amount"
                                     sqlValuesC = sqlValuesC & ",@Amount"
                                 End If
@@ -608,7 +608,7 @@ Partial Public Class Bills
                                 ' Example with TxnID, TxnType, Amount and SeqNum set: "INSERT INTO
                                 ' linkedtxnret ( TxnID,TxnType,Amount,SeqNum ) VALUES (
                                 ' @TxnID,@TxnType,@Amount,@SeqNum )".
-                                sqlString = sqlString & sqlStringC & " ) VALUES ( " & sqlValuesC & " )"
+                                sqlString = sqlString & sqlStringC.TrimStart(","c) & " ) VALUES ( " & sqlValuesC.TrimStart(","c) & " )"
                                 .Connection = oConnMySQL
                                 .CommandType = CommandType.Text
                                 .CommandText = sqlString
@@ -617,6 +617,7 @@ Partial Public Class Bills
                             commandMySQL.ExecuteNonQuery()
 
                         Catch ex As Exception
+                            If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                             ' A failing linked transaction is skipped and the rest of the list is
                             ' still inserted. Because the old rows were already deleted, the bill
                             ' can end up with fewer rows than its source list.
@@ -677,7 +678,7 @@ Partial Public Class Bills
                                     sqlValuesC = sqlValuesC & ",@AccountRef_FullName"
                                 End If
                                 If lObj.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(lObj.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(lObj.Amount, Globalization.CultureInfo.InvariantCulture))
                                     sqlStringC = sqlStringC & ",Amount"
                                     sqlValuesC = sqlValuesC & ",@Amount"
                                 End If
@@ -826,7 +827,7 @@ Partial Public Class Bills
                                 End If
 
 
-                                sqlString = sqlString & sqlStringC & " ) VALUES ( " & sqlValuesC & " )"
+                                sqlString = sqlString & sqlStringC.TrimStart(","c) & " ) VALUES ( " & sqlValuesC.TrimStart(","c) & " )"
                                 .Connection = oConnMySQL
                                 .CommandType = CommandType.Text
                                 .CommandText = sqlString
@@ -835,6 +836,7 @@ Partial Public Class Bills
                             commandMySQL.ExecuteNonQuery()
 
                         Catch ex As Exception
+                            If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                             ' A failing expense line is skipped and the remaining lines still go
                             ' in, so after the delete above a bill can end up with only part of
                             ' its expense lines.
@@ -943,9 +945,9 @@ Partial Public Class Bills
                                 End If
                                 If lObj.Quantity <> "" Then
                                     ' Quantity, Cost and Amount go through Convert.ToDecimal with
-                                    ' the current culture. Text that does not parse skips this
+                                    ' the invariant culture. Text that does not parse skips this
                                     ' line only, not the bill.
-                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(lObj.Quantity))
+                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(lObj.Quantity, Globalization.CultureInfo.InvariantCulture))
                                     sqlStringC = sqlStringC & ",Quantity"
                                     sqlValuesC = sqlValuesC & ",@Quantity"
                                 End If
@@ -965,12 +967,12 @@ Partial Public Class Bills
                                     sqlValuesC = sqlValuesC & ",@OverrideUOMSetRef_FullName"
                                 End If
                                 If lObj.Cost <> "" Then
-                                    .Parameters.AddWithValue("@Cost", Convert.ToDecimal(lObj.Cost))
+                                    .Parameters.AddWithValue("@Cost", Convert.ToDecimal(lObj.Cost, Globalization.CultureInfo.InvariantCulture))
                                     sqlStringC = sqlStringC & ",Cost"
                                     sqlValuesC = sqlValuesC & ",@Cost"
                                 End If
                                 If lObj.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(lObj.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(lObj.Amount, Globalization.CultureInfo.InvariantCulture))
                                     sqlStringC = sqlStringC & ",Amount"
                                     sqlValuesC = sqlValuesC & ",@Amount"
                                 End If
@@ -1119,7 +1121,7 @@ Partial Public Class Bills
                                 ' Example with TxnLineID, ItemRef_ListID and Amount set: "INSERT
                                 ' INTO itemlineret ( TxnLineID,ItemRef_ListID,Amount ) VALUES (
                                 ' @TxnLineID,@ItemRef_ListID,@Amount )".
-                                sqlString = sqlString & sqlStringC & " ) VALUES ( " & sqlValuesC & " )"
+                                sqlString = sqlString & sqlStringC.TrimStart(","c) & " ) VALUES ( " & sqlValuesC.TrimStart(","c) & " )"
                                 .Connection = oConnMySQL
                                 .CommandType = CommandType.Text
                                 .CommandText = sqlString
@@ -1127,6 +1129,7 @@ Partial Public Class Bills
                             commandMySQL.ExecuteNonQuery()
 
                         Catch ex As Exception
+                            If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                             ' The value logged here is the line's TxnLineID. A failing item line
                             ' is skipped and the rest are still inserted.
                             glog.LogEntry(gError, "Error Populating MySQL Server db. TxnID:" & lObj.TxnLineID & ". " & sqlString & " " & ex.Message, gMyName, False)
@@ -1210,7 +1213,7 @@ Partial Public Class Bills
                                     sqlValuesC = sqlValuesC & ",@Description"
                                 End If
                                 If lObj.Quantity <> "" Then
-                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(lObj.Quantity))
+                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(lObj.Quantity, Globalization.CultureInfo.InvariantCulture))
                                     sqlStringC = sqlStringC & ",Quantity"
                                     sqlValuesC = sqlValuesC & ",@Quantity"
                                 End If
@@ -1230,9 +1233,9 @@ Partial Public Class Bills
                                     sqlValuesC = sqlValuesC & ",@OverrideUOMSetRef_FullName"
                                 End If
                                 If lObj.TotalAmount <> "" Then
-                                    ' TotalAmount is parsed with the current culture; a value that
+                                    ' TotalAmount is parsed with the invariant culture; a value that
                                     ' fails stops this group and all of its child lines.
-                                    .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(lObj.TotalAmount))
+                                    .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(lObj.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                                     sqlStringC = sqlStringC & ",TotalAmount"
                                     sqlValuesC = sqlValuesC & ",@TotalAmount"
                                 End If
@@ -1325,7 +1328,7 @@ Partial Public Class Bills
                                 End If
 
 
-                                sqlString = sqlString & sqlStringC & " ) VALUES ( " & sqlValuesC & " )"
+                                sqlString = sqlString & sqlStringC.TrimStart(","c) & " ) VALUES ( " & sqlValuesC.TrimStart(","c) & " )"
                                 .Connection = oConnMySQL
                                 .CommandType = CommandType.Text
                                 .CommandText = sqlString
@@ -1418,7 +1421,7 @@ Partial Public Class Bills
                                         sqlValuesC = sqlValuesC & ",@Description"
                                     End If
                                     If lObjC.Quantity <> "" Then
-                                        .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(lObjC.Quantity))
+                                        .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(lObjC.Quantity, Globalization.CultureInfo.InvariantCulture))
                                         sqlStringC = sqlStringC & ",Quantity"
                                         sqlValuesC = sqlValuesC & ",@Quantity"
                                     End If
@@ -1438,12 +1441,12 @@ Partial Public Class Bills
                                         sqlValuesC = sqlValuesC & ",@OverrideUOMSetRef_FullName"
                                     End If
                                     If lObjC.Cost <> "" Then
-                                        .Parameters.AddWithValue("@Cost", Convert.ToDecimal(lObjC.Cost))
+                                        .Parameters.AddWithValue("@Cost", Convert.ToDecimal(lObjC.Cost, Globalization.CultureInfo.InvariantCulture))
                                         sqlStringC = sqlStringC & ",Cost"
                                         sqlValuesC = sqlValuesC & ",@Cost"
                                     End If
                                     If lObjC.Amount <> "" Then
-                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(lObjC.Amount))
+                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(lObjC.Amount, Globalization.CultureInfo.InvariantCulture))
                                         sqlStringC = sqlStringC & ",Amount"
                                         sqlValuesC = sqlValuesC & ",@Amount"
                                     End If
@@ -1592,7 +1595,7 @@ Partial Public Class Bills
 
                                     ' Each child line is a separate INSERT run on its own, one
                                     ' ExecuteNonQuery per line.
-                                    sqlString = sqlString & sqlStringC & " ) VALUES ( " & sqlValuesC & " )"
+                                    sqlString = sqlString & sqlStringC.TrimStart(","c) & " ) VALUES ( " & sqlValuesC.TrimStart(","c) & " )"
                                     .Connection = oConnMySQL
                                     .CommandType = CommandType.Text
                                     .CommandText = sqlString
@@ -1602,6 +1605,7 @@ Partial Public Class Bills
                             Next
 
                         Catch ex As Exception
+                            If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                             ' The failing statement could be the group row or any one of its child
                             ' lines. The log always shows the group's TxnLineID, while sqlString
                             ' shows whichever statement was being built or run.
