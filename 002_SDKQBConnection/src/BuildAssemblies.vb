@@ -160,12 +160,12 @@ Public Class BuildAssemblies
 
         Dim returnErrorMessage As String = ""
         Dim remainingRecord As Integer = gtotalRecord
+        Dim t As Thread = Nothing
 
         Try
             mResponseQueue = New Queue(Of String)
             mRecordCount = 0
             buildAssemblyList = New List(Of BuildAssembly)
-            Dim t As Thread
             RaiseEvent StatusEvent("Querying QuickBooks")
 
             If gCancel Then
@@ -186,6 +186,7 @@ Public Class BuildAssemblies
             End If
 
             If OpenDatabaseConnection() = False Then
+                t.Abort()
                 glog.LogEntry(gError, "Error Populating BuildAssembly Table. NO database connection.", gMyName, False)
                 RaiseEvent CancelEvent()
                 Return False
@@ -204,9 +205,17 @@ Public Class BuildAssemblies
                     Return False
                 End If
 
-                ' The producer thread may not have queued a block yet. The loop keeps polling, and
-                ' each pass checks gCancel first.
+                ' The producer thread may not have queued a block yet. The loop keeps polling with
+                ' a short wait, and each pass checks gCancel first. Once the producer has ended
+                ' with nothing left to write, the loop ends; a producer that failed before reading
+                ' every record ends the load without the end query.
                 If mBuildAssemblyParsedQueue.Count = 0 Then
+                    If Not t.IsAlive AndAlso mBuildAssemblyParsedQueue.Count = 0 Then
+                        If mRecordCount >= gtotalRecord Then Exit Do
+                        glog.LogEntry(gError, "Populate Block MultiThreat BuildAssembly  Table. Producer stopped before all records were read.", gMyName, False)
+                        Return False
+                    End If
+                    Thread.Sleep(10)
                     Continue Do
                 End If
 
@@ -240,6 +249,9 @@ Public Class BuildAssemblies
             Return True
 
         Catch ex As Exception
+            If t IsNot Nothing Then
+                t.Abort()
+            End If
             glog.LogEntry(gError, "Populate Block MultiThreat BuildAssembly  Table. " & ex.Message, gMyName, False)
             NewError(TableNameQB, "PopulateBlockMultiThreat", ex.Message, "", Nothing)
             TraceErrorSave(TableNameQB, "")
@@ -297,7 +309,7 @@ Public Class BuildAssemblies
                 End If
 
                 'Wait before queueing more records to avoid a full memory exception, if queue is too big
-                Do While mResponseQueue.Count > 10
+                Do While mBuildAssemblyParsedQueue.Count > 10
                     Thread.Sleep(100)
                 Loop
 
@@ -803,7 +815,7 @@ Public Class BuildAssemblies
                 End If
 
             Else
-                gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempBuildAssembly.TxnID, gXmlBuilder.GetXmlRequest))
+                gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempBuildAssembly.TxnID, ""))
                 ' The validation message is stored in place of a QuickBooks response for this
                 ' TxnID.
                 gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempBuildAssembly.TxnID, ErrorMsg))
@@ -913,7 +925,7 @@ Retry:
                 End If
 
             Else
-                gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempBuildAssembly.TxnID, gXmlBuilder.GetXmlRequest))
+                gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempBuildAssembly.TxnID, ""))
                 ' The validation message is stored in place of a QuickBooks response for this
                 ' TxnID.
                 gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempBuildAssembly.TxnID, ErrorMsgNoUpdate))
@@ -949,6 +961,7 @@ Retry:
             End Select
         Catch ex As Exception
             glog.LogEntry(gError, "Error Sending BuildAssembly Response to database. " & ex.Message, gMyName, False)
+            NewError(TableNameQB, "SendResponseToDatabase", ex.Message, "", Nothing)
         End Try
     End Sub
 
@@ -1072,20 +1085,20 @@ Retry:
                             sql1 &= ",IsPending=@IsPending"
                         End If
                         If buildRecord.QuantityToBuild <> "" Then
-                            ' Convert.ToDecimal parses with the current culture of the thread.
-                            .Parameters.AddWithValue("@QuantityToBuild", Convert.ToDecimal(buildRecord.QuantityToBuild))
+                            ' Convert.ToDecimal parses with the invariant culture.
+                            .Parameters.AddWithValue("@QuantityToBuild", Convert.ToDecimal(buildRecord.QuantityToBuild, Globalization.CultureInfo.InvariantCulture))
                             sql1 &= ",QuantityToBuild=@QuantityToBuild"
                         End If
                         If buildRecord.QuantityCanBuild <> "" Then
-                            .Parameters.AddWithValue("@QuantityCanBuild", Convert.ToDecimal(buildRecord.QuantityCanBuild))
+                            .Parameters.AddWithValue("@QuantityCanBuild", Convert.ToDecimal(buildRecord.QuantityCanBuild, Globalization.CultureInfo.InvariantCulture))
                             sql1 &= ",QuantityCanBuild=@QuantityCanBuild"
                         End If
                         If buildRecord.QuantityOnHand <> "" Then
-                            .Parameters.AddWithValue("@QuantityOnHand", Convert.ToDecimal(buildRecord.QuantityOnHand))
+                            .Parameters.AddWithValue("@QuantityOnHand", Convert.ToDecimal(buildRecord.QuantityOnHand, Globalization.CultureInfo.InvariantCulture))
                             sql1 &= ",QuantityOnHand=@QuantityOnHand"
                         End If
                         If buildRecord.QuantityOnSalesOrder <> "" Then
-                            .Parameters.AddWithValue("@QuantityOnSalesOrder", Convert.ToDecimal(buildRecord.QuantityOnSalesOrder))
+                            .Parameters.AddWithValue("@QuantityOnSalesOrder", Convert.ToDecimal(buildRecord.QuantityOnSalesOrder, Globalization.CultureInfo.InvariantCulture))
                             sql1 &= ",QuantityOnSalesOrder=@QuantityOnSalesOrder"
                         End If
                         If buildRecord.ExternalGUID <> "" Then
@@ -1103,10 +1116,9 @@ Retry:
                         End If
                         ' Added last so that it matches the WHERE placeholder at the end of the
                         ' statement, as positional binding requires.
-                        If buildRecord.TxnID <> "" Then
-                            .Parameters.AddWithValue("@TxnID", buildRecord.TxnID)
-                            sql1 &= " WHERE TxnID=@TxnID"
-                        End If
+                        .Parameters.AddWithValue("@TxnID", If(buildRecord.TxnID, ""))
+                        sql1 &= " WHERE TxnID=@TxnID"
+                        sql1 = sql1.Replace("UPDATE buildassembly Set ,", "UPDATE buildassembly Set ")
 
                         .Connection = oConnAccess
                         .CommandType = CommandType.Text
@@ -1214,22 +1226,22 @@ Retry:
                             sql3 &= ",@IsPending"
                         End If
                         If buildRecord.QuantityToBuild <> "" Then
-                            .Parameters.AddWithValue("@QuantityToBuild", Convert.ToDecimal(buildRecord.QuantityToBuild))
+                            .Parameters.AddWithValue("@QuantityToBuild", Convert.ToDecimal(buildRecord.QuantityToBuild, Globalization.CultureInfo.InvariantCulture))
                             sql2 &= ",QuantityToBuild"
                             sql3 &= ",@QuantityToBuild"
                         End If
                         If buildRecord.QuantityCanBuild <> "" Then
-                            .Parameters.AddWithValue("@QuantityCanBuild", Convert.ToDecimal(buildRecord.QuantityCanBuild))
+                            .Parameters.AddWithValue("@QuantityCanBuild", Convert.ToDecimal(buildRecord.QuantityCanBuild, Globalization.CultureInfo.InvariantCulture))
                             sql2 &= ",QuantityCanBuild"
                             sql3 &= ",@QuantityCanBuild"
                         End If
                         If buildRecord.QuantityOnHand <> "" Then
-                            .Parameters.AddWithValue("@QuantityOnHand", Convert.ToDecimal(buildRecord.QuantityOnHand))
+                            .Parameters.AddWithValue("@QuantityOnHand", Convert.ToDecimal(buildRecord.QuantityOnHand, Globalization.CultureInfo.InvariantCulture))
                             sql2 &= ",QuantityOnHand"
                             sql3 &= ",@QuantityOnHand"
                         End If
                         If buildRecord.QuantityOnSalesOrder <> "" Then
-                            .Parameters.AddWithValue("@QuantityOnSalesOrder", Convert.ToDecimal(buildRecord.QuantityOnSalesOrder))
+                            .Parameters.AddWithValue("@QuantityOnSalesOrder", Convert.ToDecimal(buildRecord.QuantityOnSalesOrder, Globalization.CultureInfo.InvariantCulture))
                             sql2 &= ",QuantityOnSalesOrder"
                             sql3 &= ",@QuantityOnSalesOrder"
                         End If
@@ -1339,12 +1351,12 @@ Retry:
                                     sql3 &= ",@FooDesc"
                                 End If
                                 If lineRet.QuantityOnHand <> "" Then
-                                    .Parameters.AddWithValue("@QuantityOnHand", Convert.ToDecimal(lineRet.QuantityOnHand))
+                                    .Parameters.AddWithValue("@QuantityOnHand", Convert.ToDecimal(lineRet.QuantityOnHand, Globalization.CultureInfo.InvariantCulture))
                                     sql2 &= ",QuantityOnHand"
                                     sql3 &= ",@QuantityOnHand"
                                 End If
                                 If lineRet.QuantityNeeded <> "" Then
-                                    .Parameters.AddWithValue("@QuantityNeeded", Convert.ToDecimal(lineRet.QuantityNeeded))
+                                    .Parameters.AddWithValue("@QuantityNeeded", Convert.ToDecimal(lineRet.QuantityNeeded, Globalization.CultureInfo.InvariantCulture))
                                     sql2 &= ",QuantityNeeded"
                                     sql3 &= ",@QuantityNeeded"
                                 End If
@@ -1496,19 +1508,19 @@ Retry:
                             sql1 &= ",IsPending=@IsPending"
                         End If
                         If buildRecord.QuantityToBuild <> "" Then
-                            .Parameters.AddWithValue("@QuantityToBuild", Convert.ToDecimal(buildRecord.QuantityToBuild))
+                            .Parameters.AddWithValue("@QuantityToBuild", Convert.ToDecimal(buildRecord.QuantityToBuild, Globalization.CultureInfo.InvariantCulture))
                             sql1 &= ",QuantityToBuild=@QuantityToBuild"
                         End If
                         If buildRecord.QuantityCanBuild <> "" Then
-                            .Parameters.AddWithValue("@QuantityCanBuild", Convert.ToDecimal(buildRecord.QuantityCanBuild))
+                            .Parameters.AddWithValue("@QuantityCanBuild", Convert.ToDecimal(buildRecord.QuantityCanBuild, Globalization.CultureInfo.InvariantCulture))
                             sql1 &= ",QuantityCanBuild=@QuantityCanBuild"
                         End If
                         If buildRecord.QuantityOnHand <> "" Then
-                            .Parameters.AddWithValue("@QuantityOnHand", Convert.ToDecimal(buildRecord.QuantityOnHand))
+                            .Parameters.AddWithValue("@QuantityOnHand", Convert.ToDecimal(buildRecord.QuantityOnHand, Globalization.CultureInfo.InvariantCulture))
                             sql1 &= ",QuantityOnHand=@QuantityOnHand"
                         End If
                         If buildRecord.QuantityOnSalesOrder <> "" Then
-                            .Parameters.AddWithValue("@QuantityOnSalesOrder", Convert.ToDecimal(buildRecord.QuantityOnSalesOrder))
+                            .Parameters.AddWithValue("@QuantityOnSalesOrder", Convert.ToDecimal(buildRecord.QuantityOnSalesOrder, Globalization.CultureInfo.InvariantCulture))
                             sql1 &= ",QuantityOnSalesOrder=@QuantityOnSalesOrder"
                         End If
                         If buildRecord.ExternalGUID <> "" Then
@@ -1522,10 +1534,9 @@ Retry:
                             .Parameters.AddWithValue("@UserData", buildRecord.UserData)
                             sql1 &= ",UserData=@UserData"
                         End If
-                        If buildRecord.TxnID <> "" Then
-                            .Parameters.AddWithValue("@TxnID", buildRecord.TxnID)
-                            sql1 &= " WHERE TxnID=@TxnID"
-                        End If
+                        .Parameters.AddWithValue("@TxnID", If(buildRecord.TxnID, ""))
+                        sql1 &= " WHERE TxnID=@TxnID"
+                        sql1 = sql1.Replace("UPDATE buildassembly Set ,", "UPDATE buildassembly Set ")
 
                         .Connection = oConnSQL
                         .CommandType = CommandType.Text
@@ -1631,22 +1642,22 @@ Retry:
                             sql3 &= ",@IsPending"
                         End If
                         If buildRecord.QuantityToBuild <> "" Then
-                            .Parameters.AddWithValue("@QuantityToBuild", Convert.ToDecimal(buildRecord.QuantityToBuild))
+                            .Parameters.AddWithValue("@QuantityToBuild", Convert.ToDecimal(buildRecord.QuantityToBuild, Globalization.CultureInfo.InvariantCulture))
                             sql2 &= ",QuantityToBuild"
                             sql3 &= ",@QuantityToBuild"
                         End If
                         If buildRecord.QuantityCanBuild <> "" Then
-                            .Parameters.AddWithValue("@QuantityCanBuild", Convert.ToDecimal(buildRecord.QuantityCanBuild))
+                            .Parameters.AddWithValue("@QuantityCanBuild", Convert.ToDecimal(buildRecord.QuantityCanBuild, Globalization.CultureInfo.InvariantCulture))
                             sql2 &= ",QuantityCanBuild"
                             sql3 &= ",@QuantityCanBuild"
                         End If
                         If buildRecord.QuantityOnHand <> "" Then
-                            .Parameters.AddWithValue("@QuantityOnHand", Convert.ToDecimal(buildRecord.QuantityOnHand))
+                            .Parameters.AddWithValue("@QuantityOnHand", Convert.ToDecimal(buildRecord.QuantityOnHand, Globalization.CultureInfo.InvariantCulture))
                             sql2 &= ",QuantityOnHand"
                             sql3 &= ",@QuantityOnHand"
                         End If
                         If buildRecord.QuantityOnSalesOrder <> "" Then
-                            .Parameters.AddWithValue("@QuantityOnSalesOrder", Convert.ToDecimal(buildRecord.QuantityOnSalesOrder))
+                            .Parameters.AddWithValue("@QuantityOnSalesOrder", Convert.ToDecimal(buildRecord.QuantityOnSalesOrder, Globalization.CultureInfo.InvariantCulture))
                             sql2 &= ",QuantityOnSalesOrder"
                             sql3 &= ",@QuantityOnSalesOrder"
                         End If
@@ -1748,12 +1759,12 @@ Retry:
                                     sql3 &= ",@FooDesc"
                                 End If
                                 If lineRet.QuantityOnHand <> "" Then
-                                    .Parameters.AddWithValue("@QuantityOnHand", Convert.ToDecimal(lineRet.QuantityOnHand))
+                                    .Parameters.AddWithValue("@QuantityOnHand", Convert.ToDecimal(lineRet.QuantityOnHand, Globalization.CultureInfo.InvariantCulture))
                                     sql2 &= ",QuantityOnHand"
                                     sql3 &= ",@QuantityOnHand"
                                 End If
                                 If lineRet.QuantityNeeded <> "" Then
-                                    .Parameters.AddWithValue("@QuantityNeeded", Convert.ToDecimal(lineRet.QuantityNeeded))
+                                    .Parameters.AddWithValue("@QuantityNeeded", Convert.ToDecimal(lineRet.QuantityNeeded, Globalization.CultureInfo.InvariantCulture))
                                     sql2 &= ",QuantityNeeded"
                                     sql3 &= ",@QuantityNeeded"
                                 End If
@@ -1902,19 +1913,19 @@ Retry:
                             sql1 &= ",IsPending=@IsPending"
                         End If
                         If buildRecord.QuantityToBuild <> "" Then
-                            .Parameters.AddWithValue("@QuantityToBuild", Convert.ToDecimal(buildRecord.QuantityToBuild))
+                            .Parameters.AddWithValue("@QuantityToBuild", Convert.ToDecimal(buildRecord.QuantityToBuild, Globalization.CultureInfo.InvariantCulture))
                             sql1 &= ",QuantityToBuild=@QuantityToBuild"
                         End If
                         If buildRecord.QuantityCanBuild <> "" Then
-                            .Parameters.AddWithValue("@QuantityCanBuild", Convert.ToDecimal(buildRecord.QuantityCanBuild))
+                            .Parameters.AddWithValue("@QuantityCanBuild", Convert.ToDecimal(buildRecord.QuantityCanBuild, Globalization.CultureInfo.InvariantCulture))
                             sql1 &= ",QuantityCanBuild=@QuantityCanBuild"
                         End If
                         If buildRecord.QuantityOnHand <> "" Then
-                            .Parameters.AddWithValue("@QuantityOnHand", Convert.ToDecimal(buildRecord.QuantityOnHand))
+                            .Parameters.AddWithValue("@QuantityOnHand", Convert.ToDecimal(buildRecord.QuantityOnHand, Globalization.CultureInfo.InvariantCulture))
                             sql1 &= ",QuantityOnHand=@QuantityOnHand"
                         End If
                         If buildRecord.QuantityOnSalesOrder <> "" Then
-                            .Parameters.AddWithValue("@QuantityOnSalesOrder", Convert.ToDecimal(buildRecord.QuantityOnSalesOrder))
+                            .Parameters.AddWithValue("@QuantityOnSalesOrder", Convert.ToDecimal(buildRecord.QuantityOnSalesOrder, Globalization.CultureInfo.InvariantCulture))
                             sql1 &= ",QuantityOnSalesOrder=@QuantityOnSalesOrder"
                         End If
                         If buildRecord.ExternalGUID <> "" Then
@@ -1928,10 +1939,9 @@ Retry:
                             .Parameters.AddWithValue("@UserData", buildRecord.UserData)
                             sql1 &= ",UserData=@UserData"
                         End If
-                        If buildRecord.TxnID <> "" Then
-                            .Parameters.AddWithValue("@TxnID", buildRecord.TxnID)
-                            sql1 &= " WHERE TxnID=@TxnID"
-                        End If
+                        .Parameters.AddWithValue("@TxnID", If(buildRecord.TxnID, ""))
+                        sql1 &= " WHERE TxnID=@TxnID"
+                        sql1 = sql1.Replace("UPDATE buildassembly Set ,", "UPDATE buildassembly Set ")
 
                         .Connection = oConnMySQL
                         .CommandType = CommandType.Text
@@ -2037,22 +2047,22 @@ Retry:
                             sql3 &= ",@IsPending"
                         End If
                         If buildRecord.QuantityToBuild <> "" Then
-                            .Parameters.AddWithValue("@QuantityToBuild", Convert.ToDecimal(buildRecord.QuantityToBuild))
+                            .Parameters.AddWithValue("@QuantityToBuild", Convert.ToDecimal(buildRecord.QuantityToBuild, Globalization.CultureInfo.InvariantCulture))
                             sql2 &= ",QuantityToBuild"
                             sql3 &= ",@QuantityToBuild"
                         End If
                         If buildRecord.QuantityCanBuild <> "" Then
-                            .Parameters.AddWithValue("@QuantityCanBuild", Convert.ToDecimal(buildRecord.QuantityCanBuild))
+                            .Parameters.AddWithValue("@QuantityCanBuild", Convert.ToDecimal(buildRecord.QuantityCanBuild, Globalization.CultureInfo.InvariantCulture))
                             sql2 &= ",QuantityCanBuild"
                             sql3 &= ",@QuantityCanBuild"
                         End If
                         If buildRecord.QuantityOnHand <> "" Then
-                            .Parameters.AddWithValue("@QuantityOnHand", Convert.ToDecimal(buildRecord.QuantityOnHand))
+                            .Parameters.AddWithValue("@QuantityOnHand", Convert.ToDecimal(buildRecord.QuantityOnHand, Globalization.CultureInfo.InvariantCulture))
                             sql2 &= ",QuantityOnHand"
                             sql3 &= ",@QuantityOnHand"
                         End If
                         If buildRecord.QuantityOnSalesOrder <> "" Then
-                            .Parameters.AddWithValue("@QuantityOnSalesOrder", Convert.ToDecimal(buildRecord.QuantityOnSalesOrder))
+                            .Parameters.AddWithValue("@QuantityOnSalesOrder", Convert.ToDecimal(buildRecord.QuantityOnSalesOrder, Globalization.CultureInfo.InvariantCulture))
                             sql2 &= ",QuantityOnSalesOrder"
                             sql3 &= ",@QuantityOnSalesOrder"
                         End If
@@ -2154,12 +2164,12 @@ Retry:
                                     sql3 &= ",@Description"
                                 End If
                                 If lineRet.QuantityOnHand <> "" Then
-                                    .Parameters.AddWithValue("@QuantityOnHand", Convert.ToDecimal(lineRet.QuantityOnHand))
+                                    .Parameters.AddWithValue("@QuantityOnHand", Convert.ToDecimal(lineRet.QuantityOnHand, Globalization.CultureInfo.InvariantCulture))
                                     sql2 &= ",QuantityOnHand"
                                     sql3 &= ",@QuantityOnHand"
                                 End If
                                 If lineRet.QuantityNeeded <> "" Then
-                                    .Parameters.AddWithValue("@QuantityNeeded", Convert.ToDecimal(lineRet.QuantityNeeded))
+                                    .Parameters.AddWithValue("@QuantityNeeded", Convert.ToDecimal(lineRet.QuantityNeeded, Globalization.CultureInfo.InvariantCulture))
                                     sql2 &= ",QuantityNeeded"
                                     sql3 &= ",@QuantityNeeded"
                                 End If
@@ -2311,19 +2321,19 @@ Retry:
                             sql1 &= ",IsPending=:IsPending"
                         End If
                         If buildRecord.QuantityToBuild <> "" Then
-                            .Parameters.Add(new Oracle.ManagedDataAccess.Client.OracleParameter("QuantityToBuild",Convert.ToDecimal(buildRecord.QuantityToBuild)))
+                            .Parameters.Add(new Oracle.ManagedDataAccess.Client.OracleParameter("QuantityToBuild",Convert.ToDecimal(buildRecord.QuantityToBuild, Globalization.CultureInfo.InvariantCulture)))
                             sql1 &= ",QuantityToBuild=:QuantityToBuild"
                         End If
                         If buildRecord.QuantityCanBuild <> "" Then
-                            .Parameters.Add(new Oracle.ManagedDataAccess.Client.OracleParameter("QuantityCanBuild",Convert.ToDecimal(buildRecord.QuantityCanBuild)))
+                            .Parameters.Add(new Oracle.ManagedDataAccess.Client.OracleParameter("QuantityCanBuild",Convert.ToDecimal(buildRecord.QuantityCanBuild, Globalization.CultureInfo.InvariantCulture)))
                             sql1 &= ",QuantityCanBuild=:QuantityCanBuild"
                         End If
                         If buildRecord.QuantityOnHand <> "" Then
-                            .Parameters.Add(new Oracle.ManagedDataAccess.Client.OracleParameter("QuantityOnHand",Convert.ToDecimal(buildRecord.QuantityOnHand)))
+                            .Parameters.Add(new Oracle.ManagedDataAccess.Client.OracleParameter("QuantityOnHand",Convert.ToDecimal(buildRecord.QuantityOnHand, Globalization.CultureInfo.InvariantCulture)))
                             sql1 &= ",QuantityOnHand=:QuantityOnHand"
                         End If
                         If buildRecord.QuantityOnSalesOrder <> "" Then
-                            .Parameters.Add(new Oracle.ManagedDataAccess.Client.OracleParameter("QuantityOnSalesOrder",Convert.ToDecimal(buildRecord.QuantityOnSalesOrder)))
+                            .Parameters.Add(new Oracle.ManagedDataAccess.Client.OracleParameter("QuantityOnSalesOrder",Convert.ToDecimal(buildRecord.QuantityOnSalesOrder, Globalization.CultureInfo.InvariantCulture)))
                             sql1 &= ",QuantityOnSalesOrder=:QuantityOnSalesOrder"
                         End If
                         If buildRecord.ExternalGUID <> "" Then
@@ -2339,10 +2349,9 @@ Retry:
                         End If
                         ' Added last so it matches the WHERE placeholder at the end of the
                         ' statement under positional binding.
-                        If buildRecord.TxnID <> "" Then
-                            .Parameters.Add(new Oracle.ManagedDataAccess.Client.OracleParameter("TxnID",buildRecord.TxnID))
-                            sql1 &= " WHERE TxnID=:TxnID"
-                        End If
+                        .Parameters.Add(new Oracle.ManagedDataAccess.Client.OracleParameter("TxnID",If(buildRecord.TxnID, "")))
+                        sql1 &= " WHERE TxnID=:TxnID"
+                        sql1 = sql1.Replace("UPDATE buildassembly Set ,", "UPDATE buildassembly Set ")
 
                         .Connection = oConnOracle
                         .CommandType = CommandType.Text
@@ -2448,22 +2457,22 @@ Retry:
                             sql3 &= ",:IsPending"
                         End If
                         If buildRecord.QuantityToBuild <> "" Then
-                            .Parameters.Add(new Oracle.ManagedDataAccess.Client.OracleParameter("QuantityToBuild",Convert.ToDecimal(buildRecord.QuantityToBuild)))
+                            .Parameters.Add(new Oracle.ManagedDataAccess.Client.OracleParameter("QuantityToBuild",Convert.ToDecimal(buildRecord.QuantityToBuild, Globalization.CultureInfo.InvariantCulture)))
                             sql2 &= ",QuantityToBuild"
                             sql3 &= ",:QuantityToBuild"
                         End If
                         If buildRecord.QuantityCanBuild <> "" Then
-                            .Parameters.Add(new Oracle.ManagedDataAccess.Client.OracleParameter("QuantityCanBuild",Convert.ToDecimal(buildRecord.QuantityCanBuild)))
+                            .Parameters.Add(new Oracle.ManagedDataAccess.Client.OracleParameter("QuantityCanBuild",Convert.ToDecimal(buildRecord.QuantityCanBuild, Globalization.CultureInfo.InvariantCulture)))
                             sql2 &= ",QuantityCanBuild"
                             sql3 &= ",:QuantityCanBuild"
                         End If
                         If buildRecord.QuantityOnHand <> "" Then
-                            .Parameters.Add(new Oracle.ManagedDataAccess.Client.OracleParameter("QuantityOnHand",Convert.ToDecimal(buildRecord.QuantityOnHand)))
+                            .Parameters.Add(new Oracle.ManagedDataAccess.Client.OracleParameter("QuantityOnHand",Convert.ToDecimal(buildRecord.QuantityOnHand, Globalization.CultureInfo.InvariantCulture)))
                             sql2 &= ",QuantityOnHand"
                             sql3 &= ",:QuantityOnHand"
                         End If
                         If buildRecord.QuantityOnSalesOrder <> "" Then
-                            .Parameters.Add(new Oracle.ManagedDataAccess.Client.OracleParameter("QuantityOnSalesOrder",Convert.ToDecimal(buildRecord.QuantityOnSalesOrder)))
+                            .Parameters.Add(new Oracle.ManagedDataAccess.Client.OracleParameter("QuantityOnSalesOrder",Convert.ToDecimal(buildRecord.QuantityOnSalesOrder, Globalization.CultureInfo.InvariantCulture)))
                             sql2 &= ",QuantityOnSalesOrder"
                             sql3 &= ",:QuantityOnSalesOrder"
                         End If
@@ -2565,12 +2574,12 @@ Retry:
                                     sql3 &= ",:Description"
                                 End If
                                 If lineRet.QuantityOnHand <> "" Then
-                                    .Parameters.Add(new Oracle.ManagedDataAccess.Client.OracleParameter("QuantityOnHand",Convert.ToDecimal(lineRet.QuantityOnHand)))
+                                    .Parameters.Add(new Oracle.ManagedDataAccess.Client.OracleParameter("QuantityOnHand",Convert.ToDecimal(lineRet.QuantityOnHand, Globalization.CultureInfo.InvariantCulture)))
                                     sql2 &= ",QuantityOnHand"
                                     sql3 &= ",:QuantityOnHand"
                                 End If
                                 If lineRet.QuantityNeeded <> "" Then
-                                    .Parameters.Add(new Oracle.ManagedDataAccess.Client.OracleParameter("QuantityNeeded",Convert.ToDecimal(lineRet.QuantityNeeded)))
+                                    .Parameters.Add(new Oracle.ManagedDataAccess.Client.OracleParameter("QuantityNeeded",Convert.ToDecimal(lineRet.QuantityNeeded, Globalization.CultureInfo.InvariantCulture)))
                                     sql2 &= ",QuantityNeeded"
                                     sql3 &= ",:QuantityNeeded"
                                 End If
