@@ -171,6 +171,7 @@ Public Class Charges
         ' RecordCount copies the total from the count query. The producer thread later overwrites
         ' gtotalRecord, but that does not change when this loop stops.
         Dim RecordCount As Integer = gtotalRecord
+        Dim iThread As Threading.Thread = Nothing
         Try
 
             mResponseQueue = New Queue(Of String)
@@ -185,7 +186,7 @@ Public Class Charges
 
             ' The thread starts before the table is cleared and the connection is opened, so the
             ' first page is being fetched while the database is prepared.
-            Dim iThread As New Threading.Thread(AddressOf GetRecordsFromQb)
+            iThread = New Threading.Thread(AddressOf GetRecordsFromQb)
             iThread.Start()
 
             If gAppendData = "del" And gCreateTablesFromScratch Then
@@ -195,6 +196,7 @@ Public Class Charges
             End If
 
             If OpenDatabaseConnection() = False Then
+                iThread.Abort()
                 glog.LogEntry(gError, "Error Populating Charge Table. NO database connection.", gMyName)
                 RaiseEvent CancelEvent()
                 Return False
@@ -212,9 +214,17 @@ Public Class Charges
                 End If
 
 
-                ' When no parsed page is waiting, the loop checks again at once. It leaves only
-                ' after enough pages have been written or when cancellation is seen.
+                ' When no parsed page is waiting, the loop waits briefly and checks again. It
+                ' leaves after enough pages have been written, when cancellation is seen, or when
+                ' the producer has ended with nothing left to write; a producer that failed before
+                ' reading every record ends the load without the end query.
                 If mChargeParsedQueue.Count = 0 Then
+                    If Not iThread.IsAlive AndAlso mChargeParsedQueue.Count = 0 Then
+                        If mRecordCount >= gtotalRecord Then Exit Do
+                        glog.LogEntry(gError, "Populate Block MultiThreat Charge  Table. Producer stopped before all records were read.", gMyName)
+                        Return False
+                    End If
+                    Threading.Thread.Sleep(10)
                     Continue Do
                 End If
 
@@ -242,6 +252,9 @@ Public Class Charges
             Return True
 
         Catch ex As Exception
+            If iThread IsNot Nothing Then
+                iThread.Abort()
+            End If
             glog.LogEntry(gError, "Populate Block MultiThreat Charge  Table. " & ex.Message, gMyName)
             NewError(TableNameQB, "PopulateBlockMultiThreat", ex.Message, "")
             TraceErrorSave(TableNameQB)
@@ -289,7 +302,7 @@ Public Class Charges
                     Exit Try
                 End If
 
-                Do While mResponseQueue.Count > 10
+                Do While mChargeParsedQueue.Count > 10
                     Threading.Thread.Sleep(100)
                 Loop
 
@@ -802,7 +815,7 @@ Public Class Charges
                 End If
 
             Else
-                gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempCharge.TxnID, gXmlBuilder.GetXmlRequest))
+                gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempCharge.TxnID, ""))
                 ' A validation failure is stored with the check's message in place of a reply, so
                 ' it appears in the response list like any other outcome.
                 gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempCharge.TxnID, resultAdd))
@@ -899,7 +912,7 @@ Public Class Charges
                 End If
 
             Else
-                gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempCharge.TxnID, gXmlBuilder.GetXmlRequest))
+                gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempCharge.TxnID, ""))
                 gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempCharge.TxnID, secondresultMod))
                 glog.LogEntry(gError, "Charge table. TxnID: " & _tempCharge.TxnID & ". Error . " & secondresultMod, gMyName)
                 NewError(TableNameQB, "ModRecords", secondresultMod, gIDKEYUpdating)
@@ -915,8 +928,8 @@ Public Class Charges
 
     ''' <summary>
     ''' Routes a parsed list to the writer for the configured database type. Both SQL Server types
-    ''' share one writer, and any other DbType writes nothing. Exceptions are logged here without
-    ''' calling NewError, and the caller is not told whether the write succeeded.
+    ''' share one writer, and any other DbType writes nothing. Exceptions are logged here and
+    ''' recorded with NewError.
     ''' </summary>
     Private Sub SendResponseToDatabase(ByVal _chargeList As List(Of Charge))
         Try
@@ -940,6 +953,7 @@ Public Class Charges
             Return
         Catch ex As Exception
             glog.LogEntry(gError, "Error Sending Charge Response to database. " & ex.Message, gMyName)
+            NewError(TableNameQB, "SendResponseToDatabase", ex.Message, "")
             Return
         End Try
 
@@ -1068,7 +1082,7 @@ Public Class Charges
 
                         End If
                         If _tempCharge.Quantity <> "" Then
-                            .Parameters.AddWithValue("@Quantity", Decimal.Parse(_tempCharge.Quantity))
+                            .Parameters.AddWithValue("@Quantity", Decimal.Parse(_tempCharge.Quantity, Globalization.CultureInfo.InvariantCulture))
                             sql1 = sql1 & ",Quantity=@Quantity"
 
                         End If
@@ -1088,17 +1102,17 @@ Public Class Charges
 
                         End If
                         If _tempCharge.Rate <> "" Then
-                            .Parameters.AddWithValue("@Rate", Decimal.Parse(_tempCharge.Rate))
+                            .Parameters.AddWithValue("@Rate", Decimal.Parse(_tempCharge.Rate, Globalization.CultureInfo.InvariantCulture))
                             sql1 = sql1 & ",Rate=@Rate"
 
                         End If
                         If _tempCharge.Amount <> "" Then
-                            .Parameters.AddWithValue("@Amount", Decimal.Parse(_tempCharge.Amount))
+                            .Parameters.AddWithValue("@Amount", Decimal.Parse(_tempCharge.Amount, Globalization.CultureInfo.InvariantCulture))
                             sql1 = sql1 & ",Amount=@Amount"
 
                         End If
                         If _tempCharge.BalanceRemaining <> "" Then
-                            .Parameters.AddWithValue("@BalanceRemaining", Decimal.Parse(_tempCharge.BalanceRemaining))
+                            .Parameters.AddWithValue("@BalanceRemaining", Decimal.Parse(_tempCharge.BalanceRemaining, Globalization.CultureInfo.InvariantCulture))
                             sql1 = sql1 & ",BalanceRemaining=@BalanceRemaining"
 
                         End If
@@ -1165,10 +1179,9 @@ Public Class Charges
                         ' position, not by name, so the AddWithValue calls above must follow the
                         ' order in which their placeholders appear in sql1. The WHERE clause comes
                         ' last in the text, so its value must come last in the collection.
-                        If _tempCharge.TxnID <> "" Then
-                            .Parameters.AddWithValue("@TxnID", _tempCharge.TxnID)
-                            sql1 = sql1 & " WHERE TxnID=@TxnID"
-                        End If
+                        .Parameters.AddWithValue("@TxnID", If(_tempCharge.TxnID, ""))
+                        sql1 = sql1 & " WHERE TxnID=@TxnID"
+                        sql1 = sql1.Replace("UPDATE charge Set ,", "UPDATE charge Set ")
 
                         .Connection = oConnAccess
                         .CommandType = CommandType.Text
@@ -1270,7 +1283,7 @@ Public Class Charges
                             sql3 = sql3 & ",@InvSiteLocRef_FullName"
                         End If
                         If _tempCharge.Quantity <> "" Then
-                            .Parameters.AddWithValue("@Quantity", Decimal.Parse(_tempCharge.Quantity))
+                            .Parameters.AddWithValue("@Quantity", Decimal.Parse(_tempCharge.Quantity, Globalization.CultureInfo.InvariantCulture))
                             sql2 = sql2 & ",Quantity"
                             sql3 = sql3 & ",@Quantity"
                         End If
@@ -1290,17 +1303,17 @@ Public Class Charges
                             sql3 = sql3 & ",@OverrideUOMSetRef_FullName"
                         End If
                         If _tempCharge.Rate <> "" Then
-                            .Parameters.AddWithValue("@Rate", Decimal.Parse(_tempCharge.Rate))
+                            .Parameters.AddWithValue("@Rate", Decimal.Parse(_tempCharge.Rate, Globalization.CultureInfo.InvariantCulture))
                             sql2 = sql2 & ",Rate"
                             sql3 = sql3 & ",@Rate"
                         End If
                         If _tempCharge.Amount <> "" Then
-                            .Parameters.AddWithValue("@Amount", Decimal.Parse(_tempCharge.Amount))
+                            .Parameters.AddWithValue("@Amount", Decimal.Parse(_tempCharge.Amount, Globalization.CultureInfo.InvariantCulture))
                             sql2 = sql2 & ",Amount"
                             sql3 = sql3 & ",@Amount"
                         End If
                         If _tempCharge.BalanceRemaining <> "" Then
-                            .Parameters.AddWithValue("@BalanceRemaining", Decimal.Parse(_tempCharge.BalanceRemaining))
+                            .Parameters.AddWithValue("@BalanceRemaining", Decimal.Parse(_tempCharge.BalanceRemaining, Globalization.CultureInfo.InvariantCulture))
                             sql2 = sql2 & ",BalanceRemaining"
                             sql3 = sql3 & ",@BalanceRemaining"
                         End If
@@ -1435,7 +1448,7 @@ Public Class Charges
                                     sql3 = sql3 & ",@LinkType"
                                 End If
                                 If _tempLinkedTxn.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Decimal.Parse(_tempLinkedTxn.Amount))
+                                    .Parameters.AddWithValue("@Amount", Decimal.Parse(_tempLinkedTxn.Amount, Globalization.CultureInfo.InvariantCulture))
                                     sql2 = sql2 & ",Amount"
                                     sql3 = sql3 & ",@Amount"
                                 End If
@@ -1581,7 +1594,7 @@ Public Class Charges
 
                         End If
                         If _tempCharge.Quantity <> "" Then
-                            .Parameters.AddWithValue("@Quantity", Decimal.Parse(_tempCharge.Quantity))
+                            .Parameters.AddWithValue("@Quantity", Decimal.Parse(_tempCharge.Quantity, Globalization.CultureInfo.InvariantCulture))
                             sql1 = sql1 & ",Quantity=@Quantity"
 
                         End If
@@ -1601,17 +1614,17 @@ Public Class Charges
 
                         End If
                         If _tempCharge.Rate <> "" Then
-                            .Parameters.AddWithValue("@Rate", Decimal.Parse(_tempCharge.Rate))
+                            .Parameters.AddWithValue("@Rate", Decimal.Parse(_tempCharge.Rate, Globalization.CultureInfo.InvariantCulture))
                             sql1 = sql1 & ",Rate=@Rate"
 
                         End If
                         If _tempCharge.Amount <> "" Then
-                            .Parameters.AddWithValue("@Amount", Decimal.Parse(_tempCharge.Amount))
+                            .Parameters.AddWithValue("@Amount", Decimal.Parse(_tempCharge.Amount, Globalization.CultureInfo.InvariantCulture))
                             sql1 = sql1 & ",Amount=@Amount"
 
                         End If
                         If _tempCharge.BalanceRemaining <> "" Then
-                            .Parameters.AddWithValue("@BalanceRemaining", Decimal.Parse(_tempCharge.BalanceRemaining))
+                            .Parameters.AddWithValue("@BalanceRemaining", Decimal.Parse(_tempCharge.BalanceRemaining, Globalization.CultureInfo.InvariantCulture))
                             sql1 = sql1 & ",BalanceRemaining=@BalanceRemaining"
 
                         End If
@@ -1674,10 +1687,9 @@ Public Class Charges
                         End If
                         ' The WHERE clause must be the last text appended to sql1. The parameter
                         ' can sit anywhere in the collection, because this provider binds by name.
-                        If _tempCharge.TxnID <> "" Then
-                            .Parameters.AddWithValue("@TxnID", _tempCharge.TxnID)
-                            sql1 = sql1 & " WHERE TxnID=@TxnID"
-                        End If
+                        .Parameters.AddWithValue("@TxnID", If(_tempCharge.TxnID, ""))
+                        sql1 = sql1 & " WHERE TxnID=@TxnID"
+                        sql1 = sql1.Replace("UPDATE charge Set ,", "UPDATE charge Set ")
 
                         .Connection = oConnSQL
                         .CommandType = CommandType.Text
@@ -1772,7 +1784,7 @@ Public Class Charges
                             sql3 = sql3 & ",@InvSiteLocRef_FullName"
                         End If
                         If _tempCharge.Quantity <> "" Then
-                            .Parameters.AddWithValue("@Quantity", Decimal.Parse(_tempCharge.Quantity))
+                            .Parameters.AddWithValue("@Quantity", Decimal.Parse(_tempCharge.Quantity, Globalization.CultureInfo.InvariantCulture))
                             sql2 = sql2 & ",Quantity"
                             sql3 = sql3 & ",@Quantity"
                         End If
@@ -1792,17 +1804,17 @@ Public Class Charges
                             sql3 = sql3 & ",@OverrideUOMSetRef_FullName"
                         End If
                         If _tempCharge.Rate <> "" Then
-                            .Parameters.AddWithValue("@Rate", Decimal.Parse(_tempCharge.Rate))
+                            .Parameters.AddWithValue("@Rate", Decimal.Parse(_tempCharge.Rate, Globalization.CultureInfo.InvariantCulture))
                             sql2 = sql2 & ",Rate"
                             sql3 = sql3 & ",@Rate"
                         End If
                         If _tempCharge.Amount <> "" Then
-                            .Parameters.AddWithValue("@Amount", Decimal.Parse(_tempCharge.Amount))
+                            .Parameters.AddWithValue("@Amount", Decimal.Parse(_tempCharge.Amount, Globalization.CultureInfo.InvariantCulture))
                             sql2 = sql2 & ",Amount"
                             sql3 = sql3 & ",@Amount"
                         End If
                         If _tempCharge.BalanceRemaining <> "" Then
-                            .Parameters.AddWithValue("@BalanceRemaining", Decimal.Parse(_tempCharge.BalanceRemaining))
+                            .Parameters.AddWithValue("@BalanceRemaining", Decimal.Parse(_tempCharge.BalanceRemaining, Globalization.CultureInfo.InvariantCulture))
                             sql2 = sql2 & ",BalanceRemaining"
                             sql3 = sql3 & ",@BalanceRemaining"
                         End If
@@ -1932,7 +1944,7 @@ Public Class Charges
                                 sql3 = sql3 & ",@LinkType"
                             End If
                             If _tempLinkedTxn.Amount <> "" Then
-                                .Parameters.AddWithValue("@Amount", Decimal.Parse(_tempLinkedTxn.Amount))
+                                .Parameters.AddWithValue("@Amount", Decimal.Parse(_tempLinkedTxn.Amount, Globalization.CultureInfo.InvariantCulture))
                                 sql2 = sql2 & ",Amount"
                                 sql3 = sql3 & ",@Amount"
                             End If
@@ -2055,7 +2067,7 @@ Public Class Charges
                             sql1 = sql1 & ",InvSiteLocRef_FullName=@InvSiteLocRef_FullName"
                         End If
                         If _tempCharge.Quantity <> "" Then
-                            .Parameters.AddWithValue("@Quantity", Decimal.Parse(_tempCharge.Quantity))
+                            .Parameters.AddWithValue("@Quantity", Decimal.Parse(_tempCharge.Quantity, Globalization.CultureInfo.InvariantCulture))
                             sql1 = sql1 & ",Quantity=@Quantity"
                         End If
                         If _tempCharge.UnitOfMeasure <> "" Then
@@ -2071,15 +2083,15 @@ Public Class Charges
                             sql1 = sql1 & ",OverrideUOMSetRef_FullName=@OverrideUOMSetRef_FullName"
                         End If
                         If _tempCharge.Rate <> "" Then
-                            .Parameters.AddWithValue("@Rate", Decimal.Parse(_tempCharge.Rate))
+                            .Parameters.AddWithValue("@Rate", Decimal.Parse(_tempCharge.Rate, Globalization.CultureInfo.InvariantCulture))
                             sql1 = sql1 & ",Rate=@Rate"
                         End If
                         If _tempCharge.Amount <> "" Then
-                            .Parameters.AddWithValue("@Amount", Decimal.Parse(_tempCharge.Amount))
+                            .Parameters.AddWithValue("@Amount", Decimal.Parse(_tempCharge.Amount, Globalization.CultureInfo.InvariantCulture))
                             sql1 = sql1 & ",Amount=@Amount"
                         End If
                         If _tempCharge.BalanceRemaining <> "" Then
-                            .Parameters.AddWithValue("@BalanceRemaining", Decimal.Parse(_tempCharge.BalanceRemaining))
+                            .Parameters.AddWithValue("@BalanceRemaining", Decimal.Parse(_tempCharge.BalanceRemaining, Globalization.CultureInfo.InvariantCulture))
                             sql1 = sql1 & ",BalanceRemaining=@BalanceRemaining"
                         End If
                         ' The MySQL table uses a column named Description instead of Desc, so no
@@ -2130,10 +2142,9 @@ Public Class Charges
                         End If
                         ' The WHERE clause must stay last in the text; parameter order does not
                         ' matter for this provider.
-                        If _tempCharge.TxnID <> "" Then
-                            .Parameters.AddWithValue("@TxnID", _tempCharge.TxnID)
-                            sql1 = sql1 & " WHERE TxnID=@TxnID"
-                        End If
+                        .Parameters.AddWithValue("@TxnID", If(_tempCharge.TxnID, ""))
+                        sql1 = sql1 & " WHERE TxnID=@TxnID"
+                        sql1 = sql1.Replace("UPDATE charge Set ,", "UPDATE charge Set ")
 
                         .Connection = oConnMySQL
                         .CommandType = CommandType.Text
@@ -2229,7 +2240,7 @@ Public Class Charges
                             sql3 = sql3 & ",@InvSiteLocRef_FullName"
                         End If
                         If _tempCharge.Quantity <> "" Then
-                            .Parameters.AddWithValue("@Quantity", Decimal.Parse(_tempCharge.Quantity))
+                            .Parameters.AddWithValue("@Quantity", Decimal.Parse(_tempCharge.Quantity, Globalization.CultureInfo.InvariantCulture))
                             sql2 = sql2 & ",Quantity"
                             sql3 = sql3 & ",@Quantity"
                         End If
@@ -2249,17 +2260,17 @@ Public Class Charges
                             sql3 = sql3 & ",@OverrideUOMSetRef_FullName"
                         End If
                         If _tempCharge.Rate <> "" Then
-                            .Parameters.AddWithValue("@Rate", Decimal.Parse(_tempCharge.Rate))
+                            .Parameters.AddWithValue("@Rate", Decimal.Parse(_tempCharge.Rate, Globalization.CultureInfo.InvariantCulture))
                             sql2 = sql2 & ",Rate"
                             sql3 = sql3 & ",@Rate"
                         End If
                         If _tempCharge.Amount <> "" Then
-                            .Parameters.AddWithValue("@Amount", Decimal.Parse(_tempCharge.Amount))
+                            .Parameters.AddWithValue("@Amount", Decimal.Parse(_tempCharge.Amount, Globalization.CultureInfo.InvariantCulture))
                             sql2 = sql2 & ",Amount"
                             sql3 = sql3 & ",@Amount"
                         End If
                         If _tempCharge.BalanceRemaining <> "" Then
-                            .Parameters.AddWithValue("@BalanceRemaining", Decimal.Parse(_tempCharge.BalanceRemaining))
+                            .Parameters.AddWithValue("@BalanceRemaining", Decimal.Parse(_tempCharge.BalanceRemaining, Globalization.CultureInfo.InvariantCulture))
                             sql2 = sql2 & ",BalanceRemaining"
                             sql3 = sql3 & ",@BalanceRemaining"
                         End If
@@ -2385,7 +2396,7 @@ Public Class Charges
                                     sql3 = sql3 & ",@LinkType"
                                 End If
                                 If _tempLinkedTxn.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Decimal.Parse(_tempLinkedTxn.Amount))
+                                    .Parameters.AddWithValue("@Amount", Decimal.Parse(_tempLinkedTxn.Amount, Globalization.CultureInfo.InvariantCulture))
                                     sql2 = sql2 & ",Amount"
                                     sql3 = sql3 & ",@Amount"
                                 End If
@@ -2513,7 +2524,7 @@ Public Class Charges
                             sql1 = sql1 & ",InvSiteLocRef_FullName=:InvSiteLocRef_FullName"
                         End If
                         If _tempCharge.Quantity <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Quantity", Decimal.Parse(_tempCharge.Quantity)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Quantity", Decimal.Parse(_tempCharge.Quantity, Globalization.CultureInfo.InvariantCulture)))
                             sql1 = sql1 & ",Quantity=:Quantity"
                         End If
                         If _tempCharge.UnitOfMeasure <> "" Then
@@ -2529,15 +2540,15 @@ Public Class Charges
                             sql1 = sql1 & ",OverrideUOMSetRef_FullName=:OverrideUOMSetRef_FullName"
                         End If
                         If _tempCharge.Rate <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Rate", Decimal.Parse(_tempCharge.Rate)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Rate", Decimal.Parse(_tempCharge.Rate, Globalization.CultureInfo.InvariantCulture)))
                             sql1 = sql1 & ",Rate=:Rate"
                         End If
                         If _tempCharge.Amount <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Amount", Decimal.Parse(_tempCharge.Amount)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Amount", Decimal.Parse(_tempCharge.Amount, Globalization.CultureInfo.InvariantCulture)))
                             sql1 = sql1 & ",Amount=:Amount"
                         End If
                         If _tempCharge.BalanceRemaining <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("BalanceRemaining", Decimal.Parse(_tempCharge.BalanceRemaining)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("BalanceRemaining", Decimal.Parse(_tempCharge.BalanceRemaining, Globalization.CultureInfo.InvariantCulture)))
                             sql1 = sql1 & ",BalanceRemaining=:BalanceRemaining"
                         End If
                         If _tempCharge.Desc <> "" Then
@@ -2592,10 +2603,9 @@ Public Class Charges
                         ' OracleCommand binds by position unless BindByName is turned on, and it
                         ' is not turned on here. The TxnID parameter must therefore be added after
                         ' every SET parameter, because the WHERE clause comes last in sql1.
-                        If _tempCharge.TxnID <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TxnID", _tempCharge.TxnID))
-                            sql1 = sql1 & " WHERE TxnID=:TxnID"
-                        End If
+                        .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TxnID", If(_tempCharge.TxnID, "")))
+                        sql1 = sql1 & " WHERE TxnID=:TxnID"
+                        sql1 = sql1.Replace("UPDATE charge Set ,", "UPDATE charge Set ")
 
                         .Connection = oConnOracle
                         .CommandType = CommandType.Text
@@ -2690,7 +2700,7 @@ Public Class Charges
                             sql3 = sql3 & ",:InvSiteLocRef_FullName"
                         End If
                         If _tempCharge.Quantity <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Quantity", Decimal.Parse(_tempCharge.Quantity)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Quantity", Decimal.Parse(_tempCharge.Quantity, Globalization.CultureInfo.InvariantCulture)))
                             sql2 = sql2 & ",Quantity"
                             sql3 = sql3 & ",:Quantity"
                         End If
@@ -2710,17 +2720,17 @@ Public Class Charges
                             sql3 = sql3 & ",:OverrideUOMSetRef_FullName"
                         End If
                         If _tempCharge.Rate <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Rate", Decimal.Parse(_tempCharge.Rate)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Rate", Decimal.Parse(_tempCharge.Rate, Globalization.CultureInfo.InvariantCulture)))
                             sql2 = sql2 & ",Rate"
                             sql3 = sql3 & ",:Rate"
                         End If
                         If _tempCharge.Amount <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Amount", Decimal.Parse(_tempCharge.Amount)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Amount", Decimal.Parse(_tempCharge.Amount, Globalization.CultureInfo.InvariantCulture)))
                             sql2 = sql2 & ",Amount"
                             sql3 = sql3 & ",:Amount"
                         End If
                         If _tempCharge.BalanceRemaining <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("BalanceRemaining", Decimal.Parse(_tempCharge.BalanceRemaining)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("BalanceRemaining", Decimal.Parse(_tempCharge.BalanceRemaining, Globalization.CultureInfo.InvariantCulture)))
                             sql2 = sql2 & ",BalanceRemaining"
                             sql3 = sql3 & ",:BalanceRemaining"
                         End If
@@ -2844,7 +2854,7 @@ Public Class Charges
                                     sql3 = sql3 & ",:LinkType"
                                 End If
                                 If _tempLinkedTxn.Amount <> "" Then
-                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Amount", Decimal.Parse(_tempLinkedTxn.Amount)))
+                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Amount", Decimal.Parse(_tempLinkedTxn.Amount, Globalization.CultureInfo.InvariantCulture)))
                                     sql2 = sql2 & ",Amount"
                                     sql3 = sql3 & ",:Amount"
                                 End If
