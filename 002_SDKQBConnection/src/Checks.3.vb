@@ -206,9 +206,9 @@ Partial Public Class Checks
 
             End Select
         Catch ex As Exception
-            ' The exception is logged and not rethrown, so ModRecords still updates the operation
-            ' field and reports the record as refreshed.
+            ' The exception is logged and added to the error list. It is not rethrown.
             glog.LogEntry(gError, "Error Sending Check Response to database. " & ex.Message, gMyName, False)
+            NewError(TableNameQB, "SendResponseToDatabase", ex.Message, "", Nothing)
         End Try
     End Sub
 

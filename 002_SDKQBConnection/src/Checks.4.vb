@@ -297,10 +297,9 @@ Partial Public Class Checks
                         ' TxnID is added last because its placeholder is the last one in the text,
                         ' inside the WHERE clause. Adding it earlier would bind the TxnID value to
                         ' a SET column, since binding is by position.
-                        If os.TxnID <> "" Then
-                            .Parameters.AddWithValue("@" & sVariableName, os.TxnID)
-                            sInsert = sInsert & " WHERE TxnID=@" & sVariableName
-                        End If
+                        .Parameters.AddWithValue("@" & sVariableName, If(os.TxnID, ""))
+                        sInsert = sInsert & " WHERE TxnID=@" & sVariableName
+                        sInsert = sInsert.Replace("UPDATE [check] Set ,", "UPDATE [check] Set ")
 
                         ' Connection, type and text are assigned only after every field has been
                         ' visited, because the statement text is complete only at this point.
@@ -675,7 +674,7 @@ Partial Public Class Checks
 
                                 sVariableName = "Amount"
                                 If oLinked.Amount <> "" Then
-                                    .Parameters.AddWithValue("@" & sVariableName, Convert.ToDecimal(oLinked.Amount))
+                                    .Parameters.AddWithValue("@" & sVariableName, Convert.ToDecimal(oLinked.Amount, System.Globalization.CultureInfo.InvariantCulture))
                                     s1 = s1 & "," & sVariableName
                                     sValue = sValue & ",@" & sVariableName
                                 End If
@@ -775,8 +774,8 @@ Partial Public Class Checks
 
                                 sVariableName = "Amount"
                                 If oExpenseLineRet.Amount <> "" Then
-                                    ' The expense amount is converted with the current culture.
-                                    .Parameters.AddWithValue("@" & sVariableName, Convert.ToDecimal(oExpenseLineRet.Amount))
+                                    ' The expense amount is converted with the invariant culture.
+                                    .Parameters.AddWithValue("@" & sVariableName, Convert.ToDecimal(oExpenseLineRet.Amount, System.Globalization.CultureInfo.InvariantCulture))
                                     s1 = s1 & "," & sVariableName
                                     sValue = sValue & ",@" & sVariableName
                                 End If
@@ -1111,7 +1110,7 @@ Partial Public Class Checks
                                 If oItemLineRet.Quantity <> "" Then
                                     ' Quantity is converted as a decimal, so a fractional quantity
                                     ' such as 2.5 is kept as it is.
-                                    .Parameters.AddWithValue("@" & sVariableName, Convert.ToDecimal(oItemLineRet.Quantity))
+                                    .Parameters.AddWithValue("@" & sVariableName, Convert.ToDecimal(oItemLineRet.Quantity, System.Globalization.CultureInfo.InvariantCulture))
                                     s1 = s1 & "," & sVariableName
                                     sValue = sValue & ",@" & sVariableName
                                 End If
@@ -1139,14 +1138,14 @@ Partial Public Class Checks
 
                                 sVariableName = "Cost"
                                 If oItemLineRet.Cost <> "" Then
-                                    .Parameters.AddWithValue("@" & sVariableName, Convert.ToDecimal(oItemLineRet.Cost))
+                                    .Parameters.AddWithValue("@" & sVariableName, Convert.ToDecimal(oItemLineRet.Cost, System.Globalization.CultureInfo.InvariantCulture))
                                     s1 = s1 & "," & sVariableName
                                     sValue = sValue & ",@" & sVariableName
                                 End If
 
                                 sVariableName = "Amount"
                                 If oItemLineRet.Amount <> "" Then
-                                    .Parameters.AddWithValue("@" & sVariableName, Convert.ToDecimal(oItemLineRet.Amount))
+                                    .Parameters.AddWithValue("@" & sVariableName, Convert.ToDecimal(oItemLineRet.Amount, System.Globalization.CultureInfo.InvariantCulture))
                                     s1 = s1 & "," & sVariableName
                                     sValue = sValue & ",@" & sVariableName
                                 End If
@@ -1435,7 +1434,7 @@ Partial Public Class Checks
 
                                 sVariableName = "Quantity"
                                 If oItemGroupLineRet.Quantity <> "" Then
-                                    .Parameters.AddWithValue("@" & sVariableName, Convert.ToDecimal(oItemGroupLineRet.Quantity))
+                                    .Parameters.AddWithValue("@" & sVariableName, Convert.ToDecimal(oItemGroupLineRet.Quantity, System.Globalization.CultureInfo.InvariantCulture))
                                     s1 = s1 & "," & sVariableName
                                     sValue = sValue & ",@" & sVariableName
                                 End If
@@ -1465,7 +1464,7 @@ Partial Public Class Checks
                                 If oItemGroupLineRet.TotalAmount <> "" Then
                                     ' TotalAmount is converted like the other amounts and follows
                                     ' the same culture rule.
-                                    .Parameters.AddWithValue("@" & sVariableName, Convert.ToDecimal(oItemGroupLineRet.TotalAmount))
+                                    .Parameters.AddWithValue("@" & sVariableName, Convert.ToDecimal(oItemGroupLineRet.TotalAmount, System.Globalization.CultureInfo.InvariantCulture))
                                     s1 = s1 & "," & sVariableName
                                     sValue = sValue & ",@" & sVariableName
                                 End If
@@ -1704,7 +1703,7 @@ Partial Public Class Checks
 
                                     sVariableName = "Quantity"
                                     If oItemLine.Quantity <> "" Then
-                                        .Parameters.AddWithValue("@" & sVariableName, Convert.ToDecimal(oItemLine.Quantity))
+                                        .Parameters.AddWithValue("@" & sVariableName, Convert.ToDecimal(oItemLine.Quantity, System.Globalization.CultureInfo.InvariantCulture))
                                         s1 = s1 & "," & sVariableName
                                         sValue = sValue & ",@" & sVariableName
                                     End If
@@ -1732,14 +1731,14 @@ Partial Public Class Checks
 
                                     sVariableName = "Cost"
                                     If oItemLine.Cost <> "" Then
-                                        .Parameters.AddWithValue("@" & sVariableName, Convert.ToDecimal(oItemLine.Cost))
+                                        .Parameters.AddWithValue("@" & sVariableName, Convert.ToDecimal(oItemLine.Cost, System.Globalization.CultureInfo.InvariantCulture))
                                         s1 = s1 & "," & sVariableName
                                         sValue = sValue & ",@" & sVariableName
                                     End If
 
                                     sVariableName = "Amount"
                                     If oItemLine.Amount <> "" Then
-                                        .Parameters.AddWithValue("@" & sVariableName, Convert.ToDecimal(oItemLine.Amount))
+                                        .Parameters.AddWithValue("@" & sVariableName, Convert.ToDecimal(oItemLine.Amount, System.Globalization.CultureInfo.InvariantCulture))
                                         s1 = s1 & "," & sVariableName
                                         sValue = sValue & ",@" & sVariableName
                                     End If

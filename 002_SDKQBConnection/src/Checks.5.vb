@@ -73,8 +73,8 @@ Partial Public Class Checks
 						.Parameters.Clear()
 
 						' TimeCreated is the one SET item written without a leading comma. Every
-						' later item starts with a comma, so the statement is well formed only
-						' when TimeCreated is present.
+						' later item starts with a comma; a comma left in front when TimeCreated is
+						' missing is removed once the statement is built.
 						If obj.TimeCreated <> "" Then
 							' Text is converted to typed values here, before any SQL runs. A value
 							' that does not parse throws, the catch logs it, and this check is
@@ -255,10 +255,9 @@ Partial Public Class Checks
 						End If
 
 						' The row is matched on TxnID, the same key the existence count used.
-						If obj.TxnID <> "" Then
-							.Parameters.AddWithValue("@TxnID", obj.TxnID)
-							setValue += " WHERE TxnID=@TxnID"
-						End If
+						.Parameters.AddWithValue("@TxnID", If(obj.TxnID, ""))
+						setValue += " WHERE TxnID=@TxnID"
+						setValue = setValue.Replace("UPDATE [check] Set ,", "UPDATE [check] Set ")
 
 						.Connection = oConnSQL
 						.CommandType = CommandType.Text
@@ -590,7 +589,7 @@ Partial Public Class Checks
 								End If
 
 								If objSub.Amount <> "" Then
-									.Parameters.AddWithValue("@Amount", Convert.ToDecimal(objSub.Amount))
+									.Parameters.AddWithValue("@Amount", Convert.ToDecimal(objSub.Amount, System.Globalization.CultureInfo.InvariantCulture))
 									FieldName += ",Amount"
 									FieldValue += ",@Amount"
 								End If
@@ -675,7 +674,7 @@ Partial Public Class Checks
 								End If
 
 								If objSub.Amount <> "" Then
-									.Parameters.AddWithValue("@Amount", Convert.ToDecimal(objSub.Amount))
+									.Parameters.AddWithValue("@Amount", Convert.ToDecimal(objSub.Amount, System.Globalization.CultureInfo.InvariantCulture))
 									FieldName += ",Amount"
 									FieldValue += ",@Amount"
 								End If
@@ -963,7 +962,7 @@ Partial Public Class Checks
 								End If
 
 								If objSub.Quantity <> "" Then
-									.Parameters.AddWithValue("@Quantity", Convert.ToDecimal(objSub.Quantity))
+									.Parameters.AddWithValue("@Quantity", Convert.ToDecimal(objSub.Quantity, System.Globalization.CultureInfo.InvariantCulture))
 									FieldName += ",Quantity"
 									FieldValue += ",@Quantity"
 								End If
@@ -986,13 +985,13 @@ Partial Public Class Checks
 									FieldValue += ",@OverrideUOMSetRef_FullName"
 								End If
 								If objSub.Cost <> "" Then
-									.Parameters.AddWithValue("@Cost", Convert.ToDecimal(objSub.Cost))
+									.Parameters.AddWithValue("@Cost", Convert.ToDecimal(objSub.Cost, System.Globalization.CultureInfo.InvariantCulture))
 									FieldName += ",Cost"
 									FieldValue += ",@Cost"
 								End If
 
 								If objSub.Amount <> "" Then
-									.Parameters.AddWithValue("@Amount", Convert.ToDecimal(objSub.Amount))
+									.Parameters.AddWithValue("@Amount", Convert.ToDecimal(objSub.Amount, System.Globalization.CultureInfo.InvariantCulture))
 									FieldName += ",Amount"
 									FieldValue += ",@Amount"
 								End If
@@ -1244,7 +1243,7 @@ Partial Public Class Checks
 								End If
 
 								If objSub.Quantity <> "" Then
-									.Parameters.AddWithValue("@Quantity", Convert.ToDecimal(objSub.Quantity))
+									.Parameters.AddWithValue("@Quantity", Convert.ToDecimal(objSub.Quantity, System.Globalization.CultureInfo.InvariantCulture))
 									FieldName += ",Quantity"
 									FieldValue += ",@Quantity"
 								End If
@@ -1268,7 +1267,7 @@ Partial Public Class Checks
 								End If
 
 								If objSub.TotalAmount <> "" Then
-									.Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(objSub.TotalAmount))
+									.Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(objSub.TotalAmount, System.Globalization.CultureInfo.InvariantCulture))
 									FieldName += ",TotalAmount"
 									FieldValue += ",@TotalAmount"
 								End If
@@ -1483,7 +1482,7 @@ Partial Public Class Checks
 									End If
 
 									If objSubSub.Quantity <> "" Then
-										.Parameters.AddWithValue("@Quantity", Convert.ToDecimal(objSubSub.Quantity))
+										.Parameters.AddWithValue("@Quantity", Convert.ToDecimal(objSubSub.Quantity, System.Globalization.CultureInfo.InvariantCulture))
 										FieldName += ",Quantity"
 										FieldValue += ",@Quantity"
 									End If
@@ -1506,13 +1505,13 @@ Partial Public Class Checks
 										FieldValue += ",@OverrideUOMSetRef_FullName"
 									End If
 									If objSubSub.Cost <> "" Then
-										.Parameters.AddWithValue("@Cost", Convert.ToDecimal(objSubSub.Cost))
+										.Parameters.AddWithValue("@Cost", Convert.ToDecimal(objSubSub.Cost, System.Globalization.CultureInfo.InvariantCulture))
 										FieldName += ",Cost"
 										FieldValue += ",@Cost"
 									End If
 
 									If objSubSub.Amount <> "" Then
-										.Parameters.AddWithValue("@Amount", Convert.ToDecimal(objSubSub.Amount))
+										.Parameters.AddWithValue("@Amount", Convert.ToDecimal(objSubSub.Amount, System.Globalization.CultureInfo.InvariantCulture))
 										FieldName += ",Amount"
 										FieldValue += ",@Amount"
 									End If

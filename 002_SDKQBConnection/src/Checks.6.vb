@@ -224,10 +224,9 @@ Partial Public Class Checks
 
                         ' The row to change is matched on the same TxnID the count query looked
                         ' up.
-                        If objCheck.TxnID <> "" Then
-                            .Parameters.AddWithValue("@TxnID", objCheck.TxnID)
-                            sqlQuery_insert = sqlQuery_insert & " WHERE TxnID=@TxnID "
-                        End If
+                        .Parameters.AddWithValue("@TxnID", If(objCheck.TxnID, ""))
+                        sqlQuery_insert = sqlQuery_insert & " WHERE TxnID=@TxnID "
+                        sqlQuery_insert = sqlQuery_insert.Replace("UPDATE `check` Set ,", "UPDATE `check` Set ")
 
                         .Connection = oConnMySQL
                         .CommandType = CommandType.Text
@@ -522,7 +521,7 @@ Partial Public Class Checks
                                     sqlQuery_value = sqlQuery_value & ",@LinkType"
                                 End If
                                 If objLinkedTxn.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(objLinkedTxn.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(objLinkedTxn.Amount, System.Globalization.CultureInfo.InvariantCulture))
                                     sqlQuery_column = sqlQuery_column & ",Amount"
                                     sqlQuery_value = sqlQuery_value & ",@Amount"
                                 End If
@@ -605,7 +604,7 @@ Partial Public Class Checks
                                     sqlQuery_value = sqlQuery_value & ",@AccountRef_FullName"
                                 End If
                                 If objExpenseLineRet.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(objExpenseLineRet.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(objExpenseLineRet.Amount, System.Globalization.CultureInfo.InvariantCulture))
                                     sqlQuery_column = sqlQuery_column & ",Amount"
                                     sqlQuery_value = sqlQuery_value & ",@Amount"
                                 End If
@@ -873,7 +872,7 @@ Partial Public Class Checks
                                 If objItemLineRet.Quantity <> "" Then
                                     ' Quantity goes through Decimal, so fractional quantities such
                                     ' as "2.5" keep their fraction.
-                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(objItemLineRet.Quantity))
+                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(objItemLineRet.Quantity, System.Globalization.CultureInfo.InvariantCulture))
                                     sqlQuery_column = sqlQuery_column & ",Quantity"
                                     sqlQuery_value = sqlQuery_value & ",@Quantity"
                                 End If
@@ -894,13 +893,13 @@ Partial Public Class Checks
                                 End If
 
                                 If objItemLineRet.Cost <> "" Then
-                                    .Parameters.AddWithValue("@Cost", Convert.ToDecimal(objItemLineRet.Cost))
+                                    .Parameters.AddWithValue("@Cost", Convert.ToDecimal(objItemLineRet.Cost, System.Globalization.CultureInfo.InvariantCulture))
                                     sqlQuery_column = sqlQuery_column & ",Cost"
                                     sqlQuery_value = sqlQuery_value & ",@Cost"
                                 End If
 
                                 If objItemLineRet.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(objItemLineRet.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(objItemLineRet.Amount, System.Globalization.CultureInfo.InvariantCulture))
                                     sqlQuery_column = sqlQuery_column & ",Amount"
                                     sqlQuery_value = sqlQuery_value & ",@Amount"
                                 End If
@@ -1129,7 +1128,7 @@ Partial Public Class Checks
                                 End If
 
                                 If objItemGroupLineRet.Quantity <> "" Then
-                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(objItemGroupLineRet.Quantity))
+                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(objItemGroupLineRet.Quantity, System.Globalization.CultureInfo.InvariantCulture))
                                     sqlQuery_column = sqlQuery_column & ",Quantity"
                                     sqlQuery_value = sqlQuery_value & ",@Quantity"
                                 End If
@@ -1152,7 +1151,7 @@ Partial Public Class Checks
                                 ' Groups carry TotalAmount rather than Amount. It is converted to
                                 ' Decimal in the same way.
                                 If objItemGroupLineRet.TotalAmount <> "" Then
-                                    .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(objItemGroupLineRet.TotalAmount))
+                                    .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(objItemGroupLineRet.TotalAmount, System.Globalization.CultureInfo.InvariantCulture))
                                     sqlQuery_column = sqlQuery_column & ",TotalAmount"
                                     sqlQuery_value = sqlQuery_value & ",@TotalAmount"
                                 End If
@@ -1343,7 +1342,7 @@ Partial Public Class Checks
                                     End If
 
                                     If objItemLineRet.Quantity <> "" Then
-                                        .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(objItemLineRet.Quantity))
+                                        .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(objItemLineRet.Quantity, System.Globalization.CultureInfo.InvariantCulture))
                                         sqlQuery_column = sqlQuery_column & ",Quantity"
                                         sqlQuery_value = sqlQuery_value & ",@Quantity"
                                     End If
@@ -1364,13 +1363,13 @@ Partial Public Class Checks
                                     End If
 
                                     If objItemLineRet.Cost <> "" Then
-                                        .Parameters.AddWithValue("@Cost", Convert.ToDecimal(objItemLineRet.Cost))
+                                        .Parameters.AddWithValue("@Cost", Convert.ToDecimal(objItemLineRet.Cost, System.Globalization.CultureInfo.InvariantCulture))
                                         sqlQuery_column = sqlQuery_column & ",Cost"
                                         sqlQuery_value = sqlQuery_value & ",@Cost"
                                     End If
 
                                     If objItemLineRet.Amount <> "" Then
-                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(objItemLineRet.Amount))
+                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(objItemLineRet.Amount, System.Globalization.CultureInfo.InvariantCulture))
                                         sqlQuery_column = sqlQuery_column & ",Amount"
                                         sqlQuery_value = sqlQuery_value & ",@Amount"
                                     End If

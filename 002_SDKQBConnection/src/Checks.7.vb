@@ -81,8 +81,9 @@ Partial Public Class Checks
                     With commandOracle
                         .Parameters.Clear()
                         ' The SET list opens with TimeCreated and has no leading comma. Every
-                        ' later clause starts with a comma, so the text is well formed only when
-                        ' TimeCreated is filled. Any field added here must keep this pattern.
+                        ' later clause starts with a comma; a comma left in front when TimeCreated
+                        ' is empty is removed once the text is built. Any field added here must
+                        ' keep this pattern.
                         If iCheck.TimeCreated <> "" Then
                             ' Convert.ToDateTime parses with the current culture of the thread. A
                             ' string that carries a UTC offset is shifted to the machine's local
@@ -239,10 +240,9 @@ Partial Public Class Checks
                         ' placeholder comes last in the text. With positional binding, moving this
                         ' block above the SET clauses would bind the TxnID value to the first SET
                         ' column and shift every other value one slot along.
-                        If iCheck.TxnID <> "" Then
-                            .Parameters.Add(New OracleParameter("TxnID", iCheck.TxnID))
-                            insertcommand = insertcommand & " WHERE TxnID=:TxnID"
-                        End If
+                        .Parameters.Add(New OracleParameter("TxnID", If(iCheck.TxnID, "")))
+                        insertcommand = insertcommand & " WHERE TxnID=:TxnID"
+                        insertcommand = insertcommand.Replace("UPDATE checks Set ,", "UPDATE checks Set ")
 
 
                         .Connection = oConnOracle
@@ -552,7 +552,7 @@ Partial Public Class Checks
                                     ValCmd = ValCmd & ",:LinkType"
                                 End If
                                 If iCheckLinkedTxn.Amount <> "" Then
-                                    .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(iCheckLinkedTxn.Amount)))
+                                    .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(iCheckLinkedTxn.Amount, System.Globalization.CultureInfo.InvariantCulture)))
                                     ColCmd = ColCmd & ",Amount"
                                     ValCmd = ValCmd & ",:Amount"
                                 End If
@@ -645,7 +645,7 @@ Partial Public Class Checks
                                     ValCmd = ValCmd & ",:AccountRef_FullName"
                                 End If
                                 If iexpenseLineRet.Amount <> "" Then
-                                    .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(iexpenseLineRet.Amount)))
+                                    .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(iexpenseLineRet.Amount, System.Globalization.CultureInfo.InvariantCulture)))
                                     ColCmd = ColCmd & ",Amount"
                                     ValCmd = ValCmd & ",:Amount"
                                 End If
@@ -908,9 +908,9 @@ Partial Public Class Checks
                                 End If
 
                                 If itemLineRet.Quantity <> "" Then
-                                    ' Quantity and Cost are parsed with the current culture, like
+                                    ' Quantity and Cost are parsed with the invariant culture, like
                                     ' Amount, and a bad value skips only this line.
-                                    .Parameters.Add(New OracleParameter("Quantity", Convert.ToDecimal(itemLineRet.Quantity)))
+                                    .Parameters.Add(New OracleParameter("Quantity", Convert.ToDecimal(itemLineRet.Quantity, System.Globalization.CultureInfo.InvariantCulture)))
                                     ColCmd = ColCmd & ",Quantity"
                                     ValCmd = ValCmd & ",:Quantity"
                                 End If
@@ -931,12 +931,12 @@ Partial Public Class Checks
                                     ValCmd = ValCmd & ",:OverrideUOMSetRef_FullName"
                                 End If
                                 If itemLineRet.Cost <> "" Then
-                                    .Parameters.Add(New OracleParameter("Cost", Convert.ToDecimal(itemLineRet.Cost)))
+                                    .Parameters.Add(New OracleParameter("Cost", Convert.ToDecimal(itemLineRet.Cost, System.Globalization.CultureInfo.InvariantCulture)))
                                     ColCmd = ColCmd & ",Cost"
                                     ValCmd = ValCmd & ",:Cost"
                                 End If
                                 If itemLineRet.Amount <> "" Then
-                                    .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(itemLineRet.Amount)))
+                                    .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(itemLineRet.Amount, System.Globalization.CultureInfo.InvariantCulture)))
                                     ColCmd = ColCmd & ",Amount"
                                     ValCmd = ValCmd & ",:Amount"
                                 End If
@@ -1168,7 +1168,7 @@ Partial Public Class Checks
                                 ' Quantity on the group line is parsed the same way, and a failure
                                 ' here also skips every nested line of the group.
                                 If itemGroupLineRet.Quantity <> "" Then
-                                    .Parameters.Add(New OracleParameter("Quantity", Convert.ToDecimal(itemGroupLineRet.Quantity)))
+                                    .Parameters.Add(New OracleParameter("Quantity", Convert.ToDecimal(itemGroupLineRet.Quantity, System.Globalization.CultureInfo.InvariantCulture)))
                                     ColCmd = ColCmd & ",Quantity"
                                     ValCmd = ValCmd & ",:Quantity"
                                 End If
@@ -1189,11 +1189,11 @@ Partial Public Class Checks
                                     ValCmd = ValCmd & ",:OverrideUOMSetRef_FullName"
                                 End If
 
-                                ' TotalAmount is converted with the current culture like every
+                                ' TotalAmount is converted with the invariant culture like every
                                 ' other amount, and text that cannot be parsed throws into the
                                 ' group line's Catch.
                                 If itemGroupLineRet.TotalAmount <> "" Then
-                                    .Parameters.Add(New OracleParameter("TotalAmount", Convert.ToDecimal(itemGroupLineRet.TotalAmount)))
+                                    .Parameters.Add(New OracleParameter("TotalAmount", Convert.ToDecimal(itemGroupLineRet.TotalAmount, System.Globalization.CultureInfo.InvariantCulture)))
                                     ColCmd = ColCmd & ",TotalAmount"
                                     ValCmd = ValCmd & ",:TotalAmount"
                                 End If
@@ -1377,7 +1377,7 @@ Partial Public Class Checks
                                     End If
 
                                     If iItemlinereti.Quantity <> "" Then
-                                        .Parameters.Add(New OracleParameter("Quantity", Convert.ToDecimal(iItemlinereti.Quantity)))
+                                        .Parameters.Add(New OracleParameter("Quantity", Convert.ToDecimal(iItemlinereti.Quantity, System.Globalization.CultureInfo.InvariantCulture)))
                                         ColCmd = ColCmd & ",Quantity"
                                         ValCmd = ValCmd & ",:Quantity"
                                     End If
@@ -1398,12 +1398,12 @@ Partial Public Class Checks
                                         ValCmd = ValCmd & ",:OverrideUOMSetRef_FullName"
                                     End If
                                     If iItemlinereti.Cost <> "" Then
-                                        .Parameters.Add(New OracleParameter("Cost", Convert.ToDecimal(iItemlinereti.Cost)))
+                                        .Parameters.Add(New OracleParameter("Cost", Convert.ToDecimal(iItemlinereti.Cost, System.Globalization.CultureInfo.InvariantCulture)))
                                         ColCmd = ColCmd & ",Cost"
                                         ValCmd = ValCmd & ",:Cost"
                                     End If
                                     If iItemlinereti.Amount <> "" Then
-                                        .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(iItemlinereti.Amount)))
+                                        .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(iItemlinereti.Amount, System.Globalization.CultureInfo.InvariantCulture)))
                                         ColCmd = ColCmd & ",Amount"
                                         ValCmd = ValCmd & ",:Amount"
                                     End If

@@ -152,6 +152,7 @@ Partial Public Class Checks
         ' A local copy is counted down because the reader thread overwrites gtotalRecord with the
         ' iterator total.
         Dim tmpTotalRecord As Integer = gtotalRecord
+        Dim getRecords As Threading.Thread = Nothing
         Try
             mResponseQueue = New Queue(Of String)
             mRecordCount = 0
@@ -166,7 +167,7 @@ Partial Public Class Checks
 
             ' The reader starts before the table is prepared and the connection is opened, so
             ' fetching overlaps that setup.
-            Dim getRecords As Threading.Thread = New Threading.Thread(AddressOf GetRecordsFromQb)
+            getRecords = New Threading.Thread(AddressOf GetRecordsFromQb)
             getRecords.Start()
 
             If gAppendData = "del" And gCreateTablesFromScratch Then
@@ -178,6 +179,7 @@ Partial Public Class Checks
             'open database connection and keep the connection open.
             If Not OpenDatabaseConnection() Then
                 glog.LogEntry(gError, "Error Populating Check Table. NO database connection.", gMyName, False)
+                getRecords.Abort()
                 RaiseEvent CancelEvent()
                 Return False
 
@@ -194,8 +196,16 @@ Partial Public Class Checks
                     RaiseEvent CancelEvent()
                     Return False
                 End If
-                ' Keeps checking until the reader thread has parsed at least one block.
+                ' Waits until the reader thread has parsed at least one block. Once the reader has
+                ' ended with nothing left to write, the loop ends; a reader that failed before
+                ' reading every record ends the load without the end query.
                 If mCheckParsedQueue.Count = 0 Then
+                    If Not getRecords.IsAlive AndAlso mCheckParsedQueue.Count = 0 Then
+                        If mRecordCount >= gtotalRecord Then Exit While
+                        glog.LogEntry(gError, "Populate Block MultiThreat Check  Table. Reader stopped before all records were read.", gMyName, False)
+                        Return False
+                    End If
+                    Threading.Thread.Sleep(10)
                     Continue While
                 End If
                 RaiseEvent StatusEvent("Sending records to database")
@@ -219,6 +229,7 @@ Partial Public Class Checks
 
             Return True
         Catch ex As Exception
+            If getRecords IsNot Nothing Then getRecords.Abort()
             glog.LogEntry(gError, "Populate Block MultiThreat Check  Table. " & ex.Message, gMyName, False)
             'save the error detail in the database so a report can be generated.
             NewError(TableNameQB, "PopulateBlockMultiThreat", ex.Message, "", Nothing)
@@ -260,8 +271,8 @@ Partial Public Class Checks
 
                 If gCancel Then Exit Sub
 
-                ' The reader pauses in 100 ms steps while more than 10 raw responses are waiting.
-                While mResponseQueue.Count > 10
+                ' The reader pauses in 100 ms steps while more than 10 parsed blocks are waiting.
+                While mCheckParsedQueue.Count > 10
                     Threading.Thread.Sleep(100)
                 End While
 
