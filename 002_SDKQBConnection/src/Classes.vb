@@ -406,7 +406,7 @@ Public Class Classes
                     RaiseEvent StatusEvent("Error adding record from QuickBooks...")
                 End If
             Else
-                gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempQBClass.ListID, gXmlBuilder.GetXmlRequest))
+                gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempQBClass.ListID, ""))
                 gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempQBClass.ListID, CheckBeforeSend))
 
                 glog.LogEntry(gError, "Class table. ListID: " + _tempQBClass.ListID + ". Error . " + CheckBeforeSend, gMyName, False)
@@ -499,7 +499,7 @@ Public Class Classes
                     RaiseEvent StatusEvent("Error modifying record from QuickBooks...")
                 End If
             Else
-                gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempQBClass.ListID, gXmlBuilder.GetXmlRequest))
+                gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempQBClass.ListID, ""))
                 gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempQBClass.ListID, CheckBeforeSend))
                 glog.LogEntry(gError, "Class table. ListID: " + _tempQBClass.ListID + ". Error . " + CheckBeforeSend, gMyName, False)
                 NewError(TableNameQB, "ModRecords", CheckBeforeSend, gIDKEYUpdating, Nothing)
@@ -529,6 +529,7 @@ Public Class Classes
             End Select
         Catch ex As Exception
             glog.LogEntry(gError, "Error Sending Class Response to database. " + ex.Message, gMyName, False)
+            NewError(TableNameQB, "SendResponseToDatabase", ex.Message, "", Nothing)
         End Try
     End Sub
 
@@ -561,6 +562,7 @@ Public Class Classes
                     commandAccess = New OleDb.OleDbCommand(tempSQL, oConnAccess)
                     commandAccess.Parameters.AddWithValue("@ListID", element.ListID)
                     RecordCount = commandAccess.ExecuteScalar
+                    commandAccess.Dispose()
                 End If
                 ' A count above 0 selects the UPDATE, otherwise the record is inserted.
                 If RecordCount > 0 Then
@@ -618,14 +620,13 @@ Public Class Classes
                         ' UPDATE, and it is never set on INSERT.
                         .Parameters.AddWithValue("@LSData", "")
                         CountSQL &= ",LSData=@LSData"
+                        CountSQL = CountSQL.Replace("UPDATE class Set ,", "UPDATE class Set ")
                         If element.UserData <> "" Then
                             .Parameters.AddWithValue("@UserData", element.UserData)
                             CountSQL &= ",UserData=@UserData"
                         End If
-                        If element.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", element.ListID)
-                            CountSQL &= " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(element.ListID, ""))
+                        CountSQL &= " WHERE ListID=@ListID"
                         .Connection = oConnAccess
                         .CommandType = CommandType.Text
                         .CommandText = CountSQL
@@ -700,7 +701,7 @@ Public Class Classes
                             FieldsInsert &= ",UserData"
                             ValuesInsert &= ",@UserData"
                         End If
-                        CountSQL &= FieldsInsert & " ) VALUES ( " & ValuesInsert & " )"
+                        CountSQL &= FieldsInsert.TrimStart(","c) & " ) VALUES ( " & ValuesInsert.TrimStart(","c) & " )"
                         .Connection = oConnAccess
                         .CommandType = CommandType.Text
                         .CommandText = CountSQL
@@ -711,6 +712,7 @@ Public Class Classes
                 End If
 
             Catch ex As Exception
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
                 glog.LogEntry(gError, "Error Populating Access db. ListID:" + element.ListID + ". " + CountSQL + " " + ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating Access", ex.Message, "", Nothing)
             End Try
@@ -740,6 +742,7 @@ Public Class Classes
                     commandSQL = New SqlClient.SqlCommand(tempSQL, oConnSQL)
                     commandSQL.Parameters.AddWithValue("@ListID", element.ListID)
                     RecordCount = commandSQL.ExecuteScalar
+                    commandSQL.Dispose()
                 End If
                 If RecordCount > 0 Then
                     CountSQL = "UPDATE class Set "
@@ -786,14 +789,13 @@ Public Class Classes
                         End If
                         .Parameters.AddWithValue("@LSData", "")
                         CountSQL &= ",LSData=@LSData"
+                        CountSQL = CountSQL.Replace("UPDATE class Set ,", "UPDATE class Set ")
                         If element.UserData <> "" Then
                             .Parameters.AddWithValue("@UserData", element.UserData)
                             CountSQL &= ",UserData=@UserData"
                         End If
-                        If element.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", element.ListID)
-                            CountSQL &= " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(element.ListID, ""))
+                        CountSQL &= " WHERE ListID=@ListID"
                         .Connection = oConnSQL
                         .CommandType = CommandType.Text
                         .CommandText = CountSQL
@@ -863,7 +865,7 @@ Public Class Classes
                             FieldsInsert &= ",UserData"
                             ValuesInsert &= ",@UserData"
                         End If
-                        CountSQL &= FieldsInsert & " ) VALUES ( " & ValuesInsert & " )"
+                        CountSQL &= FieldsInsert.TrimStart(","c) & " ) VALUES ( " & ValuesInsert.TrimStart(","c) & " )"
                         .Connection = oConnSQL
                         .CommandType = CommandType.Text
                         .CommandText = CountSQL
@@ -874,6 +876,7 @@ Public Class Classes
                 End If
 
             Catch ex As Exception
+                If commandSQL IsNot Nothing Then commandSQL.Dispose()
                 glog.LogEntry(gError, "Error Populating Sql server db. ListID:" + element.ListID + ". " + CountSQL + " " + ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
             End Try
@@ -903,6 +906,7 @@ Public Class Classes
                     commandMySQL = New MySql.Data.MySqlClient.MySqlCommand(tempSQL, oConnMySQL)
                     commandMySQL.Parameters.AddWithValue("@ListID", element.ListID)
                     RecordCount = commandMySQL.ExecuteScalar
+                    commandMySQL.Dispose()
                 End If
                 If RecordCount > 0 Then
                     CountSQL = "UPDATE class Set "
@@ -949,14 +953,13 @@ Public Class Classes
                         End If
                         .Parameters.AddWithValue("@LSData", "")
                         CountSQL &= ",LSData=@LSData"
+                        CountSQL = CountSQL.Replace("UPDATE class Set ,", "UPDATE class Set ")
                         If element.UserData <> "" Then
                             .Parameters.AddWithValue("@UserData", element.UserData)
                             CountSQL &= ",UserData=@UserData"
                         End If
-                        If element.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", element.ListID)
-                            CountSQL &= " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(element.ListID, ""))
+                        CountSQL &= " WHERE ListID=@ListID"
                         .Connection = oConnMySQL
                         .CommandType = CommandType.Text
                         .CommandText = CountSQL
@@ -1026,7 +1029,7 @@ Public Class Classes
                             FieldsInsert &= ",UserData"
                             ValuesInsert &= ",@UserData"
                         End If
-                        CountSQL &= FieldsInsert & " ) VALUES ( " & ValuesInsert & " )"
+                        CountSQL &= FieldsInsert.TrimStart(","c) & " ) VALUES ( " & ValuesInsert.TrimStart(","c) & " )"
                         .Connection = oConnMySQL
                         .CommandType = CommandType.Text
                         .CommandText = CountSQL
@@ -1037,6 +1040,7 @@ Public Class Classes
                 End If
 
             Catch ex As Exception
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" + element.ListID + ". " + CountSQL + " " + ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
             End Try
@@ -1066,6 +1070,7 @@ Public Class Classes
                     commandOracle = New Oracle.ManagedDataAccess.Client.OracleCommand(tempSQL, oConnOracle)
                     commandOracle.Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", element.ListID))
                     RecordCount = commandOracle.ExecuteScalar
+                    commandOracle.Dispose()
                 End If
                 If RecordCount > 0 Then
                     CountSQL = "UPDATE class Set "
@@ -1115,14 +1120,13 @@ Public Class Classes
                         End If
                         .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("LSData", ""))
                         CountSQL &= ",LSData=:LSData"
+                        CountSQL = CountSQL.Replace("UPDATE class Set ,", "UPDATE class Set ")
                         If element.UserData <> "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("UserData", element.UserData))
                             CountSQL &= ",UserData=:UserData"
                         End If
-                        If element.ListID <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", element.ListID))
-                            CountSQL &= " WHERE ListID=:ListID"
-                        End If
+                        .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", If(element.ListID, "")))
+                        CountSQL &= " WHERE ListID=:ListID"
                         .Connection = oConnOracle
                         .CommandType = CommandType.Text
                         .CommandText = CountSQL
@@ -1194,7 +1198,7 @@ Public Class Classes
                             FieldsInsert &= ",UserData"
                             ValuesInsert &= ",:UserData"
                         End If
-                        CountSQL &= FieldsInsert & " ) VALUES ( " & ValuesInsert & " )"
+                        CountSQL &= FieldsInsert.TrimStart(","c) & " ) VALUES ( " & ValuesInsert.TrimStart(","c) & " )"
                         .Connection = oConnOracle
                         .CommandType = CommandType.Text
                         .CommandText = CountSQL
@@ -1205,6 +1209,7 @@ Public Class Classes
                 End If
 
             Catch ex As Exception
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
                 glog.LogEntry(gError, "Error Populating Oracle  db. ListID:" + element.ListID + ". " + CountSQL + " " + ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating Oracle  db", ex.Message, "", Nothing)
             End Try
