@@ -251,8 +251,9 @@ Public Class Company
                     OraclePopulate()
             End Select
         Catch ex As Exception
-            ' Swallowed here, so Populate cannot tell a failed write from a successful one.
+            ' Logged and added to the error list; Populate itself is not told of the failure.
             glog.LogEntry(gError, "Error Sending Company Response to database. " & ex.Message, gMyName, False)
+            NewError(TableNameQB, "SendResponseToDatabase", ex.Message, "", Nothing)
         End Try
     End Sub
     Private Sub AccessPopulate()
@@ -279,9 +280,9 @@ Public Class Company
             With commandAccess
                 .Parameters.Clear()
 
-                ' Precondition: IsSampleCompany is non-empty. It is the only column appended
-                ' without a leading comma, and every later block prepends one. So the column and
-                ' value lists only come out well formed when this block runs first.
+                ' IsSampleCompany is the only column appended without a leading comma, and every
+                ' later block prepends one, so this block runs first. The comma left in front when
+                ' it is empty is trimmed when the statement is built.
                 If IsSampleCompany <> "" Then
                     ' Convert.ToBoolean accepts "true" or "false" in any case, with surrounding
                     ' white space. Any other text throws FormatException, which is caught below,
@@ -544,7 +545,7 @@ Public Class Company
                 ' Example: with only IsSampleCompany and CompanyName set, this yields "INSERT INTO
                 ' company ( IsSampleCompany,CompanyName ) VALUES ( @IsSampleCompany,@CompanyName
                 ' )".
-                sql = sql & sqlColumn & " ) VALUES ( " & sqlValue & " )"
+                sql = sql & sqlColumn.TrimStart(","c) & " ) VALUES ( " & sqlValue.TrimStart(","c) & " )"
                 .Connection = oConnAccess
                 .CommandType = CommandType.Text
                 .CommandText = sql
@@ -557,6 +558,7 @@ Public Class Company
             End With
 
         Catch ex As Exception
+            If commandAccess IsNot Nothing Then commandAccess.Dispose()
             ' The logged statement holds only column names and placeholders. Field values travel
             ' as parameters and are not part of sql.
             glog.LogEntry(gError, "Error Populating Access db. " & sql & " " & ex.Message, gMyName, False)
@@ -840,7 +842,7 @@ Public Class Company
                 End If
                 ' Same statement shape as the Access writer, with "@" placeholders, e.g. "INSERT
                 ' INTO company ( IsSampleCompany,Phone ) VALUES ( @IsSampleCompany,@Phone )".
-                sql = sql & sqlColumn & " ) VALUES ( " & sqlValue & " )"
+                sql = sql & sqlColumn.TrimStart(","c) & " ) VALUES ( " & sqlValue.TrimStart(","c) & " )"
                 .Connection = oConnSQL
                 .CommandType = CommandType.Text
                 .CommandText = sql
@@ -852,6 +854,7 @@ Public Class Company
             End With
 
         Catch ex As Exception
+            If commandSQL IsNot Nothing Then commandSQL.Dispose()
             ' If DeleteRecordFromDB throws, sql is still empty at this point, so only the message
             ' is logged.
             glog.LogEntry(gError, "Error Populating Sql server db. " & sql & " " & ex.Message, gMyName, False)
@@ -1131,7 +1134,7 @@ Public Class Company
                 End If
                 ' Example: with IsSampleCompany and Email set, this yields "INSERT INTO company (
                 ' IsSampleCompany,Email ) VALUES ( @IsSampleCompany,@Email )".
-                sql = sql & sqlColumn & " ) VALUES ( " & sqlValue & " )"
+                sql = sql & sqlColumn.TrimStart(","c) & " ) VALUES ( " & sqlValue.TrimStart(","c) & " )"
                 .Connection = oConnMySQL
                 .CommandType = CommandType.Text
                 .CommandText = sql
@@ -1143,6 +1146,7 @@ Public Class Company
             End With
 
         Catch ex As Exception
+            If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
             ' The sql in the message holds placeholders only, never the field values.
             glog.LogEntry(gError, "Error Populating MySQL server db. " & sql & " " & ex.Message, gMyName, False)
             NewError(Company.TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
@@ -1426,7 +1430,7 @@ Public Class Company
                 ' Example: with IsSampleCompany and CompanyName set, this yields "INSERT INTO
                 ' company ( IsSampleCompany,CompanyName ) VALUES ( :IsSampleCompany,:CompanyName
                 ' )".
-                sql = sql & sqlColumn & " ) VALUES ( " & sqlValue & " )"
+                sql = sql & sqlColumn.TrimStart(","c) & " ) VALUES ( " & sqlValue.TrimStart(","c) & " )"
                 .Connection = oConnOracle
                 .CommandType = CommandType.Text
                 .CommandText = sql
@@ -1438,6 +1442,7 @@ Public Class Company
             End With
 
         Catch ex As Exception
+            If commandOracle IsNot Nothing Then commandOracle.Dispose()
             ' Logged with placeholders only. NewError records the same failure under the
             ' QuickBooks table name.
             glog.LogEntry(gError, "Error Populating Oracle  db. " & sql & " " & ex.Message, gMyName, False)
