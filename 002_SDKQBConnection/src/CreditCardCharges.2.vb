@@ -326,7 +326,7 @@ Partial Public Class CreditCardCharges
                 Else
                     ' A record rejected by CheckBeforeSend is never sent. Its check message is
                     ' stored as the response.
-                    gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempCreditCardCharge.TxnID, gXmlBuilder.GetXmlRequest))
+                    gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempCreditCardCharge.TxnID, ""))
                     gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempCreditCardCharge.TxnID, _checkBeforeSend))
                     glog.LogEntry(gError, "CreditCardCharge table. TxnID: " & _tempCreditCardCharge.TxnID & ". Error . " & _checkBeforeSend, gMyName)
                     NewError(TableNameQB, "AddRecords", _checkBeforeSend, gIDKEYUpdating)
@@ -421,7 +421,7 @@ Partial Public Class CreditCardCharges
                 Else
                     ' A record rejected by CheckBeforeSend is never sent. Its check message is
                     ' stored as the response.
-                    gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempCreditCardCharge.TxnID, gXmlBuilder.GetXmlRequest))
+                    gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempCreditCardCharge.TxnID, ""))
                     gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempCreditCardCharge.TxnID, _checkBeforeSend))
                     glog.LogEntry(gError, "CreditCardCharge table. TxnID: " & _tempCreditCardCharge.TxnID & ". Error . " & _checkBeforeSend, gMyName)
                     NewError(TableNameQB, "ModRecords", _checkBeforeSend, gIDKEYUpdating)

@@ -33,9 +33,9 @@ Partial Public Class CreditCardCharges
                     OraclePopulate(_creditCardChargeList)
             End Select
         Catch ex As Exception
-            ' The failure is only logged here and not rethrown, so the caller gets no signal that
-            ' the records were not written.
+            ' The failure is logged and added to the error list.
             glog.LogEntry(gError, "Error Sending CreditCardCharge Response to database. " & ex.Message, gMyName, False)
+            NewError(TableNameQB, "SendResponseToDatabase", ex.Message, "", Nothing)
         End Try
     End Sub
 

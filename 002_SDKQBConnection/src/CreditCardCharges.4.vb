@@ -70,8 +70,8 @@ Partial Public Class CreditCardCharges
                         .Parameters.Clear()
 
                         ' This is the only SET fragment without a leading comma. Every later
-                        ' fragment starts with one and assumes a column is already listed, so the
-                        ' statement is well formed only when TimeCreated is nonempty. With
+                        ' fragment starts with one; when TimeCreated is empty, the leading comma
+                        ' is removed after LSData is added. With
                         ' TimeCreated and Amount present, the text reads "UPDATE creditcardcharge
                         ' Set TimeCreated=@TimeCreated,Amount=@Amount,LSData=@LSData WHERE
                         ' TxnID=@TxnID".
@@ -118,11 +118,10 @@ Partial Public Class CreditCardCharges
                             sSqlCmd += ",TxnDate=@TxnDate"
                         End If
                         If qbTran.Amount <> "" Then
-                            ' Convert.ToDecimal parses with the current culture and allows group
-                            ' separators. Under a culture whose group separator is "." and decimal
-                            ' separator is ",", the text 12.50 becomes 1250. Any source amount
-                            ' must therefore be in the current culture's number format.
-                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(qbTran.Amount))
+                            ' Convert.ToDecimal parses with the invariant culture and allows group
+                            ' separators. The text 12.50 becomes 12.50 whatever the machine's
+                            ' regional settings.
+                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(qbTran.Amount, Globalization.CultureInfo.InvariantCulture))
                             sSqlCmd += ",Amount=@Amount"
                         End If
                         If qbTran.CurrencyRef_ListID <> "" Then
@@ -134,11 +133,11 @@ Partial Public Class CreditCardCharges
                             sSqlCmd += ",CurrencyRef_FullName=@CurrencyRef_FullName"
                         End If
                         If qbTran.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(qbTran.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(qbTran.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             sSqlCmd += ",ExchangeRate=@ExchangeRate"
                         End If
                         If qbTran.AmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@AmountInHomeCurrency", Convert.ToDecimal(qbTran.AmountInHomeCurrency))
+                            .Parameters.AddWithValue("@AmountInHomeCurrency", Convert.ToDecimal(qbTran.AmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             sSqlCmd += ",AmountInHomeCurrency=@AmountInHomeCurrency"
                         End If
                         If qbTran.RefNumber <> "" Then
@@ -179,6 +178,7 @@ Partial Public Class CreditCardCharges
                         ' in the SET text.
                         .Parameters.AddWithValue("@LSData", "")
                         sSqlCmd += ",LSData=@LSData"
+                        sSqlCmd = sSqlCmd.Replace("UPDATE creditcardcharge Set ,", "UPDATE creditcardcharge Set ")
 
                         ' UserData gets a SET clause only when it is nonempty, so an empty value
                         ' keeps the stored UserData. This differs from LSData above, which is
@@ -276,9 +276,9 @@ Partial Public Class CreditCardCharges
                             sSqlParamFieldNames += ",@TxnDate"
                         End If
                         If qbTran.Amount <> "" Then
-                            ' Same culture rule as the update path: the amount text must use the
-                            ' current culture's decimal and group separators.
-                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(qbTran.Amount))
+                            ' Same culture rule as the update path: the amount text is read with
+                            ' the invariant culture's decimal and group separators.
+                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(qbTran.Amount, Globalization.CultureInfo.InvariantCulture))
                             sSqlDataFields += ",Amount"
                             sSqlParamFieldNames += ",@Amount"
                         End If
@@ -293,12 +293,12 @@ Partial Public Class CreditCardCharges
                             sSqlParamFieldNames += ",@CurrencyRef_FullName"
                         End If
                         If qbTran.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(qbTran.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(qbTran.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             sSqlDataFields += ",ExchangeRate"
                             sSqlParamFieldNames += ",@ExchangeRate"
                         End If
                         If qbTran.AmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@AmountInHomeCurrency", Convert.ToDecimal(qbTran.AmountInHomeCurrency))
+                            .Parameters.AddWithValue("@AmountInHomeCurrency", Convert.ToDecimal(qbTran.AmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             sSqlDataFields += ",AmountInHomeCurrency"
                             sSqlParamFieldNames += ",@AmountInHomeCurrency"
                         End If
@@ -430,7 +430,7 @@ Partial Public Class CreditCardCharges
                                     sSqlParamFieldNames += ",@AccountRef_FullName"
                                 End If
                                 If keylineitem.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(keylineitem.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(keylineitem.Amount, Globalization.CultureInfo.InvariantCulture))
                                     sSqlDataFields += ",Amount"
                                     sSqlParamFieldNames += ",@Amount"
                                 End If
@@ -694,10 +694,9 @@ Partial Public Class CreditCardCharges
                                     sSqlParamFieldNames += ",@FooDesc"
                                 End If
                                 If keylineitem.Quantity <> "" Then
-                                    ' Quantity goes through Convert.ToDecimal with the current
-                                    ' culture. Under a culture that uses "." as a group separator,
-                                    ' text such as 2.5 parses as 25.
-                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(keylineitem.Quantity))
+                                    ' Quantity goes through Convert.ToDecimal with the invariant
+                                    ' culture, so text such as 2.5 parses as 2.5 on any machine.
+                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(keylineitem.Quantity, Globalization.CultureInfo.InvariantCulture))
                                     sSqlDataFields += ",Quantity"
                                     sSqlParamFieldNames += ",@Quantity"
                                 End If
@@ -720,12 +719,12 @@ Partial Public Class CreditCardCharges
                                     ' Cost follows the same culture rule as Quantity and Amount.
                                     ' Text that cannot be read throws, and only this line is
                                     ' skipped.
-                                    .Parameters.AddWithValue("@Cost", Convert.ToDecimal(keylineitem.Cost))
+                                    .Parameters.AddWithValue("@Cost", Convert.ToDecimal(keylineitem.Cost, Globalization.CultureInfo.InvariantCulture))
                                     sSqlDataFields += ",Cost"
                                     sSqlParamFieldNames += ",@Cost"
                                 End If
                                 If keylineitem.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(keylineitem.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(keylineitem.Amount, Globalization.CultureInfo.InvariantCulture))
                                     sSqlDataFields += ",Amount"
                                     sSqlParamFieldNames += ",@Amount"
                                 End If
@@ -957,7 +956,7 @@ Partial Public Class CreditCardCharges
                                     sSqlParamFieldNames += ",@FooDesc"
                                 End If
                                 If keylineitem.Quantity <> "" Then
-                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(keylineitem.Quantity))
+                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(keylineitem.Quantity, Globalization.CultureInfo.InvariantCulture))
                                     sSqlDataFields += ",Quantity"
                                     sSqlParamFieldNames += ",@Quantity"
                                 End If
@@ -977,10 +976,10 @@ Partial Public Class CreditCardCharges
                                     sSqlParamFieldNames += ",@OverrideUOMSetRef_FullName"
                                 End If
                                 If keylineitem.TotalAmount <> "" Then
-                                    ' TotalAmount is parsed with the current culture like the
+                                    ' TotalAmount is parsed with the invariant culture like the
                                     ' other decimals. A failure skips the group row and all of its
                                     ' nested lines.
-                                    .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(keylineitem.TotalAmount))
+                                    .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(keylineitem.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                                     sSqlDataFields += ",TotalAmount"
                                     sSqlParamFieldNames += ",@TotalAmount"
                                 End If
@@ -1166,7 +1165,7 @@ Partial Public Class CreditCardCharges
                                         sSqlParamFieldNames += ",@FooDesc"
                                     End If
                                     If nestlineitem.Quantity <> "" Then
-                                        .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(nestlineitem.Quantity))
+                                        .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(nestlineitem.Quantity, Globalization.CultureInfo.InvariantCulture))
                                         sSqlDataFields += ",Quantity"
                                         sSqlParamFieldNames += ",@Quantity"
                                     End If
@@ -1186,12 +1185,12 @@ Partial Public Class CreditCardCharges
                                         sSqlParamFieldNames += ",@OverrideUOMSetRef_FullName"
                                     End If
                                     If nestlineitem.Cost <> "" Then
-                                        .Parameters.AddWithValue("@Cost", Convert.ToDecimal(nestlineitem.Cost))
+                                        .Parameters.AddWithValue("@Cost", Convert.ToDecimal(nestlineitem.Cost, Globalization.CultureInfo.InvariantCulture))
                                         sSqlDataFields += ",Cost"
                                         sSqlParamFieldNames += ",@Cost"
                                     End If
                                     If nestlineitem.Amount <> "" Then
-                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(nestlineitem.Amount))
+                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(nestlineitem.Amount, Globalization.CultureInfo.InvariantCulture))
                                         sSqlDataFields += ",Amount"
                                         sSqlParamFieldNames += ",@Amount"
                                     End If

@@ -55,6 +55,7 @@ Partial Public Class CreditCardCharges
                     ' no row has this TxnID. The command goes through the shared commandSQL field,
                     ' which the update or insert branch then replaces with a new SqlCommand.
                     gRecordCount = commandSQL.ExecuteScalar
+                    commandSQL.Dispose()
                 End If
                 ' Any count above zero takes the update path. If two rows share the TxnID, both
                 ' are updated, because the statement matches on TxnID alone.
@@ -116,11 +117,10 @@ Partial Public Class CreditCardCharges
                             sqlquery = sqlquery & ",TxnDate=@TxnDate"
                         End If
                         If qbCreditCardCharge.Amount <> "" Then
-                            ' Convert.ToDecimal uses the current culture's separators, so
-                            ' "1234.50" is read as 1234.50 only where "." is the decimal
-                            ' separator. Text that does not parse skips the record through the
-                            ' Catch.
-                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(qbCreditCardCharge.Amount))
+                            ' Convert.ToDecimal uses the invariant culture's separators, so
+                            ' "1234.50" is read as 1234.50 on any machine. Text that does not
+                            ' parse skips the record through the Catch.
+                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(qbCreditCardCharge.Amount, Globalization.CultureInfo.InvariantCulture))
                             sqlquery = sqlquery & ",Amount=@Amount"
                         End If
                         If qbCreditCardCharge.CurrencyRef_ListID <> "" Then
@@ -132,11 +132,11 @@ Partial Public Class CreditCardCharges
                             sqlquery = sqlquery & ",CurrencyRef_FullName=@CurrencyRef_FullName"
                         End If
                         If qbCreditCardCharge.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(qbCreditCardCharge.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(qbCreditCardCharge.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             sqlquery = sqlquery & ",ExchangeRate=@ExchangeRate"
                         End If
                         If qbCreditCardCharge.AmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@AmountInHomeCurrency", Convert.ToDecimal(qbCreditCardCharge.AmountInHomeCurrency))
+                            .Parameters.AddWithValue("@AmountInHomeCurrency", Convert.ToDecimal(qbCreditCardCharge.AmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             sqlquery = sqlquery & ",AmountInHomeCurrency=@AmountInHomeCurrency"
                         End If
                         If qbCreditCardCharge.RefNumber <> "" Then
@@ -177,6 +177,7 @@ Partial Public Class CreditCardCharges
                         ' it, is written only when non-empty, like the other columns.
                         .Parameters.AddWithValue("@LSData", "")
                         sqlquery = sqlquery & ",LSData=@LSData"
+                        sqlquery = sqlquery.Replace("UPDATE creditcardcharge Set ,", "UPDATE creditcardcharge Set ")
                         If qbCreditCardCharge.UserData <> "" Then
                             .Parameters.AddWithValue("@UserData", qbCreditCardCharge.UserData)
                             sqlquery = sqlquery & ",UserData=@UserData"
@@ -263,7 +264,7 @@ Partial Public Class CreditCardCharges
                             values = values & ",@TxnDate"
                         End If
                         If qbCreditCardCharge.Amount <> "" Then
-                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(qbCreditCardCharge.Amount))
+                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(qbCreditCardCharge.Amount, Globalization.CultureInfo.InvariantCulture))
                             fields = fields & ",Amount"
                             values = values & ",@Amount"
                         End If
@@ -278,12 +279,12 @@ Partial Public Class CreditCardCharges
                             values = values & ",@CurrencyRef_FullName"
                         End If
                         If qbCreditCardCharge.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(qbCreditCardCharge.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(qbCreditCardCharge.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             fields = fields & ",ExchangeRate"
                             values = values & ",@ExchangeRate"
                         End If
                         If qbCreditCardCharge.AmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@AmountInHomeCurrency", Convert.ToDecimal(qbCreditCardCharge.AmountInHomeCurrency))
+                            .Parameters.AddWithValue("@AmountInHomeCurrency", Convert.ToDecimal(qbCreditCardCharge.AmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             fields = fields & ",AmountInHomeCurrency"
                             values = values & ",@AmountInHomeCurrency"
                         End If
@@ -338,6 +339,7 @@ Partial Public Class CreditCardCharges
                 End If
 
             Catch ex As Exception
+                If commandSQL IsNot Nothing Then commandSQL.Dispose()
                 ' sqlquery is reassigned only once the update or insert branch starts. A failure
                 ' during the existence check therefore logs the statement left over from the
                 ' previous record, or an empty string on the first record. One failed record is
@@ -405,7 +407,7 @@ Partial Public Class CreditCardCharges
                                     values = values & ",@AccountRef_FullName"
                                 End If
                                 If iExpenseLineRet.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(iExpenseLineRet.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(iExpenseLineRet.Amount, Globalization.CultureInfo.InvariantCulture))
                                     fields = fields & ",Amount"
                                     values = values & ",@Amount"
                                 End If
@@ -562,6 +564,7 @@ Partial Public Class CreditCardCharges
                             commandSQL.ExecuteNonQuery()
                             commandSQL.Dispose()
                         Catch ex As Exception
+                            If commandSQL IsNot Nothing Then commandSQL.Dispose()
                             glog.LogEntry(gError, "Error Populating Sql server db. TxnLineID:" & iExpenseLineRet.TxnLineID & ". " & sqlquery & " " & ex.Message, gMyName, False)
                             NewError("ExpenseLineRet", "Populating Sql server db", ex.Message, iExpenseLineRet.TxnLineID)
                         End Try
@@ -662,9 +665,9 @@ Partial Public Class CreditCardCharges
                                 End If
                                 If jItemLineRet.Quantity <> "" Then
                                     ' Quantity, Cost and Amount are parsed with Convert.ToDecimal
-                                    ' under the current culture. One unreadable value skips the
+                                    ' under the invariant culture. One unreadable value skips the
                                     ' whole line.
-                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(jItemLineRet.Quantity))
+                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(jItemLineRet.Quantity, Globalization.CultureInfo.InvariantCulture))
                                     fields = fields & ",Quantity"
                                     values = values & ",@Quantity"
                                 End If
@@ -684,12 +687,12 @@ Partial Public Class CreditCardCharges
                                     values = values & ",@OverrideUOMSetRef_FullName"
                                 End If
                                 If jItemLineRet.Cost <> "" Then
-                                    .Parameters.AddWithValue("@Cost", Convert.ToDecimal(jItemLineRet.Cost))
+                                    .Parameters.AddWithValue("@Cost", Convert.ToDecimal(jItemLineRet.Cost, Globalization.CultureInfo.InvariantCulture))
                                     fields = fields & ",Cost"
                                     values = values & ",@Cost"
                                 End If
                                 If jItemLineRet.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(jItemLineRet.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(jItemLineRet.Amount, Globalization.CultureInfo.InvariantCulture))
                                     fields = fields & ",Amount"
                                     values = values & ",@Amount"
                                 End If
@@ -840,6 +843,7 @@ Partial Public Class CreditCardCharges
                             commandSQL.ExecuteNonQuery()
                             commandSQL.Dispose()
                         Catch ex As Exception
+                            If commandSQL IsNot Nothing Then commandSQL.Dispose()
                             glog.LogEntry(gError, "Error Populating Sql server db. TxnLineID:" & jItemLineRet.TxnLineID & ". " & sqlquery & " " & ex.Message, gMyName, False)
                             NewError("ItemLineRet", "Populating Sql server db", ex.Message, jItemLineRet.TxnLineID)
                         End Try
@@ -906,7 +910,7 @@ Partial Public Class CreditCardCharges
                                     values = values & ",@FooDesc"
                                 End If
                                 If jItemGroupLineRet.Quantity <> "" Then
-                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(jItemGroupLineRet.Quantity))
+                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(jItemGroupLineRet.Quantity, Globalization.CultureInfo.InvariantCulture))
                                     fields = fields & ",Quantity"
                                     values = values & ",@Quantity"
                                 End If
@@ -926,7 +930,7 @@ Partial Public Class CreditCardCharges
                                     values = values & ",@OverrideUOMSetRef_FullName"
                                 End If
                                 If jItemGroupLineRet.TotalAmount <> "" Then
-                                    .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(jItemGroupLineRet.TotalAmount))
+                                    .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(jItemGroupLineRet.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                                     fields = fields & ",TotalAmount"
                                     values = values & ",@TotalAmount"
                                 End If
@@ -1108,7 +1112,7 @@ Partial Public Class CreditCardCharges
                                         values = values & ",@FooDesc"
                                     End If
                                     If kItemLine.Quantity <> "" Then
-                                        .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(kItemLine.Quantity))
+                                        .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(kItemLine.Quantity, Globalization.CultureInfo.InvariantCulture))
                                         fields = fields & ",Quantity"
                                         values = values & ",@Quantity"
                                     End If
@@ -1128,12 +1132,12 @@ Partial Public Class CreditCardCharges
                                         values = values & ",@OverrideUOMSetRef_FullName"
                                     End If
                                     If kItemLine.Cost <> "" Then
-                                        .Parameters.AddWithValue("@Cost", Convert.ToDecimal(kItemLine.Cost))
+                                        .Parameters.AddWithValue("@Cost", Convert.ToDecimal(kItemLine.Cost, Globalization.CultureInfo.InvariantCulture))
                                         fields = fields & ",Cost"
                                         values = values & ",@Cost"
                                     End If
                                     If kItemLine.Amount <> "" Then
-                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(kItemLine.Amount))
+                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(kItemLine.Amount, Globalization.CultureInfo.InvariantCulture))
                                         fields = fields & ",Amount"
                                         values = values & ",@Amount"
                                     End If
@@ -1284,6 +1288,7 @@ Partial Public Class CreditCardCharges
                                 commandSQL.Dispose()
                             Next
                         Catch ex As Exception
+                            If commandSQL IsNot Nothing Then commandSQL.Dispose()
                             ' Because the Try is shared, a failure in the group row or in any of
                             ' its nested lines lands here. The identifier logged is always the
                             ' group's TxnLineID.

@@ -61,6 +61,7 @@ Partial Public Class CreditCardCharges
                     ' a value and the query counts rows whose TxnID is ''.
                     commandMySQL.Parameters.AddWithValue("@TxnID", If(oMySQLCreditCardCharge.TxnID, ""))
                     mysqlCount = commandMySQL.ExecuteScalar()
+                    commandMySQL.Dispose()
                 End If
 
 
@@ -69,8 +70,8 @@ Partial Public Class CreditCardCharges
                 ' above zero means update, and zero means insert.
                 If mysqlCount > 0 Then
                     ' The SET list begins with TimeCreated with no leading comma, and every later
-                    ' column appends ",Column=@Column". The statement is well formed only when
-                    ' TimeCreated is non-empty. Example: with TimeCreated and Amount present it
+                    ' column appends ",Column=@Column". When TimeCreated is empty, the leading
+                    ' comma is removed after LSData. Example: with TimeCreated and Amount present it
                     ' reads "UPDATE creditcardcharge Set
                     ' TimeCreated=@TimeCreated,Amount=@Amount,LSData=@LSData WHERE TxnID=@TxnID".
                     strInsert = "UPDATE creditcardcharge Set "
@@ -129,11 +130,9 @@ Partial Public Class CreditCardCharges
                             strInsert = strInsert & ",TxnDate=@TxnDate"
                         End If
                         If oMySQLCreditCardCharge.Amount <> "" Then
-                            ' Convert.ToDecimal uses the current culture. Under a culture with a
-                            ' dot as decimal separator, "12.50" becomes 12.50. Under one where the
-                            ' dot groups thousands and a comma is the decimal separator, the same
-                            ' text becomes 1250.
-                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(oMySQLCreditCardCharge.Amount))
+                            ' Convert.ToDecimal uses the invariant culture, so "12.50" becomes
+                            ' 12.50 whatever the machine's decimal separator.
+                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(oMySQLCreditCardCharge.Amount, Globalization.CultureInfo.InvariantCulture))
                             strInsert = strInsert & ",Amount=@Amount"
                         End If
                         If oMySQLCreditCardCharge.CurrencyRef_ListID <> "" Then
@@ -145,11 +144,11 @@ Partial Public Class CreditCardCharges
                             strInsert = strInsert & ",CurrencyRef_FullName=@CurrencyRef_FullName"
                         End If
                         If oMySQLCreditCardCharge.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(oMySQLCreditCardCharge.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(oMySQLCreditCardCharge.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             strInsert = strInsert & ",ExchangeRate=@ExchangeRate"
                         End If
                         If oMySQLCreditCardCharge.AmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@AmountInHomeCurrency", Convert.ToDecimal(oMySQLCreditCardCharge.AmountInHomeCurrency))
+                            .Parameters.AddWithValue("@AmountInHomeCurrency", Convert.ToDecimal(oMySQLCreditCardCharge.AmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             strInsert = strInsert & ",AmountInHomeCurrency=@AmountInHomeCurrency"
                         End If
                         If oMySQLCreditCardCharge.RefNumber <> "" Then
@@ -183,6 +182,7 @@ Partial Public Class CreditCardCharges
                         ' branch never names LSData, so new rows get the column's default.
                         .Parameters.AddWithValue("@LSData", "")
                         strInsert = strInsert & ",LSData=@LSData"
+                        strInsert = strInsert.Replace("UPDATE creditcardcharge Set ,", "UPDATE creditcardcharge Set ")
                         ' UserData is written only when non-empty. An empty value keeps what the
                         ' row already has instead of clearing it.
                         If oMySQLCreditCardCharge.UserData <> "" Then
@@ -273,7 +273,7 @@ Partial Public Class CreditCardCharges
                             strValues = strValues & ",@TxnDate"
                         End If
                         If oMySQLCreditCardCharge.Amount <> "" Then
-                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(oMySQLCreditCardCharge.Amount))
+                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(oMySQLCreditCardCharge.Amount, Globalization.CultureInfo.InvariantCulture))
                             strFields = strFields & ",Amount"
                             strValues = strValues & ",@Amount"
                         End If
@@ -288,12 +288,12 @@ Partial Public Class CreditCardCharges
                             strValues = strValues & ",@CurrencyRef_FullName"
                         End If
                         If oMySQLCreditCardCharge.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(oMySQLCreditCardCharge.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(oMySQLCreditCardCharge.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             strFields = strFields & ",ExchangeRate"
                             strValues = strValues & ",@ExchangeRate"
                         End If
                         If oMySQLCreditCardCharge.AmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@AmountInHomeCurrency", Convert.ToDecimal(oMySQLCreditCardCharge.AmountInHomeCurrency))
+                            .Parameters.AddWithValue("@AmountInHomeCurrency", Convert.ToDecimal(oMySQLCreditCardCharge.AmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             strFields = strFields & ",AmountInHomeCurrency"
                             strValues = strValues & ",@AmountInHomeCurrency"
                         End If
@@ -353,6 +353,7 @@ Partial Public Class CreditCardCharges
                     gRowsAdded = gRowsAdded + 1
                 End If
             Catch ex As Exception
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 ' strInsert carries the SQL text with @ placeholders, not the values, so the log
                 ' shows which columns were sent but not their contents. VB's & treats a Nothing
                 ' TxnID as "", so building this message does not throw.
@@ -424,7 +425,7 @@ Partial Public Class CreditCardCharges
                                     strValues = strValues & ",@AccountRef_FullName"
                                 End If
                                 If oMySQLExpenseLineRet.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(oMySQLExpenseLineRet.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(oMySQLExpenseLineRet.Amount, Globalization.CultureInfo.InvariantCulture))
                                     strFields = strFields & ",Amount"
                                     strValues = strValues & ",@Amount"
                                 End If
@@ -583,6 +584,7 @@ Partial Public Class CreditCardCharges
                             commandMySQL.ExecuteNonQuery()
                             commandMySQL.Dispose()
                         Catch ex As Exception
+                            If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                             ' Only this expense line is skipped. The delete for the charge has
                             ' already run, so a failure leaves the charge with fewer expense rows
                             ' than it had in the source.
@@ -689,7 +691,7 @@ Partial Public Class CreditCardCharges
                                     strValues = strValues & ",@Description"
                                 End If
                                 If oMySQLItemLineRet.Quantity <> "" Then
-                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(oMySQLItemLineRet.Quantity))
+                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(oMySQLItemLineRet.Quantity, Globalization.CultureInfo.InvariantCulture))
                                     strFields = strFields & ",Quantity"
                                     strValues = strValues & ",@Quantity"
                                 End If
@@ -709,14 +711,14 @@ Partial Public Class CreditCardCharges
                                     strValues = strValues & ",@OverrideUOMSetRef_FullName"
                                 End If
                                 If oMySQLItemLineRet.Cost <> "" Then
-                                    .Parameters.AddWithValue("@Cost", Convert.ToDecimal(oMySQLItemLineRet.Cost))
+                                    .Parameters.AddWithValue("@Cost", Convert.ToDecimal(oMySQLItemLineRet.Cost, Globalization.CultureInfo.InvariantCulture))
                                     strFields = strFields & ",Cost"
                                     strValues = strValues & ",@Cost"
                                 End If
                                 If oMySQLItemLineRet.Amount <> "" Then
                                     ' Amount and Cost are converted separately. A bad value in
                                     ' either throws, and the whole line is skipped.
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(oMySQLItemLineRet.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(oMySQLItemLineRet.Amount, Globalization.CultureInfo.InvariantCulture))
                                     strFields = strFields & ",Amount"
                                     strValues = strValues & ",@Amount"
                                 End If
@@ -872,6 +874,7 @@ Partial Public Class CreditCardCharges
                             commandMySQL.ExecuteNonQuery()
                             commandMySQL.Dispose()
                         Catch ex As Exception
+                            If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                             ' Only this item line is skipped. The charge's earlier item rows were
                             ' already deleted, so a failure leaves fewer item rows than the source
                             ' has.
@@ -945,7 +948,7 @@ Partial Public Class CreditCardCharges
                                     strValues = strValues & ",@Description"
                                 End If
                                 If oMySQLItemGroupLineRet.Quantity <> "" Then
-                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(oMySQLItemGroupLineRet.Quantity))
+                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(oMySQLItemGroupLineRet.Quantity, Globalization.CultureInfo.InvariantCulture))
                                     strFields = strFields & ",Quantity"
                                     strValues = strValues & ",@Quantity"
                                 End If
@@ -964,10 +967,10 @@ Partial Public Class CreditCardCharges
                                     strFields = strFields & ",OverrideUOMSetRef_FullName"
                                     strValues = strValues & ",@OverrideUOMSetRef_FullName"
                                 End If
-                                ' TotalAmount follows the same culture-dependent decimal parsing
+                                ' TotalAmount follows the same invariant-culture decimal parsing
                                 ' as the header's Amount.
                                 If oMySQLItemGroupLineRet.TotalAmount <> "" Then
-                                    .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(oMySQLItemGroupLineRet.TotalAmount))
+                                    .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(oMySQLItemGroupLineRet.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                                     strFields = strFields & ",TotalAmount"
                                     strValues = strValues & ",@TotalAmount"
                                 End If
@@ -1154,7 +1157,7 @@ Partial Public Class CreditCardCharges
                                         strValues = strValues & ",@Description"
                                     End If
                                     If oMySQLItemLineRet.Quantity <> "" Then
-                                        .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(oMySQLItemLineRet.Quantity))
+                                        .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(oMySQLItemLineRet.Quantity, Globalization.CultureInfo.InvariantCulture))
                                         strFields = strFields & ",Quantity"
                                         strValues = strValues & ",@Quantity"
                                     End If
@@ -1174,12 +1177,12 @@ Partial Public Class CreditCardCharges
                                         strValues = strValues & ",@OverrideUOMSetRef_FullName"
                                     End If
                                     If oMySQLItemLineRet.Cost <> "" Then
-                                        .Parameters.AddWithValue("@Cost", Convert.ToDecimal(oMySQLItemLineRet.Cost))
+                                        .Parameters.AddWithValue("@Cost", Convert.ToDecimal(oMySQLItemLineRet.Cost, Globalization.CultureInfo.InvariantCulture))
                                         strFields = strFields & ",Cost"
                                         strValues = strValues & ",@Cost"
                                     End If
                                     If oMySQLItemLineRet.Amount <> "" Then
-                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(oMySQLItemLineRet.Amount))
+                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(oMySQLItemLineRet.Amount, Globalization.CultureInfo.InvariantCulture))
                                         strFields = strFields & ",Amount"
                                         strValues = strValues & ",@Amount"
                                     End If
@@ -1337,6 +1340,7 @@ Partial Public Class CreditCardCharges
                             Next
 
                         Catch ex As Exception
+                            If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                             ' The TxnLineID logged is the group line's, even when a nested item
                             ' line failed. In that case strInsert holds the nested itemlineret
                             ' statement, not the group's.

@@ -124,10 +124,10 @@ Partial Public Class CreditCardCharges
                             commandText_Renamed = commandText_Renamed & ",TxnDate=:TxnDate"
                         End If
                         If Not oCreditCardCharge.Amount = "" Then
-                            ' Convert.ToDecimal uses the current culture's separators. For
-                            ' example, "12.50" becomes 12.50 where "." is the decimal
-                            ' separator. A parse failure is handled like the date case above.
-                            .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(oCreditCardCharge.Amount)))
+                            ' Convert.ToDecimal uses the invariant culture's separators. For
+                            ' example, "12.50" becomes 12.50 on any machine. A parse failure is
+                            ' handled like the date case above.
+                            .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(oCreditCardCharge.Amount, Globalization.CultureInfo.InvariantCulture)))
                             commandText_Renamed = commandText_Renamed & ",Amount=:Amount"
                         End If
                         If Not oCreditCardCharge.CurrencyRef_ListID = "" Then
@@ -139,11 +139,11 @@ Partial Public Class CreditCardCharges
                             commandText_Renamed = commandText_Renamed & ",CurrencyRef_FullName=:CurrencyRef_FullName"
                         End If
                         If Not oCreditCardCharge.ExchangeRate = "" Then
-                            .Parameters.Add(New OracleParameter("ExchangeRate", Convert.ToDecimal(oCreditCardCharge.ExchangeRate)))
+                            .Parameters.Add(New OracleParameter("ExchangeRate", Convert.ToDecimal(oCreditCardCharge.ExchangeRate, Globalization.CultureInfo.InvariantCulture)))
                             commandText_Renamed = commandText_Renamed & ",ExchangeRate=:ExchangeRate"
                         End If
                         If Not oCreditCardCharge.AmountInHomeCurrency = "" Then
-                            .Parameters.Add(New OracleParameter("AmountInHomeCurrency", Convert.ToDecimal(oCreditCardCharge.AmountInHomeCurrency)))
+                            .Parameters.Add(New OracleParameter("AmountInHomeCurrency", Convert.ToDecimal(oCreditCardCharge.AmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture)))
                             commandText_Renamed = commandText_Renamed & ",AmountInHomeCurrency=:AmountInHomeCurrency"
                         End If
                         If Not oCreditCardCharge.RefNumber = "" Then
@@ -176,6 +176,7 @@ Partial Public Class CreditCardCharges
                         ' new row gets whatever the table supplies for that column.
                         .Parameters.Add(New OracleParameter("LSData", ""))
                         commandText_Renamed = commandText_Renamed & ",LSData=:LSData"
+                        commandText_Renamed = commandText_Renamed.Replace("UPDATE creditcardcharge Set ,", "UPDATE creditcardcharge Set ")
 
                         If Not oCreditCardCharge.UserData = "" Then
                             .Parameters.Add(New OracleParameter("UserData", oCreditCardCharge.UserData))
@@ -273,7 +274,7 @@ Partial Public Class CreditCardCharges
                             sqlValueList = sqlValueList & ",:TxnDate"
                         End If
                         If Not oCreditCardCharge.Amount = "" Then
-                            .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(oCreditCardCharge.Amount)))
+                            .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(oCreditCardCharge.Amount, Globalization.CultureInfo.InvariantCulture)))
                             sqlFieldList = sqlFieldList & ",Amount"
                             sqlValueList = sqlValueList & ",:Amount"
                         End If
@@ -288,12 +289,12 @@ Partial Public Class CreditCardCharges
                             sqlValueList = sqlValueList & ",:CurrencyRef_FullName"
                         End If
                         If Not oCreditCardCharge.ExchangeRate = "" Then
-                            .Parameters.Add(New OracleParameter("ExchangeRate", Convert.ToDecimal(oCreditCardCharge.ExchangeRate)))
+                            .Parameters.Add(New OracleParameter("ExchangeRate", Convert.ToDecimal(oCreditCardCharge.ExchangeRate, Globalization.CultureInfo.InvariantCulture)))
                             sqlFieldList = sqlFieldList & ",ExchangeRate"
                             sqlValueList = sqlValueList & ",:ExchangeRate"
                         End If
                         If Not oCreditCardCharge.AmountInHomeCurrency = "" Then
-                            .Parameters.Add(New OracleParameter("AmountInHomeCurrency", Convert.ToDecimal(oCreditCardCharge.AmountInHomeCurrency)))
+                            .Parameters.Add(New OracleParameter("AmountInHomeCurrency", Convert.ToDecimal(oCreditCardCharge.AmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture)))
                             sqlFieldList = sqlFieldList & ",AmountInHomeCurrency"
                             sqlValueList = sqlValueList & ",:AmountInHomeCurrency"
                         End If
@@ -427,7 +428,7 @@ Partial Public Class CreditCardCharges
                                 sqlValueList = sqlValueList & ",:AccountRef_FullName"
                             End If
                             If Not expenseLine.Amount = "" Then
-                                .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(expenseLine.Amount)))
+                                .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(expenseLine.Amount, Globalization.CultureInfo.InvariantCulture)))
                                 sqlFieldList = sqlFieldList & ",Amount"
                                 sqlValueList = sqlValueList & ",:Amount"
                             End If
@@ -583,6 +584,7 @@ Partial Public Class CreditCardCharges
                         commandOracle.Dispose()
 
                     Catch ex As Exception
+                        If commandOracle IsNot Nothing Then commandOracle.Dispose()
                         ' A failing line is logged and skipped. The other lines of the same
                         ' charge are still inserted.
                         glog.LogEntry(gError, "Error Populating Oracle  db. TxnLineID:" & expenseLine.TxnLineID & ". " & commandText_Renamed & " " & ex.Message, gMyName, False)
@@ -692,7 +694,7 @@ Partial Public Class CreditCardCharges
                                 ' Quantity is parsed with Convert.ToDecimal, under the same
                                 ' culture rule as Amount. A parse failure skips this line
                                 ' only.
-                                .Parameters.Add(New OracleParameter("Quantity", Convert.ToDecimal(itemLine.Quantity)))
+                                .Parameters.Add(New OracleParameter("Quantity", Convert.ToDecimal(itemLine.Quantity, Globalization.CultureInfo.InvariantCulture)))
                                 sqlFieldList = sqlFieldList & ",Quantity"
                                 sqlValueList = sqlValueList & ",:Quantity"
                             End If
@@ -712,12 +714,12 @@ Partial Public Class CreditCardCharges
                                 sqlValueList = sqlValueList & ",:OverrideUOMSetRef_FullName"
                             End If
                             If Not itemLine.Cost = "" Then
-                                .Parameters.Add(New OracleParameter("Cost", Convert.ToDecimal(itemLine.Cost)))
+                                .Parameters.Add(New OracleParameter("Cost", Convert.ToDecimal(itemLine.Cost, Globalization.CultureInfo.InvariantCulture)))
                                 sqlFieldList = sqlFieldList & ",Cost"
                                 sqlValueList = sqlValueList & ",:Cost"
                             End If
                             If Not itemLine.Amount = "" Then
-                                .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(itemLine.Amount)))
+                                .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(itemLine.Amount, Globalization.CultureInfo.InvariantCulture)))
                                 sqlFieldList = sqlFieldList & ",Amount"
                                 sqlValueList = sqlValueList & ",:Amount"
                             End If
@@ -872,6 +874,7 @@ Partial Public Class CreditCardCharges
                         commandOracle.Dispose()
 
                     Catch ex As Exception
+                        If commandOracle IsNot Nothing Then commandOracle.Dispose()
                         glog.LogEntry(gError, "Error Populating Oracle  db. TxnLineID:" & itemLine.TxnLineID & ". " & commandText_Renamed & " " & ex.Message, gMyName, False)
                         NewError("ItemLineRet", "Populating Oracle  db", ex.Message, itemLine.TxnLineID, Nothing)
                     End Try
@@ -943,7 +946,7 @@ Partial Public Class CreditCardCharges
                                 sqlValueList = sqlValueList & ",:Description"
                             End If
                             If Not itemGroupLine.Quantity = "" Then
-                                .Parameters.Add(New OracleParameter("Quantity", Convert.ToDecimal(itemGroupLine.Quantity)))
+                                .Parameters.Add(New OracleParameter("Quantity", Convert.ToDecimal(itemGroupLine.Quantity, Globalization.CultureInfo.InvariantCulture)))
                                 sqlFieldList = sqlFieldList & ",Quantity"
                                 sqlValueList = sqlValueList & ",:Quantity"
                             End If
@@ -963,7 +966,7 @@ Partial Public Class CreditCardCharges
                                 sqlValueList = sqlValueList & ",:OverrideUOMSetRef_FullName"
                             End If
                             If Not itemGroupLine.TotalAmount = "" Then
-                                .Parameters.Add(New OracleParameter("TotalAmount", Convert.ToDecimal(itemGroupLine.TotalAmount)))
+                                .Parameters.Add(New OracleParameter("TotalAmount", Convert.ToDecimal(itemGroupLine.TotalAmount, Globalization.CultureInfo.InvariantCulture)))
                                 sqlFieldList = sqlFieldList & ",TotalAmount"
                                 sqlValueList = sqlValueList & ",:TotalAmount"
                             End If
@@ -1144,7 +1147,7 @@ Partial Public Class CreditCardCharges
                                     sqlValueList = sqlValueList & ",:Description"
                                 End If
                                 If Not itemLine.Quantity = "" Then
-                                    .Parameters.Add(New OracleParameter("Quantity", Convert.ToDecimal(itemLine.Quantity)))
+                                    .Parameters.Add(New OracleParameter("Quantity", Convert.ToDecimal(itemLine.Quantity, Globalization.CultureInfo.InvariantCulture)))
                                     sqlFieldList = sqlFieldList & ",Quantity"
                                     sqlValueList = sqlValueList & ",:Quantity"
                                 End If
@@ -1164,12 +1167,12 @@ Partial Public Class CreditCardCharges
                                     sqlValueList = sqlValueList & ",:OverrideUOMSetRef_FullName"
                                 End If
                                 If Not itemLine.Cost = "" Then
-                                    .Parameters.Add(New OracleParameter("Cost", Convert.ToDecimal(itemLine.Cost)))
+                                    .Parameters.Add(New OracleParameter("Cost", Convert.ToDecimal(itemLine.Cost, Globalization.CultureInfo.InvariantCulture)))
                                     sqlFieldList = sqlFieldList & ",Cost"
                                     sqlValueList = sqlValueList & ",:Cost"
                                 End If
                                 If Not itemLine.Amount = "" Then
-                                    .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(itemLine.Amount)))
+                                    .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(itemLine.Amount, Globalization.CultureInfo.InvariantCulture)))
                                     sqlFieldList = sqlFieldList & ",Amount"
                                     sqlValueList = sqlValueList & ",:Amount"
                                 End If
@@ -1323,13 +1326,14 @@ Partial Public Class CreditCardCharges
 
 
                     Catch ex As Exception
+                        If commandOracle IsNot Nothing Then commandOracle.Dispose()
                         ' The log names the group line's TxnLineID even when a sub-line
                         ' failed. In that case commandText_Renamed holds the sub-line's
                         ' INSERT, not the group line's.
                         glog.LogEntry(gError, "Error Populating Oracle  db. TxnLineID:" & itemGroupLine.TxnLineID & ". " & commandText_Renamed & " " & ex.Message, gMyName, False)
-                        ' NewError gets an empty id here, unlike the other passes, so only the
-                        ' log entry above identifies the failing group line.
-                        NewError("ItemGroupLine", "Populating Oracle  db", ex.Message, "", Nothing)
+                        ' NewError gets the group line's TxnLineID, like the other passes and
+                        ' the log entry above.
+                        NewError("ItemGroupLine", "Populating Oracle  db", ex.Message, itemGroupLine.TxnLineID, Nothing)
                     End Try
 
                 Next itemGroupLine

@@ -129,6 +129,7 @@ Partial Public Class CreditCardCharges
         ' This is copied before the fetch thread starts because that thread overwrites
         ' gtotalRecord with its own count from the first response.
         Dim totalRecord As Integer = gtotalRecord
+        Dim getRecordsThread As Threading.Thread = Nothing
         Try
             mResponseQueue = New Queue(Of String)()
             mRecordCount = 0
@@ -140,7 +141,7 @@ Partial Public Class CreditCardCharges
                 Return (False)
             End If
             ' Create thread to query records
-            Dim getRecordsThread As New Threading.Thread(AddressOf GetRecordsFromQb)
+            getRecordsThread = New Threading.Thread(AddressOf GetRecordsFromQb)
             getRecordsThread.Start()
 
             If gAppendData = "del" And gCreateTablesFromScratch Then
@@ -151,13 +152,16 @@ Partial Public Class CreditCardCharges
 
             If Not OpenDatabaseConnection() Then
                 glog.LogEntry(gError, "Error Populating CreditCardCharge Table. NO database connection.", gMyName)
+                getRecordsThread.Abort()
                 RaiseEvent CancelEvent()
                 Return (False)
             End If
             AppendStartQuery(TableNameDB)
 
-            ' Polls until the fetch thread has queued a parsed block. It stops when cancelled or
-            ' once the expected number of blocks has been written.
+            ' Polls, with a short wait, until the fetch thread has queued a parsed block. It stops
+            ' when cancelled, once the expected number of blocks has been written, or once the
+            ' fetch thread has ended with nothing left to write; a fetch thread that failed before
+            ' reading every record ends the load without the end query.
             While True
                 If gCancel Then
                     ' The fetch thread is aborted so it stops querying QuickBooks after a cancel.
@@ -168,7 +172,15 @@ Partial Public Class CreditCardCharges
 
                 ' Don't send query if the queue is empty
 
-                If mCreditCardChargeParsedQueue.Count = 0 Then Continue While
+                If mCreditCardChargeParsedQueue.Count = 0 Then
+                    If Not getRecordsThread.IsAlive AndAlso mCreditCardChargeParsedQueue.Count = 0 Then
+                        If mRecordCount >= gtotalRecord Then Exit While
+                        glog.LogEntry(gError, "Populate Block MultiThreat CreditCardCharge  Table. Reader stopped before all records were read.", gMyName)
+                        Return (False)
+                    End If
+                    Threading.Thread.Sleep(10)
+                    Continue While
+                End If
 
                 ' Query ready to be sent
                 RaiseEvent StatusEvent("Sending records to database")
@@ -192,6 +204,9 @@ Partial Public Class CreditCardCharges
             AppendEndQuery(TableNameDB)
             Return (True)
         Catch ex As Exception
+            If getRecordsThread IsNot Nothing Then
+                getRecordsThread.Abort()
+            End If
             glog.LogEntry(gError, "Populate Block MultiThreat CreditCardCharge  Table. " + ex.Message, gMyName)
             NewError(TableNameQB, "PopulateBlockMultiThreat", ex.Message, "")
             TraceErrorSave(TableNameQB)
@@ -227,8 +242,8 @@ Partial Public Class CreditCardCharges
 
             While mRecordCount < gtotalRecord
                 If gCancel Then Exit Sub
-                ' If there are more than ten response waiting to be parsed don't query more
-                While mResponseQueue.Count > 10
+                ' If there are more than ten parsed blocks waiting to be written don't query more
+                While mCreditCardChargeParsedQueue.Count > 10
                     Threading.Thread.Sleep(100)
                 End While
                 cnt = cnt + 1
