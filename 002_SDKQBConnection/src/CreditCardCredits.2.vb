@@ -392,7 +392,7 @@ Partial Public Class CreditCardCredits
             ' in the log.
             If _msgError <> "" Then
 
-                gRequestXmlList.Add(Tuple.Create(_tempCreditCardCredit.TxnID, gXmlBuilder.GetXmlRequest()))
+                gRequestXmlList.Add(Tuple.Create(_tempCreditCardCredit.TxnID, ""))
                 gResponseXmlList.Add(Tuple.Create(_tempCreditCardCredit.TxnID, _msgError))
 
                 Call glog.LogEntry(gError, "CreditCardCredit table. TxnID: " + _tempCreditCardCredit.TxnID + ". Error . " + _msgError, gMyName, False)
@@ -605,7 +605,7 @@ Partial Public Class CreditCardCredits
 
                 ' When validation fails, nothing is sent. The error text is logged in place of a
                 ' response.
-                gRequestXmlList.Add(Tuple.Create(_tempCreditCardCredit.TxnID, gXmlBuilder.GetXmlRequest()))
+                gRequestXmlList.Add(Tuple.Create(_tempCreditCardCredit.TxnID, ""))
                 gResponseXmlList.Add(Tuple.Create(_tempCreditCardCredit.TxnID, _msgError2))
 
                 Call glog.LogEntry(gError, "CreditCardCredit table. TxnID: " + _tempCreditCardCredit.TxnID + ". Error . " + _msgError2, gMyName, False)

@@ -33,9 +33,10 @@ Partial Public Class CreditCardCredits
             End Select
 
         Catch ex As Exception
-            ' Any exception from a populate routine is logged here and not rethrown, so the caller
-            ' cannot tell that the transfer failed.
+            ' Any exception from a populate routine is logged here and added to the error list.
+            ' It is not rethrown.
             glog.LogEntry(gError, "Error Sending CreditCardCredit Response to database. " & ex.Message, gMyName, False)
+            NewError(TableNameQB, "SendResponseToDatabase", ex.Message, "", Nothing)
         End Try
 
     End Sub

@@ -46,6 +46,7 @@ Partial Public Class CreditCardCredits
                     ' well, because VB string comparison treats Nothing as empty.
                     commandAccess.Parameters.AddWithValue("@TxnID", If(item.TxnID, ""))
                     oCount = commandAccess.ExecuteScalar()
+                    commandAccess.Dispose()
                 End If
                 ' oCount is assigned only inside the check above and is never reset per record.
                 ' When that check is skipped, this choice uses the value left by the last record
@@ -118,9 +119,9 @@ Partial Public Class CreditCardCredits
                         End If
 
                         If item.Amount <> "" Then
-                            ' Convert.ToDecimal reads the text with the current culture's decimal
+                            ' Convert.ToDecimal reads the text with the invariant culture's decimal
                             ' and group separators.
-                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(item.Amount))
+                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(item.Amount, System.Globalization.CultureInfo.InvariantCulture))
                             sSql = sSql & ",Amount=@Amount"
                         End If
 
@@ -135,12 +136,12 @@ Partial Public Class CreditCardCredits
                         End If
 
                         If item.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(item.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(item.ExchangeRate, System.Globalization.CultureInfo.InvariantCulture))
                             sSql = sSql & ",ExchangeRate=@ExchangeRate"
                         End If
 
                         If item.AmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@AmountInHomeCurrency", Convert.ToDecimal(item.AmountInHomeCurrency))
+                            .Parameters.AddWithValue("@AmountInHomeCurrency", Convert.ToDecimal(item.AmountInHomeCurrency, System.Globalization.CultureInfo.InvariantCulture))
                             sSql = sSql & ",AmountInHomeCurrency=@AmountInHomeCurrency"
                         End If
 
@@ -194,10 +195,9 @@ Partial Public Class CreditCardCredits
 
                         ' @TxnID is added after every SET value because its placeholder sits in
                         ' the WHERE clause, which ends the statement.
-                        If item.TxnID <> "" Then
-                            .Parameters.AddWithValue("@TxnID", item.TxnID)
-                            sSql = sSql & " WHERE TxnID=@TxnID"
-                        End If
+                        .Parameters.AddWithValue("@TxnID", If(item.TxnID, ""))
+                        sSql = sSql & " WHERE TxnID=@TxnID"
+                        sSql = sSql.Replace("UPDATE creditcardcredit Set ,", "UPDATE creditcardcredit Set ")
 
                         .Connection = oConnAccess
                         .CommandType = CommandType.Text
@@ -287,7 +287,7 @@ Partial Public Class CreditCardCredits
                         End If
 
                         If item.Amount <> "" Then
-                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(item.Amount))
+                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(item.Amount, System.Globalization.CultureInfo.InvariantCulture))
                             sField = sField & ",Amount"
 
                             sSubValue = sSubValue & ",@Amount"
@@ -308,14 +308,14 @@ Partial Public Class CreditCardCredits
                         End If
 
                         If item.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(item.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(item.ExchangeRate, System.Globalization.CultureInfo.InvariantCulture))
                             sField = sField & ",ExchangeRate"
 
                             sSubValue = sSubValue & ",@ExchangeRate"
                         End If
 
                         If item.AmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@AmountInHomeCurrency", Convert.ToDecimal(item.AmountInHomeCurrency))
+                            .Parameters.AddWithValue("@AmountInHomeCurrency", Convert.ToDecimal(item.AmountInHomeCurrency, System.Globalization.CultureInfo.InvariantCulture))
                             sField = sField & ",AmountInHomeCurrency"
 
                             sSubValue = sSubValue & ",@AmountInHomeCurrency"
@@ -390,6 +390,7 @@ Partial Public Class CreditCardCredits
                 End If
 
             Catch ex As Exception
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
                 ' sSql holds whatever had been built when the error was raised. That is a partial
                 ' UPDATE if a conversion failed mid-build, just "INSERT INTO creditcardcredit ( "
                 ' if an insert failed before its text was finished, or the previous record's
@@ -459,7 +460,7 @@ Partial Public Class CreditCardCredits
                             End If
 
                             If subitem.Amount <> "" Then
-                                .Parameters.AddWithValue("@Amount", Convert.ToDecimal(subitem.Amount))
+                                .Parameters.AddWithValue("@Amount", Convert.ToDecimal(subitem.Amount, System.Globalization.CultureInfo.InvariantCulture))
                                 sField = sField & ",Amount"
 
                                 sSubValue = sSubValue & ",@Amount"
@@ -672,6 +673,7 @@ Partial Public Class CreditCardCredits
                         commandAccess.Dispose()
                     Next
                 Catch ex As Exception
+                    If commandAccess IsNot Nothing Then commandAccess.Dispose()
                     ' A failure on any line ends this credit's expense lines. The delete and the
                     ' lines inserted before the failure stay, later lines are not written, and the
                     ' loop moves on to the next credit. NewError gets an empty TxnID here; only
@@ -799,7 +801,7 @@ Partial Public Class CreditCardCredits
                             End If
 
                             If subitem.Quantity <> "" Then
-                                .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(subitem.Quantity))
+                                .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(subitem.Quantity, System.Globalization.CultureInfo.InvariantCulture))
                                 sField = sField & ",Quantity"
 
                                 sSubValue = sSubValue & ",@Quantity"
@@ -827,14 +829,14 @@ Partial Public Class CreditCardCredits
                             End If
 
                             If subitem.Cost <> "" Then
-                                .Parameters.AddWithValue("@Cost", Convert.ToDecimal(subitem.Cost))
+                                .Parameters.AddWithValue("@Cost", Convert.ToDecimal(subitem.Cost, System.Globalization.CultureInfo.InvariantCulture))
                                 sField = sField & ",Cost"
 
                                 sSubValue = sSubValue & ",@Cost"
                             End If
 
                             If subitem.Amount <> "" Then
-                                .Parameters.AddWithValue("@Amount", Convert.ToDecimal(subitem.Amount))
+                                .Parameters.AddWithValue("@Amount", Convert.ToDecimal(subitem.Amount, System.Globalization.CultureInfo.InvariantCulture))
                                 sField = sField & ",Amount"
 
                                 sSubValue = sSubValue & ",@Amount"
@@ -1042,6 +1044,7 @@ Partial Public Class CreditCardCredits
                         commandAccess.Dispose()
                     Next
                 Catch ex As Exception
+                    If commandAccess IsNot Nothing Then commandAccess.Dispose()
                     ' A failed item line stops this credit's item lines at that point. Earlier
                     ' inserts and the delete remain, and NewError again receives an empty TxnID.
                     glog.LogEntry(gError, "Error Populating Access db. TxnID:" & item.TxnID & ". " & sSql & " " & ex.Message, gMyName, False)
@@ -1125,7 +1128,7 @@ Partial Public Class CreditCardCredits
                             End If
 
                             If subitem.Quantity <> "" Then
-                                .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(subitem.Quantity))
+                                .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(subitem.Quantity, System.Globalization.CultureInfo.InvariantCulture))
                                 sField = sField & ",Quantity"
 
                                 sSubValue = sSubValue & ",@Quantity"
@@ -1152,10 +1155,10 @@ Partial Public Class CreditCardCredits
                                 sSubValue = sSubValue & ",@OverrideUOMSetRef_FullName"
                             End If
 
-                            ' TotalAmount goes through Convert.ToDecimal with the current culture,
+                            ' TotalAmount goes through Convert.ToDecimal with the invariant culture,
                             ' and a bad value throws into the Catch below.
                             If subitem.TotalAmount <> "" Then
-                                .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(subitem.TotalAmount))
+                                .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(subitem.TotalAmount, System.Globalization.CultureInfo.InvariantCulture))
                                 sField = sField & ",TotalAmount"
 
                                 sSubValue = sSubValue & ",@TotalAmount"
@@ -1390,7 +1393,7 @@ Partial Public Class CreditCardCredits
                                 End If
 
                                 If subsubitem.Quantity <> "" Then
-                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(subsubitem.Quantity))
+                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(subsubitem.Quantity, System.Globalization.CultureInfo.InvariantCulture))
                                     sField = sField & ",Quantity"
 
                                     sSubValue = sSubValue & ",@Quantity"
@@ -1418,14 +1421,14 @@ Partial Public Class CreditCardCredits
                                 End If
 
                                 If subsubitem.Cost <> "" Then
-                                    .Parameters.AddWithValue("@Cost", Convert.ToDecimal(subsubitem.Cost))
+                                    .Parameters.AddWithValue("@Cost", Convert.ToDecimal(subsubitem.Cost, System.Globalization.CultureInfo.InvariantCulture))
                                     sField = sField & ",Cost"
 
                                     sSubValue = sSubValue & ",@Cost"
                                 End If
 
                                 If subsubitem.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(subsubitem.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(subsubitem.Amount, System.Globalization.CultureInfo.InvariantCulture))
                                     sField = sField & ",Amount"
 
                                     sSubValue = sSubValue & ",@Amount"
@@ -1635,6 +1638,7 @@ Partial Public Class CreditCardCredits
                         Next
                     Next
                 Catch ex As Exception
+                    If commandAccess IsNot Nothing Then commandAccess.Dispose()
                     ' A failure in a group line or in one of its nested item lines stops the
                     ' credit's group section at that point. Groups and nested lines already
                     ' written stay, and the loop moves on to the next credit.

@@ -71,6 +71,7 @@ Partial Public Class CreditCardCredits
                     ' row, the count is still above 0, and the update below changes every row with
                     ' that TxnID.
                     ItemCount = commandSQL.ExecuteScalar
+                    commandSQL.Dispose()
                 End If
                 '#####################################################################
 
@@ -87,10 +88,11 @@ Partial Public Class CreditCardCredits
                     With commandSQL
                         .Parameters.Clear()
 
-                        ' TimeCreated is the only SET entry written without a leading comma, so
-                        ' the SET list relies on it being present; every later column adds its own
-                        ' comma. In Visual Basic a Nothing string compares equal to "", so this
-                        ' test and every other one like it skip Nothing as well as empty text.
+                        ' TimeCreated is the only SET entry written without a leading comma; a
+                        ' comma left in front when it is missing is removed below, and every later
+                        ' column adds its own comma. In Visual Basic a Nothing string compares
+                        ' equal to "", so this test and every other one like it skip Nothing as
+                        ' well as empty text.
                         ' Convert.ToDateTime parses with the current culture. Text that carries a
                         ' UTC offset is shifted to the local time of this machine, and the offset
                         ' itself is not kept.
@@ -151,13 +153,13 @@ Partial Public Class CreditCardCredits
                             ' Add SQL string.
                             querestring = querestring & ",TxnDate=@TxnDate"
                         End If
-                        ' Convert.ToDecimal parses with the current culture's separators. "12.50"
-                        ' is sent as the decimal 12.50 only where the period is the decimal
+                        ' Convert.ToDecimal parses with the invariant culture's separators, so
+                        ' "12.50" is sent as the decimal 12.50 whatever the machine's decimal
                         ' separator. A parse failure sends the whole record to the catch. The same
                         ' holds for ExchangeRate and AmountInHomeCurrency below.
                         If RecordObj.Amount <> "" Then
                             ' Format field.
-                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(RecordObj.Amount))
+                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(RecordObj.Amount, System.Globalization.CultureInfo.InvariantCulture))
                             ' Add SQL string.
                             querestring = querestring & ",Amount=@Amount"
                         End If
@@ -175,13 +177,13 @@ Partial Public Class CreditCardCredits
                         End If
                         If RecordObj.ExchangeRate <> "" Then
                             ' Format field.
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(RecordObj.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(RecordObj.ExchangeRate, System.Globalization.CultureInfo.InvariantCulture))
                             ' Add SQL string.
                             querestring = querestring & ",ExchangeRate=@ExchangeRate"
                         End If
                         If RecordObj.AmountInHomeCurrency <> "" Then
                             ' Format field.
-                            .Parameters.AddWithValue("@AmountInHomeCurrency", Convert.ToDecimal(RecordObj.AmountInHomeCurrency))
+                            .Parameters.AddWithValue("@AmountInHomeCurrency", Convert.ToDecimal(RecordObj.AmountInHomeCurrency, System.Globalization.CultureInfo.InvariantCulture))
                             ' Add SQL string.
                             querestring = querestring & ",AmountInHomeCurrency=@AmountInHomeCurrency"
                         End If
@@ -244,12 +246,11 @@ Partial Public Class CreditCardCredits
                         ' The parameter is bound here, after all the SET columns. SqlClient
                         ' matches parameters by name, so their order in the collection does not
                         ' matter.
-                        If RecordObj.TxnID <> "" Then
-                            ' Format field.
-                            .Parameters.AddWithValue("@TxnID", RecordObj.TxnID)
-                            ' Add SQL string.
-                            querestring &= " WHERE TxnID=@TxnID"
-                        End If
+                        ' Format field.
+                        .Parameters.AddWithValue("@TxnID", If(RecordObj.TxnID, ""))
+                        ' Add SQL string.
+                        querestring &= " WHERE TxnID=@TxnID"
+                        querestring = querestring.Replace(" Set ,", " Set ")
                         ' Specify the SqlConnection that the SqlCommand uses.
                         .Connection = oConnSQL
                         ' Set the type of command.
@@ -380,7 +381,7 @@ Partial Public Class CreditCardCredits
                         End If
                         If RecordObj.Amount <> "" Then
                             ' Format field.
-                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(RecordObj.Amount))
+                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(RecordObj.Amount, System.Globalization.CultureInfo.InvariantCulture))
                             ' Add SQL string.
 
                             last_name = last_name & ",Amount"
@@ -407,7 +408,7 @@ Partial Public Class CreditCardCredits
                         End If
                         If RecordObj.ExchangeRate <> "" Then
                             ' Format field.
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(RecordObj.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(RecordObj.ExchangeRate, System.Globalization.CultureInfo.InvariantCulture))
                             ' Add SQL string.
 
                             last_name = last_name & ",ExchangeRate"
@@ -416,7 +417,7 @@ Partial Public Class CreditCardCredits
                         End If
                         If RecordObj.AmountInHomeCurrency <> "" Then
                             ' Format field.
-                            .Parameters.AddWithValue("@AmountInHomeCurrency", Convert.ToDecimal(RecordObj.AmountInHomeCurrency))
+                            .Parameters.AddWithValue("@AmountInHomeCurrency", Convert.ToDecimal(RecordObj.AmountInHomeCurrency, System.Globalization.CultureInfo.InvariantCulture))
                             ' Add SQL string.
 
                             last_name = last_name & ",AmountInHomeCurrency"
@@ -509,6 +510,7 @@ Partial Public Class CreditCardCredits
                 End If
                 '#####################################################################
             Catch ex As Exception
+                If commandSQL IsNot Nothing Then commandSQL.Dispose()
                 ' The logged SQL text shows column and parameter names but never the values, which
                 ' travel in parameters. If the failure came from the count query, querestring
                 ' still holds the previous record's statement. If it came from parsing a field
@@ -601,7 +603,7 @@ Partial Public Class CreditCardCredits
                                 End If
                                 If RecordObj2.Amount <> "" Then
                                     ' Format field.
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(RecordObj2.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(RecordObj2.Amount, System.Globalization.CultureInfo.InvariantCulture))
                                     ' Add SQL string.
 
                                     last_name = last_name & ",Amount"
@@ -879,6 +881,7 @@ Partial Public Class CreditCardCredits
 
                         Next
                     Catch ex As Exception
+                        If commandSQL IsNot Nothing Then commandSQL.Dispose()
                         ' The error is logged with the parent transaction's TxnID. The failing
                         ' line is identified only by the SQL text in querestring. The loop then
                         ' moves on to the next transaction's expense lines.
@@ -1035,7 +1038,7 @@ Partial Public Class CreditCardCredits
                                 End If
                                 If RecordObj2.Quantity <> "" Then
                                     ' Format field.
-                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(RecordObj2.Quantity))
+                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(RecordObj2.Quantity, System.Globalization.CultureInfo.InvariantCulture))
                                     ' Add SQL string.
 
                                     last_name = last_name & ",Quantity"
@@ -1071,7 +1074,7 @@ Partial Public Class CreditCardCredits
                                 End If
                                 If RecordObj2.Cost <> "" Then
                                     ' Format field.
-                                    .Parameters.AddWithValue("@Cost", Convert.ToDecimal(RecordObj2.Cost))
+                                    .Parameters.AddWithValue("@Cost", Convert.ToDecimal(RecordObj2.Cost, System.Globalization.CultureInfo.InvariantCulture))
                                     ' Add SQL string.
 
                                     last_name = last_name & ",Cost"
@@ -1080,7 +1083,7 @@ Partial Public Class CreditCardCredits
                                 End If
                                 If RecordObj2.Amount <> "" Then
                                     ' Format field.
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(RecordObj2.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(RecordObj2.Amount, System.Globalization.CultureInfo.InvariantCulture))
                                     ' Add SQL string.
 
                                     last_name = last_name & ",Amount"
@@ -1355,6 +1358,7 @@ Partial Public Class CreditCardCredits
 
                         Next
                     Catch ex As Exception
+                        If commandSQL IsNot Nothing Then commandSQL.Dispose()
                         ' The error is logged with the parent transaction's TxnID. The loop then
                         ' moves on to the next transaction's item lines, and the lines already
                         ' inserted for this one stay.
@@ -1457,7 +1461,7 @@ Partial Public Class CreditCardCredits
                                 End If
                                 If RecordObj2.Quantity <> "" Then
                                     ' Format field.
-                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(RecordObj2.Quantity))
+                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(RecordObj2.Quantity, System.Globalization.CultureInfo.InvariantCulture))
                                     ' Add SQL string.
 
                                     last_name = last_name & ",Quantity"
@@ -1496,7 +1500,7 @@ Partial Public Class CreditCardCredits
                                 ' nested lines stay written.
                                 If RecordObj2.TotalAmount <> "" Then
                                     ' Format field.
-                                    .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(RecordObj2.TotalAmount))
+                                    .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(RecordObj2.TotalAmount, System.Globalization.CultureInfo.InvariantCulture))
                                     ' Add SQL string.
 
                                     last_name = last_name & ",TotalAmount"
@@ -1814,7 +1818,7 @@ Partial Public Class CreditCardCredits
                                     End If
                                     If RecordObj3.Quantity <> "" Then
                                         ' Format field.
-                                        .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(RecordObj3.Quantity))
+                                        .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(RecordObj3.Quantity, System.Globalization.CultureInfo.InvariantCulture))
                                         ' Add SQL string.
 
                                         last_name = last_name & ",Quantity"
@@ -1850,7 +1854,7 @@ Partial Public Class CreditCardCredits
                                     End If
                                     If RecordObj3.Cost <> "" Then
                                         ' Format field.
-                                        .Parameters.AddWithValue("@Cost", Convert.ToDecimal(RecordObj3.Cost))
+                                        .Parameters.AddWithValue("@Cost", Convert.ToDecimal(RecordObj3.Cost, System.Globalization.CultureInfo.InvariantCulture))
                                         ' Add SQL string.
 
                                         last_name = last_name & ",Cost"
@@ -1859,7 +1863,7 @@ Partial Public Class CreditCardCredits
                                     End If
                                     If RecordObj3.Amount <> "" Then
                                         ' Format field.
-                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(RecordObj3.Amount))
+                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(RecordObj3.Amount, System.Globalization.CultureInfo.InvariantCulture))
                                         ' Add SQL string.
 
                                         last_name = last_name & ",Amount"
@@ -2135,6 +2139,7 @@ Partial Public Class CreditCardCredits
 
                         Next
                     Catch ex As Exception
+                        If commandSQL IsNot Nothing Then commandSQL.Dispose()
                         ' The logged SQL text may come from either a group line or a nested item
                         ' line. The TxnID logged is always the parent transaction's.
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & RecordObj.TxnID & ". " & querestring & " " & ex.Message, gMyName, False)

@@ -60,6 +60,7 @@ Partial Public Class CreditCardCredits
                     ' carries a value.
                     commandMySQL.Parameters.AddWithValue("@TxnID", If(_CreditCardCredit.TxnID, ""))
                     RecordCount = commandMySQL.ExecuteScalar
+                    commandMySQL.Dispose()
                 End If
 
                 If RecordCount > 0 Then
@@ -119,7 +120,7 @@ Partial Public Class CreditCardCredits
                         If _CreditCardCredit.Amount <> "" Then
                             ' Amounts are bound as Decimal, which keeps cents exact. For example,
                             ' "19.99" is sent as 19.99 rather than as the nearest binary double.
-                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(_CreditCardCredit.Amount))
+                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(_CreditCardCredit.Amount, System.Globalization.CultureInfo.InvariantCulture))
                             sql += ",Amount=@Amount"
                         End If
                         If _CreditCardCredit.CurrencyRef_ListID <> "" Then
@@ -133,12 +134,12 @@ Partial Public Class CreditCardCredits
                         If _CreditCardCredit.ExchangeRate <> "" Then
                             ' ExchangeRate is bound as Decimal as well, so a rate such as 1.2345
                             ' keeps every digit it was given.
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(_CreditCardCredit.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(_CreditCardCredit.ExchangeRate, System.Globalization.CultureInfo.InvariantCulture))
                             sql += ",ExchangeRate=@ExchangeRate"
                         End If
 
                         If _CreditCardCredit.AmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@AmountInHomeCurrency", Convert.ToDecimal(_CreditCardCredit.AmountInHomeCurrency))
+                            .Parameters.AddWithValue("@AmountInHomeCurrency", Convert.ToDecimal(_CreditCardCredit.AmountInHomeCurrency, System.Globalization.CultureInfo.InvariantCulture))
                             sql += ",AmountInHomeCurrency=@AmountInHomeCurrency"
                         End If
 
@@ -182,17 +183,16 @@ Partial Public Class CreditCardCredits
                         End If
                         ' The WHERE clause must remain the last piece appended, after every SET
                         ' item, or the statement text will not parse.
-                        If _CreditCardCredit.TxnID <> "" Then
-                            .Parameters.AddWithValue("@TxnID", _CreditCardCredit.TxnID)
-                            sql += " WHERE TxnID=@TxnID"
-                        End If
+                        .Parameters.AddWithValue("@TxnID", If(_CreditCardCredit.TxnID, ""))
+                        sql += " WHERE TxnID=@TxnID"
+                        sql = sql.Replace("UPDATE creditcardcredit Set ,", "UPDATE creditcardcredit Set ")
                         .Connection = oConnMySQL
                         .CommandType = CommandType.Text
                         .CommandText = sql
                     End With
                     commandMySQL.ExecuteNonQuery()
-                    ' The command is disposed after it succeeds. A new one is built for the next
-                    ' record.
+                    ' The command is disposed after it succeeds, or in the Catch when it fails. A
+                    ' new one is built for the next record.
                     commandMySQL.Dispose()
                     ' Counts statements run, not rows changed. ExecuteNonQuery's affected-row
                     ' result is ignored, so an update that matches no row still adds 1.
@@ -268,7 +268,7 @@ Partial Public Class CreditCardCredits
                             subsql2 += ",@TxnDate"
                         End If
                         If _CreditCardCredit.Amount <> "" Then
-                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(_CreditCardCredit.Amount))
+                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(_CreditCardCredit.Amount, System.Globalization.CultureInfo.InvariantCulture))
                             subsql1 += ",Amount"
                             subsql2 += ",@Amount"
                         End If
@@ -283,12 +283,12 @@ Partial Public Class CreditCardCredits
                             subsql2 += ",@CurrencyRef_FullName"
                         End If
                         If _CreditCardCredit.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(_CreditCardCredit.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(_CreditCardCredit.ExchangeRate, System.Globalization.CultureInfo.InvariantCulture))
                             subsql1 += ",ExchangeRate"
                             subsql2 += ",@ExchangeRate"
                         End If
                         If _CreditCardCredit.AmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@AmountInHomeCurrency", Convert.ToDecimal(_CreditCardCredit.AmountInHomeCurrency))
+                            .Parameters.AddWithValue("@AmountInHomeCurrency", Convert.ToDecimal(_CreditCardCredit.AmountInHomeCurrency, System.Globalization.CultureInfo.InvariantCulture))
                             subsql1 += ",AmountInHomeCurrency"
                             subsql2 += ",@AmountInHomeCurrency"
                         End If
@@ -344,6 +344,7 @@ Partial Public Class CreditCardCredits
                     gRowsAdded += 1
                 End If
             Catch ex As Exception
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 ' The log entry carries the TxnID, the statement text and the exception message.
                 ' Nothing is retried; the loop continues with the next record.
                 glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & _CreditCardCredit.TxnID & ". " & sql & " " & ex.Message, gMyName, False)
@@ -413,7 +414,7 @@ Partial Public Class CreditCardCredits
                                     subsql2 += ",@AccountRef_FullName"
                                 End If
                                 If oObject.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(oObject.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(oObject.Amount, System.Globalization.CultureInfo.InvariantCulture))
                                     subsql1 += ",Amount"
                                     subsql2 += ",@Amount"
                                 End If
@@ -577,6 +578,7 @@ Partial Public Class CreditCardCredits
                             commandMySQL.Dispose()
                         Next
                     Catch ex As Exception
+                        If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & _CreditCardCredit.TxnID & ". " & sql & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
                     End Try
@@ -678,7 +680,7 @@ Partial Public Class CreditCardCredits
                                 If oObject.Quantity <> "" Then
                                     ' Quantity is bound as Decimal, so fractional quantities such
                                     ' as 2.5 are kept exactly.
-                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(oObject.Quantity))
+                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(oObject.Quantity, System.Globalization.CultureInfo.InvariantCulture))
                                     subsql1 += ",Quantity"
                                     subsql2 += ",@Quantity"
                                 End If
@@ -698,15 +700,15 @@ Partial Public Class CreditCardCredits
                                     subsql2 += ",@OverrideUOMSetRef_FullName"
                                 End If
                                 ' Cost and Amount are both Decimal. Text that is not a number in
-                                ' the current culture throws and ends this transaction's item
+                                ' the invariant culture throws and ends this transaction's item
                                 ' lines.
                                 If oObject.Cost <> "" Then
-                                    .Parameters.AddWithValue("@Cost", Convert.ToDecimal(oObject.Cost))
+                                    .Parameters.AddWithValue("@Cost", Convert.ToDecimal(oObject.Cost, System.Globalization.CultureInfo.InvariantCulture))
                                     subsql1 += ",Cost"
                                     subsql2 += ",@Cost"
                                 End If
                                 If oObject.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(oObject.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(oObject.Amount, System.Globalization.CultureInfo.InvariantCulture))
                                     subsql1 += ",Amount"
                                     subsql2 += ",@Amount"
                                 End If
@@ -871,6 +873,7 @@ Partial Public Class CreditCardCredits
                             commandMySQL.Dispose()
                         Next
                     Catch ex As Exception
+                        If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & _CreditCardCredit.TxnID & ". " & sql & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
                     End Try
@@ -938,7 +941,7 @@ Partial Public Class CreditCardCredits
                                     subsql2 += ",@Description"
                                 End If
                                 If oObject.Quantity <> "" Then
-                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(oObject.Quantity))
+                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(oObject.Quantity, System.Globalization.CultureInfo.InvariantCulture))
                                     subsql1 += ",Quantity"
                                     subsql2 += ",@Quantity"
                                 End If
@@ -961,7 +964,7 @@ Partial Public Class CreditCardCredits
                                 ' stops the rest of this transaction's groups along with their
                                 ' nested lines.
                                 If oObject.TotalAmount <> "" Then
-                                    .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(oObject.TotalAmount))
+                                    .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(oObject.TotalAmount, System.Globalization.CultureInfo.InvariantCulture))
                                     subsql1 += ",TotalAmount"
                                     subsql2 += ",@TotalAmount"
                                 End If
@@ -1141,7 +1144,7 @@ Partial Public Class CreditCardCredits
                                         subsql2 += ",@Description"
                                     End If
                                     If itemLineObject.Quantity <> "" Then
-                                        .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(itemLineObject.Quantity))
+                                        .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(itemLineObject.Quantity, System.Globalization.CultureInfo.InvariantCulture))
                                         subsql1 += ",Quantity"
                                         subsql2 += ",@Quantity"
                                     End If
@@ -1161,12 +1164,12 @@ Partial Public Class CreditCardCredits
                                         subsql2 += ",@OverrideUOMSetRef_FullName"
                                     End If
                                     If itemLineObject.Cost <> "" Then
-                                        .Parameters.AddWithValue("@Cost", Convert.ToDecimal(itemLineObject.Cost))
+                                        .Parameters.AddWithValue("@Cost", Convert.ToDecimal(itemLineObject.Cost, System.Globalization.CultureInfo.InvariantCulture))
                                         subsql1 += ",Cost"
                                         subsql2 += ",@Cost"
                                     End If
                                     If itemLineObject.Amount <> "" Then
-                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(itemLineObject.Amount))
+                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(itemLineObject.Amount, System.Globalization.CultureInfo.InvariantCulture))
                                         subsql1 += ",Amount"
                                         subsql2 += ",@Amount"
                                     End If
@@ -1330,6 +1333,7 @@ Partial Public Class CreditCardCredits
 
                         Next
                     Catch ex As Exception
+                        If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                         ' A failure in a group line or in any of its nested lines ends the rest of
                         ' this transaction's groups. Rows written before the failure stay, and the
                         ' pass moves on to the next transaction.

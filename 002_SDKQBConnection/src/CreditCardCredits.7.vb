@@ -128,11 +128,11 @@ Partial Public Class CreditCardCredits
                                 strSqlUpdate += ",TxnDate=:TxnDate"
                             End If
                             If objCreditCardCredit.Amount <> "" Then
-                                ' Convert.ToDecimal parses with the current culture, so the
-                                ' decimal separator in the source text must match that culture. A
+                                ' Convert.ToDecimal parses with the invariant culture, so a dot is
+                                ' always the decimal separator in the source text. A
                                 ' parse failure abandons this record in the same way as a bad
                                 ' date.
-                                .Parameters.Add(New Global.Oracle.ManagedDataAccess.Client.OracleParameter("Amount", Convert.ToDecimal(objCreditCardCredit.Amount)))
+                                .Parameters.Add(New Global.Oracle.ManagedDataAccess.Client.OracleParameter("Amount", Convert.ToDecimal(objCreditCardCredit.Amount, System.Globalization.CultureInfo.InvariantCulture)))
                                 strSqlUpdate += ",Amount=:Amount"
                             End If
                             If objCreditCardCredit.CurrencyRef_ListID <> "" Then
@@ -147,11 +147,11 @@ Partial Public Class CreditCardCredits
                                 ' ExchangeRate and AmountInHomeCurrency are converted to Decimal
                                 ' like Amount, so any of the three can fail the record on text
                                 ' that does not parse.
-                                .Parameters.Add(New Global.Oracle.ManagedDataAccess.Client.OracleParameter("ExchangeRate", Convert.ToDecimal(objCreditCardCredit.ExchangeRate)))
+                                .Parameters.Add(New Global.Oracle.ManagedDataAccess.Client.OracleParameter("ExchangeRate", Convert.ToDecimal(objCreditCardCredit.ExchangeRate, System.Globalization.CultureInfo.InvariantCulture)))
                                 strSqlUpdate += ",ExchangeRate=:ExchangeRate"
                             End If
                             If objCreditCardCredit.AmountInHomeCurrency <> "" Then
-                                .Parameters.Add(New Global.Oracle.ManagedDataAccess.Client.OracleParameter("AmountInHomeCurrency", Convert.ToDecimal(objCreditCardCredit.AmountInHomeCurrency)))
+                                .Parameters.Add(New Global.Oracle.ManagedDataAccess.Client.OracleParameter("AmountInHomeCurrency", Convert.ToDecimal(objCreditCardCredit.AmountInHomeCurrency, System.Globalization.CultureInfo.InvariantCulture)))
                                 strSqlUpdate += ",AmountInHomeCurrency=:AmountInHomeCurrency"
                             End If
                             If objCreditCardCredit.RefNumber <> "" Then
@@ -198,10 +198,9 @@ Partial Public Class CreditCardCredits
                             ' TimeCreated and Amount set gives "UPDATE creditcardcredit Set
                             ' TimeCreated=:TimeCreated,Amount=:Amount,LSData=:LSData WHERE
                             ' TxnID=:TxnID" with four parameters in that same order.
-                            If objCreditCardCredit.TxnID <> "" Then
-                                .Parameters.Add(New Global.Oracle.ManagedDataAccess.Client.OracleParameter("TxnID", objCreditCardCredit.TxnID))
-                                strSqlUpdate += " WHERE TxnID=:TxnID"
-                            End If
+                            .Parameters.Add(New Global.Oracle.ManagedDataAccess.Client.OracleParameter("TxnID", If(objCreditCardCredit.TxnID, "")))
+                            strSqlUpdate += " WHERE TxnID=:TxnID"
+                            strSqlUpdate = strSqlUpdate.Replace("UPDATE creditcardcredit Set ,", "UPDATE creditcardcredit Set ")
 
                             ' A new command is created for every statement, and the connection is
                             ' set only after the text is built. oConnOracle must already be open
@@ -287,7 +286,7 @@ Partial Public Class CreditCardCredits
                                 strSqlValues += ",:TxnDate"
                             End If
                             If objCreditCardCredit.Amount <> "" Then
-                                .Parameters.Add(New Global.Oracle.ManagedDataAccess.Client.OracleParameter("Amount", Convert.ToDecimal(objCreditCardCredit.Amount)))
+                                .Parameters.Add(New Global.Oracle.ManagedDataAccess.Client.OracleParameter("Amount", Convert.ToDecimal(objCreditCardCredit.Amount, System.Globalization.CultureInfo.InvariantCulture)))
                                 strSqlInsert += ",Amount"
                                 strSqlValues += ",:Amount"
                             End If
@@ -302,12 +301,12 @@ Partial Public Class CreditCardCredits
                                 strSqlValues += ",:CurrencyRef_FullName"
                             End If
                             If objCreditCardCredit.ExchangeRate <> "" Then
-                                .Parameters.Add(New Global.Oracle.ManagedDataAccess.Client.OracleParameter("ExchangeRate", Convert.ToDecimal(objCreditCardCredit.ExchangeRate)))
+                                .Parameters.Add(New Global.Oracle.ManagedDataAccess.Client.OracleParameter("ExchangeRate", Convert.ToDecimal(objCreditCardCredit.ExchangeRate, System.Globalization.CultureInfo.InvariantCulture)))
                                 strSqlInsert += ",ExchangeRate"
                                 strSqlValues += ",:ExchangeRate"
                             End If
                             If objCreditCardCredit.AmountInHomeCurrency <> "" Then
-                                .Parameters.Add(New Global.Oracle.ManagedDataAccess.Client.OracleParameter("AmountInHomeCurrency", Convert.ToDecimal(objCreditCardCredit.AmountInHomeCurrency)))
+                                .Parameters.Add(New Global.Oracle.ManagedDataAccess.Client.OracleParameter("AmountInHomeCurrency", Convert.ToDecimal(objCreditCardCredit.AmountInHomeCurrency, System.Globalization.CultureInfo.InvariantCulture)))
                                 strSqlInsert += ",AmountInHomeCurrency"
                                 strSqlValues += ",:AmountInHomeCurrency"
                             End If
@@ -439,7 +438,7 @@ Partial Public Class CreditCardCredits
                                         strSqlValues += ",:AccountRef_FullName"
                                     End If
                                     If objExpenseLineRet.Amount <> "" Then
-                                        .Parameters.Add(New Global.Oracle.ManagedDataAccess.Client.OracleParameter("Amount", Convert.ToDecimal(objExpenseLineRet.Amount)))
+                                        .Parameters.Add(New Global.Oracle.ManagedDataAccess.Client.OracleParameter("Amount", Convert.ToDecimal(objExpenseLineRet.Amount, System.Globalization.CultureInfo.InvariantCulture)))
                                         strSqlInsert += ",Amount"
                                         strSqlValues += ",:Amount"
                                     End If
@@ -705,7 +704,7 @@ Partial Public Class CreditCardCredits
                                         ' Quantity, Cost and Amount go through Convert.ToDecimal.
                                         ' A value that does not parse throws, and this credit's
                                         ' remaining item lines are skipped.
-                                        .Parameters.Add(New Global.Oracle.ManagedDataAccess.Client.OracleParameter("Quantity", Convert.ToDecimal(objItemLineRet.Quantity)))
+                                        .Parameters.Add(New Global.Oracle.ManagedDataAccess.Client.OracleParameter("Quantity", Convert.ToDecimal(objItemLineRet.Quantity, System.Globalization.CultureInfo.InvariantCulture)))
                                         strSqlInsert += ",Quantity"
                                         strSqlValues += ",:Quantity"
                                     End If
@@ -725,12 +724,12 @@ Partial Public Class CreditCardCredits
                                         strSqlValues += ",:OverrideUOMSetRef_FullName"
                                     End If
                                     If objItemLineRet.Cost <> "" Then
-                                        .Parameters.Add(New Global.Oracle.ManagedDataAccess.Client.OracleParameter("Cost", Convert.ToDecimal(objItemLineRet.Cost)))
+                                        .Parameters.Add(New Global.Oracle.ManagedDataAccess.Client.OracleParameter("Cost", Convert.ToDecimal(objItemLineRet.Cost, System.Globalization.CultureInfo.InvariantCulture)))
                                         strSqlInsert += ",Cost"
                                         strSqlValues += ",:Cost"
                                     End If
                                     If objItemLineRet.Amount <> "" Then
-                                        .Parameters.Add(New Global.Oracle.ManagedDataAccess.Client.OracleParameter("Amount", Convert.ToDecimal(objItemLineRet.Amount)))
+                                        .Parameters.Add(New Global.Oracle.ManagedDataAccess.Client.OracleParameter("Amount", Convert.ToDecimal(objItemLineRet.Amount, System.Globalization.CultureInfo.InvariantCulture)))
                                         strSqlInsert += ",Amount"
                                         strSqlValues += ",:Amount"
                                     End If
@@ -957,7 +956,7 @@ Partial Public Class CreditCardCredits
                                         strSqlValues += ",:Description"
                                     End If
                                     If objItemGroupLineRet.Quantity <> "" Then
-                                        .Parameters.Add(New Global.Oracle.ManagedDataAccess.Client.OracleParameter("Quantity", Convert.ToDecimal(objItemGroupLineRet.Quantity)))
+                                        .Parameters.Add(New Global.Oracle.ManagedDataAccess.Client.OracleParameter("Quantity", Convert.ToDecimal(objItemGroupLineRet.Quantity, System.Globalization.CultureInfo.InvariantCulture)))
                                         strSqlInsert += ",Quantity"
                                         strSqlValues += ",:Quantity"
                                     End If
@@ -980,7 +979,7 @@ Partial Public Class CreditCardCredits
                                     ' parse ends the rest of this credit's groups, including
                                     ' groups not yet reached.
                                     If objItemGroupLineRet.TotalAmount <> "" Then
-                                        .Parameters.Add(New Global.Oracle.ManagedDataAccess.Client.OracleParameter("TotalAmount", Convert.ToDecimal(objItemGroupLineRet.TotalAmount)))
+                                        .Parameters.Add(New Global.Oracle.ManagedDataAccess.Client.OracleParameter("TotalAmount", Convert.ToDecimal(objItemGroupLineRet.TotalAmount, System.Globalization.CultureInfo.InvariantCulture)))
                                         strSqlInsert += ",TotalAmount"
                                         strSqlValues += ",:TotalAmount"
                                     End If
@@ -1165,7 +1164,7 @@ Partial Public Class CreditCardCredits
                                             strSqlValues += ",:Description"
                                         End If
                                         If objItemLineRet.Quantity <> "" Then
-                                            .Parameters.Add(New Global.Oracle.ManagedDataAccess.Client.OracleParameter("Quantity", Convert.ToDecimal(objItemLineRet.Quantity)))
+                                            .Parameters.Add(New Global.Oracle.ManagedDataAccess.Client.OracleParameter("Quantity", Convert.ToDecimal(objItemLineRet.Quantity, System.Globalization.CultureInfo.InvariantCulture)))
                                             strSqlInsert += ",Quantity"
                                             strSqlValues += ",:Quantity"
                                         End If
@@ -1185,12 +1184,12 @@ Partial Public Class CreditCardCredits
                                             strSqlValues += ",:OverrideUOMSetRef_FullName"
                                         End If
                                         If objItemLineRet.Cost <> "" Then
-                                            .Parameters.Add(New Global.Oracle.ManagedDataAccess.Client.OracleParameter("Cost", Convert.ToDecimal(objItemLineRet.Cost)))
+                                            .Parameters.Add(New Global.Oracle.ManagedDataAccess.Client.OracleParameter("Cost", Convert.ToDecimal(objItemLineRet.Cost, System.Globalization.CultureInfo.InvariantCulture)))
                                             strSqlInsert += ",Cost"
                                             strSqlValues += ",:Cost"
                                         End If
                                         If objItemLineRet.Amount <> "" Then
-                                            .Parameters.Add(New Global.Oracle.ManagedDataAccess.Client.OracleParameter("Amount", Convert.ToDecimal(objItemLineRet.Amount)))
+                                            .Parameters.Add(New Global.Oracle.ManagedDataAccess.Client.OracleParameter("Amount", Convert.ToDecimal(objItemLineRet.Amount, System.Globalization.CultureInfo.InvariantCulture)))
                                             strSqlInsert += ",Amount"
                                             strSqlValues += ",:Amount"
                                         End If

@@ -138,8 +138,10 @@ Partial Public Class CreditCardCredits
         Dim connector As String = ""
         ' Counts down by AmountRecordsPerQuery per dequeued batch, not by the batch's real size.
         ' For example, 2,500 records at 1,000 per query gives three batches: 2500 to 1500 to 500
-        ' to -500, and the loop ends. While the queue is empty the loop keeps spinning.
+        ' to -500, and the loop ends. While the queue is empty the loop waits briefly, and it
+        ' ends once the fetch thread has stopped with nothing left to write.
         Dim recordCountDecreasing As Integer = gtotalRecord
+        Dim populateThread As Thread = Nothing
 
         Try
             mResponseQueue = New Queue(Of String)
@@ -155,7 +157,7 @@ Partial Public Class CreditCardCredits
 
             ' The fetch thread starts before the table is recreated or cleared and the connection
             ' opened, so querying overlaps the database setup.
-            Dim populateThread As New Thread(AddressOf GetRecordsFromQb)
+            populateThread = New Thread(AddressOf GetRecordsFromQb)
             populateThread.Start()
 
             If (gAppendData = "del" And gCreateTablesFromScratch) Then
@@ -166,6 +168,7 @@ Partial Public Class CreditCardCredits
             End If
             If OpenDatabaseConnection() = False Then
                 glog.LogEntry(gError, "Error Populating CreditCardCredit Table. NO database connection.", gMyName, False)
+                populateThread.Abort()
                 RaiseEvent CancelEvent()
                 Return False
             End If
@@ -196,6 +199,14 @@ Partial Public Class CreditCardCredits
                     SendResponseToDatabase(creditCardCreditList)
                     ' A fresh list is made so the batch just sent is not reused.
                     creditCardCreditList = New Generic.List(Of CreditCardCredit)
+                ElseIf Not populateThread.IsAlive AndAlso mCreditCardCreditParsedQueue.Count = 0 Then
+                    ' The fetch thread has ended with nothing left to write. A fetch that failed
+                    ' before reading every record ends the load without the end query.
+                    If mRecordCount >= gtotalRecord Then Exit While
+                    glog.LogEntry(gError, "Populate Block MultiThreat CreditCardCredit  Table. Reader stopped before all records were read.", gMyName, False)
+                    Return False
+                Else
+                    Thread.Sleep(10)
                 End If
             End While
 
@@ -204,6 +215,7 @@ Partial Public Class CreditCardCredits
 
             Return True
         Catch ex As Exception
+            If populateThread IsNot Nothing Then populateThread.Abort()
             glog.LogEntry(gError, "Populate Block MultiThreat CreditCardCredit  Table. " + ex.Message, gMyName, False)
             NewError(TableNameQB, "PopulateBlockMultiThreat", ex.Message, "", Nothing)
             TraceErrorSave(TableNameQB, "")
@@ -238,9 +250,9 @@ Partial Public Class CreditCardCredits
 
                 If gCancel = True Then Exit Sub
 
-                ' Fetching pauses while more than 10 raw responses are queued, which caps the
-                ' responses held at once.
-                Do While (mResponseQueue.Count > 10)
+                ' Fetching pauses while more than 10 parsed lists are queued, which caps the
+                ' batches held at once.
+                Do While (mCreditCardCreditParsedQueue.Count > 10)
                     Thread.Sleep(100)
                 Loop
                 ' False with gIteratorID continues the iterator that was started with True on the
