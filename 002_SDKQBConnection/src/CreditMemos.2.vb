@@ -340,7 +340,7 @@ Partial Public Class CreditMemos
                 End If
             Else
                 'storing request and response
-                gRequestXmlList.Add(Tuple.Create(_tempCreditMemo.TxnID, gXmlBuilder.GetXmlRequest))
+                gRequestXmlList.Add(Tuple.Create(_tempCreditMemo.TxnID, ""))
                 gResponseXmlList.Add(Tuple.Create(_tempCreditMemo.TxnID, attList))
 
                 glog.LogEntry(gError, "CreditMemo table. TxnID: " & _tempCreditMemo.TxnID & ". Error . " & attList, gMyName, False)

@@ -132,9 +132,6 @@ Partial Public Class CreditMemos
                         Catch ex As Exception
                             NewError(TableNameQB, "ModRecords", ex.Message & ". Custom Field: " & myField, gIDKEYUpdating, Nothing)
                             glog.LogEntry(gError, "Error modifying record. Table: CreditMemo. " & ex.Message & ". Custom Field: " & myField, gMyName, False)
-                            ' reqId was already raised at the top of the iteration, so a failure
-                            ' skips a number. If field 2 fails, the next field is sent with ID 4.
-                            reqId = reqId + 1
                         End Try
                     Next
 
@@ -189,7 +186,7 @@ Partial Public Class CreditMemos
             Else
 
                 'Save the Request and Response in the Db
-                gRequestXmlList.Add(Tuple.Create(_tempCreditMemo.TxnID, gXmlBuilder.GetXmlRequest()))
+                gRequestXmlList.Add(Tuple.Create(_tempCreditMemo.TxnID, ""))
                 ' The validation error text is stored in place of a QuickBooks response.
                 gResponseXmlList.Add(Tuple.Create(_tempCreditMemo.TxnID, myError))
                 glog.LogEntry(gError, "CreditMemo table. TxnID: " & _tempCreditMemo.TxnID & ". Error . " & myError, gMyName, False)

@@ -58,9 +58,9 @@ Partial Public Class CreditMemos
                 RaiseEvent StatusEvent("Sending to database: CreditMemo")
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
-                ' The existence lookup runs only when gSupportUserDataField is True or gAppendData
-                ' is an empty string.
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                ' The existence lookup runs only when gSupportUserDataField is True, gAppendData
+                ' is an empty string or RefreshFromQB is writing.
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     ' COUNT(*) always returns exactly one value, so ExecuteScalar returns the
                     ' number of rows holding this TxnID. Any count above zero sends the memo to
                     ' the UPDATE branch, and zero sends it to INSERT.
@@ -532,6 +532,7 @@ Partial Public Class CreditMemos
                         ' gets whatever default the table defines for it.
                         .Parameters.AddWithValue("@LSData", "")
                         SQLInsert &= ",LSData=@LSData"
+                        SQLInsert = SQLInsert.Replace("UPDATE creditmemo Set ,", "UPDATE creditmemo Set ")
 
                         ' UserData comes after LSData, so when it is present its parameter binds
                         ' directly after @LSData.
@@ -544,11 +545,9 @@ Partial Public Class CreditMemos
                         ' keeps @TxnID as both the last parameter and the last placeholder, which
                         ' positional binding requires. Adding a new SET field after this block
                         ' would put its parameter after @TxnID and swap the two values.
-                        If creditMemoItem.TxnID <> "" Then
-                            .Parameters.AddWithValue("@TxnID", creditMemoItem.TxnID)
-                            SQLInsert &= " WHERE TxnID=@TxnID"
+                        .Parameters.AddWithValue("@TxnID", If(creditMemoItem.TxnID, ""))
+                        SQLInsert &= " WHERE TxnID=@TxnID"
 
-                        End If
 
                         ' Setting the connection, command type and text after the parameters does
                         ' not affect binding. Only the order of the Parameters collection does.
@@ -1085,7 +1084,7 @@ Partial Public Class CreditMemos
                         ' Parentheses and the VALUES keyword are added around the two lists here.
                         ' The lists hold only the columns whose text was non-empty, so any column
                         ' not named takes its table default.
-                        SQLInsert &= firstpart & " ) VALUES ( " & secondpart & " )"
+                        SQLInsert &= firstpart.TrimStart(","c) & " ) VALUES ( " & secondpart.TrimStart(","c) & " )"
                         .Connection = oConnAccess
                         .CommandType = CommandType.Text
                         .CommandText = SQLInsert
@@ -1210,7 +1209,7 @@ Partial Public Class CreditMemos
                                     secondpart &= ",@SeqNum"
                                 End If
 
-                                SQLInsert &= firstpart & " ) VALUES ( " & secondpart & " )"
+                                SQLInsert &= firstpart.TrimStart(","c) & " ) VALUES ( " & secondpart.TrimStart(","c) & " )"
                                 .Connection = oConnAccess
                                 .CommandType = CommandType.Text
                                 .CommandText = SQLInsert
@@ -1685,7 +1684,7 @@ Partial Public Class CreditMemos
                                     secondpart &= ",@SeqNum"
                                 End If
 
-                                SQLInsert &= firstpart & " ) VALUES ( " & secondpart & " )"
+                                SQLInsert &= firstpart.TrimStart(","c) & " ) VALUES ( " & secondpart.TrimStart(","c) & " )"
                                 .Connection = oConnAccess
                                 .CommandType = CommandType.Text
                                 .CommandText = SQLInsert
@@ -1911,7 +1910,7 @@ Partial Public Class CreditMemos
                                     secondpart &= ",@SeqNum"
                                 End If
 
-                                SQLInsert &= firstpart & " ) VALUES ( " & secondpart & " )"
+                                SQLInsert &= firstpart.TrimStart(","c) & " ) VALUES ( " & secondpart.TrimStart(","c) & " )"
                                 .Connection = oConnAccess
                                 .CommandType = CommandType.Text
                                 .CommandText = SQLInsert
@@ -2347,7 +2346,7 @@ Partial Public Class CreditMemos
 
                                     ' Lists are joined the same way as every other insert. Only
                                     ' non-empty columns are named.
-                                    SQLInsert &= firstpart & " ) VALUES ( " & secondpart & " )"
+                                    SQLInsert &= firstpart.TrimStart(","c) & " ) VALUES ( " & secondpart.TrimStart(","c) & " )"
                                     .Connection = oConnAccess
                                     .CommandType = CommandType.Text
                                     .CommandText = SQLInsert

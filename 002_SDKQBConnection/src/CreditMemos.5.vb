@@ -63,11 +63,11 @@ Partial Public Class CreditMemos
                 ' gRecordSent against whatever total the caller set up.
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
-                ' The existence query runs when gSupportUserDataField is True or gAppendData is
-                ' empty. Or is VB's non-short-circuit operator, so both sides are always
-                ' evaluated. When neither holds, no query runs and the branch below depends only
-                ' on what iDBCount already holds.
-                If (gSupportUserDataField) Or gAppendData = "" Then
+                ' The existence query runs when gSupportUserDataField is True, gAppendData is empty
+                ' or RefreshFromQB is writing. Or is VB's non-short-circuit operator, so both sides
+                ' are always evaluated. When neither holds, no query runs and the branch below
+                ' depends only on what iDBCount already holds.
+                If (gSupportUserDataField) Or gAppendData = "" Or mRefreshing Then
                     sSQLCheck = "SELECT COUNT(*) FROM creditmemo WHERE TxnID = @TxnID"
                     commandSQL = New SqlClient.SqlCommand(sSQLCheck, oConnSQL)
                     ' If(oItem.TxnID, "") passes an empty string instead of Nothing. AddWithValue
@@ -97,9 +97,9 @@ Partial Public Class CreditMemos
                         .Parameters.Clear()
 
                         ' This is the only SET column appended without a leading comma; every
-                        ' later one starts with ",". So the SET list forms valid SQL only when
-                        ' TimeCreated is non-empty. Keep this block first, or move the comma
-                        ' handling, when adding or reordering columns.
+                        ' later one starts with ",". When TimeCreated is empty, the comma left
+                        ' after "Set " is removed once the SET list is complete. Keep this block
+                        ' first, or move the comma handling, when adding or reordering columns.
                         If oItem.TimeCreated <> "" Then
                             ' Convert.ToDateTime parses with the invariant culture, so the accepted
                             ' text forms do not depend on the machine's regional settings. A timestamp
@@ -532,6 +532,7 @@ Partial Public Class CreditMemos
                         ' new rows get whatever the table supplies for it.
                         .Parameters.AddWithValue("@LSData", "")
                         sSQLCmd = sSQLCmd & ",LSData=@LSData"
+                        sSQLCmd = sSQLCmd.Replace("UPDATE creditmemo Set ,", "UPDATE creditmemo Set ")
 
                         If oItem.UserData <> "" Then
                             .Parameters.AddWithValue("@UserData", oItem.UserData)
@@ -539,13 +540,10 @@ Partial Public Class CreditMemos
                         End If
 
                         ' The WHERE clause must be appended after every SET column, since it is
-                        ' plain text concatenated onto the end of the statement. It is added only
-                        ' when TxnID is non-empty. This is the same TxnID the existence query
-                        ' above matched on.
-                        If oItem.TxnID <> "" Then
-                            .Parameters.AddWithValue("@TxnID", oItem.TxnID)
-                            sSQLCmd = sSQLCmd & " WHERE TxnID=@TxnID"
-                        End If
+                        ' plain text concatenated onto the end of the statement. It is always
+                        ' added. This is the same TxnID the existence query above matched on.
+                        .Parameters.AddWithValue("@TxnID", If(oItem.TxnID, ""))
+                        sSQLCmd = sSQLCmd & " WHERE TxnID=@TxnID"
 
                         ' CommandText is assigned only after the whole statement is built. The
                         ' parameter set and the placeholders in sSQLCmd come from the same If
@@ -576,8 +574,8 @@ Partial Public Class CreditMemos
                         .Parameters.Clear()
 
                         ' TxnID is the first INSERT column and is written without a leading comma,
-                        ' like TimeCreated in the UPDATE. A record with an empty TxnID gives a
-                        ' column list starting with ",", and the statement fails inside this Try.
+                        ' like TimeCreated in the UPDATE. For a record with an empty TxnID, the
+                        ' leading "," is trimmed from both lists when they are joined.
                         If oItem.TxnID <> "" Then
                             .Parameters.AddWithValue("@TxnID", oItem.TxnID)
                             sSQLFields = sSQLFields & "TxnID"
@@ -1085,7 +1083,7 @@ Partial Public Class CreditMemos
                         ' TxnID,TxnNumber,[Memo] ) VALUES ( @TxnID,@TxnNumber,@FooMemo )". Any new
                         ' field must be appended to both strings inside the same If, or the pairs
                         ' shift.
-                        sSQLCmd = sSQLCmd & sSQLFields & " ) VALUES ( " & sSQLData & " )"
+                        sSQLCmd = sSQLCmd & sSQLFields.TrimStart(","c) & " ) VALUES ( " & sSQLData.TrimStart(","c) & " )"
                         .Connection = oConnSQL
                         .CommandType = CommandType.Text
                         .CommandText = sSQLCmd
@@ -1163,10 +1161,9 @@ Partial Public Class CreditMemos
                             With commandSQL
                                 .Parameters.Clear()
 
-                                ' TxnID is the first column and carries no leading comma. A linked
-                                ' transaction with an empty TxnID gives a column list starting
-                                ' with ",", and that parent's remaining links are skipped by the
-                                ' Catch.
+                                ' TxnID is the first column and carries no leading comma. For a
+                                ' linked transaction with an empty TxnID, the leading "," is
+                                ' trimmed from both lists when they are joined.
                                 If oItem.TxnID <> "" Then
                                     .Parameters.AddWithValue("@TxnID", oItem.TxnID)
                                     sSQLFields = sSQLFields & "TxnID"
@@ -1227,7 +1224,7 @@ Partial Public Class CreditMemos
                                 ' The column and placeholder strings pair up by position, as in
                                 ' the main INSERT. For example, TxnID, TxnType and Amount give "(
                                 ' TxnID,TxnType,Amount ) VALUES ( @TxnID,@TxnType,@Amount )".
-                                sSQLCmd = sSQLCmd & sSQLFields & " ) VALUES ( " & sSQLData & " )"
+                                sSQLCmd = sSQLCmd & sSQLFields.TrimStart(","c) & " ) VALUES ( " & sSQLData.TrimStart(","c) & " )"
                                 .Connection = oConnSQL
                                 .CommandType = CommandType.Text
                                 .CommandText = sSQLCmd
@@ -1238,6 +1235,7 @@ Partial Public Class CreditMemos
                         Next
 
                     Catch ex As Exception
+                        If commandSQL IsNot Nothing Then commandSQL.Dispose()
                         ' There is one Catch per credit memo, and it wraps the call above and all
                         ' of that parent's inserts. A failure on one child row skips the rest of
                         ' that parent's children, leaving only the rows inserted before it. The
@@ -1285,8 +1283,8 @@ Partial Public Class CreditMemos
                             With commandSQL
                                 .Parameters.Clear()
 
-                                ' TxnLineID must be non-empty; it is the first column with no
-                                ' leading comma, as with TxnID in the other inserts.
+                                ' TxnLineID is the first column with no leading comma, as with TxnID
+                                ' in the other inserts.
                                 If oItem.TxnLineID <> "" Then
                                     .Parameters.AddWithValue("@TxnLineID", oItem.TxnLineID)
                                     sSQLFields = sSQLFields & "TxnLineID"
@@ -1708,7 +1706,7 @@ Partial Public Class CreditMemos
                                 ' Columns and placeholders line up by position. The card, result
                                 ' and custom fields are all optional, so the statement's length
                                 ' varies with how many fields the line carries.
-                                sSQLCmd = sSQLCmd & sSQLFields & " ) VALUES ( " & sSQLData & " )"
+                                sSQLCmd = sSQLCmd & sSQLFields.TrimStart(","c) & " ) VALUES ( " & sSQLData.TrimStart(","c) & " )"
                                 .Connection = oConnSQL
                                 .CommandType = CommandType.Text
                                 .CommandText = sSQLCmd
@@ -1719,6 +1717,7 @@ Partial Public Class CreditMemos
                         Next
 
                     Catch ex As Exception
+                        If commandSQL IsNot Nothing Then commandSQL.Dispose()
                         glog.LogEntry(gError, "Error Populating Sql Server db. TxnID:" & oMain.TxnID & ". " & sSQLCmd & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql Server db", ex.Message, "", Nothing)
                     End Try
@@ -1946,7 +1945,7 @@ Partial Public Class CreditMemos
 
                                 ' The same positional pairing of columns and placeholders applies
                                 ' to the group INSERT.
-                                sSQLCmd = sSQLCmd & sSQLFields & " ) VALUES ( " & sSQLData & " )"
+                                sSQLCmd = sSQLCmd & sSQLFields.TrimStart(","c) & " ) VALUES ( " & sSQLData.TrimStart(","c) & " )"
                                 .Connection = oConnSQL
                                 .CommandType = CommandType.Text
                                 .CommandText = sSQLCmd
@@ -2381,7 +2380,7 @@ Partial Public Class CreditMemos
                                     ' Nested lines use exactly the same column set as standalone
                                     ' lines in creditmemolineret. A column added to one of the two
                                     ' line inserts usually belongs in both.
-                                    sSQLCmd = sSQLCmd & sSQLFields & " ) VALUES ( " & sSQLData & " )"
+                                    sSQLCmd = sSQLCmd & sSQLFields.TrimStart(","c) & " ) VALUES ( " & sSQLData.TrimStart(","c) & " )"
                                     .Connection = oConnSQL
                                     .CommandType = CommandType.Text
                                     .CommandText = sSQLCmd
@@ -2394,6 +2393,7 @@ Partial Public Class CreditMemos
                         Next
 
                     Catch ex As Exception
+                        If commandSQL IsNot Nothing Then commandSQL.Dispose()
                         ' The log names the credit memo's TxnID even when the failure came from a
                         ' group or one of its nested lines. The group's TxnLineID appears only if
                         ' the failing statement text happens to include it.

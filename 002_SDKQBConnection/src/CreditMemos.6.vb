@@ -51,11 +51,11 @@ Partial Public Class CreditMemos
 				' includes the memo about to be written.
 				RaiseEvent StatusEvent("Sending to database: CreditMemo")
 				RaiseEvent RecordEvent(gRecordSent, gTotalRecord)
-				' The existence lookup runs only when gSupportUserDataField is True or gAppendData
-				' is empty. When it is skipped, count keeps the value from the previous memo in
-				' this loop, or 0 for the first memo. The update-or-insert choice below then
-				' follows that earlier result rather than this memo's TxnID.
-				If gSupportUserDataField = True Or gAppendData = "" Then
+				' The existence lookup runs only when gSupportUserDataField is True, gAppendData is
+				' empty or RefreshFromQB is writing. When it is skipped, count keeps the value from
+				' the previous memo in this loop, or 0 for the first memo. The update-or-insert
+				' choice below then follows that earlier result rather than this memo's TxnID.
+				If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
 					sSQL = "SELECT COUNT(*) FROM creditmemo WHERE TxnID = @TxnID"
 					commandMySQL = New MySqlCommand(sSQL, oConnMySQL)
 					' If(..., "") turns a Nothing TxnID into an empty string, so the parameter
@@ -79,9 +79,10 @@ Partial Public Class CreditMemos
 						.Parameters.Clear()
 
 						' The SET list starts right after "Set ", and this is the only clause
-						' without a leading comma; every later clause begins with one. The
-						' statement text is well formed only when TimeCreated is non-empty. Any
-						' column added ahead of this one has to take over the comma-free form.
+						' without a leading comma; every later clause begins with one. When
+						' TimeCreated is empty, the comma left after "Set " is removed once the SET
+						' list is complete. Any column added ahead of this one has to take over the
+						' comma-free form.
 						If creditMemo.TimeCreated <> "" Then
 							' Convert.ToDateTime parses with the invariant culture, so the text must
 							' be in a form that culture accepts. Text it cannot read throws
@@ -423,15 +424,14 @@ Partial Public Class CreditMemos
 						' column's own default instead.
 						.Parameters.AddWithValue("@LSData", "")
 						sSQLBuild = sSQLBuild & ",LSData=@LSData"
+						sSQLBuild = sSQLBuild.Replace("UPDATE creditmemo Set ,", "UPDATE creditmemo Set ")
 						If creditMemo.UserData <> "" Then
 							.Parameters.AddWithValue("@UserData", creditMemo.UserData)
 							sSQLBuild = sSQLBuild & ",UserData=@UserData"
 						End If
 
-						If creditMemo.TxnID <> "" Then
-							.Parameters.AddWithValue("@TxnID", creditMemo.TxnID)
-							sSQLBuild = sSQLBuild & " WHERE TxnID=@TxnID"
-						End If
+						.Parameters.AddWithValue("@TxnID", If(creditMemo.TxnID, ""))
+						sSQLBuild = sSQLBuild & " WHERE TxnID=@TxnID"
 						' The command is built detached and bound to oConnMySQL only here. Its
 						' text is the string assembled above, and every placeholder in it already
 						' has a value in Parameters.
@@ -455,9 +455,9 @@ Partial Public Class CreditMemos
 					With commandMySQL
 						.Parameters.Clear()
 
-						' TxnID is the first column and the only one without a leading comma. The
-						' column and value lists are well formed only when TxnID is non-empty,
-						' just as TimeCreated is for the update.
+						' TxnID is the first column and the only one without a leading comma. When
+						' TxnID is empty, the leading "," is trimmed from both lists when they are
+						' joined.
 						If creditMemo.TxnID <> "" Then
 							.Parameters.AddWithValue("@TxnID", creditMemo.TxnID)
 							sValueInsert = sValueInsert & "TxnID"
@@ -882,7 +882,7 @@ Partial Public Class CreditMemos
 						' with only TxnID and RefNumber set gives "INSERT INTO creditmemo (
 						' TxnID,RefNumber ) VALUES ( @TxnID,@RefNumber )". Columns left out take
 						' the table defaults.
-						sSQLBuild = sSQLBuild & sValueInsert & " ) VALUES ( " & sValueBuild & " )"
+						sSQLBuild = sSQLBuild & sValueInsert.TrimStart(","c) & " ) VALUES ( " & sValueBuild.TrimStart(","c) & " )"
 						.Connection = oConnMySQL
 						.CommandType = CommandType.Text
 						.CommandText = sSQLBuild
@@ -945,8 +945,8 @@ Partial Public Class CreditMemos
 								.Parameters.Clear()
 
 								' As in the header insert, the first column carries no comma and
-								' all later ones do, so TxnID must be non-empty for the lists to
-								' be well formed.
+								' all later ones do; an empty TxnID leaves a leading "," that is
+								' trimmed when the lists are joined.
 								If LinkedTxn.TxnID <> "" Then
 									.Parameters.AddWithValue("@TxnID", LinkedTxn.TxnID)
 									sValueInsert = sValueInsert & "TxnID"
@@ -993,7 +993,7 @@ Partial Public Class CreditMemos
 								' Example: a linked transaction with TxnID, TxnType and SeqNum set
 								' gives "INSERT INTO linkedtxnret ( TxnID,TxnType,SeqNum ) VALUES
 								' ( @TxnID,@TxnType,@SeqNum )".
-								sSQLBuild = sSQLBuild & sValueInsert & " ) VALUES ( " & sValueBuild & " )"
+								sSQLBuild = sSQLBuild & sValueInsert.TrimStart(","c) & " ) VALUES ( " & sValueBuild.TrimStart(","c) & " )"
 								.Connection = oConnMySQL
 								.CommandType = CommandType.Text
 								.CommandText = sSQLBuild
@@ -1046,8 +1046,8 @@ Partial Public Class CreditMemos
 							With commandMySQL
 								.Parameters.Clear()
 
-								' TxnLineID opens both lists without a comma, so it must be
-								' non-empty for the statement to be well formed.
+								' TxnLineID opens both lists without a comma; an empty one leaves a
+								' leading "," that is trimmed when the lists are joined.
 								If CreditMemoLineRet.TxnLineID <> "" Then
 									.Parameters.AddWithValue("@TxnLineID", CreditMemoLineRet.TxnLineID)
 									sValueInsert = sValueInsert & "TxnLineID"
@@ -1399,7 +1399,7 @@ Partial Public Class CreditMemos
 								' Example: a line with only TxnLineID, Amount and SeqNum set gives
 								' "INSERT INTO creditmemolineret ( TxnLineID,Amount,SeqNum )
 								' VALUES ( @TxnLineID,@Amount,@SeqNum )".
-								sSQLBuild = sSQLBuild & sValueInsert & " ) VALUES ( " & sValueBuild & " )"
+								sSQLBuild = sSQLBuild & sValueInsert.TrimStart(","c) & " ) VALUES ( " & sValueBuild.TrimStart(","c) & " )"
 								.Connection = oConnMySQL
 								.CommandType = CommandType.Text
 								.CommandText = sSQLBuild
@@ -1450,9 +1450,8 @@ Partial Public Class CreditMemos
 							With commandMySQL
 								.Parameters.Clear()
 
-								' TxnLineID opens both lists without a comma, so it must be
-								' non-empty. The same value is used below as the key for clearing
-								' the group's nested lines.
+								' TxnLineID opens both lists without a comma. The same value is used
+								' below as the key for clearing the group's nested lines.
 								If CreditMemoLineGroupRet.TxnLineID <> "" Then
 									.Parameters.AddWithValue("@TxnLineID", CreditMemoLineGroupRet.TxnLineID)
 									sValueInsert = sValueInsert & "TxnLineID"
@@ -1607,7 +1606,7 @@ Partial Public Class CreditMemos
 									sValueInsert = sValueInsert & ",SeqNum"
 									sValueBuild = sValueBuild & ",@SeqNum"
 								End If
-								sSQLBuild = sSQLBuild & sValueInsert & " ) VALUES ( " & sValueBuild & " )"
+								sSQLBuild = sSQLBuild & sValueInsert.TrimStart(","c) & " ) VALUES ( " & sValueBuild.TrimStart(","c) & " )"
 								.Connection = oConnMySQL
 								.CommandType = CommandType.Text
 								.CommandText = sSQLBuild
@@ -1968,7 +1967,7 @@ Partial Public Class CreditMemos
 										sValueInsert = sValueInsert & ",SeqNum"
 										sValueBuild = sValueBuild & ",@SeqNum"
 									End If
-									sSQLBuild = sSQLBuild & sValueInsert & " ) VALUES ( " & sValueBuild & " )"
+									sSQLBuild = sSQLBuild & sValueInsert.TrimStart(","c) & " ) VALUES ( " & sValueBuild.TrimStart(","c) & " )"
 									.Connection = oConnMySQL
 									.CommandType = CommandType.Text
 									.CommandText = sSQLBuild

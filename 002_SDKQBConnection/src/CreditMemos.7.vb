@@ -43,9 +43,10 @@ Partial Public Class CreditMemos
                     strSQL = ""
                     RaiseEvent StatusEvent("Sending to database: CreditMemo")
                     RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
-                    ' The existence check runs only when user-data fields are supported or
-                    ' gAppendData is empty. Unlike OrElse, Or evaluates both operands.
-                    If gSupportUserDataField Or gAppendData = "" Then
+                    ' The existence check runs only when user-data fields are supported, gAppendData
+                    ' is empty or RefreshFromQB is writing. Unlike OrElse, Or evaluates both
+                    ' operands.
+                    If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                         strSQLCriteria = "SELECT COUNT(*) FROM creditmemo WHERE TxnID = :TxnID"
                         ' ODP.NET commands bind parameters by position unless BindByName is set to
                         ' True, and no command in this method sets it. Every statement here
@@ -88,9 +89,9 @@ Partial Public Class CreditMemos
                                 ' failure also ends the rest of that memo's list.
                                 .Parameters.Add(New OracleParameter("TimeCreated", Convert.ToDateTime(oCreditMemo.TimeCreated, CultureInfo.InvariantCulture)))
                                 ' TimeCreated is the only SET item without a leading comma. Every
-                                ' later item starts with one, so the text is well formed only when
-                                ' TimeCreated is the first item present. Example with TimeCreated
-                                ' and EditSequence set: "UPDATE creditmemo Set
+                                ' later item starts with one; without TimeCreated, the comma left
+                                ' after "Set " is removed once the list is complete. Example with
+                                ' TimeCreated and EditSequence set: "UPDATE creditmemo Set
                                 ' TimeCreated=:TimeCreated,EditSequence=:EditSequence WHERE
                                 ' TxnID=:TxnID".
                                 strSQL &= "TimeCreated=:TimeCreated"
@@ -426,6 +427,7 @@ Partial Public Class CreditMemos
                             ' before is overwritten. The insert branch never names LSData.
                             .Parameters.Add(New OracleParameter("LSData", ""))
                             strSQL &= ",LSData=:LSData"
+                            strSQL = strSQL.Replace("UPDATE creditmemo Set ,", "UPDATE creditmemo Set ")
                             If oCreditMemo.UserData <> "" Then
                                 .Parameters.Add(New OracleParameter("UserData", oCreditMemo.UserData))
                                 strSQL &= ",UserData=:UserData"
@@ -433,10 +435,8 @@ Partial Public Class CreditMemos
                             ' TxnID is added last because its placeholder is in the WHERE clause
                             ' at the end of the text. With positional binding, adding it any
                             ' earlier would shift every later value into the wrong SET item.
-                            If oCreditMemo.TxnID <> "" Then
-                                .Parameters.Add(New OracleParameter("TxnID", oCreditMemo.TxnID))
-                                strSQL &= " WHERE TxnID=:TxnID"
-                            End If
+                            .Parameters.Add(New OracleParameter("TxnID", If(oCreditMemo.TxnID, "")))
+                            strSQL &= " WHERE TxnID=:TxnID"
                             ' oConnOracle must already be open. Nothing in this method opens or
                             ' closes it.
                             .Connection = oConnOracle
@@ -463,8 +463,8 @@ Partial Public Class CreditMemos
                         With commandOracle
                             .Parameters.Clear()
                             ' TxnID opens both the column list and the values list without a
-                            ' comma. Every later field starts with one, so both lists are well
-                            ' formed only when TxnID is present.
+                            ' comma. Every later field starts with one; without TxnID, the
+                            ' leading "," is trimmed from both lists when they are joined.
                             If oCreditMemo.TxnID <> "" Then
                                 .Parameters.Add(New OracleParameter("TxnID", oCreditMemo.TxnID))
                                 strSQLColumn &= "TxnID"
@@ -884,7 +884,7 @@ Partial Public Class CreditMemos
                             ' becomes "INSERT INTO creditmemo ( TxnID,TxnDate ) VALUES (
                             ' :TxnID,:TxnDate )", and the parameters were added in that same
                             ' order.
-                            strSQL += strSQLColumn + " ) VALUES ( " + strSQLValues + " )"
+                            strSQL += strSQLColumn.TrimStart(","c) + " ) VALUES ( " + strSQLValues.TrimStart(","c) + " )"
                             .Connection = oConnOracle
                             .CommandType = CommandType.Text
                             .CommandText = strSQL
@@ -1000,7 +1000,7 @@ Partial Public Class CreditMemos
                             ' Example with four fields present: "INSERT INTO linkedtxnret (
                             ' TxnID,TxnType,Amount,SeqNum ) VALUES (
                             ' :TxnID,:TxnType,:Amount,:SeqNum )".
-                            strSQL += strSQLColumn + " ) VALUES ( " + strSQLValues + " )"
+                            strSQL += strSQLColumn.TrimStart(","c) + " ) VALUES ( " + strSQLValues.TrimStart(","c) + " )"
                             .Connection = oConnOracle
                             .CommandType = CommandType.Text
                             .CommandText = strSQL
@@ -1046,8 +1046,8 @@ Partial Public Class CreditMemos
                         With commandOracle
                             .Parameters.Clear()
                             ' TxnLineID opens both lists without a comma. Every later field starts
-                            ' with one, so the INSERT is well formed only when TxnLineID is
-                            ' present. The same holds for the first field of the
+                            ' with one; without TxnLineID, the leading "," is trimmed when the
+                            ' lists are joined. The same holds for the first field of the
                             ' linked-transaction, group and nested-line inserts.
                             If oCreditMemoLineRet.TxnLineID <> "" Then
                                 .Parameters.Add(New OracleParameter("TxnLineID", oCreditMemoLineRet.TxnLineID))
@@ -1394,7 +1394,7 @@ Partial Public Class CreditMemos
                             ' Example: "INSERT INTO creditmemolineret (
                             ' TxnLineID,ItemRef_ListID,Quantity,Amount,SeqNum ) VALUES (
                             ' :TxnLineID,:ItemRef_ListID,:Quantity,:Amount,:SeqNum )".
-                            strSQL += strSQLColumn + " ) VALUES ( " + strSQLValues + " )"
+                            strSQL += strSQLColumn.TrimStart(","c) + " ) VALUES ( " + strSQLValues.TrimStart(","c) + " )"
                             .Connection = oConnOracle
                             .CommandType = CommandType.Text
                             .CommandText = strSQL
@@ -1579,7 +1579,7 @@ Partial Public Class CreditMemos
                             .Parameters.Add(New OracleParameter("SeqNum", oCreditMemoLineGroupRet.SeqNum))
                             strSQLColumn &= ",SeqNum"
                             strSQLValues &= ",:SeqNum"
-                            strSQL += strSQLColumn + " ) VALUES ( " + strSQLValues + " )"
+                            strSQL += strSQLColumn.TrimStart(","c) + " ) VALUES ( " + strSQLValues.TrimStart(","c) + " )"
                             .Connection = oConnOracle
                             .CommandType = CommandType.Text
                             .CommandText = strSQL
@@ -1943,7 +1943,7 @@ Partial Public Class CreditMemos
                                 .Parameters.Add(New OracleParameter("SeqNum", oCreditMemoLineRet.SeqNum))
                                 strSQLColumn &= ",SeqNum"
                                 strSQLValues &= ",:SeqNum"
-                                strSQL += strSQLColumn + " ) VALUES ( " + strSQLValues + " )"
+                                strSQL += strSQLColumn.TrimStart(","c) + " ) VALUES ( " + strSQLValues.TrimStart(","c) + " )"
                                 .Connection = oConnOracle
                                 .CommandType = CommandType.Text
                                 .CommandText = strSQL

@@ -8,6 +8,8 @@ Partial Public Class CreditMemos
   Public creditMemoList As List(Of CreditMemo) = New List(Of CreditMemo)
   Public creditMemoListToUpd As List(Of CreditMemo) = New List(Of CreditMemo)
 
+  ' Set while RefreshFromQB writes rows, so the TxnID lookup runs even in append mode.
+  Private mRefreshing As Boolean = False
   Public Const TableNameQB As String = "CreditMemo"
   Public Const TableNameDB As String = "creditmemo"
 
@@ -139,6 +141,7 @@ Partial Public Class CreditMemos
     ' block size) lists. Example: 2500 records at 1000 per query gives 2500, 1500, 500, -500,
     ' which is three blocks.
     Dim recordRemainsCount As Integer = gtotalRecord
+    Dim qbThread As System.Threading.Thread = Nothing
 
     Try
       mResponseQueue = New Queue(Of String)
@@ -151,7 +154,7 @@ Partial Public Class CreditMemos
       End If
       ' The QuickBooks reader starts before the table is recreated or cleared, so the query
       ' overlaps the database preparation.
-      Dim qbThread As New System.Threading.Thread(AddressOf GetRecordsFromQb)
+      qbThread = New System.Threading.Thread(AddressOf GetRecordsFromQb)
       qbThread.Start()
       If gAppendData = "del" And gCreateTablesFromScratch Then
         gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
@@ -159,6 +162,7 @@ Partial Public Class CreditMemos
         DeleteRecordFromDB(TableNameDB, True)
       End If
       If Not OpenDatabaseConnection() Then
+        qbThread.Abort()
         glog.LogEntry(gError, "Error Populating " & TableNameQB & " Table. NO database connection.", gMyName, False)
         RaiseEvent CancelEvent()
         Return False
@@ -173,8 +177,18 @@ Partial Public Class CreditMemos
           RaiseEvent CancelEvent()
           Return False
         End If
-        ' Nothing parsed yet, so poll again. This loop does not sleep between checks.
-        If mCreditMemoParsedQueue.Count = 0 Then Continue While
+        ' Nothing parsed yet, so wait briefly and poll again. Once the reader has ended with
+        ' nothing left to write, the loop ends; a reader that failed before reading every record
+        ' ends the load without the end query.
+        If mCreditMemoParsedQueue.Count = 0 Then
+          If Not qbThread.IsAlive AndAlso mCreditMemoParsedQueue.Count = 0 Then
+            If mRecordCount >= gtotalRecord Then Exit While
+            glog.LogEntry(gError, "Populate Block MultiThreat " & TableNameQB & "  Table. Reader stopped before all records were read.", gMyName, False)
+            Return False
+          End If
+          Thread.Sleep(10)
+          Continue While
+        End If
 
         RaiseEvent StatusEvent("Sending records to database")
         If gCancel Then
@@ -194,6 +208,9 @@ Partial Public Class CreditMemos
       Return True
 
     Catch ex As Exception
+      If qbThread IsNot Nothing Then
+        qbThread.Abort()
+      End If
       glog.LogEntry(gError, "Populate Block MultiThreat " & TableNameQB & "  Table. " & ex.Message, gMyName, False)
       NewError(TableNameQB, "PopulateBlockMultiThreat", ex.Message, "", Nothing)
       TraceErrorSave(TableNameQB, "")
@@ -225,9 +242,9 @@ Partial Public Class CreditMemos
 
       While mRecordCount < gtotalRecord
         If gCancel Then Exit Sub
-        ' Waits while more than 10 raw responses are pending before asking QuickBooks for the next
+        ' Waits while more than 10 parsed blocks are pending before asking QuickBooks for the next
         ' block.
-        While mResponseQueue.Count > 10
+        While mCreditMemoParsedQueue.Count > 10
           Thread.Sleep(100)
         End While
 
@@ -357,7 +374,9 @@ Partial Public Class CreditMemos
         If gCancel Then RaiseEvent CancelEvent() : Return False
         gtotalRecord = creditMemoList.Count
         gRecordSent = 0
+        mRefreshing = True
         SendResponseToDatabase(creditMemoList)
+        mRefreshing = False
         Return True
       Else
         ' No changes since the last run. It is logged as information, and the refresh still
