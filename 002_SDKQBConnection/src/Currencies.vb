@@ -215,10 +215,10 @@ Public Class Currencies
                 Return New List(Of Currency)
             Else
                 Dim ListIDToQuery As New List(Of String)
-                ' This uses the caller's list object, not a copy. The single ListID is appended to
-                ' the caller's list as well. When both arguments are Nothing, no ListID element is
-                ' written.
-                If IsNothing(ListIDs) = False Then ListIDToQuery = ListIDs
+                ' This uses a copy of the caller's list, so the single ListID appended below does
+                ' not change the caller's list. When both arguments are Nothing, no ListID element
+                ' is written.
+                If IsNothing(ListIDs) = False Then ListIDToQuery = New List(Of String)(ListIDs)
                 If IsNothing(ListID) = False Then ListIDToQuery.Add(ListID)
                 gXmlBuilder = New XMLBLDR
                 With gXmlBuilder
@@ -286,9 +286,10 @@ Public Class Currencies
                 Return New List(Of Currency)
             Else
                 Dim FullNamesToQuery As New List(Of String)
-                ' This uses the caller's list object, not a copy. The single FullName is appended
-                ' to it. When both arguments are Nothing, no FullName element is written.
-                If IsNothing(FullNames) = False Then FullNamesToQuery = FullNames
+                ' This uses a copy of the caller's list, so the single FullName appended below
+                ' does not change the caller's list. When both arguments are Nothing, no FullName
+                ' element is written.
+                If IsNothing(FullNames) = False Then FullNamesToQuery = New List(Of String)(FullNames)
                 If IsNothing(FullName) = False Then FullNamesToQuery.Add(FullName)
                 gXmlBuilder = New XMLBLDR
                 With gXmlBuilder
@@ -607,9 +608,9 @@ Public Class Currencies
                 Dim UpdateResponseList As New List(Of Currency)
                 Dim requestID As Integer = 1
                 Dim tempCurrencyList As New List(Of Currency)
-                ' The caller's list is used as is, not copied. The single _Currency argument is
-                ' appended to that same list.
-                If IsNothing(_CurrencyList) = False Then tempCurrencyList = _CurrencyList
+                ' A copy of the caller's list is used, so the single _Currency argument appended
+                ' below does not change the caller's list.
+                If IsNothing(_CurrencyList) = False Then tempCurrencyList = New List(Of Currency)(_CurrencyList)
                 If IsNothing(_Currency) = False Then tempCurrencyList.Add(_Currency)
 
                 For Each _tempCurrency As Currency In tempCurrencyList
@@ -1164,8 +1165,8 @@ intuitTID:
                 End If
             Else
                 ' When the check fails, the check message is stored in place of a response so the
-                ' trace still pairs a request with this ListID.
-                gRequestXmlList.Add(Tuple.Create(_tempCurrency.ListID, gXmlBuilder.GetXmlRequest))
+                ' trace still pairs an empty request with this ListID.
+                gRequestXmlList.Add(Tuple.Create(_tempCurrency.ListID, ""))
                 gResponseXmlList.Add(Tuple.Create(_tempCurrency.ListID, QBCheck))
                 glog.LogEntry(gError, TableNameQB & " table. ListID: " & _tempCurrency.ListID & ". Error . " & QBCheck, gMyName)
                 NewError(TableNameQB, "AddRecords", QBCheck, gIDKEYUpdating)
@@ -1278,8 +1279,8 @@ intuitTID:
                 End If
             Else
                 ' When the check fails, the check message is stored in place of a response so the
-                ' trace still pairs each request with this ListID.
-                gRequestXmlList.Add(Tuple.Create(_tempCurrency.ListID, gXmlBuilder.GetXmlRequest))
+                ' trace still pairs an empty request with this ListID.
+                gRequestXmlList.Add(Tuple.Create(_tempCurrency.ListID, ""))
                 gResponseXmlList.Add(Tuple.Create(_tempCurrency.ListID, QBError))
                 glog.LogEntry(gError, TableNameQB & " table. ListID: " & _tempCurrency.ListID & ". Error . " & QBError, gMyName)
                 NewError(TableNameQB, "ModRecords", QBError, gIDKEYUpdating)
@@ -1310,6 +1311,7 @@ intuitTID:
 
         Catch ex As Exception
             glog.LogEntry(gError, "Error Sending Currency Response to database. " & ex.Message, gMyName)
+            NewError(TableNameQB, "SendResponseToDatabase", ex.Message, "", Nothing)
         End Try
     End Sub
     ''' <summary>
@@ -1349,6 +1351,7 @@ intuitTID:
                     ' a value.
                     commandAccess.Parameters.AddWithValue("@ListID", If(currenc.ListID, ""))
                     RowCount = commandAccess.ExecuteScalar
+                    commandAccess.Dispose()
                 End If
                 ' RowCount is declared outside the loop. When the count query above is skipped,
                 ' the value left by the previous record, or 0 for the first record, decides
@@ -1408,7 +1411,7 @@ intuitTID:
                             QueryMain += ",IsUserDefinedCurrency=@IsUserDefinedCurrency"
                         End If
                         If currenc.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(currenc.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(currenc.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             QueryMain += ",ExchangeRate=@ExchangeRate"
                         End If
                         If currenc.AsOfDate <> "" Then
@@ -1419,6 +1422,7 @@ intuitTID:
                         ' does not write it.
                         .Parameters.AddWithValue("@LSData", "")
                         QueryMain += ",LSData=@LSData"
+                        QueryMain = QueryMain.Replace("UPDATE currency Set ,", "UPDATE currency Set ")
                         If currenc.UserData <> "" Then
                             .Parameters.AddWithValue("@UserData", currenc.UserData)
                             QueryMain += ",UserData=@UserData"
@@ -1427,10 +1431,8 @@ intuitTID:
                         ' OleDb ignores parameter names and binds by position. Parameters must
                         ' therefore be added in the same order their placeholders appear in the
                         ' text, with ListID last to match the WHERE clause.
-                        If currenc.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", currenc.ListID)
-                            QueryMain += " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(currenc.ListID, ""))
+                        QueryMain += " WHERE ListID=@ListID"
 
                         .Connection = oConnAccess
                         .CommandType = CommandType.Text
@@ -1512,7 +1514,7 @@ intuitTID:
                             fieldsValues += ",@IsUserDefinedCurrency"
                         End If
                         If currenc.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(currenc.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(currenc.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             fieldsList += ",ExchangeRate"
                             fieldsValues += ",@ExchangeRate"
                         End If
@@ -1540,6 +1542,7 @@ intuitTID:
                 End If
 
             Catch ex As Exception
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
                 ' The partly built query text is logged with the error, to show which field was
                 ' being written.
                 glog.LogEntry(gError, "Error Populating Access db. ListID:" & currenc.ListID & ". " & QueryMain & " " & ex.Message, gMyName)
@@ -1578,6 +1581,7 @@ intuitTID:
                     commandSQL = New SqlCommand(strPopulate, oConnSQL)
                     commandSQL.Parameters.AddWithValue("@ListID", If(currenc.ListID, ""))
                     RowCount = commandSQL.ExecuteScalar
+                    commandSQL.Dispose()
                 End If
                 ' RowCount keeps its value between records. When the count query is skipped, the
                 ' last counted value decides update versus insert.
@@ -1631,7 +1635,7 @@ intuitTID:
                             QueryMain += ",IsUserDefinedCurrency=@IsUserDefinedCurrency"
                         End If
                         If currenc.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(currenc.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(currenc.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             QueryMain += ",ExchangeRate=@ExchangeRate"
                         End If
                         If currenc.AsOfDate <> "" Then
@@ -1641,15 +1645,14 @@ intuitTID:
 
                         .Parameters.AddWithValue("@LSData", "")
                         QueryMain += ",LSData=@LSData"
+                        QueryMain = QueryMain.Replace("UPDATE currency Set ,", "UPDATE currency Set ")
                         If currenc.UserData <> "" Then
                             .Parameters.AddWithValue("@UserData", currenc.UserData)
                             QueryMain += ",UserData=@UserData"
                         End If
 
-                        If currenc.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", currenc.ListID)
-                            QueryMain += " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(currenc.ListID, ""))
+                        QueryMain += " WHERE ListID=@ListID"
 
                         .Connection = oConnSQL
                         .CommandType = CommandType.Text
@@ -1727,7 +1730,7 @@ intuitTID:
                             fieldsValues += ",@IsUserDefinedCurrency"
                         End If
                         If currenc.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(currenc.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(currenc.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             fieldsList += ",ExchangeRate"
                             fieldsValues += ",@ExchangeRate"
                         End If
@@ -1753,6 +1756,7 @@ intuitTID:
                 End If
 
             Catch ex As Exception
+                If commandSQL IsNot Nothing Then commandSQL.Dispose()
                 glog.LogEntry(gError, "Error Populating Sql server db. ListID:" & currenc.ListID & ". " & QueryMain & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating Sql server db", ex.Message, "")
             End Try
@@ -1789,6 +1793,7 @@ intuitTID:
                     commandMySQL = New MySqlCommand(strPopulate, oConnMySQL)
                     commandMySQL.Parameters.AddWithValue("@ListID", If(currenc.ListID, ""))
                     RowCount = commandMySQL.ExecuteScalar
+                    commandMySQL.Dispose()
                 End If
                 ' RowCount is carried over between records. When the count query is skipped, the
                 ' previous record's count decides the branch.
@@ -1842,7 +1847,7 @@ intuitTID:
                             QueryMain += ",IsUserDefinedCurrency=@IsUserDefinedCurrency"
                         End If
                         If currenc.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(currenc.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(currenc.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             QueryMain += ",ExchangeRate=@ExchangeRate"
                         End If
                         If currenc.AsOfDate <> "" Then
@@ -1852,15 +1857,14 @@ intuitTID:
 
                         .Parameters.AddWithValue("@LSData", "")
                         QueryMain += ",LSData=@LSData"
+                        QueryMain = QueryMain.Replace("UPDATE `currency` Set ,", "UPDATE `currency` Set ")
                         If currenc.UserData <> "" Then
                             .Parameters.AddWithValue("@UserData", currenc.UserData)
                             QueryMain += ",UserData=@UserData"
                         End If
 
-                        If currenc.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", currenc.ListID)
-                            QueryMain += " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(currenc.ListID, ""))
+                        QueryMain += " WHERE ListID=@ListID"
 
                         .Connection = oConnMySQL
                         .CommandType = CommandType.Text
@@ -1938,7 +1942,7 @@ intuitTID:
                             fieldsValues += ",@IsUserDefinedCurrency"
                         End If
                         If currenc.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(currenc.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(currenc.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             fieldsList += ",ExchangeRate"
                             fieldsValues += ",@ExchangeRate"
                         End If
@@ -1964,6 +1968,7 @@ intuitTID:
                 End If
 
             Catch ex As Exception
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & currenc.ListID & ". " & QueryMain & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating MySQL server db", ex.Message, "")
             End Try
@@ -2000,6 +2005,7 @@ intuitTID:
                     ' no colon; the colon appears only in the SQL text.
                     commandOracle.Parameters.Add(New OADB.OracleParameter("ListID", If(currenc.ListID, "")))
                     RowCount = commandOracle.ExecuteScalar
+                    commandOracle.Dispose()
                 End If
                 ' RowCount is carried over between records. When the count query is skipped, the
                 ' previous record's count decides the branch.
@@ -2056,7 +2062,7 @@ intuitTID:
                             QueryMain += ",IsUserDefinedCurrency=:IsUserDefinedCurrency"
                         End If
                         If currenc.ExchangeRate <> "" Then
-                            .Parameters.Add(New OADB.OracleParameter("ExchangeRate", Convert.ToDecimal(currenc.ExchangeRate)))
+                            .Parameters.Add(New OADB.OracleParameter("ExchangeRate", Convert.ToDecimal(currenc.ExchangeRate, Globalization.CultureInfo.InvariantCulture)))
                             QueryMain += ",ExchangeRate=:ExchangeRate"
                         End If
                         If currenc.AsOfDate <> "" Then
@@ -2067,6 +2073,7 @@ intuitTID:
                         ' LSData is always cleared on update. The insert branch leaves it unset.
                         .Parameters.Add(New OADB.OracleParameter("LSData", ""))
                         QueryMain += ",LSData=:LSData"
+                        QueryMain = QueryMain.Replace("UPDATE currency Set ,", "UPDATE currency Set ")
                         If currenc.UserData <> "" Then
                             .Parameters.Add(New OADB.OracleParameter("UserData", currenc.UserData))
                             QueryMain += ",UserData=:UserData"
@@ -2075,10 +2082,8 @@ intuitTID:
                         ' OracleCommand binds by position unless BindByName is set, and it is not
                         ' set here. ListID is added last so it lines up with the WHERE
                         ' placeholder.
-                        If currenc.ListID <> "" Then
-                            .Parameters.Add(New OADB.OracleParameter("ListID", currenc.ListID))
-                            QueryMain += " WHERE ListID=:ListID"
-                        End If
+                        .Parameters.Add(New OADB.OracleParameter("ListID", If(currenc.ListID, "")))
+                        QueryMain += " WHERE ListID=:ListID"
 
                         .Connection = oConnOracle
                         .CommandType = CommandType.Text
@@ -2158,7 +2163,7 @@ intuitTID:
                             fieldsValues += ",:IsUserDefinedCurrency"
                         End If
                         If currenc.ExchangeRate <> "" Then
-                            .Parameters.Add(New OADB.OracleParameter("ExchangeRate", Convert.ToDecimal(currenc.ExchangeRate)))
+                            .Parameters.Add(New OADB.OracleParameter("ExchangeRate", Convert.ToDecimal(currenc.ExchangeRate, Globalization.CultureInfo.InvariantCulture)))
                             fieldsList += ",ExchangeRate"
                             fieldsValues += ",:ExchangeRate"
                         End If
@@ -2184,6 +2189,7 @@ intuitTID:
                 End If
 
             Catch ex As Exception
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
                 glog.LogEntry(gError, "Error Populating Oracle db. ListID:" & currenc.ListID & ". " & QueryMain & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating Oracle db", ex.Message, "")
             End Try
