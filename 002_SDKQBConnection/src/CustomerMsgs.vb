@@ -17,6 +17,8 @@ Public Class CustomerMsgs
     Public customerMsgListToUpd As New List(Of CustomerMsg)
 
     Public Const TableNameQB As String = "CustomerMsg"
+    ' Set while RefreshFromQB writes rows, so the ListID lookup runs even in delete append mode.
+    Private mRefreshing As Boolean = False
     Public Const TableNameDB As String = "customermsg"
     Public Const EnumTableName As Enumerations.qbTableName = Enumerations.qbTableName.CustomerMsg
     ''' <summary>
@@ -175,7 +177,9 @@ Public Class CustomerMsgs
                     gRecordSent = 0
                     ' The table is not cleared here. Each record is matched by ListID and updated
                     ' or inserted, depending on the existence check in the provider methods.
+                    mRefreshing = True
                     SendResponseToDatabase()
+                    mRefreshing = False
                     Return True
                 End If
             End If
@@ -423,7 +427,7 @@ Public Class CustomerMsgs
 
                 End If
             Else
-                gRequestXmlList.Add(Tuple.Create(_tempCustomerMsg.ListID, gXmlBuilder.GetXmlRequest))
+                gRequestXmlList.Add(Tuple.Create(_tempCustomerMsg.ListID, ""))
                 gResponseXmlList.Add(Tuple.Create(_tempCustomerMsg.ListID, errorTuple))
                 glog.LogEntry(gError, "CustomerMsg table. ListID: " & _tempCustomerMsg.ListID & ". Error . " & errorTuple, gMyName)
                 NewError(TableNameQB, "AddRecords", errorTuple, gIDKEYUpdating)
@@ -439,7 +443,7 @@ Public Class CustomerMsgs
     Private Sub SendResponseToDatabase()
         Try
             ' SQL Azure uses the SQL Server path, and any other database type writes nothing.
-            ' Errors here are only logged, not passed to NewError.
+            ' Errors here are logged and passed to NewError.
             Select Case gDatabaseSchema.DbType
                 Case Enumerations.DatabaseType.Access
                     AccessPopulate()
@@ -454,6 +458,7 @@ Public Class CustomerMsgs
             End Select
         Catch ex As Exception
             glog.LogEntry(gError, "Error Sending CustomerMsg Response to database. " & ex.Message, gMyName)
+            NewError(TableNameQB, "SendResponseToDatabase", ex.Message, "", Nothing)
 
         End Try
     End Sub
@@ -478,16 +483,17 @@ Public Class CustomerMsgs
                 sql = ""
                 RaiseEvent StatusEvent("Sending to database: CustomerMsg")
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
-                ' The existence check runs when the user-data field is supported or gAppendData is
-                ' empty. Any other gAppendData value without user-data support sends every record
-                ' straight to INSERT.
-                If gSupportUserDataField Or gAppendData = "" Then
+                ' The existence check runs when the user-data field is supported, gAppendData is
+                ' empty or RefreshFromQB is writing. Any other gAppendData value without user-data
+                ' support sends every record straight to INSERT.
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     hasRecordSQL = "SELECT COUNT(*) FROM customermsg WHERE ListID = @ListID"
                     commandAccess = New OleDb.OleDbCommand(hasRecordSQL, oConnAccess)
                     ' If(record.ListID, "") substitutes an empty string when ListID is Nothing, so
                     ' the lookup always has a parameter value.
                     commandAccess.Parameters.AddWithValue("@ListID", If(record.ListID, ""))
                     HasRecord = commandAccess.ExecuteScalar
+                    commandAccess.Dispose()
                 End If
 
 
@@ -508,8 +514,8 @@ Public Class CustomerMsgs
                         ' WHERE clause.
                         .Parameters.Clear()
                         ' Empty fields are skipped, so an update never blanks a column the
-                        ' response left out. Only TimeCreated is appended without a leading comma,
-                        ' so the SET list is well formed only when TimeCreated is present.
+                        ' response left out. Only TimeCreated is appended without a leading comma;
+                        ' a comma left in front when TimeCreated is missing is removed below.
                         If record.TimeCreated <> "" Then
                             ' Convert.ToDateTime parses with the current culture and converts an
                             ' offset in the text, such as -08:00, to local time. Text it can't
@@ -545,10 +551,9 @@ Public Class CustomerMsgs
                         End If
 
                         ' Connection
-                        If record.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", record.ListID)
-                            sql &= " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(record.ListID, ""))
+                        sql &= " WHERE ListID=@ListID"
+                        sql = sql.Replace("UPDATE customermsg Set ,", "UPDATE customermsg Set ")
 
                         .Connection = oConnAccess
                         .CommandType = CommandType.Text
@@ -619,6 +624,7 @@ Public Class CustomerMsgs
                 End If
 
             Catch ex As Exception
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
                 ' A failing record is logged and skipped, and the loop goes on with the next one.
                 glog.LogEntry(gError, "Error Populating Access db. ListID:" & record.ListID & ". " & sql & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating Access", ex.Message, "")
@@ -643,11 +649,12 @@ Public Class CustomerMsgs
                 sql = ""
                 RaiseEvent StatusEvent("Sending to database: CustomerMsg")
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     hasRecordSQL = "SELECT COUNT(*) FROM customermsg WHERE ListID = @ListID"
                     commandSQL = New SqlClient.SqlCommand(hasRecordSQL, oConnSQL)
                     commandSQL.Parameters.AddWithValue("@ListID", If(record.ListID, ""))
                     HasRecord = commandSQL.ExecuteScalar
+                    commandSQL.Dispose()
                 End If
 
                 If HasRecord > 0 Then
@@ -686,10 +693,9 @@ Public Class CustomerMsgs
                         End If
 
                         ' Connection
-                        If record.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", record.ListID)
-                            sql &= " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(record.ListID, ""))
+                        sql &= " WHERE ListID=@ListID"
+                        sql = sql.Replace("UPDATE customermsg Set ,", "UPDATE customermsg Set ")
 
                         .Connection = oConnSQL
                         .CommandType = CommandType.Text
@@ -756,6 +762,7 @@ Public Class CustomerMsgs
                 End If
 
             Catch ex As Exception
+                If commandSQL IsNot Nothing Then commandSQL.Dispose()
                 glog.LogEntry(gError, "Error Populating Sql server db. ListID:" & record.ListID & ". " & sql & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating Sql server db", ex.Message, "")
             End Try
@@ -779,11 +786,12 @@ Public Class CustomerMsgs
                 sql = ""
                 RaiseEvent StatusEvent("Sending to database: CustomerMsg")
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     hasRecordSQL = "SELECT COUNT(*) FROM customermsg WHERE ListID = @ListID"
                     commandMySQL = New MySql.Data.MySqlClient.MySqlCommand(hasRecordSQL, oConnMySQL)
                     commandMySQL.Parameters.AddWithValue("@ListID", If(record.ListID, ""))
                     HasRecord = commandMySQL.ExecuteScalar
+                    commandMySQL.Dispose()
                 End If
 
 
@@ -823,10 +831,9 @@ Public Class CustomerMsgs
                         End If
 
                         ' Connection
-                        If record.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", record.ListID)
-                            sql &= " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(record.ListID, ""))
+                        sql &= " WHERE ListID=@ListID"
+                        sql = sql.Replace("UPDATE customermsg Set ,", "UPDATE customermsg Set ")
 
                         .Connection = oConnMySQL
                         .CommandType = CommandType.Text
@@ -893,6 +900,7 @@ Public Class CustomerMsgs
                 End If
 
             Catch ex As Exception
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & record.ListID & ". " & sql & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating MySQL server db", ex.Message, "")
             End Try
@@ -917,11 +925,12 @@ Public Class CustomerMsgs
                 sql = ""
                 RaiseEvent StatusEvent("Sending to database: CustomerMsg")
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     hasRecordSQL = "SELECT COUNT(*) FROM customermsg WHERE ListID = :ListID"
                     commandOracle = New Oracle.ManagedDataAccess.Client.OracleCommand(hasRecordSQL, oConnOracle)
                     commandOracle.Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", If(record.ListID, "")))
                     HasRecord = commandOracle.ExecuteScalar
+                    commandOracle.Dispose()
                 End If
 
                 ' ExecuteScalar returns a provider-specific numeric type for COUNT(*), such as
@@ -966,10 +975,9 @@ Public Class CustomerMsgs
                         End If
 
                         ' Connection
-                        If record.ListID <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", record.ListID))
-                            sql &= " WHERE ListID=:ListID"
-                        End If
+                        .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", If(record.ListID, "")))
+                        sql &= " WHERE ListID=:ListID"
+                        sql = sql.Replace("UPDATE customermsg Set ,", "UPDATE customermsg Set ")
 
                         .Connection = oConnOracle
                         .CommandType = CommandType.Text
@@ -1035,6 +1043,7 @@ Public Class CustomerMsgs
                 End If
 
             Catch ex As Exception
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
                 glog.LogEntry(gError, "Error Populating Oracle  db. ListID:" & record.ListID & ". " & sql & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating Oracle  db", ex.Message, "")
             End Try
