@@ -490,7 +490,7 @@ Public Class CustomerTypes
                     RaiseEvent StatusEvent("Error adding record from QuickBooks...")
                 End If
             Else
-                gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempCustomerType.ListID, gXmlBuilder.GetXmlRequest))
+                gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempCustomerType.ListID, ""))
                 gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempCustomerType.ListID, isItemValid))
                 glog.LogEntry(gError, "CustomerType table. ListID: " & _tempCustomerType.ListID & ". Error . " & isItemValid, gMyName)
                 NewError(TableNameQB, "AddRecords", isItemValid, gIDKEYUpdating)
@@ -530,6 +530,7 @@ Public Class CustomerTypes
             End Select
         Catch ex As Exception
             glog.LogEntry(gError, "Error Sending CustomerType Response to database. " & ex.Message, gMyName)
+            NewError(TableNameQB, "SendResponseToDatabase", ex.Message, "", Nothing)
         End Try
     End Sub
 
@@ -562,6 +563,7 @@ Public Class CustomerTypes
                     commandAccess = New OleDbCommand(Sql, oConnAccess)
                     commandAccess.Parameters.AddWithValue("@ListID", If(_tempCustomerType.ListID, ""))
                     Count = commandAccess.ExecuteScalar()
+                    commandAccess.Dispose()
                 End If
 
                 ' An existing ListID is updated in place; otherwise a new row is inserted. An
@@ -621,14 +623,13 @@ Public Class CustomerTypes
                         ' QuickBooks keeps the local UserData.
                         .Parameters.AddWithValue("@LSData", "")
                         SqlUpdate &= ",LSData=@LSData"
+                        SqlUpdate = SqlUpdate.Replace("UPDATE customertype Set ,", "UPDATE customertype Set ")
                         If _tempCustomerType.UserData <> "" Then
                             .Parameters.AddWithValue("@UserData", _tempCustomerType.UserData)
                             SqlUpdate &= ",UserData=@UserData"
                         End If
-                        If _tempCustomerType.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", _tempCustomerType.ListID)
-                            SqlUpdate &= " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(_tempCustomerType.ListID, ""))
+                        SqlUpdate &= " WHERE ListID=@ListID"
                         .Connection = oConnAccess
                         .CommandType = CommandType.Text
                         .CommandText = SqlUpdate
@@ -692,7 +693,7 @@ Public Class CustomerTypes
                             .Parameters.AddWithValue("@UserData", _tempCustomerType.UserData)
                             FldList &= ",UserData" : ValList &= ",@UserData"
                         End If
-                        SqlUpdate &= FldList & " ) VALUES ( " & ValList & " )"
+                        SqlUpdate &= FldList.TrimStart(","c) & " ) VALUES ( " & ValList.TrimStart(","c) & " )"
                         .Connection = oConnAccess
                         .CommandType = CommandType.Text
                         .CommandText = SqlUpdate
@@ -704,6 +705,7 @@ Public Class CustomerTypes
 
                 End If
             Catch ex As Exception
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
                 glog.LogEntry(gError, "Error Populating Access db. ListID:" & _tempCustomerType.ListID & ". " & SqlUpdate & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating Access", ex.Message)
             End Try
@@ -734,6 +736,7 @@ Public Class CustomerTypes
                     commandSQL = New SqlCommand(Sql, oConnSQL)
                     commandSQL.Parameters.AddWithValue("@ListID", If(_tempCustomerType.ListID, ""))
                     Count = commandSQL.ExecuteScalar()
+                    commandSQL.Dispose()
                 End If
 
                 If Count > 0 Then
@@ -780,14 +783,13 @@ Public Class CustomerTypes
                         End If
                         .Parameters.AddWithValue("@LSData", "")
                         SqlUpdate &= ",LSData=@LSData"
+                        SqlUpdate = SqlUpdate.Replace("UPDATE customertype Set ,", "UPDATE customertype Set ")
                         If _tempCustomerType.UserData <> "" Then
                             .Parameters.AddWithValue("@UserData", _tempCustomerType.UserData)
                             SqlUpdate &= ",UserData=@UserData"
                         End If
-                        If _tempCustomerType.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", _tempCustomerType.ListID)
-                            SqlUpdate &= " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(_tempCustomerType.ListID, ""))
+                        SqlUpdate &= " WHERE ListID=@ListID"
                         .Connection = oConnSQL
                         .CommandType = CommandType.Text
                         .CommandText = SqlUpdate
@@ -847,7 +849,7 @@ Public Class CustomerTypes
                             .Parameters.AddWithValue("@UserData", _tempCustomerType.UserData)
                             FldList &= ",UserData" : ValList &= ",@UserData"
                         End If
-                        SqlUpdate &= FldList & " ) VALUES ( " & ValList & " )"
+                        SqlUpdate &= FldList.TrimStart(","c) & " ) VALUES ( " & ValList.TrimStart(","c) & " )"
                         .Connection = oConnSQL
                         .CommandType = CommandType.Text
                         .CommandText = SqlUpdate
@@ -859,6 +861,7 @@ Public Class CustomerTypes
 
                 End If
             Catch ex As Exception
+                If commandSQL IsNot Nothing Then commandSQL.Dispose()
                 glog.LogEntry(gError, "Error Populating Sql server db. ListID:" & _tempCustomerType.ListID & ". " & SqlUpdate & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating Sql server db", ex.Message)
             End Try
@@ -888,6 +891,7 @@ Public Class CustomerTypes
                     commandMySQL = New MySql.Data.MySqlClient.MySqlCommand(Sql, oConnMySQL)
                     commandMySQL.Parameters.AddWithValue("@ListID", If(_tempCustomerType.ListID, ""))
                     Count = commandMySQL.ExecuteScalar()
+                    commandMySQL.Dispose()
                 End If
 
                 If Count > 0 Then
@@ -934,14 +938,13 @@ Public Class CustomerTypes
                         End If
                         .Parameters.AddWithValue("@LSData", "")
                         SqlUpdate &= ",LSData=@LSData"
+                        SqlUpdate = SqlUpdate.Replace("UPDATE customertype Set ,", "UPDATE customertype Set ")
                         If _tempCustomerType.UserData <> "" Then
                             .Parameters.AddWithValue("@UserData", _tempCustomerType.UserData)
                             SqlUpdate &= ",UserData=@UserData"
                         End If
-                        If _tempCustomerType.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", _tempCustomerType.ListID)
-                            SqlUpdate &= " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(_tempCustomerType.ListID, ""))
+                        SqlUpdate &= " WHERE ListID=@ListID"
                         .Connection = oConnMySQL
                         .CommandType = CommandType.Text
                         .CommandText = SqlUpdate
@@ -1001,7 +1004,7 @@ Public Class CustomerTypes
                             .Parameters.AddWithValue("@UserData", _tempCustomerType.UserData)
                             FldList &= ",UserData" : ValList &= ",@UserData"
                         End If
-                        SqlUpdate &= FldList & " ) VALUES ( " & ValList & " )"
+                        SqlUpdate &= FldList.TrimStart(","c) & " ) VALUES ( " & ValList.TrimStart(","c) & " )"
                         .Connection = oConnMySQL
                         .CommandType = CommandType.Text
                         .CommandText = SqlUpdate
@@ -1013,6 +1016,7 @@ Public Class CustomerTypes
 
                 End If
             Catch ex As Exception
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & _tempCustomerType.ListID & ". " & SqlUpdate & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating MySQL server db", ex.Message)
             End Try
@@ -1043,6 +1047,7 @@ Public Class CustomerTypes
                     commandOracle = New OracleCommand(Sql, oConnOracle)
                     commandOracle.Parameters.Add(New OracleParameter("ListID", If(_tempCustomerType.ListID, "")))
                     Count = commandOracle.ExecuteScalar()
+                    commandOracle.Dispose()
                 End If
 
                 If Count > 0 Then
@@ -1097,14 +1102,13 @@ Public Class CustomerTypes
                         End If
                         .Parameters.Add(New OracleParameter("LSData", ""))
                         SqlUpdate &= ",LSData=:LSData"
+                        SqlUpdate = SqlUpdate.Replace("UPDATE customertype Set ,", "UPDATE customertype Set ")
                         If _tempCustomerType.UserData <> "" Then
                             .Parameters.Add(New OracleParameter("UserData", _tempCustomerType.UserData))
                             SqlUpdate &= ",UserData=:UserData"
                         End If
-                        If _tempCustomerType.ListID <> "" Then
-                            .Parameters.Add(New OracleParameter("ListID", _tempCustomerType.ListID))
-                            SqlUpdate &= " WHERE ListID=:ListID"
-                        End If
+                        .Parameters.Add(New OracleParameter("ListID", If(_tempCustomerType.ListID, "")))
+                        SqlUpdate &= " WHERE ListID=:ListID"
                         .Connection = oConnOracle
                         .CommandType = CommandType.Text
                         .CommandText = SqlUpdate
@@ -1166,7 +1170,7 @@ Public Class CustomerTypes
                             .Parameters.Add(New OracleParameter("UserData", _tempCustomerType.UserData))
                             FldList &= ",UserData" : ValList &= ",:UserData"
                         End If
-                        SqlUpdate &= FldList & " ) VALUES ( " & ValList & " )"
+                        SqlUpdate &= FldList.TrimStart(","c) & " ) VALUES ( " & ValList.TrimStart(","c) & " )"
                         .Connection = oConnOracle
                         .CommandType = CommandType.Text
                         .CommandText = SqlUpdate
@@ -1178,6 +1182,7 @@ Public Class CustomerTypes
 
                 End If
             Catch ex As Exception
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
                 glog.LogEntry(gError, "Error Populating Oracle  db. ListID:" & _tempCustomerType.ListID & ". " & SqlUpdate & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating Oracle  db", ex.Message)
             End Try
