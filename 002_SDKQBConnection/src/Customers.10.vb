@@ -33,10 +33,10 @@ Partial Public Class Customers
                 ' across calls.
                 gRecordSent = gRecordSent + 1
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
-                ' The existence lookup runs only when gSupportUserDataField is True or gAppendData
-                ' is an empty string. In every other case sID is not refreshed for this customer
+                ' The existence lookup runs only when gSupportUserDataField is True, gAppendData
+                ' is an empty string or a refresh is writing. In every other case sID is not refreshed for this customer
                 ' and keeps its earlier value.
-                If (gSupportUserDataField = True) Or (gAppendData = "") Then
+                If (gSupportUserDataField = True) Or (gAppendData = "") Or mRefreshing Then
                     ' ListID is bound as a parameter rather than concatenated, so its text is
                     ' never parsed as SQL. The table name is a fixed literal.
                     sSQLCmd = "SELECT COUNT(*) FROM " & "customer" & " WHERE ListID = :ListID"
@@ -281,12 +281,11 @@ Partial Public Class Customers
                             .Parameters.Add(New OracleParameter("SalesRepRef_FullName", oRecord.SalesRepRef_FullName))
                             sSQLIndex = sSQLIndex & ",SalesRepRef_FullName=:SalesRepRef_FullName"
                         End If
-                        ' Convert.ToDecimal uses the current culture's separators. Under an en-US
-                        ' culture, "1,234.50" reads as 1234.50, while a culture using a comma for
-                        ' decimals would read it differently. Text that does not parse throws, and
+                        ' Convert.ToDecimal uses the invariant culture's separators, so "1,234.50"
+                        ' reads as 1234.50 on any machine. Text that does not parse throws, and
                         ' the whole customer is then skipped by the Catch.
                         If oRecord.Balance <> "" Then
-                            .Parameters.Add(New OracleParameter("Balance", Convert.ToDecimal(oRecord.Balance)))
+                            .Parameters.Add(New OracleParameter("Balance", Convert.ToDecimal(oRecord.Balance, Globalization.CultureInfo.InvariantCulture)))
                             sSQLIndex = sSQLIndex & ",Balance=:Balance"
                         End If
                         ' Parsed with the current culture like the other dates. A value that
@@ -296,10 +295,10 @@ Partial Public Class Customers
                             .Parameters.Add(New OracleParameter("OpenBalanceDate", Convert.ToDateTime(oRecord.OpenBalanceDate)))
                             sSQLIndex = sSQLIndex & ",OpenBalanceDate=:OpenBalanceDate"
                         End If
-                        ' Same culture-dependent parse as Balance. A failure here abandons this
+                        ' Same invariant-culture parse as Balance. A failure here abandons this
                         ' customer before the statement is ever executed.
                         If oRecord.TotalBalance <> "" Then
-                            .Parameters.Add(New OracleParameter("TotalBalance", Convert.ToDecimal(oRecord.TotalBalance)))
+                            .Parameters.Add(New OracleParameter("TotalBalance", Convert.ToDecimal(oRecord.TotalBalance, Globalization.CultureInfo.InvariantCulture)))
                             sSQLIndex = sSQLIndex & ",TotalBalance=:TotalBalance"
                         End If
                         If oRecord.SalesTaxCodeRef_ListID <> "" Then
@@ -333,7 +332,7 @@ Partial Public Class Customers
                         ' Same decimal parse as Balance and TotalBalance. A non-numeric value
                         ' abandons this customer before any SQL is sent.
                         If oRecord.CreditLimit <> "" Then
-                            .Parameters.Add(New OracleParameter("CreditLimit", Convert.ToDecimal(oRecord.CreditLimit)))
+                            .Parameters.Add(New OracleParameter("CreditLimit", Convert.ToDecimal(oRecord.CreditLimit, Globalization.CultureInfo.InvariantCulture)))
                             sSQLIndex = sSQLIndex & ",CreditLimit=:CreditLimit"
                         End If
                         If oRecord.PFDPaymentMethodRef_ListID <> "" Then
@@ -826,10 +825,10 @@ Partial Public Class Customers
                             sSQLValues = sSQLValues & ",:SalesRepRef_FullName"
                         End If
                         If oRecord.Balance <> "" Then
-                            ' Parsed with the current culture's separators, as in the update
+                            ' Parsed with the invariant culture's separators, as in the update
                             ' branch. A value that fails to parse means no row is inserted for
                             ' this customer.
-                            .Parameters.Add(New OracleParameter("Balance", Convert.ToDecimal(oRecord.Balance)))
+                            .Parameters.Add(New OracleParameter("Balance", Convert.ToDecimal(oRecord.Balance, Globalization.CultureInfo.InvariantCulture)))
                             sSQLFields = sSQLFields & ",Balance"
                             sSQLValues = sSQLValues & ",:Balance"
                         End If
@@ -839,7 +838,7 @@ Partial Public Class Customers
                             sSQLValues = sSQLValues & ",:OpenBalanceDate"
                         End If
                         If oRecord.TotalBalance <> "" Then
-                            .Parameters.Add(New OracleParameter("TotalBalance", Convert.ToDecimal(oRecord.TotalBalance)))
+                            .Parameters.Add(New OracleParameter("TotalBalance", Convert.ToDecimal(oRecord.TotalBalance, Globalization.CultureInfo.InvariantCulture)))
                             sSQLFields = sSQLFields & ",TotalBalance"
                             sSQLValues = sSQLValues & ",:TotalBalance"
                         End If
@@ -879,7 +878,7 @@ Partial Public Class Customers
                             sSQLValues = sSQLValues & ",:AccountNumber"
                         End If
                         If oRecord.CreditLimit <> "" Then
-                            .Parameters.Add(New OracleParameter("CreditLimit", Convert.ToDecimal(oRecord.CreditLimit)))
+                            .Parameters.Add(New OracleParameter("CreditLimit", Convert.ToDecimal(oRecord.CreditLimit, Globalization.CultureInfo.InvariantCulture)))
                             sSQLFields = sSQLFields & ",CreditLimit"
                             sSQLValues = sSQLValues & ",:CreditLimit"
                         End If

@@ -295,10 +295,9 @@ Partial Public Class Customers
 
             Dim tmpListIDs As List(Of String) = New List(Of String)
 
-            ' When ListIDs is given, tmpListIDs is that same list object, so the next line
-            ' appends ListID to the caller's list and the caller sees it after the call
-            ' returns.
-            If Not IsNothing(ListIDs) Then tmpListIDs = ListIDs
+            ' When ListIDs is given, tmpListIDs is a copy of it, so the next line does not
+            ' change the caller's list.
+            If Not IsNothing(ListIDs) Then tmpListIDs = New List(Of String)(ListIDs)
             ' Only Nothing is skipped here; an empty string is still added and sent as a
             ' ListID element. If both arguments are Nothing, ClassFilter is sent with no
             ' children.
@@ -389,10 +388,9 @@ Partial Public Class Customers
 
             Dim tmpFullNames As List(Of String) = New List(Of String)
 
-            ' When FullNames is given, tmpFullNames is that same list object, so the next line
-            ' appends FullName to the caller's list and the caller sees it after the call
-            ' returns.
-            If Not IsNothing(FullNames) Then tmpFullNames = FullNames
+            ' When FullNames is given, tmpFullNames is a copy of it, so the next line does not
+            ' change the caller's list.
+            If Not IsNothing(FullNames) Then tmpFullNames = New List(Of String)(FullNames)
             ' Only Nothing is skipped here; an empty string is still sent as a FullName
             ' element. If both arguments are Nothing, ClassFilter is sent with no children.
             If Not IsNothing(FullName) Then tmpFullNames.Add(FullName)

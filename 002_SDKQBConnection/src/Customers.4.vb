@@ -151,10 +151,10 @@ Partial Public Class Customers
             Dim factory As New List(Of Customer)
             Dim _requestID As Integer = 1
             Dim actualCustomerList As New List(Of Customer)
-            ' The assignment shares the caller's list, so _Customer is appended to that list as
-            ' well. With both arguments Nothing the loop is empty and an empty list is returned.
+            ' The caller's list is copied, so _Customer is not appended to it. With both
+            ' arguments Nothing the loop is empty and an empty list is returned.
             If Not IsNothing(_CustomerList) Then
-                actualCustomerList = _CustomerList
+                actualCustomerList = New List(Of Customer)(_CustomerList)
             End If
             If Not IsNothing(_Customer) Then
                 actualCustomerList.Add(_Customer)

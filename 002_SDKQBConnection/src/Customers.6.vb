@@ -115,8 +115,8 @@ Partial Public Class Customers
             ' Stops once the summed return counts reach the total from the first response.
             Do Until mRecordCount >= gtotalRecord
                 If gCancel = True Then Return
-                ' Holds off the next request while more than 10 raw responses are waiting.
-                Do Until mResponseQueue.Count <= 10
+                ' Holds off the next request while more than 10 parsed blocks are waiting.
+                Do Until mCustomerParsedQueue.Count <= 10
                     Thread.Sleep(100)
                 Loop
 
@@ -192,7 +192,9 @@ Partial Public Class Customers
                 ' The progress total is reset to this refresh's count, not the full-load total.
                 gtotalRecord = customerList.Count
                 gRecordSent = 0
+                mRefreshing = True
                 SendResponseToDatabase(customerList)
+                mRefreshing = False
                 Return True
             End If
 

@@ -301,7 +301,7 @@ Partial Public Class Customers
                 End If
             Else
                 'Add Xml Log
-                GlobalVariable.gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempCustomer.ListID, gXmlBuilder.GetXmlRequest))
+                GlobalVariable.gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempCustomer.ListID, ""))
                 ' The response entry holds the validation message, since QuickBooks gave no reply
                 ' for this record.
                 GlobalVariable.gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempCustomer.ListID, _tmpMessage))
@@ -521,7 +521,7 @@ Partial Public Class Customers
                 End If
             Else
                 'Add Xml Log
-                GlobalVariable.gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempCustomer.ListID, gXmlBuilder.GetXmlRequest))
+                GlobalVariable.gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempCustomer.ListID, ""))
                 GlobalVariable.gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempCustomer.ListID, _tmpMessage))
 
                 'Write to logfile

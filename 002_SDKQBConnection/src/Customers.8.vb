@@ -42,7 +42,7 @@ Partial Public Class Customers
 
                 ' Visual Basic's Or evaluates both operands. The existence lookup runs only when
                 ' this condition is true.
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     sqlstring = "SELECT COUNT(*) FROM customer WHERE ListID = @ListID"
                     commandAccess = New OleDbCommand(sqlstring, oConnAccess)
                     ' If(..., "") turns a Nothing ListID into an empty string, so the parameter
@@ -342,10 +342,10 @@ Partial Public Class Customers
                             sqlCmd += ",SalesRepRef_FullName=@SalesRepRef_FullName"
                         End If
 
-                        ' Convert.ToDecimal parses with the current culture. Under en-US,
-                        ' "1,234.50" gives 1234.50. The value is bound as a Decimal, not as text.
+                        ' Convert.ToDecimal parses with the invariant culture, so "1,234.50" gives
+                        ' 1234.50 on any machine. The value is bound as a Decimal, not as text.
                         If f_Customer.Balance <> "" Then
-                            .Parameters.AddWithValue("@Balance", Convert.ToDecimal(f_Customer.Balance))
+                            .Parameters.AddWithValue("@Balance", Convert.ToDecimal(f_Customer.Balance, Globalization.CultureInfo.InvariantCulture))
                             sqlCmd += ",Balance=@Balance"
                         End If
 
@@ -357,7 +357,7 @@ Partial Public Class Customers
                         End If
 
                         If f_Customer.TotalBalance <> "" Then
-                            .Parameters.AddWithValue("@TotalBalance", Convert.ToDecimal(f_Customer.TotalBalance))
+                            .Parameters.AddWithValue("@TotalBalance", Convert.ToDecimal(f_Customer.TotalBalance, Globalization.CultureInfo.InvariantCulture))
                             sqlCmd += ",TotalBalance=@TotalBalance"
                         End If
 
@@ -397,7 +397,7 @@ Partial Public Class Customers
                         End If
 
                         If f_Customer.CreditLimit <> "" Then
-                            .Parameters.AddWithValue("@CreditLimit", Convert.ToDecimal(f_Customer.CreditLimit))
+                            .Parameters.AddWithValue("@CreditLimit", Convert.ToDecimal(f_Customer.CreditLimit, Globalization.CultureInfo.InvariantCulture))
                             sqlCmd += ",CreditLimit=@CreditLimit"
                         End If
 
@@ -989,7 +989,7 @@ Partial Public Class Customers
                         End If
 
                         If f_Customer.Balance <> "" Then
-                            .Parameters.AddWithValue("@Balance", Convert.ToDecimal(f_Customer.Balance))
+                            .Parameters.AddWithValue("@Balance", Convert.ToDecimal(f_Customer.Balance, Globalization.CultureInfo.InvariantCulture))
                             sqlcmd1 += ",Balance"
                             sqlcmd2 += ",@Balance"
                         End If
@@ -1001,7 +1001,7 @@ Partial Public Class Customers
                         End If
 
                         If f_Customer.TotalBalance <> "" Then
-                            .Parameters.AddWithValue("@TotalBalance", Convert.ToDecimal(f_Customer.TotalBalance))
+                            .Parameters.AddWithValue("@TotalBalance", Convert.ToDecimal(f_Customer.TotalBalance, Globalization.CultureInfo.InvariantCulture))
                             sqlcmd1 += ",TotalBalance"
                             sqlcmd2 += ",@TotalBalance"
                         End If
@@ -1049,7 +1049,7 @@ Partial Public Class Customers
                         End If
 
                         If f_Customer.CreditLimit <> "" Then
-                            .Parameters.AddWithValue("@CreditLimit", Convert.ToDecimal(f_Customer.CreditLimit))
+                            .Parameters.AddWithValue("@CreditLimit", Convert.ToDecimal(f_Customer.CreditLimit, Globalization.CultureInfo.InvariantCulture))
                             sqlcmd1 += ",CreditLimit"
                             sqlcmd2 += ",@CreditLimit"
                         End If

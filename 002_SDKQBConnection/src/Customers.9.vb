@@ -58,7 +58,7 @@ Partial Public Class Customers
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
                 ' check if exist in sql server db...
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     ' The existence lookup runs only when gSupportUserDataField is set or
                     ' gAppendData is empty. The result decides whether this customer is updated or
                     ' inserted.
@@ -312,11 +312,11 @@ Partial Public Class Customers
                             .Parameters.AddWithValue("@SalesRepRef_FullName", cust.SalesRepRef_FullName)
                             sSQLCmd = sSQLCmd & ",SalesRepRef_FullName=@SalesRepRef_FullName"
                         End If
-                        ' Convert.ToDecimal reads the text with the current culture's number
-                        ' format, so the decimal and group separators depend on the machine
-                        ' settings.
+                        ' Convert.ToDecimal reads the text with the invariant culture's number
+                        ' format, so the decimal and group separators do not depend on the
+                        ' machine settings.
                         If cust.Balance <> "" Then
-                            .Parameters.AddWithValue("@Balance", Convert.ToDecimal(cust.Balance))
+                            .Parameters.AddWithValue("@Balance", Convert.ToDecimal(cust.Balance, Globalization.CultureInfo.InvariantCulture))
                             sSQLCmd = sSQLCmd & ",Balance=@Balance"
                         End If
                         If cust.OpenBalanceDate <> "" Then
@@ -324,7 +324,7 @@ Partial Public Class Customers
                             sSQLCmd = sSQLCmd & ",OpenBalanceDate=@OpenBalanceDate"
                         End If
                         If cust.TotalBalance <> "" Then
-                            .Parameters.AddWithValue("@TotalBalance", Convert.ToDecimal(cust.TotalBalance))
+                            .Parameters.AddWithValue("@TotalBalance", Convert.ToDecimal(cust.TotalBalance, Globalization.CultureInfo.InvariantCulture))
                             sSQLCmd = sSQLCmd & ",TotalBalance=@TotalBalance"
                         End If
                         If cust.SalesTaxCodeRef_ListID <> "" Then
@@ -356,7 +356,7 @@ Partial Public Class Customers
                             sSQLCmd = sSQLCmd & ",AccountNumber=@AccountNumber"
                         End If
                         If cust.CreditLimit <> "" Then
-                            .Parameters.AddWithValue("@CreditLimit", Convert.ToDecimal(cust.CreditLimit))
+                            .Parameters.AddWithValue("@CreditLimit", Convert.ToDecimal(cust.CreditLimit, Globalization.CultureInfo.InvariantCulture))
                             sSQLCmd = sSQLCmd & ",CreditLimit=@CreditLimit"
                         End If
                         If cust.PFDPaymentMethodRef_ListID <> "" Then
@@ -839,7 +839,7 @@ Partial Public Class Customers
                             sSQLvalues = sSQLvalues & ",@SalesRepRef_FullName"
                         End If
                         If cust.Balance <> "" Then
-                            .Parameters.AddWithValue("@Balance", Convert.ToDecimal(cust.Balance))
+                            .Parameters.AddWithValue("@Balance", Convert.ToDecimal(cust.Balance, Globalization.CultureInfo.InvariantCulture))
                             sSQLfields = sSQLfields & ",Balance"
                             sSQLvalues = sSQLvalues & ",@Balance"
                         End If
@@ -849,7 +849,7 @@ Partial Public Class Customers
                             sSQLvalues = sSQLvalues & ",@OpenBalanceDate"
                         End If
                         If cust.TotalBalance <> "" Then
-                            .Parameters.AddWithValue("@TotalBalance", Convert.ToDecimal(cust.TotalBalance))
+                            .Parameters.AddWithValue("@TotalBalance", Convert.ToDecimal(cust.TotalBalance, Globalization.CultureInfo.InvariantCulture))
                             sSQLfields = sSQLfields & ",TotalBalance"
                             sSQLvalues = sSQLvalues & ",@TotalBalance"
                         End If
@@ -889,7 +889,7 @@ Partial Public Class Customers
                             sSQLvalues = sSQLvalues & ",@AccountNumber"
                         End If
                         If cust.CreditLimit <> "" Then
-                            .Parameters.AddWithValue("@CreditLimit", Convert.ToDecimal(cust.CreditLimit))
+                            .Parameters.AddWithValue("@CreditLimit", Convert.ToDecimal(cust.CreditLimit, Globalization.CultureInfo.InvariantCulture))
                             sSQLfields = sSQLfields & ",CreditLimit"
                             sSQLvalues = sSQLvalues & ",@CreditLimit"
                         End If

@@ -29,6 +29,8 @@ Partial Public Class Customers
 
     Private mResponseQueue As New Queue(Of String)
     Private mCustomerParsedQueue As New Queue(Of List(Of Customer))
+    ' Set while RefreshFromQB writes rows, so the ListID lookup runs even in an append mode.
+    Private mRefreshing As Boolean = False
     ''' <summary>
     ''' A new list is assigned, so a list obtained earlier from GetErrorList still holds the old
     ''' entries.
@@ -220,9 +222,9 @@ Partial Public Class Customers
             'get data from QB
 
             Dim thisListIDs As New List(Of String)
-            ' When ListIDs is passed, ListID is appended to that same list object, so the caller's
-            ' list grows by one entry after the call.
-            If Not IsNothing(ListIDs) Then thisListIDs = ListIDs
+            ' When ListIDs is passed, ListID is appended to a copy of it, so the caller's list
+            ' is not changed.
+            If Not IsNothing(ListIDs) Then thisListIDs = New List(Of String)(ListIDs)
             ' A Nothing ListID adds nothing. If both arguments are Nothing, the request carries no
             ' ListID elements at all.
             If Not IsNothing(ListID) Then thisListIDs.Add(ListID)
@@ -277,9 +279,9 @@ Partial Public Class Customers
             'get data from QB
 
             Dim thisFullnames As New List(Of String)
-            ' When FullNames is passed, FullName is appended to that same list object, so the
-            ' caller's list grows by one entry after the call.
-            If Not IsNothing(FullNames) Then thisFullnames = FullNames
+            ' When FullNames is passed, FullName is appended to a copy of it, so the caller's
+            ' list is not changed.
+            If Not IsNothing(FullNames) Then thisFullnames = New List(Of String)(FullNames)
             ' A Nothing FullName adds nothing. If both arguments are Nothing, the request carries
             ' no FullName elements at all.
             If Not IsNothing(FullName) Then thisFullnames.Add(FullName)

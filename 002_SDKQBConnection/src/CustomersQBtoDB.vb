@@ -48,7 +48,7 @@ Partial Public Class Customers
                 ' Or evaluates both sides. In VB, gAppendData = "" is also true when gAppendData
                 ' is Nothing. When this condition is false, no lookup runs and the row is never
                 ' checked for existence.
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     ' The ListID is passed as a parameter, so quotes or other characters in it
                     ' cannot change the query text.
                     DeleteSQL = "SELECT COUNT(*) FROM customer WHERE ListID = @ListID"
@@ -302,10 +302,10 @@ Partial Public Class Customers
                             InsertSQL = InsertSQL & ",SalesRepRef_FullName=@SalesRepRef_FullName"
                         End If
                         If customerRet.Balance <> "" Then
-                            ' Convert.ToDecimal uses the current culture's decimal separator.
-                            ' "1234.50" becomes 1234.50 where "." is that separator, and a value
+                            ' Convert.ToDecimal uses the invariant culture's decimal separator.
+                            ' "1234.50" becomes 1234.50 on any machine, and a value
                             ' outside the Decimal range throws OverflowException.
-                            .Parameters.AddWithValue("@Balance", Convert.ToDecimal(customerRet.Balance))
+                            .Parameters.AddWithValue("@Balance", Convert.ToDecimal(customerRet.Balance, Globalization.CultureInfo.InvariantCulture))
                             InsertSQL = InsertSQL & ",Balance=@Balance"
                         End If
                         If customerRet.OpenBalanceDate <> "" Then
@@ -313,7 +313,7 @@ Partial Public Class Customers
                             InsertSQL = InsertSQL & ",OpenBalanceDate=@OpenBalanceDate"
                         End If
                         If customerRet.TotalBalance <> "" Then
-                            .Parameters.AddWithValue("@TotalBalance", Convert.ToDecimal(customerRet.TotalBalance))
+                            .Parameters.AddWithValue("@TotalBalance", Convert.ToDecimal(customerRet.TotalBalance, Globalization.CultureInfo.InvariantCulture))
                             InsertSQL = InsertSQL & ",TotalBalance=@TotalBalance"
                         End If
                         If customerRet.SalesTaxCodeRef_ListID <> "" Then
@@ -345,7 +345,7 @@ Partial Public Class Customers
                             InsertSQL = InsertSQL & ",AccountNumber=@AccountNumber"
                         End If
                         If customerRet.CreditLimit <> "" Then
-                            .Parameters.AddWithValue("@CreditLimit", Convert.ToDecimal(customerRet.CreditLimit))
+                            .Parameters.AddWithValue("@CreditLimit", Convert.ToDecimal(customerRet.CreditLimit, Globalization.CultureInfo.InvariantCulture))
                             InsertSQL = InsertSQL & ",CreditLimit=@CreditLimit"
                         End If
                         If customerRet.PFDPaymentMethodRef_ListID <> "" Then
@@ -841,7 +841,7 @@ Partial Public Class Customers
                             sqlstmtValues = sqlstmtValues & ",@SalesRepRef_FullName"
                         End If
                         If customerRet.Balance <> "" Then
-                            .Parameters.AddWithValue("@Balance", Convert.ToDecimal(customerRet.Balance))
+                            .Parameters.AddWithValue("@Balance", Convert.ToDecimal(customerRet.Balance, Globalization.CultureInfo.InvariantCulture))
                             sqlstmtFields = sqlstmtFields & ",Balance"
                             sqlstmtValues = sqlstmtValues & ",@Balance"
                         End If
@@ -851,7 +851,7 @@ Partial Public Class Customers
                             sqlstmtValues = sqlstmtValues & ",@OpenBalanceDate"
                         End If
                         If customerRet.TotalBalance <> "" Then
-                            .Parameters.AddWithValue("@TotalBalance", Convert.ToDecimal(customerRet.TotalBalance))
+                            .Parameters.AddWithValue("@TotalBalance", Convert.ToDecimal(customerRet.TotalBalance, Globalization.CultureInfo.InvariantCulture))
                             sqlstmtFields = sqlstmtFields & ",TotalBalance"
                             sqlstmtValues = sqlstmtValues & ",@TotalBalance"
                         End If
@@ -891,7 +891,7 @@ Partial Public Class Customers
                             sqlstmtValues = sqlstmtValues & ",@AccountNumber"
                         End If
                         If customerRet.CreditLimit <> "" Then
-                            .Parameters.AddWithValue("@CreditLimit", Convert.ToDecimal(customerRet.CreditLimit))
+                            .Parameters.AddWithValue("@CreditLimit", Convert.ToDecimal(customerRet.CreditLimit, Globalization.CultureInfo.InvariantCulture))
                             sqlstmtFields = sqlstmtFields & ",CreditLimit"
                             sqlstmtValues = sqlstmtValues & ",@CreditLimit"
                         End If
