@@ -213,6 +213,7 @@ Public Class Deposits
         ' worker later overwrites gtotalRecord with its own total, but this copy decides how many
         ' batches the loop below waits for.
         tempTotalRecord = gtotalRecord
+        Dim XmlThread As Threading.Thread = Nothing
         Try
 
             mResponseQueue = New Queue(Of String)
@@ -232,7 +233,7 @@ Public Class Deposits
             ' The worker starts before the table is cleared and the connection is opened. It may
             ' queue pages early, but nothing reaches the database until the loop below dequeues
             ' them.
-            Dim XmlThread As New Threading.Thread(AddressOf GetRecordsFromQb)
+            XmlThread = New Threading.Thread(AddressOf GetRecordsFromQb)
             XmlThread.Start()
 
             'Add the database saving here
@@ -243,6 +244,7 @@ Public Class Deposits
             End If
 
             If Not OpenDatabaseConnection() Then
+                XmlThread.Abort()
                 glog.LogEntry(gError, "Error Populating Deposit Table. NO database connection.", gMyName)
                 RaiseEvent CancelEvent()
                 Return False
@@ -259,10 +261,19 @@ Public Class Deposits
                     RaiseEvent CancelEvent()
                     Return False
                 End If
-                ' While nothing is parsed yet, the loop goes straight back to the cancel check
-                ' without sleeping. This keeps this thread busy until the worker queues the next
-                ' page.
-                If mDepositParsedQueue.Count = 0 Then Continue Do
+                ' While nothing is parsed yet, the loop waits briefly and goes back to the cancel
+                ' check. Once the worker has ended with nothing left to write, the loop ends; a
+                ' worker that failed before reading every record ends the load without the end
+                ' query.
+                If mDepositParsedQueue.Count = 0 Then
+                    If Not XmlThread.IsAlive AndAlso mDepositParsedQueue.Count = 0 Then
+                        If mRecordCount >= gtotalRecord Then Exit Do
+                        glog.LogEntry(gError, "Populate Block MultiThreat Deposit  Table. Worker stopped before all records were read.", gMyName)
+                        Return False
+                    End If
+                    Threading.Thread.Sleep(10)
+                    Continue Do
+                End If
 
                 RaiseEvent StatusEvent("Sending records to database")
                 'This will allow to kick out of the populate if we are waiting for the request to be finished and 
@@ -290,6 +301,9 @@ Public Class Deposits
             Return True
 
         Catch ex As Exception
+            If XmlThread IsNot Nothing Then
+                XmlThread.Abort()
+            End If
             glog.LogEntry(gError, "Populate Block MultiThreat Deposit  Table. " & ex.Message, gMyName)
             NewError(TableNameQB, "PopulateBlockMultiThreat", ex.Message, "")
             TraceErrorSave(TableNameQB)
@@ -342,9 +356,9 @@ Public Class Deposits
                 If gCancel = True Then
                     Exit Sub
                 End If
-                ' Fetching pauses in 100 ms steps while more than ten raw responses are waiting in
-                ' mResponseQueue.
-                Do Until mResponseQueue.Count <= 10
+                ' Fetching pauses in 100 ms steps while more than ten parsed pages are waiting in
+                ' mDepositParsedQueue.
+                Do Until mDepositParsedQueue.Count <= 10
                     Threading.Thread.Sleep(100)
                 Loop
 
@@ -943,7 +957,7 @@ Public Class Deposits
                     RaiseEvent StatusEvent("Error adding record from QuickBooks...")
                 End If
             Else
-                gRequestXmlList.Add(Tuple.Create(_tempDeposit.TxnID, gXmlBuilder.GetXmlRequest))
+                gRequestXmlList.Add(Tuple.Create(_tempDeposit.TxnID, ""))
                 gResponseXmlList.Add(Tuple.Create(_tempDeposit.TxnID, SQL))
                 glog.LogEntry(gError, "Deposit table. TxnID: " & _tempDeposit.TxnID & ". Error . " & SQL, gMyName)
                 NewError(TableNameQB, "AddRecords", SQL, gIDKEYUpdating)
@@ -1060,7 +1074,7 @@ ModifyAgain:
 
                 End If
             Else
-                gRequestXmlList.Add(Tuple.Create(_tempDeposit.TxnID, gXmlBuilder.GetXmlRequest))
+                gRequestXmlList.Add(Tuple.Create(_tempDeposit.TxnID, ""))
                 gResponseXmlList.Add(Tuple.Create(_tempDeposit.TxnID, recSQL))
                 glog.LogEntry(gError, "Deposit table. TxnID: " & _tempDeposit.TxnID & ". Error . " & recSQL, gMyName)
                 NewError(TableNameQB, "ModRecords", recSQL, gIDKEYUpdating)
@@ -1077,8 +1091,8 @@ ModifyAgain:
     End Sub
     ''' <summary>
     ''' Writes parent rows and then their lines through the provider for gDatabaseSchema.DbType. Any
-    ''' other DbType writes nothing. Errors that escape the provider methods are only logged here,
-    ''' not recorded with NewError.
+    ''' other DbType writes nothing. Errors that escape the provider methods are logged here and
+    ''' recorded with NewError.
     ''' </summary>
     Private Sub SendResponseToDatabase(_depositList As List(Of Deposit))
 
@@ -1101,6 +1115,7 @@ ModifyAgain:
 
         Catch ex As Exception
             glog.LogEntry(gError, "Error Sending Deposit Response to database. " & ex.Message, gMyName)
+            NewError(TableNameQB, "SendResponseToDatabase", ex.Message, "")
         End Try
     End Sub
 
@@ -1163,9 +1178,10 @@ ModifyAgain:
                         ' Only non-empty fields enter the statement, so an empty value in the
                         ' record never overwrites a stored value on update.
                         If tempDeposit.TimeCreated <> "" Then
-                            ' Convert.ToDateTime and Convert.ToDecimal parse using the current
-                            ' thread culture. Integer.Parse throws on a non-numeric TxnNumber, and
-                            ' the whole row then goes to the Catch below.
+                            ' Convert.ToDateTime parses using the current thread culture and
+                            ' Convert.ToDecimal using the invariant culture. Integer.Parse throws on
+                            ' a non-numeric TxnNumber, and the whole row then goes to the Catch
+                            ' below.
                             .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(tempDeposit.TimeCreated))
                             SQLRecord = SQLRecord & "TimeCreated=@TimeCreated"
                         End If
@@ -1200,7 +1216,7 @@ ModifyAgain:
                             SQLRecord = SQLRecord & ",[Memo]=@FooMemo"
                         End If
                         If tempDeposit.DepositTotal <> "" Then
-                            .Parameters.AddWithValue("@DepositTotal", Convert.ToDecimal(tempDeposit.DepositTotal))
+                            .Parameters.AddWithValue("@DepositTotal", Convert.ToDecimal(tempDeposit.DepositTotal, Globalization.CultureInfo.InvariantCulture))
                             SQLRecord = SQLRecord & ",DepositTotal=@DepositTotal"
                         End If
                         If tempDeposit.CurrencyRef_ListID <> "" Then
@@ -1212,11 +1228,11 @@ ModifyAgain:
                             SQLRecord = SQLRecord & ",CurrencyRef_FullName=@CurrencyRef_FullName"
                         End If
                         If tempDeposit.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(tempDeposit.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(tempDeposit.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             SQLRecord = SQLRecord & ",ExchangeRate=@ExchangeRate"
                         End If
                         If tempDeposit.DepositTotalInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@DepositTotalInHomeCurrency", Convert.ToDecimal(tempDeposit.DepositTotalInHomeCurrency))
+                            .Parameters.AddWithValue("@DepositTotalInHomeCurrency", Convert.ToDecimal(tempDeposit.DepositTotalInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             SQLRecord = SQLRecord & ",DepositTotalInHomeCurrency=@DepositTotalInHomeCurrency"
                         End If
                         If tempDeposit.ExternalGUID <> "" Then
@@ -1234,13 +1250,12 @@ ModifyAgain:
                             SQLRecord = SQLRecord & ",UserData=@UserData"
                         End If
                         'Key to update
-                        If tempDeposit.TxnID <> "" Then
-                            ' @TxnID is added last because the WHERE clause comes last in
-                            ' SQLRecord. Under OleDb positional binding, adding it earlier would
-                            ' bind the key to a SET column.
-                            .Parameters.AddWithValue("@TxnID", tempDeposit.TxnID)
-                            SQLRecord = SQLRecord & " WHERE TxnID=@TxnID"
-                        End If
+                        ' @TxnID is added last because the WHERE clause comes last in
+                        ' SQLRecord. Under OleDb positional binding, adding it earlier would
+                        ' bind the key to a SET column.
+                        .Parameters.AddWithValue("@TxnID", If(tempDeposit.TxnID, ""))
+                        SQLRecord = SQLRecord & " WHERE TxnID=@TxnID"
+                        SQLRecord = SQLRecord.Replace("UPDATE deposit Set ,", "UPDATE deposit Set ")
                         .Connection = oConnAccess
                         .CommandType = CommandType.Text
                         .CommandText = SQLRecord
@@ -1302,7 +1317,7 @@ ModifyAgain:
                             strsqlv = strsqlv & ",@FooMemo"
                         End If
                         If tempDeposit.DepositTotal <> "" Then
-                            .Parameters.AddWithValue("@DepositTotal", Convert.ToDecimal(tempDeposit.DepositTotal))
+                            .Parameters.AddWithValue("@DepositTotal", Convert.ToDecimal(tempDeposit.DepositTotal, Globalization.CultureInfo.InvariantCulture))
                             strsqlF = strsqlF & ",DepositTotal"
                             strsqlv = strsqlv & ",@DepositTotal"
                         End If
@@ -1317,12 +1332,12 @@ ModifyAgain:
                             strsqlv = strsqlv & ",@CurrencyRef_FullName"
                         End If
                         If tempDeposit.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(tempDeposit.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(tempDeposit.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             strsqlF = strsqlF & ",ExchangeRate"
                             strsqlv = strsqlv & ",@ExchangeRate"
                         End If
                         If tempDeposit.DepositTotalInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@DepositTotalInHomeCurrency", Convert.ToDecimal(tempDeposit.DepositTotalInHomeCurrency))
+                            .Parameters.AddWithValue("@DepositTotalInHomeCurrency", Convert.ToDecimal(tempDeposit.DepositTotalInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             strsqlF = strsqlF & ",DepositTotalInHomeCurrency"
                             strsqlv = strsqlv & ",@DepositTotalInHomeCurrency"
                         End If
@@ -1347,7 +1362,7 @@ ModifyAgain:
                 End If
             Catch ex As Exception
                 glog.LogEntry(gError, "Error Populating Access db. TxnID:" & tempDeposit.TxnID & ". " & SQLRecord & " " & ex.Message, gMyName)
-                NewError(TableNameQB, "Populating Access", ex.Message)
+                NewError(TableNameQB, "Populating Access", ex.Message, tempDeposit.TxnID)
             End Try
         Next
 
@@ -1411,7 +1426,7 @@ ModifyAgain:
                                     strsqlv = strsqlv & ",@FooMemo"
                                 End If
                                 If childtableRecord.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(childtableRecord.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(childtableRecord.Amount, Globalization.CultureInfo.InvariantCulture))
                                     strsqlF = strsqlF & ",Amount"
                                     strsqlv = strsqlv & ",@Amount"
                                 End If
@@ -1442,7 +1457,7 @@ ModifyAgain:
 
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" & tablerecord.TxnID & ". " & SQLRecord & " " & ex.Message, gMyName)
-                        NewError(TableNameQB, "Populating Access", ex.Message)
+                        NewError(TableNameQB, "Populating Access", ex.Message, tablerecord.TxnID)
                     End Try
                 End If
             Next
@@ -1547,7 +1562,7 @@ ModifyAgain:
                                     strsqlv = strsqlv & ",@ClassRef_FullName"
                                 End If
                                 If childtableRecord.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(childtableRecord.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(childtableRecord.Amount, Globalization.CultureInfo.InvariantCulture))
                                     strsqlF = strsqlF & ",Amount"
                                     strsqlv = strsqlv & ",@Amount"
                                 End If
@@ -1564,6 +1579,8 @@ ModifyAgain:
                                     strsqlv = strsqlv & ",@SeqNum"
                                 End If
                                 'Insert one new record.
+                                strsqlF = strsqlF.TrimStart(","c)
+                                strsqlv = strsqlv.TrimStart(","c)
                                 SQLRecord = SQLRecord & strsqlF & " ) VALUES ( " & strsqlv & " )"
                                 .Connection = oConnAccess
                                 .CommandType = CommandType.Text
@@ -1575,7 +1592,7 @@ ModifyAgain:
 
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" & tablerecord.TxnID & ". " & SQLRecord & " " & ex.Message, gMyName)
-                        NewError(TableNameQB, "Populating Access", ex.Message)
+                        NewError(TableNameQB, "Populating Access", ex.Message, tablerecord.TxnID)
                     End Try
                 End If
             Next
@@ -1661,7 +1678,7 @@ ModifyAgain:
                             SQLRecord = SQLRecord & ",[Memo]=@FooMemo"
                         End If
                         If tempDeposit.DepositTotal <> "" Then
-                            .Parameters.AddWithValue("@DepositTotal", Convert.ToDecimal(tempDeposit.DepositTotal))
+                            .Parameters.AddWithValue("@DepositTotal", Convert.ToDecimal(tempDeposit.DepositTotal, Globalization.CultureInfo.InvariantCulture))
                             SQLRecord = SQLRecord & ",DepositTotal=@DepositTotal"
                         End If
                         If tempDeposit.CurrencyRef_ListID <> "" Then
@@ -1673,11 +1690,11 @@ ModifyAgain:
                             SQLRecord = SQLRecord & ",CurrencyRef_FullName=@CurrencyRef_FullName"
                         End If
                         If tempDeposit.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(tempDeposit.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(tempDeposit.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             SQLRecord = SQLRecord & ",ExchangeRate=@ExchangeRate"
                         End If
                         If tempDeposit.DepositTotalInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@DepositTotalInHomeCurrency", Convert.ToDecimal(tempDeposit.DepositTotalInHomeCurrency))
+                            .Parameters.AddWithValue("@DepositTotalInHomeCurrency", Convert.ToDecimal(tempDeposit.DepositTotalInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             SQLRecord = SQLRecord & ",DepositTotalInHomeCurrency=@DepositTotalInHomeCurrency"
                         End If
                         If tempDeposit.ExternalGUID <> "" Then
@@ -1694,10 +1711,9 @@ ModifyAgain:
                             SQLRecord = SQLRecord & ",UserData=@UserData"
                         End If
                         'Key to update
-                        If tempDeposit.TxnID <> "" Then
-                            .Parameters.AddWithValue("@TxnID", tempDeposit.TxnID)
-                            SQLRecord = SQLRecord & " WHERE TxnID=@TxnID"
-                        End If
+                        .Parameters.AddWithValue("@TxnID", If(tempDeposit.TxnID, ""))
+                        SQLRecord = SQLRecord & " WHERE TxnID=@TxnID"
+                        SQLRecord = SQLRecord.Replace("UPDATE deposit Set ,", "UPDATE deposit Set ")
                         .Connection = oConnSQL
                         .CommandType = CommandType.Text
                         .CommandText = SQLRecord
@@ -1758,7 +1774,7 @@ ModifyAgain:
                             strsqlv = strsqlv & ",@FooMemo"
                         End If
                         If tempDeposit.DepositTotal <> "" Then
-                            .Parameters.AddWithValue("@DepositTotal", Convert.ToDecimal(tempDeposit.DepositTotal))
+                            .Parameters.AddWithValue("@DepositTotal", Convert.ToDecimal(tempDeposit.DepositTotal, Globalization.CultureInfo.InvariantCulture))
                             strsqlF = strsqlF & ",DepositTotal"
                             strsqlv = strsqlv & ",@DepositTotal"
                         End If
@@ -1773,12 +1789,12 @@ ModifyAgain:
                             strsqlv = strsqlv & ",@CurrencyRef_FullName"
                         End If
                         If tempDeposit.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(tempDeposit.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(tempDeposit.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             strsqlF = strsqlF & ",ExchangeRate"
                             strsqlv = strsqlv & ",@ExchangeRate"
                         End If
                         If tempDeposit.DepositTotalInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@DepositTotalInHomeCurrency", Convert.ToDecimal(tempDeposit.DepositTotalInHomeCurrency))
+                            .Parameters.AddWithValue("@DepositTotalInHomeCurrency", Convert.ToDecimal(tempDeposit.DepositTotalInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             strsqlF = strsqlF & ",DepositTotalInHomeCurrency"
                             strsqlv = strsqlv & ",@DepositTotalInHomeCurrency"
                         End If
@@ -1803,7 +1819,7 @@ ModifyAgain:
                 End If
             Catch ex As Exception
                 glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & tempDeposit.TxnID & ". " & SQLRecord & " " & ex.Message, gMyName)
-                NewError(TableNameQB, "Populating Sql server db", ex.Message)
+                NewError(TableNameQB, "Populating Sql server db", ex.Message, tempDeposit.TxnID)
             End Try
         Next
 
@@ -1860,7 +1876,7 @@ ModifyAgain:
                                     strsqlv = strsqlv & ",@FooMemo"
                                 End If
                                 If childtableRecord.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(childtableRecord.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(childtableRecord.Amount, Globalization.CultureInfo.InvariantCulture))
                                     strsqlF = strsqlF & ",Amount"
                                     strsqlv = strsqlv & ",@Amount"
                                 End If
@@ -1888,7 +1904,7 @@ ModifyAgain:
 
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & tablerecord.TxnID & ". " & SQLRecord & " " & ex.Message, gMyName)
-                        NewError(TableNameQB, "Populating Sql server db", ex.Message)
+                        NewError(TableNameQB, "Populating Sql server db", ex.Message, tablerecord.TxnID)
                     End Try
                 End If
             Next
@@ -1991,7 +2007,7 @@ ModifyAgain:
                                     strsqlv = strsqlv & ",@ClassRef_FullName"
                                 End If
                                 If childtableRecord.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(childtableRecord.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(childtableRecord.Amount, Globalization.CultureInfo.InvariantCulture))
                                     strsqlF = strsqlF & ",Amount"
                                     strsqlv = strsqlv & ",@Amount"
                                 End If
@@ -2008,6 +2024,8 @@ ModifyAgain:
                                     strsqlv = strsqlv & ",@SeqNum"
                                 End If
                                 'Insert one new record.
+                                strsqlF = strsqlF.TrimStart(","c)
+                                strsqlv = strsqlv.TrimStart(","c)
                                 SQLRecord = SQLRecord & strsqlF & " ) VALUES ( " & strsqlv & " )"
                                 .Connection = oConnSQL
                                 .CommandType = CommandType.Text
@@ -2019,7 +2037,7 @@ ModifyAgain:
 
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & tablerecord.TxnID & ". " & SQLRecord & " " & ex.Message, gMyName)
-                        NewError(TableNameQB, "Populating Sql server db", ex.Message)
+                        NewError(TableNameQB, "Populating Sql server db", ex.Message, tablerecord.TxnID)
                     End Try
                 End If
             Next
@@ -2106,7 +2124,7 @@ ModifyAgain:
                             SQLRecord = SQLRecord & ",Memo=@Memo"
                         End If
                         If tempDeposit.DepositTotal <> "" Then
-                            .Parameters.AddWithValue("@DepositTotal", Convert.ToDecimal(tempDeposit.DepositTotal))
+                            .Parameters.AddWithValue("@DepositTotal", Convert.ToDecimal(tempDeposit.DepositTotal, Globalization.CultureInfo.InvariantCulture))
                             SQLRecord = SQLRecord & ",DepositTotal=@DepositTotal"
                         End If
                         If tempDeposit.CurrencyRef_ListID <> "" Then
@@ -2118,11 +2136,11 @@ ModifyAgain:
                             SQLRecord = SQLRecord & ",CurrencyRef_FullName=@CurrencyRef_FullName"
                         End If
                         If tempDeposit.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(tempDeposit.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(tempDeposit.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             SQLRecord = SQLRecord & ",ExchangeRate=@ExchangeRate"
                         End If
                         If tempDeposit.DepositTotalInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@DepositTotalInHomeCurrency", Convert.ToDecimal(tempDeposit.DepositTotalInHomeCurrency))
+                            .Parameters.AddWithValue("@DepositTotalInHomeCurrency", Convert.ToDecimal(tempDeposit.DepositTotalInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             SQLRecord = SQLRecord & ",DepositTotalInHomeCurrency=@DepositTotalInHomeCurrency"
                         End If
                         If tempDeposit.ExternalGUID <> "" Then
@@ -2137,10 +2155,9 @@ ModifyAgain:
                             SQLRecord = SQLRecord & ",UserData=@UserData"
                         End If
                         'Key to update
-                        If tempDeposit.TxnID <> "" Then
-                            .Parameters.AddWithValue("@TxnID", tempDeposit.TxnID)
-                            SQLRecord = SQLRecord & " WHERE TxnID=@TxnID"
-                        End If
+                        .Parameters.AddWithValue("@TxnID", If(tempDeposit.TxnID, ""))
+                        SQLRecord = SQLRecord & " WHERE TxnID=@TxnID"
+                        SQLRecord = SQLRecord.Replace("UPDATE deposit Set ,", "UPDATE deposit Set ")
                         .Connection = oConnMySQL
                         .CommandType = CommandType.Text
                         .CommandText = SQLRecord
@@ -2201,7 +2218,7 @@ ModifyAgain:
                             strsqlv = strsqlv & ",@Memo"
                         End If
                         If tempDeposit.DepositTotal <> "" Then
-                            .Parameters.AddWithValue("@DepositTotal", Convert.ToDecimal(tempDeposit.DepositTotal))
+                            .Parameters.AddWithValue("@DepositTotal", Convert.ToDecimal(tempDeposit.DepositTotal, Globalization.CultureInfo.InvariantCulture))
                             strsqlF = strsqlF & ",DepositTotal"
                             strsqlv = strsqlv & ",@DepositTotal"
                         End If
@@ -2216,12 +2233,12 @@ ModifyAgain:
                             strsqlv = strsqlv & ",@CurrencyRef_FullName"
                         End If
                         If tempDeposit.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(tempDeposit.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(tempDeposit.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             strsqlF = strsqlF & ",ExchangeRate"
                             strsqlv = strsqlv & ",@ExchangeRate"
                         End If
                         If tempDeposit.DepositTotalInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@DepositTotalInHomeCurrency", Convert.ToDecimal(tempDeposit.DepositTotalInHomeCurrency))
+                            .Parameters.AddWithValue("@DepositTotalInHomeCurrency", Convert.ToDecimal(tempDeposit.DepositTotalInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             strsqlF = strsqlF & ",DepositTotalInHomeCurrency"
                             strsqlv = strsqlv & ",@DepositTotalInHomeCurrency"
                         End If
@@ -2246,7 +2263,7 @@ ModifyAgain:
                 End If
             Catch ex As Exception
                 glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & tempDeposit.TxnID & ". " & SQLRecord & " " & ex.Message, gMyName)
-                NewError(TableNameQB, "Populating MySQL server db", ex.Message)
+                NewError(TableNameQB, "Populating MySQL server db", ex.Message, tempDeposit.TxnID)
             End Try
         Next
 
@@ -2303,7 +2320,7 @@ ModifyAgain:
                                     strsqlv = strsqlv & ",@Memo"
                                 End If
                                 If childtableRecord.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(childtableRecord.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(childtableRecord.Amount, Globalization.CultureInfo.InvariantCulture))
                                     strsqlF = strsqlF & ",Amount"
                                     strsqlv = strsqlv & ",@Amount"
                                 End If
@@ -2331,7 +2348,7 @@ ModifyAgain:
 
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & tablerecord.TxnID & ". " & SQLRecord & " " & ex.Message, gMyName)
-                        NewError(TableNameQB, "Populating MySQL server db", ex.Message)
+                        NewError(TableNameQB, "Populating MySQL server db", ex.Message, tablerecord.TxnID)
                     End Try
                 End If
             Next
@@ -2434,7 +2451,7 @@ ModifyAgain:
                                     strsqlv = strsqlv & ",@ClassRef_FullName"
                                 End If
                                 If childtableRecord.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(childtableRecord.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(childtableRecord.Amount, Globalization.CultureInfo.InvariantCulture))
                                     strsqlF = strsqlF & ",Amount"
                                     strsqlv = strsqlv & ",@Amount"
                                 End If
@@ -2451,6 +2468,8 @@ ModifyAgain:
                                     strsqlv = strsqlv & ",@SeqNum"
                                 End If
                                 'Insert one new record.
+                                strsqlF = strsqlF.TrimStart(","c)
+                                strsqlv = strsqlv.TrimStart(","c)
                                 SQLRecord = SQLRecord & strsqlF & " ) VALUES ( " & strsqlv & " )"
                                 .Connection = oConnMySQL
                                 .CommandType = CommandType.Text
@@ -2462,7 +2481,7 @@ ModifyAgain:
 
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & tablerecord.TxnID & ". " & SQLRecord & " " & ex.Message, gMyName)
-                        NewError(TableNameQB, "Populating MySQL server db", ex.Message)
+                        NewError(TableNameQB, "Populating MySQL server db", ex.Message, tablerecord.TxnID)
                     End Try
                 End If
             Next
@@ -2557,7 +2576,7 @@ ModifyAgain:
                             SQLRecord = SQLRecord & ",Memo=:Memo"
                         End If
                         If tempDeposit.DepositTotal <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("DepositTotal", Convert.ToDecimal(tempDeposit.DepositTotal)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("DepositTotal", Convert.ToDecimal(tempDeposit.DepositTotal, Globalization.CultureInfo.InvariantCulture)))
                             SQLRecord = SQLRecord & ",DepositTotal=:DepositTotal"
                         End If
                         If tempDeposit.CurrencyRef_ListID <> "" Then
@@ -2569,11 +2588,11 @@ ModifyAgain:
                             SQLRecord = SQLRecord & ",CurrencyRef_FullName=:CurrencyRef_FullName"
                         End If
                         If tempDeposit.ExchangeRate <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ExchangeRate", Convert.ToDecimal(tempDeposit.ExchangeRate)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ExchangeRate", Convert.ToDecimal(tempDeposit.ExchangeRate, Globalization.CultureInfo.InvariantCulture)))
                             SQLRecord = SQLRecord & ",ExchangeRate=:ExchangeRate"
                         End If
                         If tempDeposit.DepositTotalInHomeCurrency <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("DepositTotalInHomeCurrency", Convert.ToDecimal(tempDeposit.DepositTotalInHomeCurrency)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("DepositTotalInHomeCurrency", Convert.ToDecimal(tempDeposit.DepositTotalInHomeCurrency, Globalization.CultureInfo.InvariantCulture)))
                             SQLRecord = SQLRecord & ",DepositTotalInHomeCurrency=:DepositTotalInHomeCurrency"
                         End If
                         If tempDeposit.ExternalGUID <> "" Then
@@ -2588,12 +2607,11 @@ ModifyAgain:
                             SQLRecord = SQLRecord & ",UserData=:UserData"
                         End If
                         'Key to update
-                        If tempDeposit.TxnID <> "" Then
-                            ' TxnID is added last to match the WHERE clause at the end of
-                            ' SQLRecord, which positional binding requires.
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TxnID", tempDeposit.TxnID))
-                            SQLRecord = SQLRecord & " WHERE TxnID=:TxnID"
-                        End If
+                        ' TxnID is added last to match the WHERE clause at the end of
+                        ' SQLRecord, which positional binding requires.
+                        .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TxnID", If(tempDeposit.TxnID, "")))
+                        SQLRecord = SQLRecord & " WHERE TxnID=:TxnID"
+                        SQLRecord = SQLRecord.Replace("UPDATE deposit Set ,", "UPDATE deposit Set ")
                         .Connection = oConnOracle
                         .CommandType = CommandType.Text
                         .CommandText = SQLRecord
@@ -2655,7 +2673,7 @@ ModifyAgain:
                             strsqlv = strsqlv & ",:Memo"
                         End If
                         If tempDeposit.DepositTotal <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("DepositTotal", Convert.ToDecimal(tempDeposit.DepositTotal)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("DepositTotal", Convert.ToDecimal(tempDeposit.DepositTotal, Globalization.CultureInfo.InvariantCulture)))
                             strsqlF = strsqlF & ",DepositTotal"
                             strsqlv = strsqlv & ",:DepositTotal"
                         End If
@@ -2670,12 +2688,12 @@ ModifyAgain:
                             strsqlv = strsqlv & ",:CurrencyRef_FullName"
                         End If
                         If tempDeposit.ExchangeRate <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ExchangeRate", Convert.ToDecimal(tempDeposit.ExchangeRate)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ExchangeRate", Convert.ToDecimal(tempDeposit.ExchangeRate, Globalization.CultureInfo.InvariantCulture)))
                             strsqlF = strsqlF & ",ExchangeRate"
                             strsqlv = strsqlv & ",:ExchangeRate"
                         End If
                         If tempDeposit.DepositTotalInHomeCurrency <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("DepositTotalInHomeCurrency", Convert.ToDecimal(tempDeposit.DepositTotalInHomeCurrency)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("DepositTotalInHomeCurrency", Convert.ToDecimal(tempDeposit.DepositTotalInHomeCurrency, Globalization.CultureInfo.InvariantCulture)))
                             strsqlF = strsqlF & ",DepositTotalInHomeCurrency"
                             strsqlv = strsqlv & ",:DepositTotalInHomeCurrency"
                         End If
@@ -2700,7 +2718,7 @@ ModifyAgain:
                 End If
             Catch ex As Exception
                 glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & tempDeposit.TxnID & ". " & SQLRecord & " " & ex.Message, gMyName)
-                NewError(TableNameQB, "Populating Oracle  db", ex.Message)
+                NewError(TableNameQB, "Populating Oracle  db", ex.Message, tempDeposit.TxnID)
             End Try
         Next
 
@@ -2755,7 +2773,7 @@ ModifyAgain:
                                     strsqlv = strsqlv & ",:Memo"
                                 End If
                                 If childtableRecord.Amount <> "" Then
-                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Amount", Convert.ToDecimal(childtableRecord.Amount)))
+                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Amount", Convert.ToDecimal(childtableRecord.Amount, Globalization.CultureInfo.InvariantCulture)))
                                     strsqlF = strsqlF & ",Amount"
                                     strsqlv = strsqlv & ",:Amount"
                                 End If
@@ -2783,7 +2801,7 @@ ModifyAgain:
 
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & tablerecord.TxnID & ". " & SQLRecord & " " & ex.Message, gMyName)
-                        NewError(TableNameQB, "Populating Oracle  db", ex.Message)
+                        NewError(TableNameQB, "Populating Oracle  db", ex.Message, tablerecord.TxnID)
                     End Try
                 End If
             Next
@@ -2886,7 +2904,7 @@ ModifyAgain:
                                     strsqlv = strsqlv & ",:ClassRef_FullName"
                                 End If
                                 If childtableRecord.Amount <> "" Then
-                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Amount", Convert.ToDecimal(childtableRecord.Amount)))
+                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Amount", Convert.ToDecimal(childtableRecord.Amount, Globalization.CultureInfo.InvariantCulture)))
                                     strsqlF = strsqlF & ",Amount"
                                     strsqlv = strsqlv & ",:Amount"
                                 End If
@@ -2903,6 +2921,8 @@ ModifyAgain:
                                     strsqlv = strsqlv & ",:SeqNum"
                                 End If
                                 'Insert one new record.
+                                strsqlF = strsqlF.TrimStart(","c)
+                                strsqlv = strsqlv.TrimStart(","c)
                                 SQLRecord = SQLRecord & strsqlF & " ) VALUES ( " & strsqlv & " )"
                                 .Connection = oConnOracle
                                 .CommandType = CommandType.Text
@@ -2914,7 +2934,7 @@ ModifyAgain:
 
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & tablerecord.TxnID & ". " & SQLRecord & " " & ex.Message, gMyName)
-                        NewError(TableNameQB, "Populating Oracle  db", ex.Message)
+                        NewError(TableNameQB, "Populating Oracle  db", ex.Message, tablerecord.TxnID)
                     End Try
                 End If
             Next
