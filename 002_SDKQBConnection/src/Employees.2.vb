@@ -298,9 +298,9 @@ Partial Public Class Employees
 
             Dim ListOfEmployee As New List(Of Employee)
             If IsNothing(_EmployeeList) = False Then
-                ' This assigns the caller's list itself, so adding _Employee below also appends it
-                ' to the caller's list. The single employee is processed after the listed ones.
-                ListOfEmployee = _EmployeeList
+                ' This copies the caller's list, so adding _Employee below does not change the
+                ' caller's list. The single employee is processed after the listed ones.
+                ListOfEmployee = New List(Of Employee)(_EmployeeList)
             End If
             If IsNothing(_Employee) = False Then
                 ListOfEmployee.Add(_Employee)

@@ -158,7 +158,7 @@ Partial Public Class Employees
                     RaiseEvent StatusEvent("Error adding record from QuickBooks...")
                 End If
             Else
-                gRequestXmlList.Add(Tuple.Create(_tempEmployee.ListID, gXmlBuilder.GetXmlRequest))
+                gRequestXmlList.Add(Tuple.Create(_tempEmployee.ListID, ""))
                 ' No reply exists here, so the validation message fills the response slot.
                 gResponseXmlList.Add(Tuple.Create(_tempEmployee.ListID, xmlErrorString))
                 glog.LogEntry(gError, "Employee table. ListID: " & _tempEmployee.ListID & ". Error . " & xmlErrorString, gMyName, False)
@@ -284,7 +284,7 @@ Partial Public Class Employees
                     RaiseEvent StatusEvent("Error modifying record from QuickBooks...")
                 End If
             Else
-                gRequestXmlList.Add(Tuple.Create(_tempEmployee.ListID, gXmlBuilder.GetXmlRequest))
+                gRequestXmlList.Add(Tuple.Create(_tempEmployee.ListID, ""))
                 ' No reply exists here, so the validation message fills the response slot.
                 gResponseXmlList.Add(Tuple.Create(_tempEmployee.ListID, xmlErrorString))
                 glog.LogEntry(gError, "Employee table. ListID: " & _tempEmployee.ListID & ". Error . " & xmlErrorString, gMyName, False)
@@ -318,6 +318,7 @@ Partial Public Class Employees
             End Select
         Catch ex As Exception
             glog.LogEntry(gError, "Error Sending Employee Response to database. " & ex.Message, gMyName, False)
+            NewError(TableNameQB, "SendResponseToDatabase", ex.Message, "", Nothing)
         End Try
     End Sub
 

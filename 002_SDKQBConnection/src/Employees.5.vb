@@ -176,10 +176,10 @@ Partial Public Class Employees
                         End If
 
                         If myEmployee.TargetBonus <> "" Then
-                            ' Convert.ToDecimal uses the current culture's decimal and group
-                            ' separators. The same text can therefore give different numbers on
+                            ' Convert.ToDecimal uses the invariant culture's decimal and group
+                            ' separators. The same text therefore gives the same number on
                             ' machines with different regional settings.
-                            .Parameters.AddWithValue("@TargetBonus", Convert.ToDecimal(myEmployee.TargetBonus))
+                            .Parameters.AddWithValue("@TargetBonus", Convert.ToDecimal(myEmployee.TargetBonus, Globalization.CultureInfo.InvariantCulture))
                             dynamicSQLstring = dynamicSQLstring & ",TargetBonus=@TargetBonus"
                         End If
 
@@ -579,10 +579,8 @@ Partial Public Class Employees
                         ' their names. ListID is therefore added last, so it lines up with the
                         ' WHERE placeholder at the end of the statement. Moving this block above
                         ' any SET block would bind the key value to a column instead.
-                        If myEmployee.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", myEmployee.ListID)
-                            dynamicSQLstring = dynamicSQLstring & " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(myEmployee.ListID, ""))
+                        dynamicSQLstring = dynamicSQLstring & " WHERE ListID=@ListID"
 
                         ' Connection and text are assigned after the parameters. The order only
                         ' has to be complete before ExecuteNonQuery.
@@ -593,8 +591,8 @@ Partial Public Class Employees
                     End With
 
                     ' This runs only after the full statement and parameter list exist. An
-                    ' exception here goes to the catch, so the disposal and the counter below are
-                    ' skipped for this employee.
+                    ' exception here goes to the catch, which disposes the command, so the counter
+                    ' below is skipped for this employee.
                     commandAccess.ExecuteNonQuery()
                     commandAccess.Dispose()
 
@@ -715,7 +713,7 @@ Partial Public Class Employees
                         End If
 
                         If myEmployee.TargetBonus <> "" Then
-                            .Parameters.AddWithValue("@TargetBonus", Convert.ToDecimal(myEmployee.TargetBonus))
+                            .Parameters.AddWithValue("@TargetBonus", Convert.ToDecimal(myEmployee.TargetBonus, Globalization.CultureInfo.InvariantCulture))
                             SQLstring = SQLstring & ",TargetBonus"
                             valueString = valueString & ",@TargetBonus"
                         End If
@@ -1194,8 +1192,8 @@ Partial Public Class Employees
                         .CommandText = dynamicSQLstring
                     End With
 
-                    ' As with the update, an exception here skips the counter and the dispose, and
-                    ' the catch handles the record.
+                    ' As with the update, an exception here skips the counter, and the catch
+                    ' disposes the command and handles the record.
                     commandAccess.ExecuteNonQuery()
                     commandAccess.Dispose()
 
@@ -1206,6 +1204,7 @@ Partial Public Class Employees
                 End If
 
             Catch ex As Exception
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
 
                 ' The logged SQL holds placeholders only, not the bound values, and ListID
                 ' identifies the record. After logging, the loop goes on with the next employee.
@@ -1319,6 +1318,7 @@ Partial Public Class Employees
                         Next
 
                     Catch ex As Exception
+                        If commandAccess IsNot Nothing Then commandAccess.Dispose()
 
                         ' The logged statement is the last one built, which is the one that failed
                         ' or the one being built when a conversion threw.
@@ -1418,6 +1418,7 @@ Partial Public Class Employees
                         Next
 
                     Catch ex As Exception
+                        If commandAccess IsNot Nothing Then commandAccess.Dispose()
 
                         glog.LogEntry(gError, "Error Populating Access db. ListID:" & myEmployee.ListID & ". " & dynamicSQLstring & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Access", ex.Message)
@@ -1480,16 +1481,16 @@ Partial Public Class Employees
                                 End If
 
                                 If mychild.Rate <> "" Then
-                                    ' Rate and RatePercent are read with the current culture's
+                                    ' Rate and RatePercent are read with the invariant culture's
                                     ' separators. Unreadable text throws and ends this employee's
                                     ' earnings pass.
-                                    .Parameters.AddWithValue("@Rate", Convert.ToDecimal(mychild.Rate))
+                                    .Parameters.AddWithValue("@Rate", Convert.ToDecimal(mychild.Rate, Globalization.CultureInfo.InvariantCulture))
                                     SQLstring = SQLstring & ",Rate"
                                     valueString = valueString & ",@Rate"
                                 End If
 
                                 If mychild.RatePercent <> "" Then
-                                    .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(mychild.RatePercent))
+                                    .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(mychild.RatePercent, Globalization.CultureInfo.InvariantCulture))
                                     SQLstring = SQLstring & ",RatePercent"
                                     valueString = valueString & ",@RatePercent"
                                 End If
@@ -1522,6 +1523,7 @@ Partial Public Class Employees
                         Next
 
                     Catch ex As Exception
+                        If commandAccess IsNot Nothing Then commandAccess.Dispose()
 
                         ' The logged statement is the last one built. Any earnings rows inserted
                         ' before the failure stay in the table.

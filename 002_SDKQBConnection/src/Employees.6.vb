@@ -158,10 +158,10 @@ Partial Public Class Employees
                         End If
 
                         If _employee.TargetBonus <> "" Then
-                            ' Convert.ToDecimal parses with the current culture's separators. An
+                            ' Convert.ToDecimal parses with the invariant culture's separators. An
                             ' unreadable amount, or one outside the Decimal range, throws and
                             ' skips the employee.
-                            .Parameters.AddWithValue("@TargetBonus", Convert.ToDecimal(_employee.TargetBonus))
+                            .Parameters.AddWithValue("@TargetBonus", Convert.ToDecimal(_employee.TargetBonus, Globalization.CultureInfo.InvariantCulture))
                             strSQL = strSQL & ",TargetBonus=@TargetBonus"
                         End If
 
@@ -578,10 +578,8 @@ Partial Public Class Employees
                         ' TimeCreated, Name and ListID set, the text is "UPDATE employee Set
                         ' TimeCreated=@TimeCreated,Name=@Name,LSData=@LSData WHERE
                         ' ListID=@ListID".
-                        If _employee.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", _employee.ListID)
-                            strSQL = strSQL & " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(_employee.ListID, ""))
+                        strSQL = strSQL & " WHERE ListID=@ListID"
 
                         .Connection = oConnSQL
                         .CommandType = CommandType.Text
@@ -705,7 +703,7 @@ Partial Public Class Employees
                         End If
 
                         If _employee.TargetBonus <> "" Then
-                            .Parameters.AddWithValue("@TargetBonus", Convert.ToDecimal(_employee.TargetBonus))
+                            .Parameters.AddWithValue("@TargetBonus", Convert.ToDecimal(_employee.TargetBonus, Globalization.CultureInfo.InvariantCulture))
                             paramList = paramList & ",TargetBonus"
                             paramValues = paramValues & ",@TargetBonus"
                         End If
@@ -1203,6 +1201,7 @@ Partial Public Class Employees
                 End If
 
             Catch ex As Exception
+                If commandSQL IsNot Nothing Then commandSQL.Dispose()
                 ' The logged statement holds only column and parameter names, never the values, so
                 ' fields such as SSN do not reach the log. A Nothing ListID concatenates as an
                 ' empty string here.
@@ -1308,6 +1307,7 @@ Partial Public Class Employees
                         Next
 
                     Catch ex As Exception
+                        If commandSQL IsNot Nothing Then commandSQL.Dispose()
                         ' The statement logged is the child insert that failed. The pass then
                         ' moves on to the next employee.
                         glog.LogEntry(gError, "Error Populating Sql Server db. ListID:" & _employee.ListID & ". " & strSQL & " " & ex.Message, gMyName, False)
@@ -1408,6 +1408,7 @@ Partial Public Class Employees
                         Next
 
                     Catch ex As Exception
+                        If commandSQL IsNot Nothing Then commandSQL.Dispose()
                         glog.LogEntry(gError, "Error Populating Sql Server db. ListID:" & _employee.ListID & ". " & strSQL & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql Server db", ex.Message, "", Nothing)
                     End Try
@@ -1467,15 +1468,15 @@ Partial Public Class Employees
                                 End If
 
                                 If _earnings.Rate <> "" Then
-                                    ' Rate and RatePercent are parsed as Decimal with the current
+                                    ' Rate and RatePercent are parsed as Decimal with the invariant
                                     ' culture. Unreadable text ends this employee's earnings.
-                                    .Parameters.AddWithValue("@Rate", Convert.ToDecimal(_earnings.Rate))
+                                    .Parameters.AddWithValue("@Rate", Convert.ToDecimal(_earnings.Rate, Globalization.CultureInfo.InvariantCulture))
                                     paramList = paramList & ",Rate"
                                     paramValues = paramValues & ",@Rate"
                                 End If
 
                                 If _earnings.RatePercent <> "" Then
-                                    .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(_earnings.RatePercent))
+                                    .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(_earnings.RatePercent, Globalization.CultureInfo.InvariantCulture))
                                     paramList = paramList & ",RatePercent"
                                     paramValues = paramValues & ",@RatePercent"
                                 End If
@@ -1512,6 +1513,7 @@ Partial Public Class Employees
                         Next
 
                     Catch ex As Exception
+                        If commandSQL IsNot Nothing Then commandSQL.Dispose()
                         glog.LogEntry(gError, "Error Populating Sql Server db. ListID:" & _employee.ListID & ". " & strSQL & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql Server db", ex.Message, "", Nothing)
                     End Try

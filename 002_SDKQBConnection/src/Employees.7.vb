@@ -153,9 +153,9 @@ Partial Public Class Employees
                         End If
 
                         If _employee.TargetBonus <> "" Then
-                            ' Convert.ToDecimal reads the text with the current culture, so the
-                            ' decimal separator in TargetBonus must match that culture.
-                            .Parameters.AddWithValue("@TargetBonus", Convert.ToDecimal(_employee.TargetBonus))
+                            ' Convert.ToDecimal reads the text with the invariant culture, so the
+                            ' dot decimal separator in TargetBonus reads the same on any machine.
+                            .Parameters.AddWithValue("@TargetBonus", Convert.ToDecimal(_employee.TargetBonus, Globalization.CultureInfo.InvariantCulture))
                             MySQLQuery += ",TargetBonus=@TargetBonus"
                         End If
 
@@ -572,10 +572,8 @@ Partial Public Class Employees
                         ' The WHERE clause uses the same ListID that the COUNT query looked up, so
                         ' the row that was checked and the row that is updated are matched on one
                         ' key.
-                        If _employee.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", _employee.ListID)
-                            MySQLQuery += " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(_employee.ListID, ""))
+                        MySQLQuery += " WHERE ListID=@ListID"
 
                         ' Connection, type and text are assigned only after every field has been
                         ' examined, because the statement text is not complete until then.
@@ -703,7 +701,7 @@ Partial Public Class Employees
                         End If
 
                         If _employee.TargetBonus <> "" Then
-                            .Parameters.AddWithValue("@TargetBonus", Convert.ToDecimal(_employee.TargetBonus))
+                            .Parameters.AddWithValue("@TargetBonus", Convert.ToDecimal(_employee.TargetBonus, Globalization.CultureInfo.InvariantCulture))
                             FieldNames += ",TargetBonus"
                             FieldValues += ",@TargetBonus"
                         End If
@@ -1201,6 +1199,7 @@ Partial Public Class Employees
 
                 End If
             Catch ex As Exception
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 ' MySQLQuery is reset to "" at the top of each pass. The logged text is therefore
                 ' empty when the COUNT query itself fails, and otherwise holds the partly or fully
                 ' built statement for this employee. On the insert path it is only "INSERT INTO
@@ -1298,6 +1297,7 @@ Partial Public Class Employees
                             commandMySQL.Dispose()
                         Next
                     Catch ex As Exception
+                        If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                         ' The log names the parent employee's ListID, not the child row, together
                         ' with the statement text as built when the error occurred.
                         glog.LogEntry(gError, "Error Populating MySQL Server db. ListID:" & _employee.ListID & ". " & MySQLQuery & " " & ex.Message, gMyName, False)
@@ -1387,6 +1387,7 @@ Partial Public Class Employees
                             commandMySQL.Dispose()
                         Next
                     Catch ex As Exception
+                        If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                         glog.LogEntry(gError, "Error Populating MySQL Server db. ListID:" & _employee.ListID & ". " & MySQLQuery & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL Server db", ex.Message, "", Nothing)
                     End Try
@@ -1436,16 +1437,16 @@ Partial Public Class Employees
                                 End If
 
                                 If _earnings.Rate <> "" Then
-                                    ' Rate and RatePercent are converted with the current culture,
+                                    ' Rate and RatePercent are converted with the invariant culture,
                                     ' and text that does not parse stops the rest of this
                                     ' employee's earnings.
-                                    .Parameters.AddWithValue("@Rate", Convert.ToDecimal(_earnings.Rate))
+                                    .Parameters.AddWithValue("@Rate", Convert.ToDecimal(_earnings.Rate, Globalization.CultureInfo.InvariantCulture))
                                     FieldNames += ",Rate"
                                     FieldValues += ",@Rate"
                                 End If
 
                                 If _earnings.RatePercent <> "" Then
-                                    .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(_earnings.RatePercent))
+                                    .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(_earnings.RatePercent, Globalization.CultureInfo.InvariantCulture))
                                     FieldNames += ",RatePercent"
                                     FieldValues += ",@RatePercent"
                                 End If
@@ -1468,7 +1469,7 @@ Partial Public Class Employees
                                 ' PayrollItemWageRef_ListID and Rate "15.25" gives "INSERT INTO
                                 ' earningsret ( PayrollItemWageRef_ListID,Rate ) VALUES (
                                 ' @PayrollItemWageRef_ListID,@Rate )", with @Rate bound as the
-                                ' decimal 15.25 under a culture that uses a period separator.
+                                ' decimal 15.25 on any machine.
                                 FieldNames = FieldNames.TrimStart(","c)
                                 FieldValues = FieldValues.TrimStart(","c)
                                 MySQLQuery += FieldNames & " ) VALUES ( " & FieldValues & " )"
@@ -1482,6 +1483,7 @@ Partial Public Class Employees
                             commandMySQL.Dispose()
                         Next
                     Catch ex As Exception
+                        If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                         ' The message carries the parent employee's ListID and the earnings
                         ' statement as far as it was built.
                         glog.LogEntry(gError, "Error Populating MySQL Server db. ListID:" & _employee.ListID & ". " & MySQLQuery & " " & ex.Message, gMyName, False)

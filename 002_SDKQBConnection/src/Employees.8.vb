@@ -140,9 +140,9 @@ Partial Public Class Employees
                      sqlquery = sqlquery & ",Description=:Description"
                   End If
                   If objemployee.TargetBonus <> "" Then
-                     ' Convert.ToDecimal also uses the current culture, so a decimal separator
-                     ' that does not match the culture throws and skips this employee.
-                     .Parameters.Add(New OracleParameter("TargetBonus", Convert.ToDecimal(objemployee.TargetBonus)))
+                     ' Convert.ToDecimal uses the invariant culture, so the dot decimal
+                     ' separator reads the same on any machine.
+                     .Parameters.Add(New OracleParameter("TargetBonus", Convert.ToDecimal(objemployee.TargetBonus, Globalization.CultureInfo.InvariantCulture)))
                      sqlquery = sqlquery & ",TargetBonus=:TargetBonus"
                   End If
                   If objemployee.EmployeeAddress_Addr1 <> "" Then
@@ -470,12 +470,9 @@ Partial Public Class Employees
                      sqlquery = sqlquery & ",UserData=:UserData"
                   End If
                   ' The WHERE clause comes after every SET entry, and its ListID parameter is
-                  ' added last so that positional binding still lines up. Without a ListID no
-                  ' WHERE clause is appended at all.
-                  If objemployee.ListID <> "" Then
-                     .Parameters.Add(New OracleParameter("ListID", objemployee.ListID))
-                     sqlquery = sqlquery & " WHERE ListID=:ListID"
-                  End If
+                  ' added last so that positional binding still lines up.
+                  .Parameters.Add(New OracleParameter("ListID", If(objemployee.ListID, "")))
+                  sqlquery = sqlquery & " WHERE ListID=:ListID"
                   .Connection = oConnOracle
                   .CommandType = CommandType.Text
                   .CommandText = sqlquery
@@ -588,8 +585,8 @@ Partial Public Class Employees
                      sqlvalues = sqlvalues & ",:Description"
                   End If
                   If objemployee.TargetBonus <> "" Then
-                     ' Converted with the current culture, as in the UPDATE branch.
-                     .Parameters.Add(New OracleParameter("TargetBonus", Convert.ToDecimal(objemployee.TargetBonus)))
+                     ' Converted with the invariant culture, as in the UPDATE branch.
+                     .Parameters.Add(New OracleParameter("TargetBonus", Convert.ToDecimal(objemployee.TargetBonus, Globalization.CultureInfo.InvariantCulture)))
                      sqlcolumns = sqlcolumns & ",TargetBonus"
                      sqlvalues = sqlvalues & ",:TargetBonus"
                   End If
@@ -1248,14 +1245,14 @@ Partial Public Class Employees
                            sqlvalues = sqlvalues & ",:PayrollItemWageRef_FullName"
                         End If
                         If lineitem.Rate <> "" Then
-                           ' Rate and RatePercent are parsed with the current culture. A value
+                           ' Rate and RatePercent are parsed with the invariant culture. A value
                            ' that cannot be read throws and ends this employee's earnings lines.
-                           .Parameters.Add(New OracleParameter("Rate", Convert.ToDecimal(lineitem.Rate)))
+                           .Parameters.Add(New OracleParameter("Rate", Convert.ToDecimal(lineitem.Rate, Globalization.CultureInfo.InvariantCulture)))
                            sqlcolumns = sqlcolumns & ",Rate"
                            sqlvalues = sqlvalues & ",:Rate"
                         End If
                         If lineitem.RatePercent <> "" Then
-                           .Parameters.Add(New OracleParameter("RatePercent", Convert.ToDecimal(lineitem.RatePercent)))
+                           .Parameters.Add(New OracleParameter("RatePercent", Convert.ToDecimal(lineitem.RatePercent, Globalization.CultureInfo.InvariantCulture)))
                            sqlcolumns = sqlcolumns & ",RatePercent"
                            sqlvalues = sqlvalues & ",:RatePercent"
                         End If
