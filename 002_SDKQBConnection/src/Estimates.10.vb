@@ -51,8 +51,8 @@ Partial Public Class Estimates
                 ' Any matching row, even more than one, sends the estimate to the update path. The
                 ' UPDATE then changes every row carrying this TxnID.
                 If iExist > 0 Then
-                    ' Only the TimeCreated clause has no leading comma, so the SET list is well
-                    ' formed only when TimeCreated is non-empty. Each field is written only when
+                    ' Only the TimeCreated clause has no leading comma; the comma left in front
+                    ' when TimeCreated is empty is removed below. Each field is written only when
                     ' its text is non-empty, so an empty value never clears a column that is
                     ' already stored.
                     isql = "UPDATE estimate Set "
@@ -249,10 +249,9 @@ Partial Public Class Estimates
                         End If
 
                         If qbEstimate.Subtotal <> "" Then
-                            ' Convert.ToDecimal uses the current culture's separators. "12.5"
-                            ' reads as 12.5 under en-US, but under de-DE the dot is a group
-                            ' separator and it reads as 125.
-                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(qbEstimate.Subtotal))
+                            ' Convert.ToDecimal uses the invariant culture's separators, so "12.5"
+                            ' reads as 12.5 whatever the machine's regional settings.
+                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(qbEstimate.Subtotal, Globalization.CultureInfo.InvariantCulture))
                             isql = isql & ",Subtotal=@Subtotal"
                         End If
 
@@ -267,17 +266,17 @@ Partial Public Class Estimates
                         End If
 
                         If qbEstimate.SalesTaxPercentage <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(qbEstimate.SalesTaxPercentage))
+                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(qbEstimate.SalesTaxPercentage, Globalization.CultureInfo.InvariantCulture))
                             isql = isql & ",SalesTaxPercentage=@SalesTaxPercentage"
                         End If
 
                         If qbEstimate.SalesTaxTotal <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(qbEstimate.SalesTaxTotal))
+                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(qbEstimate.SalesTaxTotal, Globalization.CultureInfo.InvariantCulture))
                             isql = isql & ",SalesTaxTotal=@SalesTaxTotal"
                         End If
 
                         If qbEstimate.TotalAmount <> "" Then
-                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(qbEstimate.TotalAmount))
+                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(qbEstimate.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                             isql = isql & ",TotalAmount=@TotalAmount"
                         End If
 
@@ -292,12 +291,12 @@ Partial Public Class Estimates
                         End If
 
                         If qbEstimate.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(qbEstimate.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(qbEstimate.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             isql = isql & ",ExchangeRate=@ExchangeRate"
                         End If
 
                         If qbEstimate.TotalAmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(qbEstimate.TotalAmountInHomeCurrency))
+                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(qbEstimate.TotalAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             isql = isql & ",TotalAmountInHomeCurrency=@TotalAmountInHomeCurrency"
                         End If
 
@@ -424,16 +423,15 @@ Partial Public Class Estimates
                         ' insert path does not name this column.
                         .Parameters.AddWithValue("@LSData", "")
                         isql = isql & ",LSData=@LSData"
+                        isql = isql.Replace("UPDATE estimate Set ,", "UPDATE estimate Set ")
 
                         If qbEstimate.UserData <> "" Then
                             .Parameters.AddWithValue("@UserData", qbEstimate.UserData)
                             isql = isql & ",UserData=@UserData"
                         End If
 
-                        If qbEstimate.TxnID <> "" Then
-                            .Parameters.AddWithValue("@TxnID", qbEstimate.TxnID)
-                            isql = isql & " WHERE TxnID=@TxnID"
-                        End If
+                        .Parameters.AddWithValue("@TxnID", If(qbEstimate.TxnID, ""))
+                        isql = isql & " WHERE TxnID=@TxnID"
 
                         ' The command only borrows oConnSQL, which must already be open. This
                         ' method never opens or closes it.
@@ -453,8 +451,8 @@ Partial Public Class Estimates
                     commandSQL = New SqlClient.SqlCommand
                     With commandSQL
                         .Parameters.Clear()
-                        ' TxnID is the only column added without a leading comma, so the column
-                        ' and value lists are well formed only when TxnID is non-empty.
+                        ' TxnID is the only column added without a leading comma; the comma left
+                        ' in front when TxnID is empty is trimmed when the statement is built.
                         If qbEstimate.TxnID <> "" Then
                             .Parameters.AddWithValue("@TxnID", qbEstimate.TxnID)
                             iSQLInsert = iSQLInsert & "TxnID"
@@ -702,7 +700,7 @@ Partial Public Class Estimates
                         End If
 
                         If qbEstimate.Subtotal <> "" Then
-                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(qbEstimate.Subtotal))
+                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(qbEstimate.Subtotal, Globalization.CultureInfo.InvariantCulture))
                             iSQLInsert = iSQLInsert & ",Subtotal"
                             iSQLValue = iSQLValue & ",@Subtotal"
                         End If
@@ -720,19 +718,19 @@ Partial Public Class Estimates
                         End If
 
                         If qbEstimate.SalesTaxPercentage <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(qbEstimate.SalesTaxPercentage))
+                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(qbEstimate.SalesTaxPercentage, Globalization.CultureInfo.InvariantCulture))
                             iSQLInsert = iSQLInsert & ",SalesTaxPercentage"
                             iSQLValue = iSQLValue & ",@SalesTaxPercentage"
                         End If
 
                         If qbEstimate.SalesTaxTotal <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(qbEstimate.SalesTaxTotal))
+                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(qbEstimate.SalesTaxTotal, Globalization.CultureInfo.InvariantCulture))
                             iSQLInsert = iSQLInsert & ",SalesTaxTotal"
                             iSQLValue = iSQLValue & ",@SalesTaxTotal"
                         End If
 
                         If qbEstimate.TotalAmount <> "" Then
-                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(qbEstimate.TotalAmount))
+                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(qbEstimate.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                             iSQLInsert = iSQLInsert & ",TotalAmount"
                             iSQLValue = iSQLValue & ",@TotalAmount"
                         End If
@@ -750,13 +748,13 @@ Partial Public Class Estimates
                         End If
 
                         If qbEstimate.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(qbEstimate.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(qbEstimate.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             iSQLInsert = iSQLInsert & ",ExchangeRate"
                             iSQLValue = iSQLValue & ",@ExchangeRate"
                         End If
 
                         If qbEstimate.TotalAmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(qbEstimate.TotalAmountInHomeCurrency))
+                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(qbEstimate.TotalAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             iSQLInsert = iSQLInsert & ",TotalAmountInHomeCurrency"
                             iSQLValue = iSQLValue & ",@TotalAmountInHomeCurrency"
                         End If
@@ -914,7 +912,7 @@ Partial Public Class Estimates
                         ' stay the same length and order. With only TxnID and TimeCreated set,
                         ' this gives INSERT INTO estimate ( TxnID,TimeCreated ) VALUES (
                         ' @TxnID,@TimeCreated ).
-                        isql = isql & iSQLInsert & " ) VALUES ( " & iSQLValue & " )"
+                        isql = isql & iSQLInsert.TrimStart(","c) & " ) VALUES ( " & iSQLValue.TrimStart(","c) & " )"
 
                         .Connection = oConnSQL
                         .CommandType = CommandType.Text
@@ -930,6 +928,7 @@ Partial Public Class Estimates
 
 
             Catch ex As Exception
+                If commandSQL IsNot Nothing Then commandSQL.Dispose()
                 'update error record
                 glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & qbEstimate.TxnID & ". " & isql & " " & ex.Message, gMyName, False)
                 ' A failure affects this estimate only; the loop continues with the next one. If
@@ -980,8 +979,8 @@ Partial Public Class Estimates
                             With commandSQL
                                 .Parameters.Clear()
                                 ' As with the parent insert, only the first column has no leading
-                                ' comma. The statement is well formed only when TxnID is
-                                ' non-empty.
+                                ' comma, and the comma left in front when TxnID is empty is
+                                ' trimmed.
                                 If qbLinkedTxn.TxnID <> "" Then
                                     .Parameters.AddWithValue("@TxnID", qbLinkedTxn.TxnID)
                                     iSQLInsert = iSQLInsert & "TxnID"
@@ -1013,7 +1012,7 @@ Partial Public Class Estimates
                                 End If
 
                                 If qbLinkedTxn.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(qbLinkedTxn.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(qbLinkedTxn.Amount, Globalization.CultureInfo.InvariantCulture))
                                     iSQLInsert = iSQLInsert & ",Amount"
                                     iSQLValue = iSQLValue & ",@Amount"
                                 End If
@@ -1033,7 +1032,7 @@ Partial Public Class Estimates
                                     iSQLValue = iSQLValue & ",@SeqNum"
                                 End If
 
-                                isql = isql & iSQLInsert & " ) VALUES ( " & iSQLValue & " )"
+                                isql = isql & iSQLInsert.TrimStart(","c) & " ) VALUES ( " & iSQLValue.TrimStart(","c) & " )"
 
                                 .Connection = oConnSQL
                                 .CommandType = CommandType.Text
@@ -1044,6 +1043,7 @@ Partial Public Class Estimates
                             commandSQL.Dispose()
                         Next
                     Catch ex As Exception
+                        If commandSQL IsNot Nothing Then commandSQL.Dispose()
                         'update error record
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & qbEstimate.TxnID & ". " & isql & " " & ex.Message, gMyName, False)
                         ' The logged SQL is the insert that failed. Rows inserted before it for
@@ -1084,8 +1084,8 @@ Partial Public Class Estimates
                             commandSQL = New SqlClient.SqlCommand
                             With commandSQL
                                 .Parameters.Clear()
-                                ' TxnLineID is the only column without a leading comma, so the
-                                ' lists are well formed only when it is non-empty.
+                                ' TxnLineID is the only column without a leading comma; the comma
+                                ' left in front when it is empty is trimmed.
                                 If qbEstimateLineRet.TxnLineID <> "" Then
                                     .Parameters.AddWithValue("@TxnLineID", qbEstimateLineRet.TxnLineID)
                                     iSQLInsert = iSQLInsert & "TxnLineID"
@@ -1113,7 +1113,7 @@ Partial Public Class Estimates
                                 End If
 
                                 If qbEstimateLineRet.Quantity <> "" Then
-                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(qbEstimateLineRet.Quantity))
+                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(qbEstimateLineRet.Quantity, Globalization.CultureInfo.InvariantCulture))
                                     iSQLInsert = iSQLInsert & ",Quantity"
                                     iSQLValue = iSQLValue & ",@Quantity"
                                 End If
@@ -1137,12 +1137,12 @@ Partial Public Class Estimates
                                 End If
 
                                 If qbEstimateLineRet.Rate <> "" Then
-                                    .Parameters.AddWithValue("@Rate", Convert.ToDecimal(qbEstimateLineRet.Rate))
+                                    .Parameters.AddWithValue("@Rate", Convert.ToDecimal(qbEstimateLineRet.Rate, Globalization.CultureInfo.InvariantCulture))
                                     iSQLInsert = iSQLInsert & ",Rate"
                                     iSQLValue = iSQLValue & ",@Rate"
                                 End If
                                 If qbEstimateLineRet.RatePercent <> "" Then
-                                    .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(qbEstimateLineRet.RatePercent))
+                                    .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(qbEstimateLineRet.RatePercent, Globalization.CultureInfo.InvariantCulture))
                                     iSQLInsert = iSQLInsert & ",RatePercent"
                                     iSQLValue = iSQLValue & ",@RatePercent"
                                 End If
@@ -1160,13 +1160,13 @@ Partial Public Class Estimates
                                 End If
 
                                 If qbEstimateLineRet.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(qbEstimateLineRet.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(qbEstimateLineRet.Amount, Globalization.CultureInfo.InvariantCulture))
                                     iSQLInsert = iSQLInsert & ",Amount"
                                     iSQLValue = iSQLValue & ",@Amount"
                                 End If
 
                                 If qbEstimateLineRet.TaxAmount <> "" Then
-                                    .Parameters.AddWithValue("@TaxAmount", Convert.ToDecimal(qbEstimateLineRet.TaxAmount))
+                                    .Parameters.AddWithValue("@TaxAmount", Convert.ToDecimal(qbEstimateLineRet.TaxAmount, Globalization.CultureInfo.InvariantCulture))
                                     iSQLInsert = iSQLInsert & ",TaxAmount"
                                     iSQLValue = iSQLValue & ",@TaxAmount"
                                 End If
@@ -1208,12 +1208,12 @@ Partial Public Class Estimates
                                 End If
 
                                 If qbEstimateLineRet.MarkupRate <> "" Then
-                                    .Parameters.AddWithValue("@MarkupRate", Convert.ToDecimal(qbEstimateLineRet.MarkupRate))
+                                    .Parameters.AddWithValue("@MarkupRate", Convert.ToDecimal(qbEstimateLineRet.MarkupRate, Globalization.CultureInfo.InvariantCulture))
                                     iSQLInsert = iSQLInsert & ",MarkupRate"
                                     iSQLValue = iSQLValue & ",@MarkupRate"
                                 End If
                                 If qbEstimateLineRet.MarkupRatePercent <> "" Then
-                                    .Parameters.AddWithValue("@MarkupRatePercent", Convert.ToDecimal(qbEstimateLineRet.MarkupRatePercent))
+                                    .Parameters.AddWithValue("@MarkupRatePercent", Convert.ToDecimal(qbEstimateLineRet.MarkupRatePercent, Globalization.CultureInfo.InvariantCulture))
                                     iSQLInsert = iSQLInsert & ",MarkupRatePercent"
                                     iSQLValue = iSQLValue & ",@MarkupRatePercent"
                                 End If
@@ -1338,7 +1338,7 @@ Partial Public Class Estimates
                                     iSQLValue = iSQLValue & ",@SeqNum"
                                 End If
 
-                                isql = isql & iSQLInsert & " ) VALUES ( " & iSQLValue & " )"
+                                isql = isql & iSQLInsert.TrimStart(","c) & " ) VALUES ( " & iSQLValue.TrimStart(","c) & " )"
 
                                 .Connection = oConnSQL
                                 .CommandType = CommandType.Text
@@ -1349,6 +1349,7 @@ Partial Public Class Estimates
                             commandSQL.Dispose()
                         Next
                     Catch ex As Exception
+                        If commandSQL IsNot Nothing Then commandSQL.Dispose()
                         'update error record
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & qbEstimate.TxnID & ". " & isql & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
@@ -1420,7 +1421,7 @@ Partial Public Class Estimates
                                 End If
 
                                 If qbEstimateLineGroupRet.Quantity <> "" Then
-                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(qbEstimateLineGroupRet.Quantity))
+                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(qbEstimateLineGroupRet.Quantity, Globalization.CultureInfo.InvariantCulture))
                                     iSQLInsert = iSQLInsert & ",Quantity"
                                     iSQLValue = iSQLValue & ",@Quantity"
                                 End If
@@ -1450,7 +1451,7 @@ Partial Public Class Estimates
                                 End If
 
                                 If qbEstimateLineGroupRet.TotalAmount <> "" Then
-                                    .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(qbEstimateLineGroupRet.TotalAmount))
+                                    .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(qbEstimateLineGroupRet.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                                     iSQLInsert = iSQLInsert & ",TotalAmount"
                                     iSQLValue = iSQLValue & ",@TotalAmount"
                                 End If
@@ -1563,7 +1564,7 @@ Partial Public Class Estimates
                                     iSQLValue = iSQLValue & ",@SeqNum"
                                 End If
 
-                                isql = isql & iSQLInsert & " ) VALUES ( " & iSQLValue & " )"
+                                isql = isql & iSQLInsert.TrimStart(","c) & " ) VALUES ( " & iSQLValue.TrimStart(","c) & " )"
 
                                 .Connection = oConnSQL
                                 .CommandType = CommandType.Text
@@ -1617,7 +1618,7 @@ Partial Public Class Estimates
                                     End If
 
                                     If qbEstimateLineRet.Quantity <> "" Then
-                                        .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(qbEstimateLineRet.Quantity))
+                                        .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(qbEstimateLineRet.Quantity, Globalization.CultureInfo.InvariantCulture))
                                         iSQLInsert = iSQLInsert & ",Quantity"
                                         iSQLValue = iSQLValue & ",@Quantity"
                                     End If
@@ -1641,12 +1642,12 @@ Partial Public Class Estimates
                                     End If
 
                                     If qbEstimateLineRet.Rate <> "" Then
-                                        .Parameters.AddWithValue("@Rate", Convert.ToDecimal(qbEstimateLineRet.Rate))
+                                        .Parameters.AddWithValue("@Rate", Convert.ToDecimal(qbEstimateLineRet.Rate, Globalization.CultureInfo.InvariantCulture))
                                         iSQLInsert = iSQLInsert & ",Rate"
                                         iSQLValue = iSQLValue & ",@Rate"
                                     End If
                                     If qbEstimateLineRet.RatePercent <> "" Then
-                                        .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(qbEstimateLineRet.RatePercent))
+                                        .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(qbEstimateLineRet.RatePercent, Globalization.CultureInfo.InvariantCulture))
                                         iSQLInsert = iSQLInsert & ",RatePercent"
                                         iSQLValue = iSQLValue & ",@RatePercent"
                                     End If
@@ -1664,13 +1665,13 @@ Partial Public Class Estimates
                                     End If
 
                                     If qbEstimateLineRet.Amount <> "" Then
-                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(qbEstimateLineRet.Amount))
+                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(qbEstimateLineRet.Amount, Globalization.CultureInfo.InvariantCulture))
                                         iSQLInsert = iSQLInsert & ",Amount"
                                         iSQLValue = iSQLValue & ",@Amount"
                                     End If
 
                                     If qbEstimateLineRet.TaxAmount <> "" Then
-                                        .Parameters.AddWithValue("@TaxAmount", Convert.ToDecimal(qbEstimateLineRet.TaxAmount))
+                                        .Parameters.AddWithValue("@TaxAmount", Convert.ToDecimal(qbEstimateLineRet.TaxAmount, Globalization.CultureInfo.InvariantCulture))
                                         iSQLInsert = iSQLInsert & ",TaxAmount"
                                         iSQLValue = iSQLValue & ",@TaxAmount"
                                     End If
@@ -1712,12 +1713,12 @@ Partial Public Class Estimates
                                     End If
 
                                     If qbEstimateLineRet.MarkupRate <> "" Then
-                                        .Parameters.AddWithValue("@MarkupRate", Convert.ToDecimal(qbEstimateLineRet.MarkupRate))
+                                        .Parameters.AddWithValue("@MarkupRate", Convert.ToDecimal(qbEstimateLineRet.MarkupRate, Globalization.CultureInfo.InvariantCulture))
                                         iSQLInsert = iSQLInsert & ",MarkupRate"
                                         iSQLValue = iSQLValue & ",@MarkupRate"
                                     End If
                                     If qbEstimateLineRet.MarkupRatePercent <> "" Then
-                                        .Parameters.AddWithValue("@MarkupRatePercent", Convert.ToDecimal(qbEstimateLineRet.MarkupRatePercent))
+                                        .Parameters.AddWithValue("@MarkupRatePercent", Convert.ToDecimal(qbEstimateLineRet.MarkupRatePercent, Globalization.CultureInfo.InvariantCulture))
                                         iSQLInsert = iSQLInsert & ",MarkupRatePercent"
                                         iSQLValue = iSQLValue & ",@MarkupRatePercent"
                                     End If
@@ -1842,7 +1843,7 @@ Partial Public Class Estimates
                                         iSQLValue = iSQLValue & ",@SeqNum"
                                     End If
 
-                                    isql = isql & iSQLInsert & " ) VALUES ( " & iSQLValue & " )"
+                                    isql = isql & iSQLInsert.TrimStart(","c) & " ) VALUES ( " & iSQLValue.TrimStart(","c) & " )"
 
                                     .Connection = oConnSQL
                                     .CommandType = CommandType.Text
@@ -1854,6 +1855,7 @@ Partial Public Class Estimates
                             Next
                         Next
                     Catch ex As Exception
+                        If commandSQL IsNot Nothing Then commandSQL.Dispose()
                         'update error record
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & qbEstimate.TxnID & ". " & isql & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)

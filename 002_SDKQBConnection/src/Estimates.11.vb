@@ -295,11 +295,10 @@ Partial Public Class Estimates
                         End If
 
                         If qp.Subtotal <> "" Then
-                            ' Convert.ToDecimal parses with the current culture, so the text must
-                            ' use that culture's decimal separator. For example, under a culture
-                            ' that uses a comma for decimals and a period for grouping, "12.50" is
-                            ' read as 1250. Every decimal field below follows the same rule.
-                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(qp.Subtotal))
+                            ' Convert.ToDecimal parses with the invariant culture, so a period is
+                            ' always the decimal separator and "12.50" is read as 12.50 on any
+                            ' machine. Every decimal field below follows the same rule.
+                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(qp.Subtotal, Globalization.CultureInfo.InvariantCulture))
                             sSQLCmd = sSQLCmd & ",Subtotal=@Subtotal"
                         End If
 
@@ -314,17 +313,17 @@ Partial Public Class Estimates
                         End If
 
                         If qp.SalesTaxPercentage <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(qp.SalesTaxPercentage))
+                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(qp.SalesTaxPercentage, Globalization.CultureInfo.InvariantCulture))
                             sSQLCmd = sSQLCmd & ",SalesTaxPercentage=@SalesTaxPercentage"
                         End If
 
                         If qp.SalesTaxTotal <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(qp.SalesTaxTotal))
+                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(qp.SalesTaxTotal, Globalization.CultureInfo.InvariantCulture))
                             sSQLCmd = sSQLCmd & ",SalesTaxTotal=@SalesTaxTotal"
                         End If
 
                         If qp.TotalAmount <> "" Then
-                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(qp.TotalAmount))
+                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(qp.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                             sSQLCmd = sSQLCmd & ",TotalAmount=@TotalAmount"
                         End If
 
@@ -339,12 +338,12 @@ Partial Public Class Estimates
                         End If
 
                         If qp.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(qp.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(qp.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             sSQLCmd = sSQLCmd & ",ExchangeRate=@ExchangeRate"
                         End If
 
                         If qp.TotalAmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(qp.TotalAmountInHomeCurrency))
+                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(qp.TotalAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             sSQLCmd = sSQLCmd & ",TotalAmountInHomeCurrency=@TotalAmountInHomeCurrency"
                         End If
 
@@ -475,6 +474,7 @@ Partial Public Class Estimates
                         ' below never sets it, so a new row gets whatever the column default is.
                         .Parameters.AddWithValue("@LSData", "")
                         sSQLCmd = sSQLCmd & ",LSData=@LSData"
+                        sSQLCmd = sSQLCmd.Replace("UPDATE estimate Set ,", "UPDATE estimate Set ")
 
                         ' UserData is written only when the incoming value is non-empty. A blank
                         ' UserData leaves the value already stored in the row as it is.
@@ -483,14 +483,12 @@ Partial Public Class Estimates
                             sSQLCmd = sSQLCmd & ",UserData=@UserData"
                         End If
 
-                        If qp.TxnID <> "" Then
-                            .Parameters.AddWithValue("@TxnID", qp.TxnID)
-                            ' The WHERE clause is appended last. Any new SET column has to be
-                            ' added above this block, or its text would land after WHERE. Every
-                            ' row whose TxnID matches is updated, so duplicate rows all receive
-                            ' the same values.
-                            sSQLCmd = sSQLCmd & " WHERE TxnID=@TxnID"
-                        End If
+                        .Parameters.AddWithValue("@TxnID", If(qp.TxnID, ""))
+                        ' The WHERE clause is appended last. Any new SET column has to be
+                        ' added above this block, or its text would land after WHERE. Every
+                        ' row whose TxnID matches is updated, so duplicate rows all receive
+                        ' the same values.
+                        sSQLCmd = sSQLCmd & " WHERE TxnID=@TxnID"
 
 
                         ' oConnMySQL has to be open before this method runs. Every command here
@@ -502,7 +500,7 @@ Partial Public Class Estimates
                     End With
 
                     ' An exception here skips the counter and the Dispose below and goes straight
-                    ' to the Catch.
+                    ' to the Catch, which disposes the command.
                     commandMySQL.ExecuteNonQuery()
 
                     commandMySQL.Dispose()
@@ -780,7 +778,7 @@ Partial Public Class Estimates
                         End If
 
                         If qp.Subtotal <> "" Then
-                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(qp.Subtotal))
+                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(qp.Subtotal, Globalization.CultureInfo.InvariantCulture))
                             sqlSelectString = sqlSelectString & ",Subtotal"
                             sqlValuesString = sqlValuesString & ",@Subtotal"
                         End If
@@ -798,19 +796,19 @@ Partial Public Class Estimates
                         End If
 
                         If qp.SalesTaxPercentage <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(qp.SalesTaxPercentage))
+                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(qp.SalesTaxPercentage, Globalization.CultureInfo.InvariantCulture))
                             sqlSelectString = sqlSelectString & ",SalesTaxPercentage"
                             sqlValuesString = sqlValuesString & ",@SalesTaxPercentage"
                         End If
 
                         If qp.SalesTaxTotal <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(qp.SalesTaxTotal))
+                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(qp.SalesTaxTotal, Globalization.CultureInfo.InvariantCulture))
                             sqlSelectString = sqlSelectString & ",SalesTaxTotal"
                             sqlValuesString = sqlValuesString & ",@SalesTaxTotal"
                         End If
 
                         If qp.TotalAmount <> "" Then
-                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(qp.TotalAmount))
+                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(qp.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                             sqlSelectString = sqlSelectString & ",TotalAmount"
                             sqlValuesString = sqlValuesString & ",@TotalAmount"
                         End If
@@ -828,13 +826,13 @@ Partial Public Class Estimates
                         End If
 
                         If qp.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(qp.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(qp.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             sqlSelectString = sqlSelectString & ",ExchangeRate"
                             sqlValuesString = sqlValuesString & ",@ExchangeRate"
                         End If
 
                         If qp.TotalAmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(qp.TotalAmountInHomeCurrency))
+                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(qp.TotalAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             sqlSelectString = sqlSelectString & ",TotalAmountInHomeCurrency"
                             sqlValuesString = sqlValuesString & ",@TotalAmountInHomeCurrency"
                         End If
@@ -993,7 +991,7 @@ Partial Public Class Estimates
 
                         ' The two lists are joined here. The spaces around the parentheses carry
                         ' no meaning; only matching order and count between the lists matter.
-                        sSQLCmd = sSQLCmd & sqlSelectString & " ) VALUES ( " & sqlValuesString & " )"
+                        sSQLCmd = sSQLCmd & sqlSelectString.TrimStart(","c) & " ) VALUES ( " & sqlValuesString.TrimStart(","c) & " )"
 
                         .Connection = oConnMySQL
                         .CommandType = CommandType.Text
@@ -1002,7 +1000,7 @@ Partial Public Class Estimates
                     End With
 
                     ' An exception here skips the counter and the Dispose below and goes straight
-                    ' to the Catch.
+                    ' to the Catch, which disposes the command.
                     commandMySQL.ExecuteNonQuery()
 
                     commandMySQL.Dispose()
@@ -1014,6 +1012,7 @@ Partial Public Class Estimates
                 End If
 
             Catch ex As Exception
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 ' The log holds the statement text with its @ placeholders, not the parameter
                 ' values, plus the TxnID and the exception message. After this the loop goes on
                 ' with the next estimate, so one bad record does not stop the batch.
@@ -1115,7 +1114,7 @@ Partial Public Class Estimates
                                 End If
 
                                 If qpd.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(qpd.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(qpd.Amount, Globalization.CultureInfo.InvariantCulture))
                                     sqlSelectString = sqlSelectString & ",Amount"
                                     sqlValuesString = sqlValuesString & ",@Amount"
                                 End If
@@ -1138,7 +1137,7 @@ Partial Public Class Estimates
 
                                 ' TxnID comes first without a comma, and every optional column
                                 ' after it carries one.
-                                sSQLCmd = sSQLCmd & sqlSelectString & " ) VALUES ( " & sqlValuesString & " )"
+                                sSQLCmd = sSQLCmd & sqlSelectString.TrimStart(","c) & " ) VALUES ( " & sqlValuesString.TrimStart(","c) & " )"
 
                                 .Connection = oConnMySQL
                                 .CommandType = CommandType.Text
@@ -1153,6 +1152,7 @@ Partial Public Class Estimates
                             commandMySQL.Dispose()
                         Next
                     Catch ex As Exception
+                        If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                         ' A failure ends only this estimate's linked-transaction list. The pass
                         ' continues with the next estimate, and the rows already deleted for this
                         ' one are not restored.
@@ -1237,10 +1237,10 @@ Partial Public Class Estimates
 
                                 If qpd.Quantity <> "" Then
                                     ' Quantity, Rate, RatePercent, Amount, TaxAmount and the
-                                    ' markup values all parse with the current culture. Text that
+                                    ' markup values all parse with the invariant culture. Text that
                                     ' cannot be parsed ends the rest of this estimate's lines in
                                     ' the Catch.
-                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(qpd.Quantity))
+                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(qpd.Quantity, Globalization.CultureInfo.InvariantCulture))
                                     sqlSelectString = sqlSelectString & ",Quantity"
                                     sqlValuesString = sqlValuesString & ",@Quantity"
                                 End If
@@ -1264,13 +1264,13 @@ Partial Public Class Estimates
                                 End If
 
                                 If qpd.Rate <> "" Then
-                                    .Parameters.AddWithValue("@Rate", Convert.ToDecimal(qpd.Rate))
+                                    .Parameters.AddWithValue("@Rate", Convert.ToDecimal(qpd.Rate, Globalization.CultureInfo.InvariantCulture))
                                     sqlSelectString = sqlSelectString & ",Rate"
                                     sqlValuesString = sqlValuesString & ",@Rate"
                                 End If
 
                                 If qpd.RatePercent <> "" Then
-                                    .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(qpd.RatePercent))
+                                    .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(qpd.RatePercent, Globalization.CultureInfo.InvariantCulture))
                                     sqlSelectString = sqlSelectString & ",RatePercent"
                                     sqlValuesString = sqlValuesString & ",@RatePercent"
                                 End If
@@ -1288,13 +1288,13 @@ Partial Public Class Estimates
                                 End If
 
                                 If qpd.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(qpd.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(qpd.Amount, Globalization.CultureInfo.InvariantCulture))
                                     sqlSelectString = sqlSelectString & ",Amount"
                                     sqlValuesString = sqlValuesString & ",@Amount"
                                 End If
 
                                 If qpd.TaxAmount <> "" Then
-                                    .Parameters.AddWithValue("@TaxAmount", Convert.ToDecimal(qpd.TaxAmount))
+                                    .Parameters.AddWithValue("@TaxAmount", Convert.ToDecimal(qpd.TaxAmount, Globalization.CultureInfo.InvariantCulture))
                                     sqlSelectString = sqlSelectString & ",TaxAmount"
                                     sqlValuesString = sqlValuesString & ",@TaxAmount"
                                 End If
@@ -1336,13 +1336,13 @@ Partial Public Class Estimates
                                 End If
 
                                 If qpd.MarkupRate <> "" Then
-                                    .Parameters.AddWithValue("@MarkupRate", Convert.ToDecimal(qpd.MarkupRate))
+                                    .Parameters.AddWithValue("@MarkupRate", Convert.ToDecimal(qpd.MarkupRate, Globalization.CultureInfo.InvariantCulture))
                                     sqlSelectString = sqlSelectString & ",MarkupRate"
                                     sqlValuesString = sqlValuesString & ",@MarkupRate"
                                 End If
 
                                 If qpd.MarkupRatePercent <> "" Then
-                                    .Parameters.AddWithValue("@MarkupRatePercent", Convert.ToDecimal(qpd.MarkupRatePercent))
+                                    .Parameters.AddWithValue("@MarkupRatePercent", Convert.ToDecimal(qpd.MarkupRatePercent, Globalization.CultureInfo.InvariantCulture))
                                     sqlSelectString = sqlSelectString & ",MarkupRatePercent"
                                     sqlValuesString = sqlValuesString & ",@MarkupRatePercent"
                                 End If
@@ -1469,7 +1469,7 @@ Partial Public Class Estimates
 
                                 ' The lists are joined the same way as in the header INSERT; the
                                 ' order and count must match between them.
-                                sSQLCmd = sSQLCmd & sqlSelectString & " ) VALUES ( " & sqlValuesString & " )"
+                                sSQLCmd = sSQLCmd & sqlSelectString.TrimStart(","c) & " ) VALUES ( " & sqlValuesString.TrimStart(","c) & " )"
 
                                 .Connection = oConnMySQL
                                 .CommandType = CommandType.Text
@@ -1484,6 +1484,7 @@ Partial Public Class Estimates
                             commandMySQL.Dispose()
                         Next
                     Catch ex As Exception
+                        If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                         ' A failure ends the remaining lines of this estimate only. The next
                         ' estimate's lines are still written.
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & qp.TxnID & ". " & sSQLCmd & " " & ex.Message, gMyName, False)
@@ -1576,7 +1577,7 @@ Partial Public Class Estimates
                                 End If
 
                                 If qpd.Quantity <> "" Then
-                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(qpd.Quantity))
+                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(qpd.Quantity, Globalization.CultureInfo.InvariantCulture))
                                     sqlSelectString = sqlSelectString & ",Quantity"
                                     sqlValuesString = sqlValuesString & ",@Quantity"
                                 End If
@@ -1609,7 +1610,7 @@ Partial Public Class Estimates
                                 End If
 
                                 If qpd.TotalAmount <> "" Then
-                                    .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(qpd.TotalAmount))
+                                    .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(qpd.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                                     sqlSelectString = sqlSelectString & ",TotalAmount"
                                     sqlValuesString = sqlValuesString & ",@TotalAmount"
                                 End If
@@ -1723,7 +1724,7 @@ Partial Public Class Estimates
                                 End If
 
                                 ' The lists are joined the same way as in the header INSERT.
-                                sSQLCmd = sSQLCmd & sqlSelectString & " ) VALUES ( " & sqlValuesString & " )"
+                                sSQLCmd = sSQLCmd & sqlSelectString.TrimStart(","c) & " ) VALUES ( " & sqlValuesString.TrimStart(","c) & " )"
 
                                 .Connection = oConnMySQL
                                 .CommandType = CommandType.Text
@@ -1783,7 +1784,7 @@ Partial Public Class Estimates
                                     End If
 
                                     If qpl.Quantity <> "" Then
-                                        .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(qpl.Quantity))
+                                        .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(qpl.Quantity, Globalization.CultureInfo.InvariantCulture))
                                         sqlSelectString = sqlSelectString & ",Quantity"
                                         sqlValuesString = sqlValuesString & ",@Quantity"
                                     End If
@@ -1807,13 +1808,13 @@ Partial Public Class Estimates
                                     End If
 
                                     If qpl.Rate <> "" Then
-                                        .Parameters.AddWithValue("@Rate", Convert.ToDecimal(qpl.Rate))
+                                        .Parameters.AddWithValue("@Rate", Convert.ToDecimal(qpl.Rate, Globalization.CultureInfo.InvariantCulture))
                                         sqlSelectString = sqlSelectString & ",Rate"
                                         sqlValuesString = sqlValuesString & ",@Rate"
                                     End If
 
                                     If qpl.RatePercent <> "" Then
-                                        .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(qpl.RatePercent))
+                                        .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(qpl.RatePercent, Globalization.CultureInfo.InvariantCulture))
                                         sqlSelectString = sqlSelectString & ",RatePercent"
                                         sqlValuesString = sqlValuesString & ",@RatePercent"
                                     End If
@@ -1831,13 +1832,13 @@ Partial Public Class Estimates
                                     End If
 
                                     If qpl.Amount <> "" Then
-                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(qpl.Amount))
+                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(qpl.Amount, Globalization.CultureInfo.InvariantCulture))
                                         sqlSelectString = sqlSelectString & ",Amount"
                                         sqlValuesString = sqlValuesString & ",@Amount"
                                     End If
 
                                     If qpl.TaxAmount <> "" Then
-                                        .Parameters.AddWithValue("@TaxAmount", Convert.ToDecimal(qpl.TaxAmount))
+                                        .Parameters.AddWithValue("@TaxAmount", Convert.ToDecimal(qpl.TaxAmount, Globalization.CultureInfo.InvariantCulture))
                                         sqlSelectString = sqlSelectString & ",TaxAmount"
                                         sqlValuesString = sqlValuesString & ",@TaxAmount"
                                     End If
@@ -1879,13 +1880,13 @@ Partial Public Class Estimates
                                     End If
 
                                     If qpl.MarkupRate <> "" Then
-                                        .Parameters.AddWithValue("@MarkupRate", Convert.ToDecimal(qpl.MarkupRate))
+                                        .Parameters.AddWithValue("@MarkupRate", Convert.ToDecimal(qpl.MarkupRate, Globalization.CultureInfo.InvariantCulture))
                                         sqlSelectString = sqlSelectString & ",MarkupRate"
                                         sqlValuesString = sqlValuesString & ",@MarkupRate"
                                     End If
 
                                     If qpl.MarkupRatePercent <> "" Then
-                                        .Parameters.AddWithValue("@MarkupRatePercent", Convert.ToDecimal(qpl.MarkupRatePercent))
+                                        .Parameters.AddWithValue("@MarkupRatePercent", Convert.ToDecimal(qpl.MarkupRatePercent, Globalization.CultureInfo.InvariantCulture))
                                         sqlSelectString = sqlSelectString & ",MarkupRatePercent"
                                         sqlValuesString = sqlValuesString & ",@MarkupRatePercent"
                                     End If
@@ -2015,7 +2016,7 @@ Partial Public Class Estimates
                                     ' Each member line is inserted right after its group row, so a
                                     ' failure here still leaves the group row and any earlier
                                     ' member lines in place.
-                                    sSQLCmd = sSQLCmd & sqlSelectString & " ) VALUES ( " & sqlValuesString & " )"
+                                    sSQLCmd = sSQLCmd & sqlSelectString.TrimStart(","c) & " ) VALUES ( " & sqlValuesString.TrimStart(","c) & " )"
 
                                     .Connection = oConnMySQL
                                     .CommandType = CommandType.Text
@@ -2029,6 +2030,7 @@ Partial Public Class Estimates
                             Next
                         Next
                     Catch ex As Exception
+                        If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                         ' The group loop and its member-line loop share this one Try. A failure in
                         ' any member line also ends the remaining groups of this estimate; the
                         ' pass then moves on to the next estimate.

@@ -238,7 +238,7 @@ Partial Public Class Estimates
                         End If
 
                         If pEstimateRet.Subtotal <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Subtotal", Convert.ToDecimal(pEstimateRet.Subtotal)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Subtotal", Convert.ToDecimal(pEstimateRet.Subtotal, Globalization.CultureInfo.InvariantCulture)))
                             strOraSQL += ",Subtotal=:Subtotal"
                         End If
 
@@ -253,17 +253,17 @@ Partial Public Class Estimates
                         End If
 
                         If pEstimateRet.SalesTaxPercentage <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("SalesTaxPercentage", Convert.ToDecimal(pEstimateRet.SalesTaxPercentage)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("SalesTaxPercentage", Convert.ToDecimal(pEstimateRet.SalesTaxPercentage, Globalization.CultureInfo.InvariantCulture)))
                             strOraSQL += ",SalesTaxPercentage=:SalesTaxPercentage"
                         End If
 
                         If pEstimateRet.SalesTaxTotal <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("SalesTaxTotal", Convert.ToDecimal(pEstimateRet.SalesTaxTotal)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("SalesTaxTotal", Convert.ToDecimal(pEstimateRet.SalesTaxTotal, Globalization.CultureInfo.InvariantCulture)))
                             strOraSQL += ",SalesTaxTotal=:SalesTaxTotal"
                         End If
 
                         If pEstimateRet.TotalAmount <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TotalAmount", Convert.ToDecimal(pEstimateRet.TotalAmount)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TotalAmount", Convert.ToDecimal(pEstimateRet.TotalAmount, Globalization.CultureInfo.InvariantCulture)))
                             strOraSQL += ",TotalAmount=:TotalAmount"
                         End If
 
@@ -278,12 +278,12 @@ Partial Public Class Estimates
                         End If
 
                         If pEstimateRet.ExchangeRate <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ExchangeRate", Convert.ToDecimal(pEstimateRet.ExchangeRate)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ExchangeRate", Convert.ToDecimal(pEstimateRet.ExchangeRate, Globalization.CultureInfo.InvariantCulture)))
                             strOraSQL += ",ExchangeRate=:ExchangeRate"
                         End If
 
                         If pEstimateRet.TotalAmountInHomeCurrency <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TotalAmountInHomeCurrency", Convert.ToDecimal(pEstimateRet.TotalAmountInHomeCurrency)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TotalAmountInHomeCurrency", Convert.ToDecimal(pEstimateRet.TotalAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture)))
                             strOraSQL += ",TotalAmountInHomeCurrency=:TotalAmountInHomeCurrency"
                         End If
 
@@ -409,6 +409,7 @@ Partial Public Class Estimates
 
                         .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("LSData", ""))
                         strOraSQL += ",LSData=:LSData"
+                        strOraSQL = strOraSQL.Replace("UPDATE estimate Set ,", "UPDATE estimate Set ")
 
                         If pEstimateRet.UserData <> "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("UserData", pEstimateRet.UserData))
@@ -416,10 +417,8 @@ Partial Public Class Estimates
                         End If
 
 
-                        If pEstimateRet.TxnID <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TxnID", pEstimateRet.TxnID))
-                            strOraSQL += " WHERE TxnID=:TxnID"
-                        End If
+                        .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TxnID", If(pEstimateRet.TxnID, "")))
+                        strOraSQL += " WHERE TxnID=:TxnID"
                         .Connection = oConnOracle
                         .CommandType = CommandType.Text
                         .CommandText = strOraSQL
@@ -683,7 +682,7 @@ Partial Public Class Estimates
                         End If
 
                         If pEstimateRet.Subtotal <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Subtotal", Convert.ToDecimal(pEstimateRet.Subtotal)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Subtotal", Convert.ToDecimal(pEstimateRet.Subtotal, Globalization.CultureInfo.InvariantCulture)))
                             strOraSQLType += ",Subtotal"
                             strOraSQLID += ",:Subtotal"
                         End If
@@ -701,19 +700,19 @@ Partial Public Class Estimates
                         End If
 
                         If pEstimateRet.SalesTaxPercentage <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("SalesTaxPercentage", Convert.ToDecimal(pEstimateRet.SalesTaxPercentage)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("SalesTaxPercentage", Convert.ToDecimal(pEstimateRet.SalesTaxPercentage, Globalization.CultureInfo.InvariantCulture)))
                             strOraSQLType += ",SalesTaxPercentage"
                             strOraSQLID += ",:SalesTaxPercentage"
                         End If
 
                         If pEstimateRet.SalesTaxTotal <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("SalesTaxTotal", Convert.ToDecimal(pEstimateRet.SalesTaxTotal)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("SalesTaxTotal", Convert.ToDecimal(pEstimateRet.SalesTaxTotal, Globalization.CultureInfo.InvariantCulture)))
                             strOraSQLType += ",SalesTaxTotal"
                             strOraSQLID += ",:SalesTaxTotal"
                         End If
 
                         If pEstimateRet.TotalAmount <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TotalAmount", Convert.ToDecimal(pEstimateRet.TotalAmount)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TotalAmount", Convert.ToDecimal(pEstimateRet.TotalAmount, Globalization.CultureInfo.InvariantCulture)))
                             strOraSQLType += ",TotalAmount"
                             strOraSQLID += ",:TotalAmount"
                         End If
@@ -731,13 +730,13 @@ Partial Public Class Estimates
                         End If
 
                         If pEstimateRet.ExchangeRate <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ExchangeRate", Convert.ToDecimal(pEstimateRet.ExchangeRate)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ExchangeRate", Convert.ToDecimal(pEstimateRet.ExchangeRate, Globalization.CultureInfo.InvariantCulture)))
                             strOraSQLType += ",ExchangeRate"
                             strOraSQLID += ",:ExchangeRate"
                         End If
 
                         If pEstimateRet.TotalAmountInHomeCurrency <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TotalAmountInHomeCurrency", Convert.ToDecimal(pEstimateRet.TotalAmountInHomeCurrency)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TotalAmountInHomeCurrency", Convert.ToDecimal(pEstimateRet.TotalAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture)))
                             strOraSQLType += ",TotalAmountInHomeCurrency"
                             strOraSQLID += ",:TotalAmountInHomeCurrency"
                         End If
@@ -891,7 +890,7 @@ Partial Public Class Estimates
                             strOraSQLType += ",UserData"
                             strOraSQLID += ",:UserData"
                         End If
-                        strOraSQL += strOraSQLType + " ) VALUES ( " + strOraSQLID + " )"
+                        strOraSQL += strOraSQLType.TrimStart(","c) + " ) VALUES ( " + strOraSQLID.TrimStart(","c) + " )"
                         .Connection = oConnOracle
                         .CommandType = CommandType.Text
                         .CommandText = strOraSQL
@@ -963,7 +962,7 @@ Partial Public Class Estimates
                                     strOraSQLID += ",:LinkType"
                                 End If
                                 If cEstimateRet.Amount <> "" Then
-                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Amount", Convert.ToDecimal(cEstimateRet.Amount)))
+                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Amount", Convert.ToDecimal(cEstimateRet.Amount, Globalization.CultureInfo.InvariantCulture)))
                                     strOraSQLType += ",Amount"
                                     strOraSQLID += ",:Amount"
                                 End If
@@ -977,7 +976,7 @@ Partial Public Class Estimates
                                     strOraSQLType += ",SeqNum"
                                     strOraSQLID += ",:SeqNum"
                                 End If
-                                strOraSQL += strOraSQLType + " ) VALUES ( " + strOraSQLID + " )"
+                                strOraSQL += strOraSQLType.TrimStart(","c) + " ) VALUES ( " + strOraSQLID.TrimStart(","c) + " )"
                                 .Connection = oConnOracle
                                 .CommandType = CommandType.Text
                                 .CommandText = strOraSQL
@@ -1038,7 +1037,7 @@ Partial Public Class Estimates
                                     strOraSQLID += ",:Description"
                                 End If
                                 If cEstimateRet.Quantity <> "" Then
-                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Quantity", Convert.ToDecimal(cEstimateRet.Quantity)))
+                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Quantity", Convert.ToDecimal(cEstimateRet.Quantity, Globalization.CultureInfo.InvariantCulture)))
                                     strOraSQLType += ",Quantity"
                                     strOraSQLID += ",:Quantity"
                                 End If
@@ -1058,12 +1057,12 @@ Partial Public Class Estimates
                                     strOraSQLID += ",:OverrideUOMSetRef_FullName"
                                 End If
                                 If cEstimateRet.Rate <> "" Then
-                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Rate", Convert.ToDecimal(cEstimateRet.Rate)))
+                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Rate", Convert.ToDecimal(cEstimateRet.Rate, Globalization.CultureInfo.InvariantCulture)))
                                     strOraSQLType += ",Rate"
                                     strOraSQLID += ",:Rate"
                                 End If
                                 If cEstimateRet.RatePercent <> "" Then
-                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("RatePercent", Convert.ToDecimal(cEstimateRet.RatePercent)))
+                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("RatePercent", Convert.ToDecimal(cEstimateRet.RatePercent, Globalization.CultureInfo.InvariantCulture)))
                                     strOraSQLType += ",RatePercent"
                                     strOraSQLID += ",:RatePercent"
                                 End If
@@ -1078,12 +1077,12 @@ Partial Public Class Estimates
                                     strOraSQLID += ",:ClassRef_FullName"
                                 End If
                                 If cEstimateRet.Amount <> "" Then
-                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Amount", Convert.ToDecimal(cEstimateRet.Amount)))
+                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Amount", Convert.ToDecimal(cEstimateRet.Amount, Globalization.CultureInfo.InvariantCulture)))
                                     strOraSQLType += ",Amount"
                                     strOraSQLID += ",:Amount"
                                 End If
                                 If cEstimateRet.TaxAmount <> "" Then
-                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TaxAmount", Convert.ToDecimal(cEstimateRet.TaxAmount)))
+                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TaxAmount", Convert.ToDecimal(cEstimateRet.TaxAmount, Globalization.CultureInfo.InvariantCulture)))
                                     strOraSQLType += ",TaxAmount"
                                     strOraSQLID += ",:TaxAmount"
                                 End If
@@ -1118,12 +1117,12 @@ Partial Public Class Estimates
                                     strOraSQLID += ",:SalesTaxCodeRef_FullName"
                                 End If
                                 If cEstimateRet.MarkupRate <> "" Then
-                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("MarkupRate", Convert.ToDecimal(cEstimateRet.MarkupRate)))
+                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("MarkupRate", Convert.ToDecimal(cEstimateRet.MarkupRate, Globalization.CultureInfo.InvariantCulture)))
                                     strOraSQLType += ",MarkupRate"
                                     strOraSQLID += ",:MarkupRate"
                                 End If
                                 If cEstimateRet.MarkupRatePercent <> "" Then
-                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("MarkupRatePercent", Convert.ToDecimal(cEstimateRet.MarkupRatePercent)))
+                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("MarkupRatePercent", Convert.ToDecimal(cEstimateRet.MarkupRatePercent, Globalization.CultureInfo.InvariantCulture)))
                                     strOraSQLType += ",MarkupRatePercent"
                                     strOraSQLID += ",:MarkupRatePercent"
                                 End If
@@ -1227,7 +1226,7 @@ Partial Public Class Estimates
                                     strOraSQLType += ",SeqNum"
                                     strOraSQLID += ",:SeqNum"
                                 End If
-                                strOraSQL += strOraSQLType + " ) VALUES ( " + strOraSQLID + " )"
+                                strOraSQL += strOraSQLType.TrimStart(","c) + " ) VALUES ( " + strOraSQLID.TrimStart(","c) + " )"
                                 .Connection = oConnOracle
                                 .CommandType = CommandType.Text
                                 .CommandText = strOraSQL
@@ -1294,7 +1293,7 @@ Partial Public Class Estimates
                                     strOraSQLID += ",:Description"
                                 End If
                                 If cEstimateRet.Quantity <> "" Then
-                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Quantity", Convert.ToDecimal(cEstimateRet.Quantity)))
+                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Quantity", Convert.ToDecimal(cEstimateRet.Quantity, Globalization.CultureInfo.InvariantCulture)))
                                     strOraSQLType += ",Quantity"
                                     strOraSQLID += ",:Quantity"
                                 End If
@@ -1319,7 +1318,7 @@ Partial Public Class Estimates
                                     strOraSQLID += ",:IsPrintItemsInGroup"
                                 End If
                                 If cEstimateRet.TotalAmount <> "" Then
-                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TotalAmount", Convert.ToDecimal(cEstimateRet.TotalAmount)))
+                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TotalAmount", Convert.ToDecimal(cEstimateRet.TotalAmount, Globalization.CultureInfo.InvariantCulture)))
                                     strOraSQLType += ",TotalAmount"
                                     strOraSQLID += ",:TotalAmount"
                                 End If
@@ -1413,7 +1412,7 @@ Partial Public Class Estimates
                                     strOraSQLType += ",SeqNum"
                                     strOraSQLID += ",:SeqNum"
                                 End If
-                                strOraSQL += strOraSQLType + " ) VALUES ( " + strOraSQLID + " )"
+                                strOraSQL += strOraSQLType.TrimStart(","c) + " ) VALUES ( " + strOraSQLID.TrimStart(","c) + " )"
                                 .Connection = oConnOracle
                                 .CommandType = CommandType.Text
                                 .CommandText = strOraSQL
@@ -1451,7 +1450,7 @@ Partial Public Class Estimates
                                         strOraSQLID += ",:Description"
                                     End If
                                     If pEstimateGroupRet1.Quantity <> "" Then
-                                        .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Quantity", Convert.ToDecimal(pEstimateGroupRet1.Quantity)))
+                                        .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Quantity", Convert.ToDecimal(pEstimateGroupRet1.Quantity, Globalization.CultureInfo.InvariantCulture)))
                                         strOraSQLType += ",Quantity"
                                         strOraSQLID += ",:Quantity"
                                     End If
@@ -1471,12 +1470,12 @@ Partial Public Class Estimates
                                         strOraSQLID += ",:OverrideUOMSetRef_FullName"
                                     End If
                                     If pEstimateGroupRet1.Rate <> "" Then
-                                        .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Rate", Convert.ToDecimal(pEstimateGroupRet1.Rate)))
+                                        .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Rate", Convert.ToDecimal(pEstimateGroupRet1.Rate, Globalization.CultureInfo.InvariantCulture)))
                                         strOraSQLType += ",Rate"
                                         strOraSQLID += ",:Rate"
                                     End If
                                     If pEstimateGroupRet1.RatePercent <> "" Then
-                                        .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("RatePercent", Convert.ToDecimal(pEstimateGroupRet1.RatePercent)))
+                                        .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("RatePercent", Convert.ToDecimal(pEstimateGroupRet1.RatePercent, Globalization.CultureInfo.InvariantCulture)))
                                         strOraSQLType += ",RatePercent"
                                         strOraSQLID += ",:RatePercent"
                                     End If
@@ -1491,12 +1490,12 @@ Partial Public Class Estimates
                                         strOraSQLID += ",:ClassRef_FullName"
                                     End If
                                     If pEstimateGroupRet1.Amount <> "" Then
-                                        .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Amount", Convert.ToDecimal(pEstimateGroupRet1.Amount)))
+                                        .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Amount", Convert.ToDecimal(pEstimateGroupRet1.Amount, Globalization.CultureInfo.InvariantCulture)))
                                         strOraSQLType += ",Amount"
                                         strOraSQLID += ",:Amount"
                                     End If
                                     If pEstimateGroupRet1.TaxAmount <> "" Then
-                                        .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TaxAmount", Convert.ToDecimal(pEstimateGroupRet1.TaxAmount)))
+                                        .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TaxAmount", Convert.ToDecimal(pEstimateGroupRet1.TaxAmount, Globalization.CultureInfo.InvariantCulture)))
                                         strOraSQLType += ",TaxAmount"
                                         strOraSQLID += ",:TaxAmount"
                                     End If
@@ -1531,12 +1530,12 @@ Partial Public Class Estimates
                                         strOraSQLID += ",:SalesTaxCodeRef_FullName"
                                     End If
                                     If pEstimateGroupRet1.MarkupRate <> "" Then
-                                        .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("MarkupRate", Convert.ToDecimal(pEstimateGroupRet1.MarkupRate)))
+                                        .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("MarkupRate", Convert.ToDecimal(pEstimateGroupRet1.MarkupRate, Globalization.CultureInfo.InvariantCulture)))
                                         strOraSQLType += ",MarkupRate"
                                         strOraSQLID += ",:MarkupRate"
                                     End If
                                     If pEstimateGroupRet1.MarkupRatePercent <> "" Then
-                                        .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("MarkupRatePercent", Convert.ToDecimal(pEstimateGroupRet1.MarkupRatePercent)))
+                                        .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("MarkupRatePercent", Convert.ToDecimal(pEstimateGroupRet1.MarkupRatePercent, Globalization.CultureInfo.InvariantCulture)))
                                         strOraSQLType += ",MarkupRatePercent"
                                         strOraSQLID += ",:MarkupRatePercent"
                                     End If
@@ -1640,7 +1639,7 @@ Partial Public Class Estimates
                                         strOraSQLType += ",SeqNum"
                                         strOraSQLID += ",:SeqNum"
                                     End If
-                                    strOraSQL += strOraSQLType + " ) VALUES ( " + strOraSQLID + " )"
+                                    strOraSQL += strOraSQLType.TrimStart(","c) + " ) VALUES ( " + strOraSQLID.TrimStart(","c) + " )"
                                     .Connection = oConnOracle
                                     .CommandType = CommandType.Text
                                     .CommandText = strOraSQL

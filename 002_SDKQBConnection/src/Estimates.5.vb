@@ -413,7 +413,7 @@ Partial Public Class Estimates
                     gResponse = gXmlBuilder.NewSendRequest()
                     GetAttributesFromModRs("DataExt")
                     If gStatusSeverity = "Error" Then
-                        NewError(TableNameQB, "UpdateCustomFields", gStatusSeverity, _sendEstimate.TxnID, errorList)
+                        NewError(TableNameQB, "UpdateCustomFields", gStatusMessage, _sendEstimate.TxnID, errorList)
                     End If
                     ' This flag is set after each DataExt request that returns without an
                     ' exception, whatever its severity. True means at least one custom field

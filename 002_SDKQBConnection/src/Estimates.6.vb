@@ -280,8 +280,8 @@ Partial Public Class Estimates
                     Return
                 End If
 
-                ' Reading pauses while more than 10 raw responses are waiting.
-                While mResponseQueue.Count > 10
+                ' Reading pauses while more than 10 parsed blocks are waiting to be written.
+                While mEstimateParsedQueue.Count > 10
                     Thread.Sleep(100)
                 End While
 

@@ -377,7 +377,7 @@ Partial Public Class Estimates
                         Else
                             ' This message gets an extra warning, and the error below is still
                             ' logged.
-                            If gStatusMessage = "A query request didn't find a matching object in QuickBooks" Then
+                            If gStatusMessage = "A query request did not find a matching object in QuickBooks" Then
                                 glog.LogEntry(gWarning, "Estimate is empty or not supported for your version of QuickBooks. " & gStatusMessage, gMyName, False)
                             End If
                             glog.LogEntry(gError, "Error Populating  Estimate   Table. " & gStatusMessage, gMyName, False)

@@ -241,9 +241,9 @@ Partial Public Class Estimates
                             SQLStmt = SQLStmt & ",FOB=@FOB"
                         End If
                         If dataRecord.Subtotal <> "" Then
-                            ' Convert.ToDecimal uses the current culture's decimal separator. Text
+                            ' Convert.ToDecimal uses the invariant culture's decimal separator. Text
                             ' that does not parse throws and skips the record.
-                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(dataRecord.Subtotal))
+                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(dataRecord.Subtotal, Globalization.CultureInfo.InvariantCulture))
                             SQLStmt = SQLStmt & ",Subtotal=@Subtotal"
                         End If
                         If dataRecord.ItemSalesTaxRef_ListID <> "" Then
@@ -255,15 +255,15 @@ Partial Public Class Estimates
                             SQLStmt = SQLStmt & ",ItemSalesTaxRef_FullName=@ItemSalesTaxRef_FullName"
                         End If
                         If dataRecord.SalesTaxPercentage <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(dataRecord.SalesTaxPercentage))
+                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(dataRecord.SalesTaxPercentage, Globalization.CultureInfo.InvariantCulture))
                             SQLStmt = SQLStmt & ",SalesTaxPercentage=@SalesTaxPercentage"
                         End If
                         If dataRecord.SalesTaxTotal <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(dataRecord.SalesTaxTotal))
+                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(dataRecord.SalesTaxTotal, Globalization.CultureInfo.InvariantCulture))
                             SQLStmt = SQLStmt & ",SalesTaxTotal=@SalesTaxTotal"
                         End If
                         If dataRecord.TotalAmount <> "" Then
-                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(dataRecord.TotalAmount))
+                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(dataRecord.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                             SQLStmt = SQLStmt & ",TotalAmount=@TotalAmount"
                         End If
                         If dataRecord.CurrencyRef_ListID <> "" Then
@@ -275,11 +275,11 @@ Partial Public Class Estimates
                             SQLStmt = SQLStmt & ",CurrencyRef_FullName=@CurrencyRef_FullName"
                         End If
                         If dataRecord.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(dataRecord.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(dataRecord.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             SQLStmt = SQLStmt & ",ExchangeRate=@ExchangeRate"
                         End If
                         If dataRecord.TotalAmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(dataRecord.TotalAmountInHomeCurrency))
+                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(dataRecord.TotalAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             SQLStmt = SQLStmt & ",TotalAmountInHomeCurrency=@TotalAmountInHomeCurrency"
                         End If
                         If dataRecord.Memo <> "" Then
@@ -384,6 +384,7 @@ Partial Public Class Estimates
                         ' update resets it to an empty string.
                         .Parameters.AddWithValue("@LSData", "")
                         SQLStmt = SQLStmt & ",LSData=@LSData"
+                        SQLStmt = SQLStmt.Replace("UPDATE estimate Set ,", "UPDATE estimate Set ")
 
                         If dataRecord.UserData <> "" Then
                             .Parameters.AddWithValue("@UserData", dataRecord.UserData)
@@ -392,10 +393,8 @@ Partial Public Class Estimates
                         ' TxnID is added last because its placeholder is in the WHERE clause at
                         ' the very end of the text. With positional binding, its value must be the
                         ' last parameter in the collection.
-                        If dataRecord.TxnID <> "" Then
-                            .Parameters.AddWithValue("@TxnID", dataRecord.TxnID)
-                            SQLStmt = SQLStmt & " WHERE TxnID=@TxnID"
-                        End If
+                        .Parameters.AddWithValue("@TxnID", If(dataRecord.TxnID, ""))
+                        SQLStmt = SQLStmt & " WHERE TxnID=@TxnID"
 
                         .Connection = oConnAccess
                         .CommandType = System.Data.CommandType.Text
@@ -403,8 +402,8 @@ Partial Public Class Estimates
                         .CommandText = SQLStmt
                     End With
 
-                    ' If the statement fails, the exception skips the dispose and the counter
-                    ' below, so gRowsUpdated counts only successful updates.
+                    ' If the statement fails, the exception skips the counter below, so
+                    ' gRowsUpdated counts only successful updates. The Catch disposes the command.
                     commandAccess.ExecuteNonQuery()
 
                     commandAccess.Dispose()
@@ -629,7 +628,7 @@ Partial Public Class Estimates
                             ValueItemLine = ValueItemLine & ",@FOB"
                         End If
                         If dataRecord.Subtotal <> "" Then
-                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(dataRecord.Subtotal))
+                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(dataRecord.Subtotal, Globalization.CultureInfo.InvariantCulture))
                             StmtItemLine = StmtItemLine & ",Subtotal"
                             ValueItemLine = ValueItemLine & ",@Subtotal"
                         End If
@@ -644,17 +643,17 @@ Partial Public Class Estimates
                             ValueItemLine = ValueItemLine & ",@ItemSalesTaxRef_FullName"
                         End If
                         If dataRecord.SalesTaxPercentage <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(dataRecord.SalesTaxPercentage))
+                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(dataRecord.SalesTaxPercentage, Globalization.CultureInfo.InvariantCulture))
                             StmtItemLine = StmtItemLine & ",SalesTaxPercentage"
                             ValueItemLine = ValueItemLine & ",@SalesTaxPercentage"
                         End If
                         If dataRecord.SalesTaxTotal <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(dataRecord.SalesTaxTotal))
+                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(dataRecord.SalesTaxTotal, Globalization.CultureInfo.InvariantCulture))
                             StmtItemLine = StmtItemLine & ",SalesTaxTotal"
                             ValueItemLine = ValueItemLine & ",@SalesTaxTotal"
                         End If
                         If dataRecord.TotalAmount <> "" Then
-                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(dataRecord.TotalAmount))
+                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(dataRecord.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                             StmtItemLine = StmtItemLine & ",TotalAmount"
                             ValueItemLine = ValueItemLine & ",@TotalAmount"
                         End If
@@ -669,12 +668,12 @@ Partial Public Class Estimates
                             ValueItemLine = ValueItemLine & ",@CurrencyRef_FullName"
                         End If
                         If dataRecord.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(dataRecord.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(dataRecord.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             StmtItemLine = StmtItemLine & ",ExchangeRate"
                             ValueItemLine = ValueItemLine & ",@ExchangeRate"
                         End If
                         If dataRecord.TotalAmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(dataRecord.TotalAmountInHomeCurrency))
+                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(dataRecord.TotalAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             StmtItemLine = StmtItemLine & ",TotalAmountInHomeCurrency"
                             ValueItemLine = ValueItemLine & ",@TotalAmountInHomeCurrency"
                         End If
@@ -809,7 +808,7 @@ Partial Public Class Estimates
                         ' @TxnID,@TxnDate,@TotalAmount )". The three parameters are added in that
                         ' order. Fields left empty are not named, so those columns take the
                         ' table's default.
-                        SQLStmt = SQLStmt & StmtItemLine & " ) " & "VALUES ( " & ValueItemLine & " )"
+                        SQLStmt = SQLStmt & StmtItemLine.TrimStart(","c) & " ) " & "VALUES ( " & ValueItemLine.TrimStart(","c) & " )"
 
                         .Connection = oConnAccess
                         .CommandType = System.Data.CommandType.Text
@@ -819,7 +818,7 @@ Partial Public Class Estimates
 
                     commandAccess.ExecuteNonQuery()
 
-                    ' The dispose is reached only when the insert succeeds.
+                    ' When the insert fails, the Catch disposes the command instead.
                     commandAccess.Dispose()
 
                     ' gRowsAdded is raised only after ExecuteNonQuery returns without error.
@@ -827,6 +826,7 @@ Partial Public Class Estimates
                 End If
 
             Catch exAdd As Exception
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
                 ' The logged SQLStmt is the statement as far as it had been built when the
                 ' exception was raised. If a conversion fails part way through, only part of the
                 ' text appears. The text holds placeholders, not values, so TxnID is logged
@@ -909,7 +909,7 @@ Partial Public Class Estimates
                                     ValueItemLine = ValueItemLine & ",@LinkType"
                                 End If
                                 If dataComponentRecord.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(dataComponentRecord.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(dataComponentRecord.Amount, Globalization.CultureInfo.InvariantCulture))
                                     StmtItemLine = StmtItemLine & ",Amount"
                                     ValueItemLine = ValueItemLine & ",@Amount"
                                 End If
@@ -928,7 +928,7 @@ Partial Public Class Estimates
                                     ValueItemLine = ValueItemLine & ",@SeqNum"
                                 End If
 
-                                SQLStmt = SQLStmt & StmtItemLine & " ) " & "VALUES ( " & ValueItemLine & " )"
+                                SQLStmt = SQLStmt & StmtItemLine.TrimStart(","c) & " ) " & "VALUES ( " & ValueItemLine.TrimStart(","c) & " )"
 
                                 .Connection = oConnAccess
                                 .CommandType = System.Data.CommandType.Text
@@ -943,6 +943,7 @@ Partial Public Class Estimates
                         Next dataComponentRecord
 
                     Catch exADD As Exception
+                        If commandAccess IsNot Nothing Then commandAccess.Dispose()
                         ' This catch sits outside the inner loop, so one failing child row stops
                         ' the remaining children of this estimate only. The next estimate is still
                         ' processed.
@@ -1011,7 +1012,7 @@ Partial Public Class Estimates
                                     ValueItemLine = ValueItemLine & ",@FooDesc"
                                 End If
                                 If dataComponentRecord.Quantity <> "" Then
-                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(dataComponentRecord.Quantity))
+                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(dataComponentRecord.Quantity, Globalization.CultureInfo.InvariantCulture))
                                     StmtItemLine = StmtItemLine & ",Quantity"
                                     ValueItemLine = ValueItemLine & ",@Quantity"
                                 End If
@@ -1031,12 +1032,12 @@ Partial Public Class Estimates
                                     ValueItemLine = ValueItemLine & ",@OverrideUOMSetRef_FullName"
                                 End If
                                 If dataComponentRecord.Rate <> "" Then
-                                    .Parameters.AddWithValue("@Rate", Convert.ToDecimal(dataComponentRecord.Rate))
+                                    .Parameters.AddWithValue("@Rate", Convert.ToDecimal(dataComponentRecord.Rate, Globalization.CultureInfo.InvariantCulture))
                                     StmtItemLine = StmtItemLine & ",Rate"
                                     ValueItemLine = ValueItemLine & ",@Rate"
                                 End If
                                 If dataComponentRecord.RatePercent <> "" Then
-                                    .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(dataComponentRecord.RatePercent))
+                                    .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(dataComponentRecord.RatePercent, Globalization.CultureInfo.InvariantCulture))
                                     StmtItemLine = StmtItemLine & ",RatePercent"
                                     ValueItemLine = ValueItemLine & ",@RatePercent"
                                 End If
@@ -1051,12 +1052,12 @@ Partial Public Class Estimates
                                     ValueItemLine = ValueItemLine & ",@ClassRef_FullName"
                                 End If
                                 If dataComponentRecord.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(dataComponentRecord.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(dataComponentRecord.Amount, Globalization.CultureInfo.InvariantCulture))
                                     StmtItemLine = StmtItemLine & ",Amount"
                                     ValueItemLine = ValueItemLine & ",@Amount"
                                 End If
                                 If dataComponentRecord.TaxAmount <> "" Then
-                                    .Parameters.AddWithValue("@TaxAmount", Convert.ToDecimal(dataComponentRecord.TaxAmount))
+                                    .Parameters.AddWithValue("@TaxAmount", Convert.ToDecimal(dataComponentRecord.TaxAmount, Globalization.CultureInfo.InvariantCulture))
                                     StmtItemLine = StmtItemLine & ",TaxAmount"
                                     ValueItemLine = ValueItemLine & ",@TaxAmount"
                                 End If
@@ -1091,12 +1092,12 @@ Partial Public Class Estimates
                                     ValueItemLine = ValueItemLine & ",@SalesTaxCodeRef_FullName"
                                 End If
                                 If dataComponentRecord.MarkupRate <> "" Then
-                                    .Parameters.AddWithValue("@MarkupRate", Convert.ToDecimal(dataComponentRecord.MarkupRate))
+                                    .Parameters.AddWithValue("@MarkupRate", Convert.ToDecimal(dataComponentRecord.MarkupRate, Globalization.CultureInfo.InvariantCulture))
                                     StmtItemLine = StmtItemLine & ",MarkupRate"
                                     ValueItemLine = ValueItemLine & ",@MarkupRate"
                                 End If
                                 If dataComponentRecord.MarkupRatePercent <> "" Then
-                                    .Parameters.AddWithValue("@MarkupRatePercent", Convert.ToDecimal(dataComponentRecord.MarkupRatePercent))
+                                    .Parameters.AddWithValue("@MarkupRatePercent", Convert.ToDecimal(dataComponentRecord.MarkupRatePercent, Globalization.CultureInfo.InvariantCulture))
                                     StmtItemLine = StmtItemLine & ",MarkupRatePercent"
                                     ValueItemLine = ValueItemLine & ",@MarkupRatePercent"
                                 End If
@@ -1203,7 +1204,7 @@ Partial Public Class Estimates
                                     ValueItemLine = ValueItemLine & ",@SeqNum"
                                 End If
 
-                                SQLStmt = SQLStmt & StmtItemLine & " ) " & "VALUES ( " & ValueItemLine & " )"
+                                SQLStmt = SQLStmt & StmtItemLine.TrimStart(","c) & " ) " & "VALUES ( " & ValueItemLine.TrimStart(","c) & " )"
 
                                 .Connection = oConnAccess
                                 .CommandType = System.Data.CommandType.Text
@@ -1218,6 +1219,7 @@ Partial Public Class Estimates
                         Next dataComponentRecord
 
                     Catch exADD As Exception
+                        If commandAccess IsNot Nothing Then commandAccess.Dispose()
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" & dataRecord.TxnID & ". " & _
                                   SQLStmt & " " & exADD.Message, gMyName, False)
                         ' A failing line ends this estimate's line pass, and the lines already
@@ -1292,7 +1294,7 @@ Partial Public Class Estimates
                                     ValueItemLine = ValueItemLine & ",@FooDesc"
                                 End If
                                 If dataComponentRecord.Quantity <> "" Then
-                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(dataComponentRecord.Quantity))
+                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(dataComponentRecord.Quantity, Globalization.CultureInfo.InvariantCulture))
                                     StmtItemLine = StmtItemLine & ",Quantity"
                                     ValueItemLine = ValueItemLine & ",@Quantity"
                                 End If
@@ -1317,7 +1319,7 @@ Partial Public Class Estimates
                                     ValueItemLine = ValueItemLine & ",@IsPrintItemsInGroup"
                                 End If
                                 If dataComponentRecord.TotalAmount <> "" Then
-                                    .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(dataComponentRecord.TotalAmount))
+                                    .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(dataComponentRecord.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                                     StmtItemLine = StmtItemLine & ",TotalAmount"
                                     ValueItemLine = ValueItemLine & ",@TotalAmount"
                                 End If
@@ -1414,7 +1416,7 @@ Partial Public Class Estimates
                                     ValueItemLine = ValueItemLine & ",@SeqNum"
                                 End If
 
-                                SQLStmt = SQLStmt & StmtItemLine & " ) " & "VALUES ( " & ValueItemLine & " )"
+                                SQLStmt = SQLStmt & StmtItemLine.TrimStart(","c) & " ) " & "VALUES ( " & ValueItemLine.TrimStart(","c) & " )"
 
                                 .Connection = oConnAccess
                                 .CommandType = System.Data.CommandType.Text
@@ -1467,7 +1469,7 @@ Partial Public Class Estimates
                                         ValueItemLine = ValueItemLine & ",@FooDesc"
                                     End If
                                     If esRet.Quantity <> "" Then
-                                        .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(esRet.Quantity))
+                                        .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(esRet.Quantity, Globalization.CultureInfo.InvariantCulture))
                                         StmtItemLine = StmtItemLine & ",Quantity"
                                         ValueItemLine = ValueItemLine & ",@Quantity"
                                     End If
@@ -1487,12 +1489,12 @@ Partial Public Class Estimates
                                         ValueItemLine = ValueItemLine & ",@OverrideUOMSetRef_FullName"
                                     End If
                                     If esRet.Rate <> "" Then
-                                        .Parameters.AddWithValue("@Rate", Convert.ToDecimal(esRet.Rate))
+                                        .Parameters.AddWithValue("@Rate", Convert.ToDecimal(esRet.Rate, Globalization.CultureInfo.InvariantCulture))
                                         StmtItemLine = StmtItemLine & ",Rate"
                                         ValueItemLine = ValueItemLine & ",@Rate"
                                     End If
                                     If esRet.RatePercent <> "" Then
-                                        .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(esRet.RatePercent))
+                                        .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(esRet.RatePercent, Globalization.CultureInfo.InvariantCulture))
                                         StmtItemLine = StmtItemLine & ",RatePercent"
                                         ValueItemLine = ValueItemLine & ",@RatePercent"
                                     End If
@@ -1507,12 +1509,12 @@ Partial Public Class Estimates
                                         ValueItemLine = ValueItemLine & ",@ClassRef_FullName"
                                     End If
                                     If esRet.Amount <> "" Then
-                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(esRet.Amount))
+                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(esRet.Amount, Globalization.CultureInfo.InvariantCulture))
                                         StmtItemLine = StmtItemLine & ",Amount"
                                         ValueItemLine = ValueItemLine & ",@Amount"
                                     End If
                                     If esRet.TaxAmount <> "" Then
-                                        .Parameters.AddWithValue("@TaxAmount", Convert.ToDecimal(esRet.TaxAmount))
+                                        .Parameters.AddWithValue("@TaxAmount", Convert.ToDecimal(esRet.TaxAmount, Globalization.CultureInfo.InvariantCulture))
                                         StmtItemLine = StmtItemLine & ",TaxAmount"
                                         ValueItemLine = ValueItemLine & ",@TaxAmount"
                                     End If
@@ -1547,12 +1549,12 @@ Partial Public Class Estimates
                                         ValueItemLine = ValueItemLine & ",@SalesTaxCodeRef_FullName"
                                     End If
                                     If esRet.MarkupRate <> "" Then
-                                        .Parameters.AddWithValue("@MarkupRate", Convert.ToDecimal(esRet.MarkupRate))
+                                        .Parameters.AddWithValue("@MarkupRate", Convert.ToDecimal(esRet.MarkupRate, Globalization.CultureInfo.InvariantCulture))
                                         StmtItemLine = StmtItemLine & ",MarkupRate"
                                         ValueItemLine = ValueItemLine & ",@MarkupRate"
                                     End If
                                     If esRet.MarkupRatePercent <> "" Then
-                                        .Parameters.AddWithValue("@MarkupRatePercent", Convert.ToDecimal(esRet.MarkupRatePercent))
+                                        .Parameters.AddWithValue("@MarkupRatePercent", Convert.ToDecimal(esRet.MarkupRatePercent, Globalization.CultureInfo.InvariantCulture))
                                         StmtItemLine = StmtItemLine & ",MarkupRatePercent"
                                         ValueItemLine = ValueItemLine & ",@MarkupRatePercent"
                                     End If
@@ -1659,7 +1661,7 @@ Partial Public Class Estimates
                                         ValueItemLine = ValueItemLine & ",@SeqNum"
                                     End If
 
-                                    SQLStmt = SQLStmt & StmtItemLine & " ) " & "VALUES ( " & ValueItemLine & " )"
+                                    SQLStmt = SQLStmt & StmtItemLine.TrimStart(","c) & " ) " & "VALUES ( " & ValueItemLine.TrimStart(","c) & " )"
 
                                     .Connection = oConnAccess
                                     .CommandType = System.Data.CommandType.Text
@@ -1676,6 +1678,7 @@ Partial Public Class Estimates
                         Next
 
                     Catch exADD As Exception
+                        If commandAccess IsNot Nothing Then commandAccess.Dispose()
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" & dataRecord.TxnID & ". " & _
                                   SQLStmt & " " & exADD.Message, gMyName, False)
                         ' A failure in a group or in one of its member lines ends this estimate's
