@@ -444,7 +444,7 @@ Public Class InventorySites
                     RaiseEvent StatusEvent("Error adding record from QuickBooks...")
                 End If
             Else
-                gRequestXmlList.Add(Tuple.Create(_tempInventorySite.ListID, gXmlBuilder.GetXmlRequest))
+                gRequestXmlList.Add(Tuple.Create(_tempInventorySite.ListID, ""))
                 ' The check message stands in for a response, so the rejection shows up in
                 ' gResponseXmlList beside the request.
                 gResponseXmlList.Add(Tuple.Create(_tempInventorySite.ListID, _result))
@@ -558,7 +558,7 @@ Public Class InventorySites
                     RaiseEvent StatusEvent("Error modifying record from QuickBooks...")
                 End If
             Else
-                gRequestXmlList.Add(Tuple.Create(_tempInventorySite.ListID, gXmlBuilder.GetXmlRequest))
+                gRequestXmlList.Add(Tuple.Create(_tempInventorySite.ListID, ""))
                 ' The check message stands in for a response, so the rejection is listed beside
                 ' the request.
                 gResponseXmlList.Add(Tuple.Create(_tempInventorySite.ListID, _resultModRq))
@@ -578,7 +578,7 @@ Public Class InventorySites
     ' *********************************************************************************************
     Private Sub SendResponseToDatabase()
         ' This dispatches on gDatabaseSchema.DbType. Any type not listed writes nothing and logs
-        ' nothing. Exceptions are only logged; they do not reach NewError or the caller.
+        ' nothing. Exceptions are logged and added to the error list.
         Try
             Select Case gDatabaseSchema.DbType
                 Case Enumerations.DatabaseType.ACCESS 'access             
@@ -595,6 +595,7 @@ Public Class InventorySites
             End Select
         Catch ex As Exception
             glog.LogEntry(gError, "Error Sending InventorySite Response to database. " & ex.Message, gMyName, False)
+            NewError(TableNameQB, "SendResponseToDatabase", ex.Message, "", Nothing)
         End Try
     End Sub
 
@@ -640,6 +641,7 @@ Public Class InventorySites
                     ' A Nothing ListID is bound as an empty string rather than DBNull.
                     commandAccess.Parameters.AddWithValue("@ListID", If(_tempInventorySite.ListID, ""))
                     _totalCount = commandAccess.ExecuteScalar()
+                    commandAccess.Dispose()
                 End If
                 ' If the record already exists, then we generate the Update sql command, otherwise, 
                 ' the insert command 
@@ -777,14 +779,13 @@ Public Class InventorySites
                         ' record holds. The INSERT branch never sets it.
                         .Parameters.AddWithValue("@LSData", "")
                         _tempString &= ",LSData=@LSData"
+                        _tempString = _tempString.Replace("UPDATE inventorysite Set ,", "UPDATE inventorysite Set ")
                         If _tempInventorySite.UserData <> "" Then
                             _tempString &= ",UserData=@UserData"
                             .Parameters.AddWithValue("@UserData", _tempInventorySite.UserData)
                         End If
-                        If _tempInventorySite.ListID <> "" Then
-                            _tempString &= " WHERE ListID=@ListID"
-                            .Parameters.AddWithValue("@ListID", _tempInventorySite.ListID)
-                        End If
+                        _tempString &= " WHERE ListID=@ListID"
+                        .Parameters.AddWithValue("@ListID", If(_tempInventorySite.ListID, ""))
                         .Connection = oConnAccess
                         .CommandType = CommandType.Text
                         .CommandText = _tempString
@@ -965,6 +966,7 @@ Public Class InventorySites
                     gRowsAdded += 1
                 End If
             Catch ex As Exception
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
                 ' A failing record is logged together with the SQL text built for it, and the loop
                 ' moves on to the next record. The error is recorded with an empty key.
                 glog.LogEntry(gError, "Error Populating Access db. ListID:" & _tempInventorySite.ListID & ". " & _tempString & " " & ex.Message, gMyName, False)
@@ -1012,6 +1014,7 @@ Public Class InventorySites
                     ' A Nothing ListID is bound as an empty string rather than DBNull.
                     commandSQL.Parameters.AddWithValue("@ListID", If(_tempInventorySite.ListID, ""))
                     _totalCount = commandSQL.ExecuteScalar()
+                    commandSQL.Dispose()
                 End If
                 ' If the record already exists, then we generate the Update sql command, otherwise, 
                 ' the insert command 
@@ -1143,14 +1146,13 @@ Public Class InventorySites
                         ' out.
                         .Parameters.AddWithValue("@LSData", "")
                         _tempString &= ",LSData=@LSData"
+                        _tempString = _tempString.Replace("UPDATE inventorysite Set ,", "UPDATE inventorysite Set ")
                         If _tempInventorySite.UserData <> "" Then
                             _tempString &= ",UserData=@UserData"
                             .Parameters.AddWithValue("@UserData", _tempInventorySite.UserData)
                         End If
-                        If _tempInventorySite.ListID <> "" Then
-                            _tempString &= " WHERE ListID=@ListID"
-                            .Parameters.AddWithValue("@ListID", _tempInventorySite.ListID)
-                        End If
+                        _tempString &= " WHERE ListID=@ListID"
+                        .Parameters.AddWithValue("@ListID", If(_tempInventorySite.ListID, ""))
                         .Connection = oConnSQL
                         .CommandType = CommandType.Text
                         .CommandText = _tempString
@@ -1326,6 +1328,7 @@ Public Class InventorySites
                     gRowsAdded += 1
                 End If
             Catch ex As Exception
+                If commandSQL IsNot Nothing Then commandSQL.Dispose()
                 ' One failing record is logged with its SQL text, and the loop continues with the
                 ' next.
                 glog.LogEntry(gError, "Error Populating Sql server db. ListID:" & _tempInventorySite.ListID & ". " & _tempString & " " & ex.Message, gMyName, False)
@@ -1371,6 +1374,7 @@ Public Class InventorySites
                     ' A Nothing ListID is bound as an empty string rather than DBNull.
                     commandMySQL.Parameters.AddWithValue("@ListID", If(_tempInventorySite.ListID, ""))
                     _totalCount = commandMySQL.ExecuteScalar()
+                    commandMySQL.Dispose()
                 End If
                 ' If the record already exists, then we generate the Update sql command, otherwise, 
                 ' the insert command 
@@ -1502,14 +1506,13 @@ Public Class InventorySites
                         ' out.
                         .Parameters.AddWithValue("@LSData", "")
                         _tempString &= ",LSData=@LSData"
+                        _tempString = _tempString.Replace("UPDATE inventorysite Set ,", "UPDATE inventorysite Set ")
                         If _tempInventorySite.UserData <> "" Then
                             _tempString &= ",UserData=@UserData"
                             .Parameters.AddWithValue("@UserData", _tempInventorySite.UserData)
                         End If
-                        If _tempInventorySite.ListID <> "" Then
-                            _tempString &= " WHERE ListID=@ListID"
-                            .Parameters.AddWithValue("@ListID", _tempInventorySite.ListID)
-                        End If
+                        _tempString &= " WHERE ListID=@ListID"
+                        .Parameters.AddWithValue("@ListID", If(_tempInventorySite.ListID, ""))
                         .Connection = oConnMySQL
                         .CommandType = CommandType.Text
                         .CommandText = _tempString
@@ -1685,6 +1688,7 @@ Public Class InventorySites
                     gRowsAdded += 1
                 End If
             Catch ex As Exception
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 ' One failing record is logged with its SQL text, and the loop continues with the
                 ' next.
                 glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & _tempInventorySite.ListID & ". " & _tempString & " " & ex.Message, gMyName, False)
@@ -1731,6 +1735,7 @@ Public Class InventorySites
                     ' A Nothing ListID is bound as an empty string rather than DBNull.
                     commandOracle.Parameters.Add(New OracleParameter("ListID", If(_tempInventorySite.ListID, "")))
                     _totalCount = commandOracle.ExecuteScalar()
+                    commandOracle.Dispose()
                 End If
                 ' If the record already exists, then we generate the Update sql command, otherwise, 
                 ' the insert command 
@@ -1866,14 +1871,13 @@ Public Class InventorySites
                         ' out.
                         .Parameters.Add(New OracleParameter("LSData", ""))
                         _tempString &= ",LSData=:LSData"
+                        _tempString = _tempString.Replace("UPDATE inventorysite Set ,", "UPDATE inventorysite Set ")
                         If _tempInventorySite.UserData <> "" Then
                             _tempString &= ",UserData=:UserData"
                             .Parameters.Add(New OracleParameter("UserData", _tempInventorySite.UserData))
                         End If
-                        If _tempInventorySite.ListID <> "" Then
-                            _tempString &= " WHERE ListID=:ListID"
-                            .Parameters.Add(New OracleParameter("ListID", _tempInventorySite.ListID))
-                        End If
+                        _tempString &= " WHERE ListID=:ListID"
+                        .Parameters.Add(New OracleParameter("ListID", If(_tempInventorySite.ListID, "")))
                         .Connection = oConnOracle
                         .CommandType = CommandType.Text
                         .CommandText = _tempString
@@ -2053,6 +2057,7 @@ Public Class InventorySites
                     gRowsAdded += 1
                 End If
             Catch ex As Exception
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
                 ' One failing record is logged with its SQL text, and the loop continues with the
                 ' next.
                 glog.LogEntry(gError, "Error Populating Oracle db. ListID:" & _tempInventorySite.ListID & ". " & _tempString & " " & ex.Message, gMyName, False)
