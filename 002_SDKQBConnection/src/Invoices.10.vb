@@ -40,7 +40,7 @@ Partial Public Class Invoices
                 ' When neither condition holds, the lookup does not run and iCount keeps the
                 ' value left by the previous invoice, or 0 for the first invoice. That earlier
                 ' outcome then decides between update and insert.
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     'CHECK IF RECORD EXIST ,UPDATE IF EXIST
                     Sql = "SELECT COUNT(*) FROM invoice WHERE TxnID = @TxnID"
                     commandAccess = New OleDbCommand(Sql, oConnAccess)
@@ -267,10 +267,9 @@ Partial Public Class Invoices
                             Sql1 = Sql1 & ",ShipMethodRef_FullName=@ShipMethodRef_FullName"
                         End If
                         If invoice.Subtotal <> "" Then
-                            ' Convert.ToDecimal uses the current culture's separators. In a
-                            ' culture whose decimal separator is a comma, "1.5" can be read as
-                            ' 15 or be rejected.
-                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(invoice.Subtotal))
+                            ' Convert.ToDecimal uses the invariant culture's separators, so "1.5"
+                            ' is read as 1.5 whatever the machine's regional settings.
+                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(invoice.Subtotal, Globalization.CultureInfo.InvariantCulture))
                             Sql1 = Sql1 & ",Subtotal=@Subtotal"
                         End If
                         If invoice.ItemSalesTaxRef_ListID <> "" Then
@@ -282,19 +281,19 @@ Partial Public Class Invoices
                             Sql1 = Sql1 & ",ItemSalesTaxRef_FullName=@ItemSalesTaxRef_FullName"
                         End If
                         If invoice.SalesTaxPercentage <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(invoice.SalesTaxPercentage))
+                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(invoice.SalesTaxPercentage, Globalization.CultureInfo.InvariantCulture))
                             Sql1 = Sql1 & ",SalesTaxPercentage=@SalesTaxPercentage"
                         End If
                         If invoice.SalesTaxTotal <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(invoice.SalesTaxTotal))
+                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(invoice.SalesTaxTotal, Globalization.CultureInfo.InvariantCulture))
                             Sql1 = Sql1 & ",SalesTaxTotal=@SalesTaxTotal"
                         End If
                         If invoice.AppliedAmount <> "" Then
-                            .Parameters.AddWithValue("@AppliedAmount", Convert.ToDecimal(invoice.AppliedAmount))
+                            .Parameters.AddWithValue("@AppliedAmount", Convert.ToDecimal(invoice.AppliedAmount, Globalization.CultureInfo.InvariantCulture))
                             Sql1 = Sql1 & ",AppliedAmount=@AppliedAmount"
                         End If
                         If invoice.BalanceRemaining <> "" Then
-                            .Parameters.AddWithValue("@BalanceRemaining", Convert.ToDecimal(invoice.BalanceRemaining))
+                            .Parameters.AddWithValue("@BalanceRemaining", Convert.ToDecimal(invoice.BalanceRemaining, Globalization.CultureInfo.InvariantCulture))
                             Sql1 = Sql1 & ",BalanceRemaining=@BalanceRemaining"
                         End If
                         If invoice.CurrencyRef_ListID <> "" Then
@@ -306,11 +305,11 @@ Partial Public Class Invoices
                             Sql1 = Sql1 & ",CurrencyRef_FullName=@CurrencyRef_FullName"
                         End If
                         If invoice.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(invoice.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(invoice.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             Sql1 = Sql1 & ",ExchangeRate=@ExchangeRate"
                         End If
                         If invoice.BalRemainingInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@BalRemainingInHomeCurrency", Convert.ToDecimal(invoice.BalRemainingInHomeCurrency))
+                            .Parameters.AddWithValue("@BalRemainingInHomeCurrency", Convert.ToDecimal(invoice.BalRemainingInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             Sql1 = Sql1 & ",BalRemainingInHomeCurrency=@BalRemainingInHomeCurrency"
                         End If
                         If invoice.Memo <> "" Then
@@ -354,7 +353,7 @@ Partial Public Class Invoices
                             Sql1 = Sql1 & ",CustSalesTaxCodeRef_FullName=@CustSalesTaxCodeRef_FullName"
                         End If
                         If invoice.SuggestedDiscountAmount <> "" Then
-                            .Parameters.AddWithValue("@SuggestedDiscountAmount", Convert.ToDecimal(invoice.SuggestedDiscountAmount))
+                            .Parameters.AddWithValue("@SuggestedDiscountAmount", Convert.ToDecimal(invoice.SuggestedDiscountAmount, Globalization.CultureInfo.InvariantCulture))
                             Sql1 = Sql1 & ",SuggestedDiscountAmount=@SuggestedDiscountAmount"
                         End If
                         If invoice.SuggestedDiscountDate <> "" Then
@@ -434,6 +433,7 @@ Partial Public Class Invoices
                         ' the table supplies for that column.
                         .Parameters.AddWithValue("@LSData", "")
                         Sql1 = Sql1 & ",LSData=@LSData"
+                        Sql1 = Sql1.Replace("UPDATE invoice Set ,", "UPDATE invoice Set ")
                         ' UserData is written only when present, so an empty value keeps what
                         ' the row already holds.
                         If invoice.UserData <> "" Then
@@ -443,10 +443,8 @@ Partial Public Class Invoices
                         ' TxnID is added last because its placeholder is the last one in the
                         ' text, in the WHERE clause. Added any earlier, the id would bind to a
                         ' SET column and the WHERE would receive some other value.
-                        If invoice.TxnID <> "" Then
-                            .Parameters.AddWithValue("@TxnID", invoice.TxnID)
-                            Sql1 = Sql1 & " WHERE TxnID=@TxnID"
-                        End If
+                        .Parameters.AddWithValue("@TxnID", If(invoice.TxnID, ""))
+                        Sql1 = Sql1 & " WHERE TxnID=@TxnID"
 
 
                         .Connection = oConnAccess
@@ -714,7 +712,7 @@ Partial Public Class Invoices
                             Sql3 = Sql3 & ",@ShipMethodRef_FullName"
                         End If
                         If invoice.Subtotal <> "" Then
-                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(invoice.Subtotal))
+                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(invoice.Subtotal, Globalization.CultureInfo.InvariantCulture))
                             Sql2 = Sql2 & ",Subtotal"
                             Sql3 = Sql3 & ",@Subtotal"
                         End If
@@ -729,22 +727,22 @@ Partial Public Class Invoices
                             Sql3 = Sql3 & ",@ItemSalesTaxRef_FullName"
                         End If
                         If invoice.SalesTaxPercentage <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(invoice.SalesTaxPercentage))
+                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(invoice.SalesTaxPercentage, Globalization.CultureInfo.InvariantCulture))
                             Sql2 = Sql2 & ",SalesTaxPercentage"
                             Sql3 = Sql3 & ",@SalesTaxPercentage"
                         End If
                         If invoice.SalesTaxTotal <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(invoice.SalesTaxTotal))
+                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(invoice.SalesTaxTotal, Globalization.CultureInfo.InvariantCulture))
                             Sql2 = Sql2 & ",SalesTaxTotal"
                             Sql3 = Sql3 & ",@SalesTaxTotal"
                         End If
                         If invoice.AppliedAmount <> "" Then
-                            .Parameters.AddWithValue("@AppliedAmount", Convert.ToDecimal(invoice.AppliedAmount))
+                            .Parameters.AddWithValue("@AppliedAmount", Convert.ToDecimal(invoice.AppliedAmount, Globalization.CultureInfo.InvariantCulture))
                             Sql2 = Sql2 & ",AppliedAmount"
                             Sql3 = Sql3 & ",@AppliedAmount"
                         End If
                         If invoice.BalanceRemaining <> "" Then
-                            .Parameters.AddWithValue("@BalanceRemaining", Convert.ToDecimal(invoice.BalanceRemaining))
+                            .Parameters.AddWithValue("@BalanceRemaining", Convert.ToDecimal(invoice.BalanceRemaining, Globalization.CultureInfo.InvariantCulture))
                             Sql2 = Sql2 & ",BalanceRemaining"
                             Sql3 = Sql3 & ",@BalanceRemaining"
                         End If
@@ -759,12 +757,12 @@ Partial Public Class Invoices
                             Sql3 = Sql3 & ",@CurrencyRef_FullName"
                         End If
                         If invoice.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(invoice.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(invoice.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             Sql2 = Sql2 & ",ExchangeRate"
                             Sql3 = Sql3 & ",@ExchangeRate"
                         End If
                         If invoice.BalRemainingInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@BalRemainingInHomeCurrency", Convert.ToDecimal(invoice.BalRemainingInHomeCurrency))
+                            .Parameters.AddWithValue("@BalRemainingInHomeCurrency", Convert.ToDecimal(invoice.BalRemainingInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             Sql2 = Sql2 & ",BalRemainingInHomeCurrency"
                             Sql3 = Sql3 & ",@BalRemainingInHomeCurrency"
                         End If
@@ -814,7 +812,7 @@ Partial Public Class Invoices
                             Sql3 = Sql3 & ",@CustSalesTaxCodeRef_FullName"
                         End If
                         If invoice.SuggestedDiscountAmount <> "" Then
-                            .Parameters.AddWithValue("@SuggestedDiscountAmount", Convert.ToDecimal(invoice.SuggestedDiscountAmount))
+                            .Parameters.AddWithValue("@SuggestedDiscountAmount", Convert.ToDecimal(invoice.SuggestedDiscountAmount, Globalization.CultureInfo.InvariantCulture))
                             Sql2 = Sql2 & ",SuggestedDiscountAmount"
                             Sql3 = Sql3 & ",@SuggestedDiscountAmount"
                         End If
@@ -936,6 +934,7 @@ Partial Public Class Invoices
             Catch ex As Exception
                 ' Reached for conversion errors as well as database errors. If TxnID is
                 ' Nothing, & treats it as an empty string, so the message still builds.
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
                 glog.LogEntry(gError, "Error Populating Access db. TxnID:" & invoice.TxnID & ". " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating Access", ex.Message, "", Nothing)
             End Try
@@ -1007,7 +1006,7 @@ Partial Public Class Invoices
                                     Sql3 = Sql3 & ",@LinkType"
                                 End If
                                 If linkedtxn.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(linkedtxn.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(linkedtxn.Amount, Globalization.CultureInfo.InvariantCulture))
                                     Sql2 = Sql2 & ",Amount"
                                     Sql3 = Sql3 & ",@Amount"
                                 End If
@@ -1040,6 +1039,7 @@ Partial Public Class Invoices
                         ' One Catch covers this invoice's whole list. The first failing row
                         ' stops the remaining rows of this invoice only, and the pass
                         ' continues with the next invoice.
+                        If commandAccess IsNot Nothing Then commandAccess.Dispose()
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" & invoice.TxnID & ". " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Access", ex.Message, "", Nothing)
                     End Try
@@ -1096,7 +1096,7 @@ Partial Public Class Invoices
                                     Sql3 = Sql3 & ",@FooDesc"
                                 End If
                                 If invoicelineRet.Quantity <> "" Then
-                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(invoicelineRet.Quantity))
+                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(invoicelineRet.Quantity, Globalization.CultureInfo.InvariantCulture))
                                     Sql2 = Sql2 & ",Quantity"
                                     Sql3 = Sql3 & ",@Quantity"
                                 End If
@@ -1116,12 +1116,12 @@ Partial Public Class Invoices
                                     Sql3 = Sql3 & ",@OverrideUOMSetRef_FullName"
                                 End If
                                 If invoicelineRet.Rate <> "" Then
-                                    .Parameters.AddWithValue("@Rate", Convert.ToDecimal(invoicelineRet.Rate))
+                                    .Parameters.AddWithValue("@Rate", Convert.ToDecimal(invoicelineRet.Rate, Globalization.CultureInfo.InvariantCulture))
                                     Sql2 = Sql2 & ",Rate"
                                     Sql3 = Sql3 & ",@Rate"
                                 End If
                                 If invoicelineRet.RatePercent <> "" Then
-                                    .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(invoicelineRet.RatePercent))
+                                    .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(invoicelineRet.RatePercent, Globalization.CultureInfo.InvariantCulture))
                                     Sql2 = Sql2 & ",RatePercent"
                                     Sql3 = Sql3 & ",@RatePercent"
                                 End If
@@ -1136,12 +1136,12 @@ Partial Public Class Invoices
                                     Sql3 = Sql3 & ",@ClassRef_FullName"
                                 End If
                                 If invoicelineRet.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(invoicelineRet.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(invoicelineRet.Amount, Globalization.CultureInfo.InvariantCulture))
                                     Sql2 = Sql2 & ",Amount"
                                     Sql3 = Sql3 & ",@Amount"
                                 End If
                                 If invoicelineRet.TaxAmount <> "" Then
-                                    .Parameters.AddWithValue("@TaxAmount", Convert.ToDecimal(invoicelineRet.TaxAmount))
+                                    .Parameters.AddWithValue("@TaxAmount", Convert.ToDecimal(invoicelineRet.TaxAmount, Globalization.CultureInfo.InvariantCulture))
                                     Sql2 = Sql2 & ",TaxAmount"
                                     Sql3 = Sql3 & ",@TaxAmount"
                                 End If
@@ -1319,6 +1319,7 @@ Partial Public Class Invoices
                     Catch ex As Exception
                         ' A failure stops this invoice's remaining lines only. The pass
                         ' continues with the next invoice.
+                        If commandAccess IsNot Nothing Then commandAccess.Dispose()
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" & invoice.TxnID & ". " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Access", ex.Message, "", Nothing)
                     End Try
@@ -1370,7 +1371,7 @@ Partial Public Class Invoices
                                     Sql3 = Sql3 & ",@FooDesc"
                                 End If
                                 If invoicelinegroupRet.Quantity <> "" Then
-                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(invoicelinegroupRet.Quantity))
+                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(invoicelinegroupRet.Quantity, Globalization.CultureInfo.InvariantCulture))
                                     Sql2 = Sql2 & ",Quantity"
                                     Sql3 = Sql3 & ",@Quantity"
                                 End If
@@ -1395,7 +1396,7 @@ Partial Public Class Invoices
                                     Sql3 = Sql3 & ",@IsPrintItemsInGroup"
                                 End If
                                 If invoicelinegroupRet.TotalAmount <> "" Then
-                                    .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(invoicelinegroupRet.TotalAmount))
+                                    .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(invoicelinegroupRet.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                                     Sql2 = Sql2 & ",TotalAmount"
                                     Sql3 = Sql3 & ",@TotalAmount"
                                 End If
@@ -1530,7 +1531,7 @@ Partial Public Class Invoices
                                         Sql3 = Sql3 & ",@FooDesc"
                                     End If
                                     If invoicelineRet.Quantity <> "" Then
-                                        .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(invoicelineRet.Quantity))
+                                        .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(invoicelineRet.Quantity, Globalization.CultureInfo.InvariantCulture))
                                         Sql2 = Sql2 & ",Quantity"
                                         Sql3 = Sql3 & ",@Quantity"
                                     End If
@@ -1550,12 +1551,12 @@ Partial Public Class Invoices
                                         Sql3 = Sql3 & ",@OverrideUOMSetRef_FullName"
                                     End If
                                     If invoicelineRet.Rate <> "" Then
-                                        .Parameters.AddWithValue("@Rate", Convert.ToDecimal(invoicelineRet.Rate))
+                                        .Parameters.AddWithValue("@Rate", Convert.ToDecimal(invoicelineRet.Rate, Globalization.CultureInfo.InvariantCulture))
                                         Sql2 = Sql2 & ",Rate"
                                         Sql3 = Sql3 & ",@Rate"
                                     End If
                                     If invoicelineRet.RatePercent <> "" Then
-                                        .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(invoicelineRet.RatePercent))
+                                        .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(invoicelineRet.RatePercent, Globalization.CultureInfo.InvariantCulture))
                                         Sql2 = Sql2 & ",RatePercent"
                                         Sql3 = Sql3 & ",@RatePercent"
                                     End If
@@ -1570,12 +1571,12 @@ Partial Public Class Invoices
                                         Sql3 = Sql3 & ",@ClassRef_FullName"
                                     End If
                                     If invoicelineRet.Amount <> "" Then
-                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(invoicelineRet.Amount))
+                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(invoicelineRet.Amount, Globalization.CultureInfo.InvariantCulture))
                                         Sql2 = Sql2 & ",Amount"
                                         Sql3 = Sql3 & ",@Amount"
                                     End If
                                     If invoicelineRet.TaxAmount <> "" Then
-                                        .Parameters.AddWithValue("@TaxAmount", Convert.ToDecimal(invoicelineRet.TaxAmount))
+                                        .Parameters.AddWithValue("@TaxAmount", Convert.ToDecimal(invoicelineRet.TaxAmount, Globalization.CultureInfo.InvariantCulture))
                                         Sql2 = Sql2 & ",TaxAmount"
                                         Sql3 = Sql3 & ",@TaxAmount"
                                     End If
@@ -1754,6 +1755,7 @@ Partial Public Class Invoices
                     Catch ex As Exception
                         ' A failure inside a group stops the rest of this invoice's groups and
                         ' their lines. Groups and lines written before it stay in place.
+                        If commandAccess IsNot Nothing Then commandAccess.Dispose()
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" & invoice.TxnID & ". " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Access", ex.Message, "", Nothing)
                     End Try

@@ -44,10 +44,10 @@ Partial Public Class Invoices
                 RaiseEvent StatusEvent(String.Format("Sending to database: Invoice"))
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
-                ' The existence check runs only when user-data support is on or gAppendData is
-                ' empty. Otherwise the UPDATE/INSERT choice below rests on the carried-over count
+                ' The existence check runs only when user-data support is on, gAppendData is
+                ' empty or a refresh is writing. Otherwise the UPDATE/INSERT choice below rests on the carried-over count
                 ' described at its declaration. VB's Or evaluates both operands every time.
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     mySQL = $"SELECT COUNT(*) FROM invoice WHERE TxnID = @TxnID"
                     commandSQL = New SqlCommand(mySQL, oConnSQL)
                     ' A Nothing TxnID is sent as an empty string, because ADO.NET treats a
@@ -82,10 +82,8 @@ Partial Public Class Invoices
                             ' the command runs only after the whole SET list is built.
                             .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(_rec.TimeCreated))
                             ' TimeCreated is the only assignment written without a leading comma,
-                            ' and every later assignment begins with ",". The SET list therefore
-                            ' expects TimeCreated to be non-empty. With it empty, the text reads
-                            ' "Set ,TimeModified=...", SQL Server rejects it, and the Catch logs
-                            ' the invoice and moves on.
+                            ' and every later assignment begins with ",". With it empty, the
+                            ' leading comma is removed once the SET list is built.
                             mySQL = $"{mySQL}TimeCreated=@TimeCreated"
                         End If
                         If Not _rec.TimeModified = "" Then
@@ -277,12 +275,11 @@ Partial Public Class Invoices
                             mySQL = $"{mySQL},ShipMethodRef_FullName=@ShipMethodRef_FullName"
                         End If
                         If Not _rec.Subtotal = "" Then
-                            ' Convert.ToDecimal reads with the current culture's number format.
-                            ' Under a culture whose decimal separator is ",", the string "12.50"
-                            ' reads "." as a group separator and yields 1250. AddWithValue infers
+                            ' Convert.ToDecimal reads with the invariant culture's number format,
+                            ' so "12.50" yields 12.50 on any machine. AddWithValue infers
                             ' the SQL type from the .NET value: Decimal to decimal, DateTime to
                             ' datetime, Boolean to bit, String to nvarchar.
-                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(_rec.Subtotal))
+                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(_rec.Subtotal, Globalization.CultureInfo.InvariantCulture))
                             mySQL = $"{mySQL},Subtotal=@Subtotal"
                         End If
                         If Not _rec.ItemSalesTaxRef_ListID = "" Then
@@ -294,19 +291,19 @@ Partial Public Class Invoices
                             mySQL = $"{mySQL},ItemSalesTaxRef_FullName=@ItemSalesTaxRef_FullName"
                         End If
                         If Not _rec.SalesTaxPercentage = "" Then
-                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(_rec.SalesTaxPercentage))
+                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(_rec.SalesTaxPercentage, Globalization.CultureInfo.InvariantCulture))
                             mySQL = $"{mySQL},SalesTaxPercentage=@SalesTaxPercentage"
                         End If
                         If Not _rec.SalesTaxTotal = "" Then
-                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(_rec.SalesTaxTotal))
+                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(_rec.SalesTaxTotal, Globalization.CultureInfo.InvariantCulture))
                             mySQL = $"{mySQL},SalesTaxTotal=@SalesTaxTotal"
                         End If
                         If Not _rec.AppliedAmount = "" Then
-                            .Parameters.AddWithValue("@AppliedAmount", Convert.ToDecimal(_rec.AppliedAmount))
+                            .Parameters.AddWithValue("@AppliedAmount", Convert.ToDecimal(_rec.AppliedAmount, Globalization.CultureInfo.InvariantCulture))
                             mySQL = $"{mySQL},AppliedAmount=@AppliedAmount"
                         End If
                         If Not _rec.BalanceRemaining = "" Then
-                            .Parameters.AddWithValue("@BalanceRemaining", Convert.ToDecimal(_rec.BalanceRemaining))
+                            .Parameters.AddWithValue("@BalanceRemaining", Convert.ToDecimal(_rec.BalanceRemaining, Globalization.CultureInfo.InvariantCulture))
                             mySQL = $"{mySQL},BalanceRemaining=@BalanceRemaining"
                         End If
                         If Not _rec.CurrencyRef_ListID = "" Then
@@ -318,11 +315,11 @@ Partial Public Class Invoices
                             mySQL = $"{mySQL},CurrencyRef_FullName=@CurrencyRef_FullName"
                         End If
                         If Not _rec.ExchangeRate = "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(_rec.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(_rec.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             mySQL = $"{mySQL},ExchangeRate=@ExchangeRate"
                         End If
                         If Not _rec.BalRemainingInHomeCurrency = "" Then
-                            .Parameters.AddWithValue("@BalRemainingInHomeCurrency", Convert.ToDecimal(_rec.BalRemainingInHomeCurrency))
+                            .Parameters.AddWithValue("@BalRemainingInHomeCurrency", Convert.ToDecimal(_rec.BalRemainingInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             mySQL = $"{mySQL},BalRemainingInHomeCurrency=@BalRemainingInHomeCurrency"
                         End If
                         If Not _rec.Memo = "" Then
@@ -362,7 +359,7 @@ Partial Public Class Invoices
                             mySQL = $"{mySQL},CustSalesTaxCodeRef_FullName=@CustSalesTaxCodeRef_FullName"
                         End If
                         If Not _rec.SuggestedDiscountAmount = "" Then
-                            .Parameters.AddWithValue("@SuggestedDiscountAmount", Convert.ToDecimal(_rec.SuggestedDiscountAmount))
+                            .Parameters.AddWithValue("@SuggestedDiscountAmount", Convert.ToDecimal(_rec.SuggestedDiscountAmount, Globalization.CultureInfo.InvariantCulture))
                             mySQL = $"{mySQL},SuggestedDiscountAmount=@SuggestedDiscountAmount"
                         End If
                         If Not _rec.SuggestedDiscountDate = "" Then
@@ -443,17 +440,16 @@ Partial Public Class Invoices
                         ' or NULL.
                         .Parameters.AddWithValue("@LSData", "")
                         mySQL = $"{mySQL},LSData=@LSData"
+                        mySQL = mySQL.Replace("UPDATE invoice Set ,", "UPDATE invoice Set ")
                         If Not _rec.UserData = "" Then
                             .Parameters.AddWithValue("@UserData", _rec.UserData)
                             mySQL = $"{mySQL},UserData=@UserData"
                         End If
-                        If Not _rec.TxnID = "" Then
-                            .Parameters.AddWithValue("@TxnID", _rec.TxnID)
-                            ' The row is found by TxnID, the same key the COUNT query used. TxnID
-                            ' never appears in the SET list, so an update never changes a row's
-                            ' key.
-                            mySQL = $"{mySQL} WHERE TxnID=@TxnID"
-                        End If
+                        .Parameters.AddWithValue("@TxnID", If(_rec.TxnID, ""))
+                        ' The row is found by TxnID, the same key the COUNT query used. TxnID
+                        ' never appears in the SET list, so an update never changes a row's
+                        ' key.
+                        mySQL = $"{mySQL} WHERE TxnID=@TxnID"
 
                         .Connection = oConnSQL
                         .CommandType = CommandType.Text
@@ -717,7 +713,7 @@ Partial Public Class Invoices
                             valuesSQL = $"{valuesSQL},@ShipMethodRef_FullName"
                         End If
                         If Not _rec.Subtotal = "" Then
-                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(_rec.Subtotal))
+                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(_rec.Subtotal, Globalization.CultureInfo.InvariantCulture))
                             columnnamesSQL = $"{columnnamesSQL},Subtotal"
                             valuesSQL = $"{valuesSQL},@Subtotal"
                         End If
@@ -732,22 +728,22 @@ Partial Public Class Invoices
                             valuesSQL = $"{valuesSQL},@ItemSalesTaxRef_FullName"
                         End If
                         If Not _rec.SalesTaxPercentage = "" Then
-                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(_rec.SalesTaxPercentage))
+                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(_rec.SalesTaxPercentage, Globalization.CultureInfo.InvariantCulture))
                             columnnamesSQL = $"{columnnamesSQL},SalesTaxPercentage"
                             valuesSQL = $"{valuesSQL},@SalesTaxPercentage"
                         End If
                         If Not _rec.SalesTaxTotal = "" Then
-                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(_rec.SalesTaxTotal))
+                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(_rec.SalesTaxTotal, Globalization.CultureInfo.InvariantCulture))
                             columnnamesSQL = $"{columnnamesSQL},SalesTaxTotal"
                             valuesSQL = $"{valuesSQL},@SalesTaxTotal"
                         End If
                         If Not _rec.AppliedAmount = "" Then
-                            .Parameters.AddWithValue("@AppliedAmount", Convert.ToDecimal(_rec.AppliedAmount))
+                            .Parameters.AddWithValue("@AppliedAmount", Convert.ToDecimal(_rec.AppliedAmount, Globalization.CultureInfo.InvariantCulture))
                             columnnamesSQL = $"{columnnamesSQL},AppliedAmount"
                             valuesSQL = $"{valuesSQL},@AppliedAmount"
                         End If
                         If Not _rec.BalanceRemaining = "" Then
-                            .Parameters.AddWithValue("@BalanceRemaining", Convert.ToDecimal(_rec.BalanceRemaining))
+                            .Parameters.AddWithValue("@BalanceRemaining", Convert.ToDecimal(_rec.BalanceRemaining, Globalization.CultureInfo.InvariantCulture))
                             columnnamesSQL = $"{columnnamesSQL},BalanceRemaining"
                             valuesSQL = $"{valuesSQL},@BalanceRemaining"
                         End If
@@ -762,12 +758,12 @@ Partial Public Class Invoices
                             valuesSQL = $"{valuesSQL},@CurrencyRef_FullName"
                         End If
                         If Not _rec.ExchangeRate = "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(_rec.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(_rec.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             columnnamesSQL = $"{columnnamesSQL},ExchangeRate"
                             valuesSQL = $"{valuesSQL},@ExchangeRate"
                         End If
                         If Not _rec.BalRemainingInHomeCurrency = "" Then
-                            .Parameters.AddWithValue("@BalRemainingInHomeCurrency", Convert.ToDecimal(_rec.BalRemainingInHomeCurrency))
+                            .Parameters.AddWithValue("@BalRemainingInHomeCurrency", Convert.ToDecimal(_rec.BalRemainingInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             columnnamesSQL = $"{columnnamesSQL},BalRemainingInHomeCurrency"
                             valuesSQL = $"{valuesSQL},@BalRemainingInHomeCurrency"
                         End If
@@ -817,7 +813,7 @@ Partial Public Class Invoices
                             valuesSQL = $"{valuesSQL},@CustSalesTaxCodeRef_FullName"
                         End If
                         If Not _rec.SuggestedDiscountAmount = "" Then
-                            .Parameters.AddWithValue("@SuggestedDiscountAmount", Convert.ToDecimal(_rec.SuggestedDiscountAmount))
+                            .Parameters.AddWithValue("@SuggestedDiscountAmount", Convert.ToDecimal(_rec.SuggestedDiscountAmount, Globalization.CultureInfo.InvariantCulture))
                             columnnamesSQL = $"{columnnamesSQL},SuggestedDiscountAmount"
                             valuesSQL = $"{valuesSQL},@SuggestedDiscountAmount"
                         End If
@@ -935,6 +931,7 @@ Partial Public Class Invoices
                 ' A failure is logged with the invoice's TxnID and recorded through NewError, and
                 ' then the loop continues. One bad record never stops the rest of the batch or the
                 ' sub-table passes.
+                If commandSQL IsNot Nothing Then commandSQL.Dispose()
                 glog.LogEntry(gError, $"Error Populating Sql Sever db. Invoice TxnID:{_rec.TxnID}. {ex.Message}", gMyName, False)
                 NewError(TableNameQB, "Populating Sql Sever", ex.Message, "", Nothing)
             End Try
@@ -1010,9 +1007,9 @@ Partial Public Class Invoices
                                 valuesSQL = $"{valuesSQL},@LinkType"
                             End If
                             If Not _childrec.Amount = "" Then
-                                ' Amount is read with the current culture's decimal separator,
+                                ' Amount is read with the invariant culture's decimal separator,
                                 ' like the invoice amounts.
-                                .Parameters.AddWithValue("@Amount", Convert.ToDecimal(_childrec.Amount))
+                                .Parameters.AddWithValue("@Amount", Convert.ToDecimal(_childrec.Amount, Globalization.CultureInfo.InvariantCulture))
                                 columnnamesSQL = $"{columnnamesSQL},Amount"
                                 valuesSQL = $"{valuesSQL},@Amount"
                             End If
@@ -1045,6 +1042,7 @@ Partial Public Class Invoices
                 Catch ex As Exception
                     ' A failure ends this invoice's linked-transaction loop only. It is logged
                     ' under the invoice's TxnID, and the next invoice is processed.
+                    If commandSQL IsNot Nothing Then commandSQL.Dispose()
                     glog.LogEntry(gError, $"Error Populating Sql Sever db. LinkedTxnRet TxnID:{_rec.TxnID}. {ex.Message}", gMyName, False)
                     NewError(TableNameQB, "Populating Sql Sever", ex.Message, "", Nothing)
                 End Try
@@ -1101,7 +1099,7 @@ Partial Public Class Invoices
                                 valuesSQL = $"{valuesSQL},@FooDesc"
                             End If
                             If Not _childrec.Quantity = "" Then
-                                .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(_childrec.Quantity))
+                                .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(_childrec.Quantity, Globalization.CultureInfo.InvariantCulture))
                                 columnnamesSQL = $"{columnnamesSQL},Quantity"
                                 valuesSQL = $"{valuesSQL},@Quantity"
                             End If
@@ -1121,12 +1119,12 @@ Partial Public Class Invoices
                                 valuesSQL = $"{valuesSQL},@OverrideUOMSetRef_FullName"
                             End If
                             If Not _childrec.Rate = "" Then
-                                .Parameters.AddWithValue("@Rate", Convert.ToDecimal(_childrec.Rate))
+                                .Parameters.AddWithValue("@Rate", Convert.ToDecimal(_childrec.Rate, Globalization.CultureInfo.InvariantCulture))
                                 columnnamesSQL = $"{columnnamesSQL},Rate"
                                 valuesSQL = $"{valuesSQL},@Rate"
                             End If
                             If Not _childrec.RatePercent = "" Then
-                                .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(_childrec.RatePercent))
+                                .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(_childrec.RatePercent, Globalization.CultureInfo.InvariantCulture))
                                 columnnamesSQL = $"{columnnamesSQL},RatePercent"
                                 valuesSQL = $"{valuesSQL},@RatePercent"
                             End If
@@ -1141,12 +1139,12 @@ Partial Public Class Invoices
                                 valuesSQL = $"{valuesSQL},@ClassRef_FullName"
                             End If
                             If Not _childrec.Amount = "" Then
-                                .Parameters.AddWithValue("@Amount", Convert.ToDecimal(_childrec.Amount))
+                                .Parameters.AddWithValue("@Amount", Convert.ToDecimal(_childrec.Amount, Globalization.CultureInfo.InvariantCulture))
                                 columnnamesSQL = $"{columnnamesSQL},Amount"
                                 valuesSQL = $"{valuesSQL},@Amount"
                             End If
                             If Not _childrec.TaxAmount = "" Then
-                                .Parameters.AddWithValue("@TaxAmount", Convert.ToDecimal(_childrec.TaxAmount))
+                                .Parameters.AddWithValue("@TaxAmount", Convert.ToDecimal(_childrec.TaxAmount, Globalization.CultureInfo.InvariantCulture))
                                 columnnamesSQL = $"{columnnamesSQL},TaxAmount"
                                 valuesSQL = $"{valuesSQL},@TaxAmount"
                             End If
@@ -1332,6 +1330,7 @@ Partial Public Class Invoices
                     ' An error on one line ends the line loop for this invoice, and the remaining
                     ' lines are not inserted. The old lines were deleted before the loop, so this
                     ' invoice keeps only the lines inserted before the failure.
+                    If commandSQL IsNot Nothing Then commandSQL.Dispose()
                     glog.LogEntry(gError, $"Error Populating Sql Sever db. InvoiceLineRet TxnID:{_rec.TxnID}. {ex.Message}", gMyName, False)
                     NewError(TableNameQB, "Populating Sql Sever", ex.Message, "", Nothing)
                 End Try
@@ -1391,9 +1390,9 @@ Partial Public Class Invoices
                                 valuesSQL = $"{valuesSQL},@FooDesc"
                             End If
                             If Not _childrec.Quantity = "" Then
-                                ' Quantity is read with the current culture's decimal separator,
+                                ' Quantity is read with the invariant culture's decimal separator,
                                 ' like the invoice amounts.
-                                .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(_childrec.Quantity))
+                                .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(_childrec.Quantity, Globalization.CultureInfo.InvariantCulture))
                                 columnnamesSQL = $"{columnnamesSQL},Quantity"
                                 valuesSQL = $"{valuesSQL},@Quantity"
                             End If
@@ -1420,7 +1419,7 @@ Partial Public Class Invoices
                                 valuesSQL = $"{valuesSQL},@IsPrintItemsInGroup"
                             End If
                             If Not _childrec.TotalAmount = "" Then
-                                .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(_childrec.TotalAmount))
+                                .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(_childrec.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                                 columnnamesSQL = $"{columnnamesSQL},TotalAmount"
                                 valuesSQL = $"{valuesSQL},@TotalAmount"
                             End If
@@ -1562,9 +1561,9 @@ Partial Public Class Invoices
                                     valuesSQL = $"{valuesSQL},@FooDesc"
                                 End If
                                 If Not _linesubchildrec.Quantity = "" Then
-                                    ' Sub-line amounts and quantities are read with the current
+                                    ' Sub-line amounts and quantities are read with the invariant
                                     ' culture's decimal separator, like the invoice amounts.
-                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(_linesubchildrec.Quantity))
+                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(_linesubchildrec.Quantity, Globalization.CultureInfo.InvariantCulture))
                                     columnnamesSQL = $"{columnnamesSQL},Quantity"
                                     valuesSQL = $"{valuesSQL},@Quantity"
                                 End If
@@ -1584,15 +1583,15 @@ Partial Public Class Invoices
                                     valuesSQL = $"{valuesSQL},@OverrideUOMSetRef_FullName"
                                 End If
                                 If Not _linesubchildrec.Rate = "" Then
-                                    ' Rate uses the same current-culture decimal parse. An
+                                    ' Rate uses the same invariant-culture decimal parse. An
                                     ' unreadable value ends this group and the later ones for the
                                     ' invoice.
-                                    .Parameters.AddWithValue("@Rate", Convert.ToDecimal(_linesubchildrec.Rate))
+                                    .Parameters.AddWithValue("@Rate", Convert.ToDecimal(_linesubchildrec.Rate, Globalization.CultureInfo.InvariantCulture))
                                     columnnamesSQL = $"{columnnamesSQL},Rate"
                                     valuesSQL = $"{valuesSQL},@Rate"
                                 End If
                                 If Not _linesubchildrec.RatePercent = "" Then
-                                    .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(_linesubchildrec.RatePercent))
+                                    .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(_linesubchildrec.RatePercent, Globalization.CultureInfo.InvariantCulture))
                                     columnnamesSQL = $"{columnnamesSQL},RatePercent"
                                     valuesSQL = $"{valuesSQL},@RatePercent"
                                 End If
@@ -1607,12 +1606,12 @@ Partial Public Class Invoices
                                     valuesSQL = $"{valuesSQL},@ClassRef_FullName"
                                 End If
                                 If Not _linesubchildrec.Amount = "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(_linesubchildrec.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(_linesubchildrec.Amount, Globalization.CultureInfo.InvariantCulture))
                                     columnnamesSQL = $"{columnnamesSQL},Amount"
                                     valuesSQL = $"{valuesSQL},@Amount"
                                 End If
                                 If Not _linesubchildrec.TaxAmount = "" Then
-                                    .Parameters.AddWithValue("@TaxAmount", Convert.ToDecimal(_linesubchildrec.TaxAmount))
+                                    .Parameters.AddWithValue("@TaxAmount", Convert.ToDecimal(_linesubchildrec.TaxAmount, Globalization.CultureInfo.InvariantCulture))
                                     columnnamesSQL = $"{columnnamesSQL},TaxAmount"
                                     valuesSQL = $"{valuesSQL},@TaxAmount"
                                 End If
@@ -1803,6 +1802,7 @@ Partial Public Class Invoices
                     ' this invoice. Groups and sub-lines already inserted stay, while the
                     ' invoice's old group rows were already deleted up front. The failure is
                     ' logged under the invoice's TxnID, and the next invoice continues.
+                    If commandSQL IsNot Nothing Then commandSQL.Dispose()
                     glog.LogEntry(gError, $"Error Populating Sql Sever db. InvoiceLineGroupRet TxnID:{_rec.TxnID}. {ex.Message}", gMyName, False)
                     NewError(TableNameQB, "Populating Sql Sever", ex.Message, "", Nothing)
                 End Try

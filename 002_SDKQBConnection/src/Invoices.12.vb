@@ -48,7 +48,7 @@ Partial Public Class Invoices
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
                 '   If there is possibility that records may already exist in the table then....
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     ' See if the record exists so we know wether to update or insert
                     sqlfld = "SELECT COUNT(*) FROM invoice WHERE TxnID = @TxnID"
                     ' The count is only used as a yes or no. Two or more rows with this TxnID
@@ -80,8 +80,8 @@ Partial Public Class Invoices
                         '  These fields can be updated (we cannot update the primary key or parent key.
                         If recInvoice.TimeCreated <> "" Then
                             ' This entry is the only one with no leading comma, and every later
-                            ' entry starts with one. The SET list is well formed only when
-                            ' TimeCreated is present.
+                            ' entry starts with one. When TimeCreated is empty, the leading comma
+                            ' is removed once the SET list is built.
                             .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(recInvoice.TimeCreated))
                             sql = sql & "TimeCreated =@TimeCreated"
                         End If
@@ -273,10 +273,9 @@ Partial Public Class Invoices
                             sql = sql & ",ShipMethodRef_FullName=@ShipMethodRef_FullName"
                         End If
                         If recInvoice.Subtotal <> "" Then
-                            ' Convert.ToDecimal also follows the current culture. A number written
-                            ' with another culture's decimal separator can be read as a different
-                            ' value or can throw.
-                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(recInvoice.Subtotal))
+                            ' Convert.ToDecimal uses the invariant culture, so a dot is always the
+                            ' decimal separator.
+                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(recInvoice.Subtotal, Globalization.CultureInfo.InvariantCulture))
                             sql = sql & ",Subtotal=@Subtotal"
                         End If
                         If recInvoice.ItemSalesTaxRef_ListID <> "" Then
@@ -289,19 +288,19 @@ Partial Public Class Invoices
                         End If
                         If recInvoice.SalesTaxPercentage <> "" Then
                             ' The percentage is stored exactly as given; nothing here scales it.
-                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(recInvoice.SalesTaxPercentage))
+                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(recInvoice.SalesTaxPercentage, Globalization.CultureInfo.InvariantCulture))
                             sql = sql & ",SalesTaxPercentage=@SalesTaxPercentage"
                         End If
                         If recInvoice.SalesTaxTotal <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(recInvoice.SalesTaxTotal))
+                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(recInvoice.SalesTaxTotal, Globalization.CultureInfo.InvariantCulture))
                             sql = sql & ",SalesTaxTotal=@SalesTaxTotal"
                         End If
                         If recInvoice.AppliedAmount <> "" Then
-                            .Parameters.AddWithValue("@AppliedAmount", Convert.ToDecimal(recInvoice.AppliedAmount))
+                            .Parameters.AddWithValue("@AppliedAmount", Convert.ToDecimal(recInvoice.AppliedAmount, Globalization.CultureInfo.InvariantCulture))
                             sql = sql & ",AppliedAmount=@AppliedAmount"
                         End If
                         If recInvoice.BalanceRemaining <> "" Then
-                            .Parameters.AddWithValue("@BalanceRemaining", Convert.ToDecimal(recInvoice.BalanceRemaining))
+                            .Parameters.AddWithValue("@BalanceRemaining", Convert.ToDecimal(recInvoice.BalanceRemaining, Globalization.CultureInfo.InvariantCulture))
                             sql = sql & ",BalanceRemaining=@BalanceRemaining"
                         End If
                         If recInvoice.CurrencyRef_ListID <> "" Then
@@ -313,11 +312,11 @@ Partial Public Class Invoices
                             sql = sql & ",CurrencyRef_FullName=@CurrencyRef_FullName"
                         End If
                         If recInvoice.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(recInvoice.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(recInvoice.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             sql = sql & ",ExchangeRate=@ExchangeRate"
                         End If
                         If recInvoice.BalRemainingInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@BalRemainingInHomeCurrency", Convert.ToDecimal(recInvoice.BalRemainingInHomeCurrency))
+                            .Parameters.AddWithValue("@BalRemainingInHomeCurrency", Convert.ToDecimal(recInvoice.BalRemainingInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             sql = sql & ",BalRemainingInHomeCurrency=@BalRemainingInHomeCurrency"
                         End If
                         If recInvoice.Memo <> "" Then
@@ -357,7 +356,7 @@ Partial Public Class Invoices
                             sql = sql & ",CustSalesTaxCodeRef_FullName=@CustSalesTaxCodeRef_FullName"
                         End If
                         If recInvoice.SuggestedDiscountAmount <> "" Then
-                            .Parameters.AddWithValue("@SuggestedDiscountAmount", Convert.ToDecimal(recInvoice.SuggestedDiscountAmount))
+                            .Parameters.AddWithValue("@SuggestedDiscountAmount", Convert.ToDecimal(recInvoice.SuggestedDiscountAmount, Globalization.CultureInfo.InvariantCulture))
                             sql = sql & ",SuggestedDiscountAmount=@SuggestedDiscountAmount"
                         End If
                         If recInvoice.SuggestedDiscountDate <> "" Then
@@ -438,6 +437,7 @@ Partial Public Class Invoices
                         ' column's default.
                         .Parameters.AddWithValue("@LSData", "")
                         sql = sql & ",LSData=@LSData"
+                        sql = sql.Replace("UPDATE invoice Set ,", "UPDATE invoice Set ")
                         ' UserData is written only when non-empty, like the other fields, so an
                         ' update never clears a stored value.
                         If recInvoice.UserData <> "" Then
@@ -447,10 +447,8 @@ Partial Public Class Invoices
 
                         ' TxnID is used only to pick the row. The key column is never part of the
                         ' SET list.
-                        If recInvoice.TxnID <> "" Then
-                            .Parameters.AddWithValue("@TxnID", recInvoice.TxnID)
-                            sql = sql & " WHERE TxnID=@TxnID"
-                        End If
+                        .Parameters.AddWithValue("@TxnID", If(recInvoice.TxnID, ""))
+                        sql = sql & " WHERE TxnID=@TxnID"
                         ' Connection, type and text are set last. By now every parameter named in
                         ' the text has been added under the same name.
                         .Connection = oConnMySQL
@@ -723,8 +721,8 @@ Partial Public Class Invoices
                             sqlval = sqlval & ",@ShipMethodRef_FullName"
                         End If
                         If recInvoice.Subtotal <> "" Then
-                            ' Decimals are parsed with the current culture, as on the update path.
-                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(recInvoice.Subtotal))
+                            ' Decimals are parsed with the invariant culture, as on the update path.
+                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(recInvoice.Subtotal, Globalization.CultureInfo.InvariantCulture))
                             sqlins = sqlins & ",Subtotal"
                             sqlval = sqlval & ",@Subtotal"
                         End If
@@ -739,22 +737,22 @@ Partial Public Class Invoices
                             sqlval = sqlval & ",@ItemSalesTaxRef_FullName"
                         End If
                         If recInvoice.SalesTaxPercentage <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(recInvoice.SalesTaxPercentage))
+                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(recInvoice.SalesTaxPercentage, Globalization.CultureInfo.InvariantCulture))
                             sqlins = sqlins & ",SalesTaxPercentage"
                             sqlval = sqlval & ",@SalesTaxPercentage"
                         End If
                         If recInvoice.SalesTaxTotal <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(recInvoice.SalesTaxTotal))
+                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(recInvoice.SalesTaxTotal, Globalization.CultureInfo.InvariantCulture))
                             sqlins = sqlins & ",SalesTaxTotal"
                             sqlval = sqlval & ",@SalesTaxTotal"
                         End If
                         If recInvoice.AppliedAmount <> "" Then
-                            .Parameters.AddWithValue("@AppliedAmount", Convert.ToDecimal(recInvoice.AppliedAmount))
+                            .Parameters.AddWithValue("@AppliedAmount", Convert.ToDecimal(recInvoice.AppliedAmount, Globalization.CultureInfo.InvariantCulture))
                             sqlins = sqlins & ",AppliedAmount"
                             sqlval = sqlval & ",@AppliedAmount"
                         End If
                         If recInvoice.BalanceRemaining <> "" Then
-                            .Parameters.AddWithValue("@BalanceRemaining", Convert.ToDecimal(recInvoice.BalanceRemaining))
+                            .Parameters.AddWithValue("@BalanceRemaining", Convert.ToDecimal(recInvoice.BalanceRemaining, Globalization.CultureInfo.InvariantCulture))
                             sqlins = sqlins & ",BalanceRemaining"
                             sqlval = sqlval & ",@BalanceRemaining"
                         End If
@@ -769,12 +767,12 @@ Partial Public Class Invoices
                             sqlval = sqlval & ",@CurrencyRef_FullName"
                         End If
                         If recInvoice.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(recInvoice.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(recInvoice.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             sqlins = sqlins & ",ExchangeRate"
                             sqlval = sqlval & ",@ExchangeRate"
                         End If
                         If recInvoice.BalRemainingInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@BalRemainingInHomeCurrency", Convert.ToDecimal(recInvoice.BalRemainingInHomeCurrency))
+                            .Parameters.AddWithValue("@BalRemainingInHomeCurrency", Convert.ToDecimal(recInvoice.BalRemainingInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             sqlins = sqlins & ",BalRemainingInHomeCurrency"
                             sqlval = sqlval & ",@BalRemainingInHomeCurrency"
                         End If
@@ -824,7 +822,7 @@ Partial Public Class Invoices
                             sqlval = sqlval & ",@CustSalesTaxCodeRef_FullName"
                         End If
                         If recInvoice.SuggestedDiscountAmount <> "" Then
-                            .Parameters.AddWithValue("@SuggestedDiscountAmount", Convert.ToDecimal(recInvoice.SuggestedDiscountAmount))
+                            .Parameters.AddWithValue("@SuggestedDiscountAmount", Convert.ToDecimal(recInvoice.SuggestedDiscountAmount, Globalization.CultureInfo.InvariantCulture))
                             sqlins = sqlins & ",SuggestedDiscountAmount"
                             sqlval = sqlval & ",@SuggestedDiscountAmount"
                         End If
@@ -944,6 +942,7 @@ Partial Public Class Invoices
             Catch ex As Exception
                 ' The log line names the TxnID of the failing invoice. NewError records the same
                 ' message under TableNameQB, once for each invoice that fails.
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 glog.LogEntry(gError, "Error Populating MySQL Sever db. TxnID:" & recInvoice.TxnID & ". " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating MySQL Sever", ex.Message, "", Nothing)
             End Try
@@ -1031,7 +1030,7 @@ Partial Public Class Invoices
                                 If oRecSub.Amount <> "" Then
                                     ' A bad amount throws, and the Catch then skips the rest of
                                     ' this parent's linked transactions.
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(oRecSub.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(oRecSub.Amount, Globalization.CultureInfo.InvariantCulture))
                                     sqlins = sqlins & ",Amount"
                                     sqlval = sqlval & ",@Amount"
                                 End If
@@ -1067,6 +1066,7 @@ Partial Public Class Invoices
                     Catch ex As Exception
                         ' The message names the parent invoice's TxnID, not the child row that
                         ' failed.
+                        If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                         glog.LogEntry(gError, "Error Populating MySQL Sever db. TxnID:" & parentInvoice.TxnID & ". " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL Sever", ex.Message, "", Nothing)
                     End Try
@@ -1139,9 +1139,9 @@ Partial Public Class Invoices
                                 End If
                                 If oRecSub.Quantity <> "" Then
                                     ' Quantity, Rate, RatePercent, Amount and TaxAmount are parsed
-                                    ' as decimals with the current culture. Any one that fails
+                                    ' as decimals with the invariant culture. Any one that fails
                                     ' ends this invoice's remaining lines.
-                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(oRecSub.Quantity))
+                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(oRecSub.Quantity, Globalization.CultureInfo.InvariantCulture))
                                     sqlins = sqlins & ",Quantity"
                                     sqlval = sqlval & ",@Quantity"
                                 End If
@@ -1161,12 +1161,12 @@ Partial Public Class Invoices
                                     sqlval = sqlval & ",@OverrideUOMSetRef_FullName"
                                 End If
                                 If oRecSub.Rate <> "" Then
-                                    .Parameters.AddWithValue("@Rate", Convert.ToDecimal(oRecSub.Rate))
+                                    .Parameters.AddWithValue("@Rate", Convert.ToDecimal(oRecSub.Rate, Globalization.CultureInfo.InvariantCulture))
                                     sqlins = sqlins & ",Rate"
                                     sqlval = sqlval & ",@Rate"
                                 End If
                                 If oRecSub.RatePercent <> "" Then
-                                    .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(oRecSub.RatePercent))
+                                    .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(oRecSub.RatePercent, Globalization.CultureInfo.InvariantCulture))
                                     sqlins = sqlins & ",RatePercent"
                                     sqlval = sqlval & ",@RatePercent"
                                 End If
@@ -1181,12 +1181,12 @@ Partial Public Class Invoices
                                     sqlval = sqlval & ",@ClassRef_FullName"
                                 End If
                                 If oRecSub.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(oRecSub.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(oRecSub.Amount, Globalization.CultureInfo.InvariantCulture))
                                     sqlins = sqlins & ",Amount"
                                     sqlval = sqlval & ",@Amount"
                                 End If
                                 If oRecSub.TaxAmount <> "" Then
-                                    .Parameters.AddWithValue("@TaxAmount", Convert.ToDecimal(oRecSub.TaxAmount))
+                                    .Parameters.AddWithValue("@TaxAmount", Convert.ToDecimal(oRecSub.TaxAmount, Globalization.CultureInfo.InvariantCulture))
                                     sqlins = sqlins & ",TaxAmount"
                                     sqlval = sqlval & ",@TaxAmount"
                                 End If
@@ -1374,6 +1374,7 @@ Partial Public Class Invoices
 
                     Catch ex As Exception
                         ' As in the other passes, the message carries only the invoice's TxnID.
+                        If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                         glog.LogEntry(gError, "Error Populating MySQL Sever db. TxnID:" & parentInvoice.TxnID & ". " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL Sever", ex.Message, "", Nothing)
                     End Try
@@ -1443,7 +1444,7 @@ Partial Public Class Invoices
                                     sqlval = sqlval & ",@Description"
                                 End If
                                 If oRecSub.Quantity <> "" Then
-                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(oRecSub.Quantity))
+                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(oRecSub.Quantity, Globalization.CultureInfo.InvariantCulture))
                                     sqlins = sqlins & ",Quantity"
                                     sqlval = sqlval & ",@Quantity"
                                 End If
@@ -1470,9 +1471,9 @@ Partial Public Class Invoices
                                     sqlval = sqlval & ",@IsPrintItemsInGroup"
                                 End If
                                 If oRecSub.TotalAmount <> "" Then
-                                    ' TotalAmount is a culture-dependent decimal parse, like the
+                                    ' TotalAmount is an invariant-culture decimal parse, like the
                                     ' line amounts.
-                                    .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(oRecSub.TotalAmount))
+                                    .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(oRecSub.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                                     sqlins = sqlins & ",TotalAmount"
                                     sqlval = sqlval & ",@TotalAmount"
                                 End If
@@ -1624,7 +1625,7 @@ Partial Public Class Invoices
                                         ' Decimal, date and boolean fields parse exactly as in the
                                         ' second pass. A failure on any line ends this group and
                                         ' every later group of the invoice.
-                                        .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(oRecSub3.Quantity))
+                                        .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(oRecSub3.Quantity, Globalization.CultureInfo.InvariantCulture))
                                         sqlins = sqlins & ",Quantity"
                                         sqlval = sqlval & ",@Quantity"
                                     End If
@@ -1644,12 +1645,12 @@ Partial Public Class Invoices
                                         sqlval = sqlval & ",@OverrideUOMSetRef_FullName"
                                     End If
                                     If oRecSub3.Rate <> "" Then
-                                        .Parameters.AddWithValue("@Rate", Convert.ToDecimal(oRecSub3.Rate))
+                                        .Parameters.AddWithValue("@Rate", Convert.ToDecimal(oRecSub3.Rate, Globalization.CultureInfo.InvariantCulture))
                                         sqlins = sqlins & ",Rate"
                                         sqlval = sqlval & ",@Rate"
                                     End If
                                     If oRecSub3.RatePercent <> "" Then
-                                        .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(oRecSub3.RatePercent))
+                                        .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(oRecSub3.RatePercent, Globalization.CultureInfo.InvariantCulture))
                                         sqlins = sqlins & ",RatePercent"
                                         sqlval = sqlval & ",@RatePercent"
                                     End If
@@ -1664,12 +1665,12 @@ Partial Public Class Invoices
                                         sqlval = sqlval & ",@ClassRef_FullName"
                                     End If
                                     If oRecSub3.Amount <> "" Then
-                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(oRecSub3.Amount))
+                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(oRecSub3.Amount, Globalization.CultureInfo.InvariantCulture))
                                         sqlins = sqlins & ",Amount"
                                         sqlval = sqlval & ",@Amount"
                                     End If
                                     If oRecSub3.TaxAmount <> "" Then
-                                        .Parameters.AddWithValue("@TaxAmount", Convert.ToDecimal(oRecSub3.TaxAmount))
+                                        .Parameters.AddWithValue("@TaxAmount", Convert.ToDecimal(oRecSub3.TaxAmount, Globalization.CultureInfo.InvariantCulture))
                                         sqlins = sqlins & ",TaxAmount"
                                         sqlval = sqlval & ",@TaxAmount"
                                     End If
@@ -1853,6 +1854,7 @@ Partial Public Class Invoices
                     Catch ex As Exception
                         ' A failure in any group or in any of its lines skips the rest of this
                         ' invoice's groups. Rows deleted before the failure stay deleted.
+                        If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                         glog.LogEntry(gError, "Error Populating MySQL Sever db. TxnID:" & parentInvoice.TxnID & ". " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL Sever", ex.Message, "", Nothing)
                     End Try

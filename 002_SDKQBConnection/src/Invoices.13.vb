@@ -41,9 +41,9 @@ Partial Public Class Invoices
                     mySQLQuery = ""
                     RaiseEvent StatusEvent("Sending to database: Invoice")
                     RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
-                    ' The existence lookup runs only under these settings. When it is skipped,
-                    ' found is not reassigned for this invoice.
-                    If gSupportUserDataField = True Or gAppendData = "" Then
+                    ' The existence lookup runs only under these settings or during a refresh.
+                    ' When it is skipped, found is not reassigned for this invoice.
+                    If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                         ' COUNT(*) always returns exactly one row, so ExecuteScalar yields a
                         ' number here, zero when no row matches.
                         mySelectQuery = "SELECT COUNT(*) FROM invoice WHERE TxnID = :TxnID"
@@ -261,12 +261,10 @@ Partial Public Class Invoices
                                 .Parameters.Add(New OracleParameter("ShipMethodRef_FullName", invT1.ShipMethodRef_FullName))
                                 mySQLQuery += ",ShipMethodRef_FullName=:ShipMethodRef_FullName"
                             End If
-                            ' Amounts are parsed with Convert.ToDecimal under the current culture.
-                            ' For example, "1234.50" reads as 1234.5 where the period is the
-                            ' decimal separator. It reads as 123450 where the period is the group
-                            ' separator.
+                            ' Amounts are parsed with Convert.ToDecimal under the invariant
+                            ' culture. For example, "1234.50" reads as 1234.5 on any machine.
                             If invT1.Subtotal <> "" Then
-                                .Parameters.Add(New OracleParameter("Subtotal", Convert.ToDecimal(invT1.Subtotal)))
+                                .Parameters.Add(New OracleParameter("Subtotal", Convert.ToDecimal(invT1.Subtotal, Globalization.CultureInfo.InvariantCulture)))
                                 mySQLQuery += ",Subtotal=:Subtotal"
                             End If
                             If invT1.ItemSalesTaxRef_ListID <> "" Then
@@ -280,19 +278,19 @@ Partial Public Class Invoices
                             ' The percentage is stored as given and is not divided by 100: "8.25"
                             ' is written as 8.25.
                             If invT1.SalesTaxPercentage <> "" Then
-                                .Parameters.Add(New OracleParameter("SalesTaxPercentage", Convert.ToDecimal(invT1.SalesTaxPercentage)))
+                                .Parameters.Add(New OracleParameter("SalesTaxPercentage", Convert.ToDecimal(invT1.SalesTaxPercentage, Globalization.CultureInfo.InvariantCulture)))
                                 mySQLQuery += ",SalesTaxPercentage=:SalesTaxPercentage"
                             End If
                             If invT1.SalesTaxTotal <> "" Then
-                                .Parameters.Add(New OracleParameter("SalesTaxTotal", Convert.ToDecimal(invT1.SalesTaxTotal)))
+                                .Parameters.Add(New OracleParameter("SalesTaxTotal", Convert.ToDecimal(invT1.SalesTaxTotal, Globalization.CultureInfo.InvariantCulture)))
                                 mySQLQuery += ",SalesTaxTotal=:SalesTaxTotal"
                             End If
                             If invT1.AppliedAmount <> "" Then
-                                .Parameters.Add(New OracleParameter("AppliedAmount", Convert.ToDecimal(invT1.AppliedAmount)))
+                                .Parameters.Add(New OracleParameter("AppliedAmount", Convert.ToDecimal(invT1.AppliedAmount, Globalization.CultureInfo.InvariantCulture)))
                                 mySQLQuery += ",AppliedAmount=:AppliedAmount"
                             End If
                             If invT1.BalanceRemaining <> "" Then
-                                .Parameters.Add(New OracleParameter("BalanceRemaining", Convert.ToDecimal(invT1.BalanceRemaining)))
+                                .Parameters.Add(New OracleParameter("BalanceRemaining", Convert.ToDecimal(invT1.BalanceRemaining, Globalization.CultureInfo.InvariantCulture)))
                                 mySQLQuery += ",BalanceRemaining=:BalanceRemaining"
                             End If
                             If invT1.CurrencyRef_ListID <> "" Then
@@ -303,14 +301,14 @@ Partial Public Class Invoices
                                 .Parameters.Add(New OracleParameter("CurrencyRef_FullName", invT1.CurrencyRef_FullName))
                                 mySQLQuery += ",CurrencyRef_FullName=:CurrencyRef_FullName"
                             End If
-                            ' The exchange rate follows the same culture-dependent decimal parse
+                            ' The exchange rate follows the same invariant-culture decimal parse
                             ' as the amounts above.
                             If invT1.ExchangeRate <> "" Then
-                                .Parameters.Add(New OracleParameter("ExchangeRate", Convert.ToDecimal(invT1.ExchangeRate)))
+                                .Parameters.Add(New OracleParameter("ExchangeRate", Convert.ToDecimal(invT1.ExchangeRate, Globalization.CultureInfo.InvariantCulture)))
                                 mySQLQuery += ",ExchangeRate=:ExchangeRate"
                             End If
                             If invT1.BalRemainingInHomeCurrency <> "" Then
-                                .Parameters.Add(New OracleParameter("BalRemainingInHomeCurrency", Convert.ToDecimal(invT1.BalRemainingInHomeCurrency)))
+                                .Parameters.Add(New OracleParameter("BalRemainingInHomeCurrency", Convert.ToDecimal(invT1.BalRemainingInHomeCurrency, Globalization.CultureInfo.InvariantCulture)))
                                 mySQLQuery += ",BalRemainingInHomeCurrency=:BalRemainingInHomeCurrency"
                             End If
                             If invT1.Memo <> "" Then
@@ -350,7 +348,7 @@ Partial Public Class Invoices
                                 mySQLQuery += ",CustSalesTaxCodeRef_FullName=:CustSalesTaxCodeRef_FullName"
                             End If
                             If invT1.SuggestedDiscountAmount <> "" Then
-                                .Parameters.Add(New OracleParameter("SuggestedDiscountAmount", Convert.ToDecimal(invT1.SuggestedDiscountAmount)))
+                                .Parameters.Add(New OracleParameter("SuggestedDiscountAmount", Convert.ToDecimal(invT1.SuggestedDiscountAmount, Globalization.CultureInfo.InvariantCulture)))
                                 mySQLQuery += ",SuggestedDiscountAmount=:SuggestedDiscountAmount"
                             End If
                             If invT1.SuggestedDiscountDate <> "" Then
@@ -433,6 +431,7 @@ Partial Public Class Invoices
                             ' TxnID, fixes its bind position.
                             .Parameters.Add(New OracleParameter("LSData", ""))
                             mySQLQuery += ",LSData=:LSData"
+                            mySQLQuery = mySQLQuery.Replace("UPDATE invoice Set ,", "UPDATE invoice Set ")
                             ' UserData is written only when the object carries a value, so an
                             ' update never clears a stored UserData.
                             If invT1.UserData <> "" Then
@@ -442,10 +441,8 @@ Partial Public Class Invoices
                             ' TxnID is bound last because its placeholder sits in the WHERE clause
                             ' at the end of the text. With positional binding it has to follow
                             ' every SET value.
-                            If invT1.TxnID <> "" Then
-                                .Parameters.Add(New OracleParameter("TxnID", invT1.TxnID))
-                                mySQLQuery += " WHERE TxnID=:TxnID"
-                            End If
+                            .Parameters.Add(New OracleParameter("TxnID", If(invT1.TxnID, "")))
+                            mySQLQuery += " WHERE TxnID=:TxnID"
                             ' oConnOracle is shared by every statement in this method. It must
                             ' already be open, because ExecuteNonQuery does not open it.
                             .Connection = oConnOracle
@@ -710,9 +707,9 @@ Partial Public Class Invoices
                                 myWhat += ",ShipMethodRef_FullName"
                                 myValues += ",:ShipMethodRef_FullName"
                             End If
-                            ' Same culture-dependent decimal parse as in the update.
+                            ' Same invariant-culture decimal parse as in the update.
                             If invT1.Subtotal <> "" Then
-                                .Parameters.Add(New OracleParameter("Subtotal", Convert.ToDecimal(invT1.Subtotal)))
+                                .Parameters.Add(New OracleParameter("Subtotal", Convert.ToDecimal(invT1.Subtotal, Globalization.CultureInfo.InvariantCulture)))
                                 myWhat += ",Subtotal"
                                 myValues += ",:Subtotal"
                             End If
@@ -727,22 +724,22 @@ Partial Public Class Invoices
                                 myValues += ",:ItemSalesTaxRef_FullName"
                             End If
                             If invT1.SalesTaxPercentage <> "" Then
-                                .Parameters.Add(New OracleParameter("SalesTaxPercentage", Convert.ToDecimal(invT1.SalesTaxPercentage)))
+                                .Parameters.Add(New OracleParameter("SalesTaxPercentage", Convert.ToDecimal(invT1.SalesTaxPercentage, Globalization.CultureInfo.InvariantCulture)))
                                 myWhat += ",SalesTaxPercentage"
                                 myValues += ",:SalesTaxPercentage"
                             End If
                             If invT1.SalesTaxTotal <> "" Then
-                                .Parameters.Add(New OracleParameter("SalesTaxTotal", Convert.ToDecimal(invT1.SalesTaxTotal)))
+                                .Parameters.Add(New OracleParameter("SalesTaxTotal", Convert.ToDecimal(invT1.SalesTaxTotal, Globalization.CultureInfo.InvariantCulture)))
                                 myWhat += ",SalesTaxTotal"
                                 myValues += ",:SalesTaxTotal"
                             End If
                             If invT1.AppliedAmount <> "" Then
-                                .Parameters.Add(New OracleParameter("AppliedAmount", Convert.ToDecimal(invT1.AppliedAmount)))
+                                .Parameters.Add(New OracleParameter("AppliedAmount", Convert.ToDecimal(invT1.AppliedAmount, Globalization.CultureInfo.InvariantCulture)))
                                 myWhat += ",AppliedAmount"
                                 myValues += ",:AppliedAmount"
                             End If
                             If invT1.BalanceRemaining <> "" Then
-                                .Parameters.Add(New OracleParameter("BalanceRemaining", Convert.ToDecimal(invT1.BalanceRemaining)))
+                                .Parameters.Add(New OracleParameter("BalanceRemaining", Convert.ToDecimal(invT1.BalanceRemaining, Globalization.CultureInfo.InvariantCulture)))
                                 myWhat += ",BalanceRemaining"
                                 myValues += ",:BalanceRemaining"
                             End If
@@ -757,12 +754,12 @@ Partial Public Class Invoices
                                 myValues += ",:CurrencyRef_FullName"
                             End If
                             If invT1.ExchangeRate <> "" Then
-                                .Parameters.Add(New OracleParameter("ExchangeRate", Convert.ToDecimal(invT1.ExchangeRate)))
+                                .Parameters.Add(New OracleParameter("ExchangeRate", Convert.ToDecimal(invT1.ExchangeRate, Globalization.CultureInfo.InvariantCulture)))
                                 myWhat += ",ExchangeRate"
                                 myValues += ",:ExchangeRate"
                             End If
                             If invT1.BalRemainingInHomeCurrency <> "" Then
-                                .Parameters.Add(New OracleParameter("BalRemainingInHomeCurrency", Convert.ToDecimal(invT1.BalRemainingInHomeCurrency)))
+                                .Parameters.Add(New OracleParameter("BalRemainingInHomeCurrency", Convert.ToDecimal(invT1.BalRemainingInHomeCurrency, Globalization.CultureInfo.InvariantCulture)))
                                 myWhat += ",BalRemainingInHomeCurrency"
                                 myValues += ",:BalRemainingInHomeCurrency"
                             End If
@@ -812,7 +809,7 @@ Partial Public Class Invoices
                                 myValues += ",:CustSalesTaxCodeRef_FullName"
                             End If
                             If invT1.SuggestedDiscountAmount <> "" Then
-                                .Parameters.Add(New OracleParameter("SuggestedDiscountAmount", Convert.ToDecimal(invT1.SuggestedDiscountAmount)))
+                                .Parameters.Add(New OracleParameter("SuggestedDiscountAmount", Convert.ToDecimal(invT1.SuggestedDiscountAmount, Globalization.CultureInfo.InvariantCulture)))
                                 myWhat += ",SuggestedDiscountAmount"
                                 myValues += ",:SuggestedDiscountAmount"
                             End If
@@ -1001,7 +998,7 @@ Partial Public Class Invoices
                                         myValues += ",:LinkType"
                                     End If
                                     If invL.Amount <> "" Then
-                                        .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(invL.Amount)))
+                                        .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(invL.Amount, Globalization.CultureInfo.InvariantCulture)))
                                         myWhat += ",Amount"
                                         myValues += ",:Amount"
                                     End If
@@ -1091,9 +1088,9 @@ Partial Public Class Invoices
                                         myValues += ",:Description"
                                     End If
                                     ' Quantity, Rate, RatePercent, Amount and TaxAmount use the
-                                    ' same culture-dependent decimal parse as the header amounts.
+                                    ' same invariant-culture decimal parse as the header amounts.
                                     If invL.Quantity <> "" Then
-                                        .Parameters.Add(New OracleParameter("Quantity", Convert.ToDecimal(invL.Quantity)))
+                                        .Parameters.Add(New OracleParameter("Quantity", Convert.ToDecimal(invL.Quantity, Globalization.CultureInfo.InvariantCulture)))
                                         myWhat += ",Quantity"
                                         myValues += ",:Quantity"
                                     End If
@@ -1113,14 +1110,14 @@ Partial Public Class Invoices
                                         myValues += ",:OverrideUOMSetRef_FullName"
                                     End If
                                     If invL.Rate <> "" Then
-                                        .Parameters.Add(New OracleParameter("Rate", Convert.ToDecimal(invL.Rate)))
+                                        .Parameters.Add(New OracleParameter("Rate", Convert.ToDecimal(invL.Rate, Globalization.CultureInfo.InvariantCulture)))
                                         myWhat += ",Rate"
                                         myValues += ",:Rate"
                                     End If
                                     ' RatePercent is stored as given, not scaled: "10" is written
                                     ' as 10.
                                     If invL.RatePercent <> "" Then
-                                        .Parameters.Add(New OracleParameter("RatePercent", Convert.ToDecimal(invL.RatePercent)))
+                                        .Parameters.Add(New OracleParameter("RatePercent", Convert.ToDecimal(invL.RatePercent, Globalization.CultureInfo.InvariantCulture)))
                                         myWhat += ",RatePercent"
                                         myValues += ",:RatePercent"
                                     End If
@@ -1135,12 +1132,12 @@ Partial Public Class Invoices
                                         myValues += ",:ClassRef_FullName"
                                     End If
                                     If invL.Amount <> "" Then
-                                        .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(invL.Amount)))
+                                        .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(invL.Amount, Globalization.CultureInfo.InvariantCulture)))
                                         myWhat += ",Amount"
                                         myValues += ",:Amount"
                                     End If
                                     If invL.TaxAmount <> "" Then
-                                        .Parameters.Add(New OracleParameter("TaxAmount", Convert.ToDecimal(invL.TaxAmount)))
+                                        .Parameters.Add(New OracleParameter("TaxAmount", Convert.ToDecimal(invL.TaxAmount, Globalization.CultureInfo.InvariantCulture)))
                                         myWhat += ",TaxAmount"
                                         myValues += ",:TaxAmount"
                                     End If
@@ -1376,7 +1373,7 @@ Partial Public Class Invoices
                                         myValues += ",:Description"
                                     End If
                                     If invL.Quantity <> "" Then
-                                        .Parameters.Add(New OracleParameter("Quantity", Convert.ToDecimal(invL.Quantity)))
+                                        .Parameters.Add(New OracleParameter("Quantity", Convert.ToDecimal(invL.Quantity, Globalization.CultureInfo.InvariantCulture)))
                                         myWhat += ",Quantity"
                                         myValues += ",:Quantity"
                                     End If
@@ -1402,10 +1399,10 @@ Partial Public Class Invoices
                                         myWhat += ",IsPrintItemsInGroup"
                                         myValues += ",:IsPrintItemsInGroup"
                                     End If
-                                    ' TotalAmount uses the same culture-dependent decimal parse as
+                                    ' TotalAmount uses the same invariant-culture decimal parse as
                                     ' the other amounts.
                                     If invL.TotalAmount <> "" Then
-                                        .Parameters.Add(New OracleParameter("TotalAmount", Convert.ToDecimal(invL.TotalAmount)))
+                                        .Parameters.Add(New OracleParameter("TotalAmount", Convert.ToDecimal(invL.TotalAmount, Globalization.CultureInfo.InvariantCulture)))
                                         myWhat += ",TotalAmount"
                                         myValues += ",:TotalAmount"
                                     End If
@@ -1542,7 +1539,7 @@ Partial Public Class Invoices
                                             myValues += ",:Description"
                                         End If
                                         If invL2.Quantity <> "" Then
-                                            .Parameters.Add(New OracleParameter("Quantity", Convert.ToDecimal(invL2.Quantity)))
+                                            .Parameters.Add(New OracleParameter("Quantity", Convert.ToDecimal(invL2.Quantity, Globalization.CultureInfo.InvariantCulture)))
                                             myWhat += ",Quantity"
                                             myValues += ",:Quantity"
                                         End If
@@ -1562,12 +1559,12 @@ Partial Public Class Invoices
                                             myValues += ",:OverrideUOMSetRef_FullName"
                                         End If
                                         If invL2.Rate <> "" Then
-                                            .Parameters.Add(New OracleParameter("Rate", Convert.ToDecimal(invL2.Rate)))
+                                            .Parameters.Add(New OracleParameter("Rate", Convert.ToDecimal(invL2.Rate, Globalization.CultureInfo.InvariantCulture)))
                                             myWhat += ",Rate"
                                             myValues += ",:Rate"
                                         End If
                                         If invL2.RatePercent <> "" Then
-                                            .Parameters.Add(New OracleParameter("RatePercent", Convert.ToDecimal(invL2.RatePercent)))
+                                            .Parameters.Add(New OracleParameter("RatePercent", Convert.ToDecimal(invL2.RatePercent, Globalization.CultureInfo.InvariantCulture)))
                                             myWhat += ",RatePercent"
                                             myValues += ",:RatePercent"
                                         End If
@@ -1582,12 +1579,12 @@ Partial Public Class Invoices
                                             myValues += ",:ClassRef_FullName"
                                         End If
                                         If invL2.Amount <> "" Then
-                                            .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(invL2.Amount)))
+                                            .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(invL2.Amount, Globalization.CultureInfo.InvariantCulture)))
                                             myWhat += ",Amount"
                                             myValues += ",:Amount"
                                         End If
                                         If invL2.TaxAmount <> "" Then
-                                            .Parameters.Add(New OracleParameter("TaxAmount", Convert.ToDecimal(invL2.TaxAmount)))
+                                            .Parameters.Add(New OracleParameter("TaxAmount", Convert.ToDecimal(invL2.TaxAmount, Globalization.CultureInfo.InvariantCulture)))
                                             myWhat += ",TaxAmount"
                                             myValues += ",:TaxAmount"
                                         End If

@@ -308,9 +308,9 @@ Partial Public Class Invoices
 
             Do Until mRecordCount >= gtotalRecord
                 If gCancel Then Exit Sub
-                ' Back-pressure: no new request is sent while more than 10 raw responses are
+                ' Back-pressure: no new request is sent while more than 10 parsed batches are
                 ' waiting. The check repeats every 100 ms.
-                Do While mResponseQueue.Count > 10
+                Do While mInvoiceParsedQueue.Count > 10
                     Sleep(100)
                 Loop
 
@@ -492,7 +492,9 @@ Partial Public Class Invoices
                     Next
                 Next
 
+                mRefreshing = True
                 SendResponseToDatabase(invoiceList)
+                mRefreshing = False
                 Return True
             End If
 

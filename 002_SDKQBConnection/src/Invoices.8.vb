@@ -351,7 +351,7 @@ Partial Public Class Invoices
                         Else
                             ' The message is compared word for word. A match adds a warning, and
                             ' the error is still logged.
-                            If gStatusMessage = "A query request didn't find a matching object in QuickBooks" Then
+                            If gStatusMessage = "A query request did not find a matching object in QuickBooks" Then
                                 glog.LogEntry(gWarning, "Invoice is empty or not supported for your version of QuickBooks. " + gStatusMessage, gMyName)
                             End If
                             glog.LogEntry(gError, "Error Populating  Invoice   Table. " + gStatusMessage, gMyName)

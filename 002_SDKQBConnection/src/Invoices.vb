@@ -30,6 +30,8 @@ Partial Public Class Invoices
     ''' Name of table in quickbooks
     ''' </summary>
     Public Const TableNameQB As String = "Invoice"
+    ' Set while RefreshFromQB writes rows, so the existence lookup runs whatever gAppendData holds.
+    Private mRefreshing As Boolean = False
     ''' <summary>
     ''' Name of table in DB
     ''' </summary>
