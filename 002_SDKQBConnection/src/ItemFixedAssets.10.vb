@@ -87,8 +87,8 @@ Partial Public Class ItemFixedAssets
                             ' nothing written for it.
                             .Parameters.Add(New OracleParameter("TimeCreated", Convert.ToDateTime(assetItem.TimeCreated)))
                             ' This is the only SET entry with no leading comma, because every
-                            ' later entry prepends one. It has to stay first in the list, or the
-                            ' clause would begin with a comma.
+                            ' later entry prepends one. It has to stay first in the list; without
+                            ' it, the leading comma is removed once the list is built.
                             updatestring &= "TimeCreated=:TimeCreated"
                         End If
 
@@ -166,10 +166,10 @@ Partial Public Class ItemFixedAssets
 
                         ' PurchaseCost Field
                         If assetItem.PurchaseCost <> "" Then
-                            ' Convert.ToDecimal also uses the current culture. Under a culture
-                            ' with a period decimal separator, "1,500.00" reads as 1500. An
+                            ' Convert.ToDecimal uses the invariant culture, so a period is the
+                            ' decimal separator and "1,500.00" reads as 1500 on any machine. An
                             ' unparseable value throws and the item is skipped.
-                            .Parameters.Add(New OracleParameter("PurchaseCost", Convert.ToDecimal(assetItem.PurchaseCost)))
+                            .Parameters.Add(New OracleParameter("PurchaseCost", Convert.ToDecimal(assetItem.PurchaseCost, Globalization.CultureInfo.InvariantCulture)))
                             updatestring &= ",PurchaseCost=:PurchaseCost"
                         End If
 
@@ -205,13 +205,13 @@ Partial Public Class ItemFixedAssets
 
                         ' FixedAssetSalesInfo_SalesPrice Field
                         If assetItem.FixedAssetSalesInfo_SalesPrice <> "" Then
-                            .Parameters.Add(New OracleParameter("FixedAssetSalesInfo_SalesPrice", Convert.ToDecimal(assetItem.FixedAssetSalesInfo_SalesPrice)))
+                            .Parameters.Add(New OracleParameter("FixedAssetSalesInfo_SalesPrice", Convert.ToDecimal(assetItem.FixedAssetSalesInfo_SalesPrice, Globalization.CultureInfo.InvariantCulture)))
                             updatestring &= ",FixedAssetSalesInfo_SalesPrice=:FixedAssetSalesInfo_SalesPrice"
                         End If
 
                         ' FixedAssetSalesInfo_SalesExpense Field
                         If assetItem.FixedAssetSalesInfo_SalesExpense <> "" Then
-                            .Parameters.Add(New OracleParameter("FixedAssetSalesInfo_SalesExpense", Convert.ToDecimal(assetItem.FixedAssetSalesInfo_SalesExpense)))
+                            .Parameters.Add(New OracleParameter("FixedAssetSalesInfo_SalesExpense", Convert.ToDecimal(assetItem.FixedAssetSalesInfo_SalesExpense, Globalization.CultureInfo.InvariantCulture)))
                             updatestring &= ",FixedAssetSalesInfo_SalesExpense=:FixedAssetSalesInfo_SalesExpense"
                         End If
 
@@ -259,19 +259,19 @@ Partial Public Class ItemFixedAssets
 
                         ' CostBasis Field
                         If assetItem.CostBasis <> "" Then
-                            .Parameters.Add(New OracleParameter("CostBasis", Convert.ToDecimal(assetItem.CostBasis)))
+                            .Parameters.Add(New OracleParameter("CostBasis", Convert.ToDecimal(assetItem.CostBasis, Globalization.CultureInfo.InvariantCulture)))
                             updatestring &= ",CostBasis=:CostBasis"
                         End If
 
                         ' YearEndAccumulatedDepreciation Field
                         If assetItem.YearEndAccumulatedDepreciation <> "" Then
-                            .Parameters.Add(New OracleParameter("YearEndAccumulatedDepreciation", Convert.ToDecimal(assetItem.YearEndAccumulatedDepreciation)))
+                            .Parameters.Add(New OracleParameter("YearEndAccumulatedDepreciation", Convert.ToDecimal(assetItem.YearEndAccumulatedDepreciation, Globalization.CultureInfo.InvariantCulture)))
                             updatestring &= ",YearEndAccumulatedDepreciation=:YearEndAccumulatedDepreciation"
                         End If
 
                         ' YearEndBookValue Field
                         If assetItem.YearEndBookValue <> "" Then
-                            .Parameters.Add(New OracleParameter("YearEndBookValue", Convert.ToDecimal(assetItem.YearEndBookValue)))
+                            .Parameters.Add(New OracleParameter("YearEndBookValue", Convert.ToDecimal(assetItem.YearEndBookValue, Globalization.CultureInfo.InvariantCulture)))
                             updatestring &= ",YearEndBookValue=:YearEndBookValue"
                         End If
 
@@ -376,6 +376,7 @@ Partial Public Class ItemFixedAssets
                         ' time the row is updated.
                         .Parameters.Add(New OracleParameter("LSData", ""))
                         updatestring &= ",LSData=:LSData"
+                        updatestring = updatestring.Replace("UPDATE itemfixedasset Set ,", "UPDATE itemfixedasset Set ")
 
                         ' UserData Field
                         If assetItem.UserData <> "" Then
@@ -386,10 +387,8 @@ Partial Public Class ItemFixedAssets
                         ' This clause is the only thing that limits the update to the row with
                         ' this ListID. Its parameter is added last to match its position at the
                         ' end of the text.
-                        If assetItem.ListID <> "" Then
-                            .Parameters.Add(New OracleParameter("ListID", assetItem.ListID))
-                            updatestring &= " WHERE ListID=:ListID"
-                        End If
+                        .Parameters.Add(New OracleParameter("ListID", If(assetItem.ListID, "")))
+                        updatestring &= " WHERE ListID=:ListID"
                         .Connection = oConnOracle
                         .CommandType = CommandType.Text
                         ' For example, an asset with only TimeCreated and Name set gives "UPDATE
@@ -521,7 +520,7 @@ Partial Public Class ItemFixedAssets
 
                         ' PurchaseCost Field
                         If assetItem.PurchaseCost <> "" Then
-                            .Parameters.Add(New OracleParameter("PurchaseCost", Convert.ToDecimal(assetItem.PurchaseCost)))
+                            .Parameters.Add(New OracleParameter("PurchaseCost", Convert.ToDecimal(assetItem.PurchaseCost, Globalization.CultureInfo.InvariantCulture)))
                             querystringIn &= ",PurchaseCost"
                             querystringOut &= ",:PurchaseCost"
                         End If
@@ -563,14 +562,14 @@ Partial Public Class ItemFixedAssets
 
                         ' FixedAssetSalesInfo_SalesPrice Field
                         If assetItem.FixedAssetSalesInfo_SalesPrice <> "" Then
-                            .Parameters.Add(New OracleParameter("FixedAssetSalesInfo_SalesPrice", Convert.ToDecimal(assetItem.FixedAssetSalesInfo_SalesPrice)))
+                            .Parameters.Add(New OracleParameter("FixedAssetSalesInfo_SalesPrice", Convert.ToDecimal(assetItem.FixedAssetSalesInfo_SalesPrice, Globalization.CultureInfo.InvariantCulture)))
                             querystringIn &= ",FixedAssetSalesInfo_SalesPrice"
                             querystringOut &= ",:FixedAssetSalesInfo_SalesPrice"
                         End If
 
                         ' FixedAssetSalesInfo_SalesExpense Field
                         If assetItem.FixedAssetSalesInfo_SalesExpense <> "" Then
-                            .Parameters.Add(New OracleParameter("FixedAssetSalesInfo_SalesExpense", Convert.ToDecimal(assetItem.FixedAssetSalesInfo_SalesExpense)))
+                            .Parameters.Add(New OracleParameter("FixedAssetSalesInfo_SalesExpense", Convert.ToDecimal(assetItem.FixedAssetSalesInfo_SalesExpense, Globalization.CultureInfo.InvariantCulture)))
                             querystringIn &= ",FixedAssetSalesInfo_SalesExpense"
                             querystringOut &= ",:FixedAssetSalesInfo_SalesExpense"
                         End If
@@ -626,21 +625,21 @@ Partial Public Class ItemFixedAssets
 
                         ' CostBasis Field
                         If assetItem.CostBasis <> "" Then
-                            .Parameters.Add(New OracleParameter("CostBasis", Convert.ToDecimal(assetItem.CostBasis)))
+                            .Parameters.Add(New OracleParameter("CostBasis", Convert.ToDecimal(assetItem.CostBasis, Globalization.CultureInfo.InvariantCulture)))
                             querystringIn &= ",CostBasis"
                             querystringOut &= ",:CostBasis"
                         End If
 
                         ' YearEndAccumulatedDepreciation Field
                         If assetItem.YearEndAccumulatedDepreciation <> "" Then
-                            .Parameters.Add(New OracleParameter("YearEndAccumulatedDepreciation", Convert.ToDecimal(assetItem.YearEndAccumulatedDepreciation)))
+                            .Parameters.Add(New OracleParameter("YearEndAccumulatedDepreciation", Convert.ToDecimal(assetItem.YearEndAccumulatedDepreciation, Globalization.CultureInfo.InvariantCulture)))
                             querystringIn &= ",YearEndAccumulatedDepreciation"
                             querystringOut &= ",:YearEndAccumulatedDepreciation"
                         End If
 
                         ' YearEndBookValue Field
                         If assetItem.YearEndBookValue <> "" Then
-                            .Parameters.Add(New OracleParameter("YearEndBookValue", Convert.ToDecimal(assetItem.YearEndBookValue)))
+                            .Parameters.Add(New OracleParameter("YearEndBookValue", Convert.ToDecimal(assetItem.YearEndBookValue, Globalization.CultureInfo.InvariantCulture)))
                             querystringIn &= ",YearEndBookValue"
                             querystringOut &= ",:YearEndBookValue"
                         End If
@@ -769,7 +768,7 @@ Partial Public Class ItemFixedAssets
                         ' "INSERT INTO itemfixedasset ( ListID,Name,PurchaseCost ) VALUES (
                         ' :ListID,:Name,:PurchaseCost )". Columns left out take whatever the table
                         ' supplies for them.
-                        updatestring &= querystringIn & " ) VALUES ( " & querystringOut & " )"
+                        updatestring &= querystringIn.TrimStart(","c) & " ) VALUES ( " & querystringOut.TrimStart(","c) & " )"
                         .Connection = oConnOracle
                         .CommandType = CommandType.Text
                         .CommandText = updatestring
@@ -783,6 +782,7 @@ Partial Public Class ItemFixedAssets
 
 
             Catch ex As Exception
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
                 ' A failure on one item is logged with its ListID, the SQL text built so far and
                 ' the message, then recorded through NewError. The loop then goes on with the next
                 ' item.
@@ -862,7 +862,7 @@ Partial Public Class ItemFixedAssets
 
                     ' For example, an asset with only ListID and Name set gives "INSERT INTO items
                     ' ( ListID,FullName,TableName ) VALUES ( :ListID,:FullName,:TableName )".
-                    updatestring &= querystringIn & " ) VALUES ( " & querystringOut & " )"
+                    updatestring &= querystringIn.TrimStart(","c) & " ) VALUES ( " & querystringOut.TrimStart(","c) & " )"
                     .Connection = oConnOracle
                     .CommandType = CommandType.Text
                     .CommandText = updatestring
@@ -871,6 +871,7 @@ Partial Public Class ItemFixedAssets
                 commandOracle.Dispose()
 
             Catch ex As Exception
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
                 ' This uses the same per-item handling as the first pass: log, record through
                 ' NewError, then continue with the next asset.
                 glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & fixedAsset.ListID & ". " & updatestring & " " & ex.Message, gMyName, False)

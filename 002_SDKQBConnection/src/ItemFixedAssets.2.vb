@@ -279,9 +279,9 @@ Partial Public Class ItemFixedAssets
             End If
 
             Dim listOfListIDs As New List(Of String)
-            ' When ListIDs is given, the caller's own list is used and ListID is appended to it.
-            ' That list therefore gains one entry per call, and repeated calls create duplicates.
-            If Not IsNothing(ListIDs) Then listOfListIDs = ListIDs
+            ' When ListIDs is given, a copy of it is used and ListID is appended to the copy, so
+            ' the caller's list is left unchanged.
+            If Not IsNothing(ListIDs) Then listOfListIDs = New List(Of String)(ListIDs)
             ' A Nothing ListID is skipped. An empty string is not Nothing, so it is added as an
             ' empty ListID element.
             If Not IsNothing(ListID) Then listOfListIDs.Add(ListID)
@@ -365,9 +365,9 @@ Partial Public Class ItemFixedAssets
             End If
 
             Dim listOfFullNames As New List(Of String)
-            ' When FullNames is given, FullName is appended to the caller's own list. That list
-            ' therefore grows with each call, and repeated calls create duplicates.
-            If Not IsNothing(FullNames) Then listOfFullNames = FullNames
+            ' When FullNames is given, FullName is appended to a copy of it, so the caller's list
+            ' is left unchanged.
+            If Not IsNothing(FullNames) Then listOfFullNames = New List(Of String)(FullNames)
             ' A Nothing FullName is skipped. An empty string is still added as an empty FullName
             ' element.
             If Not IsNothing(FullName) Then listOfFullNames.Add(FullName)

@@ -374,9 +374,7 @@ Partial Public Class ItemFixedAssets
             Dim requestID As Integer = 1
             Dim tempItemFixedAssetList As New List(Of ItemFixedAsset)
             If Not IsNothing(_ItemFixedAssetList) Then
-                ' The caller's list object is used directly, so a single record passed as well is
-                ' appended to the caller's list.
-                tempItemFixedAssetList = _ItemFixedAssetList
+                tempItemFixedAssetList = New List(Of ItemFixedAsset)(_ItemFixedAssetList)
             End If
 
             If Not IsNothing(_ItemFixedAsset) Then

@@ -121,7 +121,7 @@ Partial Public Class ItemFixedAssets
             Else
                 ' Nothing was sent to QuickBooks here. The validation message is logged as the
                 ' response for this ListID.
-                gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempItemFixedAsset.ListID, gXmlBuilder.GetXmlRequest))
+                gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempItemFixedAsset.ListID, ""))
                 gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempItemFixedAsset.ListID, checkErrors))
                 glog.LogEntry(gError, "ItemFixedAsset table. ListID: " + _tempItemFixedAsset.ListID + ". Error . " + checkErrors, gMyName)
                 NewError(TableNameQB, "AddRecords", checkErrors, gIDKEYUpdating)
@@ -243,7 +243,7 @@ Partial Public Class ItemFixedAssets
                     RaiseEvent StatusEvent("Error modifying record from QuickBooks...")
                 End If
             Else
-                gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempItemFixedAsset.ListID, gXmlBuilder.GetXmlRequest))
+                gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempItemFixedAsset.ListID, ""))
                 gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempItemFixedAsset.ListID, checkErrors))
                 glog.LogEntry(gError, "ItemFixedAsset table. ListID: " + _tempItemFixedAsset.ListID + ". Error . " + checkErrors, gMyName)
                 NewError(TableNameQB, "ModRecords", checkErrors, gIDKEYUpdating)
@@ -279,6 +279,7 @@ Partial Public Class ItemFixedAssets
             End Select
         Catch ex As Exception
             glog.LogEntry(gError, "Error Sending ItemFixedAsset Response to database. " & ex.Message, gMyName)
+            NewError(TableNameQB, "SendResponseToDatabase", ex.Message, "", Nothing)
         End Try
     End Sub
 #End Region

@@ -69,17 +69,17 @@ Partial Public Class ItemFixedAssets
                         If sINF.ClassRef_ListID <> "" Then .Parameters.AddWithValue("@ClassRef_ListID", sINF.ClassRef_ListID) : sql1 = sql1 & ",ClassRef_ListID=@ClassRef_ListID"
                         If sINF.ClassRef_FullName <> "" Then .Parameters.AddWithValue("@ClassRef_FullName", sINF.ClassRef_FullName) : sql1 = sql1 & ",ClassRef_FullName=@ClassRef_FullName"
                         If sINF.PurchaseDate <> "" Then .Parameters.AddWithValue("@PurchaseDate", Convert.ToDateTime(sINF.PurchaseDate)) : sql1 = sql1 & ",PurchaseDate=@PurchaseDate"
-                        ' Convert.ToDecimal parses with the current culture, so decimal and group
-                        ' separators must match it. Unparsable text throws.
-                        If sINF.PurchaseCost <> "" Then .Parameters.AddWithValue("@PurchaseCost", Convert.ToDecimal(sINF.PurchaseCost)) : sql1 = sql1 & ",PurchaseCost=@PurchaseCost"
+                        ' Convert.ToDecimal parses with the invariant culture, so a period is the
+                        ' decimal separator on any machine. Unparsable text throws.
+                        If sINF.PurchaseCost <> "" Then .Parameters.AddWithValue("@PurchaseCost", Convert.ToDecimal(sINF.PurchaseCost, Globalization.CultureInfo.InvariantCulture)) : sql1 = sql1 & ",PurchaseCost=@PurchaseCost"
                         If sINF.VendorOrPayeeName <> "" Then .Parameters.AddWithValue("@VendorOrPayeeName", sINF.VendorOrPayeeName) : sql1 = sql1 & ",VendorOrPayeeName=@VendorOrPayeeName"
                         If sINF.AssetAccountRef_ListID <> "" Then .Parameters.AddWithValue("@AssetAccountRef_ListID", sINF.AssetAccountRef_ListID) : sql1 = sql1 & ",AssetAccountRef_ListID=@AssetAccountRef_ListID"
                         If sINF.AssetAccountRef_FullName <> "" Then .Parameters.AddWithValue("@AssetAccountRef_FullName", sINF.AssetAccountRef_FullName) : sql1 = sql1 & ",AssetAccountRef_FullName=@AssetAccountRef_FullName"
 
                         If sINF.FixedAssetSalesInfo_SalesDesc <> "" Then .Parameters.AddWithValue("@FixedAssetSalesInfo_SalesDesc", sINF.FixedAssetSalesInfo_SalesDesc) : sql1 = sql1 & ",FixedAssetSalesInfo_SalesDesc=@FixedAssetSalesInfo_SalesDesc"
                         If sINF.FixedAssetSalesInfo_SalesDate <> "" Then .Parameters.AddWithValue("@FixedAssetSalesInfo_SalesDate", Convert.ToDateTime(sINF.FixedAssetSalesInfo_SalesDate)) : sql1 = sql1 & ",FixedAssetSalesInfo_SalesDate=@FixedAssetSalesInfo_SalesDate"
-                        If sINF.FixedAssetSalesInfo_SalesPrice <> "" Then .Parameters.AddWithValue("@FixedAssetSalesInfo_SalesPrice", Convert.ToDecimal(sINF.FixedAssetSalesInfo_SalesPrice)) : sql1 = sql1 & ",FixedAssetSalesInfo_SalesPrice=@FixedAssetSalesInfo_SalesPrice"
-                        If sINF.FixedAssetSalesInfo_SalesExpense <> "" Then .Parameters.AddWithValue("@FixedAssetSalesInfo_SalesExpense", Convert.ToDecimal(sINF.FixedAssetSalesInfo_SalesExpense)) : sql1 = sql1 & ",FixedAssetSalesInfo_SalesExpense=@FixedAssetSalesInfo_SalesExpense"
+                        If sINF.FixedAssetSalesInfo_SalesPrice <> "" Then .Parameters.AddWithValue("@FixedAssetSalesInfo_SalesPrice", Convert.ToDecimal(sINF.FixedAssetSalesInfo_SalesPrice, Globalization.CultureInfo.InvariantCulture)) : sql1 = sql1 & ",FixedAssetSalesInfo_SalesPrice=@FixedAssetSalesInfo_SalesPrice"
+                        If sINF.FixedAssetSalesInfo_SalesExpense <> "" Then .Parameters.AddWithValue("@FixedAssetSalesInfo_SalesExpense", Convert.ToDecimal(sINF.FixedAssetSalesInfo_SalesExpense, Globalization.CultureInfo.InvariantCulture)) : sql1 = sql1 & ",FixedAssetSalesInfo_SalesExpense=@FixedAssetSalesInfo_SalesExpense"
 
                         If sINF.AssetDesc <> "" Then .Parameters.AddWithValue("@AssetDesc", sINF.AssetDesc) : sql1 = sql1 & ",AssetDesc=@AssetDesc"
                         If sINF.Location <> "" Then .Parameters.AddWithValue("@Location", sINF.Location) : sql1 = sql1 & ",Location=@Location"
@@ -88,9 +88,9 @@ Partial Public Class ItemFixedAssets
                         If sINF.WarrantyExpDate <> "" Then .Parameters.AddWithValue("@WarrantyExpDate", Convert.ToDateTime(sINF.WarrantyExpDate)) : sql1 = sql1 & ",WarrantyExpDate=@WarrantyExpDate"
                         If sINF.Notes <> "" Then .Parameters.AddWithValue("@Notes", sINF.Notes) : sql1 = sql1 & ",Notes=@Notes"
                         If sINF.AssetNumber <> "" Then .Parameters.AddWithValue("@AssetNumber", sINF.AssetNumber) : sql1 = sql1 & ",AssetNumber=@AssetNumber"
-                        If sINF.CostBasis <> "" Then .Parameters.AddWithValue("@CostBasis", Convert.ToDecimal(sINF.CostBasis)) : sql1 = sql1 & ",CostBasis=@CostBasis"
-                        If sINF.YearEndAccumulatedDepreciation <> "" Then .Parameters.AddWithValue("@YearEndAccumulatedDepreciation", Convert.ToDecimal(sINF.YearEndAccumulatedDepreciation)) : sql1 = sql1 & ",YearEndAccumulatedDepreciation=@YearEndAccumulatedDepreciation"
-                        If sINF.YearEndBookValue <> "" Then .Parameters.AddWithValue("@YearEndBookValue", Convert.ToDecimal(sINF.YearEndBookValue)) : sql1 = sql1 & ",YearEndBookValue=@YearEndBookValue"
+                        If sINF.CostBasis <> "" Then .Parameters.AddWithValue("@CostBasis", Convert.ToDecimal(sINF.CostBasis, Globalization.CultureInfo.InvariantCulture)) : sql1 = sql1 & ",CostBasis=@CostBasis"
+                        If sINF.YearEndAccumulatedDepreciation <> "" Then .Parameters.AddWithValue("@YearEndAccumulatedDepreciation", Convert.ToDecimal(sINF.YearEndAccumulatedDepreciation, Globalization.CultureInfo.InvariantCulture)) : sql1 = sql1 & ",YearEndAccumulatedDepreciation=@YearEndAccumulatedDepreciation"
+                        If sINF.YearEndBookValue <> "" Then .Parameters.AddWithValue("@YearEndBookValue", Convert.ToDecimal(sINF.YearEndBookValue, Globalization.CultureInfo.InvariantCulture)) : sql1 = sql1 & ",YearEndBookValue=@YearEndBookValue"
 
                         If sINF.ExternalGUID <> "" Then .Parameters.AddWithValue("@ExternalGUID", sINF.ExternalGUID) : sql1 = sql1 & ",ExternalGUID=@ExternalGUID"
                         If sINF.CustomField1 <> "" Then .Parameters.AddWithValue("@CustomField1", sINF.CustomField1) : sql1 = sql1 & ",CustomField1=@CustomField1"
@@ -113,13 +113,14 @@ Partial Public Class ItemFixedAssets
                         ' record holds. The insert branch does not set it.
                         .Parameters.AddWithValue("@LSData", "")
                         sql1 = sql1 & ",LSData=@LSData"
+                        sql1 = sql1.Replace("UPDATE itemfixedasset Set ,", "UPDATE itemfixedasset Set ")
 
 
                         If sINF.UserData <> "" Then .Parameters.AddWithValue("@UserData", sINF.UserData) : sql1 = sql1 & ",UserData=@UserData"
 
                         ' ListID is added last because its placeholder sits in the WHERE clause
                         ' after every SET item.
-                        If sINF.ListID <> "" Then .Parameters.AddWithValue("@ListID", sINF.ListID) : sql1 = sql1 & " WHERE ListID=@ListID"
+                        .Parameters.AddWithValue("@ListID", If(sINF.ListID, "")) : sql1 = sql1 & " WHERE ListID=@ListID"
 
 
                         .Connection = oConnAccess
@@ -157,15 +158,15 @@ Partial Public Class ItemFixedAssets
                         If sINF.ClassRef_ListID <> "" Then .Parameters.AddWithValue("@ClassRef_ListID", sINF.ClassRef_ListID) : sSQL = sSQL & ",ClassRef_ListID" : sSQL1 = sSQL1 & ",@ClassRef_ListID"
                         If sINF.ClassRef_FullName <> "" Then .Parameters.AddWithValue("@ClassRef_FullName", sINF.ClassRef_FullName) : sSQL = sSQL & ",ClassRef_FullName" : sSQL1 = sSQL1 & ",@ClassRef_FullName"
                         If sINF.PurchaseDate <> "" Then .Parameters.AddWithValue("@PurchaseDate", Convert.ToDateTime(sINF.PurchaseDate)) : sSQL = sSQL & ",PurchaseDate" : sSQL1 = sSQL1 & ",@PurchaseDate"
-                        If sINF.PurchaseCost <> "" Then .Parameters.AddWithValue("@PurchaseCost", Convert.ToDecimal(sINF.PurchaseCost)) : sSQL = sSQL & ",PurchaseCost" : sSQL1 = sSQL1 & ",@PurchaseCost"
+                        If sINF.PurchaseCost <> "" Then .Parameters.AddWithValue("@PurchaseCost", Convert.ToDecimal(sINF.PurchaseCost, Globalization.CultureInfo.InvariantCulture)) : sSQL = sSQL & ",PurchaseCost" : sSQL1 = sSQL1 & ",@PurchaseCost"
                         If sINF.VendorOrPayeeName <> "" Then .Parameters.AddWithValue("@VendorOrPayeeName", sINF.VendorOrPayeeName) : sSQL = sSQL & ",VendorOrPayeeName" : sSQL1 = sSQL1 & ",@VendorOrPayeeName"
                         If sINF.AssetAccountRef_ListID <> "" Then .Parameters.AddWithValue("@AssetAccountRef_ListID", sINF.AssetAccountRef_ListID) : sSQL = sSQL & ",AssetAccountRef_ListID" : sSQL1 = sSQL1 & ",@AssetAccountRef_ListID"
                         If sINF.AssetAccountRef_FullName <> "" Then .Parameters.AddWithValue("@AssetAccountRef_FullName", sINF.AssetAccountRef_FullName) : sSQL = sSQL & ",AssetAccountRef_FullName" : sSQL1 = sSQL1 & ",@AssetAccountRef_FullName"
 
                         If sINF.FixedAssetSalesInfo_SalesDesc <> "" Then .Parameters.AddWithValue("@FixedAssetSalesInfo_SalesDesc", sINF.FixedAssetSalesInfo_SalesDesc) : sSQL = sSQL & ",FixedAssetSalesInfo_SalesDesc" : sSQL1 = sSQL1 & ",@FixedAssetSalesInfo_SalesDesc"
                         If sINF.FixedAssetSalesInfo_SalesDate <> "" Then .Parameters.AddWithValue("@FixedAssetSalesInfo_SalesDate", Convert.ToDateTime(sINF.FixedAssetSalesInfo_SalesDate)) : sSQL = sSQL & ",FixedAssetSalesInfo_SalesDate" : sSQL1 = sSQL1 & ",@FixedAssetSalesInfo_SalesDate"
-                        If sINF.FixedAssetSalesInfo_SalesPrice <> "" Then .Parameters.AddWithValue("@FixedAssetSalesInfo_SalesPrice", Convert.ToDecimal(sINF.FixedAssetSalesInfo_SalesPrice)) : sSQL = sSQL & ",FixedAssetSalesInfo_SalesPrice" : sSQL1 = sSQL1 & ",@FixedAssetSalesInfo_SalesPrice"
-                        If sINF.FixedAssetSalesInfo_SalesExpense <> "" Then .Parameters.AddWithValue("@FixedAssetSalesInfo_SalesExpense", Convert.ToDecimal(sINF.FixedAssetSalesInfo_SalesExpense)) : sSQL = sSQL & ",FixedAssetSalesInfo_SalesExpense" : sSQL1 = sSQL1 & ",@FixedAssetSalesInfo_SalesExpense"
+                        If sINF.FixedAssetSalesInfo_SalesPrice <> "" Then .Parameters.AddWithValue("@FixedAssetSalesInfo_SalesPrice", Convert.ToDecimal(sINF.FixedAssetSalesInfo_SalesPrice, Globalization.CultureInfo.InvariantCulture)) : sSQL = sSQL & ",FixedAssetSalesInfo_SalesPrice" : sSQL1 = sSQL1 & ",@FixedAssetSalesInfo_SalesPrice"
+                        If sINF.FixedAssetSalesInfo_SalesExpense <> "" Then .Parameters.AddWithValue("@FixedAssetSalesInfo_SalesExpense", Convert.ToDecimal(sINF.FixedAssetSalesInfo_SalesExpense, Globalization.CultureInfo.InvariantCulture)) : sSQL = sSQL & ",FixedAssetSalesInfo_SalesExpense" : sSQL1 = sSQL1 & ",@FixedAssetSalesInfo_SalesExpense"
 
                         If sINF.AssetDesc <> "" Then .Parameters.AddWithValue("@AssetDesc", sINF.AssetDesc) : sSQL = sSQL & ",AssetDesc" : sSQL1 = sSQL1 & ",@AssetDesc"
                         If sINF.Location <> "" Then .Parameters.AddWithValue("@Location", sINF.Location) : sSQL = sSQL & ",Location" : sSQL1 = sSQL1 & ",@Location"
@@ -174,9 +175,9 @@ Partial Public Class ItemFixedAssets
                         If sINF.WarrantyExpDate <> "" Then .Parameters.AddWithValue("@WarrantyExpDate", Convert.ToDateTime(sINF.WarrantyExpDate)) : sSQL = sSQL & ",WarrantyExpDate" : sSQL1 = sSQL1 & ",@WarrantyExpDate"
                         If sINF.Notes <> "" Then .Parameters.AddWithValue("@Notes", sINF.Notes) : sSQL = sSQL & ",Notes" : sSQL1 = sSQL1 & ",@Notes"
                         If sINF.AssetNumber <> "" Then .Parameters.AddWithValue("@AssetNumber", sINF.AssetNumber) : sSQL = sSQL & ",AssetNumber" : sSQL1 = sSQL1 & ",@AssetNumber"
-                        If sINF.CostBasis <> "" Then .Parameters.AddWithValue("@CostBasis", Convert.ToDecimal(sINF.CostBasis)) : sSQL = sSQL & ",CostBasis" : sSQL1 = sSQL1 & ",@CostBasis"
-                        If sINF.YearEndAccumulatedDepreciation <> "" Then .Parameters.AddWithValue("@YearEndAccumulatedDepreciation", Convert.ToDecimal(sINF.YearEndAccumulatedDepreciation)) : sSQL = sSQL & ",YearEndAccumulatedDepreciation" : sSQL1 = sSQL1 & ",@YearEndAccumulatedDepreciation"
-                        If sINF.YearEndBookValue <> "" Then .Parameters.AddWithValue("@YearEndBookValue", Convert.ToDecimal(sINF.YearEndBookValue)) : sSQL = sSQL & ",YearEndBookValue" : sSQL1 = sSQL1 & ",@YearEndBookValue"
+                        If sINF.CostBasis <> "" Then .Parameters.AddWithValue("@CostBasis", Convert.ToDecimal(sINF.CostBasis, Globalization.CultureInfo.InvariantCulture)) : sSQL = sSQL & ",CostBasis" : sSQL1 = sSQL1 & ",@CostBasis"
+                        If sINF.YearEndAccumulatedDepreciation <> "" Then .Parameters.AddWithValue("@YearEndAccumulatedDepreciation", Convert.ToDecimal(sINF.YearEndAccumulatedDepreciation, Globalization.CultureInfo.InvariantCulture)) : sSQL = sSQL & ",YearEndAccumulatedDepreciation" : sSQL1 = sSQL1 & ",@YearEndAccumulatedDepreciation"
+                        If sINF.YearEndBookValue <> "" Then .Parameters.AddWithValue("@YearEndBookValue", Convert.ToDecimal(sINF.YearEndBookValue, Globalization.CultureInfo.InvariantCulture)) : sSQL = sSQL & ",YearEndBookValue" : sSQL1 = sSQL1 & ",@YearEndBookValue"
                         If sINF.ExternalGUID <> "" Then .Parameters.AddWithValue("@ExternalGUID", sINF.ExternalGUID) : sSQL = sSQL & ",ExternalGUID" : sSQL1 = sSQL1 & ",@ExternalGUID"
                         If sINF.CustomField1 <> "" Then .Parameters.AddWithValue("@CustomField1", sINF.CustomField1) : sSQL = sSQL & ",CustomField1" : sSQL1 = sSQL1 & ",@CustomField1"
                         If sINF.CustomField2 <> "" Then .Parameters.AddWithValue("@CustomField2", sINF.CustomField2) : sSQL = sSQL & ",CustomField2" : sSQL1 = sSQL1 & ",@CustomField2"
@@ -198,7 +199,7 @@ Partial Public Class ItemFixedAssets
 
                         ' Columns whose source text was empty are absent from both lists, so the
                         ' new row gets whatever the table supplies when no value is given.
-                        sql1 = sql1 & sSQL & " ) VALUES ( " & sSQL1 & " )"
+                        sql1 = sql1 & sSQL.TrimStart(","c) & " ) VALUES ( " & sSQL1.TrimStart(","c) & " )"
                         .Connection = oConnAccess
                         .CommandType = CommandType.Text
                         .CommandText = sql1
@@ -246,7 +247,7 @@ Partial Public Class ItemFixedAssets
 
                     If sINF.ExternalGUID <> "" Then .Parameters.AddWithValue("@ExternalGUID", sINF.ExternalGUID) : sSQL = sSQL & ",ExternalGUID" : sSQL1 = sSQL1 & ",@ExternalGUID"
 
-                    sql1 = sql1 & sSQL & " ) VALUES ( " & sSQL1 & " )"
+                    sql1 = sql1 & sSQL.TrimStart(","c) & " ) VALUES ( " & sSQL1.TrimStart(","c) & " )"
                     .Connection = oConnAccess
                     .CommandType = CommandType.Text
                     .CommandText = sql1

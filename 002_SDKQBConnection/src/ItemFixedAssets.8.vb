@@ -143,9 +143,9 @@ Partial Public Class ItemFixedAssets
                             sSQLCmd = sSQLCmd & ",PurchaseDate=@PurchaseDate"
                         End If
                         If oItemFixedAsset.PurchaseCost <> "" Then
-                            ' Convert.ToDecimal uses the current culture. Under en-US, "1,250.50"
-                            ' becomes 1250.50 and is sent as a Decimal parameter.
-                            .Parameters.AddWithValue("@PurchaseCost", Convert.ToDecimal(oItemFixedAsset.PurchaseCost))
+                            ' Convert.ToDecimal uses the invariant culture, so "1,250.50" becomes
+                            ' 1250.50 on any machine and is sent as a Decimal parameter.
+                            .Parameters.AddWithValue("@PurchaseCost", Convert.ToDecimal(oItemFixedAsset.PurchaseCost, Globalization.CultureInfo.InvariantCulture))
                             sSQLCmd = sSQLCmd & ",PurchaseCost=@PurchaseCost"
                         End If
                         If oItemFixedAsset.VendorOrPayeeName <> "" Then
@@ -171,11 +171,11 @@ Partial Public Class ItemFixedAssets
                             sSQLCmd = sSQLCmd & ",FixedAssetSalesInfo_SalesDate=@FixedAssetSalesInfo_SalesDate"
                         End If
                         If oItemFixedAsset.FixedAssetSalesInfo_SalesPrice <> "" Then
-                            .Parameters.AddWithValue("@FixedAssetSalesInfo_SalesPrice", Convert.ToDecimal(oItemFixedAsset.FixedAssetSalesInfo_SalesPrice))
+                            .Parameters.AddWithValue("@FixedAssetSalesInfo_SalesPrice", Convert.ToDecimal(oItemFixedAsset.FixedAssetSalesInfo_SalesPrice, Globalization.CultureInfo.InvariantCulture))
                             sSQLCmd = sSQLCmd & ",FixedAssetSalesInfo_SalesPrice=@FixedAssetSalesInfo_SalesPrice"
                         End If
                         If oItemFixedAsset.FixedAssetSalesInfo_SalesExpense <> "" Then
-                            .Parameters.AddWithValue("@FixedAssetSalesInfo_SalesExpense", Convert.ToDecimal(oItemFixedAsset.FixedAssetSalesInfo_SalesExpense))
+                            .Parameters.AddWithValue("@FixedAssetSalesInfo_SalesExpense", Convert.ToDecimal(oItemFixedAsset.FixedAssetSalesInfo_SalesExpense, Globalization.CultureInfo.InvariantCulture))
                             sSQLCmd = sSQLCmd & ",FixedAssetSalesInfo_SalesExpense=@FixedAssetSalesInfo_SalesExpense"
                         End If
 
@@ -215,15 +215,15 @@ Partial Public Class ItemFixedAssets
                         End If
 
                         If oItemFixedAsset.CostBasis <> "" Then
-                            .Parameters.AddWithValue("@CostBasis", Convert.ToDecimal(oItemFixedAsset.CostBasis))
+                            .Parameters.AddWithValue("@CostBasis", Convert.ToDecimal(oItemFixedAsset.CostBasis, Globalization.CultureInfo.InvariantCulture))
                             sSQLCmd = sSQLCmd & ",CostBasis=@CostBasis"
                         End If
                         If oItemFixedAsset.YearEndAccumulatedDepreciation <> "" Then
-                            .Parameters.AddWithValue("@YearEndAccumulatedDepreciation", Convert.ToDecimal(oItemFixedAsset.YearEndAccumulatedDepreciation))
+                            .Parameters.AddWithValue("@YearEndAccumulatedDepreciation", Convert.ToDecimal(oItemFixedAsset.YearEndAccumulatedDepreciation, Globalization.CultureInfo.InvariantCulture))
                             sSQLCmd = sSQLCmd & ",YearEndAccumulatedDepreciation=@YearEndAccumulatedDepreciation"
                         End If
                         If oItemFixedAsset.YearEndBookValue <> "" Then
-                            .Parameters.AddWithValue("@YearEndBookValue", Convert.ToDecimal(oItemFixedAsset.YearEndBookValue))
+                            .Parameters.AddWithValue("@YearEndBookValue", Convert.ToDecimal(oItemFixedAsset.YearEndBookValue, Globalization.CultureInfo.InvariantCulture))
                             sSQLCmd = sSQLCmd & ",YearEndBookValue=@YearEndBookValue"
                         End If
                         If oItemFixedAsset.ExternalGUID <> "" Then
@@ -306,10 +306,8 @@ Partial Public Class ItemFixedAssets
                             sSQLCmd = sSQLCmd & ",UserData=@UserData"
                         End If
 
-                        If oItemFixedAsset.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", oItemFixedAsset.ListID)
-                            sSQLCmd = sSQLCmd & " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(oItemFixedAsset.ListID, ""))
+                        sSQLCmd = sSQLCmd & " WHERE ListID=@ListID"
 
                         ' The connection and text are assigned after all parameters are added.
                         ' Every @name in the text has a matching parameter, because each one is
@@ -417,7 +415,7 @@ Partial Public Class ItemFixedAssets
                             sSQLValueList = sSQLValueList & ",@PurchaseDate"
                         End If
                         If oItemFixedAsset.PurchaseCost <> "" Then
-                            .Parameters.AddWithValue("@PurchaseCost", Convert.ToDecimal(oItemFixedAsset.PurchaseCost))
+                            .Parameters.AddWithValue("@PurchaseCost", Convert.ToDecimal(oItemFixedAsset.PurchaseCost, Globalization.CultureInfo.InvariantCulture))
                             sSQLFieldList = sSQLFieldList & ",PurchaseCost"
                             sSQLValueList = sSQLValueList & ",@PurchaseCost"
                         End If
@@ -450,12 +448,12 @@ Partial Public Class ItemFixedAssets
                             sSQLValueList = sSQLValueList & ",@FixedAssetSalesInfo_SalesDate"
                         End If
                         If oItemFixedAsset.FixedAssetSalesInfo_SalesPrice <> "" Then
-                            .Parameters.AddWithValue("@FixedAssetSalesInfo_SalesPrice", Convert.ToDecimal(oItemFixedAsset.FixedAssetSalesInfo_SalesPrice))
+                            .Parameters.AddWithValue("@FixedAssetSalesInfo_SalesPrice", Convert.ToDecimal(oItemFixedAsset.FixedAssetSalesInfo_SalesPrice, Globalization.CultureInfo.InvariantCulture))
                             sSQLFieldList = sSQLFieldList & ",FixedAssetSalesInfo_SalesPrice"
                             sSQLValueList = sSQLValueList & ",@FixedAssetSalesInfo_SalesPrice"
                         End If
                         If oItemFixedAsset.FixedAssetSalesInfo_SalesExpense <> "" Then
-                            .Parameters.AddWithValue("@FixedAssetSalesInfo_SalesExpense", Convert.ToDecimal(oItemFixedAsset.FixedAssetSalesInfo_SalesExpense))
+                            .Parameters.AddWithValue("@FixedAssetSalesInfo_SalesExpense", Convert.ToDecimal(oItemFixedAsset.FixedAssetSalesInfo_SalesExpense, Globalization.CultureInfo.InvariantCulture))
                             sSQLFieldList = sSQLFieldList & ",FixedAssetSalesInfo_SalesExpense"
                             sSQLValueList = sSQLValueList & ",@FixedAssetSalesInfo_SalesExpense"
                         End If
@@ -503,17 +501,17 @@ Partial Public Class ItemFixedAssets
                         End If
 
                         If oItemFixedAsset.CostBasis <> "" Then
-                            .Parameters.AddWithValue("@CostBasis", Convert.ToDecimal(oItemFixedAsset.CostBasis))
+                            .Parameters.AddWithValue("@CostBasis", Convert.ToDecimal(oItemFixedAsset.CostBasis, Globalization.CultureInfo.InvariantCulture))
                             sSQLFieldList = sSQLFieldList & ",CostBasis"
                             sSQLValueList = sSQLValueList & ",@CostBasis"
                         End If
                         If oItemFixedAsset.YearEndAccumulatedDepreciation <> "" Then
-                            .Parameters.AddWithValue("@YearEndAccumulatedDepreciation", Convert.ToDecimal(oItemFixedAsset.YearEndAccumulatedDepreciation))
+                            .Parameters.AddWithValue("@YearEndAccumulatedDepreciation", Convert.ToDecimal(oItemFixedAsset.YearEndAccumulatedDepreciation, Globalization.CultureInfo.InvariantCulture))
                             sSQLFieldList = sSQLFieldList & ",YearEndAccumulatedDepreciation"
                             sSQLValueList = sSQLValueList & ",@YearEndAccumulatedDepreciation"
                         End If
                         If oItemFixedAsset.YearEndBookValue <> "" Then
-                            .Parameters.AddWithValue("@YearEndBookValue", Convert.ToDecimal(oItemFixedAsset.YearEndBookValue))
+                            .Parameters.AddWithValue("@YearEndBookValue", Convert.ToDecimal(oItemFixedAsset.YearEndBookValue, Globalization.CultureInfo.InvariantCulture))
                             sSQLFieldList = sSQLFieldList & ",YearEndBookValue"
                             sSQLValueList = sSQLValueList & ",@YearEndBookValue"
                         End If
@@ -610,7 +608,7 @@ Partial Public Class ItemFixedAssets
 
                         ' With only ListID and Name set, this yields "INSERT INTO itemfixedasset (
                         ' ListID,Name ) VALUES ( @ListID,@Name )".
-                        sSQLCmd = sSQLCmd & sSQLFieldList & " ) VALUES ( " & sSQLValueList & " )"
+                        sSQLCmd = sSQLCmd & sSQLFieldList.TrimStart(","c) & " ) VALUES ( " & sSQLValueList.TrimStart(","c) & " )"
 
                         .Connection = oConnSQL
                         .CommandType = CommandType.Text
@@ -626,6 +624,7 @@ Partial Public Class ItemFixedAssets
                 End If
 
             Catch ex As Exception
+                If commandSQL IsNot Nothing Then commandSQL.Dispose()
                 ' The log line carries the ListID and the statement text built so far. For a
                 ' conversion failure, that is a partial SET or column list.
                 glog.LogEntry(gError, "Error Populating Sql server db. ListID:" & oItemFixedAsset.ListID & ". " & sSQLCmd & " " & ex.Message, gMyName, False)
@@ -700,7 +699,7 @@ Partial Public Class ItemFixedAssets
                     ' With all fields set, this yields "INSERT INTO items (
                     ' ListID,FullName,TableName,BarCodeValue,ExternalGUID ) VALUES (
                     ' @ListID,@FullName,@TableName,@BarCodeValue,@ExternalGUID )".
-                    sSQLCmd = sSQLCmd & sSQLFieldList & " ) VALUES ( " & sSQLValueList & " )"
+                    sSQLCmd = sSQLCmd & sSQLFieldList.TrimStart(","c) & " ) VALUES ( " & sSQLValueList.TrimStart(","c) & " )"
                     .Connection = oConnSQL
                     .CommandType = CommandType.Text
                     .CommandText = sSQLCmd
@@ -714,6 +713,7 @@ Partial Public Class ItemFixedAssets
                 commandSQL.Dispose()
 
             Catch ex As Exception
+                If commandSQL IsNot Nothing Then commandSQL.Dispose()
                 ' The error is logged the same way as in the first loop, and processing continues
                 ' with the next record.
                 glog.LogEntry(gError, "Error Populating Sql server db. ListID:" & oItemFixedAsset.ListID & ". " & sSQLCmd & " " & ex.Message, gMyName, False)

@@ -143,12 +143,11 @@ Partial Public Class ItemFixedAssets
                             .Parameters.AddWithValue("@PurchaseDate", Convert.ToDateTime(itemFixedAsset.PurchaseDate))
                             DSqlstm = DSqlstm & ",PurchaseDate=@PurchaseDate"
                         End If
-                        ' Convert.ToDecimal also uses the current culture. Under en-US, "1,234.50"
-                        ' becomes 1234.50, but under a culture that uses a comma as its decimal
-                        ' separator the same text may throw.
+                        ' Convert.ToDecimal uses the invariant culture, so "1,234.50" becomes
+                        ' 1234.50 whatever the machine's regional settings.
                         If itemFixedAsset.PurchaseCost <> "" Then
                             'PurchaseCost
-                            .Parameters.AddWithValue("@PurchaseCost", Convert.ToDecimal(itemFixedAsset.PurchaseCost))
+                            .Parameters.AddWithValue("@PurchaseCost", Convert.ToDecimal(itemFixedAsset.PurchaseCost, Globalization.CultureInfo.InvariantCulture))
                             DSqlstm = DSqlstm & ",PurchaseCost=@PurchaseCost"
                         End If
                         If itemFixedAsset.VendorOrPayeeName <> "" Then
@@ -178,12 +177,12 @@ Partial Public Class ItemFixedAssets
                         End If
                         If itemFixedAsset.FixedAssetSalesInfo_SalesPrice <> "" Then
                             'FixedAssetSalesInfo_SalesPrice
-                            .Parameters.AddWithValue("@FixedAssetSalesInfo_SalesPrice", Convert.ToDecimal(itemFixedAsset.FixedAssetSalesInfo_SalesPrice))
+                            .Parameters.AddWithValue("@FixedAssetSalesInfo_SalesPrice", Convert.ToDecimal(itemFixedAsset.FixedAssetSalesInfo_SalesPrice, Globalization.CultureInfo.InvariantCulture))
                             DSqlstm = DSqlstm & ",FixedAssetSalesInfo_SalesPrice=@FixedAssetSalesInfo_SalesPrice"
                         End If
                         If itemFixedAsset.FixedAssetSalesInfo_SalesExpense <> "" Then
                             'FixedAssetSalesInfo_SalesExpense
-                            .Parameters.AddWithValue("@FixedAssetSalesInfo_SalesExpense", Convert.ToDecimal(itemFixedAsset.FixedAssetSalesInfo_SalesExpense))
+                            .Parameters.AddWithValue("@FixedAssetSalesInfo_SalesExpense", Convert.ToDecimal(itemFixedAsset.FixedAssetSalesInfo_SalesExpense, Globalization.CultureInfo.InvariantCulture))
                             DSqlstm = DSqlstm & ",FixedAssetSalesInfo_SalesExpense=@FixedAssetSalesInfo_SalesExpense"
                         End If
                         If itemFixedAsset.AssetDesc <> "" Then
@@ -223,17 +222,17 @@ Partial Public Class ItemFixedAssets
                         End If
                         If itemFixedAsset.CostBasis <> "" Then
                             'CostBasis
-                            .Parameters.AddWithValue("@CostBasis", Convert.ToDecimal(itemFixedAsset.CostBasis))
+                            .Parameters.AddWithValue("@CostBasis", Convert.ToDecimal(itemFixedAsset.CostBasis, Globalization.CultureInfo.InvariantCulture))
                             DSqlstm = DSqlstm & ",CostBasis=@CostBasis"
                         End If
                         If itemFixedAsset.YearEndAccumulatedDepreciation <> "" Then
                             'YearEndAccumulatedDepreciation
-                            .Parameters.AddWithValue("@YearEndAccumulatedDepreciation", Convert.ToDecimal(itemFixedAsset.YearEndAccumulatedDepreciation))
+                            .Parameters.AddWithValue("@YearEndAccumulatedDepreciation", Convert.ToDecimal(itemFixedAsset.YearEndAccumulatedDepreciation, Globalization.CultureInfo.InvariantCulture))
                             DSqlstm = DSqlstm & ",YearEndAccumulatedDepreciation=@YearEndAccumulatedDepreciation"
                         End If
                         If itemFixedAsset.YearEndBookValue <> "" Then
                             'YearEndBookValue
-                            .Parameters.AddWithValue("@YearEndBookValue", Convert.ToDecimal(itemFixedAsset.YearEndBookValue))
+                            .Parameters.AddWithValue("@YearEndBookValue", Convert.ToDecimal(itemFixedAsset.YearEndBookValue, Globalization.CultureInfo.InvariantCulture))
                             DSqlstm = DSqlstm & ",YearEndBookValue=@YearEndBookValue"
                         End If
                         If itemFixedAsset.ExternalGUID <> "" Then
@@ -322,6 +321,7 @@ Partial Public Class ItemFixedAssets
                         ' default.
                         .Parameters.AddWithValue("@LSData", "")
                         DSqlstm = DSqlstm & ",LSData=@LSData"
+                        DSqlstm = DSqlstm.Replace("UPDATE itemfixedasset Set ,", "UPDATE itemfixedasset Set ")
                         If itemFixedAsset.UserData <> "" Then
                             'UserData
                             .Parameters.AddWithValue("@UserData", itemFixedAsset.UserData)
@@ -330,11 +330,9 @@ Partial Public Class ItemFixedAssets
 
                         ' The ListID parameter also keys the WHERE clause, so the statement
                         ' targets the row the count query found.
-                        If itemFixedAsset.ListID <> "" Then
-                            'ListID
-                            .Parameters.AddWithValue("@ListID", itemFixedAsset.ListID)
-                            DSqlstm = DSqlstm & " WHERE ListID=@ListID"
-                        End If
+                        'ListID
+                        .Parameters.AddWithValue("@ListID", If(itemFixedAsset.ListID, ""))
+                        DSqlstm = DSqlstm & " WHERE ListID=@ListID"
 
                         ' oConnMySQL is shared and must already be open before any command here is
                         ' executed.
@@ -449,7 +447,7 @@ Partial Public Class ItemFixedAssets
                         End If
                         If itemFixedAsset.PurchaseCost <> "" Then
                             'PurchaseCost
-                            .Parameters.AddWithValue("@PurchaseCost", Convert.ToDecimal(itemFixedAsset.PurchaseCost))
+                            .Parameters.AddWithValue("@PurchaseCost", Convert.ToDecimal(itemFixedAsset.PurchaseCost, Globalization.CultureInfo.InvariantCulture))
                             sqlstm = sqlstm & ",PurchaseCost"
                             sqlstmValue = sqlstmValue & ",@PurchaseCost"
                         End If
@@ -485,13 +483,13 @@ Partial Public Class ItemFixedAssets
                         End If
                         If itemFixedAsset.FixedAssetSalesInfo_SalesPrice <> "" Then
                             'FixedAssetSalesInfo_SalesPrice
-                            .Parameters.AddWithValue("@FixedAssetSalesInfo_SalesPrice", Convert.ToDecimal(itemFixedAsset.FixedAssetSalesInfo_SalesPrice))
+                            .Parameters.AddWithValue("@FixedAssetSalesInfo_SalesPrice", Convert.ToDecimal(itemFixedAsset.FixedAssetSalesInfo_SalesPrice, Globalization.CultureInfo.InvariantCulture))
                             sqlstm = sqlstm & ",FixedAssetSalesInfo_SalesPrice"
                             sqlstmValue = sqlstmValue & ",@FixedAssetSalesInfo_SalesPrice"
                         End If
                         If itemFixedAsset.FixedAssetSalesInfo_SalesExpense <> "" Then
                             'FixedAssetSalesInfo_SalesExpense
-                            .Parameters.AddWithValue("@FixedAssetSalesInfo_SalesExpense", Convert.ToDecimal(itemFixedAsset.FixedAssetSalesInfo_SalesExpense))
+                            .Parameters.AddWithValue("@FixedAssetSalesInfo_SalesExpense", Convert.ToDecimal(itemFixedAsset.FixedAssetSalesInfo_SalesExpense, Globalization.CultureInfo.InvariantCulture))
                             sqlstm = sqlstm & ",FixedAssetSalesInfo_SalesExpense"
                             sqlstmValue = sqlstmValue & ",@FixedAssetSalesInfo_SalesExpense"
                         End If
@@ -539,19 +537,19 @@ Partial Public Class ItemFixedAssets
                         End If
                         If itemFixedAsset.CostBasis <> "" Then
                             'CostBasis
-                            .Parameters.AddWithValue("@CostBasis", Convert.ToDecimal(itemFixedAsset.CostBasis))
+                            .Parameters.AddWithValue("@CostBasis", Convert.ToDecimal(itemFixedAsset.CostBasis, Globalization.CultureInfo.InvariantCulture))
                             sqlstm = sqlstm & ",CostBasis"
                             sqlstmValue = sqlstmValue & ",@CostBasis"
                         End If
                         If itemFixedAsset.YearEndAccumulatedDepreciation <> "" Then
                             'YearEndAccumulatedDepreciation
-                            .Parameters.AddWithValue("@YearEndAccumulatedDepreciation", Convert.ToDecimal(itemFixedAsset.YearEndAccumulatedDepreciation))
+                            .Parameters.AddWithValue("@YearEndAccumulatedDepreciation", Convert.ToDecimal(itemFixedAsset.YearEndAccumulatedDepreciation, Globalization.CultureInfo.InvariantCulture))
                             sqlstm = sqlstm & ",YearEndAccumulatedDepreciation"
                             sqlstmValue = sqlstmValue & ",@YearEndAccumulatedDepreciation"
                         End If
                         If itemFixedAsset.YearEndBookValue <> "" Then
                             'YearEndBookValue
-                            .Parameters.AddWithValue("@YearEndBookValue", Convert.ToDecimal(itemFixedAsset.YearEndBookValue))
+                            .Parameters.AddWithValue("@YearEndBookValue", Convert.ToDecimal(itemFixedAsset.YearEndBookValue, Globalization.CultureInfo.InvariantCulture))
                             sqlstm = sqlstm & ",YearEndBookValue"
                             sqlstmValue = sqlstmValue & ",@YearEndBookValue"
                         End If
@@ -660,7 +658,7 @@ Partial Public Class ItemFixedAssets
                         ' With only ListID, Name and IsActive set, this gives "INSERT INTO
                         ' itemfixedasset ( ListID,Name,IsActive ) VALUES ( @ListID,@Name,@IsActive
                         ' )".
-                        DSqlstm = DSqlstm & sqlstm & " ) VALUES ( " & sqlstmValue & " )"
+                        DSqlstm = DSqlstm & sqlstm.TrimStart(","c) & " ) VALUES ( " & sqlstmValue.TrimStart(","c) & " )"
                         .Connection = oConnMySQL
                         .CommandType = CommandType.Text
                         .CommandText = DSqlstm
@@ -672,6 +670,7 @@ Partial Public Class ItemFixedAssets
                     GlobalVariable.gRowsAdded += 1
                 End If
             Catch ex As Exception
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 ' The log keeps the ListID and the SQL text as far as it was built, but not the
                 ' parameter values. After logging, the loop goes on to the next record, so one bad
                 ' record does not stop the rest.
@@ -708,8 +707,8 @@ Partial Public Class ItemFixedAssets
                 With commandMySQL
                     .Parameters.Clear()
                     ' The items row uses the same ListID as the itemfixedasset row. The columns
-                    ' below are appended with leading commas, which assumes ListID is present and
-                    ' first.
+                    ' below are appended with leading commas; without ListID the leading comma is
+                    ' trimmed when the statement is put together.
                     If itemFixedAsset.ListID <> "" Then
                         'ListID
                         .Parameters.AddWithValue("@ListID", itemFixedAsset.ListID)
@@ -744,7 +743,7 @@ Partial Public Class ItemFixedAssets
                     ' With ListID and Name set and no bar code or GUID, this gives "INSERT INTO
                     ' items ( ListID,FullName,TableName ) VALUES ( @ListID,@FullName,@TableName
                     ' )".
-                    DSqlstm = DSqlstm & sqlstm & " ) VALUES ( " & sqlstmValue & " )"
+                    DSqlstm = DSqlstm & sqlstm.TrimStart(","c) & " ) VALUES ( " & sqlstmValue.TrimStart(","c) & " )"
                     .Connection = oConnMySQL
                     .CommandType = CommandType.Text
                     .CommandText = DSqlstm
@@ -753,6 +752,7 @@ Partial Public Class ItemFixedAssets
 
                 commandMySQL.Dispose()
             Catch ex As Exception
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 ' The SQL text in this log line starts with "INSERT INTO items", which tells it
                 ' apart from a first-pass failure for the same ListID.
                 glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & itemFixedAsset.ListID & ". " & DSqlstm & " " & ex.Message, gMyName, False)
