@@ -201,10 +201,8 @@ Partial Public Class ItemPayments
 
                         ' The WHERE clause and its parameter are appended last so that both come
                         ' after every SET column, in text and in parameter order.
-                        If ip.ListID <> "" Then
-                            .Parameters.Add(New OracleParameter("ListID", ip.ListID))
-                            insertCMD += " WHERE ListID=:ListID"
-                        End If
+                        .Parameters.Add(New OracleParameter("ListID", If(ip.ListID, "")))
+                        insertCMD += " WHERE ListID=:ListID"
                         insertCMD = insertCMD.Replace("Set ,", "Set ")
 
                         .Connection = oConnOracle
@@ -389,7 +387,7 @@ Partial Public Class ItemPayments
 
                         ' Example: with only ListID and Name set, this builds "INSERT INTO
                         ' itempayment ( ListID,Name ) VALUES ( :ListID,:Name )".
-                        insertCMD += fieldCMD & " ) VALUES ( " & valueCMD & " )"
+                        insertCMD += fieldCMD.TrimStart(","c) & " ) VALUES ( " & valueCMD.TrimStart(","c) & " )"
 
                         .Connection = oConnOracle
                         .CommandType = CommandType.Text
@@ -464,7 +462,7 @@ Partial Public Class ItemPayments
                         valueCMD += ",:ExternalGUID"
                     End If
 
-                    insertCMD += fieldCMD & " ) VALUES ( " & valueCMD & " )"
+                    insertCMD += fieldCMD.TrimStart(","c) & " ) VALUES ( " & valueCMD.TrimStart(","c) & " )"
 
                     .Connection = oConnOracle
                     .CommandType = CommandType.Text

@@ -248,10 +248,9 @@ Partial Public Class ItemPayments
             End If
 
             Dim myParameterList As New List(Of String)
-            ' When ListIDs is supplied, it is used as-is, not copied. The Add below appends ListID
-            ' to the caller's own list object, and a repeated call with the same list sees that
-            ' extra entry.
-            If Not IsNothing(ListIDs) Then myParameterList = ListIDs
+            ' When ListIDs is supplied, it is copied. The Add below appends ListID to the copy, so
+            ' the caller's own list object is left unchanged.
+            If Not IsNothing(ListIDs) Then myParameterList = New List(Of String)(ListIDs)
             ' Only Nothing is skipped, so ListID is added to the list whenever it is not Nothing.
             If Not IsNothing(ListID) Then myParameterList.Add(ListID)
 
@@ -328,9 +327,8 @@ Partial Public Class ItemPayments
             End If
 
             Dim myParameterList As New List(Of String)
-            ' FullNames is used as-is, not copied, so adding FullName below changes the caller's
-            ' list.
-            If Not IsNothing(FullNames) Then myParameterList = FullNames
+            ' FullNames is copied, so adding FullName below does not change the caller's list.
+            If Not IsNothing(FullNames) Then myParameterList = New List(Of String)(FullNames)
             If Not IsNothing(FullName) Then myParameterList.Add(FullName)
 
             gXmlBuilder = New XMLBLDR

@@ -222,9 +222,7 @@ Partial Public Class ItemPayments
 
             Dim listSend As New List(Of ItemPayment)
             If Not IsNothing(_ItemPaymentList) Then
-                ' This uses the caller's list itself, not a copy, so _ItemPayment below is
-                ' appended to the caller's list.
-                listSend = _ItemPaymentList
+                listSend = New List(Of ItemPayment)(_ItemPaymentList)
             End If
             If Not IsNothing(_ItemPayment) Then
                 listSend.Add(_ItemPayment)

@@ -379,7 +379,7 @@ Partial Public Class ItemPayments
                 End If
             Else
                 ' Nothing was sent; the stored response is the validation message.
-                gRequestXmlList.Add(Tuple.Create(_tempItemPayment.ListID, gXmlBuilder.GetXmlRequest))
+                gRequestXmlList.Add(Tuple.Create(_tempItemPayment.ListID, ""))
                 gResponseXmlList.Add(Tuple.Create(_tempItemPayment.ListID, _errMsg))
 
 

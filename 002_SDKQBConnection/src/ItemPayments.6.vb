@@ -171,7 +171,7 @@ GoBackItemPayment:
                         RaiseEvent StatusEvent("Error modifying record from QuickBooks...")
                     End If
                 Else
-                    gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempItemPayment.ListID, gXmlBuilder.GetXmlRequest))
+                    gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempItemPayment.ListID, ""))
                     gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempItemPayment.ListID, tempResult))
 
                     glog.LogEntry(gError, "ItemPayment table. ListID: " & _tempItemPayment.ListID & ". Error . " & tempResult, gMyName)
@@ -212,6 +212,7 @@ GoBackItemPayment:
             End Select
         Catch ex As Exception
             glog.LogEntry(gError, "Error Sending ItemPayment Response to database. " & ex.Message, gMyName)
+            NewError(TableNameQB, "SendResponseToDatabase", ex.Message, "", Nothing)
         End Try
     End Sub
 

@@ -524,7 +524,7 @@ Partial Public Class ItemPayments
                     ' Columns and placeholders are built in parameter order, as OleDb binding by
                     ' position requires. For example, ListID and Name give (
                     ' ListID,FullName,TableName ) VALUES ( @ListID,@FullName,@TableName ).
-                    Sql = Sql & SSql & " ) VALUES ( " & VSql & " )"
+                    Sql = Sql & SSql.TrimStart(","c) & " ) VALUES ( " & VSql.TrimStart(","c) & " )"
                     .Connection = oConnAccess
                     .CommandType = CommandType.Text
                     .CommandText = Sql

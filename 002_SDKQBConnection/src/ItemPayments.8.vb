@@ -63,8 +63,8 @@ Partial Public Class ItemPayments
                             ' this item only.
                             .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(itemPayment.TimeCreated))
                             ' This is the only SET clause with no leading comma. Every clause
-                            ' after it starts with a comma and depends on this one being written
-                            ' first.
+                            ' after it starts with a comma; without this one, the leading comma is
+                            ' removed once the list is built.
                             sqlscript = sqlscript & "TimeCreated=@TimeCreated"
                         End If
                         If itemPayment.TimeModified <> "" Then
@@ -187,18 +187,17 @@ Partial Public Class ItemPayments
                         ' LSData is always set to an empty string on update. The insert path never
                         ' sets it.
                         sqlscript = sqlscript & ",LSData=@LSData"
+                        sqlscript = sqlscript.Replace("UPDATE itempayment Set ,", "UPDATE itempayment Set ")
 
                         If itemPayment.UserData <> "" Then
                             .Parameters.AddWithValue("@UserData", itemPayment.UserData)
                             sqlscript = sqlscript & ",UserData=@UserData"
                         End If
 
-                        If itemPayment.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", itemPayment.ListID)
-                            ' The WHERE clause is appended last so it comes after every SET
-                            ' clause. It matches on the same ListID used by the existence check.
-                            sqlscript = sqlscript & " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(itemPayment.ListID, ""))
+                        ' The WHERE clause is appended last so it comes after every SET
+                        ' clause. It matches on the same ListID used by the existence check.
+                        sqlscript = sqlscript & " WHERE ListID=@ListID"
 
                         .Connection = oConnSQL
                         .CommandType = CommandType.Text
@@ -382,7 +381,7 @@ Partial Public Class ItemPayments
                         ' placeholder by position. For example, with only ListID and Name set, the
                         ' text is "INSERT INTO itempayment ( ListID,Name ) VALUES ( @ListID,@Name
                         ' )".
-                        sqlscript = sqlscript & sField & " ) VALUES ( " & sValue & " )"
+                        sqlscript = sqlscript & sField.TrimStart(","c) & " ) VALUES ( " & sValue.TrimStart(","c) & " )"
                         .Connection = oConnSQL
                         .CommandType = CommandType.Text
                         .CommandText = sqlscript
@@ -395,6 +394,7 @@ Partial Public Class ItemPayments
                     gRowsAdded += 1
                 End If
             Catch ex As Exception
+                If commandSQL IsNot Nothing Then commandSQL.Dispose()
                 'log
                 glog.LogEntry(gError, "Error Populating Sql server db. ListID:" & itemPayment.ListID & ". " & sqlscript & " " & ex.Message, gMyName, False)
 
@@ -459,7 +459,7 @@ Partial Public Class ItemPayments
                     ' For example, with ListID and Name set and no bar code or GUID, the text is
                     ' "INSERT INTO items ( ListID,FullName,TableName ) VALUES (
                     ' @ListID,@FullName,@TableName )".
-                    sqlscript = sqlscript & sField & " ) VALUES ( " & sValue & " )"
+                    sqlscript = sqlscript & sField.TrimStart(","c) & " ) VALUES ( " & sValue.TrimStart(","c) & " )"
                     .Connection = oConnSQL
                     .CommandType = CommandType.Text
                     .CommandText = sqlscript
@@ -470,6 +470,7 @@ Partial Public Class ItemPayments
                 commandSQL.ExecuteNonQuery()
                 commandSQL.Dispose()
             Catch ex As Exception
+                If commandSQL IsNot Nothing Then commandSQL.Dispose()
                 'log
                 glog.LogEntry(gError, "Error Populating Sql server db. ListID:" & itemPayment.ListID & ". " & sqlscript & " " & ex.Message, gMyName, False)
 

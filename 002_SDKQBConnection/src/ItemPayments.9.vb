@@ -200,10 +200,8 @@ Partial Public Class ItemPayments
                             .Parameters.AddWithValue("@UserData", itemPayment.UserData)
                             sqlscript = sqlscript & ",UserData=@UserData"
                         End If
-                        If itemPayment.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", itemPayment.ListID)
-                            sqlscript = sqlscript & " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(itemPayment.ListID, ""))
+                        sqlscript = sqlscript & " WHERE ListID=@ListID"
                         sqlscript = sqlscript.Replace("UPDATE itempayment Set ,", "UPDATE itempayment Set ")
 
                         .Connection = oConnMySQL
@@ -232,9 +230,9 @@ Partial Public Class ItemPayments
                         .Parameters.Clear()
                         If itemPayment.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", itemPayment.ListID)
-                            ' ListID is the only insert column written without a leading comma, so
-                            ' the column and value lists start correctly only when ListID is
-                            ' present. Example: with ListID and Name set it becomes "INSERT INTO
+                            ' ListID is the only insert column written without a leading comma;
+                            ' without ListID the lists' leading comma is trimmed when the statement
+                            ' is put together. Example: with ListID and Name set it becomes "INSERT INTO
                             ' itempayment ( ListID,Name ) VALUES ( @ListID,@Name )".
                             fields = fields & "ListID"
                             values = values & "@ListID"
@@ -390,7 +388,7 @@ Partial Public Class ItemPayments
                             values = values & ",@UserData"
                         End If
 
-                        sqlscript = sqlscript + fields & " ) VALUES ( " & values & " )"
+                        sqlscript = sqlscript + fields.TrimStart(","c) & " ) VALUES ( " & values.TrimStart(","c) & " )"
 
                         .Connection = oConnMySQL
                         .CommandType = CommandType.Text
@@ -469,7 +467,7 @@ Partial Public Class ItemPayments
 
                     ' Example: with ListID and Name set it becomes "INSERT INTO items (
                     ' ListID,FullName,TableName ) VALUES ( @ListID,@FullName,@TableName )".
-                    sqlscript = sqlscript + fields & " ) VALUES ( " & values & " )"
+                    sqlscript = sqlscript + fields.TrimStart(","c) & " ) VALUES ( " & values.TrimStart(","c) & " )"
 
                     .Connection = oConnMySQL
                     .CommandType = CommandType.Text
@@ -480,6 +478,7 @@ Partial Public Class ItemPayments
                 commandMySQL.Dispose()
 
             Catch ex As Exception
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & itemPayment.ListID & ". " & sqlscript & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
             End Try

@@ -262,10 +262,10 @@ Partial Public Class ItemPayments
                 Return retList
             End If
             Dim ListIDList As New List(Of String)
-            ' ListIDList aliases the caller's list rather than copying it, so adding ListID below
-            ' also appends it to the caller's ListIDs.
+            ' ListIDList is a copy of the caller's list, so adding ListID below does not change
+            ' the caller's ListIDs.
             If Not IsNothing(ListIDs) Then
-                ListIDList = ListIDs
+                ListIDList = New List(Of String)(ListIDs)
             End If
             ' A Nothing ListID is skipped, but an empty string is still sent as a ListID element.
             If Not IsNothing(ListID) Then
@@ -364,10 +364,10 @@ Partial Public Class ItemPayments
             End If
 
             Dim FullNameList As New List(Of String)
-            ' FullNameList aliases the caller's list rather than copying it, so adding FullName
-            ' below also appends it to the caller's FullNames.
+            ' FullNameList is a copy of the caller's list, so adding FullName below does not
+            ' change the caller's FullNames.
             If Not IsNothing(FullNames) Then
-                FullNameList = FullNames
+                FullNameList = New List(Of String)(FullNames)
             End If
             ' A Nothing FullName is skipped, but an empty string is still sent as a FullName
             ' element.
