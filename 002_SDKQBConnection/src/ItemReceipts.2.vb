@@ -246,9 +246,9 @@ Partial Public Class ItemReceipts
             Dim tempItemReceiptList As New List(Of ItemReceipt)
 
             If Not IsNothing(_ItemReceiptList) Then
-                ' The caller's list is used directly, so a single receipt passed alongside it is
+                ' The caller's list is copied, so a single receipt passed alongside it is not
                 ' appended to the caller's own list.
-                tempItemReceiptList = _ItemReceiptList
+                tempItemReceiptList = New List(Of ItemReceipt)(_ItemReceiptList)
             End If
             If Not IsNothing(_ItemReceipt) Then
                 tempItemReceiptList.Add(_ItemReceipt)

@@ -175,8 +175,16 @@ Partial Public Class ItemReceipts
                     RaiseEvent CancelEvent()
                     Return False
                 ElseIf mItemReceiptParsedQueue.Count = 0 Then
-                    ' No parsed batch is ready yet, so loop again until the fetching thread
-                    ' enqueues one.
+                    ' No parsed batch is ready yet, so wait briefly and loop again until the
+                    ' fetching thread enqueues one. Once that thread has ended with nothing left
+                    ' to write, the loop ends; a thread that failed before reading every record
+                    ' ends the load without the end query.
+                    If Not t.IsAlive AndAlso mItemReceiptParsedQueue.Count = 0 Then
+                        If mRecordCount >= gtotalRecord Then Exit While
+                        glog.LogEntry(gError, "Populate Block MultiThreat ItemReceipt  Table. Reader stopped before all records were read.", gMyName, False)
+                        Return False
+                    End If
+                    Thread.Sleep(10)
                     Continue While
                 End If
 
@@ -236,7 +244,7 @@ Partial Public Class ItemReceipts
             'Bring back iterator the rest of the records
             While mRecordCount < gtotalRecord
                 If gCancel Then Exit Sub
-                While mResponseQueue.Count > 10
+                While mItemReceiptParsedQueue.Count > 10
                     Thread.Sleep(100)
                 End While
                 GetRecordAndDataStart(TableNameQB, qbTableName.ItemReceipt, False, gIteratorID)
@@ -430,7 +438,9 @@ Partial Public Class ItemReceipts
                     Next
                 Next
 
+                mRefreshing = True
                 SendResponseToDatabase(itemReceiptList)
+                mRefreshing = False
                 Return True
 
             ElseIf gStatusMessage = "A query request did not find a matching object in QuickBooks" Then

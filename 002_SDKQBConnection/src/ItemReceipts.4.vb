@@ -333,9 +333,8 @@ Partial Public Class ItemReceipts
 
 
                         Catch ex As Exception
-                            NewError(TableNameQB, "AddRecords", gStatusMessage & ". Custom Field: " & customField, gIDKEYUpdating, Nothing)
-                            glog.LogEntry(gError, "Error modifying record. Table: ItemReceipt. " & gStatusMessage & ". Custom Field: " & customField, gMyName, False)
-                            customFieldNumber += 1 'Just in case there was an error and the tag wasnt closed
+                            NewError(TableNameQB, "AddRecords", ex.Message & ". Custom Field: " & customField, gIDKEYUpdating, Nothing)
+                            glog.LogEntry(gError, "Error modifying record. Table: ItemReceipt. " & ex.Message & ". Custom Field: " & customField, gMyName, False)
                         End Try
 
                     Next
@@ -362,7 +361,7 @@ Partial Public Class ItemReceipts
 
                         Else
                             ' For this message a warning is logged as well as the error below.
-                            If gStatusMessage = "A query request didn't find a matching object in QuickBooks" Then
+                            If gStatusMessage = "A query request did not find a matching object in QuickBooks" Then
                                 glog.LogEntry(gWarning, TableNameQB & " is empty or not supported for your version of QuickBooks. " & gStatusMessage, gMyName, False)
                             End If
                             glog.LogEntry(gError, "Error Populating " & " " & TableNameQB & "  " & " Table. " & gStatusMessage, gMyName, False)

@@ -117,11 +117,8 @@ Partial Public Class ItemReceipts
                             gRequestXmlList.Add(Tuple.Create(_txnID, gXmlBuilder.GetXmlRequest()))
                             gResponseXmlList.Add(Tuple.Create(_txnID, gResponse & gResponseQBError))
                         Catch ex As Exception
-                            NewError(ItemReceipts.TableNameQB, "ModRecords", gStatusMessage & ". Custom Field: " & _fieldElement, gIDKEYUpdating)
-                            glog.LogEntry(gError, "Error modifying record. Table: ItemReceipt. " & gStatusMessage & ". Custom Field: " & _fieldElement, gMyName)
-                            ' After an exception the counter advances again, so the next
-                            ' field's request ID skips one number.
-                            _counterX += 1
+                            NewError(ItemReceipts.TableNameQB, "ModRecords", ex.Message & ". Custom Field: " & _fieldElement, gIDKEYUpdating)
+                            glog.LogEntry(gError, "Error modifying record. Table: ItemReceipt. " & ex.Message & ". Custom Field: " & _fieldElement, gMyName)
                         End Try
                     Next
                     ' Re-queries the receipt after the custom fields are written, so the
@@ -187,7 +184,7 @@ Partial Public Class ItemReceipts
 
     ''' <summary>
     ''' Writes the receipts to the configured database type. An unlisted type writes nothing,
-    ''' and exceptions are only logged, so the caller continues either way.
+    ''' and exceptions are logged and added to the error list; the caller continues either way.
     ''' </summary>
     Private Sub SendResponseToDatabase(_itemReceipList As List(Of ItemReceipt))
         Try
@@ -204,6 +201,7 @@ Partial Public Class ItemReceipts
 
         Catch ex As Exception
             glog.LogEntry(gError, "Error Sending ItemReceipt Response to database. " & ex.Message, gMyName)
+            NewError(TableNameQB, "SendResponseToDatabase", ex.Message, "", Nothing)
         End Try
     End Sub
 End Class

@@ -39,7 +39,7 @@ Partial Public Class ItemReceipts
 
                 ' The existence lookup only runs under these conditions. When it does not run,
                 ' recCount is not reassigned here.
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     sdq = "SELECT COUNT(*) FROM itemreceipt " &
                         "WHERE TxnID = @TxnID"
 
@@ -112,7 +112,7 @@ Partial Public Class ItemReceipts
                         If Not _mItemReceipt.TotalAmount = "" Then
                             ' Convert.ToDecimal parses TotalAmount with the invariant culture, so
                             ' a dot is always the decimal mark. ExchangeRate and
-                            ' TotalAmountInHomeCurrency below parse by the current culture.
+                            ' TotalAmountInHomeCurrency below are parsed the same way.
                             .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(_mItemReceipt.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                             sd = sd & ",TotalAmount=@TotalAmount"
                         End If
@@ -133,11 +133,11 @@ Partial Public Class ItemReceipts
                             sd = sd & ",LiabilityAccountRef_FullName=@LiabilityAccountRef_FullName"
                         End If
                         If Not _mItemReceipt.ExchangeRate = "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(_mItemReceipt.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(_mItemReceipt.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             sd = sd & ",ExchangeRate=@ExchangeRate"
                         End If
                         If Not _mItemReceipt.TotalAmountInHomeCurrency = "" Then
-                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(_mItemReceipt.TotalAmountInHomeCurrency))
+                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(_mItemReceipt.TotalAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             sd = sd & ",TotalAmountInHomeCurrency=@TotalAmountInHomeCurrency"
                         End If
                         If Not _mItemReceipt.RefNumber = "" Then
@@ -246,10 +246,8 @@ Partial Public Class ItemReceipts
                         ' TxnDate and TxnID set gives "UPDATE itemreceipt Set
                         ' TimeCreated=@TimeCreated,TxnDate=@TxnDate,LSData=@LSData WHERE
                         ' TxnID=@TxnID". Its four parameters are added in that same order.
-                        If Not _mItemReceipt.TxnID = "" Then
-                            .Parameters.AddWithValue("@TxnID", _mItemReceipt.TxnID)
-                            sd = sd & " WHERE TxnID=@TxnID"
-                        End If
+                        .Parameters.AddWithValue("@TxnID", If(_mItemReceipt.TxnID, ""))
+                        sd = sd & " WHERE TxnID=@TxnID"
 
                         ' All commands share oConnAccess, which must already be open when this
                         ' method is called.
@@ -357,12 +355,12 @@ Partial Public Class ItemReceipts
                             values = values & ",@LiabilityAccountRef_FullName"
                         End If
                         If Not _mItemReceipt.ExchangeRate = "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(_mItemReceipt.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(_mItemReceipt.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             fields = fields & ",ExchangeRate"
                             values = values & ",@ExchangeRate"
                         End If
                         If Not _mItemReceipt.TotalAmountInHomeCurrency = "" Then
-                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(_mItemReceipt.TotalAmountInHomeCurrency))
+                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(_mItemReceipt.TotalAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             fields = fields & ",TotalAmountInHomeCurrency"
                             values = values & ",@TotalAmountInHomeCurrency"
                         End If
@@ -573,7 +571,7 @@ Partial Public Class ItemReceipts
                                     values = values & ",@LinkType"
                                 End If
                                 If Not _mItemReceiptItem.Amount = "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(_mItemReceiptItem.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(_mItemReceiptItem.Amount, Globalization.CultureInfo.InvariantCulture))
                                     fields = fields & ",Amount"
                                     values = values & ",@Amount"
                                 End If
@@ -656,7 +654,7 @@ Partial Public Class ItemReceipts
                                     values = values & ",@AccountRef_FullName"
                                 End If
                                 If Not _mItemReceiptItem.Amount = "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(_mItemReceiptItem.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(_mItemReceiptItem.Amount, Globalization.CultureInfo.InvariantCulture))
                                     fields = fields & ",Amount"
                                     values = values & ",@Amount"
                                 End If
@@ -911,7 +909,7 @@ Partial Public Class ItemReceipts
                                 If Not _mItemReceiptItem.Quantity = "" Then
                                     ' Quantity, Cost and Amount are parsed with Convert.ToDecimal.
                                     ' Text that does not parse ends this receipt's item-line pass.
-                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(_mItemReceiptItem.Quantity))
+                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(_mItemReceiptItem.Quantity, Globalization.CultureInfo.InvariantCulture))
                                     fields = fields & ",Quantity"
                                     values = values & ",@Quantity"
                                 End If
@@ -921,12 +919,12 @@ Partial Public Class ItemReceipts
                                     values = values & ",@UnitOfMeasure"
                                 End If
                                 If Not _mItemReceiptItem.Cost = "" Then
-                                    .Parameters.AddWithValue("@Cost", Convert.ToDecimal(_mItemReceiptItem.Cost))
+                                    .Parameters.AddWithValue("@Cost", Convert.ToDecimal(_mItemReceiptItem.Cost, Globalization.CultureInfo.InvariantCulture))
                                     fields = fields & ",Cost"
                                     values = values & ",@Cost"
                                 End If
                                 If Not _mItemReceiptItem.Amount = "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(_mItemReceiptItem.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(_mItemReceiptItem.Amount, Globalization.CultureInfo.InvariantCulture))
                                     fields = fields & ",Amount"
                                     values = values & ",@Amount"
                                 End If
@@ -1146,7 +1144,7 @@ Partial Public Class ItemReceipts
                                     values = values & ",@FooDesc"
                                 End If
                                 If Not _mItemReceiptItem.Quantity = "" Then
-                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(_mItemReceiptItem.Quantity))
+                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(_mItemReceiptItem.Quantity, Globalization.CultureInfo.InvariantCulture))
                                     fields = fields & ",Quantity"
                                     values = values & ",@Quantity"
                                 End If
@@ -1156,7 +1154,7 @@ Partial Public Class ItemReceipts
                                     values = values & ",@UnitOfMeasure"
                                 End If
                                 If Not _mItemReceiptItem.TotalAmount = "" Then
-                                    .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(_mItemReceiptItem.TotalAmount))
+                                    .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(_mItemReceiptItem.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                                     fields = fields & ",TotalAmount"
                                     values = values & ",@TotalAmount"
                                 End If
@@ -1336,7 +1334,7 @@ Partial Public Class ItemReceipts
                                         values = values & ",@FooDesc"
                                     End If
                                     If Not qbItemLineRet.Quantity = "" Then
-                                        .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(qbItemLineRet.Quantity))
+                                        .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(qbItemLineRet.Quantity, Globalization.CultureInfo.InvariantCulture))
                                         fields = fields & ",Quantity"
                                         values = values & ",@Quantity"
                                     End If
@@ -1346,12 +1344,12 @@ Partial Public Class ItemReceipts
                                         values = values & ",@UnitOfMeasure"
                                     End If
                                     If Not qbItemLineRet.Cost = "" Then
-                                        .Parameters.AddWithValue("@Cost", Convert.ToDecimal(qbItemLineRet.Cost))
+                                        .Parameters.AddWithValue("@Cost", Convert.ToDecimal(qbItemLineRet.Cost, Globalization.CultureInfo.InvariantCulture))
                                         fields = fields & ",Cost"
                                         values = values & ",@Cost"
                                     End If
                                     If Not qbItemLineRet.Amount = "" Then
-                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(qbItemLineRet.Amount))
+                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(qbItemLineRet.Amount, Globalization.CultureInfo.InvariantCulture))
                                         fields = fields & ",Amount"
                                         values = values & ",@Amount"
                                     End If

@@ -56,9 +56,9 @@ Partial Public Class ItemReceipts
                     RaiseEvent StatusEvent("Sending to database: ItemReceipt")
                     RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
-                    ' The existence check runs only when gSupportUserDataField is True or
-                    ' gAppendData is empty. Or here evaluates both sides.
-                    If gSupportUserDataField = True Or gAppendData = "" Then
+                    ' The existence check runs only when gSupportUserDataField is True,
+                    ' gAppendData is empty or a refresh is writing. Or here evaluates both sides.
+                    If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
 
                         commandText = "SELECT COUNT(*) FROM itemreceipt WHERE TxnID = @TxnID"
                         ' commandSQL and oConnSQL are not declared here. Every statement creates a
@@ -175,13 +175,13 @@ Partial Public Class ItemReceipts
                             End If
 
                             If item.ExchangeRate <> "" Then
-                                ' The exchange rate is parsed as Decimal with the current culture.
-                                .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(item.ExchangeRate))
+                                ' The exchange rate is parsed as Decimal with the invariant culture.
+                                .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(item.ExchangeRate, CultureInfo.InvariantCulture))
                                 commandUpdate &= ",ExchangeRate=@ExchangeRate"
                             End If
 
                             If item.TotalAmountInHomeCurrency <> "" Then
-                                .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(item.TotalAmountInHomeCurrency))
+                                .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(item.TotalAmountInHomeCurrency, CultureInfo.InvariantCulture))
                                 commandUpdate &= ",TotalAmountInHomeCurrency=@TotalAmountInHomeCurrency"
                             End If
 
@@ -316,14 +316,12 @@ Partial Public Class ItemReceipts
                             ' The WHERE clause is appended last, after all SET entries. Its @TxnID
                             ' parameter is added here and not at the top, so the SET list cannot
                             ' reuse that name.
-                            If item.TxnID <> "" Then
-                                .Parameters.AddWithValue("@TxnID", item.TxnID)
-                                ' Worked example: with TimeCreated, RefNumber and TxnID set and
-                                ' everything else empty, the text becomes "UPDATE itemreceipt Set
-                                ' TimeCreated=@TimeCreated,RefNumber=@RefNumber,LSData=@LSData
-                                ' WHERE TxnID=@TxnID".
-                                commandUpdate &= " WHERE TxnID=@TxnID"
-                            End If
+                            .Parameters.AddWithValue("@TxnID", If(item.TxnID, ""))
+                            ' Worked example: with TimeCreated, RefNumber and TxnID set and
+                            ' everything else empty, the text becomes "UPDATE itemreceipt Set
+                            ' TimeCreated=@TimeCreated,RefNumber=@RefNumber,LSData=@LSData
+                            ' WHERE TxnID=@TxnID".
+                            commandUpdate &= " WHERE TxnID=@TxnID"
 
                             ' The connection and the text are set after all parameters have been
                             ' added. The text is final only once the last optional column has been
@@ -449,13 +447,13 @@ Partial Public Class ItemReceipts
                             End If
 
                             If item.ExchangeRate <> "" Then
-                                .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(item.ExchangeRate))
+                                .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(item.ExchangeRate, CultureInfo.InvariantCulture))
                                 commandInsert &= ",ExchangeRate"
                                 commandValue &= ",@ExchangeRate"
                             End If
 
                             If item.TotalAmountInHomeCurrency <> "" Then
-                                .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(item.TotalAmountInHomeCurrency))
+                                .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(item.TotalAmountInHomeCurrency, CultureInfo.InvariantCulture))
                                 commandInsert &= ",TotalAmountInHomeCurrency"
                                 commandValue &= ",@TotalAmountInHomeCurrency"
                             End If
@@ -715,7 +713,7 @@ Partial Public Class ItemReceipts
                                     End If
 
                                     If childItem.Amount <> "" Then
-                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(childItem.Amount))
+                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(childItem.Amount, CultureInfo.InvariantCulture))
                                         commandInsert &= ",Amount"
                                         commandValue &= ",@Amount"
                                     End If
@@ -821,11 +819,11 @@ Partial Public Class ItemReceipts
                                         commandValue &= ",@AccountRef_FullName"
                                     End If
 
-                                    ' The amount is parsed as Decimal with the current culture.
+                                    ' The amount is parsed as Decimal with the invariant culture.
                                     ' Text that cannot be parsed ends this receipt's expense lines
                                     ' at this line.
                                     If childItem.Amount <> "" Then
-                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(childItem.Amount))
+                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(childItem.Amount, CultureInfo.InvariantCulture))
                                         commandInsert &= ",Amount"
                                         commandValue &= ",@Amount"
                                     End If
@@ -1126,10 +1124,10 @@ Partial Public Class ItemReceipts
                                     End If
 
                                     ' Quantity, Cost and Amount are each parsed as Decimal with
-                                    ' the current culture. The first value that fails to parse
+                                    ' the invariant culture. The first value that fails to parse
                                     ' ends this receipt's item lines.
                                     If childItem.Quantity <> "" Then
-                                        .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(childItem.Quantity))
+                                        .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(childItem.Quantity, CultureInfo.InvariantCulture))
                                         commandInsert &= ",Quantity"
                                         commandValue &= ",@Quantity"
                                     End If
@@ -1141,13 +1139,13 @@ Partial Public Class ItemReceipts
                                     End If
 
                                     If childItem.Cost <> "" Then
-                                        .Parameters.AddWithValue("@Cost", Convert.ToDecimal(childItem.Cost))
+                                        .Parameters.AddWithValue("@Cost", Convert.ToDecimal(childItem.Cost, CultureInfo.InvariantCulture))
                                         commandInsert &= ",Cost"
                                         commandValue &= ",@Cost"
                                     End If
 
                                     If childItem.Amount <> "" Then
-                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(childItem.Amount))
+                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(childItem.Amount, CultureInfo.InvariantCulture))
                                         commandInsert &= ",Amount"
                                         commandValue &= ",@Amount"
                                     End If
@@ -1419,7 +1417,7 @@ Partial Public Class ItemReceipts
                                     End If
 
                                     If childItem.Quantity <> "" Then
-                                        .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(childItem.Quantity))
+                                        .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(childItem.Quantity, CultureInfo.InvariantCulture))
                                         commandInsert &= ",Quantity"
                                         commandValue &= ",@Quantity"
                                     End If
@@ -1431,11 +1429,11 @@ Partial Public Class ItemReceipts
                                     End If
 
                                     ' The group's TotalAmount is parsed as Decimal with the
-                                    ' current culture. A failure here skips this group line, its
+                                    ' invariant culture. A failure here skips this group line, its
                                     ' nested lines, and every group line after it for this
                                     ' receipt.
                                     If childItem.TotalAmount <> "" Then
-                                        .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(childItem.TotalAmount))
+                                        .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(childItem.TotalAmount, CultureInfo.InvariantCulture))
                                         commandInsert &= ",TotalAmount"
                                         commandValue &= ",@TotalAmount"
                                     End If
@@ -1654,7 +1652,7 @@ Partial Public Class ItemReceipts
                                         End If
 
                                         If childChildItem.Quantity <> "" Then
-                                            .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(childChildItem.Quantity))
+                                            .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(childChildItem.Quantity, CultureInfo.InvariantCulture))
                                             commandInsert &= ",Quantity"
                                             commandValue &= ",@Quantity"
                                         End If
@@ -1666,13 +1664,13 @@ Partial Public Class ItemReceipts
                                         End If
 
                                         If childChildItem.Cost <> "" Then
-                                            .Parameters.AddWithValue("@Cost", Convert.ToDecimal(childChildItem.Cost))
+                                            .Parameters.AddWithValue("@Cost", Convert.ToDecimal(childChildItem.Cost, CultureInfo.InvariantCulture))
                                             commandInsert &= ",Cost"
                                             commandValue &= ",@Cost"
                                         End If
 
                                         If childChildItem.Amount <> "" Then
-                                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(childChildItem.Amount))
+                                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(childChildItem.Amount, CultureInfo.InvariantCulture))
                                             commandInsert &= ",Amount"
                                             commandValue &= ",@Amount"
                                         End If

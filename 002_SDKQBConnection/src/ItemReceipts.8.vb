@@ -53,9 +53,9 @@ Partial Public Class ItemReceipts
                 ' passes below report per-receipt counts instead.
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
-                ' The existence query runs only when gSupportUserDataField is True or gAppendData
-                ' is empty.
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                ' The existence query runs only when gSupportUserDataField is True, gAppendData
+                ' is empty or a refresh is writing.
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     sSQLString = "SELECT COUNT(*) FROM itemreceipt WHERE TxnID = @TxnID"
                     commandMySQL = New MySqlCommand(sSQLString, oConnMySQL)
                     commandMySQL.Parameters.AddWithValue("@TxnID", itemReceip.TxnID)
@@ -160,12 +160,12 @@ Partial Public Class ItemReceipts
                         End If
 
                         If itemReceip.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(itemReceip.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(itemReceip.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             sSubSQLString = sSubSQLString & ",ExchangeRate=@ExchangeRate"
                         End If
 
                         If itemReceip.TotalAmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(itemReceip.TotalAmountInHomeCurrency))
+                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(itemReceip.TotalAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             sSubSQLString = sSubSQLString & ",TotalAmountInHomeCurrency=@TotalAmountInHomeCurrency"
                         End If
 
@@ -290,11 +290,9 @@ Partial Public Class ItemReceipts
 
 
                         ' The WHERE clause ends the statement, so it must be appended after every
-                        ' SET fragment. It is added only when TxnID is non-empty.
-                        If itemReceip.TxnID <> "" Then
-                            .Parameters.AddWithValue("@TxnID", itemReceip.TxnID)
-                            sSubSQLString = sSubSQLString & " WHERE TxnID=@TxnID"
-                        End If
+                        ' SET fragment. It is always added, so an empty TxnID matches no row.
+                        .Parameters.AddWithValue("@TxnID", If(itemReceip.TxnID, ""))
+                        sSubSQLString = sSubSQLString & " WHERE TxnID=@TxnID"
 
                         ' Every statement shares the single connection oConnMySQL, and no
                         ' transaction is opened here. Each statement stands on its own, so earlier
@@ -428,13 +426,13 @@ Partial Public Class ItemReceipts
                         End If
 
                         If itemReceip.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(itemReceip.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(itemReceip.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             sColList = sColList & ",ExchangeRate"
                             sValueList = sValueList & ",@ExchangeRate"
                         End If
 
                         If itemReceip.TotalAmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(itemReceip.TotalAmountInHomeCurrency))
+                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(itemReceip.TotalAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             sColList = sColList & ",TotalAmountInHomeCurrency"
                             sValueList = sValueList & ",@TotalAmountInHomeCurrency"
                         End If
@@ -676,7 +674,7 @@ Partial Public Class ItemReceipts
                                 End If
 
                                 If linkedTxnRet.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(linkedTxnRet.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(linkedTxnRet.Amount, Globalization.CultureInfo.InvariantCulture))
                                     sColList = sColList & ",Amount"
                                     sValueList = sValueList & ",@Amount"
                                 End If
@@ -773,7 +771,7 @@ Partial Public Class ItemReceipts
                                 End If
 
                                 If expenseLineRet.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(expenseLineRet.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(expenseLineRet.Amount, Globalization.CultureInfo.InvariantCulture))
                                     sColList = sColList & ",Amount"
                                     sValueList = sValueList & ",@Amount"
                                 End If
@@ -1070,7 +1068,7 @@ Partial Public Class ItemReceipts
                                 End If
 
                                 If itemLineRet.Quantity <> "" Then
-                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(itemLineRet.Quantity))
+                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(itemLineRet.Quantity, Globalization.CultureInfo.InvariantCulture))
                                     sColList = sColList & ",Quantity"
                                     sValueList = sValueList & ",@Quantity"
                                 End If
@@ -1082,13 +1080,13 @@ Partial Public Class ItemReceipts
                                 End If
 
                                 If itemLineRet.Cost <> "" Then
-                                    .Parameters.AddWithValue("@Cost", Convert.ToDecimal(itemLineRet.Cost))
+                                    .Parameters.AddWithValue("@Cost", Convert.ToDecimal(itemLineRet.Cost, Globalization.CultureInfo.InvariantCulture))
                                     sColList = sColList & ",Cost"
                                     sValueList = sValueList & ",@Cost"
                                 End If
 
                                 If itemLineRet.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(itemLineRet.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(itemLineRet.Amount, Globalization.CultureInfo.InvariantCulture))
                                     sColList = sColList & ",Amount"
                                     sValueList = sValueList & ",@Amount"
                                 End If
@@ -1349,7 +1347,7 @@ Partial Public Class ItemReceipts
                                 End If
 
                                 If itemGroupLineRet.Quantity <> "" Then
-                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(itemGroupLineRet.Quantity))
+                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(itemGroupLineRet.Quantity, Globalization.CultureInfo.InvariantCulture))
                                     sColList = sColList & ",Quantity"
                                     sValueList = sValueList & ",@Quantity"
                                 End If
@@ -1360,10 +1358,10 @@ Partial Public Class ItemReceipts
                                     sValueList = sValueList & ",@UnitOfMeasure"
                                 End If
 
-                                ' TotalAmount is parsed with the current culture, like the other
+                                ' TotalAmount is parsed with the invariant culture, like the other
                                 ' decimal fields; unreadable text ends this receipt's group pass.
                                 If itemGroupLineRet.TotalAmount <> "" Then
-                                    .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(itemGroupLineRet.TotalAmount))
+                                    .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(itemGroupLineRet.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                                     sColList = sColList & ",TotalAmount"
                                     sValueList = sValueList & ",@TotalAmount"
                                 End If
@@ -1578,7 +1576,7 @@ Partial Public Class ItemReceipts
                                     End If
 
                                     If itemLineRet.Quantity <> "" Then
-                                        .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(itemLineRet.Quantity))
+                                        .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(itemLineRet.Quantity, Globalization.CultureInfo.InvariantCulture))
                                         sColList = sColList & ",Quantity"
                                         sValueList = sValueList & ",@Quantity"
                                     End If
@@ -1590,13 +1588,13 @@ Partial Public Class ItemReceipts
                                     End If
 
                                     If itemLineRet.Cost <> "" Then
-                                        .Parameters.AddWithValue("@Cost", Convert.ToDecimal(itemLineRet.Cost))
+                                        .Parameters.AddWithValue("@Cost", Convert.ToDecimal(itemLineRet.Cost, Globalization.CultureInfo.InvariantCulture))
                                         sColList = sColList & ",Cost"
                                         sValueList = sValueList & ",@Cost"
                                     End If
 
                                     If itemLineRet.Amount <> "" Then
-                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(itemLineRet.Amount))
+                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(itemLineRet.Amount, Globalization.CultureInfo.InvariantCulture))
                                         sColList = sColList & ",Amount"
                                         sValueList = sValueList & ",@Amount"
                                     End If

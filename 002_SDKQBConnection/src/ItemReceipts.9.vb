@@ -35,11 +35,11 @@ Partial Public Class ItemReceipts
                     ' display is called once per header.
                     RaiseEvent StatusEvent("Sending to database: ItemReceipt")
                     RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
-                    ' The existence check runs only when user data fields are supported or
-                    ' gAppendData is empty. When neither holds, no query is issued for this
+                    ' The existence check runs only when user data fields are supported,
+                    ' gAppendData is empty or a refresh is writing. When none holds, no query is issued for this
                     ' receipt, and count keeps the value it already has when the update-or-insert
                     ' choice is made below.
-                    If gSupportUserDataField = True Or gAppendData = "" Then
+                    If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                         ' The check is keyed on TxnID alone. One matching row or several both lead
                         ' to the update branch, and the update then touches every row with that
                         ' TxnID.
@@ -154,12 +154,12 @@ Partial Public Class ItemReceipts
                             End If
                             If Not oitemReceip.ExchangeRate = "" Then
                                 .Parameters.Add(New OracleParameter("ExchangeRate",
-                                    Convert.ToDecimal(oitemReceip.ExchangeRate)))
+                                    Convert.ToDecimal(oitemReceip.ExchangeRate, Globalization.CultureInfo.InvariantCulture)))
                                 ssql &= ",ExchangeRate=:ExchangeRate"
                             End If
                             If Not oitemReceip.TotalAmountInHomeCurrency = "" Then
                                 .Parameters.Add(New OracleParameter("TotalAmountInHomeCurrency",
-                                    Convert.ToDecimal(oitemReceip.TotalAmountInHomeCurrency)))
+                                    Convert.ToDecimal(oitemReceip.TotalAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture)))
                                 ssql &= ",TotalAmountInHomeCurrency=:TotalAmountInHomeCurrency"
                             End If
                             If Not oitemReceip.RefNumber = "" Then
@@ -288,11 +288,8 @@ Partial Public Class ItemReceipts
                             ' the text becomes "UPDATE itemreceipt Set
                             ' TimeCreated=:TimeCreated,TimeModified=:TimeModified,LSData=:LSData
                             ' WHERE TxnID=:TxnID". Four parameters are bound, in that same order.
-                            If Not oitemReceip.TxnID = "" Then
-                                .Parameters.Add(New OracleParameter("TxnID",
-                                    oitemReceip.TxnID))
-                                ssql &= " WHERE TxnID=:TxnID"
-                            End If
+                            .Parameters.Add(New OracleParameter("TxnID", If(oitemReceip.TxnID, "")))
+                            ssql &= " WHERE TxnID=:TxnID"
                             .Connection = oConnOracle
                             .CommandType = CommandType.Text
                             .CommandText = ssql
@@ -415,13 +412,13 @@ Partial Public Class ItemReceipts
                             End If
                             If Not oitemReceip.ExchangeRate = "" Then
                                 .Parameters.Add(New OracleParameter("ExchangeRate",
-                                    Convert.ToDecimal(oitemReceip.ExchangeRate)))
+                                    Convert.ToDecimal(oitemReceip.ExchangeRate, Globalization.CultureInfo.InvariantCulture)))
                                 lfields &= ",ExchangeRate"
                                 lvalues &= ",:ExchangeRate"
                             End If
                             If Not oitemReceip.TotalAmountInHomeCurrency = "" Then
                                 .Parameters.Add(New OracleParameter("TotalAmountInHomeCurrency",
-                                    Convert.ToDecimal(oitemReceip.TotalAmountInHomeCurrency)))
+                                    Convert.ToDecimal(oitemReceip.TotalAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture)))
                                 lfields &= ",TotalAmountInHomeCurrency"
                                 lvalues &= ",:TotalAmountInHomeCurrency"
                             End If
@@ -664,7 +661,7 @@ Partial Public Class ItemReceipts
                                 End If
                                 If Not oLinkedTxn.Amount = "" Then
                                     .Parameters.Add(New OracleParameter("Amount",
-                                        Convert.ToDecimal(oLinkedTxn.Amount)))
+                                        Convert.ToDecimal(oLinkedTxn.Amount, Globalization.CultureInfo.InvariantCulture)))
                                     lfields &= ",Amount"
                                     lvalues &= ",:Amount"
                                 End If
@@ -757,7 +754,7 @@ Partial Public Class ItemReceipts
                                 ' parse ends this receipt's expense lines at this line.
                                 If Not oExpenseLine.Amount = "" Then
                                     .Parameters.Add(New OracleParameter("Amount",
-                                        Convert.ToDecimal(oExpenseLine.Amount)))
+                                        Convert.ToDecimal(oExpenseLine.Amount, Globalization.CultureInfo.InvariantCulture)))
                                     lfields &= ",Amount"
                                     lvalues &= ",:Amount"
                                 End If
@@ -1044,7 +1041,7 @@ Partial Public Class ItemReceipts
                                 ' line.
                                 If Not oItemLine.Quantity = "" Then
                                     .Parameters.Add(New OracleParameter("Quantity",
-                                        Convert.ToDecimal(oItemLine.Quantity)))
+                                        Convert.ToDecimal(oItemLine.Quantity, Globalization.CultureInfo.InvariantCulture)))
                                     lfields &= ",Quantity"
                                     lvalues &= ",:Quantity"
                                 End If
@@ -1056,13 +1053,13 @@ Partial Public Class ItemReceipts
                                 End If
                                 If Not oItemLine.Cost = "" Then
                                     .Parameters.Add(New OracleParameter("Cost",
-                                        Convert.ToDecimal(oItemLine.Cost)))
+                                        Convert.ToDecimal(oItemLine.Cost, Globalization.CultureInfo.InvariantCulture)))
                                     lfields &= ",Cost"
                                     lvalues &= ",:Cost"
                                 End If
                                 If Not oItemLine.Amount = "" Then
                                     .Parameters.Add(New OracleParameter("Amount",
-                                        Convert.ToDecimal(oItemLine.Amount)))
+                                        Convert.ToDecimal(oItemLine.Amount, Globalization.CultureInfo.InvariantCulture)))
                                     lfields &= ",Amount"
                                     lvalues &= ",:Amount"
                                 End If
@@ -1314,7 +1311,7 @@ Partial Public Class ItemReceipts
                                 End If
                                 If Not itemGroupLine.Quantity = "" Then
                                     .Parameters.Add(New OracleParameter("Quantity",
-                                        Convert.ToDecimal(itemGroupLine.Quantity)))
+                                        Convert.ToDecimal(itemGroupLine.Quantity, Globalization.CultureInfo.InvariantCulture)))
                                     lfields &= ",Quantity"
                                     lvalues &= ",:Quantity"
                                 End If
@@ -1329,7 +1326,7 @@ Partial Public Class ItemReceipts
                                 ' lines.
                                 If Not itemGroupLine.TotalAmount = "" Then
                                     .Parameters.Add(New OracleParameter("TotalAmount",
-                                        Convert.ToDecimal(itemGroupLine.TotalAmount)))
+                                        Convert.ToDecimal(itemGroupLine.TotalAmount, Globalization.CultureInfo.InvariantCulture)))
                                     lfields &= ",TotalAmount"
                                     lvalues &= ",:TotalAmount"
                                 End If
@@ -1536,7 +1533,7 @@ Partial Public Class ItemReceipts
                                     End If
                                     If Not oItemLine.Quantity = "" Then
                                         .Parameters.Add(New OracleParameter("Quantity",
-                                            Convert.ToDecimal(oItemLine.Quantity)))
+                                            Convert.ToDecimal(oItemLine.Quantity, Globalization.CultureInfo.InvariantCulture)))
                                         lfields &= ",Quantity"
                                         lvalues &= ",:Quantity"
                                     End If
@@ -1548,13 +1545,13 @@ Partial Public Class ItemReceipts
                                     End If
                                     If Not oItemLine.Cost = "" Then
                                         .Parameters.Add(New OracleParameter("Cost",
-                                            Convert.ToDecimal(oItemLine.Cost)))
+                                            Convert.ToDecimal(oItemLine.Cost, Globalization.CultureInfo.InvariantCulture)))
                                         lfields &= ",Cost"
                                         lvalues &= ",:Cost"
                                     End If
                                     If Not oItemLine.Amount = "" Then
                                         .Parameters.Add(New OracleParameter("Amount",
-                                            Convert.ToDecimal(oItemLine.Amount)))
+                                            Convert.ToDecimal(oItemLine.Amount, Globalization.CultureInfo.InvariantCulture)))
                                         lfields &= ",Amount"
                                         lvalues &= ",:Amount"
                                     End If

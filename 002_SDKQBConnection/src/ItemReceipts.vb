@@ -52,6 +52,8 @@ Partial Public Class ItemReceipts
     Private errorList As List(Of ErrorClass) = New List(Of ErrorClass)
     Private mResponseQueue As New Queue(Of String)
     Private mItemReceiptParsedQueue As New Queue(Of List(Of ItemReceipt))
+    ' Set while RefreshFromQB writes rows, so the TxnID lookup runs even in an append mode.
+    Private mRefreshing As Boolean = False
 
 
     ''' <summary>
@@ -263,10 +265,10 @@ Partial Public Class ItemReceipts
             End If
 
             Dim gListIDs As New List(Of String)
-            ' When ListIDs is given it is used as is, not copied, so ListID is appended to the
-            ' caller's own list. If both arguments are Nothing, the loop writes no ListID element
-            ' and the request carries no ID filter.
-            If Not IsNothing(ListIDs) Then gListIDs = ListIDs
+            ' When ListIDs is given it is copied, so ListID is not appended to the caller's own
+            ' list. If both arguments are Nothing, the loop writes no ListID element and the
+            ' request carries no ID filter.
+            If Not IsNothing(ListIDs) Then gListIDs = New List(Of String)(ListIDs)
             If Not IsNothing(ListID) Then gListIDs.Add(ListID)
 
             gXmlBuilder = New XMLBLDR
@@ -347,10 +349,10 @@ Partial Public Class ItemReceipts
             End If
 
             Dim grFullNames As New List(Of String)
-            ' When FullNames is given it is used as is, not copied, so FullName is appended to the
-            ' caller's own list. If both are Nothing, no FullName element is written and the
-            ' request carries no name filter.
-            If Not IsNothing(FullNames) Then grFullNames = FullNames
+            ' When FullNames is given it is copied, so FullName is not appended to the caller's
+            ' own list. If both are Nothing, no FullName element is written and the request
+            ' carries no name filter.
+            If Not IsNothing(FullNames) Then grFullNames = New List(Of String)(FullNames)
             If Not IsNothing(FullName) Then grFullNames.Add(FullName)
 
             gXmlBuilder = New XMLBLDR
