@@ -301,9 +301,7 @@ Partial Public Class ItemSalesTaxGroups
             Dim tList As New List(Of ItemSalesTaxGroup)
 
             If Not IsNothing(_ItemSalesTaxGroupList) Then
-                ' This is the caller's own list, not a copy, so the single item added below is
-                ' appended to the list the caller passed in.
-                tList = _ItemSalesTaxGroupList
+                tList = New List(Of ItemSalesTaxGroup)(_ItemSalesTaxGroupList)
             End If
             ' The single item is processed after any items already in the list.
             If Not IsNothing(_ItemSalesTaxGroup) Then

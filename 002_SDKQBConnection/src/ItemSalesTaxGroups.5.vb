@@ -394,7 +394,7 @@ Partial Public Class ItemSalesTaxGroups
                 End If
 
             Else
-                gRequestXmlList.Add(Tuple.Create(_tempItemSalesTaxGroup.ListID, gXmlBuilder.GetXmlRequest()))
+                gRequestXmlList.Add(Tuple.Create(_tempItemSalesTaxGroup.ListID, ""))
                 gResponseXmlList.Add(Tuple.Create(_tempItemSalesTaxGroup.ListID, _tempCheckBeforesendRq))
                 glog.LogEntry(gError, TableNameQB & " table. " & "ListID: " & _tempItemSalesTaxGroup.ListID & ". " & "Error . " + _tempCheckBeforesendRq, gMyName, False)
                 NewError(TableNameQB, "AddRecords", _tempCheckBeforesendRq, gIDKEYUpdating, Nothing)

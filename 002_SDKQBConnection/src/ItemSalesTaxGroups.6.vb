@@ -109,7 +109,7 @@ Partial Public Class ItemSalesTaxGroups
             Else
                 ' When validation fails, the validation message takes the place of a QuickBooks
                 ' response in the response list.
-                gRequestXmlList.Add(Tuple.Create(_tempItemSalesTaxGroup.ListID, gXmlBuilder.GetXmlRequest()))
+                gRequestXmlList.Add(Tuple.Create(_tempItemSalesTaxGroup.ListID, ""))
                 gResponseXmlList.Add(Tuple.Create(_tempItemSalesTaxGroup.ListID, ErrMsg))
                 glog.LogEntry(gError, "ItemSalesTaxGroup table. ListID: " & _tempItemSalesTaxGroup.ListID & ". Error . " & ErrMsg, gMyName, False)
                 NewError(TableNameQB, "ModRecords", ErrMsg, gIDKEYUpdating)
@@ -147,6 +147,7 @@ Partial Public Class ItemSalesTaxGroups
             End Select
         Catch ex As Exception
             glog.LogEntry(gError, "Error Sending ItemSalesTaxGroup Response to database. " & ex.Message, gMyName, False)
+            NewError(TableNameQB, "SendResponseToDatabase", ex.Message, "", Nothing)
         End Try
     End Sub
 
@@ -199,8 +200,8 @@ Partial Public Class ItemSalesTaxGroups
                         .Parameters.Clear()
 
 
-                        ' Only TimeCreated is written without a leading comma. The SET list is
-                        ' well formed only when TimeCreated is non-empty.
+                        ' Only TimeCreated is written without a leading comma. Without it, the
+                        ' leading comma is removed once the SET list is built.
                         If _del.TimeCreated <> "" Then
                             .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(_del.TimeCreated))
                             SQLcommand &= "TimeCreated=@TimeCreated"
@@ -245,6 +246,7 @@ Partial Public Class ItemSalesTaxGroups
                         ' value for it.
                         .Parameters.AddWithValue("@LSData", "")
                         SQLcommand &= ",LSData=@LSData"
+                        SQLcommand = SQLcommand.Replace("Set ,", "Set ")
 
                         If _del.UserData <> "" Then
                             .Parameters.AddWithValue("@UserData", _del.UserData)
@@ -253,10 +255,8 @@ Partial Public Class ItemSalesTaxGroups
 
                         ' @ListID is added last because it fills the WHERE placeholder, which
                         ' comes after every SET placeholder.
-                        If _del.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", _del.ListID)
-                            SQLcommand &= " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(_del.ListID, ""))
+                        SQLcommand &= " WHERE ListID=@ListID"
 
                         .Connection = oConnAccess
                         .CommandType = CommandType.Text
@@ -273,8 +273,8 @@ Partial Public Class ItemSalesTaxGroups
                     commandAccess = New OleDb.OleDbCommand
                     With commandAccess
                         .Parameters.Clear()
-                        ' ListID is the only insert column without a leading comma. The column and
-                        ' value lists are well formed only when ListID is non-empty.
+                        ' ListID is the only insert column without a leading comma. Without it, the
+                        ' lists' leading comma is trimmed when the statement is put together.
                         If _del.ListID <> "" Then
 
                             .Parameters.AddWithValue("@ListID", _del.ListID)
@@ -336,7 +336,7 @@ Partial Public Class ItemSalesTaxGroups
                             InsertSqlValues &= ",@UserData"
                         End If
 
-                        SQLcommand &= InsertFields & " ) VALUES ( " & InsertSqlValues & " )"
+                        SQLcommand &= InsertFields.TrimStart(","c) & " ) VALUES ( " & InsertSqlValues.TrimStart(","c) & " )"
                         .Connection = oConnAccess
                         .CommandType = CommandType.Text
                         .CommandText = SQLcommand
@@ -346,6 +346,7 @@ Partial Public Class ItemSalesTaxGroups
                     gRowsAdded += 1
                 End If
             Catch ex As Exception
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
                 glog.LogEntry(gError, "Error Populating Access db. ListID:" & _del.ListID & ". " & SQLcommand & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating Access", ex.Message)
             End Try
@@ -412,7 +413,7 @@ Partial Public Class ItemSalesTaxGroups
                                     InsertSqlValues &= ",@SeqNum"
                                 End If
 
-                                SQLcommand &= InsertFields & " ) VALUES ( " & InsertSqlValues & " )"
+                                SQLcommand &= InsertFields.TrimStart(","c) & " ) VALUES ( " & InsertSqlValues.TrimStart(","c) & " )"
                                 .Connection = oConnAccess
                                 .CommandType = CommandType.Text
                                 .CommandText = SQLcommand
@@ -422,6 +423,7 @@ Partial Public Class ItemSalesTaxGroups
                         Next
 
                     Catch ex As Exception
+                        If commandAccess IsNot Nothing Then commandAccess.Dispose()
                         glog.LogEntry(gError, "Error Populating Access db. ListID:" & tempItemSalesTaxGroup.ListID & ". " & SQLcommand & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Access", ex.Message)
                     End Try
@@ -477,7 +479,7 @@ Partial Public Class ItemSalesTaxGroups
                         InsertSqlValues &= ",@ExternalGUID"
                     End If
 
-                    SQLcommand &= InsertFields & " ) VALUES ( " & InsertSqlValues & " )"
+                    SQLcommand &= InsertFields.TrimStart(","c) & " ) VALUES ( " & InsertSqlValues.TrimStart(","c) & " )"
                     .Connection = oConnAccess
                     .CommandType = CommandType.Text
                     .CommandText = SQLcommand
@@ -485,6 +487,7 @@ Partial Public Class ItemSalesTaxGroups
                 commandAccess.ExecuteNonQuery()
                 commandAccess.Dispose()
             Catch ex As Exception
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
                 glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & _tempItem.ListID & ". " & SQLcommand & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating MySQL server db", ex.Message)
             End Try

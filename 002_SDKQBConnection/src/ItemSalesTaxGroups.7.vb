@@ -118,11 +118,9 @@ Partial Public Class ItemSalesTaxGroups
                             End If
 
 
-                            If element.ListID <> "" Then
-                                '.AddWithValue allow Null, .Add(x)=0
-                                .Parameters.AddWithValue("@ListID", element.ListID)
-                                sqlcmd = sqlcmd & " WHERE ListID=@ListID"
-                            End If
+                            '.AddWithValue allow Null, .Add(x)=0
+                            .Parameters.AddWithValue("@ListID", If(element.ListID, ""))
+                            sqlcmd = sqlcmd & " WHERE ListID=@ListID"
 
                             .Connection = oConnSQL
                             .CommandType = CommandType.Text
@@ -218,7 +216,7 @@ Partial Public Class ItemSalesTaxGroups
 
 
                             'Prepare command
-                            sqlcmd = sqlcmd & sqlcmdSub & " ) VALUES ( " & sqlcmdValues & " )"
+                            sqlcmd = sqlcmd & sqlcmdSub.TrimStart(","c) & " ) VALUES ( " & sqlcmdValues.TrimStart(","c) & " )"
                             .Connection = oConnSQL
                             .CommandType = CommandType.Text
                             .CommandText = sqlcmd
@@ -231,6 +229,7 @@ Partial Public Class ItemSalesTaxGroups
                     End If
                 End If
             Catch ex As Exception
+                If commandSQL IsNot Nothing Then commandSQL.Dispose()
                 ' The logged command is the statement built for this group, possibly incomplete.
                 ' The failure is also saved through NewError, and the loop continues with the next
                 ' group.
@@ -301,7 +300,7 @@ Partial Public Class ItemSalesTaxGroups
                                     End If
 
                                     'Prepare command
-                                    sqlcmd = sqlcmd & sqlcmdSub & " ) VALUES ( " & sqlcmdValues & " )"
+                                    sqlcmd = sqlcmd & sqlcmdSub.TrimStart(","c) & " ) VALUES ( " & sqlcmdValues.TrimStart(","c) & " )"
                                     .Connection = oConnSQL
                                     .CommandType = CommandType.Text
                                     .CommandText = sqlcmd
@@ -312,6 +311,7 @@ Partial Public Class ItemSalesTaxGroups
                             Next
                         End If
                     Catch ex As Exception
+                        If commandSQL IsNot Nothing Then commandSQL.Dispose()
                         ' sqlcmd here holds the last tax code statement built for this group.
                         glog.LogEntry(gError, "Error Populating Sql server db. ListID:" & element.ListID & ". " & sqlcmd & " " & ex.Message, gMyName, False)
                         'Save error to db
@@ -375,7 +375,7 @@ Partial Public Class ItemSalesTaxGroups
                         End If
 
                         'Prepare command
-                        sqlcmd = sqlcmd & sqlcmdSub & " ) VALUES ( " & sqlcmdValues & " )"
+                        sqlcmd = sqlcmd & sqlcmdSub.TrimStart(","c) & " ) VALUES ( " & sqlcmdValues.TrimStart(","c) & " )"
                         .Connection = oConnSQL
                         .CommandType = CommandType.Text
                         .CommandText = sqlcmd
@@ -385,6 +385,7 @@ Partial Public Class ItemSalesTaxGroups
 
                 End If
             Catch ex As Exception
+                If commandSQL IsNot Nothing Then commandSQL.Dispose()
                 glog.LogEntry(gError, "Error Populating Sql server db. ListID:" & element.ListID & ". " & sqlcmd & " " & ex.Message, gMyName, False)
                 'Save error to db
                 NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)

@@ -96,16 +96,15 @@ Partial Public Class ItemSalesTaxGroups
                         ' never writes it.
                         .Parameters.AddWithValue("@LSData", "")
                         updateMySQLCmdinsert = updateMySQLCmdinsert & ",LSData=@LSData"
+                        updateMySQLCmdinsert = updateMySQLCmdinsert.Replace("Set ,", "Set ")
                         If _itemSalesTaxGroup.UserData <> "" Then
                             .Parameters.AddWithValue("@UserData", _itemSalesTaxGroup.UserData)
                             updateMySQLCmdinsert = updateMySQLCmdinsert & ",UserData=@UserData"
                         End If
                         ' ListID is the key the count query matched, so it limits the update to
                         ' that one row.
-                        If _itemSalesTaxGroup.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", _itemSalesTaxGroup.ListID)
-                            updateMySQLCmdinsert = updateMySQLCmdinsert & " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(_itemSalesTaxGroup.ListID, ""))
+                        updateMySQLCmdinsert = updateMySQLCmdinsert & " WHERE ListID=@ListID"
 
                         .Connection = oConnMySQL
                         .CommandType = CommandType.Text
@@ -176,7 +175,7 @@ Partial Public Class ItemSalesTaxGroups
                         End If
 
 
-                        updateMySQLCmdinsert = updateMySQLCmdinsert & insCols & " ) VALUES ( " & insVals & " )"
+                        updateMySQLCmdinsert = updateMySQLCmdinsert & insCols.TrimStart(","c) & " ) VALUES ( " & insVals.TrimStart(","c) & " )"
                         .Connection = oConnMySQL
                         .CommandType = CommandType.Text
                         .CommandText = updateMySQLCmdinsert
@@ -187,6 +186,7 @@ Partial Public Class ItemSalesTaxGroups
                 End If
 
             Catch ex As Exception
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 ' The logged SQL holds parameter names only, not the values sent.
                 glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & _itemSalesTaxGroup.ListID & ". " & updateMySQLCmdinsert & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
@@ -252,7 +252,7 @@ Partial Public Class ItemSalesTaxGroups
                                     insCols = insCols & ",SeqNum"
                                     insVals = insVals & ",@SeqNum"
                                 End If
-                                updateMySQLCmdinsert = updateMySQLCmdinsert & insCols & " ) VALUES ( " & insVals & " )"
+                                updateMySQLCmdinsert = updateMySQLCmdinsert & insCols.TrimStart(","c) & " ) VALUES ( " & insVals.TrimStart(","c) & " )"
                                 .Connection = oConnMySQL
                                 .CommandType = CommandType.Text
                                 .CommandText = updateMySQLCmdinsert
@@ -262,6 +262,7 @@ Partial Public Class ItemSalesTaxGroups
 
                         Next
                     Catch ex As Exception
+                        If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                         glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & _itemSalesTaxGroup.ListID & ". " & updateMySQLCmdinsert & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
                     End Try
@@ -319,7 +320,7 @@ Partial Public Class ItemSalesTaxGroups
                         insCols = insCols & ",ExternalGUID"
                         insVals = insVals & ",@ExternalGUID"
                     End If
-                    updateMySQLCmdinsert = updateMySQLCmdinsert & insCols & " ) VALUES ( " & insVals & " )"
+                    updateMySQLCmdinsert = updateMySQLCmdinsert & insCols.TrimStart(","c) & " ) VALUES ( " & insVals.TrimStart(","c) & " )"
                     .Connection = oConnMySQL
                     .CommandType = CommandType.Text
                     .CommandText = updateMySQLCmdinsert
@@ -328,6 +329,7 @@ Partial Public Class ItemSalesTaxGroups
                 commandMySQL.Dispose()
 
             Catch ex As Exception
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & _itemSalesTaxGroup.ListID & ". " & updateMySQLCmdinsert & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
 

@@ -84,14 +84,13 @@ Partial Public Class ItemSalesTaxGroups
                             ' that column whatever it held before.
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("LSData", ""))
                             SQLcmd = SQLcmd & ",LSData=:LSData"
+                            SQLcmd = SQLcmd.Replace("UPDATE itemsalestaxgroup Set ,", "UPDATE itemsalestaxgroup Set ")
                             If ItemSalesTaxGroup.UserData <> "" Then
                                 .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("UserData", ItemSalesTaxGroup.UserData))
                                 SQLcmd = SQLcmd & ",UserData=:UserData"
                             End If
-                            If ItemSalesTaxGroup.ListID <> "" Then
-                                .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", ItemSalesTaxGroup.ListID))
-                                SQLcmd = SQLcmd & " WHERE ListID=:ListID"
-                            End If
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", If(ItemSalesTaxGroup.ListID, "")))
+                            SQLcmd = SQLcmd & " WHERE ListID=:ListID"
                             .Connection = oConnOracle
                             .CommandType = CommandType.Text
                             .CommandText = SQLcmd
@@ -158,7 +157,7 @@ Partial Public Class ItemSalesTaxGroups
                                 SQLValues = SQLValues & ",:UserData"
                             End If
 
-                            SQLcmd = SQLcmd & SQLFields & " ) VALUES ( " & SQLValues & " )"
+                            SQLcmd = SQLcmd & SQLFields.TrimStart(","c) & " ) VALUES ( " & SQLValues.TrimStart(","c) & " )"
 
                             .Connection = oConnOracle
                             .CommandType = CommandType.Text
@@ -236,7 +235,7 @@ Partial Public Class ItemSalesTaxGroups
                                         SQLValues = SQLValues & ",:SeqNum"
                                     End If
 
-                                    SQLcmd = SQLcmd & SQLFields & " ) VALUES ( " & SQLValues & " )"
+                                    SQLcmd = SQLcmd & SQLFields.TrimStart(","c) & " ) VALUES ( " & SQLValues.TrimStart(","c) & " )"
 
                                     .Connection = oConnOracle
                                     .CommandType = CommandType.Text
@@ -308,7 +307,7 @@ Partial Public Class ItemSalesTaxGroups
                             SQLValues = SQLValues & ",:ExternalGUID"
                         End If
 
-                        SQLcmd = SQLcmd & SQLFields & " ) VALUES ( " & SQLValues & " )"
+                        SQLcmd = SQLcmd & SQLFields.TrimStart(","c) & " ) VALUES ( " & SQLValues.TrimStart(","c) & " )"
 
                         .Connection = oConnOracle
                         .CommandType = CommandType.Text
