@@ -187,9 +187,7 @@ Partial Public Class ItemSalesTaxes
 
             'see if single record or list of records: 
             If Not IsNothing(_ItemSalesTaxList) Then
-                ' This keeps the caller's own list, not a copy, so the single record added below
-                ' is appended to the list the caller passed in.
-                _listSend = _ItemSalesTaxList
+                _listSend = New List(Of ItemSalesTax)(_ItemSalesTaxList)
             End If
             If Not IsNothing(_ItemSalesTax) Then
                 _listSend.Add(_ItemSalesTax)

@@ -229,7 +229,7 @@ Partial Public Class ItemSalesTaxes
         ' AmountRecordsPerQuery for each batch taken, as if every batch were full. With 1200
         ' records and 500 per query it goes 700, 200, -300, so the loop ends after three batches.
         Dim recordCountFromQB As Integer = gtotalRecord
-        Dim GetRecordsFromQbThread As Threading.Thread
+        Dim GetRecordsFromQbThread As Threading.Thread = Nothing
         Try
 
             mResponseQueue = New Queue(Of String)
@@ -263,6 +263,7 @@ Partial Public Class ItemSalesTaxes
 
             If Not OpenDatabaseConnection() Then
                 glog.LogEntry(gError, "Error Populating ItemSalesTax Table. NO database connection.", gMyName, False)
+                GetRecordsFromQbThread.Abort()
                 RaiseEvent CancelEvent()
                 Return False
             End If
@@ -271,9 +272,10 @@ Partial Public Class ItemSalesTaxes
             ' opened.
             AppendStartQuery(TableNameDB)
 
-            ' This loop ends only when that count reaches zero or below, or on cancel. It does not
-            ' check whether the reader thread has finished. When the queue is empty it goes
-            ' straight back to the cancel check.
+            ' This loop ends when that count reaches zero or below, on cancel, or once the reader
+            ' thread has ended with nothing left to write; a reader that failed before reading
+            ' every record ends the load without the end query. When the queue is empty it waits
+            ' briefly and goes back to the cancel check.
             Do
 
                 If gCancel Then
@@ -301,6 +303,13 @@ Partial Public Class ItemSalesTaxes
 
                     ' A new list is used so the batch just sent is not reused.
                     itemSalesTaxList = New List(Of ItemSalesTax)
+                Else
+                    If Not GetRecordsFromQbThread.IsAlive AndAlso mItemSalesTaxParsedQueue.Count = 0 Then
+                        If mRecordCount >= gtotalRecord Then Exit Do
+                        glog.LogEntry(gError, "Populate Block MultiThreat ItemSalesTax  Table. Reader stopped before all records were read.", gMyName, False)
+                        Return False
+                    End If
+                    Threading.Thread.Sleep(10)
                 End If
 
             Loop While (recordCountFromQB > 0)
@@ -310,6 +319,7 @@ Partial Public Class ItemSalesTaxes
             Return True
 
         Catch ex As Exception
+            If GetRecordsFromQbThread IsNot Nothing Then GetRecordsFromQbThread.Abort()
             glog.LogEntry(gError, "Populate Block MultiThreat ItemSalesTax  Table. " & ex.Message, gMyName, False)
             NewError(TableNameQB, "PopulateBlockMultiThreat", ex.Message, "", Nothing)
             TraceErrorSave(TableNameQB, "")
@@ -363,8 +373,8 @@ Partial Public Class ItemSalesTaxes
                     Exit Sub
                 End If
 
-                ' This waits while more than 10 raw responses are queued.
-                While mResponseQueue.Count > 10
+                ' This waits while more than 10 parsed batches are queued.
+                While mItemSalesTaxParsedQueue.Count > 10
                     Threading.Thread.Sleep(100)
                 End While
 

@@ -232,7 +232,7 @@ Partial Public Class ItemSalesTaxes
                     RaiseEvent StatusEvent("Error adding record from QuickBooks...")
                 End If
             Else
-                gRequestXmlList.Add(System.Tuple.Create(_tempItemSalesTax.ListID, gXmlBuilder.GetXmlRequest()))
+                gRequestXmlList.Add(System.Tuple.Create(_tempItemSalesTax.ListID, ""))
                 ' The validation message is logged as the response, because nothing was sent.
                 gResponseXmlList.Add(System.Tuple.Create(_tempItemSalesTax.ListID, _ErrorString))
                 glog.LogEntry(gError, "ItemSalesTax table. ListID: " & _tempItemSalesTax.ListID & ". Error . " & _ErrorString, gMyName)
@@ -320,7 +320,7 @@ Partial Public Class ItemSalesTaxes
                     RaiseEvent StatusEvent("Error modifying record from QuickBooks...")
                 End If
             Else
-                gRequestXmlList.Add(System.Tuple.Create(_tempItemSalesTax.ListID, gXmlBuilder.GetXmlRequest()))
+                gRequestXmlList.Add(System.Tuple.Create(_tempItemSalesTax.ListID, ""))
                 gResponseXmlList.Add(System.Tuple.Create(_tempItemSalesTax.ListID, _ErrorString))
                 glog.LogEntry(gError, "ItemSalesTax table. ListID: " & _tempItemSalesTax.ListID & ". Error . " & _ErrorString, gMyName)
 
@@ -349,9 +349,9 @@ Partial Public Class ItemSalesTaxes
                     OraclePopulate(_itemSalesTaxList)
             End Select
         Catch ex As Exception
-            ' The error is logged and not passed on, so the caller still marks the record as added
-            ' or updated.
+            ' The error is logged and added to the error list.
             glog.LogEntry(gError, "Error Sending ItemSalesTax Response to database. " & ex.Message, gMyName)
+            NewError(TableNameQB, "SendResponseToDatabase", ex.Message, "", Nothing)
         End Try
     End Sub
 #End Region

@@ -46,6 +46,7 @@ Partial Public Class ItemSalesTaxes
                     ' no ListID counts rows whose ListID is empty.
                     commandAccess.Parameters.AddWithValue("@ListID", If(so.ListID, ""))
                     exist = commandAccess.ExecuteScalar()
+                    commandAccess.Dispose()
                 End If
                 If exist > 0 Then
                     sqlStmt = "UPDATE " & TableNameDB & " Set "
@@ -105,9 +106,9 @@ Partial Public Class ItemSalesTaxes
                             sqlStmt &= ",IsUsedOnPurchaseTransaction=@IsUsedOnPurchaseTransaction"
                         End If
                         If so.TaxRate <> "" Then
-                            ' Convert.ToDecimal parses with the current culture. Text it cannot
+                            ' Convert.ToDecimal parses with the invariant culture. Text it cannot
                             ' read throws, and the record is skipped.
-                            .Parameters.AddWithValue("@TaxRate", Convert.ToDecimal(so.TaxRate))
+                            .Parameters.AddWithValue("@TaxRate", Convert.ToDecimal(so.TaxRate, Globalization.CultureInfo.InvariantCulture))
                             sqlStmt &= ",TaxRate=@TaxRate"
                         End If
                         If so.TaxVendorRef_ListID <> "" Then
@@ -134,6 +135,7 @@ Partial Public Class ItemSalesTaxes
                         ' insert branch never sets it.
                         .Parameters.AddWithValue("@LSData", "")
                         sqlStmt &= ",LSData=@LSData"
+                        sqlStmt = sqlStmt.Replace("Set ,", "Set ")
                         If so.UserData <> "" Then
                             .Parameters.AddWithValue("@UserData", so.UserData)
                             sqlStmt &= ",UserData=@UserData"
@@ -142,10 +144,8 @@ Partial Public Class ItemSalesTaxes
                         ' @ListID is added last because the WHERE clause is the last placeholder
                         ' in the text. With positional binding it must stay after every SET
                         ' parameter.
-                        If so.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", so.ListID)
-                            sqlStmt &= " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(so.ListID, ""))
+                        sqlStmt &= " WHERE ListID=@ListID"
                         .Connection = oConnAccess
                         .CommandType = CommandType.Text
                         .CommandText = sqlStmt
@@ -223,7 +223,7 @@ Partial Public Class ItemSalesTaxes
                             sqlValues &= ",@IsUsedOnPurchaseTransaction"
                         End If
                         If so.TaxRate <> "" Then
-                            .Parameters.AddWithValue("@TaxRate", Convert.ToDecimal(so.TaxRate))
+                            .Parameters.AddWithValue("@TaxRate", Convert.ToDecimal(so.TaxRate, Globalization.CultureInfo.InvariantCulture))
                             sqlFields &= ",TaxRate"
                             sqlValues &= ",@TaxRate"
                         End If
@@ -258,7 +258,7 @@ Partial Public Class ItemSalesTaxes
                             sqlFields &= ",UserData"
                             sqlValues &= ",@UserData"
                         End If
-                        sqlStmt &= sqlFields & " ) VALUES ( " & sqlValues & " )"
+                        sqlStmt &= sqlFields.TrimStart(","c) & " ) VALUES ( " & sqlValues.TrimStart(","c) & " )"
                         .Connection = oConnAccess
                         .CommandType = CommandType.Text
                         .CommandText = sqlStmt
@@ -269,6 +269,7 @@ Partial Public Class ItemSalesTaxes
                 End If
 
             Catch ex As Exception
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
                 glog.LogEntry(gError, "Error Populating Access db. ListID:" & so.ListID & ". " & sqlStmt & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating Access", ex.Message, "")
             End Try
@@ -323,7 +324,7 @@ Partial Public Class ItemSalesTaxes
                         sqlValues &= ",@ExternalGUID"
                     End If
 
-                    sqlStmt &= sqlFields & " ) VALUES ( " & sqlValues & " )"
+                    sqlStmt &= sqlFields.TrimStart(","c) & " ) VALUES ( " & sqlValues.TrimStart(","c) & " )"
                     .Connection = oConnAccess
                     .CommandType = CommandType.Text
                     .CommandText = sqlStmt
@@ -332,6 +333,7 @@ Partial Public Class ItemSalesTaxes
                 commandAccess.Dispose()
 
             Catch ex As Exception
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
                 glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & so.ListID & ". " & sqlStmt & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating MySQL server db", ex.Message, "")
             End Try

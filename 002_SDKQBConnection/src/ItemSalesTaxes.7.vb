@@ -69,6 +69,7 @@ Partial Public Class ItemSalesTaxes
                     ' A null ListID is looked up as an empty string.
                     commandSQL.Parameters.AddWithValue("@ListID", If(lObjItemSalesTax.ListID, ""))
                     lCount = commandSQL.ExecuteScalar()
+                    commandSQL.Dispose()
                 End If
 
 
@@ -136,7 +137,7 @@ Partial Public Class ItemSalesTaxes
                         End If
 
                         If lObjItemSalesTax.TaxRate <> "" Then
-                            .Parameters.AddWithValue("@TaxRate", Convert.ToDecimal(lObjItemSalesTax.TaxRate))
+                            .Parameters.AddWithValue("@TaxRate", Convert.ToDecimal(lObjItemSalesTax.TaxRate, Globalization.CultureInfo.InvariantCulture))
                             lSQLCommand = lSQLCommand & ",TaxRate=@TaxRate"
                         End If
 
@@ -171,6 +172,7 @@ Partial Public Class ItemSalesTaxes
                         ' stored value. Inserts leave the column out.
                         .Parameters.AddWithValue("@LSData", "")
                         lSQLCommand = lSQLCommand & ",LSData=@LSData"
+                        lSQLCommand = lSQLCommand.Replace("Set ,", "Set ")
 
                         If lObjItemSalesTax.UserData <> "" Then
                             .Parameters.AddWithValue("@UserData", lObjItemSalesTax.UserData)
@@ -180,10 +182,8 @@ Partial Public Class ItemSalesTaxes
 
                         ' ListID is appended last because the WHERE clause must follow the whole
                         ' SET list.
-                        If lObjItemSalesTax.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", lObjItemSalesTax.ListID)
-                            lSQLCommand = lSQLCommand & " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(lObjItemSalesTax.ListID, ""))
+                        lSQLCommand = lSQLCommand & " WHERE ListID=@ListID"
 
                         .Connection = oConnSQL
                         .CommandType = CommandType.Text
@@ -273,7 +273,7 @@ Partial Public Class ItemSalesTaxes
                         End If
 
                         If lObjItemSalesTax.TaxRate <> "" Then
-                            .Parameters.AddWithValue("@TaxRate", Convert.ToDecimal(lObjItemSalesTax.TaxRate))
+                            .Parameters.AddWithValue("@TaxRate", Convert.ToDecimal(lObjItemSalesTax.TaxRate, Globalization.CultureInfo.InvariantCulture))
                             lSqlCmdColName = lSqlCmdColName & ",TaxRate"
                             lSqlCmdColValue = lSqlCmdColValue & ",@TaxRate"
                         End If
@@ -320,7 +320,7 @@ Partial Public Class ItemSalesTaxes
 
                         ' Column names and parameter placeholders are appended in the same order,
                         ' so the Nth column receives the Nth value.
-                        lSQLCommand = lSQLCommand & lSqlCmdColName & " ) VALUES ( " & lSqlCmdColValue & " )"
+                        lSQLCommand = lSQLCommand & lSqlCmdColName.TrimStart(","c) & " ) VALUES ( " & lSqlCmdColValue.TrimStart(","c) & " )"
 
                         .Connection = oConnSQL
                         .CommandType = CommandType.Text
@@ -334,6 +334,7 @@ Partial Public Class ItemSalesTaxes
 
 
             Catch ex As Exception
+                If commandSQL IsNot Nothing Then commandSQL.Dispose()
                 ' The log holds the SQL text with parameter names, not their values; the only item
                 ' value logged is ListID. Catching here lets the loop continue with the next item.
                 glog.LogEntry(gError, "Error Populating Sql server db. ListID:" & lObjItemSalesTax.ListID & ". " & lSQLCommand & " " & ex.Message, gMyName, False)
@@ -403,7 +404,7 @@ Partial Public Class ItemSalesTaxes
                         lSqlCmdColValue = lSqlCmdColValue & ",@ExternalGUID"
                     End If
 
-                    lSQLCommand = lSQLCommand & lSqlCmdColName & " ) VALUES ( " & lSqlCmdColValue & " )"
+                    lSQLCommand = lSQLCommand & lSqlCmdColName.TrimStart(","c) & " ) VALUES ( " & lSqlCmdColValue.TrimStart(","c) & " )"
 
                     .Connection = oConnSQL
                     .CommandType = CommandType.Text
@@ -414,6 +415,7 @@ Partial Public Class ItemSalesTaxes
 
 
             Catch ex As Exception
+                If commandSQL IsNot Nothing Then commandSQL.Dispose()
                 ' A failure here affects only this item's row in items. The loop continues with
                 ' the next item.
                 glog.LogEntry(gError, "Error Populating Sql server db. ListID:" & lObjqbItem.ListID & ". " & lSQLCommand & " " & ex.Message, gMyName, False)

@@ -42,6 +42,7 @@ Partial Public Class ItemSalesTaxes
                     commandMySQL = New MySqlCommand(querystringCount, oConnMySQL)
                     commandMySQL.Parameters.AddWithValue("@ListID", itemSalesTax.ListID)
                     gID = commandMySQL.ExecuteScalar
+                    commandMySQL.Dispose()
                 End If
                 ' When the lookup above is skipped, gID keeps the previous record's count (0 for
                 ' the first record), and that decides between update and insert.
@@ -51,8 +52,8 @@ Partial Public Class ItemSalesTaxes
                     commandMySQL = New MySqlCommand()
                     With commandMySQL
                         .Parameters.Clear()
-                        ' Every later assignment adds a leading comma, so the SET list is only
-                        ' well-formed when TimeCreated is present.
+                        ' Every later assignment adds a leading comma, which is removed once the
+                        ' SET list is built when TimeCreated is absent.
                         If itemSalesTax.TimeCreated <> "" Then
                             ' Convert.ToDateTime, ToBoolean and ToDecimal throw on text they
                             ' cannot parse. The Catch below then skips this record and writes
@@ -97,7 +98,7 @@ Partial Public Class ItemSalesTaxes
                             querystring = querystring & ",IsUsedOnPurchaseTransaction=@IsUsedOnPurchaseTransaction"
                         End If
                         If itemSalesTax.TaxRate <> "" Then
-                            .Parameters.AddWithValue("@TaxRate", Convert.ToDecimal(itemSalesTax.TaxRate))
+                            .Parameters.AddWithValue("@TaxRate", Convert.ToDecimal(itemSalesTax.TaxRate, Globalization.CultureInfo.InvariantCulture))
                             querystring = querystring & ",TaxRate=@TaxRate"
                         End If
                         If itemSalesTax.TaxVendorRef_ListID <> "" Then
@@ -124,15 +125,14 @@ Partial Public Class ItemSalesTaxes
                         ' whatever was stored. Inserts leave the column at its default.
                         .Parameters.AddWithValue("@LSData", "")
                         querystring = querystring & ",LSData=@LSData"
+                        querystring = querystring.Replace("Set ,", "Set ")
                         If itemSalesTax.UserData <> "" Then
                             .Parameters.AddWithValue("@UserData", itemSalesTax.UserData)
                             querystring = querystring & ",UserData=@UserData"
                         End If
-                        If itemSalesTax.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", itemSalesTax.ListID)
-                            ' Selects the same row the COUNT matched on.
-                            querystring = querystring & " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(itemSalesTax.ListID, ""))
+                        ' Selects the same row the COUNT matched on.
+                        querystring = querystring & " WHERE ListID=@ListID"
                         .Connection = oConnMySQL
                         .CommandType = CommandType.Text
                         .CommandText = querystring
@@ -152,7 +152,8 @@ Partial Public Class ItemSalesTaxes
                     With commandMySQL
                         .Parameters.Clear()
                         ' ListID goes first with no leading comma, and every later column adds
-                        ' one. The lists are only well-formed when ListID is present.
+                        ' one. Without ListID the leading comma is trimmed when the statement is
+                        ' put together.
                         If itemSalesTax.ListID <> "" Then
                             .Parameters.AddWithValue("@ListID", itemSalesTax.ListID)
                             querystringInsert1 = querystringInsert1 & "ListID"
@@ -209,7 +210,7 @@ Partial Public Class ItemSalesTaxes
                             querystringInsert2 = querystringInsert2 & ",@IsUsedOnPurchaseTransaction"
                         End If
                         If itemSalesTax.TaxRate <> "" Then
-                            .Parameters.AddWithValue("@TaxRate", Convert.ToDecimal(itemSalesTax.TaxRate))
+                            .Parameters.AddWithValue("@TaxRate", Convert.ToDecimal(itemSalesTax.TaxRate, Globalization.CultureInfo.InvariantCulture))
                             querystringInsert1 = querystringInsert1 & ",TaxRate"
                             querystringInsert2 = querystringInsert2 & ",@TaxRate"
                         End If
@@ -245,7 +246,7 @@ Partial Public Class ItemSalesTaxes
                         End If
                         ' Example: with only ListID and Name set, this builds "INSERT INTO
                         ' itemsalestax ( ListID,Name ) VALUES ( @ListID,@Name )".
-                        querystring = querystring & querystringInsert1 & " ) VALUES ( " & querystringInsert2 & " )"
+                        querystring = querystring & querystringInsert1.TrimStart(","c) & " ) VALUES ( " & querystringInsert2.TrimStart(","c) & " )"
 
                         .Connection = oConnMySQL
                         .CommandType = CommandType.Text
@@ -258,6 +259,7 @@ Partial Public Class ItemSalesTaxes
                     GlobalVariable.gRowsAdded = GlobalVariable.gRowsAdded + 1
                 End If
             Catch ex As Exception
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & itemSalesTax.ListID & ". " & querystring & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating MySQL sever db", ex.Message, "", Nothing)
             End Try
@@ -316,7 +318,7 @@ Partial Public Class ItemSalesTaxes
                     ' Example: with ListID and Name set and no bar code or GUID, this builds
                     ' "INSERT INTO items ( ListID,FullName,TableName ) VALUES (
                     ' @ListID,@FullName,@TableName )".
-                    querystring = querystring & querystringInsert1 & " ) VALUES ( " & querystringInsert2 & " )"
+                    querystring = querystring & querystringInsert1.TrimStart(","c) & " ) VALUES ( " & querystringInsert2.TrimStart(","c) & " )"
 
                     .Connection = oConnMySQL
                     .CommandType = CommandType.Text
@@ -326,6 +328,7 @@ Partial Public Class ItemSalesTaxes
                 commandMySQL.Dispose()
 
             Catch ex As Exception
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 ' The logged text shows the SQL with parameter names only, not their values.
                 glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & item.ListID & ". " & querystring & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)

@@ -55,6 +55,7 @@ Partial Public Class ItemSalesTaxes
                     commandOracle = New OracleCommand(mySQL, oConnOracle)
                     commandOracle.Parameters.Add(New OracleParameter("ListID", itemSalesTax.ListID))
                     found = commandOracle.ExecuteScalar()
+                    commandOracle.Dispose()
                 End If
 
                 ' A positive count takes the update branch. The update writes only the fields that
@@ -122,10 +123,9 @@ Partial Public Class ItemSalesTaxes
                         End If
 
                         If Not itemSalesTax.TaxRate = "" Then
-                            ' Convert.ToDecimal also uses the current culture. "8.25" gives 8.25
-                            ' only where '.' is the decimal separator, and elsewhere it may throw
-                            ' or be read differently.
-                            .Parameters.Add(New OracleParameter("TaxRate", Convert.ToDecimal(itemSalesTax.TaxRate)))
+                            ' Convert.ToDecimal uses the invariant culture, so "8.25" gives 8.25
+                            ' on any machine.
+                            .Parameters.Add(New OracleParameter("TaxRate", Convert.ToDecimal(itemSalesTax.TaxRate, Globalization.CultureInfo.InvariantCulture)))
                             strUpdate = strUpdate + ",TaxRate=:TaxRate"
                         End If
 
@@ -159,6 +159,7 @@ Partial Public Class ItemSalesTaxes
                         ' NULL.
                         .Parameters.Add(New OracleParameter("LSData", ""))
                         strUpdate = strUpdate + ",LSData=:LSData"
+                        strUpdate = strUpdate.Replace("UPDATE itemsalestax Set ,", "UPDATE itemsalestax Set ")
 
                         If Not itemSalesTax.UserData = "" Then
                             .Parameters.Add(New OracleParameter("UserData", itemSalesTax.UserData))
@@ -168,10 +169,8 @@ Partial Public Class ItemSalesTaxes
                         ' ListID is added last because its placeholder sits in the WHERE clause at
                         ' the end of the text. That keeps positional binding lined up with the SET
                         ' list before it.
-                        If Not itemSalesTax.ListID = "" Then
-                            .Parameters.Add(New OracleParameter("ListID", itemSalesTax.ListID))
-                            strUpdate = strUpdate + " WHERE ListID=:ListID"
-                        End If
+                        .Parameters.Add(New OracleParameter("ListID", If(itemSalesTax.ListID, "")))
+                        strUpdate = strUpdate + " WHERE ListID=:ListID"
 
                         .Connection = oConnOracle
                         .CommandType = CommandType.Text
@@ -260,7 +259,7 @@ Partial Public Class ItemSalesTaxes
                         End If
 
                         If Not itemSalesTax.TaxRate = "" Then
-                            .Parameters.Add(New OracleParameter("TaxRate", Convert.ToDecimal(itemSalesTax.TaxRate)))
+                            .Parameters.Add(New OracleParameter("TaxRate", Convert.ToDecimal(itemSalesTax.TaxRate, Globalization.CultureInfo.InvariantCulture)))
                             strColumns = strColumns + ",TaxRate"
                             strValues = strValues + ",:TaxRate"
                         End If
@@ -302,7 +301,7 @@ Partial Public Class ItemSalesTaxes
                             strValues = strValues + ",:UserData"
                         End If
 
-                        strUpdate = strUpdate + strColumns + " ) VALUES ( " + strValues + " )"
+                        strUpdate = strUpdate + strColumns.TrimStart(","c) + " ) VALUES ( " + strValues.TrimStart(","c) + " )"
                         .Connection = oConnOracle
                         .CommandType = CommandType.Text
                         .CommandText = strUpdate
@@ -315,6 +314,7 @@ Partial Public Class ItemSalesTaxes
 
 
             Catch ex As Exception
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
                 ' The error is logged with the ListID and the SQL text built so far, and the loop
                 ' goes on to the next item. One bad item does not stop the rest.
                 glog.LogEntry(gError, "Error Populating Oracle db. ListID:" + itemSalesTax.ListID + ". " + strUpdate + " " + ex.Message, gMyName, False)
@@ -377,7 +377,7 @@ Partial Public Class ItemSalesTaxes
                         strValues = strValues + ",:ExternalGUID"
                     End If
 
-                    strUpdate = strUpdate + strColumns + " ) VALUES ( " + strValues + " )"
+                    strUpdate = strUpdate + strColumns.TrimStart(","c) + " ) VALUES ( " + strValues.TrimStart(","c) + " )"
                     .Connection = oConnOracle
                     .CommandType = CommandType.Text
                     .CommandText = strUpdate
@@ -385,6 +385,7 @@ Partial Public Class ItemSalesTaxes
                 commandOracle.ExecuteNonQuery()
                 commandOracle.Dispose()
             Catch ex As Exception
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
                 glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" + itemSalesTax.ListID + ". " + strUpdate + " " + ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
             End Try
