@@ -319,15 +319,16 @@ Public Class ItemSitess
     ' Insert the data. Populate = delete all records in the table and insert the QuickBooks data.
     '*****************************************************************************************************
     Private Function PopulateBlockMultiThreat
-        ' If the database connection fails, the fetch thread started above keeps running.
+        ' If the database connection fails, the fetch thread started above is aborted.
         Dim qbXMLImport As String = ""
         ' intSendCount starts at the count from GetRecordCount and drops by a full
         ' AmountRecordsPerQuery for each block taken off the queue, whatever that block actually
         ' holds. With 1200 records and 500 per query it goes 1200, 700, 200, -300, so three blocks
-        ' are written. The loop below ends only when it reaches zero or below, or when gCancel is
-        ' set. The fetch thread feeds the blocks while this thread prepares the table and writes
-        ' them.
+        ' are written. The loop below ends when it reaches zero or below, when gCancel is set, or
+        ' when the fetch thread has ended with nothing left to write. The fetch thread feeds the
+        ' blocks while this thread prepares the table and writes them.
         Dim intSendCount As Integer = gtotalRecord
+        Dim t As Thread = Nothing
 
         Try
 
@@ -345,7 +346,7 @@ Public Class ItemSitess
             End If
 
             'Send a block multi-thread request
-            Dim t As New Thread(AddressOf GetRecordsFromQb)
+            t = New Thread(AddressOf GetRecordsFromQb)
             ' The fetch thread starts before the table is recreated or emptied and before the
             ' database connection opens, so QuickBooks work overlaps the database setup. Parsed
             ' blocks wait in mItemSitesParsedQueue until the loop below picks them up.
@@ -360,6 +361,7 @@ Public Class ItemSitess
 
             'Open database connection (Create new connection instance)
             If Not OpenDatabaseConnection() Then
+                t.Abort()
                 glog.LogEntry(gError, "Error Populating ItemSites Table. NO database connection.", gMyName, False)
                 RaiseEvent CancelEvent()
                 Return False
@@ -368,8 +370,10 @@ Public Class ItemSitess
             'Delete existing data.
             Call AppendStartQuery(TableNameDB)
 
-            ' Polls the parsed queue without sleeping. Each pass that finds a block writes it on
-            ' this thread while GetRecordsFromQb keeps fetching on the other.
+            ' Polls the parsed queue, waiting briefly while it is empty. Each pass that finds a
+            ' block writes it on this thread while GetRecordsFromQb keeps fetching on the other.
+            ' Once the fetch thread has ended with nothing left to write, the loop ends; a fetch
+            ' that failed before reading every record ends the load without the end query.
             Do While True
 
                 'Handle cancel
@@ -383,6 +387,15 @@ Public Class ItemSitess
                 End If
 
                 'Wait for records needing to be sent to the database
+                If mItemSitesParsedQueue.Count = 0 Then
+                    If Not t.IsAlive AndAlso mItemSitesParsedQueue.Count = 0 Then
+                        If mRecordCount >= gtotalRecord Then Exit Do
+                        glog.LogEntry(gError, "Populate Block MultiThreat ItemSites  Table. Fetch stopped before all records were read.", gMyName, False)
+                        Return False
+                    End If
+                    Thread.Sleep(10)
+                    Continue Do
+                End If
                 If Not (mItemSitesParsedQueue.Count = 0) Then
 
                     'Send response back to database
@@ -412,13 +425,16 @@ Public Class ItemSitess
 
             Loop
 
-            ' Reached only after intSendCount drops to zero or below; every cancel path returns
-            ' before it.
+            ' Reached after intSendCount drops to zero or below, or after the fetch thread has
+            ' read every record; every cancel path returns before it.
             Call AppendEndQuery(TableNameDB)
 
             Return True
 
         Catch ex As Exception
+            If t IsNot Nothing Then
+                t.Abort()
+            End If
             glog.LogEntry(gError, "Populate Block MultiThreat ItemSites  Table. " & ex.Message, gMyName, False)
             NewError(TableNameQB, "PopulateBlockMultiThreat", ex.Message, "", Nothing)
             TraceErrorSave(TableNameQB, "")
@@ -476,7 +492,7 @@ Public Class ItemSitess
                 If gCancel Then Exit Sub
 
                 'Wait for records needing to be sent to the database
-                Do Until mResponseQueue.Count <= 10
+                Do Until mItemSitesParsedQueue.Count <= 10
                     Thread.Sleep(100)
                 Loop
 
@@ -730,8 +746,7 @@ Public Class ItemSitess
     Private Sub SendResponseToDatabase(_itemSitesList As List(Of ItemSites))
         ' Dispatches one list to the writer for the configured database type, with SqlServer and
         ' SqlServerNative sharing one writer. Any other DbType matches no Case, and nothing is
-        ' written or logged. Exceptions are only logged, so callers carry on as if the list had
-        ' been written.
+        ' written or logged. Exceptions are logged and recorded with NewError.
         Try
             Select Case gDatabaseSchema.DbType
                 Case Enumerations.DatabaseType.Access
@@ -748,6 +763,7 @@ Public Class ItemSitess
 
         Catch ex As Exception
             glog.LogEntry(gError, "Error Sending ItemSites Response to database. " & ex.Message, gMyName, False)
+            NewError(TableNameQB, "SendResponseToDatabase", ex.Message, "", Nothing)
         End Try
     End Sub
 
@@ -872,42 +888,42 @@ Public Class ItemSitess
                         End If
 
                         If itemSites.ReorderLevel <> "" Then
-                            .Parameters.AddWithValue("@ReorderLevel", Convert.ToDecimal(itemSites.ReorderLevel))
+                            .Parameters.AddWithValue("@ReorderLevel", Convert.ToDecimal(itemSites.ReorderLevel, Globalization.CultureInfo.InvariantCulture))
                             sqlUpdate &= ",ReorderLevel=@ReorderLevel"
                         End If
 
                         If itemSites.QuantityOnHand <> "" Then
-                            .Parameters.AddWithValue("@QuantityOnHand", Convert.ToDecimal(itemSites.QuantityOnHand))
+                            .Parameters.AddWithValue("@QuantityOnHand", Convert.ToDecimal(itemSites.QuantityOnHand, Globalization.CultureInfo.InvariantCulture))
                             sqlUpdate &= ",QuantityOnHand=@QuantityOnHand"
                         End If
 
                         If itemSites.QuantityOnPurchaseOrders <> "" Then
-                            .Parameters.AddWithValue("@QuantityOnPurchaseOrders", Convert.ToDecimal(itemSites.QuantityOnPurchaseOrders))
+                            .Parameters.AddWithValue("@QuantityOnPurchaseOrders", Convert.ToDecimal(itemSites.QuantityOnPurchaseOrders, Globalization.CultureInfo.InvariantCulture))
                             sqlUpdate &= ",QuantityOnPurchaseOrders=@QuantityOnPurchaseOrders"
                         End If
 
                         If itemSites.QuantityOnSalesOrders <> "" Then
-                            .Parameters.AddWithValue("@QuantityOnSalesOrders", Convert.ToDecimal(itemSites.QuantityOnSalesOrders))
+                            .Parameters.AddWithValue("@QuantityOnSalesOrders", Convert.ToDecimal(itemSites.QuantityOnSalesOrders, Globalization.CultureInfo.InvariantCulture))
                             sqlUpdate &= ",QuantityOnSalesOrders=@QuantityOnSalesOrders"
                         End If
 
                         If itemSites.QuantityToBeBuiltByPendingBuildTxns <> "" Then
-                            .Parameters.AddWithValue("@QuantityToBeBuiltByPendingBuildTxns", Convert.ToDecimal(itemSites.QuantityToBeBuiltByPendingBuildTxns))
+                            .Parameters.AddWithValue("@QuantityToBeBuiltByPendingBuildTxns", Convert.ToDecimal(itemSites.QuantityToBeBuiltByPendingBuildTxns, Globalization.CultureInfo.InvariantCulture))
                             sqlUpdate &= ",QuantityToBeBuiltByPendingBuildTxns=@QuantityToBeBuiltByPendingBuildTxns"
                         End If
 
                         If itemSites.QuantityRequiredByPendingBuildTxns <> "" Then
-                            .Parameters.AddWithValue("@QuantityRequiredByPendingBuildTxns", Convert.ToDecimal(itemSites.QuantityRequiredByPendingBuildTxns))
+                            .Parameters.AddWithValue("@QuantityRequiredByPendingBuildTxns", Convert.ToDecimal(itemSites.QuantityRequiredByPendingBuildTxns, Globalization.CultureInfo.InvariantCulture))
                             sqlUpdate &= ",QuantityRequiredByPendingBuildTxns=@QuantityRequiredByPendingBuildTxns"
                         End If
 
                         If itemSites.QuantityOnPendingTransfers <> "" Then
-                            .Parameters.AddWithValue("@QuantityOnPendingTransfers", Convert.ToDecimal(itemSites.QuantityOnPendingTransfers))
+                            .Parameters.AddWithValue("@QuantityOnPendingTransfers", Convert.ToDecimal(itemSites.QuantityOnPendingTransfers, Globalization.CultureInfo.InvariantCulture))
                             sqlUpdate &= ",QuantityOnPendingTransfers=@QuantityOnPendingTransfers"
                         End If
 
                         If itemSites.AssemblyBuildPoint <> "" Then
-                            .Parameters.AddWithValue("@AssemblyBuildPoint", Convert.ToDecimal(itemSites.AssemblyBuildPoint))
+                            .Parameters.AddWithValue("@AssemblyBuildPoint", Convert.ToDecimal(itemSites.AssemblyBuildPoint, Globalization.CultureInfo.InvariantCulture))
                             sqlUpdate &= ",AssemblyBuildPoint=@AssemblyBuildPoint"
                         End If
 
@@ -923,11 +939,10 @@ Public Class ItemSitess
                             sqlUpdate &= ",UserData=@UserData"
                         End If
 
-                        ' The WHERE clause is added only when ListID is non-empty.
-                        If itemSites.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", itemSites.ListID)
-                            sqlUpdate &= " WHERE ListID=@ListID"
-                        End If
+                        ' The WHERE clause is always added, so an empty ListID matches no row.
+                        .Parameters.AddWithValue("@ListID", If(itemSites.ListID, ""))
+                        sqlUpdate &= " WHERE ListID=@ListID"
+                        sqlUpdate = sqlUpdate.Replace("UPDATE itemsites Set ,", "UPDATE itemsites Set ")
 
                         .Connection = oConnAccess
                         .CommandType = CommandType.Text
@@ -1054,7 +1069,7 @@ Public Class ItemSitess
 
                         If itemSites.ReorderLevel <> "" Then
 
-                            .Parameters.AddWithValue("@ReorderLevel", Convert.ToDecimal(itemSites.ReorderLevel))
+                            .Parameters.AddWithValue("@ReorderLevel", Convert.ToDecimal(itemSites.ReorderLevel, Globalization.CultureInfo.InvariantCulture))
                             sqlFields &= ",ReorderLevel"
                             sqlvalue &= ",@ReorderLevel"
 
@@ -1062,7 +1077,7 @@ Public Class ItemSitess
 
                         If itemSites.QuantityOnHand <> "" Then
 
-                            .Parameters.AddWithValue("@QuantityOnHand", Convert.ToDecimal(itemSites.QuantityOnHand))
+                            .Parameters.AddWithValue("@QuantityOnHand", Convert.ToDecimal(itemSites.QuantityOnHand, Globalization.CultureInfo.InvariantCulture))
                             sqlFields &= ",QuantityOnHand"
                             sqlvalue &= ",@QuantityOnHand"
 
@@ -1070,7 +1085,7 @@ Public Class ItemSitess
 
                         If itemSites.QuantityOnPurchaseOrders <> "" Then
 
-                            .Parameters.AddWithValue("@QuantityOnPurchaseOrders", Convert.ToDecimal(itemSites.QuantityOnPurchaseOrders))
+                            .Parameters.AddWithValue("@QuantityOnPurchaseOrders", Convert.ToDecimal(itemSites.QuantityOnPurchaseOrders, Globalization.CultureInfo.InvariantCulture))
                             sqlFields &= ",QuantityOnPurchaseOrders"
                             sqlvalue &= ",@QuantityOnPurchaseOrders"
 
@@ -1078,7 +1093,7 @@ Public Class ItemSitess
 
                         If itemSites.QuantityOnSalesOrders <> "" Then
 
-                            .Parameters.AddWithValue("@QuantityOnSalesOrders", Convert.ToDecimal(itemSites.QuantityOnSalesOrders))
+                            .Parameters.AddWithValue("@QuantityOnSalesOrders", Convert.ToDecimal(itemSites.QuantityOnSalesOrders, Globalization.CultureInfo.InvariantCulture))
                             sqlFields &= ",QuantityOnSalesOrders"
                             sqlvalue &= ",@QuantityOnSalesOrders"
 
@@ -1086,7 +1101,7 @@ Public Class ItemSitess
 
                         If itemSites.QuantityToBeBuiltByPendingBuildTxns <> "" Then
 
-                            .Parameters.AddWithValue("@QuantityToBeBuiltByPendingBuildTxns", Convert.ToDecimal(itemSites.QuantityToBeBuiltByPendingBuildTxns))
+                            .Parameters.AddWithValue("@QuantityToBeBuiltByPendingBuildTxns", Convert.ToDecimal(itemSites.QuantityToBeBuiltByPendingBuildTxns, Globalization.CultureInfo.InvariantCulture))
                             sqlFields &= ",QuantityToBeBuiltByPendingBuildTxns"
                             sqlvalue &= ",@QuantityToBeBuiltByPendingBuildTxns"
 
@@ -1094,7 +1109,7 @@ Public Class ItemSitess
 
                         If itemSites.QuantityRequiredByPendingBuildTxns <> "" Then
 
-                            .Parameters.AddWithValue("@QuantityRequiredByPendingBuildTxns", Convert.ToDecimal(itemSites.QuantityRequiredByPendingBuildTxns))
+                            .Parameters.AddWithValue("@QuantityRequiredByPendingBuildTxns", Convert.ToDecimal(itemSites.QuantityRequiredByPendingBuildTxns, Globalization.CultureInfo.InvariantCulture))
                             sqlFields &= ",QuantityRequiredByPendingBuildTxns"
                             sqlvalue &= ",@QuantityRequiredByPendingBuildTxns"
 
@@ -1102,7 +1117,7 @@ Public Class ItemSitess
 
                         If itemSites.QuantityOnPendingTransfers <> "" Then
 
-                            .Parameters.AddWithValue("@QuantityOnPendingTransfers", Convert.ToDecimal(itemSites.QuantityOnPendingTransfers))
+                            .Parameters.AddWithValue("@QuantityOnPendingTransfers", Convert.ToDecimal(itemSites.QuantityOnPendingTransfers, Globalization.CultureInfo.InvariantCulture))
                             sqlFields &= ",QuantityOnPendingTransfers"
                             sqlvalue &= ",@QuantityOnPendingTransfers"
 
@@ -1110,7 +1125,7 @@ Public Class ItemSitess
 
                         If itemSites.AssemblyBuildPoint <> "" Then
 
-                            .Parameters.AddWithValue("@AssemblyBuildPoint", Convert.ToDecimal(itemSites.AssemblyBuildPoint))
+                            .Parameters.AddWithValue("@AssemblyBuildPoint", Convert.ToDecimal(itemSites.AssemblyBuildPoint, Globalization.CultureInfo.InvariantCulture))
                             sqlFields &= ",AssemblyBuildPoint"
                             sqlvalue &= ",@AssemblyBuildPoint"
 
@@ -1140,7 +1155,7 @@ Public Class ItemSitess
                 ' The log line carries the SQL text with its placeholders, not the parameter
                 ' values.
                 glog.LogEntry(gError, "Error Populating Access db. ListID:" & itemSites.ListID & ". " & sqlUpdate & " " & ex.Message, gMyName, False)
-                NewError(TableNameQB, "Populating Access", ex.Message, "", Nothing)
+                NewError(TableNameQB, "Populating Access", ex.Message, itemSites.ListID, Nothing)
             End Try
         Next
 
@@ -1201,7 +1216,7 @@ Public Class ItemSitess
 
             Catch ex As Exception
                 glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & itemSites.ListID & ". " & sqlUpdate & " " & ex.Message, gMyName, False)
-                NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
+                NewError(TableNameQB, "Populating MySQL server db", ex.Message, itemSites.ListID, Nothing)
             End Try
         Next
     End Sub
@@ -1311,42 +1326,42 @@ Public Class ItemSitess
                         End If
 
                         If itemSites.ReorderLevel <> "" Then
-                            .Parameters.AddWithValue("@ReorderLevel", Convert.ToDecimal(itemSites.ReorderLevel))
+                            .Parameters.AddWithValue("@ReorderLevel", Convert.ToDecimal(itemSites.ReorderLevel, Globalization.CultureInfo.InvariantCulture))
                             sqlUpdate &= ",ReorderLevel=@ReorderLevel"
                         End If
 
                         If itemSites.QuantityOnHand <> "" Then
-                            .Parameters.AddWithValue("@QuantityOnHand", Convert.ToDecimal(itemSites.QuantityOnHand))
+                            .Parameters.AddWithValue("@QuantityOnHand", Convert.ToDecimal(itemSites.QuantityOnHand, Globalization.CultureInfo.InvariantCulture))
                             sqlUpdate &= ",QuantityOnHand=@QuantityOnHand"
                         End If
 
                         If itemSites.QuantityOnPurchaseOrders <> "" Then
-                            .Parameters.AddWithValue("@QuantityOnPurchaseOrders", Convert.ToDecimal(itemSites.QuantityOnPurchaseOrders))
+                            .Parameters.AddWithValue("@QuantityOnPurchaseOrders", Convert.ToDecimal(itemSites.QuantityOnPurchaseOrders, Globalization.CultureInfo.InvariantCulture))
                             sqlUpdate &= ",QuantityOnPurchaseOrders=@QuantityOnPurchaseOrders"
                         End If
 
                         If itemSites.QuantityOnSalesOrders <> "" Then
-                            .Parameters.AddWithValue("@QuantityOnSalesOrders", Convert.ToDecimal(itemSites.QuantityOnSalesOrders))
+                            .Parameters.AddWithValue("@QuantityOnSalesOrders", Convert.ToDecimal(itemSites.QuantityOnSalesOrders, Globalization.CultureInfo.InvariantCulture))
                             sqlUpdate &= ",QuantityOnSalesOrders=@QuantityOnSalesOrders"
                         End If
 
                         If itemSites.QuantityToBeBuiltByPendingBuildTxns <> "" Then
-                            .Parameters.AddWithValue("@QuantityToBeBuiltByPendingBuildTxns", Convert.ToDecimal(itemSites.QuantityToBeBuiltByPendingBuildTxns))
+                            .Parameters.AddWithValue("@QuantityToBeBuiltByPendingBuildTxns", Convert.ToDecimal(itemSites.QuantityToBeBuiltByPendingBuildTxns, Globalization.CultureInfo.InvariantCulture))
                             sqlUpdate &= ",QuantityToBeBuiltByPendingBuildTxns=@QuantityToBeBuiltByPendingBuildTxns"
                         End If
 
                         If itemSites.QuantityRequiredByPendingBuildTxns <> "" Then
-                            .Parameters.AddWithValue("@QuantityRequiredByPendingBuildTxns", Convert.ToDecimal(itemSites.QuantityRequiredByPendingBuildTxns))
+                            .Parameters.AddWithValue("@QuantityRequiredByPendingBuildTxns", Convert.ToDecimal(itemSites.QuantityRequiredByPendingBuildTxns, Globalization.CultureInfo.InvariantCulture))
                             sqlUpdate &= ",QuantityRequiredByPendingBuildTxns=@QuantityRequiredByPendingBuildTxns"
                         End If
 
                         If itemSites.QuantityOnPendingTransfers <> "" Then
-                            .Parameters.AddWithValue("@QuantityOnPendingTransfers", Convert.ToDecimal(itemSites.QuantityOnPendingTransfers))
+                            .Parameters.AddWithValue("@QuantityOnPendingTransfers", Convert.ToDecimal(itemSites.QuantityOnPendingTransfers, Globalization.CultureInfo.InvariantCulture))
                             sqlUpdate &= ",QuantityOnPendingTransfers=@QuantityOnPendingTransfers"
                         End If
 
                         If itemSites.AssemblyBuildPoint <> "" Then
-                            .Parameters.AddWithValue("@AssemblyBuildPoint", Convert.ToDecimal(itemSites.AssemblyBuildPoint))
+                            .Parameters.AddWithValue("@AssemblyBuildPoint", Convert.ToDecimal(itemSites.AssemblyBuildPoint, Globalization.CultureInfo.InvariantCulture))
                             sqlUpdate &= ",AssemblyBuildPoint=@AssemblyBuildPoint"
                         End If
 
@@ -1358,10 +1373,9 @@ Public Class ItemSitess
                             sqlUpdate &= ",UserData=@UserData"
                         End If
 
-                        If itemSites.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", itemSites.ListID)
-                            sqlUpdate &= " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(itemSites.ListID, ""))
+                        sqlUpdate &= " WHERE ListID=@ListID"
+                        sqlUpdate = sqlUpdate.Replace("UPDATE itemsites Set ,", "UPDATE itemsites Set ")
 
                         .Connection = oConnSQL
                         .CommandType = CommandType.Text
@@ -1482,7 +1496,7 @@ Public Class ItemSitess
 
                         If itemSites.ReorderLevel <> "" Then
 
-                            .Parameters.AddWithValue("@ReorderLevel", Convert.ToDecimal(itemSites.ReorderLevel))
+                            .Parameters.AddWithValue("@ReorderLevel", Convert.ToDecimal(itemSites.ReorderLevel, Globalization.CultureInfo.InvariantCulture))
                             sqlFields &= ",ReorderLevel"
                             sqlvalue &= ",@ReorderLevel"
 
@@ -1490,7 +1504,7 @@ Public Class ItemSitess
 
                         If itemSites.QuantityOnHand <> "" Then
 
-                            .Parameters.AddWithValue("@QuantityOnHand", Convert.ToDecimal(itemSites.QuantityOnHand))
+                            .Parameters.AddWithValue("@QuantityOnHand", Convert.ToDecimal(itemSites.QuantityOnHand, Globalization.CultureInfo.InvariantCulture))
                             sqlFields &= ",QuantityOnHand"
                             sqlvalue &= ",@QuantityOnHand"
 
@@ -1498,7 +1512,7 @@ Public Class ItemSitess
 
                         If itemSites.QuantityOnPurchaseOrders <> "" Then
 
-                            .Parameters.AddWithValue("@QuantityOnPurchaseOrders", Convert.ToDecimal(itemSites.QuantityOnPurchaseOrders))
+                            .Parameters.AddWithValue("@QuantityOnPurchaseOrders", Convert.ToDecimal(itemSites.QuantityOnPurchaseOrders, Globalization.CultureInfo.InvariantCulture))
                             sqlFields &= ",QuantityOnPurchaseOrders"
                             sqlvalue &= ",@QuantityOnPurchaseOrders"
 
@@ -1506,7 +1520,7 @@ Public Class ItemSitess
 
                         If itemSites.QuantityOnSalesOrders <> "" Then
 
-                            .Parameters.AddWithValue("@QuantityOnSalesOrders", Convert.ToDecimal(itemSites.QuantityOnSalesOrders))
+                            .Parameters.AddWithValue("@QuantityOnSalesOrders", Convert.ToDecimal(itemSites.QuantityOnSalesOrders, Globalization.CultureInfo.InvariantCulture))
                             sqlFields &= ",QuantityOnSalesOrders"
                             sqlvalue &= ",@QuantityOnSalesOrders"
 
@@ -1514,7 +1528,7 @@ Public Class ItemSitess
 
                         If itemSites.QuantityToBeBuiltByPendingBuildTxns <> "" Then
 
-                            .Parameters.AddWithValue("@QuantityToBeBuiltByPendingBuildTxns", Convert.ToDecimal(itemSites.QuantityToBeBuiltByPendingBuildTxns))
+                            .Parameters.AddWithValue("@QuantityToBeBuiltByPendingBuildTxns", Convert.ToDecimal(itemSites.QuantityToBeBuiltByPendingBuildTxns, Globalization.CultureInfo.InvariantCulture))
                             sqlFields &= ",QuantityToBeBuiltByPendingBuildTxns"
                             sqlvalue &= ",@QuantityToBeBuiltByPendingBuildTxns"
 
@@ -1522,7 +1536,7 @@ Public Class ItemSitess
 
                         If itemSites.QuantityRequiredByPendingBuildTxns <> "" Then
 
-                            .Parameters.AddWithValue("@QuantityRequiredByPendingBuildTxns", Convert.ToDecimal(itemSites.QuantityRequiredByPendingBuildTxns))
+                            .Parameters.AddWithValue("@QuantityRequiredByPendingBuildTxns", Convert.ToDecimal(itemSites.QuantityRequiredByPendingBuildTxns, Globalization.CultureInfo.InvariantCulture))
                             sqlFields &= ",QuantityRequiredByPendingBuildTxns"
                             sqlvalue &= ",@QuantityRequiredByPendingBuildTxns"
 
@@ -1530,7 +1544,7 @@ Public Class ItemSitess
 
                         If itemSites.QuantityOnPendingTransfers <> "" Then
 
-                            .Parameters.AddWithValue("@QuantityOnPendingTransfers", Convert.ToDecimal(itemSites.QuantityOnPendingTransfers))
+                            .Parameters.AddWithValue("@QuantityOnPendingTransfers", Convert.ToDecimal(itemSites.QuantityOnPendingTransfers, Globalization.CultureInfo.InvariantCulture))
                             sqlFields &= ",QuantityOnPendingTransfers"
                             sqlvalue &= ",@QuantityOnPendingTransfers"
 
@@ -1538,7 +1552,7 @@ Public Class ItemSitess
 
                         If itemSites.AssemblyBuildPoint <> "" Then
 
-                            .Parameters.AddWithValue("@AssemblyBuildPoint", Convert.ToDecimal(itemSites.AssemblyBuildPoint))
+                            .Parameters.AddWithValue("@AssemblyBuildPoint", Convert.ToDecimal(itemSites.AssemblyBuildPoint, Globalization.CultureInfo.InvariantCulture))
                             sqlFields &= ",AssemblyBuildPoint"
                             sqlvalue &= ",@AssemblyBuildPoint"
 
@@ -1567,7 +1581,7 @@ Public Class ItemSitess
 
             Catch ex As Exception
                 glog.LogEntry(gError, "Error Populating Sql server db. ListID:" & itemSites.ListID & ". " & sqlUpdate & " " & ex.Message, gMyName, False)
-                NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
+                NewError(TableNameQB, "Populating Sql server db", ex.Message, itemSites.ListID, Nothing)
             End Try
         Next
 
@@ -1621,7 +1635,7 @@ Public Class ItemSitess
 
             Catch ex As Exception
                 glog.LogEntry(gError, "Error Populating Sql server db. ListID:" & itemSites.ListID & ". " & sqlUpdate & " " & ex.Message, gMyName, False)
-                NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
+                NewError(TableNameQB, "Populating Sql server db", ex.Message, itemSites.ListID, Nothing)
             End Try
         Next
     End Sub
@@ -1731,42 +1745,42 @@ Public Class ItemSitess
                         End If
 
                         If itemSites.ReorderLevel <> "" Then
-                            .Parameters.AddWithValue("@ReorderLevel", Convert.ToDecimal(itemSites.ReorderLevel))
+                            .Parameters.AddWithValue("@ReorderLevel", Convert.ToDecimal(itemSites.ReorderLevel, Globalization.CultureInfo.InvariantCulture))
                             sqlUpdate &= ",ReorderLevel=@ReorderLevel"
                         End If
 
                         If itemSites.QuantityOnHand <> "" Then
-                            .Parameters.AddWithValue("@QuantityOnHand", Convert.ToDecimal(itemSites.QuantityOnHand))
+                            .Parameters.AddWithValue("@QuantityOnHand", Convert.ToDecimal(itemSites.QuantityOnHand, Globalization.CultureInfo.InvariantCulture))
                             sqlUpdate &= ",QuantityOnHand=@QuantityOnHand"
                         End If
 
                         If itemSites.QuantityOnPurchaseOrders <> "" Then
-                            .Parameters.AddWithValue("@QuantityOnPurchaseOrders", Convert.ToDecimal(itemSites.QuantityOnPurchaseOrders))
+                            .Parameters.AddWithValue("@QuantityOnPurchaseOrders", Convert.ToDecimal(itemSites.QuantityOnPurchaseOrders, Globalization.CultureInfo.InvariantCulture))
                             sqlUpdate &= ",QuantityOnPurchaseOrders=@QuantityOnPurchaseOrders"
                         End If
 
                         If itemSites.QuantityOnSalesOrders <> "" Then
-                            .Parameters.AddWithValue("@QuantityOnSalesOrders", Convert.ToDecimal(itemSites.QuantityOnSalesOrders))
+                            .Parameters.AddWithValue("@QuantityOnSalesOrders", Convert.ToDecimal(itemSites.QuantityOnSalesOrders, Globalization.CultureInfo.InvariantCulture))
                             sqlUpdate &= ",QuantityOnSalesOrders=@QuantityOnSalesOrders"
                         End If
 
                         If itemSites.QuantityToBeBuiltByPendingBuildTxns <> "" Then
-                            .Parameters.AddWithValue("@QuantityToBeBuiltByPendingBuildTxns", Convert.ToDecimal(itemSites.QuantityToBeBuiltByPendingBuildTxns))
+                            .Parameters.AddWithValue("@QuantityToBeBuiltByPendingBuildTxns", Convert.ToDecimal(itemSites.QuantityToBeBuiltByPendingBuildTxns, Globalization.CultureInfo.InvariantCulture))
                             sqlUpdate &= ",QuantityToBeBuiltByPendingBuildTxns=@QuantityToBeBuiltByPendingBuildTxns"
                         End If
 
                         If itemSites.QuantityRequiredByPendingBuildTxns <> "" Then
-                            .Parameters.AddWithValue("@QuantityRequiredByPendingBuildTxns", Convert.ToDecimal(itemSites.QuantityRequiredByPendingBuildTxns))
+                            .Parameters.AddWithValue("@QuantityRequiredByPendingBuildTxns", Convert.ToDecimal(itemSites.QuantityRequiredByPendingBuildTxns, Globalization.CultureInfo.InvariantCulture))
                             sqlUpdate &= ",QuantityRequiredByPendingBuildTxns=@QuantityRequiredByPendingBuildTxns"
                         End If
 
                         If itemSites.QuantityOnPendingTransfers <> "" Then
-                            .Parameters.AddWithValue("@QuantityOnPendingTransfers", Convert.ToDecimal(itemSites.QuantityOnPendingTransfers))
+                            .Parameters.AddWithValue("@QuantityOnPendingTransfers", Convert.ToDecimal(itemSites.QuantityOnPendingTransfers, Globalization.CultureInfo.InvariantCulture))
                             sqlUpdate &= ",QuantityOnPendingTransfers=@QuantityOnPendingTransfers"
                         End If
 
                         If itemSites.AssemblyBuildPoint <> "" Then
-                            .Parameters.AddWithValue("@AssemblyBuildPoint", Convert.ToDecimal(itemSites.AssemblyBuildPoint))
+                            .Parameters.AddWithValue("@AssemblyBuildPoint", Convert.ToDecimal(itemSites.AssemblyBuildPoint, Globalization.CultureInfo.InvariantCulture))
                             sqlUpdate &= ",AssemblyBuildPoint=@AssemblyBuildPoint"
                         End If
 
@@ -1778,10 +1792,9 @@ Public Class ItemSitess
                             sqlUpdate &= ",UserData=@UserData"
                         End If
 
-                        If itemSites.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", itemSites.ListID)
-                            sqlUpdate &= " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(itemSites.ListID, ""))
+                        sqlUpdate &= " WHERE ListID=@ListID"
+                        sqlUpdate = sqlUpdate.Replace("UPDATE itemsites Set ,", "UPDATE itemsites Set ")
 
                         .Connection = oConnMySQL
                         .CommandType = CommandType.Text
@@ -1902,7 +1915,7 @@ Public Class ItemSitess
 
                         If itemSites.ReorderLevel <> "" Then
 
-                            .Parameters.AddWithValue("@ReorderLevel", Convert.ToDecimal(itemSites.ReorderLevel))
+                            .Parameters.AddWithValue("@ReorderLevel", Convert.ToDecimal(itemSites.ReorderLevel, Globalization.CultureInfo.InvariantCulture))
                             sqlFields &= ",ReorderLevel"
                             sqlvalue &= ",@ReorderLevel"
 
@@ -1910,7 +1923,7 @@ Public Class ItemSitess
 
                         If itemSites.QuantityOnHand <> "" Then
 
-                            .Parameters.AddWithValue("@QuantityOnHand", Convert.ToDecimal(itemSites.QuantityOnHand))
+                            .Parameters.AddWithValue("@QuantityOnHand", Convert.ToDecimal(itemSites.QuantityOnHand, Globalization.CultureInfo.InvariantCulture))
                             sqlFields &= ",QuantityOnHand"
                             sqlvalue &= ",@QuantityOnHand"
 
@@ -1918,7 +1931,7 @@ Public Class ItemSitess
 
                         If itemSites.QuantityOnPurchaseOrders <> "" Then
 
-                            .Parameters.AddWithValue("@QuantityOnPurchaseOrders", Convert.ToDecimal(itemSites.QuantityOnPurchaseOrders))
+                            .Parameters.AddWithValue("@QuantityOnPurchaseOrders", Convert.ToDecimal(itemSites.QuantityOnPurchaseOrders, Globalization.CultureInfo.InvariantCulture))
                             sqlFields &= ",QuantityOnPurchaseOrders"
                             sqlvalue &= ",@QuantityOnPurchaseOrders"
 
@@ -1926,7 +1939,7 @@ Public Class ItemSitess
 
                         If itemSites.QuantityOnSalesOrders <> "" Then
 
-                            .Parameters.AddWithValue("@QuantityOnSalesOrders", Convert.ToDecimal(itemSites.QuantityOnSalesOrders))
+                            .Parameters.AddWithValue("@QuantityOnSalesOrders", Convert.ToDecimal(itemSites.QuantityOnSalesOrders, Globalization.CultureInfo.InvariantCulture))
                             sqlFields &= ",QuantityOnSalesOrders"
                             sqlvalue &= ",@QuantityOnSalesOrders"
 
@@ -1934,7 +1947,7 @@ Public Class ItemSitess
 
                         If itemSites.QuantityToBeBuiltByPendingBuildTxns <> "" Then
 
-                            .Parameters.AddWithValue("@QuantityToBeBuiltByPendingBuildTxns", Convert.ToDecimal(itemSites.QuantityToBeBuiltByPendingBuildTxns))
+                            .Parameters.AddWithValue("@QuantityToBeBuiltByPendingBuildTxns", Convert.ToDecimal(itemSites.QuantityToBeBuiltByPendingBuildTxns, Globalization.CultureInfo.InvariantCulture))
                             sqlFields &= ",QuantityToBeBuiltByPendingBuildTxns"
                             sqlvalue &= ",@QuantityToBeBuiltByPendingBuildTxns"
 
@@ -1942,7 +1955,7 @@ Public Class ItemSitess
 
                         If itemSites.QuantityRequiredByPendingBuildTxns <> "" Then
 
-                            .Parameters.AddWithValue("@QuantityRequiredByPendingBuildTxns", Convert.ToDecimal(itemSites.QuantityRequiredByPendingBuildTxns))
+                            .Parameters.AddWithValue("@QuantityRequiredByPendingBuildTxns", Convert.ToDecimal(itemSites.QuantityRequiredByPendingBuildTxns, Globalization.CultureInfo.InvariantCulture))
                             sqlFields &= ",QuantityRequiredByPendingBuildTxns"
                             sqlvalue &= ",@QuantityRequiredByPendingBuildTxns"
 
@@ -1950,7 +1963,7 @@ Public Class ItemSitess
 
                         If itemSites.QuantityOnPendingTransfers <> "" Then
 
-                            .Parameters.AddWithValue("@QuantityOnPendingTransfers", Convert.ToDecimal(itemSites.QuantityOnPendingTransfers))
+                            .Parameters.AddWithValue("@QuantityOnPendingTransfers", Convert.ToDecimal(itemSites.QuantityOnPendingTransfers, Globalization.CultureInfo.InvariantCulture))
                             sqlFields &= ",QuantityOnPendingTransfers"
                             sqlvalue &= ",@QuantityOnPendingTransfers"
 
@@ -1958,7 +1971,7 @@ Public Class ItemSitess
 
                         If itemSites.AssemblyBuildPoint <> "" Then
 
-                            .Parameters.AddWithValue("@AssemblyBuildPoint", Convert.ToDecimal(itemSites.AssemblyBuildPoint))
+                            .Parameters.AddWithValue("@AssemblyBuildPoint", Convert.ToDecimal(itemSites.AssemblyBuildPoint, Globalization.CultureInfo.InvariantCulture))
                             sqlFields &= ",AssemblyBuildPoint"
                             sqlvalue &= ",@AssemblyBuildPoint"
 
@@ -1987,7 +2000,7 @@ Public Class ItemSitess
 
             Catch ex As Exception
                 glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & itemSites.ListID & ". " & sqlUpdate & " " & ex.Message, gMyName, False)
-                NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
+                NewError(TableNameQB, "Populating MySQL server db", ex.Message, itemSites.ListID, Nothing)
             End Try
         Next
 
@@ -2041,7 +2054,7 @@ Public Class ItemSitess
 
             Catch ex As Exception
                 glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & itemSites.ListID & ". " & sqlUpdate & " " & ex.Message, gMyName, False)
-                NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
+                NewError(TableNameQB, "Populating MySQL server db", ex.Message, itemSites.ListID, Nothing)
             End Try
         Next
     End Sub
@@ -2157,42 +2170,42 @@ Public Class ItemSitess
                         End If
 
                         If itemSites.ReorderLevel <> "" Then
-                            .Parameters.Add(New OracleParameter("ReorderLevel", Convert.ToDecimal(itemSites.ReorderLevel)))
+                            .Parameters.Add(New OracleParameter("ReorderLevel", Convert.ToDecimal(itemSites.ReorderLevel, Globalization.CultureInfo.InvariantCulture)))
                             sqlUpdate &= ",ReorderLevel=:ReorderLevel"
                         End If
 
                         If itemSites.QuantityOnHand <> "" Then
-                            .Parameters.Add(New OracleParameter("QuantityOnHand", Convert.ToDecimal(itemSites.QuantityOnHand)))
+                            .Parameters.Add(New OracleParameter("QuantityOnHand", Convert.ToDecimal(itemSites.QuantityOnHand, Globalization.CultureInfo.InvariantCulture)))
                             sqlUpdate &= ",QuantityOnHand=:QuantityOnHand"
                         End If
 
                         If itemSites.QuantityOnPurchaseOrders <> "" Then
-                            .Parameters.Add(New OracleParameter("QuantityOnPurchaseOrders", Convert.ToDecimal(itemSites.QuantityOnPurchaseOrders)))
+                            .Parameters.Add(New OracleParameter("QuantityOnPurchaseOrders", Convert.ToDecimal(itemSites.QuantityOnPurchaseOrders, Globalization.CultureInfo.InvariantCulture)))
                             sqlUpdate &= ",QuantityOnPurchaseOrders=:QuantityOnPurchaseOrders"
                         End If
 
                         If itemSites.QuantityOnSalesOrders <> "" Then
-                            .Parameters.Add(New OracleParameter("QuantityOnSalesOrders", Convert.ToDecimal(itemSites.QuantityOnSalesOrders)))
+                            .Parameters.Add(New OracleParameter("QuantityOnSalesOrders", Convert.ToDecimal(itemSites.QuantityOnSalesOrders, Globalization.CultureInfo.InvariantCulture)))
                             sqlUpdate &= ",QuantityOnSalesOrders=:QuantityOnSalesOrders"
                         End If
 
                         If itemSites.QuantityToBeBuiltByPendingBuildTxns <> "" Then
-                            .Parameters.Add(New OracleParameter("QuantityToBeBuiltByPendingBuildTxns", Convert.ToDecimal(itemSites.QuantityToBeBuiltByPendingBuildTxns)))
+                            .Parameters.Add(New OracleParameter("QuantityToBeBuiltByPendingBuildTxns", Convert.ToDecimal(itemSites.QuantityToBeBuiltByPendingBuildTxns, Globalization.CultureInfo.InvariantCulture)))
                             sqlUpdate &= ",QuantityToBeBuiltByPendingBuildTxns=:QuantityToBeBuiltByPendingBuildTxns"
                         End If
 
                         If itemSites.QuantityRequiredByPendingBuildTxns <> "" Then
-                            .Parameters.Add(New OracleParameter("QuantityRequiredByPendingBuildTxns", Convert.ToDecimal(itemSites.QuantityRequiredByPendingBuildTxns)))
+                            .Parameters.Add(New OracleParameter("QuantityRequiredByPendingBuildTxns", Convert.ToDecimal(itemSites.QuantityRequiredByPendingBuildTxns, Globalization.CultureInfo.InvariantCulture)))
                             sqlUpdate &= ",QuantityRequiredByPendingBuildTxns=:QuantityRequiredByPendingBuildTxns"
                         End If
 
                         If itemSites.QuantityOnPendingTransfers <> "" Then
-                            .Parameters.Add(New OracleParameter("QuantityOnPendingTransfers", Convert.ToDecimal(itemSites.QuantityOnPendingTransfers)))
+                            .Parameters.Add(New OracleParameter("QuantityOnPendingTransfers", Convert.ToDecimal(itemSites.QuantityOnPendingTransfers, Globalization.CultureInfo.InvariantCulture)))
                             sqlUpdate &= ",QuantityOnPendingTransfers=:QuantityOnPendingTransfers"
                         End If
 
                         If itemSites.AssemblyBuildPoint <> "" Then
-                            .Parameters.Add(New OracleParameter("AssemblyBuildPoint", Convert.ToDecimal(itemSites.AssemblyBuildPoint)))
+                            .Parameters.Add(New OracleParameter("AssemblyBuildPoint", Convert.ToDecimal(itemSites.AssemblyBuildPoint, Globalization.CultureInfo.InvariantCulture)))
                             sqlUpdate &= ",AssemblyBuildPoint=:AssemblyBuildPoint"
                         End If
 
@@ -2206,10 +2219,9 @@ Public Class ItemSitess
                             sqlUpdate &= ",UserData=:UserData"
                         End If
 
-                        If itemSites.ListID <> "" Then
-                            .Parameters.Add(New OracleParameter("ListID", itemSites.ListID))
-                            sqlUpdate &= " WHERE ListID=:ListID"
-                        End If
+                        .Parameters.Add(New OracleParameter("ListID", If(itemSites.ListID, "")))
+                        sqlUpdate &= " WHERE ListID=:ListID"
+                        sqlUpdate = sqlUpdate.Replace("UPDATE itemsites Set ,", "UPDATE itemsites Set ")
 
                         .Connection = oConnOracle
                         .CommandType = CommandType.Text
@@ -2333,7 +2345,7 @@ Public Class ItemSitess
 
                         If itemSites.ReorderLevel <> "" Then
 
-                            .Parameters.Add(New OracleParameter("ReorderLevel", Convert.ToDecimal(itemSites.ReorderLevel)))
+                            .Parameters.Add(New OracleParameter("ReorderLevel", Convert.ToDecimal(itemSites.ReorderLevel, Globalization.CultureInfo.InvariantCulture)))
                             sqlFields &= ",ReorderLevel"
                             sqlvalue &= ",:ReorderLevel"
 
@@ -2341,7 +2353,7 @@ Public Class ItemSitess
 
                         If itemSites.QuantityOnHand <> "" Then
 
-                            .Parameters.Add(New OracleParameter("QuantityOnHand", Convert.ToDecimal(itemSites.QuantityOnHand)))
+                            .Parameters.Add(New OracleParameter("QuantityOnHand", Convert.ToDecimal(itemSites.QuantityOnHand, Globalization.CultureInfo.InvariantCulture)))
                             sqlFields &= ",QuantityOnHand"
                             sqlvalue &= ",:QuantityOnHand"
 
@@ -2349,7 +2361,7 @@ Public Class ItemSitess
 
                         If itemSites.QuantityOnPurchaseOrders <> "" Then
 
-                            .Parameters.Add(New OracleParameter("QuantityOnPurchaseOrders", Convert.ToDecimal(itemSites.QuantityOnPurchaseOrders)))
+                            .Parameters.Add(New OracleParameter("QuantityOnPurchaseOrders", Convert.ToDecimal(itemSites.QuantityOnPurchaseOrders, Globalization.CultureInfo.InvariantCulture)))
                             sqlFields &= ",QuantityOnPurchaseOrders"
                             sqlvalue &= ",:QuantityOnPurchaseOrders"
 
@@ -2357,7 +2369,7 @@ Public Class ItemSitess
 
                         If itemSites.QuantityOnSalesOrders <> "" Then
 
-                            .Parameters.Add(New OracleParameter("QuantityOnSalesOrders", Convert.ToDecimal(itemSites.QuantityOnSalesOrders)))
+                            .Parameters.Add(New OracleParameter("QuantityOnSalesOrders", Convert.ToDecimal(itemSites.QuantityOnSalesOrders, Globalization.CultureInfo.InvariantCulture)))
                             sqlFields &= ",QuantityOnSalesOrders"
                             sqlvalue &= ",:QuantityOnSalesOrders"
 
@@ -2365,7 +2377,7 @@ Public Class ItemSitess
 
                         If itemSites.QuantityToBeBuiltByPendingBuildTxns <> "" Then
 
-                            .Parameters.Add(New OracleParameter("QuantityToBeBuiltByPendingBuildTxns", Convert.ToDecimal(itemSites.QuantityToBeBuiltByPendingBuildTxns)))
+                            .Parameters.Add(New OracleParameter("QuantityToBeBuiltByPendingBuildTxns", Convert.ToDecimal(itemSites.QuantityToBeBuiltByPendingBuildTxns, Globalization.CultureInfo.InvariantCulture)))
                             sqlFields &= ",QuantityToBeBuiltByPendingBuildTxns"
                             sqlvalue &= ",:QuantityToBeBuiltByPendingBuildTxns"
 
@@ -2373,7 +2385,7 @@ Public Class ItemSitess
 
                         If itemSites.QuantityRequiredByPendingBuildTxns <> "" Then
 
-                            .Parameters.Add(New OracleParameter("QuantityRequiredByPendingBuildTxns", Convert.ToDecimal(itemSites.QuantityRequiredByPendingBuildTxns)))
+                            .Parameters.Add(New OracleParameter("QuantityRequiredByPendingBuildTxns", Convert.ToDecimal(itemSites.QuantityRequiredByPendingBuildTxns, Globalization.CultureInfo.InvariantCulture)))
                             sqlFields &= ",QuantityRequiredByPendingBuildTxns"
                             sqlvalue &= ",:QuantityRequiredByPendingBuildTxns"
 
@@ -2381,7 +2393,7 @@ Public Class ItemSitess
 
                         If itemSites.QuantityOnPendingTransfers <> "" Then
 
-                            .Parameters.Add(New OracleParameter("QuantityOnPendingTransfers", Convert.ToDecimal(itemSites.QuantityOnPendingTransfers)))
+                            .Parameters.Add(New OracleParameter("QuantityOnPendingTransfers", Convert.ToDecimal(itemSites.QuantityOnPendingTransfers, Globalization.CultureInfo.InvariantCulture)))
                             sqlFields &= ",QuantityOnPendingTransfers"
                             sqlvalue &= ",:QuantityOnPendingTransfers"
 
@@ -2389,7 +2401,7 @@ Public Class ItemSitess
 
                         If itemSites.AssemblyBuildPoint <> "" Then
 
-                            .Parameters.Add(New OracleParameter("AssemblyBuildPoint", Convert.ToDecimal(itemSites.AssemblyBuildPoint)))
+                            .Parameters.Add(New OracleParameter("AssemblyBuildPoint", Convert.ToDecimal(itemSites.AssemblyBuildPoint, Globalization.CultureInfo.InvariantCulture)))
                             sqlFields &= ",AssemblyBuildPoint"
                             sqlvalue &= ",:AssemblyBuildPoint"
 
@@ -2418,7 +2430,7 @@ Public Class ItemSitess
 
             Catch ex As Exception
                 glog.LogEntry(gError, "Error Populating Oracle  db. ListID:" & itemSites.ListID & ". " & sqlUpdate & " " & ex.Message, gMyName, False)
-                NewError(TableNameQB, "Populating Oracle  db", ex.Message, "", Nothing)
+                NewError(TableNameQB, "Populating Oracle  db", ex.Message, itemSites.ListID, Nothing)
             End Try
         Next
 
@@ -2474,7 +2486,7 @@ Public Class ItemSitess
 
             Catch ex As Exception
                 glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & itemSites.ListID & ". " & sqlUpdate & " " & ex.Message, gMyName, False)
-                NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
+                NewError(TableNameQB, "Populating MySQL server db", ex.Message, itemSites.ListID, Nothing)
             End Try
         Next
     End Sub
