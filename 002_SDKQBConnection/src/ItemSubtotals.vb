@@ -37,6 +37,8 @@ Public Class ItemSubtotals
     ''' </summary>
     Public StatusMessage As String = ""
 
+    ' Set while RefreshFromQB writes rows, so the ListID lookup runs even in append mode.
+    Private mRefreshing As Boolean = False
     ''' <summary>
     ''' Name used when building requests to the package.
     ''' </summary>
@@ -197,10 +199,8 @@ Public Class ItemSubtotals
 
             tempItemSubtotalList = New List(Of ItemSubtotal)
 
-            ' The caller's list is used directly, so _ItemSubtotal, when given, is appended to
-            ' that list as well.
             If Not IsNothing(_ItemSubtotalList) Then
-                tempItemSubtotalList = _ItemSubtotalList
+                tempItemSubtotalList = New List(Of ItemSubtotal)(_ItemSubtotalList)
             End If
 
             If Not IsNothing(_ItemSubtotal) Then
@@ -710,6 +710,7 @@ TryToSendAgain:
     Private Function PopulateBlockMultiThreat()
         Dim msg As String = ""
         Dim counterTemp As Integer = gtotalRecord
+        Dim getRecordsFromQbThread As System.Threading.Thread = Nothing
 
         Try
             mResponseQueue = New Queue(Of String)
@@ -723,7 +724,7 @@ TryToSendAgain:
                 Return False
             End If
 
-            Dim getRecordsFromQbThread As New System.Threading.Thread(AddressOf GetRecordsFromQb)
+            getRecordsFromQbThread = New System.Threading.Thread(AddressOf GetRecordsFromQb)
             getRecordsFromQbThread.Start()
 
             ' The table reset and the connection happen while the reader thread is already
@@ -736,6 +737,7 @@ TryToSendAgain:
             End If
 
             If Not OpenDatabaseConnection() Then
+                getRecordsFromQbThread.Abort()
                 glog.LogEntry(gError, "Error Populating ItemSubtotal Table. NO database connection.", gMyName)
                 RaiseEvent CancelEvent()
                 Return False
@@ -752,9 +754,17 @@ TryToSendAgain:
                     Return False
                 End If
 
-                ' Continue Do jumps to the Loop While test, which still holds. This polls without
-                ' pausing until the reader thread enqueues a block.
+                ' Continue Do jumps to the Loop While test, which still holds. This polls with a
+                ' short pause until the reader thread enqueues a block. Once the reader has ended
+                ' with nothing left to write, the loop ends; a reader that failed before reading
+                ' every record ends the load without the end query.
                 If mItemSubtotalParsedQueue.Count = 0 Then
+                    If Not getRecordsFromQbThread.IsAlive AndAlso mItemSubtotalParsedQueue.Count = 0 Then
+                        If mRecordCount >= gtotalRecord Then Exit Do
+                        glog.LogEntry(gError, "Populate Block MultiThreat ItemSubtotal  Table. Reader stopped before all records were read.", gMyName)
+                        Return False
+                    End If
+                    System.Threading.Thread.Sleep(10)
                     Continue Do
                 End If
 
@@ -780,6 +790,9 @@ TryToSendAgain:
 
             Return True
         Catch ex As Exception
+            If getRecordsFromQbThread IsNot Nothing Then
+                getRecordsFromQbThread.Abort()
+            End If
             glog.LogEntry(gError, "Populate Block MultiThreat ItemSubtotal  Table. " & ex.Message, gMyName)
             NewError(TableNameQB, "PopulateBlockMultiThreat", ex.Message)
             TraceErrorSave(TableNameQB)
@@ -815,9 +828,9 @@ TryToSendAgain:
             Do Until mRecordCount >= gtotalRecord
                 If gCancel Then Exit Sub
 
-                ' Waits in 100 ms steps while more than 10 raw responses are held, so reading
-                ' cannot run far ahead of parsing.
-                Do While mResponseQueue.Count > 10
+                ' Waits in 100 ms steps while more than 10 parsed blocks are held, so reading
+                ' cannot run far ahead of writing.
+                Do While mItemSubtotalParsedQueue.Count > 10
                     System.Threading.Thread.Sleep(100)
                 Loop
 
@@ -1004,7 +1017,9 @@ TryToSendAgain:
 
                 gtotalRecord = itemSubtotalList.Count
                 gRecordSent = 0
+                mRefreshing = True
                 SendResponseToDatabase(itemSubtotalList)
+                mRefreshing = False
                 Return True
             End If
 
@@ -1263,7 +1278,7 @@ TryToSendAgain:
                     RaiseEvent StatusEvent("Error adding record from QuickBooks...")
                 End If
             Else
-                gRequestXmlList.Add(Tuple.Create(_tempItemSubtotal.ListID, gXmlBuilder.GetXmlRequest))
+                gRequestXmlList.Add(Tuple.Create(_tempItemSubtotal.ListID, ""))
                 gResponseXmlList.Add(Tuple.Create(_tempItemSubtotal.ListID, msg))
                 glog.LogEntry(gError, "ItemSubtotal table. " & "ListID: " & _tempItemSubtotal.ListID & ". " & "Error . " & msg, gMyName)
                 NewError(TableNameQB, "AddRecords", msg, gIDKEYUpdating)
@@ -1344,7 +1359,7 @@ TryToSendAgain:
                 End If
 
             Else
-                gRequestXmlList.Add(Tuple.Create(_tempItemSubtotal.ListID, gXmlBuilder.GetXmlRequest))
+                gRequestXmlList.Add(Tuple.Create(_tempItemSubtotal.ListID, ""))
                 gResponseXmlList.Add(Tuple.Create(_tempItemSubtotal.ListID, msg))
                 glog.LogEntry(gError, "ItemSubtotal table. " & "ListID: " & _tempItemSubtotal.ListID & ". " & "Error . " & msg, gMyName)
                 NewError(TableNameQB, "ModRecords", msg, gIDKEYUpdating)
@@ -1380,6 +1395,7 @@ TryToSendAgain:
             End Select
         Catch ex As Exception
             glog.LogEntry(gError, "Error Sending ItemSubtotal Response to database. " & ex.Message, gMyName)
+            NewError(TableNameQB, "SendResponseToDatabase", ex.Message, "", Nothing)
         End Try
 
     End Sub
@@ -1412,13 +1428,14 @@ TryToSendAgain:
                 ' The condition does not change inside the loop, so either every row is looked up
                 ' or none is. With no lookup, count stays 0 and every row goes to the INSERT
                 ' branch.
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     SQLInsert = "SELECT COUNT(*) FROM itemsubtotal WHERE ListID = @ListID"
                     commandAccess = New OleDbCommand(SQLInsert, oConnAccess)
                     ' Concatenating with "" turns a Nothing ListID into an empty string, so the
                     ' parameter always carries a string.
                     commandAccess.Parameters.AddWithValue("@ListID", ItemSubtotal.ListID & "")
                     count = commandAccess.ExecuteScalar
+                    commandAccess.Dispose()
                 End If
 
                 If count > 0 Then
@@ -1444,8 +1461,9 @@ TryToSendAgain:
                         ' LSData is always set to an empty string on update. Inserts leave the
                         ' column out.
                         .Parameters.AddWithValue("@LSData", "") : SQLStatement = SQLStatement & ",LSData=@LSData"
+                        SQLStatement = SQLStatement.Replace("UPDATE itemsubtotal Set ,", "UPDATE itemsubtotal Set ")
                         If ItemSubtotal.UserData <> "" Then .Parameters.AddWithValue("@UserData", ItemSubtotal.UserData) : SQLStatement = SQLStatement & ",UserData=@UserData"
-                        If ItemSubtotal.ListID <> "" Then .Parameters.AddWithValue("@ListID", ItemSubtotal.ListID) : SQLStatement = SQLStatement & " WHERE ListID=@ListID"
+                        .Parameters.AddWithValue("@ListID", If(ItemSubtotal.ListID, "")) : SQLStatement = SQLStatement & " WHERE ListID=@ListID"
 
                         .Connection = oConnAccess
                         .CommandType = CommandType.Text
@@ -1476,7 +1494,7 @@ TryToSendAgain:
                         If ItemSubtotal.ExternalGUID <> "" Then .Parameters.AddWithValue("@ExternalGUID", ItemSubtotal.ExternalGUID) : SQLInto = SQLInto & ",ExternalGUID" : SQLInsertValue = SQLInsertValue & ",@ExternalGUID"
                         If ItemSubtotal.UserData <> "" Then .Parameters.AddWithValue("@UserData", ItemSubtotal.UserData) : SQLInto = SQLInto & ",UserData" : SQLInsertValue = SQLInsertValue & ",@UserData"
 
-                        SQLStatement = SQLStatement & SQLInto & " ) VALUES ( " & SQLInsertValue & " )"
+                        SQLStatement = SQLStatement & SQLInto.TrimStart(","c) & " ) VALUES ( " & SQLInsertValue.TrimStart(","c) & " )"
 
                         .Connection = oConnAccess
                         .CommandType = CommandType.Text
@@ -1489,6 +1507,7 @@ TryToSendAgain:
                 End If
 
             Catch ex As Exception
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
                 glog.LogEntry(gError, "Error Populating Access db. ListID:" & ItemSubtotal.ListID & ". " & SQLStatement & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating Access", ex.Message, "")
             End Try
@@ -1546,7 +1565,7 @@ TryToSendAgain:
                         SQLInsertValue = SQLInsertValue & ",@ExternalGUID"
                     End If
 
-                    SQLStatement = SQLStatement & SQLInto & " ) VALUES ( " & SQLInsertValue & " )"
+                    SQLStatement = SQLStatement & SQLInto.TrimStart(","c) & " ) VALUES ( " & SQLInsertValue.TrimStart(","c) & " )"
                     .Connection = oConnAccess
                     .CommandType = CommandType.Text
                     .CommandText = SQLStatement
@@ -1554,6 +1573,7 @@ TryToSendAgain:
                 commandAccess.ExecuteNonQuery()
                 commandAccess.Dispose()
             Catch ex As Exception
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
                 glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & item.ListID & ". " & SQLStatement & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating MySQL server db", ex.Message, "")
             End Try
@@ -1587,11 +1607,12 @@ TryToSendAgain:
                 RaiseEvent StatusEvent("Sending to database: ItemSubtotal")
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     SQLInsert = "SELECT COUNT(*) FROM itemsubtotal WHERE ListID = @ListID"
                     commandSQL = New SqlCommand(SQLInsert, oConnSQL)
                     commandSQL.Parameters.AddWithValue("@ListID", ItemSubtotal.ListID & "")
                     count = commandSQL.ExecuteScalar
+                    commandSQL.Dispose()
                 End If
 
                 If count > 0 Then
@@ -1610,8 +1631,9 @@ TryToSendAgain:
                         If ItemSubtotal.SpecialItemType <> "" Then .Parameters.AddWithValue("@SpecialItemType", ItemSubtotal.SpecialItemType) : SQLStatement = SQLStatement & ",SpecialItemType=@SpecialItemType"
                         If ItemSubtotal.ExternalGUID <> "" Then .Parameters.AddWithValue("@ExternalGUID", ItemSubtotal.ExternalGUID) : SQLStatement = SQLStatement & ",ExternalGUID=@ExternalGUID"
                         .Parameters.AddWithValue("@LSData", "") : SQLStatement = SQLStatement & ",LSData=@LSData"
+                        SQLStatement = SQLStatement.Replace("UPDATE itemsubtotal Set ,", "UPDATE itemsubtotal Set ")
                         If ItemSubtotal.UserData <> "" Then .Parameters.AddWithValue("@UserData", ItemSubtotal.UserData) : SQLStatement = SQLStatement & ",UserData=@UserData"
-                        If ItemSubtotal.ListID <> "" Then .Parameters.AddWithValue("@ListID", ItemSubtotal.ListID) : SQLStatement = SQLStatement & " WHERE ListID=@ListID"
+                        .Parameters.AddWithValue("@ListID", If(ItemSubtotal.ListID, "")) : SQLStatement = SQLStatement & " WHERE ListID=@ListID"
 
                         .Connection = oConnSQL
                         .CommandType = CommandType.Text
@@ -1642,7 +1664,7 @@ TryToSendAgain:
                         If ItemSubtotal.ExternalGUID <> "" Then .Parameters.AddWithValue("@ExternalGUID", ItemSubtotal.ExternalGUID) : SQLInto = SQLInto & ",ExternalGUID" : SQLInsertValue = SQLInsertValue & ",@ExternalGUID"
                         If ItemSubtotal.UserData <> "" Then .Parameters.AddWithValue("@UserData", ItemSubtotal.UserData) : SQLInto = SQLInto & ",UserData" : SQLInsertValue = SQLInsertValue & ",@UserData"
 
-                        SQLStatement = SQLStatement & SQLInto & " ) VALUES ( " & SQLInsertValue & " )"
+                        SQLStatement = SQLStatement & SQLInto.TrimStart(","c) & " ) VALUES ( " & SQLInsertValue.TrimStart(","c) & " )"
 
                         .Connection = oConnSQL
                         .CommandType = CommandType.Text
@@ -1655,6 +1677,7 @@ TryToSendAgain:
                 End If
 
             Catch ex As Exception
+                If commandSQL IsNot Nothing Then commandSQL.Dispose()
                 glog.LogEntry(gError, "Error Populating Sql server db. ListID:" & ItemSubtotal.ListID & ". " & SQLStatement & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating Sql server db", ex.Message, "")
             End Try
@@ -1706,7 +1729,7 @@ TryToSendAgain:
                         SQLInsertValue = SQLInsertValue & ",@ExternalGUID"
                     End If
 
-                    SQLStatement = SQLStatement & SQLInto & " ) VALUES ( " & SQLInsertValue & " )"
+                    SQLStatement = SQLStatement & SQLInto.TrimStart(","c) & " ) VALUES ( " & SQLInsertValue.TrimStart(","c) & " )"
                     .Connection = oConnSQL
                     .CommandType = CommandType.Text
                     .CommandText = SQLStatement
@@ -1714,6 +1737,7 @@ TryToSendAgain:
                 commandSQL.ExecuteNonQuery()
                 commandSQL.Dispose()
             Catch ex As Exception
+                If commandSQL IsNot Nothing Then commandSQL.Dispose()
                 glog.LogEntry(gError, "Error Populating Sql server db. ListID:" & item.ListID & ". " & SQLStatement & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating Sql server db", ex.Message, "")
             End Try
@@ -1747,11 +1771,12 @@ TryToSendAgain:
                 RaiseEvent StatusEvent("Sending to database: ItemSubtotal")
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     SQLInsert = "SELECT COUNT(*) FROM itemsubtotal WHERE ListID = @ListID"
                     commandMySQL = New MySql.Data.MySqlClient.MySqlCommand(SQLInsert, oConnMySQL)
                     commandMySQL.Parameters.AddWithValue("@ListID", ItemSubtotal.ListID & "")
                     count = commandMySQL.ExecuteScalar()
+                    commandMySQL.Dispose()
                 End If
 
                 If count > 0 Then
@@ -1770,8 +1795,9 @@ TryToSendAgain:
                         If ItemSubtotal.SpecialItemType <> "" Then .Parameters.AddWithValue("@SpecialItemType", ItemSubtotal.SpecialItemType) : SQLStatement = SQLStatement & ",SpecialItemType=@SpecialItemType"
                         If ItemSubtotal.ExternalGUID <> "" Then .Parameters.AddWithValue("@ExternalGUID", ItemSubtotal.ExternalGUID) : SQLStatement = SQLStatement & ",ExternalGUID=@ExternalGUID"
                         .Parameters.AddWithValue("@LSData", "") : SQLStatement = SQLStatement & ",LSData=@LSData"
+                        SQLStatement = SQLStatement.Replace("UPDATE itemsubtotal Set ,", "UPDATE itemsubtotal Set ")
                         If ItemSubtotal.UserData <> "" Then .Parameters.AddWithValue("@UserData", ItemSubtotal.UserData) : SQLStatement = SQLStatement & ",UserData=@UserData"
-                        If ItemSubtotal.ListID <> "" Then .Parameters.AddWithValue("@ListID", ItemSubtotal.ListID) : SQLStatement = SQLStatement & " WHERE ListID=@ListID"
+                        .Parameters.AddWithValue("@ListID", If(ItemSubtotal.ListID, "")) : SQLStatement = SQLStatement & " WHERE ListID=@ListID"
 
                         .Connection = oConnMySQL
                         .CommandType = CommandType.Text
@@ -1802,7 +1828,7 @@ TryToSendAgain:
                         If ItemSubtotal.ExternalGUID <> "" Then .Parameters.AddWithValue("@ExternalGUID", ItemSubtotal.ExternalGUID) : SQLInto = SQLInto & ",ExternalGUID" : SQLInsertValue = SQLInsertValue & ",@ExternalGUID"
                         If ItemSubtotal.UserData <> "" Then .Parameters.AddWithValue("@UserData", ItemSubtotal.UserData) : SQLInto = SQLInto & ",UserData" : SQLInsertValue = SQLInsertValue & ",@UserData"
 
-                        SQLStatement = SQLStatement & SQLInto & " ) VALUES ( " & SQLInsertValue & " )"
+                        SQLStatement = SQLStatement & SQLInto.TrimStart(","c) & " ) VALUES ( " & SQLInsertValue.TrimStart(","c) & " )"
 
                         .Connection = oConnMySQL
                         .CommandType = CommandType.Text
@@ -1815,6 +1841,7 @@ TryToSendAgain:
                 End If
 
             Catch ex As Exception
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & ItemSubtotal.ListID & ". " & SQLStatement & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating MySQL server db", ex.Message, "")
             End Try
@@ -1866,7 +1893,7 @@ TryToSendAgain:
                         SQLInsertValue = SQLInsertValue & ",@ExternalGUID"
                     End If
 
-                    SQLStatement = SQLStatement & SQLInto & " ) VALUES ( " & SQLInsertValue & " )"
+                    SQLStatement = SQLStatement & SQLInto.TrimStart(","c) & " ) VALUES ( " & SQLInsertValue.TrimStart(","c) & " )"
                     .Connection = oConnMySQL
                     .CommandType = CommandType.Text
                     .CommandText = SQLStatement
@@ -1874,6 +1901,7 @@ TryToSendAgain:
                 commandMySQL.ExecuteNonQuery()
                 commandMySQL.Dispose()
             Catch ex As Exception
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & item.ListID & ". " & SQLStatement & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating MySQL server db", ex.Message, "")
             End Try
@@ -1907,11 +1935,12 @@ TryToSendAgain:
                 RaiseEvent StatusEvent("Sending to database: ItemSubtotal")
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     SQLInsert = "SELECT COUNT(*) FROM itemsubtotal WHERE ListID = :ListID"
                     commandOracle = New OracleCommand(SQLInsert, oConnOracle)
                     commandOracle.Parameters.Add(New OracleParameter("ListID", ItemSubtotal.ListID & ""))
                     count = commandOracle.ExecuteScalar()
+                    commandOracle.Dispose()
                 End If
 
                 If count > 0 Then
@@ -1934,8 +1963,9 @@ TryToSendAgain:
                         If ItemSubtotal.SpecialItemType <> "" Then .Parameters.Add(New OracleParameter("SpecialItemType", ItemSubtotal.SpecialItemType)) : SQLStatement = SQLStatement & ",SpecialItemType=:SpecialItemType"
                         If ItemSubtotal.ExternalGUID <> "" Then .Parameters.Add(New OracleParameter("ExternalGUID", ItemSubtotal.ExternalGUID)) : SQLStatement = SQLStatement & ",ExternalGUID=:ExternalGUID"
                         .Parameters.Add(New OracleParameter("LSData", "")) : SQLStatement = SQLStatement & ",LSData=:LSData"
+                        SQLStatement = SQLStatement.Replace("UPDATE itemsubtotal Set ,", "UPDATE itemsubtotal Set ")
                         If ItemSubtotal.UserData <> "" Then .Parameters.Add(New OracleParameter("UserData", ItemSubtotal.UserData)) : SQLStatement = SQLStatement & ",UserData=:UserData"
-                        If ItemSubtotal.ListID <> "" Then .Parameters.Add(New OracleParameter("ListID", ItemSubtotal.ListID)) : SQLStatement = SQLStatement & " WHERE ListID=:ListID"
+                        .Parameters.Add(New OracleParameter("ListID", If(ItemSubtotal.ListID, ""))) : SQLStatement = SQLStatement & " WHERE ListID=:ListID"
 
                         .Connection = oConnOracle
                         .CommandType = CommandType.Text
@@ -1966,7 +1996,7 @@ TryToSendAgain:
                         If ItemSubtotal.ExternalGUID <> "" Then .Parameters.Add(New OracleParameter("ExternalGUID", ItemSubtotal.ExternalGUID)) : SQLInto = SQLInto & ",ExternalGUID" : SQLInsertValue = SQLInsertValue & ",:ExternalGUID"
                         If ItemSubtotal.UserData <> "" Then .Parameters.Add(New OracleParameter("UserData", ItemSubtotal.UserData)) : SQLInto = SQLInto & ",UserData" : SQLInsertValue = SQLInsertValue & ",:UserData"
 
-                        SQLStatement = SQLStatement & SQLInto & " ) VALUES ( " & SQLInsertValue & " )"
+                        SQLStatement = SQLStatement & SQLInto.TrimStart(","c) & " ) VALUES ( " & SQLInsertValue.TrimStart(","c) & " )"
 
                         .Connection = oConnOracle
                         .CommandType = CommandType.Text
@@ -1979,6 +2009,7 @@ TryToSendAgain:
                 End If
 
             Catch ex As Exception
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
                 glog.LogEntry(gError, "Error Populating Oracle  db. ListID:" & ItemSubtotal.ListID & ". " & SQLStatement & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating Oracle  db", ex.Message, "")
             End Try
@@ -2030,7 +2061,7 @@ TryToSendAgain:
                         SQLInsertValue = SQLInsertValue & ",:ExternalGUID"
                     End If
 
-                    SQLStatement = SQLStatement & SQLInto & " ) VALUES ( " & SQLInsertValue & " )"
+                    SQLStatement = SQLStatement & SQLInto.TrimStart(","c) & " ) VALUES ( " & SQLInsertValue.TrimStart(","c) & " )"
                     .Connection = oConnOracle
                     .CommandType = CommandType.Text
                     .CommandText = SQLStatement
@@ -2038,6 +2069,7 @@ TryToSendAgain:
                 commandOracle.ExecuteNonQuery()
                 commandOracle.Dispose()
             Catch ex As Exception
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
                 glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & item.ListID & ". " & SQLStatement & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating MySQL server db", ex.Message, "")
             End Try
