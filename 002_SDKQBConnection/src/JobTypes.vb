@@ -10,6 +10,8 @@ Imports System.Xml
 Public Class JobTypes
 
     Public Const TableNameQB = "JobType"
+    ' Set while RefreshFromQB writes rows, so the existence lookup runs whatever gAppendData holds.
+    Private mRefreshing As Boolean = False
     Public Const TableNameDB = "jobtype"
     Public Const EnumTableName = Enumerations.qbTableName.qbJobType
     'define table special needs
@@ -227,7 +229,9 @@ Public Class JobTypes
                 gRecordSent = 0
 
                 'save results to database
+                mRefreshing = True
                 Call SendResponseToDatabase()
+                mRefreshing = False
                 Return True
             Else
             End If
@@ -574,7 +578,7 @@ Public Class JobTypes
                 'nothing to retun, this function is a sub
             Else
                 ' Raise gResponseQBError
-                gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempJobType.ListID, gXmlBuilder.GetXmlRequest))
+                gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempJobType.ListID, ""))
                 ' The validation message is stored as the response for this ListID, because no
                 ' request was sent.
                 gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempJobType.ListID, _strResponse))
@@ -622,6 +626,7 @@ Public Class JobTypes
             ' Row errors are caught inside each provider method, so this catch sees only failures
             ' outside the row loop.
             glog.LogEntry(gError, "Error Sending JobType Response to database. " & EX.Message, gMyName, False)
+            NewError(TableNameQB, "SendResponseToDatabase", EX.Message, "", Nothing)
         End Try
     End Sub
 
@@ -656,7 +661,7 @@ Public Class JobTypes
 
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
                 'count existing records for the ListID
-                If (gSupportUserDataField = False And gAppendData = "") Or gSupportUserDataField = True Then
+                If (gSupportUserDataField = False And gAppendData = "") Or gSupportUserDataField = True Or mRefreshing Then
                     sql = "SELECT COUNT(*) FROM jobtype WHERE ListID = @ListID"
 
                     commandAccess = New OleDbCommand(sql, oConnAccess)
@@ -665,6 +670,7 @@ Public Class JobTypes
                     ' ListID is empty.
                     commandAccess.Parameters.AddWithValue("@ListID", If(record.ListID, ""))
                     CountTest = commandAccess.ExecuteScalar
+                    commandAccess.Dispose()
                 End If
                 'if the record is new, CountTest value would be equal to zero and we won't run this case statement
                 'if the record exists, CountTest value would be greather than 0 so we update the database record instead of adding it. 
@@ -727,16 +733,15 @@ Public Class JobTypes
                         ' the column default.
                         .Parameters.AddWithValue("@LSData", "")
                         SqlCount &= ",LSData=@LSData"
+                        SqlCount = SqlCount.Replace("UPDATE jobtype Set ,", "UPDATE jobtype Set ")
                         If record.UserData <> "" Then
                             .Parameters.AddWithValue("@UserData", record.UserData)
                             SqlCount &= ",UserData=@UserData"
                         End If
                         ' @ListID is added last because its placeholder sits last, after the SET
                         ' list.
-                        If record.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", record.ListID)
-                            SqlCount &= " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(record.ListID, ""))
+                        SqlCount &= " WHERE ListID=@ListID"
 
                         .Connection = oConnAccess
                         .CommandType = CommandType.Text
@@ -837,6 +842,7 @@ Public Class JobTypes
             Catch ex As Exception
                 ' A failing row is logged with its SQL text and skipped, and the rest of the list
                 ' is still written. gRowsUpdated and gRowsAdded count only rows whose command ran.
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
                 glog.LogEntry(gError, "Error Populating Access db. ListID:" & record.ListID & ". " & SqlCount & " " & ex.Message, gMyName, False)
                 'update the error table
                 NewError(Me.TableNameQB, "Populating Access", ex.Message, "", Nothing)
@@ -871,12 +877,13 @@ Public Class JobTypes
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
                 'count existing records for the ListID
 
-                If (gSupportUserDataField = False And gAppendData = "") Or gSupportUserDataField = True Then
+                If (gSupportUserDataField = False And gAppendData = "") Or gSupportUserDataField = True Or mRefreshing Then
                     sql = "SELECT COUNT(*) FROM jobtype WHERE ListID = @ListID"
                     commandSQL = New SqlClient.SqlCommand(sql, oConnSQL)
                     commandSQL.Parameters.AddWithValue("@ListID", If(record.ListID, ""))
 
                     CountTest = commandSQL.ExecuteScalar
+                    commandSQL.Dispose()
                 End If
                 'if the record is new, CountTest value would be equal to zero and we won't run this case statement
                 'if the record exists, CountTest value would be greather than 0 so we update the database record instead of adding it. 
@@ -924,14 +931,13 @@ Public Class JobTypes
                         End If
                         .Parameters.AddWithValue("@LSData", "")
                         SqlCount &= ",LSData=@LSData"
+                        SqlCount = SqlCount.Replace("UPDATE jobtype Set ,", "UPDATE jobtype Set ")
                         If record.UserData <> "" Then
                             .Parameters.AddWithValue("@UserData", record.UserData)
                             SqlCount &= ",UserData=@UserData"
                         End If
-                        If record.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", record.ListID)
-                            SqlCount &= " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(record.ListID, ""))
+                        SqlCount &= " WHERE ListID=@ListID"
 
                         .Connection = oConnSQL
                         .CommandType = CommandType.Text
@@ -1025,6 +1031,7 @@ Public Class JobTypes
 
 
             Catch ex As Exception
+                If commandSQL IsNot Nothing Then commandSQL.Dispose()
                 glog.LogEntry(gError, "Error Populating Sql server db. ListID:" & record.ListID & ". " & SqlCount & " " & ex.Message, gMyName, False)
                 'update the error table
                 NewError(Me.TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
@@ -1058,12 +1065,13 @@ Public Class JobTypes
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
                 'count existing records for the ListID
 
-                If (gSupportUserDataField = False And gAppendData = "") Or gSupportUserDataField = True Then
+                If (gSupportUserDataField = False And gAppendData = "") Or gSupportUserDataField = True Or mRefreshing Then
                     sql = "SELECT COUNT(*) FROM jobtype WHERE ListID = @ListID"
                     commandMySQL = New MySql.Data.MySqlClient.MySqlCommand(sql, oConnMySQL)
                     commandMySQL.Parameters.AddWithValue("@ListID", If(record.ListID, ""))
 
                     CountTest = commandMySQL.ExecuteScalar
+                    commandMySQL.Dispose()
                 End If
 
                 'if the record is new, CountTest value would be equal to zero and we won't run this case statement
@@ -1113,14 +1121,13 @@ Public Class JobTypes
                         End If
                         .Parameters.AddWithValue("@LSData", "")
                         SqlCount &= ",LSData=@LSData"
+                        SqlCount = SqlCount.Replace("UPDATE jobtype Set ,", "UPDATE jobtype Set ")
                         If record.UserData <> "" Then
                             .Parameters.AddWithValue("@UserData", record.UserData)
                             SqlCount &= ",UserData=@UserData"
                         End If
-                        If record.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", record.ListID)
-                            SqlCount &= " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(record.ListID, ""))
+                        SqlCount &= " WHERE ListID=@ListID"
 
                         .Connection = oConnMySQL
                         .CommandType = CommandType.Text
@@ -1214,6 +1221,7 @@ Public Class JobTypes
                 End If
 
             Catch ex As Exception
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & record.ListID & ". " & SqlCount & " " & ex.Message, gMyName, False)
                 'update the error table
                 NewError(Me.TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
@@ -1247,7 +1255,7 @@ Public Class JobTypes
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
                 'count existing records for the ListID
 
-                If (gSupportUserDataField = False And gAppendData = "") Or gSupportUserDataField = True Then
+                If (gSupportUserDataField = False And gAppendData = "") Or gSupportUserDataField = True Or mRefreshing Then
                     sql = "SELECT COUNT(*) FROM jobtype WHERE ListID = :ListID"
                     commandOracle = New Oracle.ManagedDataAccess.Client.OracleCommand(sql, oConnOracle)
                     ' Same Nothing-to-"" rule as the other providers. The parameter name omits the
@@ -1255,6 +1263,7 @@ Public Class JobTypes
                     commandOracle.Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", If(record.ListID, "")))
 
                     CountTest = commandOracle.ExecuteScalar
+                    commandOracle.Dispose()
                 End If
                 'if the record is new, CountTest value would be equal to zero and we won't run this case statement
                 'if the record exists, CountTest value would be greather than 0 so we update the database record instead of adding it. 
@@ -1306,14 +1315,13 @@ Public Class JobTypes
                         End If
                         .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("LSData", ""))
                         SqlCount &= ",LSData=:LSData"
+                        SqlCount = SqlCount.Replace("UPDATE jobtype Set ,", "UPDATE jobtype Set ")
                         If record.UserData <> "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("UserData", record.UserData))
                             SqlCount &= ",UserData=:UserData"
                         End If
-                        If record.ListID <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", record.ListID))
-                            SqlCount &= " WHERE ListID=:ListID"
-                        End If
+                        .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", If(record.ListID, "")))
+                        SqlCount &= " WHERE ListID=:ListID"
 
                         .Connection = oConnOracle
                         .CommandType = CommandType.Text
@@ -1407,6 +1415,7 @@ Public Class JobTypes
 
 
             Catch ex As Exception
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
                 glog.LogEntry(gError, "Error Populating Oracle  db. ListID:" & record.ListID & ". " & SqlCount & " " & ex.Message, gMyName, False)
                 'update the error table
                 NewError(Me.TableNameQB, "Populating Oracle  db", ex.Message, "", Nothing)
