@@ -554,9 +554,8 @@ Public Class OtherNames
           RaiseEvent StatusEvent("Error adding record from QuickBooks...")
         End If
       Else
-        ' The request list gets whatever the XML builder last held, since no request was built for
-        ' this record.
-        gRequestXmlList.Add(Tuple.Create(_tempOtherName.ListID, gXmlBuilder.GetXmlRequest()))
+        ' The request list gets an empty request, since no request was built for this record.
+        gRequestXmlList.Add(Tuple.Create(_tempOtherName.ListID, ""))
         gResponseXmlList.Add(Tuple.Create(_tempOtherName.ListID, ocheckBeforeSendErrors))
         glog.LogEntry(gError, "OtherName table. ListID: " & _tempOtherName.ListID & ". Error . " & ocheckBeforeSendErrors, gMyName, False)
         NewError(TableNameQB, "AddRecords", ocheckBeforeSendErrors, gIDKEYUpdating, Nothing)
@@ -676,9 +675,8 @@ TOP:
           RaiseEvent StatusEvent("Error modifying record from QuickBooks...")
         End If
       Else
-        ' The request list gets whatever the XML builder last held, since no request was built for
-        ' this record.
-        gRequestXmlList.Add(Tuple.Create(_tempOtherName.ListID, gXmlBuilder.GetXmlRequest()))
+        ' The request list gets an empty request, since no request was built for this record.
+        gRequestXmlList.Add(Tuple.Create(_tempOtherName.ListID, ""))
         gResponseXmlList.Add(Tuple.Create(_tempOtherName.ListID, ocheckBeforeSendErrors))
         glog.LogEntry(gError, "OtherName table. ListID: " & _tempOtherName.ListID & ". Error . " & ocheckBeforeSendErrors, gMyName, False)
         NewError(TableNameQB, "ModRecords", ocheckBeforeSendErrors, gIDKEYUpdating, Nothing)
@@ -694,7 +692,7 @@ TOP:
 #Region "OtherName Database Section"
   ''' <summary>
   ''' Writes otherNameList to the database type in use. An unmatched DbType writes nothing and logs
-  ''' nothing. Exceptions here are logged, but no NewError entry is made.
+  ''' nothing. Exceptions here are logged and recorded with NewError.
   ''' </summary>
   Private Sub SendResponseToDatabase()
     Try
@@ -713,6 +711,7 @@ TOP:
       End Select
     Catch ex As Exception
       glog.LogEntry(gError, "Error Sending OtherName Response to database. " & ex.Message, gMyName, False)
+      NewError(TableNameQB, "SendResponseToDatabase", ex.Message, "", Nothing)
     End Try
   End Sub
 
@@ -945,10 +944,9 @@ TOP:
             End If
 
 
-            If otherName.ListID <> "" Then
-              .Parameters.AddWithValue("@ListID", otherName.ListID)
-              tempQuery2 &= " WHERE ListID=@ListID"
-            End If
+            .Parameters.AddWithValue("@ListID", If(otherName.ListID, ""))
+            tempQuery2 &= " WHERE ListID=@ListID"
+            tempQuery2 = tempQuery2.Replace("UPDATE othername Set ,", "UPDATE othername Set ")
 
 
             .Connection = oConnAccess
@@ -1198,7 +1196,7 @@ TOP:
         ' The log includes the statement text built so far, which helps match a failure to the
         ' columns sent.
         glog.LogEntry(gError, "Error Populating Access db. ListID:" & otherName.ListID & ". " & tempQuery2 & " " & ex.Message, gMyName, False)
-        NewError(TableNameQB, "Populating Access", ex.Message, "", Nothing)
+        NewError(TableNameQB, "Populating Access", ex.Message, otherName.ListID, Nothing)
       End Try
 
     Next
@@ -1414,10 +1412,9 @@ TOP:
             End If
 
 
-            If otherName.ListID <> "" Then
-              .Parameters.AddWithValue("@ListID", otherName.ListID)
-              tempQuery2 &= " WHERE ListID=@ListID"
-            End If
+            .Parameters.AddWithValue("@ListID", If(otherName.ListID, ""))
+            tempQuery2 &= " WHERE ListID=@ListID"
+            tempQuery2 = tempQuery2.Replace("UPDATE othername Set ,", "UPDATE othername Set ")
 
 
             .Connection = oConnSQL
@@ -1662,7 +1659,7 @@ TOP:
 
       Catch ex As Exception
         glog.LogEntry(gError, "Error Populating Sql server db. ListID:" & otherName.ListID & ". " & tempQuery2 & " " & ex.Message, gMyName, False)
-        NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
+        NewError(TableNameQB, "Populating Sql server db", ex.Message, otherName.ListID, Nothing)
       End Try
 
     Next
@@ -1878,10 +1875,9 @@ TOP:
             End If
 
 
-            If otherName.ListID <> "" Then
-              .Parameters.AddWithValue("@ListID", otherName.ListID)
-              tempQuery2 &= " WHERE ListID=@ListID"
-            End If
+            .Parameters.AddWithValue("@ListID", If(otherName.ListID, ""))
+            tempQuery2 &= " WHERE ListID=@ListID"
+            tempQuery2 = tempQuery2.Replace("UPDATE othername Set ,", "UPDATE othername Set ")
 
 
             .Connection = oConnMySQL
@@ -2126,7 +2122,7 @@ TOP:
 
       Catch ex As Exception
         glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & otherName.ListID & ". " & tempQuery2 & " " & ex.Message, gMyName, False)
-        NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
+        NewError(TableNameQB, "Populating MySQL server db", ex.Message, otherName.ListID, Nothing)
       End Try
 
     Next
@@ -2347,10 +2343,9 @@ TOP:
             End If
 
 
-            If otherName.ListID <> "" Then
-              .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", otherName.ListID))
-              tempQuery2 &= " WHERE ListID=:ListID"
-            End If
+            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", If(otherName.ListID, "")))
+            tempQuery2 &= " WHERE ListID=:ListID"
+            tempQuery2 = tempQuery2.Replace("UPDATE othername Set ,", "UPDATE othername Set ")
 
 
             .Connection = oConnOracle
@@ -2599,7 +2594,7 @@ TOP:
 
       Catch ex As Exception
         glog.LogEntry(gError, "Error Populating Oracle  db. ListID:" & otherName.ListID & ". " & tempQuery2 & " " & ex.Message, gMyName, False)
-        NewError(TableNameQB, "Populating Oracle  db", ex.Message, "", Nothing)
+        NewError(TableNameQB, "Populating Oracle  db", ex.Message, otherName.ListID, Nothing)
       End Try
 
     Next
