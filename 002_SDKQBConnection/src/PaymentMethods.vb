@@ -22,6 +22,8 @@ Public Class PaymentMethods
     ''' separately.
     ''' </summary>
     Public Const TableNameQB As String = "PaymentMethod"
+    ' Set while RefreshFromQB writes rows, so the ListID lookup runs even in delete append mode.
+    Private mRefreshing As Boolean = False
     ''' <summary>
     ''' The SQL text in the populate methods spells out paymentmethod itself rather than using this
     ''' constant.
@@ -238,7 +240,9 @@ Public Class PaymentMethods
                 '5.//////////////////////////////////////////////////////////
                 '           Sending QB data to Database
                 '//////////////////////////////////////////////////////////
+                mRefreshing = True
                 SendResponseToDatabase()
+                mRefreshing = False
                 Return True
             End If
 
@@ -483,7 +487,7 @@ Public Class PaymentMethods
                     RaiseEvent StatusEvent("Error adding record from QuickBooks...")
                 End If
             Else
-                gRequestXmlList.Add(Tuple.Create(_tempPaymentMethod.ListID, gXmlBuilder.GetXmlRequest))
+                gRequestXmlList.Add(Tuple.Create(_tempPaymentMethod.ListID, ""))
                 ' No request was sent, so the check message is stored in place of a response.
                 gResponseXmlList.Add(Tuple.Create(_tempPaymentMethod.ListID, checkAdd))
                 glog.LogEntry(gError, "PaymentMethod table. ListID: " & _tempPaymentMethod.ListID & ". Error . " & checkAdd, gMyName)
@@ -510,6 +514,7 @@ Public Class PaymentMethods
             End Select
         Catch ex As Exception
             glog.LogEntry(gError, "Error Sending PaymentMethod Response to database. " & ex.Message, gMyName)
+            NewError(TableNameQB, "SendResponseToDatabase", ex.Message, "", Nothing)
         End Try
     End Sub
 #Region "Table Specific Populate Operation"
@@ -537,7 +542,7 @@ Public Class PaymentMethods
                 RaiseEvent StatusEvent("Sending to database: " & TableNameQB)
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     '//////////////////////////////////////////////////
                     '           Check for record existence
                     '/////////////////////////////////////////////////
@@ -547,6 +552,7 @@ Public Class PaymentMethods
                     ' value.
                     commandAccess.Parameters.AddWithValue("@ListID", If(paymentMethod.ListID, ""))
                     res = commandAccess.ExecuteScalar
+                    commandAccess.Dispose()
                 End If
 
                 ' res is an Object, so this comparison is late-bound and accepts whatever numeric
@@ -602,11 +608,9 @@ Public Class PaymentMethods
                             .Parameters.AddWithValue("@UserData", paymentMethod.UserData)
                             updfields = updfields & ",UserData=@UserData"
                         End If
-                        If paymentMethod.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", paymentMethod.ListID)
-                            ' The WHERE clause is added only when ListID is set.
-                            updfields = updfields & " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(paymentMethod.ListID, ""))
+                        updfields = updfields & " WHERE ListID=@ListID"
+                        updfields = updfields.Replace("UPDATE paymentmethod Set ,", "UPDATE paymentmethod Set ")
                         .Connection = oConnAccess
                         .CommandType = CommandType.Text
                         .CommandText = updfields
@@ -675,6 +679,7 @@ Public Class PaymentMethods
                     gRowsAdded += 1
                 End If
             Catch ex As Exception
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
                 ' One bad record does not stop the loop; the failed SQL text is included in the
                 ' log.
                 glog.LogEntry(gError, "Error Populating Access db. ListID:" & paymentMethod.ListID & ". " & updfields & " " & ex.Message, gMyName)
@@ -705,7 +710,7 @@ Public Class PaymentMethods
                 RaiseEvent StatusEvent("Sending to database: " & TableNameQB)
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     '//////////////////////////////////////////////////
                     '           Check for record existence
                     '/////////////////////////////////////////////////
@@ -713,6 +718,7 @@ Public Class PaymentMethods
                     commandSQL = New SqlClient.SqlCommand(sqlquery, oConnSQL)
                     commandSQL.Parameters.AddWithValue("@ListID", If(paymentMethod.ListID, ""))
                     res = commandSQL.ExecuteScalar()
+                    commandSQL.Dispose()
                 End If
 
                 ' Same late-bound test as in AccessPopulate; when the existence check is skipped,
@@ -755,10 +761,9 @@ Public Class PaymentMethods
                             .Parameters.AddWithValue("@UserData", paymentMethod.UserData)
                             updfields = updfields & ",UserData=@UserData"
                         End If
-                        If paymentMethod.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", paymentMethod.ListID)
-                            updfields = updfields & " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(paymentMethod.ListID, ""))
+                        updfields = updfields & " WHERE ListID=@ListID"
+                        updfields = updfields.Replace("UPDATE paymentmethod Set ,", "UPDATE paymentmethod Set ")
                         .Connection = oConnSQL
                         .CommandType = CommandType.Text
                         .CommandText = updfields
@@ -819,6 +824,7 @@ Public Class PaymentMethods
                     gRowsAdded += 1
                 End If
             Catch ex As Exception
+                If commandSQL IsNot Nothing Then commandSQL.Dispose()
                 glog.LogEntry(gError, "Error Populating Sql server db. ListID:" & paymentMethod.ListID & ". " & updfields & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating Sql server db", ex.Message)
                 Continue For
@@ -848,7 +854,7 @@ Public Class PaymentMethods
                 RaiseEvent StatusEvent("Sending to database: " & TableNameQB)
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     '//////////////////////////////////////////////////
                     '           Check for record existence
                     '/////////////////////////////////////////////////
@@ -856,6 +862,7 @@ Public Class PaymentMethods
                     commandMySQL = New MySql.Data.MySqlClient.MySqlCommand(sqlquery, oConnMySQL)
                     commandMySQL.Parameters.AddWithValue("@ListID", If(paymentMethod.ListID, ""))
                     res = commandMySQL.ExecuteScalar
+                    commandMySQL.Dispose()
                 End If
 
                 ' MySQL returns COUNT(*) as a 64-bit value; the late-bound comparison handles it
@@ -898,10 +905,9 @@ Public Class PaymentMethods
                             .Parameters.AddWithValue("@UserData", paymentMethod.UserData)
                             updfields = updfields & ",UserData=@UserData"
                         End If
-                        If paymentMethod.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", paymentMethod.ListID)
-                            updfields = updfields & " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(paymentMethod.ListID, ""))
+                        updfields = updfields & " WHERE ListID=@ListID"
+                        updfields = updfields.Replace("UPDATE paymentmethod Set ,", "UPDATE paymentmethod Set ")
                         .Connection = oConnMySQL
                         .CommandType = CommandType.Text
                         .CommandText = updfields
@@ -962,6 +968,7 @@ Public Class PaymentMethods
                     gRowsAdded += 1
                 End If
             Catch ex As Exception
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & paymentMethod.ListID & ". " & updfields & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating MySQL server db", ex.Message)
                 Continue For
@@ -991,7 +998,7 @@ Public Class PaymentMethods
                 RaiseEvent StatusEvent("Sending to database: " & TableNameQB)
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     '//////////////////////////////////////////////////
                     '           Check for record existence
                     '/////////////////////////////////////////////////
@@ -999,6 +1006,7 @@ Public Class PaymentMethods
                     commandOracle = New Oracle.ManagedDataAccess.Client.OracleCommand(sqlquery, oConnOracle)
                     commandOracle.Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", If(paymentMethod.ListID, "")))
                     res = commandOracle.ExecuteScalar
+                    commandOracle.Dispose()
                 End If
 
                 ' Oracle returns COUNT(*) as a decimal; the late-bound comparison still works, and
@@ -1046,10 +1054,9 @@ Public Class PaymentMethods
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("UserData", paymentMethod.UserData))
                             updfields = updfields & ",UserData=:UserData"
                         End If
-                        If paymentMethod.ListID <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", paymentMethod.ListID))
-                            updfields = updfields & " WHERE ListID=:ListID"
-                        End If
+                        .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", If(paymentMethod.ListID, "")))
+                        updfields = updfields & " WHERE ListID=:ListID"
+                        updfields = updfields.Replace("UPDATE paymentmethod Set ,", "UPDATE paymentmethod Set ")
                         .Connection = oConnOracle
                         .CommandType = CommandType.Text
                         .CommandText = updfields
@@ -1112,6 +1119,7 @@ Public Class PaymentMethods
                     gRowsAdded += 1
                 End If
             Catch ex As Exception
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
                 glog.LogEntry(gError, "Error Populating Oracle  db. ListID:" & paymentMethod.ListID & ". " & updfields & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating Oracle  db", ex.Message)
                 Continue For
