@@ -2,6 +2,8 @@ Public Class PayrollItemNonWages
 
     'values should not be Updated
     Public Const TableNameQB As String = "PayrollItemNonWage"
+    ' Set while RefreshFromQB writes rows, so the ListID lookup runs even in delete append mode.
+    Private mRefreshing As Boolean = False
     Public Const TableNameDB As String = "payrollitemnonwage"
     Public Const EnumTableName As Enumerations.qbTableName = Enumerations.qbTableName.PayrollItemNonWage
     Public Const InsertAllows As Boolean = False
@@ -196,7 +198,9 @@ Public Class PayrollItemNonWages
                 End If
                 gtotalRecord = payrollItemNonWageList.Count
                 gRecordSent = 0
+                mRefreshing = True
                 SendResponseToDatabase()
+                mRefreshing = False
 
                 Return True
             ElseIf gStatusMessage = "A query request did not find a matching object in QuickBooks" Then
@@ -252,7 +256,7 @@ Public Class PayrollItemNonWages
 
     ''' <summary>
     ''' Dispatches on gDatabaseSchema.DbType; a type not listed here sends nothing. Exceptions are
-    ''' only logged here, not passed to NewError.
+    ''' logged here and passed to NewError.
     ''' </summary>
     Private Sub SendResponseToDatabase()
 
@@ -273,6 +277,7 @@ Public Class PayrollItemNonWages
             End Select
         Catch ex As Exception
             gLog.LogEntry(gError, "Error Sending " & TableNameQB & " Response to database. " & ex.Message, gMyName, False)
+            NewError(TableNameQB, "SendResponseToDatabase", ex.Message, "", Nothing)
         End Try
     End Sub
 
@@ -305,10 +310,11 @@ Public Class PayrollItemNonWages
                 RaiseEvent StatusEvent("Sending to database: PayrollItemNonWage")
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
-                ' The existence lookup runs only when user data is supported or gAppendData is
-                ' empty. In Populate with "del", the table was emptied or recreated just before
-                ' this loop, so rows go straight to the insert unless user data is supported.
-                If gSupportUserDataField Or gAppendData = "" Then
+                ' The existence lookup runs only when user data is supported, gAppendData is empty
+                ' or RefreshFromQB is writing. In Populate with "del", the table was emptied or
+                ' recreated just before this loop, so rows go straight to the insert unless user
+                ' data is supported.
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     str = "SELECT COUNT(*) FROM payrollitemnonwage WHERE ListID = @ListID"
                     commandAccess = New OleDb.OleDbCommand(str, oConnAccess)
                     ' If(..., "") turns a Nothing ListID into an empty string so the parameter
@@ -316,6 +322,7 @@ Public Class PayrollItemNonWages
                     ' empty.
                     commandAccess.Parameters.AddWithValue("@ListID", If(qbRecord.ListID, ""))
                     obj_cnt = commandAccess.ExecuteScalar()
+                    commandAccess.Dispose()
                 End If
 
                 ' The count arrives as Object and is compared late-bound, so the test works
@@ -394,10 +401,9 @@ Public Class PayrollItemNonWages
 
                         ' The WHERE clause is appended to the end of the text, so it must stay
                         ' after all SET fragments.
-                        If qbRecord.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", qbRecord.ListID)
-                            strQuery = strQuery & " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(qbRecord.ListID, ""))
+                        strQuery = strQuery & " WHERE ListID=@ListID"
+                        strQuery = strQuery.Replace("UPDATE payrollitemnonwage Set ,", "UPDATE payrollitemnonwage Set ")
                         .Connection = oConnAccess
                         .CommandType = CommandType.Text
                         .CommandText = strQuery
@@ -493,6 +499,7 @@ Public Class PayrollItemNonWages
                     GlobalVariable.gRowsAdded = GlobalVariable.gRowsAdded + 1
                 End If
             Catch ex As Exception
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
                 ' The log line holds the SQL text but not the parameter values.
                 gLog.LogEntry(gError, "Error Populating Access db. ListID:" & qbRecord.ListID & ". " & strQuery & " " & ex.Message, gMyName, False)
                 ' NewError records the failure alongside the log entry; it does not stop the loop.
@@ -527,11 +534,12 @@ Public Class PayrollItemNonWages
 
                 ' Same lookup rule as the Access writer: when the lookup is skipped, obj_cnt keeps
                 ' its last value.
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     str = "SELECT COUNT(*) FROM payrollitemnonwage WHERE ListID = @ListID"
                     commandSQL = New SqlClient.SqlCommand(str, oConnSQL)
                     commandSQL.Parameters.AddWithValue("@ListID", If(qbRecord.ListID, ""))
                     obj_cnt = commandSQL.ExecuteScalar()
+                    commandSQL.Dispose()
                 End If
 
                 If obj_cnt > 0 Then ' Record exists, hence updating the record
@@ -596,10 +604,9 @@ Public Class PayrollItemNonWages
                             strQuery = strQuery & ",UserData=@UserData"
                         End If
 
-                        If qbRecord.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", qbRecord.ListID)
-                            strQuery = strQuery & " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(qbRecord.ListID, ""))
+                        strQuery = strQuery & " WHERE ListID=@ListID"
+                        strQuery = strQuery.Replace("UPDATE payrollitemnonwage Set ,", "UPDATE payrollitemnonwage Set ")
                         .Connection = oConnSQL
                         .CommandType = CommandType.Text
                         .CommandText = strQuery
@@ -692,6 +699,7 @@ Public Class PayrollItemNonWages
                     GlobalVariable.gRowsAdded = GlobalVariable.gRowsAdded + 1
                 End If
             Catch ex As Exception
+                If commandSQL IsNot Nothing Then commandSQL.Dispose()
                 gLog.LogEntry(gError, "Error Populating Sql server db. ListID:" & qbRecord.ListID & ". " & strQuery & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
             End Try
@@ -722,11 +730,12 @@ Public Class PayrollItemNonWages
 
                 ' Same lookup rule as the Access writer: when the lookup is skipped, obj_cnt keeps
                 ' its last value.
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     str = "SELECT COUNT(*) FROM payrollitemnonwage WHERE ListID = @ListID"
                     commandMySQL = New MySql.Data.MySqlClient.MySqlCommand(str, oConnMySQL)
                     commandMySQL.Parameters.AddWithValue("@ListID", If(qbRecord.ListID, ""))
                     obj_cnt = commandMySQL.ExecuteScalar()
+                    commandMySQL.Dispose()
                 End If
 
                 If obj_cnt > 0 Then ' Record exists, hence updating the record
@@ -788,10 +797,9 @@ Public Class PayrollItemNonWages
                             strQuery = strQuery & ",UserData=@UserData"
                         End If
 
-                        If qbRecord.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", qbRecord.ListID)
-                            strQuery = strQuery & " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(qbRecord.ListID, ""))
+                        strQuery = strQuery & " WHERE ListID=@ListID"
+                        strQuery = strQuery.Replace("UPDATE payrollitemnonwage Set ,", "UPDATE payrollitemnonwage Set ")
                         .Connection = oConnMySQL
                         .CommandType = CommandType.Text
                         .CommandText = strQuery
@@ -884,6 +892,7 @@ Public Class PayrollItemNonWages
                     GlobalVariable.gRowsAdded = GlobalVariable.gRowsAdded + 1
                 End If
             Catch ex As Exception
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 gLog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & qbRecord.ListID & ". " & strQuery & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
             End Try
@@ -913,12 +922,13 @@ Public Class PayrollItemNonWages
                 RaiseEvent StatusEvent("Sending to database: PayrollItemNonWage")
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     str = "SELECT COUNT(*) FROM payrollitemnonwage WHERE ListID = :ListID"
                     commandOracle = New Oracle.ManagedDataAccess.Client.OracleCommand(str, oConnOracle)
                     ' The OracleParameter name is given without the colon used in the SQL text.
                     commandOracle.Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", If(qbRecord.ListID, "")))
                     obj_cnt = commandOracle.ExecuteScalar()
+                    commandOracle.Dispose()
                 End If
 
                 If obj_cnt > 0 Then ' Record exists, hence updating the record
@@ -983,10 +993,9 @@ Public Class PayrollItemNonWages
                             strQuery = strQuery & ",UserData=:UserData"
                         End If
 
-                        If qbRecord.ListID <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", qbRecord.ListID))
-                            strQuery = strQuery & " WHERE ListID=:ListID"
-                        End If
+                        .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", If(qbRecord.ListID, "")))
+                        strQuery = strQuery & " WHERE ListID=:ListID"
+                        strQuery = strQuery.Replace("UPDATE payrollitemnonwage Set ,", "UPDATE payrollitemnonwage Set ")
                         .Connection = oConnOracle
                         .CommandType = CommandType.Text
                         .CommandText = strQuery
@@ -1079,6 +1088,7 @@ Public Class PayrollItemNonWages
                     GlobalVariable.gRowsAdded = GlobalVariable.gRowsAdded + 1
                 End If
             Catch ex As Exception
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
                 gLog.LogEntry(gError, "Error Populating Oracle  db. ListID:" & qbRecord.ListID & ". " & strQuery & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating Oracle  db", ex.Message, "", Nothing)
             End Try
