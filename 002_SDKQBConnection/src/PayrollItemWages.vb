@@ -24,6 +24,8 @@ Public Class PayrollItemWages
     Public payrollItemWageListToUpd As List(Of PayrollItemWage)
 
 #Region "Constants"
+    ' Set while RefreshFromQB writes rows, so the ListID lookup runs even in append mode.
+    Private mRefreshing As Boolean = False
     Public Const TableNameQB As String = "PayrollItemWage"
     Public Const TableNameDB As String = "payrollitemwage"
     Public Const EnumTableName As qbTableName = qbTableName.PayrollItemWage
@@ -189,7 +191,9 @@ Public Class PayrollItemWages
                 If gCancel Then RaiseEvent CancelEvent() : Return False
                 gtotalRecord = payrollItemWageList.Count
                 gRecordSent = 0
+                mRefreshing = True
                 SendResponseToDatabase()
+                mRefreshing = False
                 Return True
             End If
 
@@ -449,7 +453,7 @@ Public Class PayrollItemWages
                 End If
 
             Else
-                gRequestXmlList.Add(Tuple.Create(_tempPayrollItemWage.ListID, gXmlBuilder.GetXmlRequest))
+                gRequestXmlList.Add(Tuple.Create(_tempPayrollItemWage.ListID, ""))
                 gResponseXmlList.Add(Tuple.Create(_tempPayrollItemWage.ListID, checkError))
                 glog.LogEntry(gError, TableNameQB & " table. ListID: " & _tempPayrollItemWage.ListID & ". Error . " & checkError, gMyName, False)
                 NewError(TableNameQB, "AddRecords", checkError, gIDKEYUpdating, Nothing)
@@ -471,7 +475,7 @@ Public Class PayrollItemWages
     ''' <summary>
     ''' Routes to the writer for the configured provider. SQL Server CE shares the SQL Server
     ''' path with SqlCommand and oConnSQL. Any other DbType writes nothing. Errors here are
-    ''' logged only, with no NewError entry.
+    ''' logged and added to the error list.
     ''' </summary>
     Private Sub SendResponseToDatabase()
         Try
@@ -491,6 +495,7 @@ Public Class PayrollItemWages
 
         Catch ex As Exception
             glog.LogEntry(gError, "Error Sending " & TableNameQB & " Response to database. " & ex.Message, gMyName, False)
+            NewError(TableNameQB, "SendResponseToDatabase", ex.Message, "", Nothing)
         End Try
     End Sub
 
@@ -517,16 +522,17 @@ Public Class PayrollItemWages
                 RaiseEvent StatusEvent("Sending to database: " & TableNameQB)
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
-                ' The existence check runs only when the UserData field is supported or the
-                ' append mode is empty. In "del" mode, Populate has already emptied or
-                ' recreated the table before this loop runs.
-                If gSupportUserDataField Or gAppendData = "" Then
+                ' The existence check runs only when the UserData field is supported, the append
+                ' mode is empty or RefreshFromQB is writing. In "del" mode, Populate has already
+                ' emptied or recreated the table before this loop runs.
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     CheckIdentity = "SELECT COUNT(*) FROM " & TableNameDB & " WHERE ListID = @ListID"
                     commandAccess = New System.Data.OleDb.OleDbCommand(CheckIdentity, oConnAccess)
                     ' A Nothing ListID is sent as an empty string, so the parameter always has
                     ' a value.
                     commandAccess.Parameters.AddWithValue("@ListID", If(_tempPayrollItemWage.ListID, ""))
                     count = commandAccess.ExecuteScalar()
+                    commandAccess.Dispose()
                 End If
 
                 If count > 0 Then
@@ -578,14 +584,13 @@ Public Class PayrollItemWages
                         ' The INSERT branch leaves this column out.
                         .Parameters.AddWithValue("@LSData", "")
                         accesscommandbuilder = accesscommandbuilder & ",LSData=@LSData"
+                        accesscommandbuilder = accesscommandbuilder.Replace("UPDATE " & TableNameDB & " Set ,", "UPDATE " & TableNameDB & " Set ")
                         If _tempPayrollItemWage.UserData <> "" Then
                             .Parameters.AddWithValue("@UserData", _tempPayrollItemWage.UserData)
                             accesscommandbuilder = accesscommandbuilder & ",UserData=@UserData"
                         End If
-                        If _tempPayrollItemWage.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", _tempPayrollItemWage.ListID)
-                            accesscommandbuilder = accesscommandbuilder & " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(_tempPayrollItemWage.ListID, ""))
+                        accesscommandbuilder = accesscommandbuilder & " WHERE ListID=@ListID"
                         .Connection = oConnAccess
                         .CommandType = CommandType.Text
                         .CommandText = accesscommandbuilder
@@ -657,7 +662,7 @@ Public Class PayrollItemWages
 
 
                         'Lastly inserts into database
-                        accesscommandbuilder = accesscommandbuilder & accesscommandcolumns & " ) VALUES ( " & accesscommandvalues & " )"
+                        accesscommandbuilder = accesscommandbuilder & accesscommandcolumns.TrimStart(","c) & " ) VALUES ( " & accesscommandvalues.TrimStart(","c) & " )"
                         .Connection = oConnAccess
                         .CommandType = CommandType.Text
                         .CommandText = accesscommandbuilder
@@ -667,6 +672,7 @@ Public Class PayrollItemWages
                     gRowsAdded += 1
                 End If
             Catch ex As Exception
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
                 glog.LogEntry(gError, "Error Populating Access db. ListID:" & _tempPayrollItemWage.ListID & ". " & accesscommandbuilder & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating Access", ex.Message, "", Nothing)
             End Try
@@ -693,11 +699,12 @@ Public Class PayrollItemWages
                 RaiseEvent StatusEvent("Sending to database: " & TableNameQB)
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     CheckIdentity = "SELECT COUNT(*) FROM " & TableNameDB & " WHERE ListID = @ListID"
                     commandSQL = New SqlCommand(CheckIdentity, oConnSQL)
                     commandSQL.Parameters.AddWithValue("@ListID", If(_tempPayrollItemWage.ListID, ""))
                     count = commandSQL.ExecuteScalar()
+                    commandSQL.Dispose()
                 End If
 
                 If count > 0 Then
@@ -740,14 +747,13 @@ Public Class PayrollItemWages
                         End If
                         .Parameters.AddWithValue("@LSData", "")
                         SQLcommandbuilder = SQLcommandbuilder & ",LSData=@LSData"
+                        SQLcommandbuilder = SQLcommandbuilder.Replace("UPDATE " & TableNameDB & " Set ,", "UPDATE " & TableNameDB & " Set ")
                         If _tempPayrollItemWage.UserData <> "" Then
                             .Parameters.AddWithValue("@UserData", _tempPayrollItemWage.UserData)
                             SQLcommandbuilder = SQLcommandbuilder & ",UserData=@UserData"
                         End If
-                        If _tempPayrollItemWage.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", _tempPayrollItemWage.ListID)
-                            SQLcommandbuilder = SQLcommandbuilder & " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(_tempPayrollItemWage.ListID, ""))
+                        SQLcommandbuilder = SQLcommandbuilder & " WHERE ListID=@ListID"
                         .Connection = oConnSQL
                         .CommandType = CommandType.Text
                         .CommandText = SQLcommandbuilder
@@ -815,7 +821,7 @@ Public Class PayrollItemWages
                         End If
 
                         'Lastly inserts into database
-                        SQLcommandbuilder = SQLcommandbuilder & SQLcommandcolumns & " ) VALUES ( " & SQLcommandvalues & " )"
+                        SQLcommandbuilder = SQLcommandbuilder & SQLcommandcolumns.TrimStart(","c) & " ) VALUES ( " & SQLcommandvalues.TrimStart(","c) & " )"
                         .Connection = oConnSQL
                         .CommandType = CommandType.Text
                         .CommandText = SQLcommandbuilder
@@ -825,6 +831,7 @@ Public Class PayrollItemWages
                     gRowsAdded += 1
                 End If
             Catch ex As Exception
+                If commandSQL IsNot Nothing Then commandSQL.Dispose()
                 glog.LogEntry(gError, "Error Populating Sql server db. ListID:" & _tempPayrollItemWage.ListID & ". " & SQLcommandbuilder & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
             End Try
@@ -852,11 +859,12 @@ Public Class PayrollItemWages
                 RaiseEvent StatusEvent("Sending to database: " & TableNameQB)
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     CheckIdentity = "SELECT COUNT(*) FROM " & TableNameDB & " WHERE ListID = @ListID"
                     commandMySQL = New MySqlCommand(CheckIdentity, oConnMySQL)
                     commandMySQL.Parameters.AddWithValue("@ListID", If(_tempPayrollItemWage.ListID, ""))
                     count = commandMySQL.ExecuteScalar()
+                    commandMySQL.Dispose()
                 End If
 
                 If count > 0 Then
@@ -899,14 +907,13 @@ Public Class PayrollItemWages
                         End If
                         .Parameters.AddWithValue("@LSData", "")
                         MySQLcommandbuilder = MySQLcommandbuilder & ",LSData=@LSData"
+                        MySQLcommandbuilder = MySQLcommandbuilder.Replace("UPDATE " & TableNameDB & " Set ,", "UPDATE " & TableNameDB & " Set ")
                         If _tempPayrollItemWage.UserData <> "" Then
                             .Parameters.AddWithValue("@UserData", _tempPayrollItemWage.UserData)
                             MySQLcommandbuilder = MySQLcommandbuilder & ",UserData=@UserData"
                         End If
-                        If _tempPayrollItemWage.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", _tempPayrollItemWage.ListID)
-                            MySQLcommandbuilder = MySQLcommandbuilder & " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(_tempPayrollItemWage.ListID, ""))
+                        MySQLcommandbuilder = MySQLcommandbuilder & " WHERE ListID=@ListID"
                         .Connection = oConnMySQL
                         .CommandType = CommandType.Text
                         .CommandText = MySQLcommandbuilder
@@ -973,7 +980,7 @@ Public Class PayrollItemWages
                         End If
 
                         'Lastly inserts into database
-                        MySQLcommandbuilder = MySQLcommandbuilder & MySQLcommandcolumns & " ) VALUES ( " & MySQLcommandvalues & " )"
+                        MySQLcommandbuilder = MySQLcommandbuilder & MySQLcommandcolumns.TrimStart(","c) & " ) VALUES ( " & MySQLcommandvalues.TrimStart(","c) & " )"
                         .Connection = oConnMySQL
                         .CommandType = CommandType.Text
                         .CommandText = MySQLcommandbuilder
@@ -983,6 +990,7 @@ Public Class PayrollItemWages
                     gRowsAdded += 1
                 End If
             Catch ex As Exception
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & _tempPayrollItemWage.ListID & ". " & MySQLcommandbuilder & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
             End Try
@@ -1009,11 +1017,12 @@ Public Class PayrollItemWages
                 RaiseEvent StatusEvent("Sending to database: " & TableNameQB)
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     CheckIdentity = "SELECT COUNT(*) FROM " & TableNameDB & " WHERE ListID = :ListID"
                     commandOracle = New OracleCommand(CheckIdentity, oConnOracle)
                     commandOracle.Parameters.Add(New OracleParameter("ListID", If(_tempPayrollItemWage.ListID, "")))
                     count = commandOracle.ExecuteScalar()
+                    commandOracle.Dispose()
                 End If
 
                 If count > 0 Then
@@ -1063,14 +1072,13 @@ Public Class PayrollItemWages
                         End If
                         .Parameters.Add(New OracleParameter("LSData", ""))
                         OracleCommandbuilder = OracleCommandbuilder & ",LSData=:LSData"
+                        OracleCommandbuilder = OracleCommandbuilder.Replace("UPDATE " & TableNameDB & " Set ,", "UPDATE " & TableNameDB & " Set ")
                         If _tempPayrollItemWage.UserData <> "" Then
                             .Parameters.Add(New OracleParameter("UserData", _tempPayrollItemWage.UserData))
                             OracleCommandbuilder = OracleCommandbuilder & ",UserData=:UserData"
                         End If
-                        If _tempPayrollItemWage.ListID <> "" Then
-                            .Parameters.Add(New OracleParameter("ListID", _tempPayrollItemWage.ListID))
-                            OracleCommandbuilder = OracleCommandbuilder & " WHERE ListID=:ListID"
-                        End If
+                        .Parameters.Add(New OracleParameter("ListID", If(_tempPayrollItemWage.ListID, "")))
+                        OracleCommandbuilder = OracleCommandbuilder & " WHERE ListID=:ListID"
                         .Connection = oConnOracle
                         .CommandType = CommandType.Text
                         .CommandText = OracleCommandbuilder
@@ -1141,7 +1149,7 @@ Public Class PayrollItemWages
                         End If
 
                         'Lastly inserts into database
-                        OracleCommandbuilder = OracleCommandbuilder & OracleCommandcolumns & " ) VALUES ( " & OracleCommandvalues & " )"
+                        OracleCommandbuilder = OracleCommandbuilder & OracleCommandcolumns.TrimStart(","c) & " ) VALUES ( " & OracleCommandvalues.TrimStart(","c) & " )"
                         .Connection = oConnOracle
                         .CommandType = CommandType.Text
                         .CommandText = OracleCommandbuilder
@@ -1151,6 +1159,7 @@ Public Class PayrollItemWages
                     gRowsAdded += 1
                 End If
             Catch ex As Exception
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
                 glog.LogEntry(gError, "Error Populating Oracle  db. ListID:" & _tempPayrollItemWage.ListID & ". " & OracleCommandbuilder & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating Oracle  db", ex.Message, "", Nothing)
             End Try
