@@ -30,6 +30,8 @@ Public Class PriceLevels
     ''' </summary>
     Public priceLevelList As New List(Of PriceLevel)
     Public priceLevelListToUpd As New List(Of PriceLevel)
+    ' Set while RefreshFromQB writes rows, so the ListID lookup runs even in an append mode.
+    Private mRefreshing As Boolean = False
 
     ''' <summary>
     ''' StatusEvent carries progress text. RecordEvent carries the count done and the total, and
@@ -213,7 +215,9 @@ Public Class PriceLevels
                 gRecordSent = 0
 
                 'Sending request to database
+                mRefreshing = True
                 SendResponseToDatabase()
+                mRefreshing = False
 
                 Return True
             End If
@@ -552,7 +556,7 @@ Public Class PriceLevels
                     RaiseEvent StatusEvent("Error adding record from QuickBooks...")
                 End If
             Else
-                gRequestXmlList.Add(Tuple.Create(_tempPriceLevel.ListID, gXmlBuilder.GetXmlRequest))
+                gRequestXmlList.Add(Tuple.Create(_tempPriceLevel.ListID, ""))
                 gResponseXmlList.Add(Tuple.Create(_tempPriceLevel.ListID, _errMessage))
                 glog.LogEntry(gError, "PriceLevel table. " & "ListID: " & _tempPriceLevel.ListID & ". Error . " & _errMessage, gMyName)
                 NewError(TableNameQB, "AddRecords", _errMessage, gIDKEYUpdating)
@@ -655,7 +659,7 @@ ModError:
                     RaiseEvent StatusEvent("Error modifying record from QuickBooks...")
                 End If
             Else
-                gRequestXmlList.Add(Tuple.Create(_tempPriceLevel.ListID, gXmlBuilder.GetXmlRequest))
+                gRequestXmlList.Add(Tuple.Create(_tempPriceLevel.ListID, ""))
                 gResponseXmlList.Add(Tuple.Create(_tempPriceLevel.ListID, _errMessage))
                 glog.LogEntry(gError, "PriceLevel table. " & "ListID: " & _tempPriceLevel.ListID & ". Error . " & _errMessage, gMyName)
                 NewError(TableNameQB, "ModRecords", _errMessage, gIDKEYUpdating)
@@ -678,7 +682,7 @@ ModError:
         Try
 
             ' SQL Server and Azure share one writer. Any other DbType writes nothing,
-            ' and errors here are logged without NewError.
+            ' and errors here are logged and added to the error list.
             Select Case gDatabaseSchema.DbType
 
                 Case Enumerations.DatabaseType.Access
@@ -700,6 +704,7 @@ ModError:
 
         Catch ex As Exception
             glog.LogEntry(gError, "Error Sending PriceLevel Response to database. " & ex.Message, gMyName)
+            NewError(TableNameQB, "SendResponseToDatabase", ex.Message, "", Nothing)
         End Try
 
     End Sub
@@ -734,20 +739,21 @@ ModError:
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
                 'Finding if there is an ID already in the database
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     stSQL = "SELECT COUNT(*) FROM pricelevel WHERE ListID = @ListID"
                     commandAccess = New Data.OleDb.OleDbCommand(stSQL, oConnAccess)
                     ' A Nothing ListID becomes an empty string, so the parameter always has a
                     ' value.
                     commandAccess.Parameters.AddWithValue("@ListID", If(li.ListID, ""))
                     _countRecRef = commandAccess.ExecuteScalar()
+                    commandAccess.Dispose()
                 End If
 
-                ' When the count query is skipped (gSupportUserDataField False and gAppendData not
-                ' empty), _countRecRef keeps its value from the previous row, or 0 for the first
-                ' row. That value then decides between update and insert. ExecuteScalar returns a
-                ' different numeric type for each provider, so the Object comparison does the
-                ' conversion at run time.
+                ' When the count query is skipped (gSupportUserDataField False, gAppendData not
+                ' empty and no refresh), _countRecRef keeps its value from the previous row, or 0
+                ' for the first row. That value then decides between update and insert.
+                ' ExecuteScalar returns a different numeric type for each provider, so the Object
+                ' comparison does the conversion at run time.
                 If _countRecRef > 0 Then        'Executing update file
                     _comando += "UPDATE pricelevel Set "
                     commandAccess = New Data.OleDb.OleDbCommand
@@ -799,9 +805,9 @@ ModError:
 
                         'One option for PriceLevelFixedPercentage
                         If li.PriceLevelFixedPercentage <> "" Then
-                            ' Convert.ToDecimal reads with the current culture's separators. Under
-                            ' a culture that uses a comma for decimals, "12.50" is read as 1250.
-                            .Parameters.AddWithValue("@PriceLevelFixedPercentage", Convert.ToDecimal(li.PriceLevelFixedPercentage))
+                            ' Convert.ToDecimal reads with the invariant culture's separators, so
+                            ' "12.50" is read as 12.50 whatever the machine's culture.
+                            .Parameters.AddWithValue("@PriceLevelFixedPercentage", Convert.ToDecimal(li.PriceLevelFixedPercentage, Globalization.CultureInfo.InvariantCulture))
                             _comando += ",PriceLevelFixedPercentage=@PriceLevelFixedPercentage"
                         End If
 
@@ -820,6 +826,7 @@ ModError:
                         'LSData
                         .Parameters.AddWithValue("@LSData", "")
                         _comando += ",LSData=@LSData"
+                        _comando = _comando.Replace("UPDATE pricelevel Set ,", "UPDATE pricelevel Set ")
 
 
                         ' UserData is written only when it is not empty. An empty value leaves the
@@ -830,10 +837,8 @@ ModError:
                         End If
 
 
-                        If li.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", li.ListID)
-                            _comando += " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(li.ListID, ""))
+                        _comando += " WHERE ListID=@ListID"
 
 
                         .Connection = oConnAccess
@@ -906,7 +911,7 @@ ModError:
 
                         'One option for PriceLevelFixedPercentage
                         If li.PriceLevelFixedPercentage <> "" Then
-                            .Parameters.AddWithValue("@PriceLevelFixedPercentage", Convert.ToDecimal(li.PriceLevelFixedPercentage))
+                            .Parameters.AddWithValue("@PriceLevelFixedPercentage", Convert.ToDecimal(li.PriceLevelFixedPercentage, Globalization.CultureInfo.InvariantCulture))
                             _dataStringTemp += ",PriceLevelFixedPercentage"
                             stValues += ",@PriceLevelFixedPercentage"
                         End If
@@ -945,6 +950,7 @@ ModError:
                 End If
 
             Catch ex As Exception
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
                 ' A failing row is logged together with its SQL text and skipped. The rows before
                 ' it stay written, so a load can end partly applied.
                 glog.LogEntry(gError, "Error Populating Access db. " & "ListID:" & li.ListID & ". " & _comando & " " & ex.Message, gMyName)
@@ -1006,19 +1012,19 @@ ModError:
                                 End If
 
                                 If rec.CustomPrice <> "" Then
-                                    .Parameters.AddWithValue("@CustomPrice", Convert.ToDecimal(rec.CustomPrice))
+                                    .Parameters.AddWithValue("@CustomPrice", Convert.ToDecimal(rec.CustomPrice, Globalization.CultureInfo.InvariantCulture))
                                     _dataStringTemp += ",CustomPrice"
                                     stValues += ",@CustomPrice"
                                 End If
 
                                 If rec.CustomPricePercent <> "" Then
-                                    .Parameters.AddWithValue("@CustomPricePercent", Convert.ToDecimal(rec.CustomPricePercent))
+                                    .Parameters.AddWithValue("@CustomPricePercent", Convert.ToDecimal(rec.CustomPricePercent, Globalization.CultureInfo.InvariantCulture))
                                     _dataStringTemp += ",CustomPricePercent"
                                     stValues += ",@CustomPricePercent"
                                 End If
 
                                 If rec.AdjustPercentage <> "" Then
-                                    .Parameters.AddWithValue("@AdjustPercentage", Convert.ToDecimal(rec.AdjustPercentage))
+                                    .Parameters.AddWithValue("@AdjustPercentage", Convert.ToDecimal(rec.AdjustPercentage, Globalization.CultureInfo.InvariantCulture))
                                     _dataStringTemp += ",AdjustPercentage"
                                     stValues += ",@AdjustPercentage"
                                 End If
@@ -1058,6 +1064,7 @@ ModError:
                         Next
 
                     Catch ex As Exception
+                        If commandAccess IsNot Nothing Then commandAccess.Dispose()
                         glog.LogEntry(gError, "Error Populating Access db. " & "ListID:" & li.ListID & ". " & _comando & " " & ex.Message, gMyName)
                         NewError(TableNameQB, "Populating Access", ex.Message)
                         Continue For
@@ -1101,11 +1108,12 @@ ModError:
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
                 'Finding if there is an ID already in the database
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     stSQL = "SELECT COUNT(*) FROM pricelevel WHERE ListID = @ListID"
                     commandSQL = New Data.SqlClient.SqlCommand(stSQL, oConnSQL)
                     commandSQL.Parameters.AddWithValue("@ListID", If(li.ListID, ""))
                     _countRecRef = commandSQL.ExecuteScalar()
+                    commandSQL.Dispose()
                 End If
 
                 ' The same count carry-over as in AccessPopulate applies: a skipped count reuses
@@ -1155,7 +1163,7 @@ ModError:
 
                         'One option for PriceLevelFixedPercentage
                         If li.PriceLevelFixedPercentage <> "" Then
-                            .Parameters.AddWithValue("@PriceLevelFixedPercentage", Convert.ToDecimal(li.PriceLevelFixedPercentage))
+                            .Parameters.AddWithValue("@PriceLevelFixedPercentage", Convert.ToDecimal(li.PriceLevelFixedPercentage, Globalization.CultureInfo.InvariantCulture))
                             _comando += ",PriceLevelFixedPercentage=@PriceLevelFixedPercentage"
                         End If
 
@@ -1174,6 +1182,7 @@ ModError:
                         'LSData
                         .Parameters.AddWithValue("@LSData", "")
                         _comando += ",LSData=@LSData"
+                        _comando = _comando.Replace("UPDATE pricelevel Set ,", "UPDATE pricelevel Set ")
 
 
                         If li.UserData <> "" Then
@@ -1182,10 +1191,8 @@ ModError:
                         End If
 
 
-                        If li.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", li.ListID)
-                            _comando += " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(li.ListID, ""))
+                        _comando += " WHERE ListID=@ListID"
 
 
                         .Connection = oConnSQL
@@ -1256,7 +1263,7 @@ ModError:
 
                         'One option for PriceLevelFixedPercentage
                         If li.PriceLevelFixedPercentage <> "" Then
-                            .Parameters.AddWithValue("@PriceLevelFixedPercentage", Convert.ToDecimal(li.PriceLevelFixedPercentage))
+                            .Parameters.AddWithValue("@PriceLevelFixedPercentage", Convert.ToDecimal(li.PriceLevelFixedPercentage, Globalization.CultureInfo.InvariantCulture))
                             _dataStringTemp += ",PriceLevelFixedPercentage"
                             stValues += ",@PriceLevelFixedPercentage"
                         End If
@@ -1295,6 +1302,7 @@ ModError:
                 End If
 
             Catch ex As Exception
+                If commandSQL IsNot Nothing Then commandSQL.Dispose()
                 glog.LogEntry(gError, "Error Populating Sql server db. " & "ListID:" & li.ListID & ". " & _comando & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating Sql server db", ex.Message)
                 Continue For
@@ -1349,19 +1357,19 @@ ModError:
                                 End If
 
                                 If rec.CustomPrice <> "" Then
-                                    .Parameters.AddWithValue("@CustomPrice", Convert.ToDecimal(rec.CustomPrice))
+                                    .Parameters.AddWithValue("@CustomPrice", Convert.ToDecimal(rec.CustomPrice, Globalization.CultureInfo.InvariantCulture))
                                     _dataStringTemp += ",CustomPrice"
                                     stValues += ",@CustomPrice"
                                 End If
 
                                 If rec.CustomPricePercent <> "" Then
-                                    .Parameters.AddWithValue("@CustomPricePercent", Convert.ToDecimal(rec.CustomPricePercent))
+                                    .Parameters.AddWithValue("@CustomPricePercent", Convert.ToDecimal(rec.CustomPricePercent, Globalization.CultureInfo.InvariantCulture))
                                     _dataStringTemp += ",CustomPricePercent"
                                     stValues += ",@CustomPricePercent"
                                 End If
 
                                 If rec.AdjustPercentage <> "" Then
-                                    .Parameters.AddWithValue("@AdjustPercentage", Convert.ToDecimal(rec.AdjustPercentage))
+                                    .Parameters.AddWithValue("@AdjustPercentage", Convert.ToDecimal(rec.AdjustPercentage, Globalization.CultureInfo.InvariantCulture))
                                     _dataStringTemp += ",AdjustPercentage"
                                     stValues += ",@AdjustPercentage"
                                 End If
@@ -1398,6 +1406,7 @@ ModError:
                         Next
 
                     Catch ex As Exception
+                        If commandSQL IsNot Nothing Then commandSQL.Dispose()
                         glog.LogEntry(gError, "Error Populating Sql server db. " & "ListID:" & li.ListID & ". " & _comando & " " & ex.Message, gMyName)
                         NewError(TableNameQB, "Populating Sql server db", ex.Message)
                         Continue For
@@ -1441,11 +1450,12 @@ ModError:
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
                 'Finding if there is an ID already in the database
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     stSQL = "SELECT COUNT(*) FROM pricelevel WHERE ListID = @ListID"
                     commandMySQL = New MySql.Data.MySqlClient.MySqlCommand(stSQL, oConnMySQL)
                     commandMySQL.Parameters.AddWithValue("@ListID", If(li.ListID, ""))
                     _countRecRef = commandMySQL.ExecuteScalar()
+                    commandMySQL.Dispose()
                 End If
 
                 ' A skipped count reuses the previous row's value, as in the other writers.
@@ -1494,7 +1504,7 @@ ModError:
 
                         'One option for PriceLevelFixedPercentage
                         If li.PriceLevelFixedPercentage <> "" Then
-                            .Parameters.AddWithValue("@PriceLevelFixedPercentage", Convert.ToDecimal(li.PriceLevelFixedPercentage))
+                            .Parameters.AddWithValue("@PriceLevelFixedPercentage", Convert.ToDecimal(li.PriceLevelFixedPercentage, Globalization.CultureInfo.InvariantCulture))
                             _comando += ",PriceLevelFixedPercentage=@PriceLevelFixedPercentage"
                         End If
 
@@ -1513,6 +1523,7 @@ ModError:
                         'LSData
                         .Parameters.AddWithValue("@LSData", "")
                         _comando += ",LSData=@LSData"
+                        _comando = _comando.Replace("UPDATE pricelevel Set ,", "UPDATE pricelevel Set ")
 
 
                         If li.UserData <> "" Then
@@ -1521,10 +1532,8 @@ ModError:
                         End If
 
 
-                        If li.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", li.ListID)
-                            _comando += " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(li.ListID, ""))
+                        _comando += " WHERE ListID=@ListID"
 
 
                         .Connection = oConnMySQL
@@ -1595,7 +1604,7 @@ ModError:
 
                         'One option for PriceLevelFixedPercentage
                         If li.PriceLevelFixedPercentage <> "" Then
-                            .Parameters.AddWithValue("@PriceLevelFixedPercentage", Convert.ToDecimal(li.PriceLevelFixedPercentage))
+                            .Parameters.AddWithValue("@PriceLevelFixedPercentage", Convert.ToDecimal(li.PriceLevelFixedPercentage, Globalization.CultureInfo.InvariantCulture))
                             _dataStringTemp += ",PriceLevelFixedPercentage"
                             stValues += ",@PriceLevelFixedPercentage"
                         End If
@@ -1634,6 +1643,7 @@ ModError:
                 End If
 
             Catch ex As Exception
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 glog.LogEntry(gError, "Error Populating MySQL server db. " & "ListID:" & li.ListID & ". " & _comando & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating MySQL server db", ex.Message)
                 Continue For
@@ -1688,19 +1698,19 @@ ModError:
                                 End If
 
                                 If rec.CustomPrice <> "" Then
-                                    .Parameters.AddWithValue("@CustomPrice", Convert.ToDecimal(rec.CustomPrice))
+                                    .Parameters.AddWithValue("@CustomPrice", Convert.ToDecimal(rec.CustomPrice, Globalization.CultureInfo.InvariantCulture))
                                     _dataStringTemp += ",CustomPrice"
                                     stValues += ",@CustomPrice"
                                 End If
 
                                 If rec.CustomPricePercent <> "" Then
-                                    .Parameters.AddWithValue("@CustomPricePercent", Convert.ToDecimal(rec.CustomPricePercent))
+                                    .Parameters.AddWithValue("@CustomPricePercent", Convert.ToDecimal(rec.CustomPricePercent, Globalization.CultureInfo.InvariantCulture))
                                     _dataStringTemp += ",CustomPricePercent"
                                     stValues += ",@CustomPricePercent"
                                 End If
 
                                 If rec.AdjustPercentage <> "" Then
-                                    .Parameters.AddWithValue("@AdjustPercentage", Convert.ToDecimal(rec.AdjustPercentage))
+                                    .Parameters.AddWithValue("@AdjustPercentage", Convert.ToDecimal(rec.AdjustPercentage, Globalization.CultureInfo.InvariantCulture))
                                     _dataStringTemp += ",AdjustPercentage"
                                     stValues += ",@AdjustPercentage"
                                 End If
@@ -1737,6 +1747,7 @@ ModError:
                         Next
 
                     Catch ex As Exception
+                        If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                         glog.LogEntry(gError, "Error Populating MySQL server db. " & "ListID:" & li.ListID & ". " & _comando & " " & ex.Message, gMyName)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message)
                         Continue For
@@ -1780,11 +1791,12 @@ ModError:
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
                 'Finding if there is an ID already in the database
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     stSQL = "SELECT COUNT(*) FROM pricelevel WHERE ListID = :ListID"
                     commandOracle = New Oracle.ManagedDataAccess.Client.OracleCommand(stSQL, oConnOracle)
                     commandOracle.Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", If(li.ListID, "")))
                     _countRecRef = commandOracle.ExecuteScalar()
+                    commandOracle.Dispose()
                 End If
 
                 ' A skipped count reuses the previous row's value. ExecuteScalar returns COUNT as
@@ -1838,7 +1850,7 @@ ModError:
 
                         'One option for PriceLevelFixedPercentage
                         If li.PriceLevelFixedPercentage <> "" Then
-                            .Parameters.Add(new Oracle.ManagedDataAccess.Client.OracleParameter ("PriceLevelFixedPercentage", Convert.ToDecimal(li.PriceLevelFixedPercentage)))
+                            .Parameters.Add(new Oracle.ManagedDataAccess.Client.OracleParameter ("PriceLevelFixedPercentage", Convert.ToDecimal(li.PriceLevelFixedPercentage, Globalization.CultureInfo.InvariantCulture)))
                             _comando += ",PriceLevelFixedPercentage=:PriceLevelFixedPercentage"
                         End If
 
@@ -1857,6 +1869,7 @@ ModError:
                         'LSData
                         .Parameters.Add(new Oracle.ManagedDataAccess.Client.OracleParameter ("LSData", ""))
                         _comando += ",LSData=:LSData"
+                        _comando = _comando.Replace("UPDATE pricelevel Set ,", "UPDATE pricelevel Set ")
 
 
                         If li.UserData <> "" Then
@@ -1865,10 +1878,8 @@ ModError:
                         End If
 
 
-                        If li.ListID <> "" Then
-                            .Parameters.Add(new Oracle.ManagedDataAccess.Client.OracleParameter ("ListID", li.ListID))
-                            _comando += " WHERE ListID=:ListID"
-                        End If
+                        .Parameters.Add(new Oracle.ManagedDataAccess.Client.OracleParameter ("ListID", If(li.ListID, "")))
+                        _comando += " WHERE ListID=:ListID"
 
 
                         .Connection = oConnOracle
@@ -1941,7 +1952,7 @@ ModError:
 
                         'One option for PriceLevelFixedPercentage
                         If li.PriceLevelFixedPercentage <> "" Then
-                            .Parameters.Add(new Oracle.ManagedDataAccess.Client.OracleParameter ("PriceLevelFixedPercentage", Convert.ToDecimal(li.PriceLevelFixedPercentage)))
+                            .Parameters.Add(new Oracle.ManagedDataAccess.Client.OracleParameter ("PriceLevelFixedPercentage", Convert.ToDecimal(li.PriceLevelFixedPercentage, Globalization.CultureInfo.InvariantCulture)))
                             _dataStringTemp += ",PriceLevelFixedPercentage"
                             stValues += ",:PriceLevelFixedPercentage"
                         End If
@@ -1980,6 +1991,7 @@ ModError:
                 End If
 
             Catch ex As Exception
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
                 glog.LogEntry(gError, "Error Populating Oracle  db. " & "ListID:" & li.ListID & ". " & _comando & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating Oracle  db", ex.Message)
                 Continue For
@@ -2034,19 +2046,19 @@ ModError:
                                 End If
 
                                 If rec.CustomPrice <> "" Then
-                                    .Parameters.Add(new Oracle.ManagedDataAccess.Client.OracleParameter ("CustomPrice", Convert.ToDecimal(rec.CustomPrice)))
+                                    .Parameters.Add(new Oracle.ManagedDataAccess.Client.OracleParameter ("CustomPrice", Convert.ToDecimal(rec.CustomPrice, Globalization.CultureInfo.InvariantCulture)))
                                     _dataStringTemp += ",CustomPrice"
                                     stValues += ",:CustomPrice"
                                 End If
 
                                 If rec.CustomPricePercent <> "" Then
-                                    .Parameters.Add(new Oracle.ManagedDataAccess.Client.OracleParameter ("CustomPricePercent", Convert.ToDecimal(rec.CustomPricePercent)))
+                                    .Parameters.Add(new Oracle.ManagedDataAccess.Client.OracleParameter ("CustomPricePercent", Convert.ToDecimal(rec.CustomPricePercent, Globalization.CultureInfo.InvariantCulture)))
                                     _dataStringTemp += ",CustomPricePercent"
                                     stValues += ",:CustomPricePercent"
                                 End If
 
                                 If rec.AdjustPercentage <> "" Then
-                                    .Parameters.Add(new Oracle.ManagedDataAccess.Client.OracleParameter ("AdjustPercentage", Convert.ToDecimal(rec.AdjustPercentage)))
+                                    .Parameters.Add(new Oracle.ManagedDataAccess.Client.OracleParameter ("AdjustPercentage", Convert.ToDecimal(rec.AdjustPercentage, Globalization.CultureInfo.InvariantCulture)))
                                     _dataStringTemp += ",AdjustPercentage"
                                     stValues += ",:AdjustPercentage"
                                 End If
@@ -2083,6 +2095,7 @@ ModError:
                         Next
 
                     Catch ex As Exception
+                        If commandOracle IsNot Nothing Then commandOracle.Dispose()
                         glog.LogEntry(gError, "Error Populating Oracle  db. " & "ListID:" & li.ListID & ". " & _comando & " " & ex.Message, gMyName)
                         NewError(TableNameQB, "Populating Oracle  db", ex.Message)
                         Continue For
