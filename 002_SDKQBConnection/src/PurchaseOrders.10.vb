@@ -46,10 +46,10 @@ Partial Public Class PurchaseOrders
                 RaiseEvent StatusEvent("Sending to database: " + "PurchaseOrder")
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
-                ' The existence query runs only when user data fields are supported or no append
-                ' mode is set. In every other case the branch below reuses whatever rows last
-                ' held.
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                ' The existence query runs only when user data fields are supported, no append mode
+                ' is set or RefreshFromQB is writing. In every other case the branch below reuses
+                ' whatever rows last held.
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     sql = "SELECT COUNT(*) FROM purchaseorder WHERE TxnID = @TxnID"
                     commandSQL = New SqlCommand(sql, oConnSQL)
                     ' If() replaces a Nothing TxnID with an empty string, so the parameter always
@@ -60,6 +60,7 @@ Partial Public Class PurchaseOrders
                     ' COUNT(*) comes back from ExecuteScalar as a boxed Integer. Any value above 0
                     ' means a row with this TxnID already exists.
                     rows = commandSQL.ExecuteScalar()
+                    commandSQL.Dispose()
                 End If
 
                 ' Any positive count takes the update path. This includes several rows sharing one
@@ -309,11 +310,9 @@ Partial Public Class PurchaseOrders
                         End If
 
                         If item.TotalAmount <> "" Then
-                            ' Convert.ToDecimal reads the text with the current culture. "12.50"
-                            ' gives 12.50 where the period is the decimal separator. Where the
-                            ' period is the group separator and the comma the decimal one, the
-                            ' same text gives 1250.
-                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(item.TotalAmount))
+                            ' Convert.ToDecimal reads the text with the invariant culture, so
+                            ' "12.50" gives 12.50 whatever the machine's regional settings.
+                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(item.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                             sqlcmd = sqlcmd + ",TotalAmount=@TotalAmount"
                         End If
 
@@ -329,13 +328,13 @@ Partial Public Class PurchaseOrders
 
                         If item.ExchangeRate <> "" Then
                             ' ExchangeRate and TotalAmountInHomeCurrency go through the same
-                            ' culture-dependent decimal parse as TotalAmount.
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(item.ExchangeRate))
+                            ' invariant-culture decimal parse as TotalAmount.
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(item.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             sqlcmd = sqlcmd + ",ExchangeRate=@ExchangeRate"
                         End If
 
                         If item.TotalAmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(item.TotalAmountInHomeCurrency))
+                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(item.TotalAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             sqlcmd = sqlcmd + ",TotalAmountInHomeCurrency=@TotalAmountInHomeCurrency"
                         End If
 
@@ -485,6 +484,7 @@ Partial Public Class PurchaseOrders
                         ' new row gets the column's default.
                         .Parameters.AddWithValue("@LSData", "")
                         sqlcmd = sqlcmd + ",LSData=@LSData"
+                        sqlcmd = sqlcmd.Replace("UPDATE purchaseorder Set ,", "UPDATE purchaseorder Set ")
 
                         ' UserData follows the skip-when-empty rule, so an existing value survives
                         ' an order that brings none.
@@ -495,10 +495,8 @@ Partial Public Class PurchaseOrders
 
                         ' The WHERE clause has to be the last text appended. Any SET item added
                         ' below this point would land behind the WHERE and break the statement.
-                        If item.TxnID <> "" Then
-                            .Parameters.AddWithValue("@TxnID", item.TxnID)
-                            sqlcmd = sqlcmd + " WHERE TxnID=@TxnID"
-                        End If
+                        .Parameters.AddWithValue("@TxnID", If(item.TxnID, ""))
+                        sqlcmd = sqlcmd + " WHERE TxnID=@TxnID"
 
                         ' Connection and text are set after all parameters are added. The
                         ' statement runs as plain text on the shared connection.
@@ -807,7 +805,7 @@ Partial Public Class PurchaseOrders
                         End If
 
                         If item.TotalAmount <> "" Then
-                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(item.TotalAmount))
+                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(item.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                             sqlcmd2 = sqlcmd2 + ",TotalAmount"
                             sqlcmd3 = sqlcmd3 + ",@TotalAmount"
                         End If
@@ -825,13 +823,13 @@ Partial Public Class PurchaseOrders
                         End If
 
                         If item.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(item.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(item.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             sqlcmd2 = sqlcmd2 + ",ExchangeRate"
                             sqlcmd3 = sqlcmd3 + ",@ExchangeRate"
                         End If
 
                         If item.TotalAmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(item.TotalAmountInHomeCurrency))
+                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(item.TotalAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             sqlcmd2 = sqlcmd2 + ",TotalAmountInHomeCurrency"
                             sqlcmd3 = sqlcmd3 + ",@TotalAmountInHomeCurrency"
                         End If
@@ -1006,7 +1004,7 @@ Partial Public Class PurchaseOrders
 
                         ' An order carrying only TxnID and TxnDate gives "INSERT INTO
                         ' purchaseorder ( TxnID,TxnDate ) VALUES ( @TxnID,@TxnDate )".
-                        sqlcmd = sqlcmd + sqlcmd2 + " ) VALUES ( " + sqlcmd3 + " )"
+                        sqlcmd = sqlcmd + sqlcmd2.TrimStart(","c) + " ) VALUES ( " + sqlcmd3.TrimStart(","c) + " )"
 
                         .Connection = oConnSQL
                         .CommandType = CommandType.Text
@@ -1020,6 +1018,7 @@ Partial Public Class PurchaseOrders
 
                 End If
             Catch ex As Exception
+                If commandSQL IsNot Nothing Then commandSQL.Dispose()
                 ' sqlcmd holds the statement as far as it was built when the failure happened.
                 ' Only this order is skipped, and the loop carries on with the next one.
                 glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" + item.TxnID + ". " + sqlcmd + " " + ex.Message, gMyName, False)
@@ -1104,9 +1103,9 @@ Partial Public Class PurchaseOrders
                                 End If
 
                                 If linkedTxn.Amount <> "" Then
-                                    ' Amount goes through the culture-dependent decimal parse; an
+                                    ' Amount goes through the invariant-culture decimal parse; an
                                     ' unreadable value ends this order's linked pass.
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(linkedTxn.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(linkedTxn.Amount, Globalization.CultureInfo.InvariantCulture))
                                     sqlcmd2 = sqlcmd2 + ",Amount"
                                     sqlcmd3 = sqlcmd3 + ",@Amount"
                                 End If
@@ -1130,7 +1129,7 @@ Partial Public Class PurchaseOrders
 
                                 ' With only TxnID and TxnType present this gives "INSERT INTO
                                 ' linkedtxnret ( TxnID,TxnType ) VALUES ( @TxnID,@TxnType )".
-                                sqlcmd = sqlcmd + sqlcmd2 + " ) VALUES ( " + sqlcmd3 + " )"
+                                sqlcmd = sqlcmd + sqlcmd2.TrimStart(","c) + " ) VALUES ( " + sqlcmd3.TrimStart(","c) + " )"
 
                                 .Connection = oConnSQL
                                 .CommandType = CommandType.Text
@@ -1142,6 +1141,7 @@ Partial Public Class PurchaseOrders
 
                         Next
                     Catch ex As Exception
+                        If commandSQL IsNot Nothing Then commandSQL.Dispose()
                         ' One failure ends this order's linked transactions and is logged under
                         ' the order's TxnID; the pass continues with the next order.
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" + item.TxnID + ". " + sqlcmd + " " + ex.Message, gMyName, False)
@@ -1221,9 +1221,9 @@ Partial Public Class PurchaseOrders
                                 If purchaseOrderLineRet.Quantity <> "" Then
                                     ' Quantity, Rate, Amount, ReceivedQuantity and
                                     ' UnbilledQuantity all pass through Convert.ToDecimal with the
-                                    ' current culture. One unreadable value ends this order's line
+                                    ' invariant culture. One unreadable value ends this order's line
                                     ' pass.
-                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(purchaseOrderLineRet.Quantity))
+                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(purchaseOrderLineRet.Quantity, Globalization.CultureInfo.InvariantCulture))
                                     sqlcmd2 = sqlcmd2 + ",Quantity"
                                     sqlcmd3 = sqlcmd3 + ",@Quantity"
                                 End If
@@ -1247,7 +1247,7 @@ Partial Public Class PurchaseOrders
                                 End If
 
                                 If purchaseOrderLineRet.Rate <> "" Then
-                                    .Parameters.AddWithValue("@Rate", Convert.ToDecimal(purchaseOrderLineRet.Rate))
+                                    .Parameters.AddWithValue("@Rate", Convert.ToDecimal(purchaseOrderLineRet.Rate, Globalization.CultureInfo.InvariantCulture))
                                     sqlcmd2 = sqlcmd2 + ",Rate"
                                     sqlcmd3 = sqlcmd3 + ",@Rate"
                                 End If
@@ -1265,7 +1265,7 @@ Partial Public Class PurchaseOrders
                                 End If
 
                                 If purchaseOrderLineRet.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(purchaseOrderLineRet.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(purchaseOrderLineRet.Amount, Globalization.CultureInfo.InvariantCulture))
                                     sqlcmd2 = sqlcmd2 + ",Amount"
                                     sqlcmd3 = sqlcmd3 + ",@Amount"
                                 End If
@@ -1304,7 +1304,7 @@ Partial Public Class PurchaseOrders
                                 End If
 
                                 If purchaseOrderLineRet.ReceivedQuantity <> "" Then
-                                    .Parameters.AddWithValue("@ReceivedQuantity", Convert.ToDecimal(purchaseOrderLineRet.ReceivedQuantity))
+                                    .Parameters.AddWithValue("@ReceivedQuantity", Convert.ToDecimal(purchaseOrderLineRet.ReceivedQuantity, Globalization.CultureInfo.InvariantCulture))
                                     sqlcmd2 = sqlcmd2 + ",ReceivedQuantity"
                                     sqlcmd3 = sqlcmd3 + ",@ReceivedQuantity"
                                 End If
@@ -1336,7 +1336,7 @@ Partial Public Class PurchaseOrders
                                 End If
 
                                 If purchaseOrderLineRet.UnbilledQuantity <> "" Then
-                                    .Parameters.AddWithValue("@UnbilledQuantity", Convert.ToDecimal(purchaseOrderLineRet.UnbilledQuantity))
+                                    .Parameters.AddWithValue("@UnbilledQuantity", Convert.ToDecimal(purchaseOrderLineRet.UnbilledQuantity, Globalization.CultureInfo.InvariantCulture))
                                     sqlcmd2 = sqlcmd2 + ",UnbilledQuantity"
                                     sqlcmd3 = sqlcmd3 + ",@UnbilledQuantity"
                                 End If
@@ -1465,7 +1465,7 @@ Partial Public Class PurchaseOrders
                                     sqlcmd3 = sqlcmd3 + ",@SeqNum"
                                 End If
 
-                                sqlcmd = sqlcmd + sqlcmd2 + " ) VALUES ( " + sqlcmd3 + " )"
+                                sqlcmd = sqlcmd + sqlcmd2.TrimStart(","c) + " ) VALUES ( " + sqlcmd3.TrimStart(","c) + " )"
 
                                 .Connection = oConnSQL
                                 .CommandType = CommandType.Text
@@ -1477,6 +1477,7 @@ Partial Public Class PurchaseOrders
 
                         Next
                     Catch ex As Exception
+                        If commandSQL IsNot Nothing Then commandSQL.Dispose()
                         ' One failure ends this order's remaining lines and is logged under the
                         ' order's TxnID. Lines inserted before the failure stay.
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" + item.TxnID + ". " + sqlcmd + " " + ex.Message, gMyName, False)
@@ -1546,7 +1547,7 @@ Partial Public Class PurchaseOrders
                                 End If
 
                                 If purchaseOrderLineGroupRet.Quantity <> "" Then
-                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(purchaseOrderLineGroupRet.Quantity))
+                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(purchaseOrderLineGroupRet.Quantity, Globalization.CultureInfo.InvariantCulture))
                                     sqlcmd2 = sqlcmd2 + ",Quantity"
                                     sqlcmd3 = sqlcmd3 + ",@Quantity"
                                 End If
@@ -1559,8 +1560,8 @@ Partial Public Class PurchaseOrders
 
                                 If purchaseOrderLineGroupRet.TotalAmount <> "" Then
                                     ' TotalAmount and Quantity go through the same
-                                    ' culture-dependent decimal parse as the line amounts.
-                                    .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(purchaseOrderLineGroupRet.TotalAmount))
+                                    ' invariant-culture decimal parse as the line amounts.
+                                    .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(purchaseOrderLineGroupRet.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                                     sqlcmd2 = sqlcmd2 + ",TotalAmount"
                                     sqlcmd3 = sqlcmd3 + ",@TotalAmount"
                                 End If
@@ -1682,7 +1683,7 @@ Partial Public Class PurchaseOrders
                                     sqlcmd3 = sqlcmd3 + ",@SeqNum"
                                 End If
 
-                                sqlcmd = sqlcmd + sqlcmd2 + " ) VALUES ( " + sqlcmd3 + " )"
+                                sqlcmd = sqlcmd + sqlcmd2.TrimStart(","c) + " ) VALUES ( " + sqlcmd3.TrimStart(","c) + " )"
 
                                 .Connection = oConnSQL
                                 .CommandType = CommandType.Text
@@ -1694,6 +1695,7 @@ Partial Public Class PurchaseOrders
 
                         Next
                     Catch ex As Exception
+                        If commandSQL IsNot Nothing Then commandSQL.Dispose()
                         ' One failure ends this order's remaining groups; the pass goes on with
                         ' the next order.
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" + item.TxnID + ". " + sqlcmd + " " + ex.Message, gMyName, False)

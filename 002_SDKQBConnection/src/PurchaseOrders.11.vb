@@ -51,10 +51,10 @@ Partial Public Class PurchaseOrders
                 RaiseEvent StatusEvent("Sending to database: PurchaseOrder")
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
-                ' The existence lookup runs only when user data fields are supported or no append
-                ' mode is set. Its result in iCount decides below between the UPDATE path and the
-                ' INSERT path.
-                If gSupportUserDataField Or gAppendData = "" Then
+                ' The existence lookup runs only when user data fields are supported, no append mode
+                ' is set or RefreshFromQB is writing. Its result in iCount decides below between the
+                ' UPDATE path and the INSERT path.
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     sSQLCmd = "SELECT COUNT(*) FROM purchaseorder WHERE TxnID = @TxnID"
 
                     'See if this record already exist in the database.
@@ -65,6 +65,7 @@ Partial Public Class PurchaseOrders
                     ' COUNT(*) comes back from MySQL as a 64-bit integer boxed in iCount. Because
                     ' iCount is an Object, the "> 0" test below is resolved at run time.
                     iCount = commandMySQL.ExecuteScalar()
+                    commandMySQL.Dispose()
                 End If
 
                 ' A count above zero means a row with this TxnID is already stored. Since the
@@ -274,10 +275,10 @@ Partial Public Class PurchaseOrders
                             sSQLIns = sSQLIns & ",FOB=@FOB"
                         End If
                         If purchaseOrderObject.TotalAmount <> "" Then
-                            ' Convert.ToDecimal follows the current culture's decimal separator,
-                            ' so "1,500" may read as one thousand five hundred on one machine and
-                            ' one and a half on another. Text it cannot parse skips the record.
-                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(purchaseOrderObject.TotalAmount))
+                            ' Convert.ToDecimal follows the invariant culture's decimal separator,
+                            ' so "1500.50" reads the same on every machine. Text it cannot parse
+                            ' skips the record.
+                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(purchaseOrderObject.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                             sSQLIns = sSQLIns & ",TotalAmount=@TotalAmount"
                         End If
                         If purchaseOrderObject.CurrencyRef_ListID <> "" Then
@@ -291,11 +292,11 @@ Partial Public Class PurchaseOrders
                         If purchaseOrderObject.ExchangeRate <> "" Then
                             ' ExchangeRate and TotalAmountInHomeCurrency follow the same decimal
                             ' parsing as TotalAmount, so one bad number skips the record.
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(purchaseOrderObject.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(purchaseOrderObject.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             sSQLIns = sSQLIns & ",ExchangeRate=@ExchangeRate"
                         End If
                         If purchaseOrderObject.TotalAmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(purchaseOrderObject.TotalAmountInHomeCurrency))
+                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(purchaseOrderObject.TotalAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             sSQLIns = sSQLIns & ",TotalAmountInHomeCurrency=@TotalAmountInHomeCurrency"
                         End If
                         If purchaseOrderObject.Memo <> "" Then
@@ -416,6 +417,7 @@ Partial Public Class PurchaseOrders
                         ' names LSData, so new rows get the column default.
                         .Parameters.AddWithValue("@LSData", "")
                         sSQLIns = sSQLIns & ",LSData=@LSData"
+                        sSQLIns = sSQLIns.Replace("UPDATE purchaseorder Set ,", "UPDATE purchaseorder Set ")
 
                         'With an UPDATE, this needs to be last
                         If purchaseOrderObject.UserData <> "" Then
@@ -427,10 +429,8 @@ Partial Public Class PurchaseOrders
                         ' The WHERE clause is appended after every SET field, UserData included,
                         ' because nothing may follow it in the statement. It matches on the same
                         ' TxnID that the existence check counted.
-                        If purchaseOrderObject.TxnID <> "" Then
-                            .Parameters.AddWithValue("@TxnID", purchaseOrderObject.TxnID)
-                            sSQLIns = sSQLIns & " WHERE TxnID=@TxnID"
-                        End If
+                        .Parameters.AddWithValue("@TxnID", If(purchaseOrderObject.TxnID, ""))
+                        sSQLIns = sSQLIns & " WHERE TxnID=@TxnID"
 
                         ' The connection and text are set only after all parameters are added.
                         ' Parameters match the @ names in the text by name, so the order of the
@@ -700,7 +700,7 @@ Partial Public Class PurchaseOrders
                         If purchaseOrderObject.TotalAmount <> "" Then
                             ' Decimal fields on insert parse exactly as on update; a value
                             ' rejected here skips the insert of this order.
-                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(purchaseOrderObject.TotalAmount))
+                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(purchaseOrderObject.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                             sSQLField = sSQLField & ",TotalAmount"
                             sSQLValue = sSQLValue & ",@TotalAmount"
                         End If
@@ -715,12 +715,12 @@ Partial Public Class PurchaseOrders
                             sSQLValue = sSQLValue & ",@CurrencyRef_FullName"
                         End If
                         If purchaseOrderObject.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(purchaseOrderObject.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(purchaseOrderObject.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             sSQLField = sSQLField & ",ExchangeRate"
                             sSQLValue = sSQLValue & ",@ExchangeRate"
                         End If
                         If purchaseOrderObject.TotalAmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(purchaseOrderObject.TotalAmountInHomeCurrency))
+                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(purchaseOrderObject.TotalAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             sSQLField = sSQLField & ",TotalAmountInHomeCurrency"
                             sSQLValue = sSQLValue & ",@TotalAmountInHomeCurrency"
                         End If
@@ -872,7 +872,7 @@ Partial Public Class PurchaseOrders
                         ' The column list and the value list are built in step, so the nth column
                         ' always pairs with the nth placeholder. A new field must be added to both
                         ' lists inside the same If block.
-                        sSQLIns = sSQLIns & sSQLField & " ) VALUES ( " & sSQLValue & " )"
+                        sSQLIns = sSQLIns & sSQLField.TrimStart(","c) & " ) VALUES ( " & sSQLValue.TrimStart(","c) & " )"
 
                         .Connection = oConnMySQL
                         .CommandType = CommandType.Text
@@ -891,6 +891,7 @@ Partial Public Class PurchaseOrders
                     GlobalVariable.gRowsAdded += 1
                 End If
             Catch ex As Exception
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 ' The log line carries the TxnID and the statement text with its @ names, not the
                 ' parameter values. NewError then reports the same message under TableNameQB, and
                 ' the loop continues with the next order.
@@ -981,9 +982,9 @@ Partial Public Class PurchaseOrders
                                     sSQLValue = sSQLValue & ",@LinkType"
                                 End If
                                 If linkedTxnObj.Amount <> "" Then
-                                    ' A linked amount uses the same culture-dependent decimal
+                                    ' A linked amount uses the same invariant-culture decimal
                                     ' parsing as the parent totals.
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(linkedTxnObj.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(linkedTxnObj.Amount, Globalization.CultureInfo.InvariantCulture))
                                     sSQLField = sSQLField & ",Amount"
                                     sSQLValue = sSQLValue & ",@Amount"
                                 End If
@@ -1008,7 +1009,7 @@ Partial Public Class PurchaseOrders
                                 ' TxnID, TxnType, PARENT_IDKEY and SeqNum 2 filled, the text is
                                 ' "INSERT INTO linkedtxnret ( TxnID,TxnType,PARENT_IDKEY,SeqNum )
                                 ' VALUES ( @TxnID,@TxnType,@PARENT_IDKEY,@SeqNum )".
-                                sSQLIns = sSQLIns & sSQLField & " ) VALUES ( " & sSQLValue & " )"
+                                sSQLIns = sSQLIns & sSQLField.TrimStart(","c) & " ) VALUES ( " & sSQLValue.TrimStart(","c) & " )"
 
                                 .Connection = oConnMySQL
                                 .CommandType = CommandType.Text
@@ -1021,6 +1022,7 @@ Partial Public Class PurchaseOrders
                             commandMySQL.Dispose()
                         Next
                     Catch ex As Exception
+                        If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                         ' sSQLIns holds the last statement built, so when the delete itself fails,
                         ' the logged text comes from an earlier statement. A failure here stops
                         ' only this order's linked transactions; the pass goes on to the next
@@ -1104,7 +1106,7 @@ Partial Public Class PurchaseOrders
                                     ' UnbilledQuantity all go through Convert.ToDecimal. Any one
                                     ' that cannot be parsed stops the remaining lines of this
                                     ' order.
-                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(purchaseOrderLineRetObj.Quantity))
+                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(purchaseOrderLineRetObj.Quantity, Globalization.CultureInfo.InvariantCulture))
                                     sSQLField = sSQLField & ",Quantity"
                                     sSQLValue = sSQLValue & ",@Quantity"
                                 End If
@@ -1124,7 +1126,7 @@ Partial Public Class PurchaseOrders
                                     sSQLValue = sSQLValue & ",@OverrideUOMSetRef_FullName"
                                 End If
                                 If purchaseOrderLineRetObj.Rate <> "" Then
-                                    .Parameters.AddWithValue("@Rate", Convert.ToDecimal(purchaseOrderLineRetObj.Rate))
+                                    .Parameters.AddWithValue("@Rate", Convert.ToDecimal(purchaseOrderLineRetObj.Rate, Globalization.CultureInfo.InvariantCulture))
                                     sSQLField = sSQLField & ",Rate"
                                     sSQLValue = sSQLValue & ",@Rate"
                                 End If
@@ -1139,7 +1141,7 @@ Partial Public Class PurchaseOrders
                                     sSQLValue = sSQLValue & ",@ClassRef_FullName"
                                 End If
                                 If purchaseOrderLineRetObj.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(purchaseOrderLineRetObj.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(purchaseOrderLineRetObj.Amount, Globalization.CultureInfo.InvariantCulture))
                                     sSQLField = sSQLField & ",Amount"
                                     sSQLValue = sSQLValue & ",@Amount"
                                 End If
@@ -1171,7 +1173,7 @@ Partial Public Class PurchaseOrders
                                     sSQLValue = sSQLValue & ",@SalesTaxCodeRef_FullName"
                                 End If
                                 If purchaseOrderLineRetObj.ReceivedQuantity <> "" Then
-                                    .Parameters.AddWithValue("@ReceivedQuantity", Convert.ToDecimal(purchaseOrderLineRetObj.ReceivedQuantity))
+                                    .Parameters.AddWithValue("@ReceivedQuantity", Convert.ToDecimal(purchaseOrderLineRetObj.ReceivedQuantity, Globalization.CultureInfo.InvariantCulture))
                                     sSQLField = sSQLField & ",ReceivedQuantity"
                                     sSQLValue = sSQLValue & ",@ReceivedQuantity"
                                 End If
@@ -1199,7 +1201,7 @@ Partial Public Class PurchaseOrders
                                     sSQLValue = sSQLValue & ",@IsManuallyClosed"
                                 End If
                                 If purchaseOrderLineRetObj.UnbilledQuantity <> "" Then
-                                    .Parameters.AddWithValue("@UnbilledQuantity", Convert.ToDecimal(purchaseOrderLineRetObj.UnbilledQuantity))
+                                    .Parameters.AddWithValue("@UnbilledQuantity", Convert.ToDecimal(purchaseOrderLineRetObj.UnbilledQuantity, Globalization.CultureInfo.InvariantCulture))
                                     sSQLField = sSQLField & ",UnbilledQuantity"
                                     sSQLValue = sSQLValue & ",@UnbilledQuantity"
                                 End If
@@ -1315,7 +1317,7 @@ Partial Public Class PurchaseOrders
                                 ' purchaseorderlineret (
                                 ' TxnLineID,ItemRef_ListID,Quantity,PARENT_IDKEY ) VALUES (
                                 ' @TxnLineID,@ItemRef_ListID,@Quantity,@PARENT_IDKEY )".
-                                sSQLIns = sSQLIns & sSQLField & " ) VALUES ( " & sSQLValue & " )"
+                                sSQLIns = sSQLIns & sSQLField.TrimStart(","c) & " ) VALUES ( " & sSQLValue.TrimStart(","c) & " )"
 
                                 .Connection = oConnMySQL
                                 .CommandType = CommandType.Text
@@ -1327,6 +1329,7 @@ Partial Public Class PurchaseOrders
                             commandMySQL.Dispose()
                         Next
                     Catch ex As Exception
+                        If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                         ' A failure stops only this order's remaining lines. The line group pass
                         ' below still runs for every order.
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & purchaseOrderObject.TxnID & ". " & sSQLIns & " " & ex.Message, gMyName, False)
@@ -1395,9 +1398,9 @@ Partial Public Class PurchaseOrders
                                     sSQLValue = sSQLValue & ",@Description"
                                 End If
                                 If purchaseOrderLineGroupRetObj.Quantity <> "" Then
-                                    ' Quantity and TotalAmount are parsed with the current
+                                    ' Quantity and TotalAmount are parsed with the invariant
                                     ' culture's decimal separator.
-                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(purchaseOrderLineGroupRetObj.Quantity))
+                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(purchaseOrderLineGroupRetObj.Quantity, Globalization.CultureInfo.InvariantCulture))
                                     sSQLField = sSQLField & ",Quantity"
                                     sSQLValue = sSQLValue & ",@Quantity"
                                 End If
@@ -1409,7 +1412,7 @@ Partial Public Class PurchaseOrders
                                     sSQLValue = sSQLValue & ",@IsPrintItemsInGroup"
                                 End If
                                 If purchaseOrderLineGroupRetObj.TotalAmount <> "" Then
-                                    .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(purchaseOrderLineGroupRetObj.TotalAmount))
+                                    .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(purchaseOrderLineGroupRetObj.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                                     sSQLField = sSQLField & ",TotalAmount"
                                     sSQLValue = sSQLValue & ",@TotalAmount"
                                 End If
@@ -1517,7 +1520,7 @@ Partial Public Class PurchaseOrders
                                 ' filled, the text is "INSERT INTO purchaseorderlinegroupret (
                                 ' TxnLineID,ItemGroupRef_FullName,PARENT_IDKEY ) VALUES (
                                 ' @TxnLineID,@ItemGroupRef_FullName,@PARENT_IDKEY )".
-                                sSQLIns = sSQLIns & sSQLField & " ) VALUES ( " & sSQLValue & " )"
+                                sSQLIns = sSQLIns & sSQLField.TrimStart(","c) & " ) VALUES ( " & sSQLValue.TrimStart(","c) & " )"
 
                                 .Connection = oConnMySQL
                                 .CommandType = CommandType.Text
@@ -1530,6 +1533,7 @@ Partial Public Class PurchaseOrders
                             commandMySQL.Dispose()
                         Next
                     Catch ex As Exception
+                        If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                         ' A failure ends only this order's groups. The log shows the statement
                         ' built for the failing row, or an earlier one if the delete failed.
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & purchaseOrderObject.TxnID & ". " & sSQLIns & " " & ex.Message, gMyName, False)

@@ -43,11 +43,11 @@ Partial Public Class PurchaseOrders
                 ' Progress is raised against gtotalRecord before the order is written, so the
                 ' reported count includes the order in progress.
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
-                ' The existence check runs only when gSupportUserDataField is set or gAppendData
-                ' is empty. Otherwise iv keeps the value from the last count query made in this
-                ' call. Before any such query that value is 0, so the order goes to the insert
-                ' branch without a lookup.
-                If gSupportUserDataField Or gAppendData = "" Then
+                ' The existence check runs only when gSupportUserDataField is set, gAppendData is
+                ' empty or RefreshFromQB is writing. Otherwise iv keeps the value from the last
+                ' count query made in this call. Before any such query that value is 0, so the order
+                ' goes to the insert branch without a lookup.
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     ' TxnID alone decides update versus insert: a count above 0 means a stored row
                     ' already exists for this order.
                     si = "SELECT COUNT(*) FROM purchaseorder WHERE TxnID = :TxnID"
@@ -56,6 +56,7 @@ Partial Public Class PurchaseOrders
                     ' order with an empty TxnID therefore counts 0 and takes the insert branch.
                     commandOracle.Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TxnID", p.TxnID))
                     iv = commandOracle.ExecuteScalar
+                    commandOracle.Dispose()
                 End If
                 ' In the update branch only fields with a non-empty value are written. A field
                 ' that is empty in the source keeps whatever the stored row already holds; it is
@@ -317,10 +318,10 @@ Partial Public Class PurchaseOrders
                         End If
 
                         If p.TotalAmount <> "" Then
-                            ' Convert.ToDecimal uses the current culture, so under en-US "1234.50"
-                            ' is stored as 1234.5. Text that does not parse throws and skips the
-                            ' whole order.
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TotalAmount", Convert.ToDecimal(p.TotalAmount)))
+                            ' Convert.ToDecimal uses the invariant culture, so "1234.50" is stored
+                            ' as 1234.5 on any machine. Text that does not parse throws and skips
+                            ' the whole order.
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TotalAmount", Convert.ToDecimal(p.TotalAmount, Globalization.CultureInfo.InvariantCulture)))
                             sSQL = sSQL & ",TotalAmount=:TotalAmount"
                         End If
 
@@ -339,12 +340,12 @@ Partial Public Class PurchaseOrders
                             ' and stored as received. For example, TotalAmount 100.00 at rate 1.25
                             ' arrives with 125.00 as the home amount, and nothing here recomputes
                             ' or compares the three.
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ExchangeRate", Convert.ToDecimal(p.ExchangeRate)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ExchangeRate", Convert.ToDecimal(p.ExchangeRate, Globalization.CultureInfo.InvariantCulture)))
                             sSQL = sSQL & ",ExchangeRate=:ExchangeRate"
                         End If
 
                         If p.TotalAmountInHomeCurrency <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TotalAmountInHomeCurrency", Convert.ToDecimal(p.TotalAmountInHomeCurrency)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TotalAmountInHomeCurrency", Convert.ToDecimal(p.TotalAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture)))
                             sSQL = sSQL & ",TotalAmountInHomeCurrency=:TotalAmountInHomeCurrency"
                         End If
 
@@ -495,6 +496,7 @@ Partial Public Class PurchaseOrders
                         ' row gets the column's default.
                         .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("LSData", ""))
                         sSQL = sSQL & ",LSData=:LSData"
+                        sSQL = sSQL.Replace("UPDATE purchaseorder Set ,", "UPDATE purchaseorder Set ")
 
                         If p.UserData <> "" Then
                             ' UserData is appended after LSData, and its parameter is added in the
@@ -503,13 +505,11 @@ Partial Public Class PurchaseOrders
                             sSQL = sSQL & ",UserData=:UserData"
                         End If
 
-                        If p.TxnID <> "" Then
-                            ' The TxnID parameter is added last because the WHERE placeholder is
-                            ' the last one in the text. Adding it earlier would bind the key to a
-                            ' SET column.
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TxnID", p.TxnID))
-                            sSQL = sSQL & " WHERE TxnID=:TxnID"
-                        End If
+                        ' The TxnID parameter is added last because the WHERE placeholder is
+                        ' the last one in the text. Adding it earlier would bind the key to a
+                        ' SET column.
+                        .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TxnID", If(p.TxnID, "")))
+                        sSQL = sSQL & " WHERE TxnID=:TxnID"
 
                         ' The method neither opens nor closes oConnOracle, so the connection must
                         ' already be open when this is called.
@@ -824,9 +824,9 @@ Partial Public Class PurchaseOrders
 
 
                         If p.TotalAmount <> "" Then
-                            ' Amounts convert with the current culture; text that does not parse
+                            ' Amounts convert with the invariant culture; text that does not parse
                             ' means this order is not inserted at all.
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TotalAmount", Convert.ToDecimal(p.TotalAmount)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TotalAmount", Convert.ToDecimal(p.TotalAmount, Globalization.CultureInfo.InvariantCulture)))
                             sp = sp & ",TotalAmount"
                             vp = vp & ",:TotalAmount"
                         End If
@@ -844,13 +844,13 @@ Partial Public Class PurchaseOrders
                         End If
 
                         If p.ExchangeRate <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ExchangeRate", Convert.ToDecimal(p.ExchangeRate)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ExchangeRate", Convert.ToDecimal(p.ExchangeRate, Globalization.CultureInfo.InvariantCulture)))
                             sp = sp & ",ExchangeRate"
                             vp = vp & ",:ExchangeRate"
                         End If
 
                         If p.TotalAmountInHomeCurrency <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TotalAmountInHomeCurrency", Convert.ToDecimal(p.TotalAmountInHomeCurrency)))
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TotalAmountInHomeCurrency", Convert.ToDecimal(p.TotalAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture)))
                             sp = sp & ",TotalAmountInHomeCurrency"
                             vp = vp & ",:TotalAmountInHomeCurrency"
                         End If
@@ -1028,7 +1028,7 @@ Partial Public Class PurchaseOrders
 
                         ' The parameter collection, sp and vp must hold the same number of entries
                         ' in the same order for the statement to bind.
-                        sSQL = sSQL & sp & " ) VALUES ( " & vp & " )"
+                        sSQL = sSQL & sp.TrimStart(","c) & " ) VALUES ( " & vp.TrimStart(","c) & " )"
                         .Connection = oConnOracle
                         .CommandType = CommandType.Text
                         .CommandText = sSQL
@@ -1041,6 +1041,7 @@ Partial Public Class PurchaseOrders
 
 
             Catch ex As Exception
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
                 ' The log entry carries TxnID and the SQL text with placeholders only. Parameter
                 ' values are not logged, so the failing value must be found from the source order.
                 glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & p.TxnID & ". " & sSQL & " " & ex.Message, gMyName)
@@ -1129,9 +1130,9 @@ Partial Public Class PurchaseOrders
 
 
                                 If litem.Amount <> "" Then
-                                    ' Amount converts with the current culture; under en-US
-                                    ' "-50.00" is stored as -50.
-                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Amount", Convert.ToDecimal(litem.Amount)))
+                                    ' Amount converts with the invariant culture, so "-50.00" is
+                                    ' stored as -50.
+                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Amount", Convert.ToDecimal(litem.Amount, Globalization.CultureInfo.InvariantCulture)))
                                     sp = sp & ",Amount"
                                     vp = vp & ",:Amount"
                                 End If
@@ -1155,7 +1156,7 @@ Partial Public Class PurchaseOrders
 
                                 ' Every child statement uses the same comma rule as the header
                                 ' insert, so the first field of the item must be non-empty.
-                                sSQL = sSQL & sp & " ) VALUES ( " & vp & " )"
+                                sSQL = sSQL & sp.TrimStart(","c) & " ) VALUES ( " & vp.TrimStart(","c) & " )"
                                 .Connection = oConnOracle
                                 .CommandType = CommandType.Text
                                 .CommandText = sSQL
@@ -1166,6 +1167,7 @@ Partial Public Class PurchaseOrders
                         Next
 
                     Catch ex As Exception
+                        If commandOracle IsNot Nothing Then commandOracle.Dispose()
                         ' In the child passes sSQL holds the last statement built. For a failure
                         ' in the delete, that is text from an earlier item.
                         glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & p.TxnID & ". " & sSQL & " " & ex.Message, gMyName)
@@ -1244,7 +1246,7 @@ Partial Public Class PurchaseOrders
                                     ' UnbilledQuantity each convert separately. A line with
                                     ' Quantity "2" and Rate "12.50" carries its Amount, such as
                                     ' 25.00, as received; nothing here recomputes it.
-                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Quantity", Convert.ToDecimal(pitem.Quantity)))
+                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Quantity", Convert.ToDecimal(pitem.Quantity, Globalization.CultureInfo.InvariantCulture)))
                                     sp = sp & ",Quantity"
                                     vp = vp & ",:Quantity"
                                 End If
@@ -1268,7 +1270,7 @@ Partial Public Class PurchaseOrders
                                 End If
 
                                 If pitem.Rate <> "" Then
-                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Rate", Convert.ToDecimal(pitem.Rate)))
+                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Rate", Convert.ToDecimal(pitem.Rate, Globalization.CultureInfo.InvariantCulture)))
                                     sp = sp & ",Rate"
                                     vp = vp & ",:Rate"
                                 End If
@@ -1286,7 +1288,7 @@ Partial Public Class PurchaseOrders
                                 End If
 
                                 If pitem.Amount <> "" Then
-                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Amount", Convert.ToDecimal(pitem.Amount)))
+                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Amount", Convert.ToDecimal(pitem.Amount, Globalization.CultureInfo.InvariantCulture)))
                                     sp = sp & ",Amount"
                                     vp = vp & ",:Amount"
                                 End If
@@ -1324,7 +1326,7 @@ Partial Public Class PurchaseOrders
                                 End If
 
                                 If pitem.ReceivedQuantity <> "" Then
-                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ReceivedQuantity", Convert.ToDecimal(pitem.ReceivedQuantity)))
+                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ReceivedQuantity", Convert.ToDecimal(pitem.ReceivedQuantity, Globalization.CultureInfo.InvariantCulture)))
                                     sp = sp & ",ReceivedQuantity"
                                     vp = vp & ",:ReceivedQuantity"
                                 End If
@@ -1356,7 +1358,7 @@ Partial Public Class PurchaseOrders
                                 End If
 
                                 If pitem.UnbilledQuantity <> "" Then
-                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("UnbilledQuantity", Convert.ToDecimal(pitem.UnbilledQuantity)))
+                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("UnbilledQuantity", Convert.ToDecimal(pitem.UnbilledQuantity, Globalization.CultureInfo.InvariantCulture)))
                                     sp = sp & ",UnbilledQuantity"
                                     vp = vp & ",:UnbilledQuantity"
                                 End If
@@ -1485,7 +1487,7 @@ Partial Public Class PurchaseOrders
                                     vp = vp & ",:SeqNum"
                                 End If
 
-                                sSQL = sSQL & sp & " ) VALUES ( " & vp & " )"
+                                sSQL = sSQL & sp.TrimStart(","c) & " ) VALUES ( " & vp.TrimStart(","c) & " )"
                                 .Connection = oConnOracle
                                 .CommandType = CommandType.Text
                                 .CommandText = sSQL
@@ -1496,6 +1498,7 @@ Partial Public Class PurchaseOrders
                         Next
 
                     Catch ex As Exception
+                        If commandOracle IsNot Nothing Then commandOracle.Dispose()
                         ' The log carries the order's TxnID and the last SQL text built. The
                         ' failing line's own TxnLineID appears only in that text's bound values,
                         ' which are not logged.
@@ -1563,9 +1566,9 @@ Partial Public Class PurchaseOrders
                                 End If
 
                                 If pitem.Quantity <> "" Then
-                                    ' Converted with the current culture; text that does not parse
+                                    ' Converted with the invariant culture; text that does not parse
                                     ' stops this order's remaining groups.
-                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Quantity", Convert.ToDecimal(pitem.Quantity)))
+                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Quantity", Convert.ToDecimal(pitem.Quantity, Globalization.CultureInfo.InvariantCulture)))
                                     sp = sp & ",Quantity"
                                     vp = vp & ",:Quantity"
                                 End If
@@ -1580,7 +1583,7 @@ Partial Public Class PurchaseOrders
                                 If pitem.TotalAmount <> "" Then
                                     ' TotalAmount is stored as received, not summed from the
                                     ' group's lines.
-                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TotalAmount", Convert.ToDecimal(pitem.TotalAmount)))
+                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TotalAmount", Convert.ToDecimal(pitem.TotalAmount, Globalization.CultureInfo.InvariantCulture)))
                                     sp = sp & ",TotalAmount"
                                     vp = vp & ",:TotalAmount"
                                 End If
@@ -1702,7 +1705,7 @@ Partial Public Class PurchaseOrders
                                     vp = vp & ",:SeqNum"
                                 End If
 
-                                sSQL = sSQL & sp & " ) VALUES ( " & vp & " )"
+                                sSQL = sSQL & sp.TrimStart(","c) & " ) VALUES ( " & vp.TrimStart(","c) & " )"
                                 .Connection = oConnOracle
                                 .CommandType = CommandType.Text
                                 .CommandText = sSQL
@@ -1713,6 +1716,7 @@ Partial Public Class PurchaseOrders
                         Next
 
                     Catch ex As Exception
+                        If commandOracle IsNot Nothing Then commandOracle.Dispose()
                         ' Logged and recorded like the other passes; the loop then moves to the
                         ' next order.
                         glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & p.TxnID & ". " & sSQL & " " & ex.Message, gMyName)

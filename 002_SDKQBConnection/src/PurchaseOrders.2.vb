@@ -366,7 +366,7 @@ Partial Public Class PurchaseOrders
             Dim listOfIDS As New List(Of String)
 
             If Not (IsNothing(ListIDs)) Then
-                listOfIDS = ListIDs
+                listOfIDS = New List(Of String)(ListIDs)
             End If
 
             ' ListID is appended after the entries from ListIDs, so it is the last ListID in the

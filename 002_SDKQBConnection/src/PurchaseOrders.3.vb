@@ -29,10 +29,10 @@ Partial Public Class PurchaseOrders
                 Return New List(Of PurchaseOrder)
             End If
             Dim gEntityList As New List(Of String)
-            ' The caller's FullNames list is used as is, not copied. A non-Nothing FullName is
-            ' appended to that list, so the caller's list grows by one on each call. An empty
-            ' string is not Nothing and is sent as a blank FullName.
-            If IsNothing(FullNames) = False Then gEntityList = FullNames
+            ' The caller's FullNames list is copied, so a non-Nothing FullName appended below does
+            ' not change the caller's list. An empty string is not Nothing and is sent as a blank
+            ' FullName.
+            If IsNothing(FullNames) = False Then gEntityList = New List(Of String)(FullNames)
             If IsNothing(FullName) = False Then gEntityList.Add(FullName)
             gXmlBuilder = New XMLBLDR
             With gXmlBuilder
@@ -283,9 +283,7 @@ Partial Public Class PurchaseOrders
                 Return New List(Of PurchaseOrder)
             End If
             Dim gEntityList As New List(Of String)
-            ' ListIDs is used as is, not copied. A non-Nothing ListID is appended to the caller's
-            ' list.
-            If IsNothing(ListIDs) = False Then gEntityList = ListIDs
+            If IsNothing(ListIDs) = False Then gEntityList = New List(Of String)(ListIDs)
             If IsNothing(ListID) = False Then gEntityList.Add(ListID)
             gXmlBuilder = New XMLBLDR
             With gXmlBuilder
@@ -368,9 +366,7 @@ Partial Public Class PurchaseOrders
                 Return New List(Of PurchaseOrder)
             End If
             Dim gEntityList As New List(Of String)
-            ' FullNames is used as is, not copied. A non-Nothing FullName is appended to the
-            ' caller's list.
-            If IsNothing(FullNames) = False Then gEntityList = FullNames
+            If IsNothing(FullNames) = False Then gEntityList = New List(Of String)(FullNames)
             If IsNothing(FullName) = False Then gEntityList.Add(FullName)
             gXmlBuilder = New XMLBLDR
             With gXmlBuilder

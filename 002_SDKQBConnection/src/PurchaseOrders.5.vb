@@ -137,9 +137,7 @@ Partial Public Class PurchaseOrders
             ' Create a list of PurchaseOrders and add any entry that is in the list as well as the parameter
             Dim tempList As New List(Of PurchaseOrder)
             If Not IsNothing(_PurchaseOrderList) Then
-                ' When a list is passed, tempList is that same list object, so the single order
-                ' added below is appended to the caller's list as well.
-                tempList = _PurchaseOrderList
+                tempList = New List(Of PurchaseOrder)(_PurchaseOrderList)
             End If
             If Not IsNothing(_PurchaseOrder) Then
                 tempList.Add(_PurchaseOrder)

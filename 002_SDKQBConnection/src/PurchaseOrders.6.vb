@@ -194,6 +194,7 @@ Partial Public Class PurchaseOrders
     Private Function PopulateBlockMultiThreat()
         Dim iteratorID As String = ""
         Dim localTotalRecord As Integer = gtotalRecord
+        Dim t As Threading.Thread = Nothing
         Try
             mResponseQueue = New Queue(Of String)
             mRecordCount = 0                        'Used in a loop, When value less Then record count get more of data And record from QuickBooks
@@ -203,7 +204,7 @@ Partial Public Class PurchaseOrders
                 RaiseEvent CancelEvent()
                 Return False
             End If
-            Dim t As New Threading.Thread(AddressOf GetRecordsFromQb)
+            t = New Threading.Thread(AddressOf GetRecordsFromQb)
             t.Start()
             ' The table is recreated or emptied on this thread while the fetch thread is already
             ' running. This always happens before the first batch is written.
@@ -213,6 +214,7 @@ Partial Public Class PurchaseOrders
                 DeleteRecordFromDB(TableNameDB, True)
             End If
             If Not OpenDatabaseConnection() Then
+                t.Abort()
                 glog.LogEntry(gError, "Error Populating PurchaseOrder Table. NO database connection.", gMyName, False)
                 RaiseEvent CancelEvent()
                 Return False
@@ -228,8 +230,16 @@ Partial Public Class PurchaseOrders
                 End If
 
                 ' Nothing is written until the fetch thread has parsed a batch. Continue Do keeps
-                ' checking gCancel on every pass while it waits.
+                ' checking gCancel on every pass while it waits briefly. Once the fetch thread has
+                ' ended with nothing left to write, the loop ends; a fetch that failed before
+                ' reading every record ends the load without the end query.
                 If mPurchaseOrderParsedQueue.Count = 0 Then
+                    If Not t.IsAlive AndAlso mPurchaseOrderParsedQueue.Count = 0 Then
+                        If mRecordCount >= gtotalRecord Then Exit Do
+                        glog.LogEntry(gError, "Populate Block MultiThreat PurchaseOrder  Table. Fetch stopped before all records were read.", gMyName, False)
+                        Return False
+                    End If
+                    Thread.Sleep(10)
                     Continue Do
                 End If
 
@@ -258,6 +268,9 @@ Partial Public Class PurchaseOrders
 
             Return True
         Catch ex As Exception
+            If t IsNot Nothing Then
+                t.Abort()
+            End If
             glog.LogEntry(gError, "Populate Block MultiThreat PurchaseOrder  Table. " & ex.Message, gMyName, False)
             NewError(TableNameQB, "PopulateBlockMultiThreat", ex.Message, "", Nothing)
             TraceErrorSave(TableNameQB, "")
@@ -297,8 +310,8 @@ Partial Public Class PurchaseOrders
                 If gCancel Then
                     Exit Sub
                 End If
-                ' Fetching pauses while more than 10 raw responses are waiting in the queue.
-                Do While mResponseQueue.Count > 10
+                ' Fetching pauses while more than 10 parsed batches are waiting to be written.
+                Do While mPurchaseOrderParsedQueue.Count > 10
                     Thread.Sleep(100)
                 Loop
                 GetRecordAndDataStart(TableNameQB, qbTableName.PurchaseOrder, False, gIteratorID)
@@ -482,7 +495,9 @@ Partial Public Class PurchaseOrders
                     Next
                 Next
 
+                mRefreshing = True
                 SendResponseToDatabase(purchaseOrderList)
+                mRefreshing = False
                 Return True
             Else
                 ' With no changes since the last run, QuickBooks returns this message and nothing

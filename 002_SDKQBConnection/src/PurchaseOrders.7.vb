@@ -307,11 +307,8 @@ Partial Public Class PurchaseOrders
                                     gResponseXmlList.Add(System.Tuple.Create(Of String, String)(_txnID, gResponse & gResponseQBError))
                                 End If
                             Catch ex As Exception
-                                NewError(TableNameQB, "AddRecords", gStatusMessage & ". Custom Field: " & _customFieldtemp, gIDKEYUpdating, Nothing)
-                                glog.LogEntry(gError, "Error modifying record. Table: PurchaseOrder. " & gStatusMessage & ". Custom Field: " & _customFieldtemp, gMyName, False)
-                                ' After an exception the ID moves on twice. If field 2 fails, the
-                                ' next field uses ID 4.
-                                _requestIDCustomField += 1
+                                NewError(TableNameQB, "AddRecords", ex.Message & ". Custom Field: " & _customFieldtemp, gIDKEYUpdating, Nothing)
+                                glog.LogEntry(gError, "Error modifying record. Table: PurchaseOrder. " & ex.Message & ". Custom Field: " & _customFieldtemp, gMyName, False)
                             End Try
                         Next
 
@@ -336,7 +333,7 @@ Partial Public Class PurchaseOrders
                             Else
                                 ' This message gets an extra warning, and the error below is still
                                 ' logged.
-                                If gStatusMessage = "A query request didn't find a matching object in QuickBooks" Then
+                                If gStatusMessage = "A query request did not find a matching object in QuickBooks" Then
                                     glog.LogEntry(gWarning, "PurchaseOrder is empty or not supported for your version of QuickBooks. " & gStatusMessage, gMyName, False)
                                 End If
                                 glog.LogEntry(gError, "Error Populating  PurchaseOrder   Table. " & gStatusMessage, gMyName, False)
@@ -356,7 +353,7 @@ Partial Public Class PurchaseOrders
                 End If
 
             Else
-                gRequestXmlList.Add(System.Tuple.Create(Of String, String)(_tempPurchaseOrder.TxnID, gXmlBuilder.GetXmlRequest))
+                gRequestXmlList.Add(System.Tuple.Create(Of String, String)(_tempPurchaseOrder.TxnID, ""))
                 gResponseXmlList.Add(System.Tuple.Create(Of String, String)(_tempPurchaseOrder.TxnID, _errorMessage))
                 glog.LogEntry(gError, "PurchaseOrder table. TxnID: " & _tempPurchaseOrder.TxnID & ". Error . " & _errorMessage, gMyName, False)
                 NewError(TableNameQB, "AddRecords", _errorMessage, gIDKEYUpdating, Nothing)

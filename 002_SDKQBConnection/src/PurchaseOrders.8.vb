@@ -90,9 +90,8 @@ resend:
                             gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempVendorTxnID, gXmlBuilder.GetXmlRequest()))
                             gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempVendorTxnID, gResponse + gResponseQBError))
                         Catch ex As Exception
-                            NewError(TableNameQB, "ModRecords", gStatusMessage & ". Custom Field: " & customFieldItem, gIDKEYUpdating)
-                            glog.LogEntry(gError, "Error modifying record. Table: PurchaseOrder. " & gStatusMessage & ". Custom Field: " & customFieldItem, gMyName, False)
-                            _txnLineIDCount += 1
+                            NewError(TableNameQB, "ModRecords", ex.Message & ". Custom Field: " & customFieldItem, gIDKEYUpdating)
+                            glog.LogEntry(gError, "Error modifying record. Table: PurchaseOrder. " & ex.Message & ". Custom Field: " & customFieldItem, gMyName, False)
                         End Try
                     Next
                     ' Re-querying by TxnID overwrites the status globals. "Updated" is set only
@@ -136,7 +135,7 @@ resend:
             Else
                 ' No request was built for this order on this path. The response slot holds the
                 ' pre-send check's error text.
-                gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempPurchaseOrder.TxnID, gXmlBuilder.GetXmlRequest()))
+                gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempPurchaseOrder.TxnID, ""))
                 gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempPurchaseOrder.TxnID, _tempResponse))
                 glog.LogEntry(gError, "PurchaseOrder table. TxnID: " & _tempPurchaseOrder.TxnID & ". Error . " & _tempResponse, gMyName, False)
                 NewError(TableNameQB, "ModRecords", _tempResponse, gIDKEYUpdating)
@@ -157,8 +156,8 @@ resend:
     ''' </summary>
     Private Sub SendResponseToDatabase(ByVal _purchaseOrderList As List(Of PurchaseOrder))
         Try
-            ' A DbType not listed here writes nothing. Errors are only logged, so the caller still
-            ' reports the record as refreshed.
+            ' A DbType not listed here writes nothing. Errors are logged and added to the error
+            ' list.
             Select Case gDatabaseSchema.DbType
                 Case Enumerations.DatabaseType.Access
                     AccessPopulate(_purchaseOrderList)
@@ -172,6 +171,7 @@ resend:
 
         Catch ex As Exception
             glog.LogEntry(gError, "Error Sending PurchaseOrder Response to database. " & ex.Message, gMyName, False)
+            NewError(TableNameQB, "SendResponseToDatabase", ex.Message, "", Nothing)
         End Try
     End Sub
 

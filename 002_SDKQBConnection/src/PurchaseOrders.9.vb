@@ -46,9 +46,10 @@ Partial Public Class PurchaseOrders
                 ' order out of twenty raises RecordEvent(5, 20).
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
-                ' The existence lookup runs only when user data fields are supported or
-                ' gAppendData is empty. Otherwise count is not refreshed for this order.
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                ' The existence lookup runs only when user data fields are supported, gAppendData
+                ' is empty or RefreshFromQB is writing. Otherwise count is not refreshed for this
+                ' order.
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     sql = "SELECT COUNT(*) FROM purchaseorder WHERE TxnID = @TxnID"
                     ' oConnAccess must already be open. ExecuteScalar throws on a closed
                     ' connection, and that throw lands in the Catch below.
@@ -56,6 +57,7 @@ Partial Public Class PurchaseOrders
                     ' A Nothing TxnID is searched for as an empty string.
                     commandAccess.Parameters.AddWithValue("@TxnID", If(a.TxnID, ""))
                     count = commandAccess.ExecuteScalar
+                    commandAccess.Dispose()
                 End If
 
                 ' count is an Object holding the COUNT(*) result, so this comparison is late
@@ -306,10 +308,10 @@ Partial Public Class PurchaseOrders
                         End If
 
                         If a.TotalAmount <> "" Then
-                            ' Convert.ToDecimal uses the current culture's decimal and group
-                            ' separators. The same text can therefore give different values, or
-                            ' fail, depending on the machine's settings.
-                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(a.TotalAmount))
+                            ' Convert.ToDecimal uses the invariant culture's decimal and group
+                            ' separators, so the same text gives the same value whatever the
+                            ' machine's settings.
+                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(a.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                             tSQL = tSQL & ",TotalAmount=@TotalAmount"
                         End If
 
@@ -324,12 +326,12 @@ Partial Public Class PurchaseOrders
                         End If
 
                         If a.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(a.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(a.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             tSQL = tSQL & ",ExchangeRate=@ExchangeRate"
                         End If
 
                         If a.TotalAmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(a.TotalAmountInHomeCurrency))
+                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(a.TotalAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             tSQL = tSQL & ",TotalAmountInHomeCurrency=@TotalAmountInHomeCurrency"
                         End If
 
@@ -477,6 +479,7 @@ Partial Public Class PurchaseOrders
                         ' order holds. The insert branch never sets it.
                         .Parameters.AddWithValue("@LSData", "")
                         tSQL = tSQL & ",LSData=@LSData"
+                        tSQL = tSQL.Replace("UPDATE purchaseorder Set ,", "UPDATE purchaseorder Set ")
 
                         ' UserData comes after LSData, both in the SQL text and in the parameter
                         ' list, which keeps the positional binding in step.
@@ -488,10 +491,8 @@ Partial Public Class PurchaseOrders
                         ' TxnID is added last because the WHERE placeholder is the last one in the
                         ' text. Adding it any earlier would bind its value to whichever assignment
                         ' sits in that position.
-                        If a.TxnID <> "" Then
-                            .Parameters.AddWithValue("@TxnID", a.TxnID)
-                            tSQL = tSQL & " WHERE TxnID=@TxnID"
-                        End If
+                        .Parameters.AddWithValue("@TxnID", If(a.TxnID, ""))
+                        tSQL = tSQL & " WHERE TxnID=@TxnID"
 
                         ' The command is assembled on its own and only then given its connection
                         ' and text. Nothing runs until ExecuteNonQuery.
@@ -795,8 +796,8 @@ Partial Public Class PurchaseOrders
                         End If
 
                         If a.TotalAmount <> "" Then
-                            ' Culture-dependent decimal parsing, the same as for the update.
-                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(a.TotalAmount))
+                            ' Invariant-culture decimal parsing, the same as for the update.
+                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(a.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                             sql2 = sql2 & ",TotalAmount"
                             sql3 = sql3 & ",@TotalAmount"
                         End If
@@ -814,13 +815,13 @@ Partial Public Class PurchaseOrders
                         End If
 
                         If a.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(a.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(a.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             sql2 = sql2 & ",ExchangeRate"
                             sql3 = sql3 & ",@ExchangeRate"
                         End If
 
                         If a.TotalAmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(a.TotalAmountInHomeCurrency))
+                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(a.TotalAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             sql2 = sql2 & ",TotalAmountInHomeCurrency"
                             sql3 = sql3 & ",@TotalAmountInHomeCurrency"
                         End If
@@ -1002,7 +1003,7 @@ Partial Public Class PurchaseOrders
                         ' @TxnID,@TimeCreated,@FooMemo )", and the three values were added in that
                         ' order. Column and placeholder counts always match because each field
                         ' appends to both lists.
-                        tSQL = tSQL & sql2 & " ) VALUES ( " & sql3 & " )"
+                        tSQL = tSQL & sql2.TrimStart(","c) & " ) VALUES ( " & sql3.TrimStart(","c) & " )"
 
                         .Connection = oConnAccess
                         .CommandType = CommandType.Text
@@ -1016,6 +1017,7 @@ Partial Public Class PurchaseOrders
 
                 End If
             Catch ex As Exception
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
                 ' The log line carries the order's TxnID and whatever SQL text had been built when
                 ' the failure came. The exception is not rethrown, so the loop continues with the
                 ' next order.
@@ -1103,9 +1105,9 @@ Partial Public Class PurchaseOrders
                                     sql3 = sql3 & ",@LinkType"
                                 End If
                                 If sd.Amount <> "" Then
-                                    ' Culture-dependent decimal parsing. A failure ends the
+                                    ' Invariant-culture decimal parsing. A failure ends the
                                     ' inserts for this order.
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(sd.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(sd.Amount, Globalization.CultureInfo.InvariantCulture))
                                     sql2 = sql2 & ",Amount"
                                     sql3 = sql3 & ",@Amount"
                                 End If
@@ -1123,7 +1125,7 @@ Partial Public Class PurchaseOrders
                                 End If
                                 ' The column list and placeholder list close together, so their
                                 ' counts match by construction.
-                                tSQL = tSQL & sql2 & " ) VALUES ( " & sql3 & " )"
+                                tSQL = tSQL & sql2.TrimStart(","c) & " ) VALUES ( " & sql3.TrimStart(","c) & " )"
 
                                 .Connection = oConnAccess
                                 .CommandType = CommandType.Text
@@ -1134,6 +1136,7 @@ Partial Public Class PurchaseOrders
 
                         Next
                     Catch ex As Exception
+                        If commandAccess IsNot Nothing Then commandAccess.Dispose()
                         ' A failure drops the rest of this order's linked transactions. The pass
                         ' continues with the next order.
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" & a.TxnID & ". " & tSQL & " " & ex.Message, gMyName, False)
@@ -1209,9 +1212,9 @@ Partial Public Class PurchaseOrders
                                 End If
                                 If da.Quantity <> "" Then
                                     ' Quantity, Rate, Amount and the other numeric fields parse
-                                    ' with the current culture. A failure stops this order's
+                                    ' with the invariant culture. A failure stops this order's
                                     ' remaining lines.
-                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(da.Quantity))
+                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(da.Quantity, Globalization.CultureInfo.InvariantCulture))
                                     sql2 = sql2 & ",Quantity"
                                     sql3 = sql3 & ",@Quantity"
                                 End If
@@ -1231,7 +1234,7 @@ Partial Public Class PurchaseOrders
                                     sql3 = sql3 & ",@OverrideUOMSetRef_FullName"
                                 End If
                                 If da.Rate <> "" Then
-                                    .Parameters.AddWithValue("@Rate", Convert.ToDecimal(da.Rate))
+                                    .Parameters.AddWithValue("@Rate", Convert.ToDecimal(da.Rate, Globalization.CultureInfo.InvariantCulture))
                                     sql2 = sql2 & ",Rate"
                                     sql3 = sql3 & ",@Rate"
                                 End If
@@ -1246,7 +1249,7 @@ Partial Public Class PurchaseOrders
                                     sql3 = sql3 & ",@ClassRef_FullName"
                                 End If
                                 If da.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(da.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(da.Amount, Globalization.CultureInfo.InvariantCulture))
                                     sql2 = sql2 & ",Amount"
                                     sql3 = sql3 & ",@Amount"
                                 End If
@@ -1278,7 +1281,7 @@ Partial Public Class PurchaseOrders
                                     sql3 = sql3 & ",@SalesTaxCodeRef_FullName"
                                 End If
                                 If da.ReceivedQuantity <> "" Then
-                                    .Parameters.AddWithValue("@ReceivedQuantity", Convert.ToDecimal(da.ReceivedQuantity))
+                                    .Parameters.AddWithValue("@ReceivedQuantity", Convert.ToDecimal(da.ReceivedQuantity, Globalization.CultureInfo.InvariantCulture))
                                     sql2 = sql2 & ",ReceivedQuantity"
                                     sql3 = sql3 & ",@ReceivedQuantity"
                                 End If
@@ -1305,7 +1308,7 @@ Partial Public Class PurchaseOrders
                                     sql3 = sql3 & ",@IsManuallyClosed"
                                 End If
                                 If da.UnbilledQuantity <> "" Then
-                                    .Parameters.AddWithValue("@UnbilledQuantity", Convert.ToDecimal(da.UnbilledQuantity))
+                                    .Parameters.AddWithValue("@UnbilledQuantity", Convert.ToDecimal(da.UnbilledQuantity, Globalization.CultureInfo.InvariantCulture))
                                     sql2 = sql2 & ",UnbilledQuantity"
                                     sql3 = sql3 & ",@UnbilledQuantity"
                                 End If
@@ -1413,7 +1416,7 @@ Partial Public Class PurchaseOrders
                                 End If
                                 ' Column and placeholder lists close together, in the order the
                                 ' parameters were added.
-                                tSQL = tSQL & sql2 & " ) VALUES ( " & sql3 & " )"
+                                tSQL = tSQL & sql2.TrimStart(","c) & " ) VALUES ( " & sql3.TrimStart(","c) & " )"
 
                                 .Connection = oConnAccess
                                 .CommandType = CommandType.Text
@@ -1424,6 +1427,7 @@ Partial Public Class PurchaseOrders
 
                         Next
                     Catch ex As Exception
+                        If commandAccess IsNot Nothing Then commandAccess.Dispose()
                         ' The remaining lines for this order are dropped, and the pass goes on to
                         ' the next order.
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" & a.TxnID & ". " & tSQL & " " & ex.Message, gMyName, False)
@@ -1491,9 +1495,9 @@ Partial Public Class PurchaseOrders
                                     sql3 = sql3 & ",@FooDesc"
                                 End If
                                 If dd.Quantity <> "" Then
-                                    ' Culture-dependent decimal parsing. A failure ends this
+                                    ' Invariant-culture decimal parsing. A failure ends this
                                     ' order's group inserts.
-                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(dd.Quantity))
+                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(dd.Quantity, Globalization.CultureInfo.InvariantCulture))
                                     sql2 = sql2 & ",Quantity"
                                     sql3 = sql3 & ",@Quantity"
                                 End If
@@ -1504,7 +1508,7 @@ Partial Public Class PurchaseOrders
                                     sql3 = sql3 & ",@IsPrintItemsInGroup"
                                 End If
                                 If dd.TotalAmount <> "" Then
-                                    .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(dd.TotalAmount))
+                                    .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(dd.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                                     sql2 = sql2 & ",TotalAmount"
                                     sql3 = sql3 & ",@TotalAmount"
                                 End If
@@ -1605,7 +1609,7 @@ Partial Public Class PurchaseOrders
                                     sql2 = sql2 & ",SeqNum"
                                     sql3 = sql3 & ",@SeqNum"
                                 End If
-                                tSQL = tSQL & sql2 & " ) VALUES ( " & sql3 & " )"
+                                tSQL = tSQL & sql2.TrimStart(","c) & " ) VALUES ( " & sql3.TrimStart(","c) & " )"
 
                                 .Connection = oConnAccess
                                 .CommandType = CommandType.Text
@@ -1616,6 +1620,7 @@ Partial Public Class PurchaseOrders
 
                         Next
                     Catch ex As Exception
+                        If commandAccess IsNot Nothing Then commandAccess.Dispose()
                         ' The remaining groups for this order are dropped, and the pass continues
                         ' with the next order.
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" & a.TxnID & ". " & tSQL & " " & ex.Message, gMyName, False)

@@ -9,6 +9,8 @@ Partial Public Class PurchaseOrders
     Public StatusCode As String = ""
     Public StatusSeverity As String = ""
     Public StatusMessage As String = ""
+    ' Set while RefreshFromQB writes rows, so the TxnID lookup runs even in append mode.
+    Private mRefreshing As Boolean = False
     Public Const TableNameQB As String = "PurchaseOrder"
     Public Const TableNameDB As String = "purchaseorder"
     Public Const EnumTableName As qbTableName = qbTableName.PurchaseOrder
@@ -215,9 +217,9 @@ Partial Public Class PurchaseOrders
             Dim TxnIDFinal As New List(Of String)
 
             If Not IsNothing(TxnIDs) Then
-                ' This assigns the caller's list itself, not a copy. Adding TxnID below therefore
-                ' also appends it to the list the caller passed in.
-                TxnIDFinal = TxnIDs
+                ' This assigns a copy of the caller's list, so adding TxnID below does not change
+                ' the list the caller passed in.
+                TxnIDFinal = New List(Of String)(TxnIDs)
             End If
 
             ' Only Nothing is skipped; an empty string is still sent as an ID.
@@ -308,8 +310,8 @@ Partial Public Class PurchaseOrders
 
             Dim RefNumbersFinal As New List(Of String)
             If Not IsNothing(RefNumbers) Then
-                ' The caller's list is used directly, so RefNumber below is appended to it.
-                RefNumbersFinal = RefNumbers
+                ' A copy of the caller's list is used, so RefNumber below is not appended to it.
+                RefNumbersFinal = New List(Of String)(RefNumbers)
             End If
             ' When both arguments are Nothing, no reference number element is written.
             If Not IsNothing(RefNumber) Then
