@@ -240,9 +240,10 @@ Public Class ReceivePaymentToDeposits
                     OraclePopulate()
             End Select
         Catch ex As Exception
-            ' Errors here are only logged, not passed to NewError. Populate and RefreshFromQB
-            ' still return True afterwards.
+            ' Errors here are logged and passed to NewError. Populate and RefreshFromQB still
+            ' return True afterwards.
             glog.LogEntry(gError, "Error Sending ReceivePaymentToDeposit Response to database. " & ex.Message, gMyName)
+            NewError(TableNameQB, "SendResponseToDatabase", ex.Message, "", Nothing)
         End Try
     End Sub
 
@@ -312,7 +313,8 @@ Public Class ReceivePaymentToDeposits
                         values = values & ",@CustomerRef_FullName"
                     End If
                     If ReceivePaymentToDeposit.TxnDate <> "" Then
-                        ' Convert.ToDateTime and Convert.ToDecimal parse with the current culture.
+                        ' Convert.ToDateTime parses with the current culture and Convert.ToDecimal
+                        ' with the invariant culture.
                         ' A value that does not parse throws, and the catch below logs it and
                         ' skips only this row.
                         .Parameters.AddWithValue("@TxnDate", Convert.ToDateTime(ReceivePaymentToDeposit.TxnDate))
@@ -325,7 +327,7 @@ Public Class ReceivePaymentToDeposits
                         values = values & ",@RefNumber"
                     End If
                     If ReceivePaymentToDeposit.Amount <> "" Then
-                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(ReceivePaymentToDeposit.Amount))
+                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(ReceivePaymentToDeposit.Amount, Globalization.CultureInfo.InvariantCulture))
                         fields = fields & ",Amount"
                         values = values & ",@Amount"
                     End If
@@ -340,12 +342,12 @@ Public Class ReceivePaymentToDeposits
                         values = values & ",@CurrencyRef_FullName"
                     End If
                     If ReceivePaymentToDeposit.ExchangeRate <> "" Then
-                        .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(ReceivePaymentToDeposit.ExchangeRate))
+                        .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(ReceivePaymentToDeposit.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                         fields = fields & ",ExchangeRate"
                         values = values & ",@ExchangeRate"
                     End If
                     If ReceivePaymentToDeposit.AmountInHomeCurrency <> "" Then
-                        .Parameters.AddWithValue("@AmountInHomeCurrency", Convert.ToDecimal(ReceivePaymentToDeposit.AmountInHomeCurrency))
+                        .Parameters.AddWithValue("@AmountInHomeCurrency", Convert.ToDecimal(ReceivePaymentToDeposit.AmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                         fields = fields & ",AmountInHomeCurrency"
                         values = values & ",@AmountInHomeCurrency"
                     End If
@@ -361,6 +363,7 @@ Public Class ReceivePaymentToDeposits
                 commandAccess.Dispose()
                 gRowsAdded = gRowsAdded + 1
             Catch ex As Exception
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
                 glog.LogEntry(gError, "Error Populating Access db. TxnID:" & ReceivePaymentToDeposit.TxnID & ". " & query & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating Access", ex.Message, "")
             End Try
@@ -430,7 +433,7 @@ Public Class ReceivePaymentToDeposits
                         values = values & ",@RefNumber"
                     End If
                     If ReceivePaymentToDeposit.Amount <> "" Then
-                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(ReceivePaymentToDeposit.Amount))
+                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(ReceivePaymentToDeposit.Amount, Globalization.CultureInfo.InvariantCulture))
                         fields = fields & ",Amount"
                         values = values & ",@Amount"
                     End If
@@ -445,12 +448,12 @@ Public Class ReceivePaymentToDeposits
                         values = values & ",@CurrencyRef_FullName"
                     End If
                     If ReceivePaymentToDeposit.ExchangeRate <> "" Then
-                        .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(ReceivePaymentToDeposit.ExchangeRate))
+                        .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(ReceivePaymentToDeposit.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                         fields = fields & ",ExchangeRate"
                         values = values & ",@ExchangeRate"
                     End If
                     If ReceivePaymentToDeposit.AmountInHomeCurrency <> "" Then
-                        .Parameters.AddWithValue("@AmountInHomeCurrency", Convert.ToDecimal(ReceivePaymentToDeposit.AmountInHomeCurrency))
+                        .Parameters.AddWithValue("@AmountInHomeCurrency", Convert.ToDecimal(ReceivePaymentToDeposit.AmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                         fields = fields & ",AmountInHomeCurrency"
                         values = values & ",@AmountInHomeCurrency"
                     End If
@@ -463,6 +466,7 @@ Public Class ReceivePaymentToDeposits
                 commandSQL.Dispose()
                 gRowsAdded = gRowsAdded + 1
             Catch ex As Exception
+                If commandSQL IsNot Nothing Then commandSQL.Dispose()
                 glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & ReceivePaymentToDeposit.TxnID & ". " & query & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating Sql server db", ex.Message, "")
             End Try
@@ -533,7 +537,7 @@ Public Class ReceivePaymentToDeposits
                         values = values & ",@RefNumber"
                     End If
                     If ReceivePaymentToDeposit.Amount <> "" Then
-                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(ReceivePaymentToDeposit.Amount))
+                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(ReceivePaymentToDeposit.Amount, Globalization.CultureInfo.InvariantCulture))
                         fields = fields & ",Amount"
                         values = values & ",@Amount"
                     End If
@@ -548,12 +552,12 @@ Public Class ReceivePaymentToDeposits
                         values = values & ",@CurrencyRef_FullName"
                     End If
                     If ReceivePaymentToDeposit.ExchangeRate <> "" Then
-                        .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(ReceivePaymentToDeposit.ExchangeRate))
+                        .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(ReceivePaymentToDeposit.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                         fields = fields & ",ExchangeRate"
                         values = values & ",@ExchangeRate"
                     End If
                     If ReceivePaymentToDeposit.AmountInHomeCurrency <> "" Then
-                        .Parameters.AddWithValue("@AmountInHomeCurrency", Convert.ToDecimal(ReceivePaymentToDeposit.AmountInHomeCurrency))
+                        .Parameters.AddWithValue("@AmountInHomeCurrency", Convert.ToDecimal(ReceivePaymentToDeposit.AmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                         fields = fields & ",AmountInHomeCurrency"
                         values = values & ",@AmountInHomeCurrency"
                     End If
@@ -566,6 +570,7 @@ Public Class ReceivePaymentToDeposits
                 commandMySQL.Dispose()
                 gRowsAdded = gRowsAdded + 1
             Catch ex As Exception
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & ReceivePaymentToDeposit.TxnID & ". " & query & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating MySQL server db", ex.Message, "")
             End Try
@@ -638,7 +643,7 @@ Public Class ReceivePaymentToDeposits
                         values = values & ",:RefNumber"
                     End If
                     If ReceivePaymentToDeposit.Amount <> "" Then
-                        .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(ReceivePaymentToDeposit.Amount)))
+                        .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(ReceivePaymentToDeposit.Amount, Globalization.CultureInfo.InvariantCulture)))
                         fields = fields & ",Amount"
                         values = values & ",:Amount"
                     End If
@@ -653,12 +658,12 @@ Public Class ReceivePaymentToDeposits
                         values = values & ",:CurrencyRef_FullName"
                     End If
                     If ReceivePaymentToDeposit.ExchangeRate <> "" Then
-                        .Parameters.Add(New OracleParameter("ExchangeRate", Convert.ToDecimal(ReceivePaymentToDeposit.ExchangeRate)))
+                        .Parameters.Add(New OracleParameter("ExchangeRate", Convert.ToDecimal(ReceivePaymentToDeposit.ExchangeRate, Globalization.CultureInfo.InvariantCulture)))
                         fields = fields & ",ExchangeRate"
                         values = values & ",:ExchangeRate"
                     End If
                     If ReceivePaymentToDeposit.AmountInHomeCurrency <> "" Then
-                        .Parameters.Add(New OracleParameter("AmountInHomeCurrency", Convert.ToDecimal(ReceivePaymentToDeposit.AmountInHomeCurrency)))
+                        .Parameters.Add(New OracleParameter("AmountInHomeCurrency", Convert.ToDecimal(ReceivePaymentToDeposit.AmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture)))
                         fields = fields & ",AmountInHomeCurrency"
                         values = values & ",:AmountInHomeCurrency"
                     End If
@@ -673,6 +678,7 @@ Public Class ReceivePaymentToDeposits
                 commandOracle.Dispose()
                 gRowsAdded = gRowsAdded + 1
             Catch ex As Exception
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
                 glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & ReceivePaymentToDeposit.TxnID & ". " & query & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating Oracle  db", ex.Message, "")
             End Try
