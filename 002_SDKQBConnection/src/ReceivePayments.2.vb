@@ -307,7 +307,7 @@ Partial Public Class ReceivePayments
             Else
                 ' When the pre-send check fails, nothing is sent. The check message is stored in
                 ' the response slot in place of a QuickBooks reply.
-                gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempReceivePayment.TxnID, gXmlBuilder.GetXmlRequest))
+                gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempReceivePayment.TxnID, ""))
                 gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempReceivePayment.TxnID, _errMsg))
                 glog.LogEntry(gError, "ReceivePayment table. TxnID: " & _tempReceivePayment.TxnID & ". Error . " & _errMsg)
                 NewError(TableNameQB, "AddRecords", _errMsg, gIDKEYUpdating)
@@ -394,7 +394,7 @@ Partial Public Class ReceivePayments
                     RaiseEvent StatusEvent("Error modifying record from QuickBooks...")
                 End If
             Else
-                gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempReceivePayment.TxnID, gXmlBuilder.GetXmlRequest))
+                gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempReceivePayment.TxnID, ""))
                 gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempReceivePayment.TxnID, _errCheckBeforeSend))
                 glog.LogEntry(gError, "ReceivePayment table. TxnID: " & _tempReceivePayment.TxnID & ". Error . " & _errCheckBeforeSend)
                 NewError(TableNameQB, "ModRecords", _errCheckBeforeSend, gIDKEYUpdating)

@@ -91,6 +91,7 @@ Partial Public Class ReceivePayments
             End Select
         Catch ex As Exception
             glog.LogEntry(gError, "Error Sending ReceivePayment Response to database. " & ex.Message, gMyName, False)
+            Call NewError(TableNameQB, "SendResponseToDatabase", ex.Message, "", Nothing)
         End Try
     End Sub
 

@@ -53,6 +53,7 @@ Partial Public Class ReceivePayments
                     ' on late binding to treat it as a number, which only compiles with Option
                     ' Strict Off.
                     record = commandAccess.ExecuteScalar()
+                    commandAccess.Dispose()
                 End If
 
                 ' Any positive count updates the stored row and zero inserts a new one. If the
@@ -126,9 +127,9 @@ Partial Public Class ReceivePayments
                             tSQL = tSQL & ",RefNumber=@RefNumber"
                         End If
                         If oReceivePayment.TotalAmount <> "" Then
-                            ' Convert.ToDecimal also follows the current culture, so the decimal
-                            ' separator in the text must match it.
-                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(oReceivePayment.TotalAmount))
+                            ' Convert.ToDecimal uses the invariant culture, so a period is the
+                            ' decimal separator on any machine.
+                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(oReceivePayment.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                             tSQL = tSQL & ",TotalAmount=@TotalAmount"
                         End If
                         If oReceivePayment.CurrencyRef_ListID <> "" Then
@@ -140,11 +141,11 @@ Partial Public Class ReceivePayments
                             tSQL = tSQL & ",CurrencyRef_FullName=@CurrencyRef_FullName"
                         End If
                         If oReceivePayment.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(oReceivePayment.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(oReceivePayment.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             tSQL = tSQL & ",ExchangeRate=@ExchangeRate"
                         End If
                         If oReceivePayment.TotalAmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(oReceivePayment.TotalAmountInHomeCurrency))
+                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(oReceivePayment.TotalAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             tSQL = tSQL & ",TotalAmountInHomeCurrency=@TotalAmountInHomeCurrency"
                         End If
                         If oReceivePayment.PaymentMethodRef_ListID <> "" Then
@@ -171,11 +172,11 @@ Partial Public Class ReceivePayments
                             tSQL = tSQL & ",DepositToAccountRef_FullName=@DepositToAccountRef_FullName"
                         End If
                         If oReceivePayment.UnusedPayment <> "" Then
-                            .Parameters.AddWithValue("@UnusedPayment", Convert.ToDecimal(oReceivePayment.UnusedPayment))
+                            .Parameters.AddWithValue("@UnusedPayment", Convert.ToDecimal(oReceivePayment.UnusedPayment, Globalization.CultureInfo.InvariantCulture))
                             tSQL = tSQL & ",UnusedPayment=@UnusedPayment"
                         End If
                         If oReceivePayment.UnusedCredits <> "" Then
-                            .Parameters.AddWithValue("@UnusedCredits", Convert.ToDecimal(oReceivePayment.UnusedCredits))
+                            .Parameters.AddWithValue("@UnusedCredits", Convert.ToDecimal(oReceivePayment.UnusedCredits, Globalization.CultureInfo.InvariantCulture))
                             tSQL = tSQL & ",UnusedCredits=@UnusedCredits"
                         End If
                         If oReceivePayment.CCTII_CreditCardNumber <> "" Then
@@ -342,6 +343,7 @@ Partial Public Class ReceivePayments
                         ' before. The insert path never writes it.
                         .Parameters.AddWithValue("@LSData", "")
                         tSQL = tSQL & ",LSData=@LSData"
+                        tSQL = tSQL.Replace("UPDATE receivepayment Set ,", "UPDATE receivepayment Set ")
                         ' UserData is written only when it has a value, so a payment without one
                         ' keeps the stored UserData. Its parameter follows LSData's because its
                         ' placeholder does.
@@ -353,10 +355,8 @@ Partial Public Class ReceivePayments
                             ' The TxnID parameter is added after every SET parameter because its
                             ' placeholder sits in the WHERE clause at the end of the text. Adding
                             ' it earlier would bind the key value to a SET column instead.
-                            If oReceivePayment.TxnID <> "" Then
-                            .Parameters.AddWithValue("@TxnID", oReceivePayment.TxnID)
+                            .Parameters.AddWithValue("@TxnID", If(oReceivePayment.TxnID, ""))
                             tSQL = tSQL & " WHERE TxnID=@TxnID"
-                        End If
 
                         ' The connection and text are attached only after the whole statement has
                         ' been built.
@@ -436,7 +436,7 @@ Partial Public Class ReceivePayments
                             tSQLvalues = tSQLvalues & ",@RefNumber"
                         End If
                         If oReceivePayment.TotalAmount <> "" Then
-                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(oReceivePayment.TotalAmount))
+                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(oReceivePayment.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                             tSQLFields = tSQLFields & ",TotalAmount"
                             tSQLvalues = tSQLvalues & ",@TotalAmount"
                         End If
@@ -451,12 +451,12 @@ Partial Public Class ReceivePayments
                             tSQLvalues = tSQLvalues & ",@CurrencyRef_FullName"
                         End If
                         If oReceivePayment.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(oReceivePayment.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(oReceivePayment.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             tSQLFields = tSQLFields & ",ExchangeRate"
                             tSQLvalues = tSQLvalues & ",@ExchangeRate"
                         End If
                         If oReceivePayment.TotalAmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(oReceivePayment.TotalAmountInHomeCurrency))
+                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(oReceivePayment.TotalAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             tSQLFields = tSQLFields & ",TotalAmountInHomeCurrency"
                             tSQLvalues = tSQLvalues & ",@TotalAmountInHomeCurrency"
                         End If
@@ -486,12 +486,12 @@ Partial Public Class ReceivePayments
                             tSQLvalues = tSQLvalues & ",@DepositToAccountRef_FullName"
                         End If
                         If oReceivePayment.UnusedPayment <> "" Then
-                            .Parameters.AddWithValue("@UnusedPayment", Convert.ToDecimal(oReceivePayment.UnusedPayment))
+                            .Parameters.AddWithValue("@UnusedPayment", Convert.ToDecimal(oReceivePayment.UnusedPayment, Globalization.CultureInfo.InvariantCulture))
                             tSQLFields = tSQLFields & ",UnusedPayment"
                             tSQLvalues = tSQLvalues & ",@UnusedPayment"
                         End If
                         If oReceivePayment.UnusedCredits <> "" Then
-                            .Parameters.AddWithValue("@UnusedCredits", Convert.ToDecimal(oReceivePayment.UnusedCredits))
+                            .Parameters.AddWithValue("@UnusedCredits", Convert.ToDecimal(oReceivePayment.UnusedCredits, Globalization.CultureInfo.InvariantCulture))
                             tSQLFields = tSQLFields & ",UnusedCredits"
                             tSQLvalues = tSQLvalues & ",@UnusedCredits"
                         End If
@@ -703,7 +703,7 @@ Partial Public Class ReceivePayments
                         ' and TotalAmount "125.50" gives "INSERT INTO receivepayment (
                         ' TxnID,TotalAmount ) VALUES ( @TxnID,@TotalAmount )", with the string and
                         ' then the decimal 125.50 bound in that order.
-                        tSQL = tSQL & tSQLFields & " ) VALUES ( " & tSQLvalues & " )"
+                        tSQL = tSQL & tSQLFields.TrimStart(","c) & " ) VALUES ( " & tSQLvalues.TrimStart(","c) & " )"
                         .Connection = oConnAccess
                         .CommandType = Data.CommandType.Text
                         .CommandText = tSQL
@@ -716,6 +716,7 @@ Partial Public Class ReceivePayments
                 End If
 
             Catch er As Exception
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
                 ' The log carries the statement text but not the parameter values. The loop then
                 ' continues with the next payment, so one bad record does not stop the run.
                 glog.LogEntry(gError, "Error Populating Access db. TxnID:" & oReceivePayment.TxnID & ". " & tSQL & " " & er.Message, gMyName, False)
@@ -783,32 +784,32 @@ Partial Public Class ReceivePayments
                                     ' Amount fields on the child rows are converted to decimals
                                     ' with the current culture; unreadable text throws and ends
                                     ' this payment's child writing.
-                                    .Parameters.AddWithValue("@BalanceRemaining", Convert.ToDecimal(obj.BalanceRemaining))
+                                    .Parameters.AddWithValue("@BalanceRemaining", Convert.ToDecimal(obj.BalanceRemaining, Globalization.CultureInfo.InvariantCulture))
                                     tSQLFields = tSQLFields & ",BalanceRemaining"
                                     tSQLvalues = tSQLvalues & ",@BalanceRemaining"
                                 End If
                                 If obj.CreditRemaining <> "" Then
-                                    .Parameters.AddWithValue("@CreditRemaining", Convert.ToDecimal(obj.CreditRemaining))
+                                    .Parameters.AddWithValue("@CreditRemaining", Convert.ToDecimal(obj.CreditRemaining, Globalization.CultureInfo.InvariantCulture))
                                     tSQLFields = tSQLFields & ",CreditRemaining"
                                     tSQLvalues = tSQLvalues & ",@CreditRemaining"
                                 End If
                                 If obj.CreditRemainingInHomeCurrency <> "" Then
-                                    .Parameters.AddWithValue("@CreditRemainingInHomeCurrency", Convert.ToDecimal(obj.CreditRemainingInHomeCurrency))
+                                    .Parameters.AddWithValue("@CreditRemainingInHomeCurrency", Convert.ToDecimal(obj.CreditRemainingInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                                     tSQLFields = tSQLFields & ",CreditRemainingInHomeCurrency"
                                     tSQLvalues = tSQLvalues & ",@CreditRemainingInHomeCurrency"
                                 End If
                                 If obj.RefundAmountInHomeCurrency <> "" Then
-                                    .Parameters.AddWithValue("@RefundAmountInHomeCurrency", Convert.ToDecimal(obj.RefundAmountInHomeCurrency))
+                                    .Parameters.AddWithValue("@RefundAmountInHomeCurrency", Convert.ToDecimal(obj.RefundAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                                     tSQLFields = tSQLFields & ",RefundAmountInHomeCurrency"
                                     tSQLvalues = tSQLvalues & ",@RefundAmountInHomeCurrency"
                                 End If
                                 If obj.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(obj.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(obj.Amount, Globalization.CultureInfo.InvariantCulture))
                                     tSQLFields = tSQLFields & ",Amount"
                                     tSQLvalues = tSQLvalues & ",@Amount"
                                 End If
                                 If obj.DiscountAmount <> "" Then
-                                    .Parameters.AddWithValue("@DiscountAmount", Convert.ToDecimal(obj.DiscountAmount))
+                                    .Parameters.AddWithValue("@DiscountAmount", Convert.ToDecimal(obj.DiscountAmount, Globalization.CultureInfo.InvariantCulture))
                                     tSQLFields = tSQLFields & ",DiscountAmount"
                                     tSQLvalues = tSQLvalues & ",@DiscountAmount"
                                 End If
@@ -850,7 +851,7 @@ Partial Public Class ReceivePayments
                                 ' The column list, the placeholder list and the parameter order
                                 ' all come from the same sequence of checks, so they always line
                                 ' up.
-                                tSQL = tSQL & tSQLFields & " ) VALUES ( " & tSQLvalues & " )"
+                                tSQL = tSQL & tSQLFields.TrimStart(","c) & " ) VALUES ( " & tSQLvalues.TrimStart(","c) & " )"
                                 .Connection = oConnAccess
                                 .CommandType = Data.CommandType.Text
                                 .CommandText = tSQL
@@ -899,7 +900,7 @@ Partial Public Class ReceivePayments
                                         tSQLvalues = tSQLvalues & ",@LinkType"
                                     End If
                                     If objL.Amount <> "" Then
-                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(objL.Amount))
+                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(objL.Amount, Globalization.CultureInfo.InvariantCulture))
                                         tSQLFields = tSQLFields & ",Amount"
                                         tSQLvalues = tSQLvalues & ",@Amount"
                                     End If
@@ -919,7 +920,7 @@ Partial Public Class ReceivePayments
                                     ' Same pairing as above: fields, placeholders and parameters
                                     ' are appended together, with TxnID as the only entry without
                                     ' a leading comma.
-                                    tSQL = tSQL & tSQLFields & " ) VALUES ( " & tSQLvalues & " )"
+                                    tSQL = tSQL & tSQLFields.TrimStart(","c) & " ) VALUES ( " & tSQLvalues.TrimStart(","c) & " )"
                                     .Connection = oConnAccess
                                     .CommandType = Data.CommandType.Text
                                     .CommandText = tSQL
@@ -930,6 +931,7 @@ Partial Public Class ReceivePayments
                             Next
                         Next
                     Catch er As Exception
+                        If commandAccess IsNot Nothing Then commandAccess.Dispose()
                         ' tSQL holds the last statement built. That may be an applied-to or linked
                         ' insert rather than the payment's own statement. An error in any child
                         ' statement ends the child writing for this payment only; statements

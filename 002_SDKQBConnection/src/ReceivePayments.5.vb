@@ -47,6 +47,7 @@ Partial Public Class ReceivePayments
                     ' COUNT(*) always returns a single row, so the result is a number and never
                     ' empty, even when no payment matches.
                     count = commandSQL.ExecuteScalar()
+                    commandSQL.Dispose()
                 End If
 
                 ' Any count above zero, including duplicates, takes the update path. Zero leads to
@@ -61,12 +62,12 @@ Partial Public Class ReceivePayments
                         .Parameters.Clear()
 
                         ' TimeCreated is the only SET assignment written without a leading comma,
-                        ' and every later assignment starts with one. The statement is therefore
-                        ' well-formed only when TimeCreated is non-empty, because it must open the
-                        ' list. Keep it first if columns are added or reordered.
+                        ' and every later assignment starts with one. Without TimeCreated the
+                        ' leading comma is removed once the list is built. Keep it first if columns
+                        ' are added or reordered.
                         If Not oReceivePayment.TimeCreated = "" Then
-                            ' Convert.ToDateTime, Convert.ToDecimal and Integer.Parse read the
-                            ' string using the current culture. A value that cannot be parsed
+                            ' Convert.ToDateTime and Integer.Parse read the string using the
+                            ' current culture, Convert.ToDecimal the invariant culture. A value that cannot be parsed
                             ' throws here, while the command is still being built, so nothing is
                             ' written for this payment. The Catch at 649 then logs the error and
                             ' moves on to the next payment.
@@ -119,10 +120,9 @@ Partial Public Class ReceivePayments
                             strSQL = strSQL & ",RefNumber=@RefNumber"
                         End If
                         If Not oReceivePayment.TotalAmount = "" Then
-                            ' Decimal fields are parsed with the current culture. For example,
-                            ' "12.50" becomes 12.50 in a culture that uses a period as the decimal
-                            ' separator; elsewhere it may parse differently or throw.
-                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(oReceivePayment.TotalAmount))
+                            ' Decimal fields are parsed with the invariant culture. For example,
+                            ' "12.50" becomes 12.50 whatever the machine's regional settings.
+                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(oReceivePayment.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                             strSQL = strSQL & ",TotalAmount=@TotalAmount"
                         End If
                         If Not oReceivePayment.CurrencyRef_ListID = "" Then
@@ -134,11 +134,11 @@ Partial Public Class ReceivePayments
                             strSQL = strSQL & ",CurrencyRef_FullName=@CurrencyRef_FullName"
                         End If
                         If Not oReceivePayment.ExchangeRate = "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(oReceivePayment.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(oReceivePayment.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             strSQL = strSQL & ",ExchangeRate=@ExchangeRate"
                         End If
                         If Not oReceivePayment.TotalAmountInHomeCurrency = "" Then
-                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(oReceivePayment.TotalAmountInHomeCurrency))
+                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(oReceivePayment.TotalAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             strSQL = strSQL & ",TotalAmountInHomeCurrency=@TotalAmountInHomeCurrency"
                         End If
                         If Not oReceivePayment.PaymentMethodRef_ListID = "" Then
@@ -165,11 +165,11 @@ Partial Public Class ReceivePayments
                             strSQL = strSQL & ",DepositToAccountRef_FullName=@DepositToAccountRef_FullName"
                         End If
                         If Not oReceivePayment.UnusedPayment = "" Then
-                            .Parameters.AddWithValue("@UnusedPayment", Convert.ToDecimal(oReceivePayment.UnusedPayment))
+                            .Parameters.AddWithValue("@UnusedPayment", Convert.ToDecimal(oReceivePayment.UnusedPayment, Globalization.CultureInfo.InvariantCulture))
                             strSQL = strSQL & ",UnusedPayment=@UnusedPayment"
                         End If
                         If Not oReceivePayment.UnusedCredits = "" Then
-                            .Parameters.AddWithValue("@UnusedCredits", Convert.ToDecimal(oReceivePayment.UnusedCredits))
+                            .Parameters.AddWithValue("@UnusedCredits", Convert.ToDecimal(oReceivePayment.UnusedCredits, Globalization.CultureInfo.InvariantCulture))
                             strSQL = strSQL & ",UnusedCredits=@UnusedCredits"
                         End If
                         If Not oReceivePayment.CCTII_CreditCardNumber = "" Then
@@ -333,6 +333,7 @@ Partial Public Class ReceivePayments
                         ' column's default instead.
                         .Parameters.AddWithValue("@LSData", "")
                         strSQL = strSQL & ",LSData=@LSData"
+                        strSQL = strSQL.Replace("UPDATE receivepayment Set ,", "UPDATE receivepayment Set ")
                         If Not oReceivePayment.UserData = "" Then
                             .Parameters.AddWithValue("@UserData", oReceivePayment.UserData)
                             strSQL = strSQL & ",UserData=@UserData"
@@ -343,10 +344,8 @@ Partial Public Class ReceivePayments
                         ' whole SET list. It is the only thing that limits the update to this
                         ' payment. The existence check at 32 matches any number of rows, so if
                         ' several rows share this TxnID, all of them are updated.
-                        If Not oReceivePayment.TxnID = "" Then
-                            .Parameters.AddWithValue("@TxnID", oReceivePayment.TxnID)
-                            strSQL = strSQL & " WHERE TxnID=@TxnID"
-                        End If
+                        .Parameters.AddWithValue("@TxnID", If(oReceivePayment.TxnID, ""))
+                        strSQL = strSQL & " WHERE TxnID=@TxnID"
 
                         .Connection = oConnSQL
                         .CommandType = CommandType.Text
@@ -374,8 +373,8 @@ Partial Public Class ReceivePayments
                         .Parameters.Clear()
 
                         ' TxnID is added first and is the only column without a leading comma.
-                        ' This branch therefore relies on TxnID being non-empty, or the column and
-                        ' value lists would start with a comma.
+                        ' Without TxnID the lists' leading comma is trimmed when the statement is
+                        ' put together.
                         If Not oReceivePayment.TxnID = "" Then
                             .Parameters.AddWithValue("@TxnID", oReceivePayment.TxnID)
                             strColumns = strColumns & "TxnID"
@@ -434,7 +433,7 @@ Partial Public Class ReceivePayments
                             strValues = strValues & ",@RefNumber"
                         End If
                         If Not oReceivePayment.TotalAmount = "" Then
-                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(oReceivePayment.TotalAmount))
+                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(oReceivePayment.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                             strColumns = strColumns & ",TotalAmount"
                             strValues = strValues & ",@TotalAmount"
                         End If
@@ -449,12 +448,12 @@ Partial Public Class ReceivePayments
                             strValues = strValues & ",@CurrencyRef_FullName"
                         End If
                         If Not oReceivePayment.ExchangeRate = "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(oReceivePayment.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(oReceivePayment.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             strColumns = strColumns & ",ExchangeRate"
                             strValues = strValues & ",@ExchangeRate"
                         End If
                         If Not oReceivePayment.TotalAmountInHomeCurrency = "" Then
-                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(oReceivePayment.TotalAmountInHomeCurrency))
+                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(oReceivePayment.TotalAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             strColumns = strColumns & ",TotalAmountInHomeCurrency"
                             strValues = strValues & ",@TotalAmountInHomeCurrency"
                         End If
@@ -484,12 +483,12 @@ Partial Public Class ReceivePayments
                             strValues = strValues & ",@DepositToAccountRef_FullName"
                         End If
                         If Not oReceivePayment.UnusedPayment = "" Then
-                            .Parameters.AddWithValue("@UnusedPayment", Convert.ToDecimal(oReceivePayment.UnusedPayment))
+                            .Parameters.AddWithValue("@UnusedPayment", Convert.ToDecimal(oReceivePayment.UnusedPayment, Globalization.CultureInfo.InvariantCulture))
                             strColumns = strColumns & ",UnusedPayment"
                             strValues = strValues & ",@UnusedPayment"
                         End If
                         If Not oReceivePayment.UnusedCredits = "" Then
-                            .Parameters.AddWithValue("@UnusedCredits", Convert.ToDecimal(oReceivePayment.UnusedCredits))
+                            .Parameters.AddWithValue("@UnusedCredits", Convert.ToDecimal(oReceivePayment.UnusedCredits, Globalization.CultureInfo.InvariantCulture))
                             strColumns = strColumns & ",UnusedCredits"
                             strValues = strValues & ",@UnusedCredits"
                         End If
@@ -699,7 +698,7 @@ Partial Public Class ReceivePayments
                         ' which keeps the two lists aligned. Example: with only TxnID, TxnDate and
                         ' TotalAmount set, the result is "INSERT INTO receivepayment (
                         ' TxnID,TxnDate,TotalAmount ) VALUES ( @TxnID,@TxnDate,@TotalAmount )".
-                        strSQL = strSQL & strColumns & " ) VALUES ( " & strValues & " )"
+                        strSQL = strSQL & strColumns.TrimStart(","c) & " ) VALUES ( " & strValues.TrimStart(","c) & " )"
 
                         .Connection = oConnSQL
                         .CommandType = CommandType.Text
@@ -714,6 +713,7 @@ Partial Public Class ReceivePayments
                 End If
 
             Catch ex As Exception
+                If commandSQL IsNot Nothing Then commandSQL.Dispose()
                 ' Only parameter names appear in strSQL, not values. The log shows which columns
                 ' were being written, as far as the statement was built before the failure. The
                 ' loop then continues with the next payment.
@@ -767,8 +767,8 @@ Partial Public Class ReceivePayments
                             With commandSQL
                                 .Parameters.Clear()
 
-                                ' TxnID is again the only column without a leading comma, so each
-                                ' applied row must have a non-empty TxnID.
+                                ' TxnID is again the only column without a leading comma; without it
+                                ' the leading comma is trimmed when the statement is put together.
                                 If Not oAppliedToTxnRet.TxnID = "" Then
                                     .Parameters.AddWithValue("@TxnID", oAppliedToTxnRet.TxnID)
                                     strColumns = strColumns & "TxnID"
@@ -790,32 +790,32 @@ Partial Public Class ReceivePayments
                                     strValues = strValues & ",@RefNumber"
                                 End If
                                 If Not oAppliedToTxnRet.BalanceRemaining = "" Then
-                                    .Parameters.AddWithValue("@BalanceRemaining", Convert.ToDecimal(oAppliedToTxnRet.BalanceRemaining))
+                                    .Parameters.AddWithValue("@BalanceRemaining", Convert.ToDecimal(oAppliedToTxnRet.BalanceRemaining, Globalization.CultureInfo.InvariantCulture))
                                     strColumns = strColumns & ",BalanceRemaining"
                                     strValues = strValues & ",@BalanceRemaining"
                                 End If
                                 If Not oAppliedToTxnRet.CreditRemaining = "" Then
-                                    .Parameters.AddWithValue("@CreditRemaining", Convert.ToDecimal(oAppliedToTxnRet.CreditRemaining))
+                                    .Parameters.AddWithValue("@CreditRemaining", Convert.ToDecimal(oAppliedToTxnRet.CreditRemaining, Globalization.CultureInfo.InvariantCulture))
                                     strColumns = strColumns & ",CreditRemaining"
                                     strValues = strValues & ",@CreditRemaining"
                                 End If
                                 If Not oAppliedToTxnRet.CreditRemainingInHomeCurrency = "" Then
-                                    .Parameters.AddWithValue("@CreditRemainingInHomeCurrency", Convert.ToDecimal(oAppliedToTxnRet.CreditRemainingInHomeCurrency))
+                                    .Parameters.AddWithValue("@CreditRemainingInHomeCurrency", Convert.ToDecimal(oAppliedToTxnRet.CreditRemainingInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                                     strColumns = strColumns & ",CreditRemainingInHomeCurrency"
                                     strValues = strValues & ",@CreditRemainingInHomeCurrency"
                                 End If
                                 If Not oAppliedToTxnRet.RefundAmountInHomeCurrency = "" Then
-                                    .Parameters.AddWithValue("@RefundAmountInHomeCurrency", Convert.ToDecimal(oAppliedToTxnRet.RefundAmountInHomeCurrency))
+                                    .Parameters.AddWithValue("@RefundAmountInHomeCurrency", Convert.ToDecimal(oAppliedToTxnRet.RefundAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                                     strColumns = strColumns & ",RefundAmountInHomeCurrency"
                                     strValues = strValues & ",@RefundAmountInHomeCurrency"
                                 End If
                                 If Not oAppliedToTxnRet.Amount = "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(oAppliedToTxnRet.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(oAppliedToTxnRet.Amount, Globalization.CultureInfo.InvariantCulture))
                                     strColumns = strColumns & ",Amount"
                                     strValues = strValues & ",@Amount"
                                 End If
                                 If Not oAppliedToTxnRet.DiscountAmount = "" Then
-                                    .Parameters.AddWithValue("@DiscountAmount", Convert.ToDecimal(oAppliedToTxnRet.DiscountAmount))
+                                    .Parameters.AddWithValue("@DiscountAmount", Convert.ToDecimal(oAppliedToTxnRet.DiscountAmount, Globalization.CultureInfo.InvariantCulture))
                                     strColumns = strColumns & ",DiscountAmount"
                                     strValues = strValues & ",@DiscountAmount"
                                 End If
@@ -856,7 +856,7 @@ Partial Public Class ReceivePayments
                                     strColumns = strColumns & ",SeqNum"
                                     strValues = strValues & ",@SeqNum"
                                 End If
-                                strSQL = strSQL & strColumns & " ) VALUES ( " & strValues & " )"
+                                strSQL = strSQL & strColumns.TrimStart(","c) & " ) VALUES ( " & strValues.TrimStart(","c) & " )"
 
                                 .Connection = oConnSQL
                                 .CommandType = CommandType.Text
@@ -908,7 +908,7 @@ Partial Public Class ReceivePayments
                                         strValues = strValues & ",@LinkType"
                                     End If
                                     If Not oLinkedTxn.Amount = "" Then
-                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(oLinkedTxn.Amount))
+                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(oLinkedTxn.Amount, Globalization.CultureInfo.InvariantCulture))
                                         strColumns = strColumns & ",Amount"
                                         strValues = strValues & ",@Amount"
                                     End If
@@ -924,7 +924,7 @@ Partial Public Class ReceivePayments
                                         strColumns = strColumns & ",SeqNum"
                                         strValues = strValues & ",@SeqNum"
                                     End If
-                                    strSQL = strSQL & strColumns & " ) VALUES ( " & strValues & " )"
+                                    strSQL = strSQL & strColumns.TrimStart(","c) & " ) VALUES ( " & strValues.TrimStart(","c) & " )"
 
                                     .Connection = oConnSQL
                                     .CommandType = CommandType.Text
@@ -939,6 +939,7 @@ Partial Public Class ReceivePayments
                         Next 'app to txn
 
                     Catch ex As Exception
+                        If commandSQL IsNot Nothing Then commandSQL.Dispose()
                         ' A failure anywhere in this payment's applied or linked rows stops the
                         ' rest of that payment's child rows. Rows already inserted for it stay.
                         ' The loop then moves on to the next payment. The logged statement is the

@@ -51,6 +51,7 @@ Partial Public Class ReceivePayments
                     commandMySQL = New MySqlCommand(sSQLcmdMySQL1, oConnMySQL)
                     commandMySQL.Parameters.AddWithValue("@TxnID", oReceivePaymentSet.TxnID)
                     sCountCmdMySQL = commandMySQL.ExecuteScalar()
+                    commandMySQL.Dispose()
                 End If
                 ' COUNT(*) comes back boxed, and the comparison with 0 is resolved at run time.
                 ' Any count above 0 takes the update path, and if it is 2 or more, the UPDATE
@@ -119,9 +120,9 @@ Partial Public Class ReceivePayments
                         End If
                         If oReceivePaymentSet.TotalAmount <> "" Then
                             ' Amounts are converted to Decimal so MySQL receives an exact numeric
-                            ' value rather than text. The parse follows the current culture, so
-                            ' the decimal separator must match it.
-                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(oReceivePaymentSet.TotalAmount))
+                            ' value rather than text. The parse uses the invariant culture, so a
+                            ' period is the decimal separator on any machine.
+                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(oReceivePaymentSet.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                             sSQLcmdMySQL = sSQLcmdMySQL & ",TotalAmount=@TotalAmount"
                         End If
                         If oReceivePaymentSet.CurrencyRef_ListID <> "" Then
@@ -133,11 +134,11 @@ Partial Public Class ReceivePayments
                             sSQLcmdMySQL = sSQLcmdMySQL & ",CurrencyRef_FullName=@CurrencyRef_FullName"
                         End If
                         If oReceivePaymentSet.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(oReceivePaymentSet.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(oReceivePaymentSet.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             sSQLcmdMySQL = sSQLcmdMySQL & ",ExchangeRate=@ExchangeRate"
                         End If
                         If oReceivePaymentSet.TotalAmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(oReceivePaymentSet.TotalAmountInHomeCurrency))
+                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(oReceivePaymentSet.TotalAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             sSQLcmdMySQL = sSQLcmdMySQL & ",TotalAmountInHomeCurrency=@TotalAmountInHomeCurrency"
                         End If
                         If oReceivePaymentSet.PaymentMethodRef_ListID <> "" Then
@@ -161,11 +162,11 @@ Partial Public Class ReceivePayments
                             sSQLcmdMySQL = sSQLcmdMySQL & ",DepositToAccountRef_FullName=@DepositToAccountRef_FullName"
                         End If
                         If oReceivePaymentSet.UnusedPayment <> "" Then
-                            .Parameters.AddWithValue("@UnusedPayment", Convert.ToDecimal(oReceivePaymentSet.UnusedPayment))
+                            .Parameters.AddWithValue("@UnusedPayment", Convert.ToDecimal(oReceivePaymentSet.UnusedPayment, Globalization.CultureInfo.InvariantCulture))
                             sSQLcmdMySQL = sSQLcmdMySQL & ",UnusedPayment=@UnusedPayment"
                         End If
                         If oReceivePaymentSet.UnusedCredits <> "" Then
-                            .Parameters.AddWithValue("@UnusedCredits", Convert.ToDecimal(oReceivePaymentSet.UnusedCredits))
+                            .Parameters.AddWithValue("@UnusedCredits", Convert.ToDecimal(oReceivePaymentSet.UnusedCredits, Globalization.CultureInfo.InvariantCulture))
                             sSQLcmdMySQL = sSQLcmdMySQL & ",UnusedCredits=@UnusedCredits"
                         End If
                         If oReceivePaymentSet.CCTII_CreditCardNumber <> "" Then
@@ -336,6 +337,7 @@ Partial Public Class ReceivePayments
                         ' default.
                         .Parameters.AddWithValue("@LSData", "")
                         sSQLcmdMySQL = sSQLcmdMySQL & ",LSData=@LSData"
+                        sSQLcmdMySQL = sSQLcmdMySQL.Replace("UPDATE receivepayment Set ,", "UPDATE receivepayment Set ")
                         ' UserData follows the same rule as the other columns: an empty value
                         ' leaves the stored value in place on update.
                         If oReceivePaymentSet.UserData <> "" Then
@@ -346,10 +348,8 @@ Partial Public Class ReceivePayments
                         ' of the SET list. Example: with only TimeCreated and TxnID set, the final
                         ' text is "UPDATE receivepayment Set TimeCreated
                         ' =@TimeCreated,LSData=@LSData WHERE TxnID=@TxnID".
-                        If oReceivePaymentSet.TxnID <> "" Then
-                            .Parameters.AddWithValue("@TxnID", oReceivePaymentSet.TxnID)
-                            sSQLcmdMySQL = sSQLcmdMySQL & " WHERE TxnID=@TxnID"
-                        End If
+                        .Parameters.AddWithValue("@TxnID", If(oReceivePaymentSet.TxnID, ""))
+                        sSQLcmdMySQL = sSQLcmdMySQL & " WHERE TxnID=@TxnID"
                         .Connection = oConnMySQL
                         .CommandType = CommandType.Text
                         .CommandText = sSQLcmdMySQL
@@ -433,7 +433,7 @@ Partial Public Class ReceivePayments
                             sCounter = sCounter & ",@RefNumber"
                         End If
                         If oReceivePaymentSet.TotalAmount <> "" Then
-                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(oReceivePaymentSet.TotalAmount))
+                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(oReceivePaymentSet.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                             sSQLFields = sSQLFields & ",TotalAmount"
                             sCounter = sCounter & ",@TotalAmount"
                         End If
@@ -448,12 +448,12 @@ Partial Public Class ReceivePayments
                             sCounter = sCounter & ",@CurrencyRef_FullName"
                         End If
                         If oReceivePaymentSet.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(oReceivePaymentSet.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(oReceivePaymentSet.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             sSQLFields = sSQLFields & ",ExchangeRate"
                             sCounter = sCounter & ",@ExchangeRate"
                         End If
                         If oReceivePaymentSet.TotalAmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(oReceivePaymentSet.TotalAmountInHomeCurrency))
+                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(oReceivePaymentSet.TotalAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             sSQLFields = sSQLFields & ",TotalAmountInHomeCurrency"
                             sCounter = sCounter & ",@TotalAmountInHomeCurrency"
                         End If
@@ -483,12 +483,12 @@ Partial Public Class ReceivePayments
                             sCounter = sCounter & ",@DepositToAccountRef_FullName"
                         End If
                         If oReceivePaymentSet.UnusedPayment <> "" Then
-                            .Parameters.AddWithValue("@UnusedPayment", Convert.ToDecimal(oReceivePaymentSet.UnusedPayment))
+                            .Parameters.AddWithValue("@UnusedPayment", Convert.ToDecimal(oReceivePaymentSet.UnusedPayment, Globalization.CultureInfo.InvariantCulture))
                             sSQLFields = sSQLFields & ",UnusedPayment"
                             sCounter = sCounter & ",@UnusedPayment"
                         End If
                         If oReceivePaymentSet.UnusedCredits <> "" Then
-                            .Parameters.AddWithValue("@UnusedCredits", Convert.ToDecimal(oReceivePaymentSet.UnusedCredits))
+                            .Parameters.AddWithValue("@UnusedCredits", Convert.ToDecimal(oReceivePaymentSet.UnusedCredits, Globalization.CultureInfo.InvariantCulture))
                             sSQLFields = sSQLFields & ",UnusedCredits"
                             sCounter = sCounter & ",@UnusedCredits"
                         End If
@@ -696,7 +696,7 @@ Partial Public Class ReceivePayments
                         End If
                         ' Example: with only TxnID, TxnDate and Memo set, this builds "INSERT INTO
                         ' receivepayment ( TxnID,TxnDate,Memo ) VALUES ( @TxnID,@TxnDate,@Memo )".
-                        sSQLcmdMySQL = sSQLcmdMySQL & sSQLFields & " ) VALUES ( " & sCounter & " )"
+                        sSQLcmdMySQL = sSQLcmdMySQL & sSQLFields.TrimStart(","c) & " ) VALUES ( " & sCounter.TrimStart(","c) & " )"
                         .Connection = oConnMySQL
                         .CommandType = CommandType.Text
                         .CommandText = sSQLcmdMySQL
@@ -708,6 +708,7 @@ Partial Public Class ReceivePayments
                     GlobalVariable.gRowsAdded = GlobalVariable.gRowsAdded + 1
                 End If
             Catch ex As Exception
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 ' The log line holds the TxnID and whatever statement text had been built when the
                 ' error was raised. If a value failed to parse partway through, that text is only
                 ' partly built.
@@ -780,32 +781,32 @@ Partial Public Class ReceivePayments
                                     ' Each amount field goes through Convert.ToDecimal. A value
                                     ' that cannot be parsed ends this payment's sub-table work in
                                     ' the Catch below.
-                                    .Parameters.AddWithValue("@BalanceRemaining", Convert.ToDecimal(oAppliedTo.BalanceRemaining))
+                                    .Parameters.AddWithValue("@BalanceRemaining", Convert.ToDecimal(oAppliedTo.BalanceRemaining, Globalization.CultureInfo.InvariantCulture))
                                     sSQLFields = sSQLFields & ",BalanceRemaining"
                                     sCounter = sCounter & ",@BalanceRemaining"
                                 End If
                                 If oAppliedTo.CreditRemaining <> "" Then
-                                    .Parameters.AddWithValue("@CreditRemaining", Convert.ToDecimal(oAppliedTo.CreditRemaining))
+                                    .Parameters.AddWithValue("@CreditRemaining", Convert.ToDecimal(oAppliedTo.CreditRemaining, Globalization.CultureInfo.InvariantCulture))
                                     sSQLFields = sSQLFields & ",CreditRemaining"
                                     sCounter = sCounter & ",@CreditRemaining"
                                 End If
                                 If oAppliedTo.CreditRemainingInHomeCurrency <> "" Then
-                                    .Parameters.AddWithValue("@CreditRemainingInHomeCurrency", Convert.ToDecimal(oAppliedTo.CreditRemainingInHomeCurrency))
+                                    .Parameters.AddWithValue("@CreditRemainingInHomeCurrency", Convert.ToDecimal(oAppliedTo.CreditRemainingInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                                     sSQLFields = sSQLFields & ",CreditRemainingInHomeCurrency"
                                     sCounter = sCounter & ",@CreditRemainingInHomeCurrency"
                                 End If
                                 If oAppliedTo.RefundAmountInHomeCurrency <> "" Then
-                                    .Parameters.AddWithValue("@RefundAmountInHomeCurrency", Convert.ToDecimal(oAppliedTo.RefundAmountInHomeCurrency))
+                                    .Parameters.AddWithValue("@RefundAmountInHomeCurrency", Convert.ToDecimal(oAppliedTo.RefundAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                                     sSQLFields = sSQLFields & ",RefundAmountInHomeCurrency"
                                     sCounter = sCounter & ",@RefundAmountInHomeCurrency"
                                 End If
                                 If oAppliedTo.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(oAppliedTo.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(oAppliedTo.Amount, Globalization.CultureInfo.InvariantCulture))
                                     sSQLFields = sSQLFields & ",Amount"
                                     sCounter = sCounter & ",@Amount"
                                 End If
                                 If oAppliedTo.DiscountAmount <> "" Then
-                                    .Parameters.AddWithValue("@DiscountAmount", Convert.ToDecimal(oAppliedTo.DiscountAmount))
+                                    .Parameters.AddWithValue("@DiscountAmount", Convert.ToDecimal(oAppliedTo.DiscountAmount, Globalization.CultureInfo.InvariantCulture))
                                     sSQLFields = sSQLFields & ",DiscountAmount"
                                     sCounter = sCounter & ",@DiscountAmount"
                                 End If
@@ -842,7 +843,7 @@ Partial Public Class ReceivePayments
                                     sSQLFields = sSQLFields & ",SeqNum"
                                     sCounter = sCounter & ",@SeqNum"
                                 End If
-                                sSQLcmdMySQL = sSQLcmdMySQL & sSQLFields & " ) VALUES ( " & sCounter & " )"
+                                sSQLcmdMySQL = sSQLcmdMySQL & sSQLFields.TrimStart(","c) & " ) VALUES ( " & sCounter.TrimStart(","c) & " )"
                                 .Connection = oConnMySQL
                                 .CommandType = CommandType.Text
                                 .CommandText = sSQLcmdMySQL
@@ -891,7 +892,7 @@ Partial Public Class ReceivePayments
                                         sCounter = sCounter & ",@LinkType"
                                     End If
                                     If oLinkedTxn.Amount <> "" Then
-                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(oLinkedTxn.Amount))
+                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(oLinkedTxn.Amount, Globalization.CultureInfo.InvariantCulture))
                                         sSQLFields = sSQLFields & ",Amount"
                                         sCounter = sCounter & ",@Amount"
                                     End If
@@ -910,7 +911,7 @@ Partial Public Class ReceivePayments
                                     ' Example: with only TxnID, TxnType and Amount set, this
                                     ' builds "INSERT INTO linkedtxnret ( TxnID,TxnType,Amount )
                                     ' VALUES ( @TxnID,@TxnType,@Amount )".
-                                    sSQLcmdMySQL = sSQLcmdMySQL & sSQLFields & " ) VALUES ( " & sCounter & " )"
+                                    sSQLcmdMySQL = sSQLcmdMySQL & sSQLFields.TrimStart(","c) & " ) VALUES ( " & sCounter.TrimStart(","c) & " )"
                                     .Connection = oConnMySQL
                                     .CommandType = CommandType.Text
                                     .CommandText = sSQLcmdMySQL
@@ -920,6 +921,7 @@ Partial Public Class ReceivePayments
                             Next
                         Next
                     Catch ex As Exception
+                        If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                         ' The payment's TxnID is logged even when the failing statement was for
                         ' one of its applied-to or linked rows. sSQLcmdMySQL holds that child
                         ' statement.

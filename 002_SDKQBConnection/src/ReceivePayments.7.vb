@@ -70,6 +70,7 @@ Partial Public Class ReceivePayments
                         ' count of 2 or more also takes the update path, and that update's WHERE
                         ' then writes every row sharing this TxnID.
                         countNum = commandOracle.ExecuteScalar
+                        commandOracle.Dispose()
                     End If
 
                     ' The late-bound comparison accepts whatever numeric type ExecuteScalar
@@ -97,9 +98,9 @@ Partial Public Class ReceivePayments
                                 ' executed for it.
                                 .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TimeCreated", Convert.ToDateTime(iReceivePayment.TimeCreated)))
                                 ' This is the only SET piece written without a leading comma;
-                                ' every later piece starts with one. It has to stay first, and a
-                                ' payment reaching this branch needs a TimeCreated for the SET
-                                ' list to be valid SQL.
+                                ' every later piece starts with one. It has to stay first; without
+                                ' a TimeCreated the leading comma is removed once the SET list is
+                                ' built.
                                 sqlCommand &= "TimeCreated =:TimeCreated"
                             End If
 
@@ -154,11 +155,10 @@ Partial Public Class ReceivePayments
                             ' dates, and every other field is sent as text. The insert branch uses
                             ' the same split.
                             If iReceivePayment.TotalAmount <> "" Then
-                                ' Convert.ToDecimal also uses the current culture. "12.50" is
-                                ' twelve and a half where "." is the decimal separator, but it is
-                                ' not read that way where "," is. A failed parse sends the payment
+                                ' Convert.ToDecimal uses the invariant culture, so "12.50" is
+                                ' twelve and a half on any machine. A failed parse sends the payment
                                 ' to the Catch with nothing written for it.
-                                .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TotalAmount", Convert.ToDecimal(iReceivePayment.TotalAmount)))
+                                .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TotalAmount", Convert.ToDecimal(iReceivePayment.TotalAmount, Globalization.CultureInfo.InvariantCulture)))
                                 sqlCommand &= ",TotalAmount=:TotalAmount"
                             End If
 
@@ -173,12 +173,12 @@ Partial Public Class ReceivePayments
                             End If
 
                             If iReceivePayment.ExchangeRate <> "" Then
-                                .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ExchangeRate", Convert.ToDecimal(iReceivePayment.ExchangeRate)))
+                                .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ExchangeRate", Convert.ToDecimal(iReceivePayment.ExchangeRate, Globalization.CultureInfo.InvariantCulture)))
                                 sqlCommand &= ",ExchangeRate=:ExchangeRate"
                             End If
 
                             If iReceivePayment.TotalAmountInHomeCurrency <> "" Then
-                                .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TotalAmountInHomeCurrency", Convert.ToDecimal(iReceivePayment.TotalAmountInHomeCurrency)))
+                                .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TotalAmountInHomeCurrency", Convert.ToDecimal(iReceivePayment.TotalAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture)))
                                 sqlCommand &= ",TotalAmountInHomeCurrency=:TotalAmountInHomeCurrency"
                             End If
 
@@ -208,12 +208,12 @@ Partial Public Class ReceivePayments
                             End If
 
                             If iReceivePayment.UnusedPayment <> "" Then
-                                .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("UnusedPayment", Convert.ToDecimal(iReceivePayment.UnusedPayment)))
+                                .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("UnusedPayment", Convert.ToDecimal(iReceivePayment.UnusedPayment, Globalization.CultureInfo.InvariantCulture)))
                                 sqlCommand &= ",UnusedPayment=:UnusedPayment"
                             End If
 
                             If iReceivePayment.UnusedCredits <> "" Then
-                                .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("UnusedCredits", Convert.ToDecimal(iReceivePayment.UnusedCredits)))
+                                .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("UnusedCredits", Convert.ToDecimal(iReceivePayment.UnusedCredits, Globalization.CultureInfo.InvariantCulture)))
                                 sqlCommand &= ",UnusedCredits=:UnusedCredits"
                             End If
 
@@ -420,6 +420,7 @@ Partial Public Class ReceivePayments
                             ' column's default, or NULL if it has none.
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("LSData", ""))
                             sqlCommand &= ",LSData=:LSData"
+                            sqlCommand = sqlCommand.Replace("UPDATE receivepayment Set ,", "UPDATE receivepayment Set ")
 
                             If iReceivePayment.UserData <> "" Then
                                 .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("UserData", iReceivePayment.UserData))
@@ -432,10 +433,8 @@ Partial Public Class ReceivePayments
                             ' text. TxnID is added last because its placeholder ends the
                             ' statement. Moving an Add without moving its text piece shifts every
                             ' later value into the wrong column.
-                            If iReceivePayment.TxnID <> "" Then
-                                .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TxnID", iReceivePayment.TxnID))
-                                sqlCommand &= " WHERE TxnID=:TxnID"
-                            End If
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TxnID", If(iReceivePayment.TxnID, "")))
+                            sqlCommand &= " WHERE TxnID=:TxnID"
 
                             .Connection = oConnOracle
                             .CommandType = CommandType.Text
@@ -527,7 +526,7 @@ Partial Public Class ReceivePayments
                             End If
 
                             If iReceivePayment.TotalAmount <> "" Then
-                                .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TotalAmount", Convert.ToDecimal(iReceivePayment.TotalAmount)))
+                                .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TotalAmount", Convert.ToDecimal(iReceivePayment.TotalAmount, Globalization.CultureInfo.InvariantCulture)))
                                 sqlColumns = sqlColumns & ",TotalAmount"
                                 sqlValues = sqlValues & ",:TotalAmount"
                             End If
@@ -545,13 +544,13 @@ Partial Public Class ReceivePayments
                             End If
 
                             If iReceivePayment.ExchangeRate <> "" Then
-                                .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ExchangeRate", Convert.ToDecimal(iReceivePayment.ExchangeRate)))
+                                .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ExchangeRate", Convert.ToDecimal(iReceivePayment.ExchangeRate, Globalization.CultureInfo.InvariantCulture)))
                                 sqlColumns = sqlColumns & ",ExchangeRate"
                                 sqlValues = sqlValues & ",:ExchangeRate"
                             End If
 
                             If iReceivePayment.TotalAmountInHomeCurrency <> "" Then
-                                .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TotalAmountInHomeCurrency", Convert.ToDecimal(iReceivePayment.TotalAmountInHomeCurrency)))
+                                .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TotalAmountInHomeCurrency", Convert.ToDecimal(iReceivePayment.TotalAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture)))
                                 sqlColumns = sqlColumns & ",TotalAmountInHomeCurrency"
                                 sqlValues = sqlValues & ",:TotalAmountInHomeCurrency"
                             End If
@@ -587,13 +586,13 @@ Partial Public Class ReceivePayments
                             End If
 
                             If iReceivePayment.UnusedPayment <> "" Then
-                                .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("UnusedPayment", Convert.ToDecimal(iReceivePayment.UnusedPayment)))
+                                .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("UnusedPayment", Convert.ToDecimal(iReceivePayment.UnusedPayment, Globalization.CultureInfo.InvariantCulture)))
                                 sqlColumns = sqlColumns & ",UnusedPayment"
                                 sqlValues = sqlValues & ",:UnusedPayment"
                             End If
 
                             If iReceivePayment.UnusedCredits <> "" Then
-                                .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("UnusedCredits", Convert.ToDecimal(iReceivePayment.UnusedCredits)))
+                                .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("UnusedCredits", Convert.ToDecimal(iReceivePayment.UnusedCredits, Globalization.CultureInfo.InvariantCulture)))
                                 sqlColumns = sqlColumns & ",UnusedCredits"
                                 sqlValues = sqlValues & ",:UnusedCredits"
                             End If
@@ -843,7 +842,7 @@ Partial Public Class ReceivePayments
                             ' gives "INSERT INTO receivepayment ( TxnID,TimeCreated ) VALUES (
                             ' :TxnID,:TimeCreated )". The parameters were added in the same order
                             ' as the placeholders, which positional binding requires.
-                            sqlCommand &= sqlColumns & " ) VALUES ( " & sqlValues & " )"
+                            sqlCommand &= sqlColumns.TrimStart(","c) & " ) VALUES ( " & sqlValues.TrimStart(","c) & " )"
 
                             .Connection = oConnOracle
                             .CommandType = CommandType.Text
@@ -856,6 +855,7 @@ Partial Public Class ReceivePayments
                         GlobalVariable.gRowsAdded += 1
                     End If
                 Catch ex As Exception
+                    If commandOracle IsNot Nothing Then commandOracle.Dispose()
                     ' The logged text holds placeholders, not values, because the values travel as
                     ' parameters. In the insert path it is still the bare "INSERT INTO
                     ' receivepayment ( " unless the failure came from ExecuteNonQuery itself. In
@@ -933,32 +933,32 @@ Partial Public Class ReceivePayments
                                         sqlValues = sqlValues & ",:RefNumber"
                                     End If
                                     If iAppliedToTxnRet.BalanceRemaining <> "" Then
-                                        .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("BalanceRemaining", Convert.ToDecimal(iAppliedToTxnRet.BalanceRemaining)))
+                                        .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("BalanceRemaining", Convert.ToDecimal(iAppliedToTxnRet.BalanceRemaining, Globalization.CultureInfo.InvariantCulture)))
                                         sqlColumns = sqlColumns & ",BalanceRemaining"
                                         sqlValues = sqlValues & ",:BalanceRemaining"
                                     End If
                                     If iAppliedToTxnRet.CreditRemaining <> "" Then
-                                        .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("CreditRemaining", Convert.ToDecimal(iAppliedToTxnRet.CreditRemaining)))
+                                        .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("CreditRemaining", Convert.ToDecimal(iAppliedToTxnRet.CreditRemaining, Globalization.CultureInfo.InvariantCulture)))
                                         sqlColumns = sqlColumns & ",CreditRemaining"
                                         sqlValues = sqlValues & ",:CreditRemaining"
                                     End If
                                     If iAppliedToTxnRet.CreditRemainingInHomeCurrency <> "" Then
-                                        .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("CreditRemainingInHomeCurrency", Convert.ToDecimal(iAppliedToTxnRet.CreditRemainingInHomeCurrency)))
+                                        .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("CreditRemainingInHomeCurrency", Convert.ToDecimal(iAppliedToTxnRet.CreditRemainingInHomeCurrency, Globalization.CultureInfo.InvariantCulture)))
                                         sqlColumns = sqlColumns & ",CreditRemainingInHomeCurrency"
                                         sqlValues = sqlValues & ",:CreditRemainingInHomeCurrency"
                                     End If
                                     If iAppliedToTxnRet.RefundAmountInHomeCurrency <> "" Then
-                                        .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("RefundAmountInHomeCurrency", Convert.ToDecimal(iAppliedToTxnRet.RefundAmountInHomeCurrency)))
+                                        .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("RefundAmountInHomeCurrency", Convert.ToDecimal(iAppliedToTxnRet.RefundAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture)))
                                         sqlColumns = sqlColumns & ",RefundAmountInHomeCurrency"
                                         sqlValues = sqlValues & ",:RefundAmountInHomeCurrency"
                                     End If
                                     If iAppliedToTxnRet.Amount <> "" Then
-                                        .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Amount", Convert.ToDecimal(iAppliedToTxnRet.Amount)))
+                                        .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Amount", Convert.ToDecimal(iAppliedToTxnRet.Amount, Globalization.CultureInfo.InvariantCulture)))
                                         sqlColumns = sqlColumns & ",Amount"
                                         sqlValues = sqlValues & ",:Amount"
                                     End If
                                     If iAppliedToTxnRet.DiscountAmount <> "" Then
-                                        .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("DiscountAmount", Convert.ToDecimal(iAppliedToTxnRet.DiscountAmount)))
+                                        .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("DiscountAmount", Convert.ToDecimal(iAppliedToTxnRet.DiscountAmount, Globalization.CultureInfo.InvariantCulture)))
                                         sqlColumns = sqlColumns & ",DiscountAmount"
                                         sqlValues = sqlValues & ",:DiscountAmount"
                                     End If
@@ -1001,7 +1001,7 @@ Partial Public Class ReceivePayments
                                     ' Example: an applied row with only TxnID, Amount and SeqNum 0
                                     ' gives "INSERT INTO appliedtotxnret ( TxnID,Amount,SeqNum )
                                     ' VALUES ( :TxnID,:Amount,:SeqNum )".
-                                    sqlCommand &= sqlColumns & " ) VALUES ( " & sqlValues & " )"
+                                    sqlCommand &= sqlColumns.TrimStart(","c) & " ) VALUES ( " & sqlValues.TrimStart(","c) & " )"
                                     .Connection = oConnOracle
                                     .CommandType = CommandType.Text
                                     .CommandText = sqlCommand
@@ -1053,7 +1053,7 @@ Partial Public Class ReceivePayments
                                             sqlValues = sqlValues & ",:LinkType"
                                         End If
                                         If iLinkedTxn.Amount <> "" Then
-                                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Amount", Convert.ToDecimal(iLinkedTxn.Amount)))
+                                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("Amount", Convert.ToDecimal(iLinkedTxn.Amount, Globalization.CultureInfo.InvariantCulture)))
                                             sqlColumns = sqlColumns & ",Amount"
                                             sqlValues = sqlValues & ",:Amount"
                                         End If
@@ -1075,7 +1075,7 @@ Partial Public Class ReceivePayments
                                         ' TxnID,LinkType,Amount ) VALUES (
                                         ' :TxnID,:LinkType,:Amount )". The parameters follow the
                                         ' same order.
-                                        sqlCommand &= sqlColumns & " ) VALUES ( " & sqlValues & " )"
+                                        sqlCommand &= sqlColumns.TrimStart(","c) & " ) VALUES ( " & sqlValues.TrimStart(","c) & " )"
                                         .Connection = oConnOracle
                                         .CommandType = CommandType.Text
                                         .CommandText = sqlCommand
@@ -1087,6 +1087,7 @@ Partial Public Class ReceivePayments
                             Next 'iAppliedToTxnRet As AppliedToTxnRet In iReceivePayment.appliedToTxnRetList
 
                         Catch ex As Exception
+                            If commandOracle IsNot Nothing Then commandOracle.Dispose()
                             ' A failure in any applied or linked insert ends the child work for
                             ' this payment only. Rows already inserted in this pass are not
                             ' undone, the remaining rows are not attempted, and the loop moves on

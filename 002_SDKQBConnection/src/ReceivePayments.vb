@@ -192,12 +192,13 @@ Partial Public Class ReceivePayments
     ''' <summary>
     ''' Full load with two threads: a background thread fetches and parses blocks from QuickBooks
     ''' while this thread writes them to the database. Returns True once the expected number of
-    ''' blocks has been written, and False on cancel, on a missing database connection or on an
-    ''' exception.
+    ''' blocks, or every record read, has been written, and False on cancel, on a missing database
+    ''' connection, on an exception or when the fetch stops before every record was read.
     ''' </summary>
     Private Function PopulateBlockMultiThreat()
 
         Dim totalCount As Integer = gtotalRecord
+        Dim QbQueryingThread As System.Threading.Thread = Nothing
 
         Try
 
@@ -216,7 +217,7 @@ Partial Public Class ReceivePayments
             ' The fetch starts before the table is dropped or recreated, so the first QuickBooks
             ' request overlaps the database preparation. Writes still begin only after the table
             ' is ready.
-            Dim QbQueryingThread As New System.Threading.Thread(AddressOf GetRecordsFromQb)
+            QbQueryingThread = New System.Threading.Thread(AddressOf GetRecordsFromQb)
 
             QbQueryingThread.Start()
 
@@ -233,6 +234,7 @@ Partial Public Class ReceivePayments
             If Not OpenDatabaseConnection() Then
                 glog.LogEntry(gError, "Error Populating ReceivePayment Table. NO database connection.",
                               gMyName, False)
+                QbQueryingThread.Abort()
                 RaiseEvent CancelEvent()
                 Return False
             End If
@@ -240,8 +242,10 @@ Partial Public Class ReceivePayments
             'not on the loop, add the line only once
             AppendStartQuery(TableNameDB)
 
-            ' This polls the parsed queue without pausing. Cancellation is checked on every pass,
-            ' so an abort is noticed even while no block is ready.
+            ' This polls the parsed queue with a short pause while no block is ready. Cancellation
+            ' is checked on every pass, so an abort is noticed even while no block is ready. Once
+            ' the fetch thread has ended with nothing left to write, the loop ends; a fetch that
+            ' failed before reading every record ends the load without the end query.
             Do
                 'Check for Abort by the user.
                 If gCancel Then
@@ -251,6 +255,12 @@ Partial Public Class ReceivePayments
                 End If
 
                 If mReceivePaymentParsedQueue.Count = 0 Then
+                    If Not QbQueryingThread.IsAlive AndAlso mReceivePaymentParsedQueue.Count = 0 Then
+                        If mRecordCount >= gtotalRecord Then Exit Do
+                        glog.LogEntry(gError, "Populate Block MultiThreat ReceivePayment  Table. Fetch stopped before all records were read.", gMyName, False)
+                        Return False
+                    End If
+                    Thread.Sleep(10)
                     Continue Do
                 End If
                 RaiseEvent StatusEvent("Sending records to database")
@@ -281,6 +291,7 @@ Partial Public Class ReceivePayments
 
         Catch ex As Exception
 
+            If QbQueryingThread IsNot Nothing Then QbQueryingThread.Abort()
             glog.LogEntry(gError, "Populate Block MultiThreat ReceivePayment  Table. " & ex.Message, gMyName, False)
             NewError(TableNameQB, "PopulateBlockMultiThreat", ex.Message, "", Nothing)
             TraceErrorSave(TableNameQB, "")
@@ -339,8 +350,8 @@ Partial Public Class ReceivePayments
 
                 If gCancel Then Exit Sub
 
-                'Wait while more than 10 responses are waiting in the queue.
-                Do While mResponseQueue.Count > 10
+                'Wait while more than 10 parsed blocks are waiting in the queue.
+                Do While mReceivePaymentParsedQueue.Count > 10
                     Thread.Sleep(100)
                 Loop
 
