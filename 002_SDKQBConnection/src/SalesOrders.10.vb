@@ -41,9 +41,9 @@ Partial Public Class SalesOrders
                 update_sql = ""
                 RaiseEvent StatusEvent("Sending to database: SalesOrder")
                 RaiseEvent RecordEvent(gRecordSent, gTotalRecord)
-                ' Either condition alone enables the lookup: a True gSupportUserDataField or an
-                ' empty gAppendData.
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                ' Any condition alone enables the lookup: a True gSupportUserDataField, an empty
+                ' gAppendData or a refresh.
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     select_sql = "SELECT COUNT(*) FROM salesorder WHERE TxnID = @TxnID"
                     ' see if we have this record already
                     commandSQL = New SqlCommand(select_sql, oConnSQL)
@@ -55,6 +55,7 @@ Partial Public Class SalesOrders
                     ' COUNT(*) always returns exactly one row, so ExecuteScalar yields an Integer
                     ' here and never Nothing. A zero count sends the order to the insert branch.
                     vRowCount = commandSQL.ExecuteScalar()
+                    commandSQL.Dispose()
                 End If
                 ' vRowCount is typed Object, so this comparison is resolved at run time against
                 ' the boxed Integer that ExecuteScalar returned. Any count above zero takes the
@@ -254,11 +255,10 @@ Partial Public Class SalesOrders
                         ' Subtotal, tax and total figures are stored as given. Nothing here checks
                         ' that they add up.
                         If pSalesOrder.Subtotal <> "" Then
-                            ' Convert.ToDecimal reads the string with the current culture. Under a
-                            ' culture whose decimal separator is a comma, the period counts as a
-                            ' group separator, so "12.50" is read as 1250 rather than 12.5. The
-                            ' same holds for every decimal field in this method.
-                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(pSalesOrder.Subtotal))
+                            ' Convert.ToDecimal reads the string with the invariant culture, so
+                            ' "12.50" is read as 12.5 on any machine. The same holds for every
+                            ' decimal field in this method.
+                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(pSalesOrder.Subtotal, Globalization.CultureInfo.InvariantCulture))
                             update_sql = update_sql & ",Subtotal=@Subtotal"
                         End If
                         If pSalesOrder.ItemSalesTaxRef_ListID <> "" Then
@@ -270,15 +270,15 @@ Partial Public Class SalesOrders
                             update_sql = update_sql & ",ItemSalesTaxRef_FullName=@ItemSalesTaxRef_FullName"
                         End If
                         If pSalesOrder.SalesTaxPercentage <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(pSalesOrder.SalesTaxPercentage))
+                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(pSalesOrder.SalesTaxPercentage, Globalization.CultureInfo.InvariantCulture))
                             update_sql = update_sql & ",SalesTaxPercentage=@SalesTaxPercentage"
                         End If
                         If pSalesOrder.SalesTaxTotal <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(pSalesOrder.SalesTaxTotal))
+                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(pSalesOrder.SalesTaxTotal, Globalization.CultureInfo.InvariantCulture))
                             update_sql = update_sql & ",SalesTaxTotal=@SalesTaxTotal"
                         End If
                         If pSalesOrder.TotalAmount <> "" Then
-                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(pSalesOrder.TotalAmount))
+                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(pSalesOrder.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                             update_sql = update_sql & ",TotalAmount=@TotalAmount"
                         End If
                         If pSalesOrder.CurrencyRef_ListID <> "" Then
@@ -290,11 +290,11 @@ Partial Public Class SalesOrders
                             update_sql = update_sql & ",CurrencyRef_FullName=@CurrencyRef_FullName"
                         End If
                         If pSalesOrder.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(pSalesOrder.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(pSalesOrder.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             update_sql = update_sql & ",ExchangeRate=@ExchangeRate"
                         End If
                         If pSalesOrder.TotalAmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(pSalesOrder.TotalAmountInHomeCurrency))
+                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(pSalesOrder.TotalAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             update_sql = update_sql & ",TotalAmountInHomeCurrency=@TotalAmountInHomeCurrency"
                         End If
                         If pSalesOrder.IsManuallyClosed <> "" Then
@@ -422,6 +422,7 @@ Partial Public Class SalesOrders
                         ' it.
                         .Parameters.AddWithValue("@LSData", "")
                         update_sql = update_sql & ",LSData=@LSData"
+                        update_sql = update_sql.Replace("UPDATE salesorder Set ,", "UPDATE salesorder Set ")
                         ' UserData follows the same skip-if-empty rule, so a stored UserData value
                         ' survives an update when the order carries none.
                         If pSalesOrder.UserData <> "" Then
@@ -431,10 +432,8 @@ Partial Public Class SalesOrders
                         ' The row is matched on TxnID, the same value the count lookup used.
                         ' @TxnID is added after all SET parameters, which does not matter because
                         ' SqlClient binds parameters by name, not position.
-                        If pSalesOrder.TxnID <> "" Then
-                            .Parameters.AddWithValue("@TxnID", pSalesOrder.TxnID)
-                            update_sql = update_sql & " WHERE TxnID=@TxnID"
-                        End If
+                        .Parameters.AddWithValue("@TxnID", If(pSalesOrder.TxnID, ""))
+                        update_sql = update_sql & " WHERE TxnID=@TxnID"
                         ' No transaction is assigned to this command. The parent write and the
                         ' later child writes are separate statements and are not undone together
                         ' when a later step fails.
@@ -684,7 +683,7 @@ Partial Public Class SalesOrders
                             SqlValues = SqlValues & ",@ShipMethodRef_FullName"
                         End If
                         If pSalesOrder.Subtotal <> "" Then
-                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(pSalesOrder.Subtotal))
+                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(pSalesOrder.Subtotal, Globalization.CultureInfo.InvariantCulture))
                             Sqlcolumns = Sqlcolumns & ",Subtotal"
                             SqlValues = SqlValues & ",@Subtotal"
                         End If
@@ -699,17 +698,17 @@ Partial Public Class SalesOrders
                             SqlValues = SqlValues & ",@ItemSalesTaxRef_FullName"
                         End If
                         If pSalesOrder.SalesTaxPercentage <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(pSalesOrder.SalesTaxPercentage))
+                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(pSalesOrder.SalesTaxPercentage, Globalization.CultureInfo.InvariantCulture))
                             Sqlcolumns = Sqlcolumns & ",SalesTaxPercentage"
                             SqlValues = SqlValues & ",@SalesTaxPercentage"
                         End If
                         If pSalesOrder.SalesTaxTotal <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(pSalesOrder.SalesTaxTotal))
+                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(pSalesOrder.SalesTaxTotal, Globalization.CultureInfo.InvariantCulture))
                             Sqlcolumns = Sqlcolumns & ",SalesTaxTotal"
                             SqlValues = SqlValues & ",@SalesTaxTotal"
                         End If
                         If pSalesOrder.TotalAmount <> "" Then
-                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(pSalesOrder.TotalAmount))
+                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(pSalesOrder.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                             Sqlcolumns = Sqlcolumns & ",TotalAmount"
                             SqlValues = SqlValues & ",@TotalAmount"
                         End If
@@ -724,12 +723,12 @@ Partial Public Class SalesOrders
                             SqlValues = SqlValues & ",@CurrencyRef_FullName"
                         End If
                         If pSalesOrder.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(pSalesOrder.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(pSalesOrder.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             Sqlcolumns = Sqlcolumns & ",ExchangeRate"
                             SqlValues = SqlValues & ",@ExchangeRate"
                         End If
                         If pSalesOrder.TotalAmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(pSalesOrder.TotalAmountInHomeCurrency))
+                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(pSalesOrder.TotalAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             Sqlcolumns = Sqlcolumns & ",TotalAmountInHomeCurrency"
                             SqlValues = SqlValues & ",@TotalAmountInHomeCurrency"
                         End If
@@ -897,6 +896,7 @@ Partial Public Class SalesOrders
                 ' only "INSERT INTO salesorder ( " is assigned until the lists are joined.
                 ' Parameter values never appear here, only their names. The loop then goes on to
                 ' the next order.
+                If commandSQL IsNot Nothing Then commandSQL.Dispose()
                 glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & pSalesOrder.TxnID & ". " & update_sql & " " & ex.Message, gMyName, False)
                 ' Only ex.Message reaches this record. The TxnID and the SQL text appear only in
                 ' the log entry above.
@@ -978,8 +978,8 @@ Partial Public Class SalesOrders
                                     SqlValues = SqlValues & ",@LinkType"
                                 End If
                                 If vLinkedTxn.Amount <> "" Then
-                                    ' Same current-culture decimal rule as the parent amounts.
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(vLinkedTxn.Amount))
+                                    ' Same invariant-culture decimal rule as the parent amounts.
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(vLinkedTxn.Amount, Globalization.CultureInfo.InvariantCulture))
                                     Sqlcolumns = Sqlcolumns & ",Amount"
                                     SqlValues = SqlValues & ",@Amount"
                                 End If
@@ -1012,6 +1012,7 @@ Partial Public Class SalesOrders
                         ' A failure abandons the rest of this order's linked transactions. Rows
                         ' inserted before it stay, and rows removed by the delete stay removed.
                         ' The pass then continues with the next order.
+                        If commandSQL IsNot Nothing Then commandSQL.Dispose()
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & vSalesOrder.TxnID & ". " & update_sql & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
                     End Try
@@ -1076,9 +1077,9 @@ Partial Public Class SalesOrders
                                 End If
                                 If vSalesOrderLineRet.Quantity <> "" Then
                                     ' Quantity, Rate, RatePercent, Amount and Invoiced all go
-                                    ' through Convert.ToDecimal with the current culture. One
+                                    ' through Convert.ToDecimal with the invariant culture. One
                                     ' unreadable value abandons the remaining lines of this order.
-                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(vSalesOrderLineRet.Quantity))
+                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(vSalesOrderLineRet.Quantity, Globalization.CultureInfo.InvariantCulture))
                                     Sqlcolumns = Sqlcolumns & ",Quantity"
                                     SqlValues = SqlValues & ",@Quantity"
                                 End If
@@ -1098,12 +1099,12 @@ Partial Public Class SalesOrders
                                     SqlValues = SqlValues & ",@OverrideUOMSetRef_FullName"
                                 End If
                                 If vSalesOrderLineRet.Rate <> "" Then
-                                    .Parameters.AddWithValue("@Rate", Convert.ToDecimal(vSalesOrderLineRet.Rate))
+                                    .Parameters.AddWithValue("@Rate", Convert.ToDecimal(vSalesOrderLineRet.Rate, Globalization.CultureInfo.InvariantCulture))
                                     Sqlcolumns = Sqlcolumns & ",Rate"
                                     SqlValues = SqlValues & ",@Rate"
                                 End If
                                 If vSalesOrderLineRet.RatePercent <> "" Then
-                                    .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(vSalesOrderLineRet.RatePercent))
+                                    .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(vSalesOrderLineRet.RatePercent, Globalization.CultureInfo.InvariantCulture))
                                     Sqlcolumns = Sqlcolumns & ",RatePercent"
                                     SqlValues = SqlValues & ",@RatePercent"
                                 End If
@@ -1118,7 +1119,7 @@ Partial Public Class SalesOrders
                                     SqlValues = SqlValues & ",@ClassRef_FullName"
                                 End If
                                 If vSalesOrderLineRet.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(vSalesOrderLineRet.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(vSalesOrderLineRet.Amount, Globalization.CultureInfo.InvariantCulture))
                                     Sqlcolumns = Sqlcolumns & ",Amount"
                                     SqlValues = SqlValues & ",@Amount"
                                 End If
@@ -1163,7 +1164,7 @@ Partial Public Class SalesOrders
                                     SqlValues = SqlValues & ",@SalesTaxCodeRef_FullName"
                                 End If
                                 If vSalesOrderLineRet.Invoiced <> "" Then
-                                    .Parameters.AddWithValue("@Invoiced", Convert.ToDecimal(vSalesOrderLineRet.Invoiced))
+                                    .Parameters.AddWithValue("@Invoiced", Convert.ToDecimal(vSalesOrderLineRet.Invoiced, Globalization.CultureInfo.InvariantCulture))
                                     Sqlcolumns = Sqlcolumns & ",Invoiced"
                                     SqlValues = SqlValues & ",@Invoiced"
                                 End If
@@ -1291,6 +1292,7 @@ Partial Public Class SalesOrders
                     Catch ex As Exception
                         ' A failure stops the remaining lines of this order only. Earlier inserts
                         ' and the delete stand, and the next order is processed.
+                        If commandSQL IsNot Nothing Then commandSQL.Dispose()
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & vSalesOrder.TxnID & ". " & update_sql & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
                     End Try
@@ -1348,7 +1350,7 @@ Partial Public Class SalesOrders
                                     SqlValues = SqlValues & ",@FooDesc"
                                 End If
                                 If vSalesOrderLineGroupRet.Quantity <> "" Then
-                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(vSalesOrderLineGroupRet.Quantity))
+                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(vSalesOrderLineGroupRet.Quantity, Globalization.CultureInfo.InvariantCulture))
                                     Sqlcolumns = Sqlcolumns & ",Quantity"
                                     SqlValues = SqlValues & ",@Quantity"
                                 End If
@@ -1362,7 +1364,7 @@ Partial Public Class SalesOrders
                                 If vSalesOrderLineGroupRet.TotalAmount <> "" Then
                                     ' The group total is stored as given and is not checked
                                     ' against its nested lines' amounts.
-                                    .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(vSalesOrderLineGroupRet.TotalAmount))
+                                    .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(vSalesOrderLineGroupRet.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                                     Sqlcolumns = Sqlcolumns & ",TotalAmount"
                                     SqlValues = SqlValues & ",@TotalAmount"
                                 End If
@@ -1508,7 +1510,7 @@ Partial Public Class SalesOrders
                                         SqlValues = SqlValues & ",@FooDesc"
                                     End If
                                     If vSalesOrderLineRet.Quantity <> "" Then
-                                        .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(vSalesOrderLineRet.Quantity))
+                                        .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(vSalesOrderLineRet.Quantity, Globalization.CultureInfo.InvariantCulture))
                                         Sqlcolumns = Sqlcolumns & ",Quantity"
                                         SqlValues = SqlValues & ",@Quantity"
                                     End If
@@ -1528,12 +1530,12 @@ Partial Public Class SalesOrders
                                         SqlValues = SqlValues & ",@OverrideUOMSetRef_FullName"
                                     End If
                                     If vSalesOrderLineRet.Rate <> "" Then
-                                        .Parameters.AddWithValue("@Rate", Convert.ToDecimal(vSalesOrderLineRet.Rate))
+                                        .Parameters.AddWithValue("@Rate", Convert.ToDecimal(vSalesOrderLineRet.Rate, Globalization.CultureInfo.InvariantCulture))
                                         Sqlcolumns = Sqlcolumns & ",Rate"
                                         SqlValues = SqlValues & ",@Rate"
                                     End If
                                     If vSalesOrderLineRet.RatePercent <> "" Then
-                                        .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(vSalesOrderLineRet.RatePercent))
+                                        .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(vSalesOrderLineRet.RatePercent, Globalization.CultureInfo.InvariantCulture))
                                         Sqlcolumns = Sqlcolumns & ",RatePercent"
                                         SqlValues = SqlValues & ",@RatePercent"
                                     End If
@@ -1548,7 +1550,7 @@ Partial Public Class SalesOrders
                                         SqlValues = SqlValues & ",@ClassRef_FullName"
                                     End If
                                     If vSalesOrderLineRet.Amount <> "" Then
-                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(vSalesOrderLineRet.Amount))
+                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(vSalesOrderLineRet.Amount, Globalization.CultureInfo.InvariantCulture))
                                         Sqlcolumns = Sqlcolumns & ",Amount"
                                         SqlValues = SqlValues & ",@Amount"
                                     End If
@@ -1593,7 +1595,7 @@ Partial Public Class SalesOrders
                                         SqlValues = SqlValues & ",@SalesTaxCodeRef_FullName"
                                     End If
                                     If vSalesOrderLineRet.Invoiced <> "" Then
-                                        .Parameters.AddWithValue("@Invoiced", Convert.ToDecimal(vSalesOrderLineRet.Invoiced))
+                                        .Parameters.AddWithValue("@Invoiced", Convert.ToDecimal(vSalesOrderLineRet.Invoiced, Globalization.CultureInfo.InvariantCulture))
                                         Sqlcolumns = Sqlcolumns & ",Invoiced"
                                         SqlValues = SqlValues & ",@Invoiced"
                                     End If
@@ -1720,6 +1722,7 @@ Partial Public Class SalesOrders
                         ' Any failure in a group or in its nested lines abandons the remaining
                         ' groups of this order. The log names the order's TxnID, not the group's
                         ' TxnLineID. The pass then continues with the next order.
+                        If commandSQL IsNot Nothing Then commandSQL.Dispose()
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & vSalesOrder.TxnID & ". " & update_sql & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
                     End Try

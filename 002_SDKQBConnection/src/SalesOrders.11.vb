@@ -74,7 +74,7 @@ Partial Public Class SalesOrders
                 '
                 'if appenddata checked, check if id already exists. if it does update record else insert it
                 '
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     ' The TxnID is bound as a parameter, not joined into the text, so quotes or
                     ' other characters in it are passed as data. A count above zero selects the
                     ' UPDATE branch; if several rows share the TxnID, the UPDATE below changes all
@@ -88,6 +88,7 @@ Partial Public Class SalesOrders
                     ' call returns a number. A connection or SQL error throws and is handled by
                     ' the Catch, skipping this order.
                     rows = commandMySQL.ExecuteScalar()
+                    commandMySQL.Dispose()
                 End If
 
                 '
@@ -121,8 +122,8 @@ Partial Public Class SalesOrders
                             sql &= "TimeCreated=@TimeCreated"
                         End If
 
-                        ' TimeModified and every later column are appended with a leading comma
-                        ' and rely on TimeCreated having opened the list.
+                        ' TimeModified and every later column are appended with a leading comma.
+                        ' When TimeCreated is empty, that comma is removed once the list is built.
                         If _repo.TimeModified <> "" Then
                             .Parameters.AddWithValue("@TimeModified", Convert.ToDateTime(_repo.TimeModified))
                             sql &= ",TimeModified=@TimeModified"
@@ -335,12 +336,10 @@ Partial Public Class SalesOrders
                         End If
 
                         If _repo.Subtotal <> "" Then
-                            ' Convert.ToDecimal parses with the current culture and allows group
-                            ' separators. Under a culture with "." as decimal point, "1,234.50"
-                            ' binds 1234.50; under one that uses "," as decimal point and "." to
-                            ' group digits, "12.50" binds 1250. The same rule applies to every
-                            ' Convert.ToDecimal in this method.
-                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(_repo.Subtotal))
+                            ' Convert.ToDecimal parses with the invariant culture and allows group
+                            ' separators, so "1,234.50" binds 1234.50 on any machine. The same
+                            ' rule applies to every Convert.ToDecimal in this method.
+                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(_repo.Subtotal, Globalization.CultureInfo.InvariantCulture))
                             sql &= ",Subtotal=@Subtotal"
                         End If
 
@@ -357,17 +356,17 @@ Partial Public Class SalesOrders
                         If _repo.SalesTaxPercentage <> "" Then
                             ' The percentage is stored as written, with no scaling: "7.5" binds
                             ' 7.5, not 0.075.
-                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(_repo.SalesTaxPercentage))
+                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(_repo.SalesTaxPercentage, Globalization.CultureInfo.InvariantCulture))
                             sql &= ",SalesTaxPercentage=@SalesTaxPercentage"
                         End If
 
                         If _repo.SalesTaxTotal <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(_repo.SalesTaxTotal))
+                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(_repo.SalesTaxTotal, Globalization.CultureInfo.InvariantCulture))
                             sql &= ",SalesTaxTotal=@SalesTaxTotal"
                         End If
 
                         If _repo.TotalAmount <> "" Then
-                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(_repo.TotalAmount))
+                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(_repo.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                             sql &= ",TotalAmount=@TotalAmount"
                         End If
 
@@ -384,12 +383,12 @@ Partial Public Class SalesOrders
                         If _repo.ExchangeRate <> "" Then
                             ' The exchange rate and the home-currency total are copied as given;
                             ' no figure is derived from another here.
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(_repo.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(_repo.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             sql &= ",ExchangeRate=@ExchangeRate"
                         End If
 
                         If _repo.TotalAmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(_repo.TotalAmountInHomeCurrency))
+                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(_repo.TotalAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             sql &= ",TotalAmountInHomeCurrency=@TotalAmountInHomeCurrency"
                         End If
 
@@ -543,6 +542,7 @@ Partial Public Class SalesOrders
                         ' The INSERT branch never names LSData, so a new row gets the column's
                         ' default there instead.
                         sql &= ",LSData=@LSData"
+                        sql = sql.Replace("UPDATE salesorder Set ,", "UPDATE salesorder Set ")
 
                         If _repo.UserData <> "" Then
                             ' UserData is written on update and on insert whenever it is present,
@@ -552,12 +552,10 @@ Partial Public Class SalesOrders
                             sql &= ",UserData=@UserData"
                         End If
 
-                        If _repo.TxnID <> "" Then
-                            .Parameters.AddWithValue("@TxnID", _repo.TxnID)
-                            ' Ties the UPDATE to the TxnID the existence check counted; every row
-                            ' carrying that TxnID receives the same values.
-                            sql &= " WHERE TxnID=@TxnID"
-                        End If
+                        .Parameters.AddWithValue("@TxnID", If(_repo.TxnID, ""))
+                        ' Ties the UPDATE to the TxnID the existence check counted; every row
+                        ' carrying that TxnID receives the same values.
+                        sql &= " WHERE TxnID=@TxnID"
                         '
                         'create command object
                         '
@@ -859,7 +857,7 @@ Partial Public Class SalesOrders
                         End If
 
                         If _repo.Subtotal <> "" Then
-                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(_repo.Subtotal))
+                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(_repo.Subtotal, Globalization.CultureInfo.InvariantCulture))
                             field1 &= ",Subtotal"
                             field2 &= ",@Subtotal"
                         End If
@@ -877,19 +875,19 @@ Partial Public Class SalesOrders
                         End If
 
                         If _repo.SalesTaxPercentage <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(_repo.SalesTaxPercentage))
+                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(_repo.SalesTaxPercentage, Globalization.CultureInfo.InvariantCulture))
                             field1 &= ",SalesTaxPercentage"
                             field2 &= ",@SalesTaxPercentage"
                         End If
 
                         If _repo.SalesTaxTotal <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(_repo.SalesTaxTotal))
+                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(_repo.SalesTaxTotal, Globalization.CultureInfo.InvariantCulture))
                             field1 &= ",SalesTaxTotal"
                             field2 &= ",@SalesTaxTotal"
                         End If
 
                         If _repo.TotalAmount <> "" Then
-                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(_repo.TotalAmount))
+                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(_repo.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                             field1 &= ",TotalAmount"
                             field2 &= ",@TotalAmount"
                         End If
@@ -907,13 +905,13 @@ Partial Public Class SalesOrders
                         End If
 
                         If _repo.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(_repo.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(_repo.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             field1 &= ",ExchangeRate"
                             field2 &= ",@ExchangeRate"
                         End If
 
                         If _repo.TotalAmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(_repo.TotalAmountInHomeCurrency))
+                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(_repo.TotalAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             field1 &= ",TotalAmountInHomeCurrency"
                             field2 &= ",@TotalAmountInHomeCurrency"
                         End If
@@ -1109,6 +1107,7 @@ Partial Public Class SalesOrders
                 '
                 'log it
                 '
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & _repo.TxnID & ". " & sql & " " & er.Message, gMyName, False)
                 '
                 'log it to the table
@@ -1227,7 +1226,7 @@ Partial Public Class SalesOrders
 
                                 If _linkedTxn.Amount <> "" Then
                                     ' Same Convert.ToDecimal culture rule as the header amounts.
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(_linkedTxn.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(_linkedTxn.Amount, Globalization.CultureInfo.InvariantCulture))
                                     field1 &= ",Amount"
                                     field2 &= ",@Amount"
                                 End If
@@ -1271,6 +1270,7 @@ Partial Public Class SalesOrders
                         '
                         'log it
                         '
+                        If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & _repo.TxnID & ". " & sql & " " & er.Message, gMyName, False)
                         '
                         'log it to the table
@@ -1373,9 +1373,9 @@ Partial Public Class SalesOrders
 
                                 If _salesOrderRet.Quantity <> "" Then
                                     ' Quantity, Rate, RatePercent and Amount all go through
-                                    ' Convert.ToDecimal with the current culture, as in the header
+                                    ' Convert.ToDecimal with the invariant culture, as in the header
                                     ' pass.
-                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(_salesOrderRet.Quantity))
+                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(_salesOrderRet.Quantity, Globalization.CultureInfo.InvariantCulture))
                                     field1 &= ",Quantity"
                                     field2 &= ",@Quantity"
                                 End If
@@ -1399,13 +1399,13 @@ Partial Public Class SalesOrders
                                 End If
 
                                 If _salesOrderRet.Rate <> "" Then
-                                    .Parameters.AddWithValue("@Rate", Convert.ToDecimal(_salesOrderRet.Rate))
+                                    .Parameters.AddWithValue("@Rate", Convert.ToDecimal(_salesOrderRet.Rate, Globalization.CultureInfo.InvariantCulture))
                                     field1 &= ",Rate"
                                     field2 &= ",@Rate"
                                 End If
 
                                 If _salesOrderRet.RatePercent <> "" Then
-                                    .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(_salesOrderRet.RatePercent))
+                                    .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(_salesOrderRet.RatePercent, Globalization.CultureInfo.InvariantCulture))
                                     field1 &= ",RatePercent"
                                     field2 &= ",@RatePercent"
                                 End If
@@ -1423,7 +1423,7 @@ Partial Public Class SalesOrders
                                 End If
 
                                 If _salesOrderRet.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(_salesOrderRet.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(_salesOrderRet.Amount, Globalization.CultureInfo.InvariantCulture))
                                     field1 &= ",Amount"
                                     field2 &= ",@Amount"
                                 End If
@@ -1480,7 +1480,7 @@ Partial Public Class SalesOrders
                                     ' Invoiced is converted as a decimal, not a flag: "2" binds 2,
                                     ' while "true" throws FormatException and ends this order's
                                     ' line pass.
-                                    .Parameters.AddWithValue("@Invoiced", Convert.ToDecimal(_salesOrderRet.Invoiced))
+                                    .Parameters.AddWithValue("@Invoiced", Convert.ToDecimal(_salesOrderRet.Invoiced, Globalization.CultureInfo.InvariantCulture))
                                     field1 &= ",Invoiced"
                                     field2 &= ",@Invoiced"
                                 End If
@@ -1635,6 +1635,7 @@ Partial Public Class SalesOrders
                         '
                         'log it
                         '
+                        If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & _repo.TxnID & ". " & sql & " " & er.Message, gMyName, False)
                         '
                         'log it to the table
@@ -1731,7 +1732,7 @@ Partial Public Class SalesOrders
                                 End If
 
                                 If _salesOrderLineGroupRet.Quantity <> "" Then
-                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(_salesOrderLineGroupRet.Quantity))
+                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(_salesOrderLineGroupRet.Quantity, Globalization.CultureInfo.InvariantCulture))
                                     field1 &= ",Quantity"
                                     field2 &= ",@Quantity"
                                 End If
@@ -1745,7 +1746,7 @@ Partial Public Class SalesOrders
                                 End If
                                 ' Same Convert.ToDecimal culture rule as the other amounts.
                                 If _salesOrderLineGroupRet.TotalAmount <> "" Then
-                                    .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(_salesOrderLineGroupRet.TotalAmount))
+                                    .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(_salesOrderLineGroupRet.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                                     field1 &= ",TotalAmount"
                                     field2 &= ",@TotalAmount"
                                 End If
@@ -1929,7 +1930,7 @@ Partial Public Class SalesOrders
                                     End If
 
                                     If _salesOrderRet.Quantity <> "" Then
-                                        .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(_salesOrderRet.Quantity))
+                                        .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(_salesOrderRet.Quantity, Globalization.CultureInfo.InvariantCulture))
                                         field1 &= ",Quantity"
                                         field2 &= ",@Quantity"
                                     End If
@@ -1953,13 +1954,13 @@ Partial Public Class SalesOrders
                                     End If
 
                                     If _salesOrderRet.Rate <> "" Then
-                                        .Parameters.AddWithValue("@Rate", Convert.ToDecimal(_salesOrderRet.Rate))
+                                        .Parameters.AddWithValue("@Rate", Convert.ToDecimal(_salesOrderRet.Rate, Globalization.CultureInfo.InvariantCulture))
                                         field1 &= ",Rate"
                                         field2 &= ",@Rate"
                                     End If
 
                                     If _salesOrderRet.RatePercent <> "" Then
-                                        .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(_salesOrderRet.RatePercent))
+                                        .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(_salesOrderRet.RatePercent, Globalization.CultureInfo.InvariantCulture))
                                         field1 &= ",RatePercent"
                                         field2 &= ",@RatePercent"
                                     End If
@@ -1977,7 +1978,7 @@ Partial Public Class SalesOrders
                                     End If
 
                                     If _salesOrderRet.Amount <> "" Then
-                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(_salesOrderRet.Amount))
+                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(_salesOrderRet.Amount, Globalization.CultureInfo.InvariantCulture))
                                         field1 &= ",Amount"
                                         field2 &= ",@Amount"
                                     End If
@@ -2031,7 +2032,7 @@ Partial Public Class SalesOrders
                                     End If
 
                                     If _salesOrderRet.Invoiced <> "" Then
-                                        .Parameters.AddWithValue("@Invoiced", Convert.ToDecimal(_salesOrderRet.Invoiced))
+                                        .Parameters.AddWithValue("@Invoiced", Convert.ToDecimal(_salesOrderRet.Invoiced, Globalization.CultureInfo.InvariantCulture))
                                         field1 &= ",Invoiced"
                                         field2 &= ",@Invoiced"
                                     End If
@@ -2183,6 +2184,7 @@ Partial Public Class SalesOrders
                         '
                         'log it
                         '
+                        If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & _repo.TxnID & ". " & sql & " " & er.Message, gMyName, False)
                         '
                         'log it to the table

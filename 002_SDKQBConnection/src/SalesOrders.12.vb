@@ -52,7 +52,7 @@ Partial Public Class SalesOrders
                 ' child passes below report against each order's own list size instead.
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
                 'If SalesOrder record exists, update it, else insert it.
-                If gSupportUserDataField Or gAppendData = "" Then 'we do not insert duplicate records for gSupportUserDataField  or gAppendData = ""
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then 'we do not insert duplicate records for gSupportUserDataField  or gAppendData = ""
                     ' The existence check runs only when the If condition holds. Otherwise iCount
                     ' is not touched and keeps the value it already holds. That value is 0 from
                     ' its declaration unless an earlier order's check set it, and with 0 the order
@@ -71,6 +71,7 @@ Partial Public Class SalesOrders
                     ' failure at this point, such as a lost connection, sends the order to the
                     ' Catch while strSQL is still empty.
                     iCount = commandOracle.ExecuteScalar()
+                    commandOracle.Dispose()
                 End If
                 ' iCount is an Object holding whatever ExecuteScalar returned, and this comparison
                 ' with 0 is resolved at run time, which Option Strict Off allows. Any count above
@@ -90,9 +91,8 @@ Partial Public Class SalesOrders
                         ' TxnID=:TxnID, with four parameters added in exactly that order.
                         .Parameters.Clear()
                         ' TimeCreated is the only column in the SET list appended without a
-                        ' leading comma; every later column starts with one. The statement as
-                        ' built therefore depends on TimeCreated being non-empty for every order
-                        ' that reaches this branch.
+                        ' leading comma; every later column starts with one. When TimeCreated is
+                        ' empty, the leading comma is removed once the SET list is built.
                         If mySalesOrder.TimeCreated <> "" Then
                             ' Convert.ToDateTime parses with the current culture of the process. A
                             ' string that does not parse throws before any statement is executed,
@@ -277,12 +277,12 @@ Partial Public Class SalesOrders
                             strSQL = strSQL & ",ShipMethodRef_FullName=:ShipMethodRef_FullName"
                         End If
                         If mySalesOrder.Subtotal <> "" Then
-                            ' Convert.ToDecimal follows the current culture, so the separators in
-                            ' the source text must match it. For example, "1234.50" parses as
-                            ' 1234.5 under a culture that uses a period for decimals. A value that
+                            ' Convert.ToDecimal follows the invariant culture, so a period is the
+                            ' decimal separator. For example, "1234.50" parses as 1234.5 on any
+                            ' machine. A value that
                             ' fails to parse throws and sends the order to the Catch with nothing
                             ' written for it.
-                            .Parameters.Add(New OracleParameter("Subtotal", Convert.ToDecimal(mySalesOrder.Subtotal)))
+                            .Parameters.Add(New OracleParameter("Subtotal", Convert.ToDecimal(mySalesOrder.Subtotal, Globalization.CultureInfo.InvariantCulture)))
                             strSQL = strSQL & ",Subtotal=:Subtotal"
                         End If
                         If mySalesOrder.ItemSalesTaxRef_ListID <> "" Then
@@ -294,15 +294,15 @@ Partial Public Class SalesOrders
                             strSQL = strSQL & ",ItemSalesTaxRef_FullName=:ItemSalesTaxRef_FullName"
                         End If
                         If mySalesOrder.SalesTaxPercentage <> "" Then
-                            .Parameters.Add(New OracleParameter("SalesTaxPercentage", Convert.ToDecimal(mySalesOrder.SalesTaxPercentage)))
+                            .Parameters.Add(New OracleParameter("SalesTaxPercentage", Convert.ToDecimal(mySalesOrder.SalesTaxPercentage, Globalization.CultureInfo.InvariantCulture)))
                             strSQL = strSQL & ",SalesTaxPercentage=:SalesTaxPercentage"
                         End If
                         If mySalesOrder.SalesTaxTotal <> "" Then
-                            .Parameters.Add(New OracleParameter("SalesTaxTotal", Convert.ToDecimal(mySalesOrder.SalesTaxTotal)))
+                            .Parameters.Add(New OracleParameter("SalesTaxTotal", Convert.ToDecimal(mySalesOrder.SalesTaxTotal, Globalization.CultureInfo.InvariantCulture)))
                             strSQL = strSQL & ",SalesTaxTotal=:SalesTaxTotal"
                         End If
                         If mySalesOrder.TotalAmount <> "" Then
-                            .Parameters.Add(New OracleParameter("TotalAmount", Convert.ToDecimal(mySalesOrder.TotalAmount)))
+                            .Parameters.Add(New OracleParameter("TotalAmount", Convert.ToDecimal(mySalesOrder.TotalAmount, Globalization.CultureInfo.InvariantCulture)))
                             strSQL = strSQL & ",TotalAmount=:TotalAmount"
                         End If
                         If mySalesOrder.CurrencyRef_ListID <> "" Then
@@ -314,11 +314,11 @@ Partial Public Class SalesOrders
                             strSQL = strSQL & ",CurrencyRef_FullName=:CurrencyRef_FullName"
                         End If
                         If mySalesOrder.ExchangeRate <> "" Then
-                            .Parameters.Add(New OracleParameter("ExchangeRate", Convert.ToDecimal(mySalesOrder.ExchangeRate)))
+                            .Parameters.Add(New OracleParameter("ExchangeRate", Convert.ToDecimal(mySalesOrder.ExchangeRate, Globalization.CultureInfo.InvariantCulture)))
                             strSQL = strSQL & ",ExchangeRate=:ExchangeRate"
                         End If
                         If mySalesOrder.TotalAmountInHomeCurrency <> "" Then
-                            .Parameters.Add(New OracleParameter("TotalAmountInHomeCurrency", Convert.ToDecimal(mySalesOrder.TotalAmountInHomeCurrency)))
+                            .Parameters.Add(New OracleParameter("TotalAmountInHomeCurrency", Convert.ToDecimal(mySalesOrder.TotalAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture)))
                             strSQL = strSQL & ",TotalAmountInHomeCurrency=:TotalAmountInHomeCurrency"
                         End If
                         If mySalesOrder.IsManuallyClosed <> "" Then
@@ -443,6 +443,7 @@ Partial Public Class SalesOrders
                         ' exactly this point.
                         .Parameters.Add(New OracleParameter("LSData", ""))
                         strSQL = strSQL & ",LSData=:LSData"
+                        strSQL = strSQL.Replace("UPDATE salesorder Set ,", "UPDATE salesorder Set ")
                         ' UserData comes after LSData in both the SET text and the Add calls, and
                         ' after it only the WHERE clause follows.
                         If mySalesOrder.UserData <> "" Then
@@ -453,10 +454,8 @@ Partial Public Class SalesOrders
                         ' after the SET list, and positional binding needs the final Add to match
                         ' it. It is the same value the existence check counted, so the WHERE
                         ' clause targets the rows that check found.
-                        If mySalesOrder.TxnID <> "" Then
-                            .Parameters.Add(New OracleParameter("TxnID", mySalesOrder.TxnID))
-                            strSQL = strSQL & " WHERE TxnID=:TxnID"
-                        End If
+                        .Parameters.Add(New OracleParameter("TxnID", If(mySalesOrder.TxnID, "")))
+                        strSQL = strSQL & " WHERE TxnID=:TxnID"
                         ' Connection and text are set only after every parameter has been added,
                         ' so the command is complete before it is executed.
                         .Connection = oConnOracle
@@ -706,7 +705,7 @@ Partial Public Class SalesOrders
                         ' therefore abandons the insert before the statement is sent, and this
                         ' branch never leaves a partial salesorder row behind.
                         If mySalesOrder.Subtotal <> "" Then
-                            .Parameters.Add(New OracleParameter("Subtotal", Convert.ToDecimal(mySalesOrder.Subtotal)))
+                            .Parameters.Add(New OracleParameter("Subtotal", Convert.ToDecimal(mySalesOrder.Subtotal, Globalization.CultureInfo.InvariantCulture)))
                             strSQLInsertPart1 = strSQLInsertPart1 & ",Subtotal"
                             strSQLInsertPart2 = strSQLInsertPart2 & ",:Subtotal"
                         End If
@@ -721,17 +720,17 @@ Partial Public Class SalesOrders
                             strSQLInsertPart2 = strSQLInsertPart2 & ",:ItemSalesTaxRef_FullName"
                         End If
                         If mySalesOrder.SalesTaxPercentage <> "" Then
-                            .Parameters.Add(New OracleParameter("SalesTaxPercentage", Convert.ToDecimal(mySalesOrder.SalesTaxPercentage)))
+                            .Parameters.Add(New OracleParameter("SalesTaxPercentage", Convert.ToDecimal(mySalesOrder.SalesTaxPercentage, Globalization.CultureInfo.InvariantCulture)))
                             strSQLInsertPart1 = strSQLInsertPart1 & ",SalesTaxPercentage"
                             strSQLInsertPart2 = strSQLInsertPart2 & ",:SalesTaxPercentage"
                         End If
                         If mySalesOrder.SalesTaxTotal <> "" Then
-                            .Parameters.Add(New OracleParameter("SalesTaxTotal", Convert.ToDecimal(mySalesOrder.SalesTaxTotal)))
+                            .Parameters.Add(New OracleParameter("SalesTaxTotal", Convert.ToDecimal(mySalesOrder.SalesTaxTotal, Globalization.CultureInfo.InvariantCulture)))
                             strSQLInsertPart1 = strSQLInsertPart1 & ",SalesTaxTotal"
                             strSQLInsertPart2 = strSQLInsertPart2 & ",:SalesTaxTotal"
                         End If
                         If mySalesOrder.TotalAmount <> "" Then
-                            .Parameters.Add(New OracleParameter("TotalAmount", Convert.ToDecimal(mySalesOrder.TotalAmount)))
+                            .Parameters.Add(New OracleParameter("TotalAmount", Convert.ToDecimal(mySalesOrder.TotalAmount, Globalization.CultureInfo.InvariantCulture)))
                             strSQLInsertPart1 = strSQLInsertPart1 & ",TotalAmount"
                             strSQLInsertPart2 = strSQLInsertPart2 & ",:TotalAmount"
                         End If
@@ -746,12 +745,12 @@ Partial Public Class SalesOrders
                             strSQLInsertPart2 = strSQLInsertPart2 & ",:CurrencyRef_FullName"
                         End If
                         If mySalesOrder.ExchangeRate <> "" Then
-                            .Parameters.Add(New OracleParameter("ExchangeRate", Convert.ToDecimal(mySalesOrder.ExchangeRate)))
+                            .Parameters.Add(New OracleParameter("ExchangeRate", Convert.ToDecimal(mySalesOrder.ExchangeRate, Globalization.CultureInfo.InvariantCulture)))
                             strSQLInsertPart1 = strSQLInsertPart1 & ",ExchangeRate"
                             strSQLInsertPart2 = strSQLInsertPart2 & ",:ExchangeRate"
                         End If
                         If mySalesOrder.TotalAmountInHomeCurrency <> "" Then
-                            .Parameters.Add(New OracleParameter("TotalAmountInHomeCurrency", Convert.ToDecimal(mySalesOrder.TotalAmountInHomeCurrency)))
+                            .Parameters.Add(New OracleParameter("TotalAmountInHomeCurrency", Convert.ToDecimal(mySalesOrder.TotalAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture)))
                             strSQLInsertPart1 = strSQLInsertPart1 & ",TotalAmountInHomeCurrency"
                             strSQLInsertPart2 = strSQLInsertPart2 & ",:TotalAmountInHomeCurrency"
                         End If
@@ -919,6 +918,7 @@ Partial Public Class SalesOrders
                 ' threw first, and empty if the existence check failed. Bound values never appear
                 ' in the text, only their placeholders. The loop then continues with the next
                 ' order, so one bad order does not stop the rest.
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
                 glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" + mySalesOrder.TxnID + ". " + strSQL + " " + ex.Message, gMyName, False)
                 ' NewError is passed only TableNameQB and the exception message. The TxnID and the
                 ' SQL text are recorded only in the log entry above.
@@ -992,7 +992,7 @@ Partial Public Class SalesOrders
                                     strSQLInsertPart2 = strSQLInsertPart2 & ",:LinkType"
                                 End If
                                 If myLinkedTxn.Amount <> "" Then
-                                    .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(myLinkedTxn.Amount)))
+                                    .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(myLinkedTxn.Amount, Globalization.CultureInfo.InvariantCulture)))
                                     strSQLInsertPart1 = strSQLInsertPart1 & ",Amount"
                                     strSQLInsertPart2 = strSQLInsertPart2 & ",:Amount"
                                 End If
@@ -1034,6 +1034,7 @@ Partial Public Class SalesOrders
                         ' The TxnID logged is the sales order's, not the linked transaction's, and
                         ' strSQL holds the child statement that was being built or run when the
                         ' failure happened.
+                        If commandOracle IsNot Nothing Then commandOracle.Dispose()
                         glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" + mySalesOrder.TxnID + ". " + strSQL + " " + ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle  db", ex.Message, "")
                     End Try
@@ -1095,7 +1096,7 @@ Partial Public Class SalesOrders
                                     ' through Convert.ToDecimal. A value that will not parse ends
                                     ' this order's line pass at that line, and the lines after it
                                     ' are not inserted.
-                                    .Parameters.Add(New OracleParameter("Quantity", Convert.ToDecimal(mySalesOrderLineRet.Quantity)))
+                                    .Parameters.Add(New OracleParameter("Quantity", Convert.ToDecimal(mySalesOrderLineRet.Quantity, Globalization.CultureInfo.InvariantCulture)))
                                     strSQLInsertPart1 = strSQLInsertPart1 & ",Quantity"
                                     strSQLInsertPart2 = strSQLInsertPart2 & ",:Quantity"
                                 End If
@@ -1115,12 +1116,12 @@ Partial Public Class SalesOrders
                                     strSQLInsertPart2 = strSQLInsertPart2 & ",:OverrideUOMSetRef_FullName"
                                 End If
                                 If mySalesOrderLineRet.Rate <> "" Then
-                                    .Parameters.Add(New OracleParameter("Rate", Convert.ToDecimal(mySalesOrderLineRet.Rate)))
+                                    .Parameters.Add(New OracleParameter("Rate", Convert.ToDecimal(mySalesOrderLineRet.Rate, Globalization.CultureInfo.InvariantCulture)))
                                     strSQLInsertPart1 = strSQLInsertPart1 & ",Rate"
                                     strSQLInsertPart2 = strSQLInsertPart2 & ",:Rate"
                                 End If
                                 If mySalesOrderLineRet.RatePercent <> "" Then
-                                    .Parameters.Add(New OracleParameter("RatePercent", Convert.ToDecimal(mySalesOrderLineRet.RatePercent)))
+                                    .Parameters.Add(New OracleParameter("RatePercent", Convert.ToDecimal(mySalesOrderLineRet.RatePercent, Globalization.CultureInfo.InvariantCulture)))
                                     strSQLInsertPart1 = strSQLInsertPart1 & ",RatePercent"
                                     strSQLInsertPart2 = strSQLInsertPart2 & ",:RatePercent"
                                 End If
@@ -1135,7 +1136,7 @@ Partial Public Class SalesOrders
                                     strSQLInsertPart2 = strSQLInsertPart2 & ",:ClassRef_FullName"
                                 End If
                                 If mySalesOrderLineRet.Amount <> "" Then
-                                    .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(mySalesOrderLineRet.Amount)))
+                                    .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(mySalesOrderLineRet.Amount, Globalization.CultureInfo.InvariantCulture)))
                                     strSQLInsertPart1 = strSQLInsertPart1 & ",Amount"
                                     strSQLInsertPart2 = strSQLInsertPart2 & ",:Amount"
                                 End If
@@ -1182,7 +1183,7 @@ Partial Public Class SalesOrders
                                 If mySalesOrderLineRet.Invoiced <> "" Then
                                     ' Invoiced is converted to a decimal, while IsManuallyClosed
                                     ' just below is bound as text.
-                                    .Parameters.Add(New OracleParameter("Invoiced", Convert.ToDecimal(mySalesOrderLineRet.Invoiced)))
+                                    .Parameters.Add(New OracleParameter("Invoiced", Convert.ToDecimal(mySalesOrderLineRet.Invoiced, Globalization.CultureInfo.InvariantCulture)))
                                     strSQLInsertPart1 = strSQLInsertPart1 & ",Invoiced"
                                     strSQLInsertPart2 = strSQLInsertPart2 & ",:Invoiced"
                                 End If
@@ -1303,6 +1304,7 @@ Partial Public Class SalesOrders
                             commandOracle.Dispose()
                         Next
                     Catch ex As Exception
+                        If commandOracle IsNot Nothing Then commandOracle.Dispose()
                         glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" + mySalesOrder.TxnID + ". " + strSQL + " " + ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle  db", ex.Message, "")
                     End Try
@@ -1363,7 +1365,7 @@ Partial Public Class SalesOrders
                                     strSQLInsertPart2 = strSQLInsertPart2 & ",:Description"
                                 End If
                                 If mySalesOrderLineGroupRet.Quantity <> "" Then
-                                    .Parameters.Add(New OracleParameter("Quantity", Convert.ToDecimal(mySalesOrderLineGroupRet.Quantity)))
+                                    .Parameters.Add(New OracleParameter("Quantity", Convert.ToDecimal(mySalesOrderLineGroupRet.Quantity, Globalization.CultureInfo.InvariantCulture)))
                                     strSQLInsertPart1 = strSQLInsertPart1 & ",Quantity"
                                     strSQLInsertPart2 = strSQLInsertPart2 & ",:Quantity"
                                 End If
@@ -1375,7 +1377,7 @@ Partial Public Class SalesOrders
                                     strSQLInsertPart2 = strSQLInsertPart2 & ",:IsPrintItemsInGroup"
                                 End If
                                 If mySalesOrderLineGroupRet.TotalAmount <> "" Then
-                                    .Parameters.Add(New OracleParameter("TotalAmount", Convert.ToDecimal(mySalesOrderLineGroupRet.TotalAmount)))
+                                    .Parameters.Add(New OracleParameter("TotalAmount", Convert.ToDecimal(mySalesOrderLineGroupRet.TotalAmount, Globalization.CultureInfo.InvariantCulture)))
                                     strSQLInsertPart1 = strSQLInsertPart1 & ",TotalAmount"
                                     strSQLInsertPart2 = strSQLInsertPart2 & ",:TotalAmount"
                                 End If
@@ -1518,7 +1520,7 @@ Partial Public Class SalesOrders
                                         strSQLInsertPart2 = strSQLInsertPart2 & ",:Description"
                                     End If
                                     If mySalesOrderLineRet.Quantity <> "" Then
-                                        .Parameters.Add(New OracleParameter("Quantity", Convert.ToDecimal(mySalesOrderLineRet.Quantity)))
+                                        .Parameters.Add(New OracleParameter("Quantity", Convert.ToDecimal(mySalesOrderLineRet.Quantity, Globalization.CultureInfo.InvariantCulture)))
                                         strSQLInsertPart1 = strSQLInsertPart1 & ",Quantity"
                                         strSQLInsertPart2 = strSQLInsertPart2 & ",:Quantity"
                                     End If
@@ -1538,12 +1540,12 @@ Partial Public Class SalesOrders
                                         strSQLInsertPart2 = strSQLInsertPart2 & ",:OverrideUOMSetRef_FullName"
                                     End If
                                     If mySalesOrderLineRet.Rate <> "" Then
-                                        .Parameters.Add(New OracleParameter("Rate", Convert.ToDecimal(mySalesOrderLineRet.Rate)))
+                                        .Parameters.Add(New OracleParameter("Rate", Convert.ToDecimal(mySalesOrderLineRet.Rate, Globalization.CultureInfo.InvariantCulture)))
                                         strSQLInsertPart1 = strSQLInsertPart1 & ",Rate"
                                         strSQLInsertPart2 = strSQLInsertPart2 & ",:Rate"
                                     End If
                                     If mySalesOrderLineRet.RatePercent <> "" Then
-                                        .Parameters.Add(New OracleParameter("RatePercent", Convert.ToDecimal(mySalesOrderLineRet.RatePercent)))
+                                        .Parameters.Add(New OracleParameter("RatePercent", Convert.ToDecimal(mySalesOrderLineRet.RatePercent, Globalization.CultureInfo.InvariantCulture)))
                                         strSQLInsertPart1 = strSQLInsertPart1 & ",RatePercent"
                                         strSQLInsertPart2 = strSQLInsertPart2 & ",:RatePercent"
                                     End If
@@ -1558,7 +1560,7 @@ Partial Public Class SalesOrders
                                         strSQLInsertPart2 = strSQLInsertPart2 & ",:ClassRef_FullName"
                                     End If
                                     If mySalesOrderLineRet.Amount <> "" Then
-                                        .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(mySalesOrderLineRet.Amount)))
+                                        .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(mySalesOrderLineRet.Amount, Globalization.CultureInfo.InvariantCulture)))
                                         strSQLInsertPart1 = strSQLInsertPart1 & ",Amount"
                                         strSQLInsertPart2 = strSQLInsertPart2 & ",:Amount"
                                     End If
@@ -1603,7 +1605,7 @@ Partial Public Class SalesOrders
                                         strSQLInsertPart2 = strSQLInsertPart2 & ",:SalesTaxCodeRef_FullName"
                                     End If
                                     If mySalesOrderLineRet.Invoiced <> "" Then
-                                        .Parameters.Add(New OracleParameter("Invoiced", Convert.ToDecimal(mySalesOrderLineRet.Invoiced)))
+                                        .Parameters.Add(New OracleParameter("Invoiced", Convert.ToDecimal(mySalesOrderLineRet.Invoiced, Globalization.CultureInfo.InvariantCulture)))
                                         strSQLInsertPart1 = strSQLInsertPart1 & ",Invoiced"
                                         strSQLInsertPart2 = strSQLInsertPart2 & ",:Invoiced"
                                     End If
@@ -1730,6 +1732,7 @@ Partial Public Class SalesOrders
                         ' strSQL here is whichever statement was built last: the group insert, or
                         ' one of the inserts for that group's lines. The TxnID is always the sales
                         ' order's.
+                        If commandOracle IsNot Nothing Then commandOracle.Dispose()
                         glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" + mySalesOrder.TxnID + ". " + strSQL + " " + ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle  db", ex.Message, "")
                     End Try

@@ -300,7 +300,7 @@ Partial Public Class SalesOrders
             Dim ReturnList As New List(Of String)
 
             If Not IsNothing(ListIDs) Then
-                ReturnList = ListIDs
+                ReturnList = New List(Of String)(ListIDs)
             End If
 
             If Not IsNothing(ListID) Then
@@ -394,7 +394,7 @@ Partial Public Class SalesOrders
             Dim ReturnList As New List(Of String)
 
             If Not IsNothing(FullNames) Then
-                ReturnList = FullNames
+                ReturnList = New List(Of String)(FullNames)
             End If
 
             If Not IsNothing(FullName) Then

@@ -270,10 +270,7 @@ Partial Public Class SalesOrders
 
             'start with wrapper to build xml aggregates and elements
             Dim ids As New List(Of String)
-            ' ids now refers to the caller's FullNames or ListIDs list itself, not a copy. The Add
-            ' below therefore appends ListID to the caller's list, and a list reused across calls
-            ' picks up one more entry each time.
-            If Not IsNothing(ListIDs) Then ids = ListIDs
+            If Not IsNothing(ListIDs) Then ids = New List(Of String)(ListIDs)
             ' If both ListID and ListIDs are Nothing, the AccountFilter aggregate is still written
             ' but holds no ListID elements.
             If Not IsNothing(ListID) Then ids.Add(ListID)
@@ -387,7 +384,7 @@ Partial Public Class SalesOrders
 
             'start with wrapper to build xml aggregates and elements
             Dim ids As New List(Of String)
-            If Not IsNothing(FullNames) Then ids = FullNames
+            If Not IsNothing(FullNames) Then ids = New List(Of String)(FullNames)
             ' If both FullName and FullNames are Nothing, the AccountFilter aggregate is written
             ' with no FullName elements.
             If Not IsNothing(FullName) Then ids.Add(FullName)

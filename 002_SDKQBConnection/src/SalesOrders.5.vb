@@ -158,9 +158,7 @@ Partial Public Class SalesOrders
 
             'Add or Update using the List sent
             Dim tempSendList As New List(Of SalesOrder)
-            ' The caller's list is used directly, not copied, so the single record added next is
-            ' appended to the caller's own list.
-            If Not IsNothing(_SalesOrderList) Then tempSendList = _SalesOrderList
+            If Not IsNothing(_SalesOrderList) Then tempSendList = New List(Of SalesOrder)(_SalesOrderList)
 
             'Add individual record
             If Not IsNothing(_SalesOrder) Then tempSendList.Add(_SalesOrder)

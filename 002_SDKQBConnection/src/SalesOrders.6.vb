@@ -219,6 +219,7 @@ Partial Public Class SalesOrders
         ' and the loop ends at zero or below. For example, 2500 records at 1000 per query give
         ' 1500, 500, then -500, so exactly three blocks are written.
         Dim grecordSentServer As Integer = gtotalRecord
+        Dim NewThread As Thread = Nothing
         Try
             mResponseQueue = New Queue(Of String)
             mRecordCount = 0
@@ -232,7 +233,7 @@ Partial Public Class SalesOrders
 
             ' The reader thread is started before the tables are recreated or cleared, so fetching
             ' from QuickBooks overlaps with preparing the database.
-            Dim NewThread As New Thread(AddressOf GetRecordsFromQb)
+            NewThread = New Thread(AddressOf GetRecordsFromQb)
             NewThread.Start()
 
             If gAppendData = "del" And gCreateTablesFromScratch = True Then
@@ -248,6 +249,7 @@ Partial Public Class SalesOrders
 
             If Not OpenDatabaseConnection() Then
                 glog.LogEntry(gError, "Error Populating SalesOrder Table. NO database connection.", gMyName, False)
+                NewThread.Abort()
                 RaiseEvent CancelEvent()
                 Return False
             End If
@@ -265,8 +267,18 @@ Partial Public Class SalesOrders
                     Return False
                 End If
 
-                ' This polls until the reader thread has parsed at least one block.
-                If mSalesOrderParsedQueue.Count = 0 Then Continue Do
+                ' This polls until the reader thread has parsed at least one block. Once the reader
+                ' has ended with nothing left to write, the loop ends; a reader that failed before
+                ' reading every record ends the load without the end query.
+                If mSalesOrderParsedQueue.Count = 0 Then
+                    If Not NewThread.IsAlive AndAlso mSalesOrderParsedQueue.Count = 0 Then
+                        If mRecordCount >= gtotalRecord Then Exit Do
+                        glog.LogEntry(gError, "Populate Block MultiThreat SalesOrder  Table. Reader stopped before all records were read.", gMyName, False)
+                        Return False
+                    End If
+                    Thread.Sleep(10)
+                    Continue Do
+                End If
 
                 RaiseEvent StatusEvent("Sending records to database")
 
@@ -291,6 +303,9 @@ Partial Public Class SalesOrders
             Return True
 
         Catch ex As Exception
+            If NewThread IsNot Nothing Then
+                NewThread.Abort()
+            End If
             glog.LogEntry(gError, "Populate Block MultiThreat SalesOrder  Table. " & ex.Message, gMyName, False)
             NewError(TableNameQB, "PopulateBlockMultiThreat", ex.Message, "", Nothing)
             TraceErrorSave(TableNameQB, "")
@@ -332,8 +347,8 @@ Partial Public Class SalesOrders
                 If gCancel Then
                     Exit Sub
                 End If
-                ' This throttles the reader while more than 10 raw responses are waiting.
-                Do While (mResponseQueue.Count > 10)
+                ' This throttles the reader while more than 10 parsed blocks are waiting.
+                Do While (mSalesOrderParsedQueue.Count > 10)
                     Thread.Sleep(100)
                 Loop
 
@@ -540,7 +555,9 @@ Partial Public Class SalesOrders
                     Next
                 Next
 
+                mRefreshing = True
                 SendResponseToDatabase(salesOrderList)
+                mRefreshing = False
                 Return True
 
             Else

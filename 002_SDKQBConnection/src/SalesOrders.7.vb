@@ -353,10 +353,9 @@ Partial Public Class SalesOrders
                             gRequestXmlList.Add(Tuple.Create(tempTxnID, gXmlBuilder.GetXmlRequest()))
                             gResponseXmlList.Add(Tuple.Create(tempTxnID, gResponse + gResponseQBError))
                         Catch ex As Exception
-                            NewError(TableNameQB, "AddRecords", gStatusMessage + ". Custom Field: " + CustomField, gIDKEYUpdating)
-                            glog.LogEntry(gError, "Error modifying record. Table: SalesOrder. " + gStatusMessage + ". Custom Field: " + CustomField, gMyName)
+                            NewError(TableNameQB, "AddRecords", ex.Message + ". Custom Field: " + CustomField, gIDKEYUpdating)
+                            glog.LogEntry(gError, "Error modifying record. Table: SalesOrder. " + ex.Message + ". Custom Field: " + CustomField, gMyName)
                             'Continue to the next
-                            i = i + 1
                         End Try
                     Next
 
@@ -380,7 +379,7 @@ Partial Public Class SalesOrders
                             SetOperationFieldTxnID(TableNameDB, salesOrderList.First.TxnID)
                             RaiseEvent StatusEvent("Record refreshed on the database...")
                         Else
-                            If gStatusMessage = "A query request didn't find a matching object in QuickBooks" Then
+                            If gStatusMessage = "A query request did not find a matching object in QuickBooks" Then
                                 glog.LogEntry(gWarning, "SalesOrder is empty or not supported for your version of QuickBooks. " + gStatusMessage, gMyName)
                             End If
                             glog.LogEntry(gError, "Error Populating  SalesOrder   Table. " + gStatusMessage, gMyName)
@@ -400,7 +399,7 @@ Partial Public Class SalesOrders
                 End If
             Else
 
-                gRequestXmlList.Add(Tuple.Create(_tempSalesOrder.TxnID, gXmlBuilder.GetXmlRequest()))
+                gRequestXmlList.Add(Tuple.Create(_tempSalesOrder.TxnID, ""))
                 gResponseXmlList.Add(Tuple.Create(_tempSalesOrder.TxnID, strError))
 
 

@@ -103,8 +103,7 @@ Partial Public Class SalesOrders
 
                     'custom fields
                     Call CustomFieldsListMaker(_tempSalesOrder.CustomField1, _tempSalesOrder.CustomField2, _tempSalesOrder.CustomField3, _tempSalesOrder.CustomField4, _tempSalesOrder.CustomField5, _tempSalesOrder.CustomField6, _tempSalesOrder.CustomField7, _tempSalesOrder.CustomField8, _tempSalesOrder.CustomField9, _tempSalesOrder.CustomField10, _tempSalesOrder.CustomField11, _tempSalesOrder.CustomField12, _tempSalesOrder.CustomField13, _tempSalesOrder.CustomField14, _tempSalesOrder.CustomField15)
-                    ' i numbers each DataExt request. After an exception it is raised a second
-                    ' time, so the next request skips one number.
+                    ' i numbers each DataExt request.
                     Dim i As Integer = 0
                     For Each _sOpMultiCustomField In gCustomFieldList
                         Try
@@ -126,9 +125,8 @@ Partial Public Class SalesOrders
                                 gResponseXmlList.Add(Tuple.Create(Of String, String)(_ID, gResponse & gResponseQBError))
                             End If
                         Catch ex As Exception
-                            NewError(TableNameQB, "ModRecords", gStatusMessage & ". Custom Field: " & _sOpMultiCustomField, gIDKEYUpdating)
-                            glog.LogEntry(gError, "Error modifying record. Table: SalesOrder. " & gStatusMessage & ". Custom Field: " & _sOpMultiCustomField, gMyName)
-                            i = i + 1
+                            NewError(TableNameQB, "ModRecords", ex.Message & ". Custom Field: " & _sOpMultiCustomField, gIDKEYUpdating)
+                            glog.LogEntry(gError, "Error modifying record. Table: SalesOrder. " & ex.Message & ". Custom Field: " & _sOpMultiCustomField, gMyName)
                         End Try
                     Next
 
@@ -171,7 +169,7 @@ Partial Public Class SalesOrders
                     RaiseEvent StatusEvent("Error modifying record from QuickBooks...")
                 End If
             Else
-                gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempSalesOrder.TxnID, gXmlBuilder.GetXmlRequest))
+                gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempSalesOrder.TxnID, ""))
                 gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempSalesOrder.TxnID, _errormsg))
                 glog.LogEntry(gError, "SalesOrder table. TxnID: " & _tempSalesOrder.TxnID & ". Error . " & _errormsg, gMyName)
 
@@ -203,9 +201,9 @@ Partial Public Class SalesOrders
                     Call OraclePopulate(_salesOrderList)
             End Select
         Catch ex As Exception
-            ' A failed database write is only logged. It is not recorded with NewError, and the
-            ' caller still marks the record as refreshed.
+            ' A failed database write is logged and added to the error list.
             glog.LogEntry(gError, "Error Sending SalesOrder Response to database. " & ex.Message, gMyName)
+            NewError(TableNameQB, "SendResponseToDatabase", ex.Message, "", Nothing)
         End Try
     End Sub
 #End Region

@@ -41,10 +41,10 @@ Partial Public Class SalesOrders
                 _SQLcmd = "" 'reset cmd
                 RaiseEvent StatusEvent("Sending to database: SalesOrder")
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
-                ' The existence check runs only when gSupportUserDataField is True or gAppendData
-                ' is empty. When it does not run, _exists keeps the value it already had: 0 before
+                ' The existence check runs only when gSupportUserDataField is True, gAppendData
+                ' is empty or a refresh is writing. When it does not run, _exists keeps the value it already had: 0 before
                 ' the first order, otherwise the count from an earlier order in this loop.
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     _SQLcmd1 = "SELECT COUNT(*) FROM salesorder WHERE TxnID = @TxnID"
                     commandAccess = New OleDbCommand(_SQLcmd1, oConnAccess)
                     ' If() passes an empty string when TxnID is Nothing, so the parameter always
@@ -55,6 +55,7 @@ Partial Public Class SalesOrders
                     ' count above 0 takes the update path, and the UPDATE then applies to every
                     ' row with that TxnID.
                     _exists = commandAccess.ExecuteScalar()
+                    commandAccess.Dispose()
                 End If
                 If _exists > 0 Then ' Do Update
                     ' Only fields with a non-empty value go into the SET list. An empty value
@@ -252,12 +253,10 @@ Partial Public Class SalesOrders
                             _SQLcmd &= ",ShipMethodRef_FullName=@ShipMethodRef_FullName"
                         End If
                         If _salesOrder.Subtotal <> "" Then
-                            ' Convert.ToDecimal parses with the current culture. "19.95" becomes
-                            ' 19.95 where the decimal separator is a point. Under a culture that
-                            ' uses a comma for decimals and a point for grouping, the same text
-                            ' reads as 1995. This rule holds for every decimal field here and in
-                            ' the child tables.
-                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(_salesOrder.Subtotal))
+                            ' Convert.ToDecimal parses with the invariant culture. "19.95" becomes
+                            ' 19.95 whatever the machine's regional settings. This rule holds for
+                            ' every decimal field here and in the child tables.
+                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(_salesOrder.Subtotal, Globalization.CultureInfo.InvariantCulture))
                             _SQLcmd &= ",Subtotal=@Subtotal"
                         End If
                         If _salesOrder.ItemSalesTaxRef_ListID <> "" Then
@@ -271,15 +270,15 @@ Partial Public Class SalesOrders
                         If _salesOrder.SalesTaxPercentage <> "" Then
                             ' The percentage is stored as given, with no scaling: "8.25" is stored
                             ' as 8.25.
-                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(_salesOrder.SalesTaxPercentage))
+                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(_salesOrder.SalesTaxPercentage, Globalization.CultureInfo.InvariantCulture))
                             _SQLcmd &= ",SalesTaxPercentage=@SalesTaxPercentage"
                         End If
                         If _salesOrder.SalesTaxTotal <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(_salesOrder.SalesTaxTotal))
+                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(_salesOrder.SalesTaxTotal, Globalization.CultureInfo.InvariantCulture))
                             _SQLcmd &= ",SalesTaxTotal=@SalesTaxTotal"
                         End If
                         If _salesOrder.TotalAmount <> "" Then
-                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(_salesOrder.TotalAmount))
+                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(_salesOrder.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                             _SQLcmd &= ",TotalAmount=@TotalAmount"
                         End If
                         If _salesOrder.CurrencyRef_ListID <> "" Then
@@ -291,14 +290,14 @@ Partial Public Class SalesOrders
                             _SQLcmd &= ",CurrencyRef_FullName=@CurrencyRef_FullName"
                         End If
                         If _salesOrder.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(_salesOrder.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(_salesOrder.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             _SQLcmd &= ",ExchangeRate=@ExchangeRate"
                         End If
                         If _salesOrder.TotalAmountInHomeCurrency <> "" Then
                             ' This is stored as received and not recomputed here. A TotalAmount of
                             ' 100 at an ExchangeRate of 1.25 stores whatever home-currency figure
                             ' came with the order, not 125 worked out locally.
-                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(_salesOrder.TotalAmountInHomeCurrency))
+                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(_salesOrder.TotalAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             _SQLcmd &= ",TotalAmountInHomeCurrency=@TotalAmountInHomeCurrency"
                         End If
                         If _salesOrder.IsManuallyClosed <> "" Then
@@ -423,6 +422,7 @@ Partial Public Class SalesOrders
                         ' column.
                         .Parameters.AddWithValue("@LSData", "")
                         _SQLcmd &= ",LSData=@LSData"
+                        _SQLcmd = _SQLcmd.Replace("UPDATE salesorder Set ,", "UPDATE salesorder Set ")
                         ' UserData is set only when non-empty. Otherwise the stored value stays,
                         ' unlike LSData, which is cleared on every update.
                         If _salesOrder.UserData <> "" Then
@@ -432,10 +432,8 @@ Partial Public Class SalesOrders
                         ' TxnID is added after every SET value so that, by position, it fills the
                         ' WHERE placeholder appended last. Moving this block above any SET field
                         ' would bind the TxnID to that field's slot instead.
-                        If _salesOrder.TxnID <> "" Then
-                            .Parameters.AddWithValue("@TxnID", _salesOrder.TxnID)
-                            _SQLcmd &= " WHERE TxnID=@TxnID"
-                        End If
+                        .Parameters.AddWithValue("@TxnID", If(_salesOrder.TxnID, ""))
+                        _SQLcmd &= " WHERE TxnID=@TxnID"
                         .Connection = oConnAccess
                         .CommandType = CommandType.Text
                         .CommandText = _SQLcmd
@@ -674,7 +672,7 @@ Partial Public Class SalesOrders
                             _PartialSQLv &= ",@ShipMethodRef_FullName"
                         End If
                         If _salesOrder.Subtotal <> "" Then
-                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(_salesOrder.Subtotal))
+                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(_salesOrder.Subtotal, Globalization.CultureInfo.InvariantCulture))
                             _PartialSQLs &= ",Subtotal"
                             _PartialSQLv &= ",@Subtotal"
                         End If
@@ -689,17 +687,17 @@ Partial Public Class SalesOrders
                             _PartialSQLv &= ",@ItemSalesTaxRef_FullName"
                         End If
                         If _salesOrder.SalesTaxPercentage <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(_salesOrder.SalesTaxPercentage))
+                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(_salesOrder.SalesTaxPercentage, Globalization.CultureInfo.InvariantCulture))
                             _PartialSQLs &= ",SalesTaxPercentage"
                             _PartialSQLv &= ",@SalesTaxPercentage"
                         End If
                         If _salesOrder.SalesTaxTotal <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(_salesOrder.SalesTaxTotal))
+                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(_salesOrder.SalesTaxTotal, Globalization.CultureInfo.InvariantCulture))
                             _PartialSQLs &= ",SalesTaxTotal"
                             _PartialSQLv &= ",@SalesTaxTotal"
                         End If
                         If _salesOrder.TotalAmount <> "" Then
-                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(_salesOrder.TotalAmount))
+                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(_salesOrder.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                             _PartialSQLs &= ",TotalAmount"
                             _PartialSQLv &= ",@TotalAmount"
                         End If
@@ -714,12 +712,12 @@ Partial Public Class SalesOrders
                             _PartialSQLv &= ",@CurrencyRef_FullName"
                         End If
                         If _salesOrder.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(_salesOrder.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(_salesOrder.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             _PartialSQLs &= ",ExchangeRate"
                             _PartialSQLv &= ",@ExchangeRate"
                         End If
                         If _salesOrder.TotalAmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(_salesOrder.TotalAmountInHomeCurrency))
+                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(_salesOrder.TotalAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             _PartialSQLs &= ",TotalAmountInHomeCurrency"
                             _PartialSQLv &= ",@TotalAmountInHomeCurrency"
                         End If
@@ -883,6 +881,7 @@ Partial Public Class SalesOrders
                 ' The log holds the order's TxnID and the SQL text as built so far, with
                 ' placeholders but no parameter values. NewError records the same message under
                 ' TableNameQB. After both, the loop continues with the next order.
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
                 glog.LogEntry(gError, "Error Populating Access db. TxnID:" & _salesOrder.TxnID & ". " & _SQLcmd & " " & oExcept.Message, gMyName, False)
                 NewError(TableNameQB, "Populating Access", oExcept.Message, "")
             End Try
@@ -957,7 +956,7 @@ Partial Public Class SalesOrders
                                     _PartialSQLv &= ",@LinkType"
                                 End If
                                 If _linkedTxn.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(_linkedTxn.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(_linkedTxn.Amount, Globalization.CultureInfo.InvariantCulture))
                                     _PartialSQLs &= ",Amount"
                                     _PartialSQLv &= ",@Amount"
                                 End If
@@ -991,6 +990,7 @@ Partial Public Class SalesOrders
                     Catch oExcept As Exception
                         ' The TxnID in this entry is the order's, while the SQL text is the child
                         ' statement that was being built when the error was raised.
+                        If commandAccess IsNot Nothing Then commandAccess.Dispose()
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" & _salesOrder.TxnID & ". " & _SQLcmd & " " & oExcept.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Access", oExcept.Message, "")
                     End Try
@@ -1052,7 +1052,7 @@ Partial Public Class SalesOrders
                                     _PartialSQLv &= ",@FooDesc"
                                 End If
                                 If _salesOrderLineRet.Quantity <> "" Then
-                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(_salesOrderLineRet.Quantity))
+                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(_salesOrderLineRet.Quantity, Globalization.CultureInfo.InvariantCulture))
                                     _PartialSQLs &= ",Quantity"
                                     _PartialSQLv &= ",@Quantity"
                                 End If
@@ -1072,14 +1072,14 @@ Partial Public Class SalesOrders
                                     _PartialSQLv &= ",@OverrideUOMSetRef_FullName"
                                 End If
                                 If _salesOrderLineRet.Rate <> "" Then
-                                    .Parameters.AddWithValue("@Rate", Convert.ToDecimal(_salesOrderLineRet.Rate))
+                                    .Parameters.AddWithValue("@Rate", Convert.ToDecimal(_salesOrderLineRet.Rate, Globalization.CultureInfo.InvariantCulture))
                                     _PartialSQLs &= ",Rate"
                                     _PartialSQLv &= ",@Rate"
                                 End If
                                 If _salesOrderLineRet.RatePercent <> "" Then
                                     ' RatePercent is stored as given, with no scaling: "7.5" is
                                     ' stored as 7.5, not 0.075.
-                                    .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(_salesOrderLineRet.RatePercent))
+                                    .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(_salesOrderLineRet.RatePercent, Globalization.CultureInfo.InvariantCulture))
                                     _PartialSQLs &= ",RatePercent"
                                     _PartialSQLv &= ",@RatePercent"
                                 End If
@@ -1094,7 +1094,7 @@ Partial Public Class SalesOrders
                                     _PartialSQLv &= ",@ClassRef_FullName"
                                 End If
                                 If _salesOrderLineRet.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(_salesOrderLineRet.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(_salesOrderLineRet.Amount, Globalization.CultureInfo.InvariantCulture))
                                     _PartialSQLs &= ",Amount"
                                     _PartialSQLv &= ",@Amount"
                                 End If
@@ -1140,9 +1140,9 @@ Partial Public Class SalesOrders
                                 End If
                                 If _salesOrderLineRet.Invoiced <> "" Then
                                     ' Invoiced goes through Convert.ToDecimal like the other
-                                    ' amounts, so the current-culture rule for decimal separators
+                                    ' amounts, so the invariant-culture rule for decimal separators
                                     ' applies here too.
-                                    .Parameters.AddWithValue("@Invoiced", Convert.ToDecimal(_salesOrderLineRet.Invoiced))
+                                    .Parameters.AddWithValue("@Invoiced", Convert.ToDecimal(_salesOrderLineRet.Invoiced, Globalization.CultureInfo.InvariantCulture))
                                     _PartialSQLs &= ",Invoiced"
                                     _PartialSQLv &= ",@Invoiced"
                                 End If
@@ -1274,6 +1274,7 @@ Partial Public Class SalesOrders
                     Catch oExcept As Exception
                         ' This logs the order's TxnID with the text of the line statement that
                         ' failed.
+                        If commandAccess IsNot Nothing Then commandAccess.Dispose()
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" & _salesOrder.TxnID & ". " & _SQLcmd & " " & oExcept.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Access", oExcept.Message, "")
                     End Try
@@ -1334,7 +1335,7 @@ Partial Public Class SalesOrders
                                     _PartialSQLv &= ",@FooDesc"
                                 End If
                                 If _salesOrderLineGroupRet.Quantity <> "" Then
-                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(_salesOrderLineGroupRet.Quantity))
+                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(_salesOrderLineGroupRet.Quantity, Globalization.CultureInfo.InvariantCulture))
                                     _PartialSQLs &= ",Quantity"
                                     _PartialSQLv &= ",@Quantity"
                                 End If
@@ -1348,7 +1349,7 @@ Partial Public Class SalesOrders
                                 If _salesOrderLineGroupRet.TotalAmount <> "" Then
                                     ' The group total is stored as received; it is not summed from
                                     ' the group's lines here.
-                                    .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(_salesOrderLineGroupRet.TotalAmount))
+                                    .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(_salesOrderLineGroupRet.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                                     _PartialSQLs &= ",TotalAmount"
                                     _PartialSQLv &= ",@TotalAmount"
                                 End If
@@ -1494,7 +1495,7 @@ Partial Public Class SalesOrders
                                         _PartialSQLv &= ",@FooDesc"
                                     End If
                                     If _salesOrderLineRet.Quantity <> "" Then
-                                        .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(_salesOrderLineRet.Quantity))
+                                        .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(_salesOrderLineRet.Quantity, Globalization.CultureInfo.InvariantCulture))
                                         _PartialSQLs &= ",Quantity"
                                         _PartialSQLv &= ",@Quantity"
                                     End If
@@ -1514,12 +1515,12 @@ Partial Public Class SalesOrders
                                         _PartialSQLv &= ",@OverrideUOMSetRef_FullName"
                                     End If
                                     If _salesOrderLineRet.Rate <> "" Then
-                                        .Parameters.AddWithValue("@Rate", Convert.ToDecimal(_salesOrderLineRet.Rate))
+                                        .Parameters.AddWithValue("@Rate", Convert.ToDecimal(_salesOrderLineRet.Rate, Globalization.CultureInfo.InvariantCulture))
                                         _PartialSQLs &= ",Rate"
                                         _PartialSQLv &= ",@Rate"
                                     End If
                                     If _salesOrderLineRet.RatePercent <> "" Then
-                                        .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(_salesOrderLineRet.RatePercent))
+                                        .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(_salesOrderLineRet.RatePercent, Globalization.CultureInfo.InvariantCulture))
                                         _PartialSQLs &= ",RatePercent"
                                         _PartialSQLv &= ",@RatePercent"
                                     End If
@@ -1534,7 +1535,7 @@ Partial Public Class SalesOrders
                                         _PartialSQLv &= ",@ClassRef_FullName"
                                     End If
                                     If _salesOrderLineRet.Amount <> "" Then
-                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(_salesOrderLineRet.Amount))
+                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(_salesOrderLineRet.Amount, Globalization.CultureInfo.InvariantCulture))
                                         _PartialSQLs &= ",Amount"
                                         _PartialSQLv &= ",@Amount"
                                     End If
@@ -1579,7 +1580,7 @@ Partial Public Class SalesOrders
                                         _PartialSQLv &= ",@SalesTaxCodeRef_FullName"
                                     End If
                                     If _salesOrderLineRet.Invoiced <> "" Then
-                                        .Parameters.AddWithValue("@Invoiced", Convert.ToDecimal(_salesOrderLineRet.Invoiced))
+                                        .Parameters.AddWithValue("@Invoiced", Convert.ToDecimal(_salesOrderLineRet.Invoiced, Globalization.CultureInfo.InvariantCulture))
                                         _PartialSQLs &= ",Invoiced"
                                         _PartialSQLv &= ",@Invoiced"
                                     End If
@@ -1708,6 +1709,7 @@ Partial Public Class SalesOrders
                         ' _SQLcmd is shared by the group and its lines, so the logged text is
                         ' whichever statement was built last. That may be a group line rather than
                         ' the group itself.
+                        If commandAccess IsNot Nothing Then commandAccess.Dispose()
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" & _salesOrder.TxnID & ". " & _SQLcmd & " " & oExcept.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Access", oExcept.Message, "")
                     End Try

@@ -8,6 +8,8 @@ Partial Public Class SalesOrders
   Public StatusMessage As String = ""
 
   Public Const TableNameQB As String = "SalesOrder"
+  ' Set while RefreshFromQB writes rows, so the existence lookup runs whatever gAppendData holds.
+  Private mRefreshing As Boolean = False
   Public Const TableNameDB As String = "salesorder"
 
   Public Const EnumTableName As Enumerations.qbTableName = Enumerations.qbTableName.SalesOrder
@@ -216,9 +218,9 @@ Partial Public Class SalesOrders
       If gCancel Then RaiseEvent CancelEvent() : Return New List(Of SalesOrder)
 
       Dim TxnIDList As New List(Of String)
-      ' The caller's TxnIDs list is used as is, not copied, and the single TxnID is added after
-      ' it. If both are Nothing, no TxnID element is written.
-      If Not IsNothing(TxnIDs) Then TxnIDList = TxnIDs
+      ' A copy of the caller's TxnIDs list is used, and the single TxnID is added after it. If
+      ' both are Nothing, no TxnID element is written.
+      If Not IsNothing(TxnIDs) Then TxnIDList = New List(Of String)(TxnIDs)
       If Not IsNothing(TxnID) Then TxnIDList.Add(TxnID)
 
       gXmlBuilder = New XMLBLDR
@@ -307,9 +309,9 @@ Partial Public Class SalesOrders
       If gCancel Then RaiseEvent CancelEvent() : Return New List(Of SalesOrder)
 
       Dim RefNumberList As New List(Of String)
-      ' The caller's RefNumbers list is used as is, not copied, and the single RefNumber is added
-      ' after it. If both are Nothing, no RefNumber element is written.
-      If Not IsNothing(RefNumbers) Then RefNumberList = RefNumbers
+      ' A copy of the caller's RefNumbers list is used, and the single RefNumber is added after
+      ' it. If both are Nothing, no RefNumber element is written.
+      If Not IsNothing(RefNumbers) Then RefNumberList = New List(Of String)(RefNumbers)
       If Not IsNothing(RefNumber) Then RefNumberList.Add(RefNumber)
 
       gXmlBuilder = New XMLBLDR
