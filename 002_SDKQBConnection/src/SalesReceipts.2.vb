@@ -303,8 +303,8 @@ Partial Public Class SalesReceipts
 
                                 _RqNum = _RqNum + 1
                             Catch ex As Exception
-                                NewError(TableNameQB, "AddRecords", gStatusMessage & ". Custom Field: " & _tempCustomField, gIDKEYUpdating, Nothing)
-                                glog.LogEntry(gError, $"Error modifying record. Table: SalesReceipt. " & gStatusMessage & ". Custom Field: " & _tempCustomField, gMyName, False)
+                                NewError(TableNameQB, "AddRecords", ex.Message & ". Custom Field: " & _tempCustomField, gIDKEYUpdating, Nothing)
+                                glog.LogEntry(gError, $"Error modifying record. Table: SalesReceipt. " & ex.Message & ". Custom Field: " & _tempCustomField, gMyName, False)
                                 _RqNum = _RqNum + 1
                                 Continue For
                             End Try
@@ -327,7 +327,7 @@ Partial Public Class SalesReceipts
                                 RaiseEvent StatusEvent("Record refreshed on the database...")
                             Else
                                 ' This message adds a warning; the error is still recorded below.
-                                If gStatusMessage = "A query request didn't find a matching object in QuickBooks" Then
+                                If gStatusMessage = "A query request did not find a matching object in QuickBooks" Then
                                     glog.LogEntry(gWarning, "SalesReceipt is empty or not supported for your version of QuickBooks. " & gStatusMessage, gMyName, False)
                                 End If
                                 glog.LogEntry(gError, "Error Populating " & " SalesReceipt " & "  Table. " & gStatusMessage, gMyName, False)
@@ -346,7 +346,7 @@ Partial Public Class SalesReceipts
             Else
                 ' The validation message is stored as the response so the failure shows with its
                 ' TxnID in the XML log.
-                gRequestXmlList.Add(Tuple.Create(_tempSalesReceipt.TxnID, gXmlBuilder.GetXmlRequest()))
+                gRequestXmlList.Add(Tuple.Create(_tempSalesReceipt.TxnID, ""))
                 gResponseXmlList.Add(Tuple.Create(_tempSalesReceipt.TxnID, _strResponse))
 
                 glog.LogEntry(gError, "SalesReceipt table. TxnID: " & _tempSalesReceipt.TxnID & ". Error . " & _strResponse, gMyName, False)

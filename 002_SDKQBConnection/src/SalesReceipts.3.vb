@@ -138,9 +138,8 @@ Partial Public Class SalesReceipts
                             End If
 
                         Catch ex As Exception
-                            NewError(TableNameQB, "ModRecords", gStatusMessage + ". Custom Field: " + itm, gIDKEYUpdating)
-                            glog.LogEntry(gError, "Error modifying record. Table: SalesReceipt. " & gStatusMessage + ". Custom Field: " + itm, gMyName, False)
-                            _count = _count + 1
+                            NewError(TableNameQB, "ModRecords", ex.Message + ". Custom Field: " + itm, gIDKEYUpdating)
+                            glog.LogEntry(gError, "Error modifying record. Table: SalesReceipt. " & ex.Message + ". Custom Field: " + itm, gMyName, False)
                         End Try
 
                     Next
@@ -190,7 +189,7 @@ Partial Public Class SalesReceipts
                     RaiseEvent StatusEvent("Error modifying record from QuickBooks...")
                 End If
             Else
-                gRequestXmlList.Add(Tuple.Create(_tempSalesReceipt.TxnID, gXmlBuilder.GetXmlRequest()))
+                gRequestXmlList.Add(Tuple.Create(_tempSalesReceipt.TxnID, ""))
                 gResponseXmlList.Add(Tuple.Create(_tempSalesReceipt.TxnID, _errorXML))
                 glog.LogEntry(gError, "SalesReceipt table. TxnID: " + _tempSalesReceipt.TxnID + ". Error . " & _errorXML, gMyName, False)
                 NewError(TableNameQB, "ModRecords", _errorXML, gIDKEYUpdating)
@@ -212,7 +211,8 @@ Partial Public Class SalesReceipts
     Private Sub SendResponseToDatabase(ByVal _salesReceiptList As List(Of SalesReceipt))
         Try
             ' SQL Server and Azure use the same writer, and any other DbType writes nothing.
-            ' Errors are logged and not rethrown, so the caller's result stays "Updated".
+            ' Errors are logged and added to the error list but not rethrown, so the caller's
+            ' result stays "Updated".
             Select Case gDatabaseSchema.DbType
                 Case Enumerations.DatabaseType.Access  'MS Office Access
                     AccessPopulate(_salesReceiptList)
@@ -227,6 +227,7 @@ Partial Public Class SalesReceipts
             End Select
         Catch ex As Exception
             glog.LogEntry(gError, "Error Sending SalesReceipt Response to database. " + ex.Message, gMyName, False)
+            NewError(TableNameQB, "SendResponseToDatabase", ex.Message, "", Nothing)
         End Try
 
     End Sub

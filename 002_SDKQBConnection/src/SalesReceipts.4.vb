@@ -42,7 +42,7 @@ Partial Public Class SalesReceipts
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
                 ' The existence check runs only when one of these settings holds. "Or" evaluates
                 ' both sides. The vNumRows value then decides between update and insert below.
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     'check if data exist
                     mySelectQuery = "SELECT COUNT(*) FROM salesreceipt WHERE TxnID = @TxnID"
 
@@ -55,6 +55,7 @@ Partial Public Class SalesReceipts
                     ' the insert branch. If several rows share the TxnID, the count is above one,
                     ' the update branch runs, and its WHERE changes all of them.
                     vNumRows = commandAccess.ExecuteScalar
+                    commandAccess.Dispose()
                 End If
                 ' Any count above zero takes the update path. Zero takes the insert path.
                 If vNumRows > 0 Then 'Update
@@ -269,11 +270,10 @@ Partial Public Class SalesReceipts
                             .Parameters.AddWithValue("@FOB", ml.FOB)
                             myInsertQuery &= ",FOB=@FOB"
                         End If
-                        ' Convert.ToDecimal uses the current culture. Under a culture with "." for
-                        ' decimals, "1,234.50" becomes 1234.50. Under a culture with "," for
-                        ' decimals and "." for grouping, "12.50" becomes 1250.
+                        ' Convert.ToDecimal uses the invariant culture, so "." is always the
+                        ' decimal mark and "1,234.50" becomes 1234.50 on any machine.
                         If ml.Subtotal <> "" Then
-                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(ml.Subtotal))
+                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(ml.Subtotal, Globalization.CultureInfo.InvariantCulture))
                             myInsertQuery &= ",Subtotal=@Subtotal"
                         End If
                         If ml.ItemSalesTaxRef_ListID <> "" Then
@@ -287,15 +287,15 @@ Partial Public Class SalesReceipts
                         If ml.SalesTaxPercentage <> "" Then
                             ' Parsed as a plain decimal. The number is stored as given, with no
                             ' scaling between percent and fraction, so "8.25" is stored as 8.25.
-                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(ml.SalesTaxPercentage))
+                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(ml.SalesTaxPercentage, Globalization.CultureInfo.InvariantCulture))
                             myInsertQuery &= ",SalesTaxPercentage=@SalesTaxPercentage"
                         End If
                         If ml.SalesTaxTotal <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(ml.SalesTaxTotal))
+                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(ml.SalesTaxTotal, Globalization.CultureInfo.InvariantCulture))
                             myInsertQuery &= ",SalesTaxTotal=@SalesTaxTotal"
                         End If
                         If ml.TotalAmount <> "" Then
-                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(ml.TotalAmount))
+                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(ml.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                             myInsertQuery &= ",TotalAmount=@TotalAmount"
                         End If
                         If ml.CurrencyRef_ListID <> "" Then
@@ -309,11 +309,11 @@ Partial Public Class SalesReceipts
                         ' Same decimal rules as Subtotal. An unreadable rate fails the whole
                         ' receipt, not just this column.
                         If ml.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(ml.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(ml.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             myInsertQuery &= ",ExchangeRate=@ExchangeRate"
                         End If
                         If ml.TotalAmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(ml.TotalAmountInHomeCurrency))
+                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(ml.TotalAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             myInsertQuery &= ",TotalAmountInHomeCurrency=@TotalAmountInHomeCurrency"
                         End If
                         ' Memo is a reserved word in Access SQL, so the column name is bracketed.
@@ -541,6 +541,7 @@ Partial Public Class SalesReceipts
                         ' whatever the source holds. The insert branch never lists this column.
                         .Parameters.AddWithValue("@LSData", "")
                         myInsertQuery &= ",LSData=@LSData"
+                        myInsertQuery = myInsertQuery.Replace("UPDATE salesreceipt Set ,", "UPDATE salesreceipt Set ")
                         ' UserData is the last SET item, so it must stay directly before the WHERE
                         ' clause.
                         If ml.UserData <> "" Then
@@ -550,10 +551,8 @@ Partial Public Class SalesReceipts
                         ' @TxnID is added last because the WHERE placeholder is the last one in
                         ' the text. Adding it any earlier would bind the receipt id to a SET
                         ' column and shift every later value.
-                        If ml.TxnID <> "" Then
-                            .Parameters.AddWithValue("@TxnID", ml.TxnID)
-                            myInsertQuery &= " WHERE TxnID=@TxnID"
-                        End If
+                        .Parameters.AddWithValue("@TxnID", If(ml.TxnID, ""))
+                        myInsertQuery &= " WHERE TxnID=@TxnID"
                         ' The connection is attached only after all parameters are in place.
                         ' oConnAccess must already be open, because ExecuteNonQuery on a closed
                         ' connection throws InvalidOperationException.
@@ -808,9 +807,9 @@ Partial Public Class SalesReceipts
                             myParameter &= ",@FOB"
                         End If
                         If ml.Subtotal <> "" Then
-                            ' Decimal columns are parsed with the current culture, as in the
+                            ' Decimal columns are parsed with the invariant culture, as in the
                             ' update branch.
-                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(ml.Subtotal))
+                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(ml.Subtotal, Globalization.CultureInfo.InvariantCulture))
                             myColumn &= ",Subtotal"
                             myParameter &= ",@Subtotal"
                         End If
@@ -825,17 +824,17 @@ Partial Public Class SalesReceipts
                             myParameter &= ",@ItemSalesTaxRef_FullName"
                         End If
                         If ml.SalesTaxPercentage <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(ml.SalesTaxPercentage))
+                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(ml.SalesTaxPercentage, Globalization.CultureInfo.InvariantCulture))
                             myColumn &= ",SalesTaxPercentage"
                             myParameter &= ",@SalesTaxPercentage"
                         End If
                         If ml.SalesTaxTotal <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(ml.SalesTaxTotal))
+                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(ml.SalesTaxTotal, Globalization.CultureInfo.InvariantCulture))
                             myColumn &= ",SalesTaxTotal"
                             myParameter &= ",@SalesTaxTotal"
                         End If
                         If ml.TotalAmount <> "" Then
-                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(ml.TotalAmount))
+                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(ml.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                             myColumn &= ",TotalAmount"
                             myParameter &= ",@TotalAmount"
                         End If
@@ -850,12 +849,12 @@ Partial Public Class SalesReceipts
                             myParameter &= ",@CurrencyRef_FullName"
                         End If
                         If ml.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(ml.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(ml.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             myColumn &= ",ExchangeRate"
                             myParameter &= ",@ExchangeRate"
                         End If
                         If ml.TotalAmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(ml.TotalAmountInHomeCurrency))
+                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(ml.TotalAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             myColumn &= ",TotalAmountInHomeCurrency"
                             myParameter &= ",@TotalAmountInHomeCurrency"
                         End If
@@ -1131,6 +1130,7 @@ Partial Public Class SalesReceipts
                 End If
 
             Catch ex As Exception
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
                 ' The logged query is the statement text with placeholders, not the values. The
                 ' TxnID in the message is what identifies the receipt.
                 glog.LogEntry(gError, "Error Populating Access db. TxnID:" & ml.TxnID & ". " & myInsertQuery & " " & ex.Message, gMyName, False)
@@ -1204,10 +1204,10 @@ Partial Public Class SalesReceipts
                                     myParameter &= ",@FooDesc"
                                 End If
                                 ' Quantity, Rate, RatePercent, Amount and TaxAmount go through
-                                ' Convert.ToDecimal with the current culture. One unreadable
+                                ' Convert.ToDecimal with the invariant culture. One unreadable
                                 ' number aborts the rest of this receipt's lines.
                                 If ld.Quantity <> "" Then
-                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(ld.Quantity))
+                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(ld.Quantity, Globalization.CultureInfo.InvariantCulture))
                                     myColumn &= ",Quantity"
                                     myParameter &= ",@Quantity"
                                 End If
@@ -1229,12 +1229,12 @@ Partial Public Class SalesReceipts
                                 ' Rate and RatePercent are written independently. Whichever is
                                 ' present is stored, and both are stored when both are present.
                                 If ld.Rate <> "" Then
-                                    .Parameters.AddWithValue("@Rate", Convert.ToDecimal(ld.Rate))
+                                    .Parameters.AddWithValue("@Rate", Convert.ToDecimal(ld.Rate, Globalization.CultureInfo.InvariantCulture))
                                     myColumn &= ",Rate"
                                     myParameter &= ",@Rate"
                                 End If
                                 If ld.RatePercent <> "" Then
-                                    .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(ld.RatePercent))
+                                    .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(ld.RatePercent, Globalization.CultureInfo.InvariantCulture))
                                     myColumn &= ",RatePercent"
                                     myParameter &= ",@RatePercent"
                                 End If
@@ -1249,12 +1249,12 @@ Partial Public Class SalesReceipts
                                     myParameter &= ",@ClassRef_FullName"
                                 End If
                                 If ld.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(ld.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(ld.Amount, Globalization.CultureInfo.InvariantCulture))
                                     myColumn &= ",Amount"
                                     myParameter &= ",@Amount"
                                 End If
                                 If ld.TaxAmount <> "" Then
-                                    .Parameters.AddWithValue("@TaxAmount", Convert.ToDecimal(ld.TaxAmount))
+                                    .Parameters.AddWithValue("@TaxAmount", Convert.ToDecimal(ld.TaxAmount, Globalization.CultureInfo.InvariantCulture))
                                     myColumn &= ",TaxAmount"
                                     myParameter &= ",@TaxAmount"
                                 End If
@@ -1542,6 +1542,7 @@ Partial Public Class SalesReceipts
                             commandAccess.Dispose()
                         Next
                     Catch ex As Exception
+                        If commandAccess IsNot Nothing Then commandAccess.Dispose()
                         ' myInsertQuery holds the text for the line that failed, or for the last
                         ' line built if the failure came from the delete or the cancel check.
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" & ml.TxnID & ". " & myInsertQuery & " " & ex.Message, gMyName, False)
@@ -1606,7 +1607,7 @@ Partial Public Class SalesReceipts
                                     myParameter &= ",@FooDesc"
                                 End If
                                 If ld.Quantity <> "" Then
-                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(ld.Quantity))
+                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(ld.Quantity, Globalization.CultureInfo.InvariantCulture))
                                     myColumn &= ",Quantity"
                                     myParameter &= ",@Quantity"
                                 End If
@@ -1635,7 +1636,7 @@ Partial Public Class SalesReceipts
                                 ' The group total is written as given. It is not recomputed from
                                 ' the nested line amounts.
                                 If ld.TotalAmount <> "" Then
-                                    .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(ld.TotalAmount))
+                                    .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(ld.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                                     myColumn &= ",TotalAmount"
                                     myParameter &= ",@TotalAmount"
                                 End If
@@ -1786,10 +1787,10 @@ Partial Public Class SalesReceipts
                                         myColumn &= ",[Desc]"
                                         myParameter &= ",@FooDesc"
                                     End If
-                                    ' Decimal fields on nested lines use the same current-culture
+                                    ' Decimal fields on nested lines use the same invariant-culture
                                     ' parsing as plain lines.
                                     If lm.Quantity <> "" Then
-                                        .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(lm.Quantity))
+                                        .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(lm.Quantity, Globalization.CultureInfo.InvariantCulture))
                                         myColumn &= ",Quantity"
                                         myParameter &= ",@Quantity"
                                     End If
@@ -1809,12 +1810,12 @@ Partial Public Class SalesReceipts
                                         myParameter &= ",@OverrideUOMSetRef_FullName"
                                     End If
                                     If lm.Rate <> "" Then
-                                        .Parameters.AddWithValue("@Rate", Convert.ToDecimal(lm.Rate))
+                                        .Parameters.AddWithValue("@Rate", Convert.ToDecimal(lm.Rate, Globalization.CultureInfo.InvariantCulture))
                                         myColumn &= ",Rate"
                                         myParameter &= ",@Rate"
                                     End If
                                     If lm.RatePercent <> "" Then
-                                        .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(lm.RatePercent))
+                                        .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(lm.RatePercent, Globalization.CultureInfo.InvariantCulture))
                                         myColumn &= ",RatePercent"
                                         myParameter &= ",@RatePercent"
                                     End If
@@ -1829,12 +1830,12 @@ Partial Public Class SalesReceipts
                                         myParameter &= ",@ClassRef_FullName"
                                     End If
                                     If lm.Amount <> "" Then
-                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(lm.Amount))
+                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(lm.Amount, Globalization.CultureInfo.InvariantCulture))
                                         myColumn &= ",Amount"
                                         myParameter &= ",@Amount"
                                     End If
                                     If lm.TaxAmount <> "" Then
-                                        .Parameters.AddWithValue("@TaxAmount", Convert.ToDecimal(lm.TaxAmount))
+                                        .Parameters.AddWithValue("@TaxAmount", Convert.ToDecimal(lm.TaxAmount, Globalization.CultureInfo.InvariantCulture))
                                         myColumn &= ",TaxAmount"
                                         myParameter &= ",@TaxAmount"
                                     End If
@@ -2115,6 +2116,7 @@ Partial Public Class SalesReceipts
 
                         Next
                     Catch ex As Exception
+                        If commandAccess IsNot Nothing Then commandAccess.Dispose()
                         ' The same log format as the other passes. The TxnID names the receipt,
                         ' not the group or line that failed.
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" & ml.TxnID & ". " & myInsertQuery & " " & ex.Message, gMyName, False)

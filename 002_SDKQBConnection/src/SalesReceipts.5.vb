@@ -51,11 +51,12 @@ Partial Public Class SalesReceipts
                 ' receipt.
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
-                ' The existence lookup runs only when gSupportUserDataField is True or gAppendData
-                ' is empty. A Nothing gAppendData compares equal to "" in Visual Basic, so it also
-                ' triggers the lookup. With the flag False and gAppendData non-empty, no lookup
-                ' happens and the branch depends on the carried-over recordCount.
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                ' The existence lookup runs only when gSupportUserDataField is True, gAppendData
+                ' is empty or a refresh is writing. A Nothing gAppendData compares equal to "" in
+                ' Visual Basic, so it also triggers the lookup. With the flag False, gAppendData
+                ' non-empty and no refresh, no lookup happens and the branch depends on the
+                ' carried-over recordCount.
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     sqlQuery = "SELECT COUNT(*) FROM salesreceipt WHERE TxnID = @TxnID"
 
                     ' COUNT(*) always returns one row, so ExecuteScalar yields a boxed Integer and
@@ -68,6 +69,7 @@ Partial Public Class SalesReceipts
                     ' string.
                     commandSQL.Parameters.AddWithValue("@TxnID", If(oSalesReceipt.TxnID, ""))
                     recordCount = commandSQL.ExecuteScalar
+                    commandSQL.Dispose()
                 End If
 
                 ' recordCount is an Object, so this comparison is late-bound on the boxed count.
@@ -335,12 +337,10 @@ Partial Public Class SalesReceipts
                         End If
 
                         If oSalesReceipt.Subtotal <> "" Then
-                            ' Convert.ToDecimal parses with the current culture and allows group
-                            ' separators. "12.50" gives 12.50 where "." is the decimal separator.
-                            ' Under a culture that uses "." as the group separator, the same text
-                            ' gives 1250. Text that cannot be parsed throws FormatException and
-                            ' lands in the Catch.
-                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(oSalesReceipt.Subtotal))
+                            ' Convert.ToDecimal parses with the invariant culture and allows group
+                            ' separators. "12.50" gives 12.50 on any machine. Text that cannot be
+                            ' parsed throws FormatException and lands in the Catch.
+                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(oSalesReceipt.Subtotal, Globalization.CultureInfo.InvariantCulture))
                             sqlString = sqlString & ",Subtotal=@Subtotal"
                         End If
 
@@ -355,7 +355,7 @@ Partial Public Class SalesReceipts
                         End If
 
                         If oSalesReceipt.SalesTaxPercentage <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(oSalesReceipt.SalesTaxPercentage))
+                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(oSalesReceipt.SalesTaxPercentage, Globalization.CultureInfo.InvariantCulture))
                             ' SalesTaxPercentage is stored as the decimal parsed from the text.
                             ' For example, "7.5" gives 7.5 where "." is the decimal separator,
                             ' with no division by 100.
@@ -363,12 +363,12 @@ Partial Public Class SalesReceipts
                         End If
 
                         If oSalesReceipt.SalesTaxTotal <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(oSalesReceipt.SalesTaxTotal))
+                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(oSalesReceipt.SalesTaxTotal, Globalization.CultureInfo.InvariantCulture))
                             sqlString = sqlString & ",SalesTaxTotal=@SalesTaxTotal"
                         End If
 
                         If oSalesReceipt.TotalAmount <> "" Then
-                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(oSalesReceipt.TotalAmount))
+                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(oSalesReceipt.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                             sqlString = sqlString & ",TotalAmount=@TotalAmount"
                         End If
 
@@ -384,12 +384,12 @@ Partial Public Class SalesReceipts
 
                         If oSalesReceipt.ExchangeRate <> "" Then
                             ' ExchangeRate is stored as parsed, with no rounding applied here.
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(oSalesReceipt.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(oSalesReceipt.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             sqlString = sqlString & ",ExchangeRate=@ExchangeRate"
                         End If
 
                         If oSalesReceipt.TotalAmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(oSalesReceipt.TotalAmountInHomeCurrency))
+                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(oSalesReceipt.TotalAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             sqlString = sqlString & ",TotalAmountInHomeCurrency=@TotalAmountInHomeCurrency"
                         End If
 
@@ -665,6 +665,7 @@ Partial Public Class SalesReceipts
                         ' at least one entry. The insert path never writes LSData at all.
                         .Parameters.AddWithValue("@LSData", "")
                         sqlString = sqlString & ",LSData=@LSData"
+                        sqlString = sqlString.Replace("UPDATE salesreceipt Set ,", "UPDATE salesreceipt Set ")
 
                         ' UserData follows the same rule as the other fields. An empty value keeps
                         ' the column's stored contents.
@@ -673,13 +674,11 @@ Partial Public Class SalesReceipts
                             sqlString = sqlString & ",UserData=@UserData"
                         End If
 
-                        ' The WHERE clause is appended only when TxnID is non-empty. This fragment
-                        ' is the only thing that limits the UPDATE to one receipt, because nothing
-                        ' else in the SET-building code adds a filter.
-                        If oSalesReceipt.TxnID <> "" Then
-                            .Parameters.AddWithValue("@TxnID", oSalesReceipt.TxnID)
-                            sqlString = sqlString & " WHERE TxnID=@TxnID"
-                        End If
+                        ' The WHERE clause is always appended. This fragment is the only thing
+                        ' that limits the UPDATE to one receipt, because nothing else in the
+                        ' SET-building code adds a filter.
+                        .Parameters.AddWithValue("@TxnID", If(oSalesReceipt.TxnID, ""))
+                        sqlString = sqlString & " WHERE TxnID=@TxnID"
 
                         ' The connection is attached only after all parameters are in place.
                         ' ExecuteNonQuery requires oConnSQL to be open, and throws
@@ -997,7 +996,7 @@ Partial Public Class SalesReceipts
                         End If
 
                         If oSalesReceipt.Subtotal <> "" Then
-                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(oSalesReceipt.Subtotal))
+                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(oSalesReceipt.Subtotal, Globalization.CultureInfo.InvariantCulture))
                             sqlSubString = sqlSubString & ",Subtotal"
                             ' Subtotal, tax and total are stored as parsed and are not
                             ' recalculated against each other. A mismatch between them is stored
@@ -1018,19 +1017,19 @@ Partial Public Class SalesReceipts
                         End If
 
                         If oSalesReceipt.SalesTaxPercentage <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(oSalesReceipt.SalesTaxPercentage))
+                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(oSalesReceipt.SalesTaxPercentage, Globalization.CultureInfo.InvariantCulture))
                             sqlSubString = sqlSubString & ",SalesTaxPercentage"
                             sqlSubParams = sqlSubParams & ",@SalesTaxPercentage"
                         End If
 
                         If oSalesReceipt.SalesTaxTotal <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(oSalesReceipt.SalesTaxTotal))
+                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(oSalesReceipt.SalesTaxTotal, Globalization.CultureInfo.InvariantCulture))
                             sqlSubString = sqlSubString & ",SalesTaxTotal"
                             sqlSubParams = sqlSubParams & ",@SalesTaxTotal"
                         End If
 
                         If oSalesReceipt.TotalAmount <> "" Then
-                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(oSalesReceipt.TotalAmount))
+                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(oSalesReceipt.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                             sqlSubString = sqlSubString & ",TotalAmount"
                             sqlSubParams = sqlSubParams & ",@TotalAmount"
                         End If
@@ -1048,15 +1047,15 @@ Partial Public Class SalesReceipts
                         End If
 
                         If oSalesReceipt.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(oSalesReceipt.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(oSalesReceipt.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             sqlSubString = sqlSubString & ",ExchangeRate"
                             sqlSubParams = sqlSubParams & ",@ExchangeRate"
                         End If
 
                         If oSalesReceipt.TotalAmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(oSalesReceipt.TotalAmountInHomeCurrency))
+                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(oSalesReceipt.TotalAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             sqlSubString = sqlSubString & ",TotalAmountInHomeCurrency"
-                            ' Exchange rate and home-currency total use the same culture-dependent
+                            ' Exchange rate and home-currency total use the same invariant-culture
                             ' decimal parse as the other amounts.
                             sqlSubParams = sqlSubParams & ",@TotalAmountInHomeCurrency"
                         End If
@@ -1398,6 +1397,7 @@ Partial Public Class SalesReceipts
                     GlobalVariable.gRowsAdded = GlobalVariable.gRowsAdded + 1
                 End If
             Catch ex As Exception
+                If commandSQL IsNot Nothing Then commandSQL.Dispose()
                 ' The log entry includes the SQL text but no parameter values, so field contents
                 ' are not copied into the log. TxnID is concatenated directly, and a Nothing TxnID
                 ' becomes an empty string in the message.
@@ -1496,10 +1496,10 @@ Partial Public Class SalesReceipts
 
                                 If oSalesReceiptLineRet.Quantity <> "" Then
                                     ' Quantity, Rate, RatePercent, Amount and TaxAmount all go
-                                    ' through Convert.ToDecimal with the current culture. A
+                                    ' through Convert.ToDecimal with the invariant culture. A
                                     ' malformed value ends the pass for the whole receipt, not
                                     ' just this line.
-                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(oSalesReceiptLineRet.Quantity))
+                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(oSalesReceiptLineRet.Quantity, Globalization.CultureInfo.InvariantCulture))
                                     sqlSubString = sqlSubString & ",Quantity"
                                     sqlSubParams = sqlSubParams & ",@Quantity"
                                 End If
@@ -1527,7 +1527,7 @@ Partial Public Class SalesReceipts
                                 If oSalesReceiptLineRet.Rate <> "" Then
                                     ' Rate and RatePercent are independent columns. Either, both
                                     ' or neither may be written, depending on which is filled.
-                                    .Parameters.AddWithValue("@Rate", Convert.ToDecimal(oSalesReceiptLineRet.Rate))
+                                    .Parameters.AddWithValue("@Rate", Convert.ToDecimal(oSalesReceiptLineRet.Rate, Globalization.CultureInfo.InvariantCulture))
                                     sqlSubString = sqlSubString & ",Rate"
                                     sqlSubParams = sqlSubParams & ",@Rate"
                                 End If
@@ -1535,7 +1535,7 @@ Partial Public Class SalesReceipts
                                 If oSalesReceiptLineRet.RatePercent <> "" Then
                                     ' RatePercent is stored as parsed, with no scaling. For
                                     ' example, "10" is stored as 10, not 0.1.
-                                    .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(oSalesReceiptLineRet.RatePercent))
+                                    .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(oSalesReceiptLineRet.RatePercent, Globalization.CultureInfo.InvariantCulture))
                                     sqlSubString = sqlSubString & ",RatePercent"
                                     sqlSubParams = sqlSubParams & ",@RatePercent"
                                 End If
@@ -1555,15 +1555,15 @@ Partial Public Class SalesReceipts
                                 If oSalesReceiptLineRet.Amount <> "" Then
                                     ' Amount is parsed on its own and is not checked against
                                     ' Quantity times Rate.
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(oSalesReceiptLineRet.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(oSalesReceiptLineRet.Amount, Globalization.CultureInfo.InvariantCulture))
                                     sqlSubString = sqlSubString & ",Amount"
                                     sqlSubParams = sqlSubParams & ",@Amount"
                                 End If
 
                                 If oSalesReceiptLineRet.TaxAmount <> "" Then
-                                    ' TaxAmount is culture-parsed like the other amounts. A
+                                    ' TaxAmount is parsed like the other amounts. A
                                     ' failure ends the pass for this receipt.
-                                    .Parameters.AddWithValue("@TaxAmount", Convert.ToDecimal(oSalesReceiptLineRet.TaxAmount))
+                                    .Parameters.AddWithValue("@TaxAmount", Convert.ToDecimal(oSalesReceiptLineRet.TaxAmount, Globalization.CultureInfo.InvariantCulture))
                                     sqlSubString = sqlSubString & ",TaxAmount"
                                     sqlSubParams = sqlSubParams & ",@TaxAmount"
                                 End If
@@ -1938,6 +1938,7 @@ Partial Public Class SalesReceipts
                             commandSQL.Dispose()
                         Next
                     Catch ex As Exception
+                        If commandSQL IsNot Nothing Then commandSQL.Dispose()
                         ' sqlString here holds the line INSERT that was being built or run when
                         ' the failure occurred. The TxnID logged is the receipt's, not the line's
                         ' TxnLineID.
@@ -2027,8 +2028,8 @@ Partial Public Class SalesReceipts
                                 End If
 
                                 If oSalesReceiptLineGroupRet.Quantity <> "" Then
-                                    ' The group Quantity is culture-parsed like the line Quantity.
-                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(oSalesReceiptLineGroupRet.Quantity))
+                                    ' The group Quantity is parsed like the line Quantity.
+                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(oSalesReceiptLineGroupRet.Quantity, Globalization.CultureInfo.InvariantCulture))
                                     sqlSubString = sqlSubString & ",Quantity"
                                     sqlSubParams = sqlSubParams & ",@Quantity"
                                 End If
@@ -2065,7 +2066,7 @@ Partial Public Class SalesReceipts
                                 If oSalesReceiptLineGroupRet.TotalAmount <> "" Then
                                     ' The group TotalAmount is parsed on its own and is not
                                     ' checked against the sum of its nested lines.
-                                    .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(oSalesReceiptLineGroupRet.TotalAmount))
+                                    .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(oSalesReceiptLineGroupRet.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                                     sqlSubString = sqlSubString & ",TotalAmount"
                                     sqlSubParams = sqlSubParams & ",@TotalAmount"
                                 End If
@@ -2264,7 +2265,7 @@ Partial Public Class SalesReceipts
                                     End If
 
                                     If oSalesReceiptLineRet.Quantity <> "" Then
-                                        .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(oSalesReceiptLineRet.Quantity))
+                                        .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(oSalesReceiptLineRet.Quantity, Globalization.CultureInfo.InvariantCulture))
                                         sqlSubString = sqlSubString & ",Quantity"
                                         sqlSubParams = sqlSubParams & ",@Quantity"
                                     End If
@@ -2288,13 +2289,13 @@ Partial Public Class SalesReceipts
                                     End If
 
                                     If oSalesReceiptLineRet.Rate <> "" Then
-                                        .Parameters.AddWithValue("@Rate", Convert.ToDecimal(oSalesReceiptLineRet.Rate))
+                                        .Parameters.AddWithValue("@Rate", Convert.ToDecimal(oSalesReceiptLineRet.Rate, Globalization.CultureInfo.InvariantCulture))
                                         sqlSubString = sqlSubString & ",Rate"
                                         sqlSubParams = sqlSubParams & ",@Rate"
                                     End If
 
                                     If oSalesReceiptLineRet.RatePercent <> "" Then
-                                        .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(oSalesReceiptLineRet.RatePercent))
+                                        .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(oSalesReceiptLineRet.RatePercent, Globalization.CultureInfo.InvariantCulture))
                                         sqlSubString = sqlSubString & ",RatePercent"
                                         sqlSubParams = sqlSubParams & ",@RatePercent"
                                     End If
@@ -2312,13 +2313,13 @@ Partial Public Class SalesReceipts
                                     End If
 
                                     If oSalesReceiptLineRet.Amount <> "" Then
-                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(oSalesReceiptLineRet.Amount))
+                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(oSalesReceiptLineRet.Amount, Globalization.CultureInfo.InvariantCulture))
                                         sqlSubString = sqlSubString & ",Amount"
                                         sqlSubParams = sqlSubParams & ",@Amount"
                                     End If
 
                                     If oSalesReceiptLineRet.TaxAmount <> "" Then
-                                        .Parameters.AddWithValue("@TaxAmount", Convert.ToDecimal(oSalesReceiptLineRet.TaxAmount))
+                                        .Parameters.AddWithValue("@TaxAmount", Convert.ToDecimal(oSalesReceiptLineRet.TaxAmount, Globalization.CultureInfo.InvariantCulture))
                                         sqlSubString = sqlSubString & ",TaxAmount"
                                         sqlSubParams = sqlSubParams & ",@TaxAmount"
                                     End If
@@ -2670,6 +2671,7 @@ Partial Public Class SalesReceipts
                             Next
                         Next
                     Catch ex As Exception
+                        If commandSQL IsNot Nothing Then commandSQL.Dispose()
                         ' sqlString may hold either a group INSERT or a nested line INSERT,
                         ' depending on where the failure happened. The TxnID logged is always the
                         ' receipt's.

@@ -43,9 +43,9 @@ Partial Public Class SalesReceipts
                     RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
                 End If
 
-                ' The existence check runs only when user data is supported or gAppendData is
-                ' blank as text. Or evaluates both operands.
-                If gSupportUserDataField = True Or CStr(gAppendData) = "" Then
+                ' The existence check runs only when user data is supported, gAppendData is
+                ' blank as text or a refresh is writing. Or evaluates both operands.
+                If gSupportUserDataField = True Or CStr(gAppendData) = "" Or mRefreshing Then
                     'Insert or update only.
                     sSql = "SELECT COUNT(*) FROM salesreceipt WHERE TxnID = @TxnID"
                     'check for existing ID
@@ -55,6 +55,7 @@ Partial Public Class SalesReceipts
                     ' Existing rows are matched only by TxnID. A count of 1 or more sends the
                     ' receipt down the UPDATE branch.
                     MySQLKeysvalues = commandMySQL.ExecuteScalar
+                    commandMySQL.Dispose()
                 End If
 
                 'Insert or update based on count.
@@ -249,10 +250,9 @@ Partial Public Class SalesReceipts
                             liSql = liSql & ",FOB=@FOB"
                         End If
                         If pSalesReceipt.Subtotal <> "" Then
-                            ' Convert.ToDecimal uses the current culture's decimal separator, so
-                            ' "12.50" and "12,50" parse differently depending on the machine's
-                            ' settings.
-                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(pSalesReceipt.Subtotal))
+                            ' Convert.ToDecimal uses the invariant culture's decimal separator, so
+                            ' "12.50" parses the same whatever the machine's settings.
+                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(pSalesReceipt.Subtotal, Globalization.CultureInfo.InvariantCulture))
                             liSql = liSql & ",Subtotal=@Subtotal"
                         End If
                         If pSalesReceipt.ItemSalesTaxRef_ListID <> "" Then
@@ -264,15 +264,15 @@ Partial Public Class SalesReceipts
                             liSql = liSql & ",ItemSalesTaxRef_FullName=@ItemSalesTaxRef_FullName"
                         End If
                         If pSalesReceipt.SalesTaxPercentage <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(pSalesReceipt.SalesTaxPercentage))
+                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(pSalesReceipt.SalesTaxPercentage, Globalization.CultureInfo.InvariantCulture))
                             liSql = liSql & ",SalesTaxPercentage=@SalesTaxPercentage"
                         End If
                         If pSalesReceipt.SalesTaxTotal <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(pSalesReceipt.SalesTaxTotal))
+                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(pSalesReceipt.SalesTaxTotal, Globalization.CultureInfo.InvariantCulture))
                             liSql = liSql & ",SalesTaxTotal=@SalesTaxTotal"
                         End If
                         If pSalesReceipt.TotalAmount <> "" Then
-                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(pSalesReceipt.TotalAmount))
+                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(pSalesReceipt.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                             liSql = liSql & ",TotalAmount=@TotalAmount"
                         End If
                         If pSalesReceipt.CurrencyRef_ListID <> "" Then
@@ -284,11 +284,11 @@ Partial Public Class SalesReceipts
                             liSql = liSql & ",CurrencyRef_FullName=@CurrencyRef_FullName"
                         End If
                         If pSalesReceipt.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(pSalesReceipt.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(pSalesReceipt.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             liSql = liSql & ",ExchangeRate=@ExchangeRate"
                         End If
                         If pSalesReceipt.TotalAmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(pSalesReceipt.TotalAmountInHomeCurrency))
+                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(pSalesReceipt.TotalAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             liSql = liSql & ",TotalAmountInHomeCurrency=@TotalAmountInHomeCurrency"
                         End If
                         If pSalesReceipt.Memo <> "" Then
@@ -501,16 +501,15 @@ Partial Public Class SalesReceipts
                         ' holds. The INSERT branch does not write this column.
                         .Parameters.AddWithValue("@LSData", "")
                         liSql = liSql & ",LSData=@LSData"
+                        liSql = liSql.Replace("UPDATE salesreceipt Set ,", "UPDATE salesreceipt Set ")
                         If pSalesReceipt.UserData <> "" Then
                             .Parameters.AddWithValue("@UserData", pSalesReceipt.UserData)
                             liSql = liSql & ",UserData=@UserData"
                         End If
                         ' The WHERE clause is appended after the last SET column, so any new
                         ' column must be added above this block to stay inside the SET list.
-                        If pSalesReceipt.TxnID <> "" Then
-                            .Parameters.AddWithValue("@TxnID", pSalesReceipt.TxnID)
-                            liSql = liSql & " WHERE TxnID=@TxnID"
-                        End If
+                        .Parameters.AddWithValue("@TxnID", If(pSalesReceipt.TxnID, ""))
+                        liSql = liSql & " WHERE TxnID=@TxnID"
                         ' The connection is attached only after the text and parameters are built.
                         ' The command was created without one.
                         .Connection = oConnMySQL
@@ -756,7 +755,7 @@ Partial Public Class SalesReceipts
                             v = v & ",@FOB"
                         End If
                         If pSalesReceipt.Subtotal <> "" Then
-                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(pSalesReceipt.Subtotal))
+                            .Parameters.AddWithValue("@Subtotal", Convert.ToDecimal(pSalesReceipt.Subtotal, Globalization.CultureInfo.InvariantCulture))
                             k = k & ",Subtotal"
                             v = v & ",@Subtotal"
                         End If
@@ -771,17 +770,17 @@ Partial Public Class SalesReceipts
                             v = v & ",@ItemSalesTaxRef_FullName"
                         End If
                         If pSalesReceipt.SalesTaxPercentage <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(pSalesReceipt.SalesTaxPercentage))
+                            .Parameters.AddWithValue("@SalesTaxPercentage", Convert.ToDecimal(pSalesReceipt.SalesTaxPercentage, Globalization.CultureInfo.InvariantCulture))
                             k = k & ",SalesTaxPercentage"
                             v = v & ",@SalesTaxPercentage"
                         End If
                         If pSalesReceipt.SalesTaxTotal <> "" Then
-                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(pSalesReceipt.SalesTaxTotal))
+                            .Parameters.AddWithValue("@SalesTaxTotal", Convert.ToDecimal(pSalesReceipt.SalesTaxTotal, Globalization.CultureInfo.InvariantCulture))
                             k = k & ",SalesTaxTotal"
                             v = v & ",@SalesTaxTotal"
                         End If
                         If pSalesReceipt.TotalAmount <> "" Then
-                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(pSalesReceipt.TotalAmount))
+                            .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(pSalesReceipt.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                             k = k & ",TotalAmount"
                             v = v & ",@TotalAmount"
                         End If
@@ -796,12 +795,12 @@ Partial Public Class SalesReceipts
                             v = v & ",@CurrencyRef_FullName"
                         End If
                         If pSalesReceipt.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(pSalesReceipt.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(pSalesReceipt.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             k = k & ",ExchangeRate"
                             v = v & ",@ExchangeRate"
                         End If
                         If pSalesReceipt.TotalAmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(pSalesReceipt.TotalAmountInHomeCurrency))
+                            .Parameters.AddWithValue("@TotalAmountInHomeCurrency", Convert.ToDecimal(pSalesReceipt.TotalAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             k = k & ",TotalAmountInHomeCurrency"
                             v = v & ",@TotalAmountInHomeCurrency"
                         End If
@@ -1069,6 +1068,7 @@ Partial Public Class SalesReceipts
                 End If
 
             Catch ex As Exception
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 ' liSql holds the SQL text with parameter names, not values, so the log shows
                 ' which statement failed without the data. It is empty if the failure came from
                 ' the existence check, because liSql is reset before that check.
@@ -1149,7 +1149,7 @@ Partial Public Class SalesReceipts
                                     v = v & ",@Description"
                                 End If
                                 If pSalesReceiptLineRet.Quantity <> "" Then
-                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(pSalesReceiptLineRet.Quantity))
+                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(pSalesReceiptLineRet.Quantity, Globalization.CultureInfo.InvariantCulture))
                                     k = k & ",Quantity"
                                     v = v & ",@Quantity"
                                 End If
@@ -1169,12 +1169,12 @@ Partial Public Class SalesReceipts
                                     v = v & ",@OverrideUOMSetRef_FullName"
                                 End If
                                 If pSalesReceiptLineRet.Rate <> "" Then
-                                    .Parameters.AddWithValue("@Rate", Convert.ToDecimal(pSalesReceiptLineRet.Rate))
+                                    .Parameters.AddWithValue("@Rate", Convert.ToDecimal(pSalesReceiptLineRet.Rate, Globalization.CultureInfo.InvariantCulture))
                                     k = k & ",Rate"
                                     v = v & ",@Rate"
                                 End If
                                 If pSalesReceiptLineRet.RatePercent <> "" Then
-                                    .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(pSalesReceiptLineRet.RatePercent))
+                                    .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(pSalesReceiptLineRet.RatePercent, Globalization.CultureInfo.InvariantCulture))
                                     k = k & ",RatePercent"
                                     v = v & ",@RatePercent"
                                 End If
@@ -1189,12 +1189,12 @@ Partial Public Class SalesReceipts
                                     v = v & ",@ClassRef_FullName"
                                 End If
                                 If pSalesReceiptLineRet.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(pSalesReceiptLineRet.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(pSalesReceiptLineRet.Amount, Globalization.CultureInfo.InvariantCulture))
                                     k = k & ",Amount"
                                     v = v & ",@Amount"
                                 End If
                                 If pSalesReceiptLineRet.TaxAmount <> "" Then
-                                    .Parameters.AddWithValue("@TaxAmount", Convert.ToDecimal(pSalesReceiptLineRet.TaxAmount))
+                                    .Parameters.AddWithValue("@TaxAmount", Convert.ToDecimal(pSalesReceiptLineRet.TaxAmount, Globalization.CultureInfo.InvariantCulture))
                                     k = k & ",TaxAmount"
                                     v = v & ",@TaxAmount"
                                 End If
@@ -1476,6 +1476,7 @@ Partial Public Class SalesReceipts
                         Next
 
                     Catch ex As Exception
+                        If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                         ' One failure ends this receipt's remaining lines, because the Try wraps
                         ' the whole inner loop. Lines inserted before the failure and the earlier
                         ' delete both stand, and the outer loop moves on to the next receipt.
@@ -1542,7 +1543,7 @@ Partial Public Class SalesReceipts
                                     v = v & ",@Description"
                                 End If
                                 If pSalesReceiptLineGroupRet.Quantity <> "" Then
-                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(pSalesReceiptLineGroupRet.Quantity))
+                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(pSalesReceiptLineGroupRet.Quantity, Globalization.CultureInfo.InvariantCulture))
                                     k = k & ",Quantity"
                                     v = v & ",@Quantity"
                                 End If
@@ -1567,7 +1568,7 @@ Partial Public Class SalesReceipts
                                     v = v & ",@IsPrintItemsInGroup"
                                 End If
                                 If pSalesReceiptLineGroupRet.TotalAmount <> "" Then
-                                    .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(pSalesReceiptLineGroupRet.TotalAmount))
+                                    .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(pSalesReceiptLineGroupRet.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                                     k = k & ",TotalAmount"
                                     v = v & ",@TotalAmount"
                                 End If
@@ -1721,7 +1722,7 @@ Partial Public Class SalesReceipts
                                         v = v & ",@Description"
                                     End If
                                     If pSalesReceiptLineRet.Quantity <> "" Then
-                                        .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(pSalesReceiptLineRet.Quantity))
+                                        .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(pSalesReceiptLineRet.Quantity, Globalization.CultureInfo.InvariantCulture))
                                         k = k & ",Quantity"
                                         v = v & ",@Quantity"
                                     End If
@@ -1741,12 +1742,12 @@ Partial Public Class SalesReceipts
                                         v = v & ",@OverrideUOMSetRef_FullName"
                                     End If
                                     If pSalesReceiptLineRet.Rate <> "" Then
-                                        .Parameters.AddWithValue("@Rate", Convert.ToDecimal(pSalesReceiptLineRet.Rate))
+                                        .Parameters.AddWithValue("@Rate", Convert.ToDecimal(pSalesReceiptLineRet.Rate, Globalization.CultureInfo.InvariantCulture))
                                         k = k & ",Rate"
                                         v = v & ",@Rate"
                                     End If
                                     If pSalesReceiptLineRet.RatePercent <> "" Then
-                                        .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(pSalesReceiptLineRet.RatePercent))
+                                        .Parameters.AddWithValue("@RatePercent", Convert.ToDecimal(pSalesReceiptLineRet.RatePercent, Globalization.CultureInfo.InvariantCulture))
                                         k = k & ",RatePercent"
                                         v = v & ",@RatePercent"
                                     End If
@@ -1761,12 +1762,12 @@ Partial Public Class SalesReceipts
                                         v = v & ",@ClassRef_FullName"
                                     End If
                                     If pSalesReceiptLineRet.Amount <> "" Then
-                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(pSalesReceiptLineRet.Amount))
+                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(pSalesReceiptLineRet.Amount, Globalization.CultureInfo.InvariantCulture))
                                         k = k & ",Amount"
                                         v = v & ",@Amount"
                                     End If
                                     If pSalesReceiptLineRet.TaxAmount <> "" Then
-                                        .Parameters.AddWithValue("@TaxAmount", Convert.ToDecimal(pSalesReceiptLineRet.TaxAmount))
+                                        .Parameters.AddWithValue("@TaxAmount", Convert.ToDecimal(pSalesReceiptLineRet.TaxAmount, Globalization.CultureInfo.InvariantCulture))
                                         k = k & ",TaxAmount"
                                         v = v & ",@TaxAmount"
                                     End If
@@ -2047,6 +2048,7 @@ Partial Public Class SalesReceipts
                         Next
 
                     Catch ex As Exception
+                        If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                         ' A failure in a group or in one of its nested lines ends all remaining
                         ' groups for this receipt. Rows already written stay.
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & pSalesReceipt.TxnID & ". " & liSql & " " & ex.Message, gMyName, False)

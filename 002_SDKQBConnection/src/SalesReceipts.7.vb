@@ -55,7 +55,7 @@ Partial Public Class SalesReceipts
                 'Sometimes Intuit has multiple records with same TxnID and different IDKEY
                 'This would not insert into DB because of index
 
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     ' This check runs only when user data fields are supported or gAppendData is
                     ' empty. Counting by TxnID alone sends a repeated TxnID to the update path
                     ' instead of to an insert the index would reject.
@@ -68,6 +68,7 @@ Partial Public Class SalesReceipts
                     ' ExecuteScalar returns COUNT(*) as a boxed numeric value. A count over no
                     ' matching rows is 0, not Nothing.
                     recPresent = commandOracle.ExecuteScalar()
+                    commandOracle.Dispose()
                 End If
 
                 ' Any count above zero, including several rows sharing this TxnID, takes the
@@ -147,19 +148,19 @@ Partial Public Class SalesReceipts
 
                         If receipt.FOB <> "" Then .Parameters.Add(New OracleParameter("FOB", receipt.FOB)) : oraInsertCmd &= ",FOB=:FOB"
                         ' Amounts, rates and percentages go through Convert.ToDecimal using the
-                        ' current culture, so the exact decimal value is kept rather than a
+                        ' invariant culture, so the exact decimal value is kept rather than a
                         ' floating-point one. A value that does not parse throws here, before the
                         ' statement runs.
-                        If receipt.Subtotal <> "" Then .Parameters.Add(New OracleParameter("Subtotal", Convert.ToDecimal(receipt.Subtotal))) : oraInsertCmd &= ",Subtotal=:Subtotal"
+                        If receipt.Subtotal <> "" Then .Parameters.Add(New OracleParameter("Subtotal", Convert.ToDecimal(receipt.Subtotal, Globalization.CultureInfo.InvariantCulture))) : oraInsertCmd &= ",Subtotal=:Subtotal"
                         If receipt.ItemSalesTaxRef_ListID <> "" Then .Parameters.Add(New OracleParameter("ItemSalesTaxRef_ListID", receipt.ItemSalesTaxRef_ListID)) : oraInsertCmd &= ",ItemSalesTaxRef_ListID=:ItemSalesTaxRef_ListID"
                         If receipt.ItemSalesTaxRef_FullName <> "" Then .Parameters.Add(New OracleParameter("ItemSalesTaxRef_FullName", receipt.ItemSalesTaxRef_FullName)) : oraInsertCmd &= ",ItemSalesTaxRef_FullName=:ItemSalesTaxRef_FullName"
-                        If receipt.SalesTaxPercentage <> "" Then .Parameters.Add(New OracleParameter("SalesTaxPercentage", Convert.ToDecimal(receipt.SalesTaxPercentage))) : oraInsertCmd &= ",SalesTaxPercentage=:SalesTaxPercentage"
-                        If receipt.SalesTaxTotal <> "" Then .Parameters.Add(New OracleParameter("SalesTaxTotal", Convert.ToDecimal(receipt.SalesTaxTotal))) : oraInsertCmd &= ",SalesTaxTotal=:SalesTaxTotal"
-                        If receipt.TotalAmount <> "" Then .Parameters.Add(New OracleParameter("TotalAmount", Convert.ToDecimal(receipt.TotalAmount))) : oraInsertCmd &= ",TotalAmount=:TotalAmount"
+                        If receipt.SalesTaxPercentage <> "" Then .Parameters.Add(New OracleParameter("SalesTaxPercentage", Convert.ToDecimal(receipt.SalesTaxPercentage, Globalization.CultureInfo.InvariantCulture))) : oraInsertCmd &= ",SalesTaxPercentage=:SalesTaxPercentage"
+                        If receipt.SalesTaxTotal <> "" Then .Parameters.Add(New OracleParameter("SalesTaxTotal", Convert.ToDecimal(receipt.SalesTaxTotal, Globalization.CultureInfo.InvariantCulture))) : oraInsertCmd &= ",SalesTaxTotal=:SalesTaxTotal"
+                        If receipt.TotalAmount <> "" Then .Parameters.Add(New OracleParameter("TotalAmount", Convert.ToDecimal(receipt.TotalAmount, Globalization.CultureInfo.InvariantCulture))) : oraInsertCmd &= ",TotalAmount=:TotalAmount"
                         If receipt.CurrencyRef_ListID <> "" Then .Parameters.Add(New OracleParameter("CurrencyRef_ListID", receipt.CurrencyRef_ListID)) : oraInsertCmd &= ",CurrencyRef_ListID=:CurrencyRef_ListID"
                         If receipt.CurrencyRef_FullName <> "" Then .Parameters.Add(New OracleParameter("CurrencyRef_FullName", receipt.CurrencyRef_FullName)) : oraInsertCmd &= ",CurrencyRef_FullName=:CurrencyRef_FullName"
-                        If receipt.ExchangeRate <> "" Then .Parameters.Add(New OracleParameter("ExchangeRate", Convert.ToDecimal(receipt.ExchangeRate))) : oraInsertCmd &= ",ExchangeRate=:ExchangeRate"
-                        If receipt.TotalAmountInHomeCurrency <> "" Then .Parameters.Add(New OracleParameter("TotalAmountInHomeCurrency", Convert.ToDecimal(receipt.TotalAmountInHomeCurrency))) : oraInsertCmd &= ",TotalAmountInHomeCurrency=:TotalAmountInHomeCurrency"
+                        If receipt.ExchangeRate <> "" Then .Parameters.Add(New OracleParameter("ExchangeRate", Convert.ToDecimal(receipt.ExchangeRate, Globalization.CultureInfo.InvariantCulture))) : oraInsertCmd &= ",ExchangeRate=:ExchangeRate"
+                        If receipt.TotalAmountInHomeCurrency <> "" Then .Parameters.Add(New OracleParameter("TotalAmountInHomeCurrency", Convert.ToDecimal(receipt.TotalAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))) : oraInsertCmd &= ",TotalAmountInHomeCurrency=:TotalAmountInHomeCurrency"
                         If receipt.Memo <> "" Then .Parameters.Add(New OracleParameter("Memo", receipt.Memo)) : oraInsertCmd &= ",Memo=:Memo"
                         If receipt.CustomerMsgRef_ListID <> "" Then .Parameters.Add(New OracleParameter("CustomerMsgRef_ListID", receipt.CustomerMsgRef_ListID)) : oraInsertCmd &= ",CustomerMsgRef_ListID=:CustomerMsgRef_ListID"
                         If receipt.CustomerMsgRef_FullName <> "" Then .Parameters.Add(New OracleParameter("CustomerMsgRef_FullName", receipt.CustomerMsgRef_FullName)) : oraInsertCmd &= ",CustomerMsgRef_FullName=:CustomerMsgRef_FullName"
@@ -223,10 +224,11 @@ Partial Public Class SalesReceipts
                         If receipt.UserData <> "" Then .Parameters.Add(New OracleParameter("UserData", receipt.UserData)) : oraInsertCmd &= ",UserData=:UserData"
                         'No need to use LSData in Oracle
                         .Parameters.Add(New OracleParameter("LSData", "")) : oraInsertCmd &= ",LSData=:LSData"
+                        oraInsertCmd = oraInsertCmd.Replace("UPDATE salesreceipt Set ,", "UPDATE salesreceipt Set ")
                         ' Oracle stores the empty LSData value bound just above as NULL, so every
                         ' update clears that column. TxnID is added last because its placeholder
                         ' is the last one in the text, after the whole SET list.
-                        If receipt.TxnID <> "" Then .Parameters.Add(New OracleParameter("TxnID", receipt.TxnID)) : oraInsertCmd &= " WHERE TxnID=:TxnID"
+                        .Parameters.Add(New OracleParameter("TxnID", If(receipt.TxnID, ""))) : oraInsertCmd &= " WHERE TxnID=:TxnID"
 
                         ' The connection is assigned after the parameters. Order within this block
                         ' does not matter, since nothing runs until ExecuteNonQuery.
@@ -310,16 +312,16 @@ Partial Public Class SalesReceipts
                         ' Numeric fields convert the same way as in the update branch. A value
                         ' that does not parse throws before the insert runs, so no partial row is
                         ' written.
-                        If receipt.Subtotal <> "" Then .Parameters.Add(New OracleParameter("Subtotal", Convert.ToDecimal(receipt.Subtotal))) : oraInsertField &= ",Subtotal" : oraInsertParam &= ",:Subtotal"
+                        If receipt.Subtotal <> "" Then .Parameters.Add(New OracleParameter("Subtotal", Convert.ToDecimal(receipt.Subtotal, Globalization.CultureInfo.InvariantCulture))) : oraInsertField &= ",Subtotal" : oraInsertParam &= ",:Subtotal"
                         If receipt.ItemSalesTaxRef_ListID <> "" Then .Parameters.Add(New OracleParameter("ItemSalesTaxRef_ListID", receipt.ItemSalesTaxRef_ListID)) : oraInsertField &= ",ItemSalesTaxRef_ListID" : oraInsertParam &= ",:ItemSalesTaxRef_ListID"
                         If receipt.ItemSalesTaxRef_FullName <> "" Then .Parameters.Add(New OracleParameter("ItemSalesTaxRef_FullName", receipt.ItemSalesTaxRef_FullName)) : oraInsertField &= ",ItemSalesTaxRef_FullName" : oraInsertParam &= ",:ItemSalesTaxRef_FullName"
-                        If receipt.SalesTaxPercentage <> "" Then .Parameters.Add(New OracleParameter("SalesTaxPercentage", Convert.ToDecimal(receipt.SalesTaxPercentage))) : oraInsertField &= ",SalesTaxPercentage" : oraInsertParam &= ",:SalesTaxPercentage"
-                        If receipt.SalesTaxTotal <> "" Then .Parameters.Add(New OracleParameter("SalesTaxTotal", Convert.ToDecimal(receipt.SalesTaxTotal))) : oraInsertField &= ",SalesTaxTotal" : oraInsertParam &= ",:SalesTaxTotal"
-                        If receipt.TotalAmount <> "" Then .Parameters.Add(New OracleParameter("TotalAmount", Convert.ToDecimal(receipt.TotalAmount))) : oraInsertField &= ",TotalAmount" : oraInsertParam &= ",:TotalAmount"
+                        If receipt.SalesTaxPercentage <> "" Then .Parameters.Add(New OracleParameter("SalesTaxPercentage", Convert.ToDecimal(receipt.SalesTaxPercentage, Globalization.CultureInfo.InvariantCulture))) : oraInsertField &= ",SalesTaxPercentage" : oraInsertParam &= ",:SalesTaxPercentage"
+                        If receipt.SalesTaxTotal <> "" Then .Parameters.Add(New OracleParameter("SalesTaxTotal", Convert.ToDecimal(receipt.SalesTaxTotal, Globalization.CultureInfo.InvariantCulture))) : oraInsertField &= ",SalesTaxTotal" : oraInsertParam &= ",:SalesTaxTotal"
+                        If receipt.TotalAmount <> "" Then .Parameters.Add(New OracleParameter("TotalAmount", Convert.ToDecimal(receipt.TotalAmount, Globalization.CultureInfo.InvariantCulture))) : oraInsertField &= ",TotalAmount" : oraInsertParam &= ",:TotalAmount"
                         If receipt.CurrencyRef_ListID <> "" Then .Parameters.Add(New OracleParameter("CurrencyRef_ListID", receipt.CurrencyRef_ListID)) : oraInsertField &= ",CurrencyRef_ListID" : oraInsertParam &= ",:CurrencyRef_ListID"
                         If receipt.CurrencyRef_FullName <> "" Then .Parameters.Add(New OracleParameter("CurrencyRef_FullName", receipt.CurrencyRef_FullName)) : oraInsertField &= ",CurrencyRef_FullName" : oraInsertParam &= ",:CurrencyRef_FullName"
-                        If receipt.ExchangeRate <> "" Then .Parameters.Add(New OracleParameter("ExchangeRate", Convert.ToDecimal(receipt.ExchangeRate))) : oraInsertField &= ",ExchangeRate" : oraInsertParam &= ",:ExchangeRate"
-                        If receipt.TotalAmountInHomeCurrency <> "" Then .Parameters.Add(New OracleParameter("TotalAmountInHomeCurrency", Convert.ToDecimal(receipt.TotalAmountInHomeCurrency))) : oraInsertField &= ",TotalAmountInHomeCurrency" : oraInsertParam &= ",:TotalAmountInHomeCurrency"
+                        If receipt.ExchangeRate <> "" Then .Parameters.Add(New OracleParameter("ExchangeRate", Convert.ToDecimal(receipt.ExchangeRate, Globalization.CultureInfo.InvariantCulture))) : oraInsertField &= ",ExchangeRate" : oraInsertParam &= ",:ExchangeRate"
+                        If receipt.TotalAmountInHomeCurrency <> "" Then .Parameters.Add(New OracleParameter("TotalAmountInHomeCurrency", Convert.ToDecimal(receipt.TotalAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))) : oraInsertField &= ",TotalAmountInHomeCurrency" : oraInsertParam &= ",:TotalAmountInHomeCurrency"
                         If receipt.Memo <> "" Then .Parameters.Add(New OracleParameter("Memo", receipt.Memo)) : oraInsertField &= ",Memo" : oraInsertParam &= ",:Memo"
                         If receipt.CustomerMsgRef_ListID <> "" Then .Parameters.Add(New OracleParameter("CustomerMsgRef_ListID", receipt.CustomerMsgRef_ListID)) : oraInsertField &= ",CustomerMsgRef_ListID" : oraInsertParam &= ",:CustomerMsgRef_ListID"
                         If receipt.CustomerMsgRef_FullName <> "" Then .Parameters.Add(New OracleParameter("CustomerMsgRef_FullName", receipt.CustomerMsgRef_FullName)) : oraInsertField &= ",CustomerMsgRef_FullName" : oraInsertParam &= ",:CustomerMsgRef_FullName"
@@ -393,6 +395,7 @@ Partial Public Class SalesReceipts
                     gRowsAdded = gRowsAdded + 1
                 End If
             Catch ex As Exception
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
                 ' The log records the TxnID, the SQL text with placeholders only, and the
                 ' exception message. Bound values do not appear in it. The loop then continues
                 ' with the next receipt.
@@ -464,16 +467,16 @@ Partial Public Class SalesReceipts
                                 ' Quantity, Rate, RatePercent, Amount and TaxAmount are converted
                                 ' to Decimal, and ServiceDate and the authorization time to
                                 ' DateTime. Every other field is sent as text.
-                                If lineRet.Quantity <> "" Then .Parameters.Add(New OracleParameter("Quantity", Convert.ToDecimal(lineRet.Quantity))) : oraInsertField &= ",Quantity" : oraInsertParam &= ",:Quantity"
+                                If lineRet.Quantity <> "" Then .Parameters.Add(New OracleParameter("Quantity", Convert.ToDecimal(lineRet.Quantity, Globalization.CultureInfo.InvariantCulture))) : oraInsertField &= ",Quantity" : oraInsertParam &= ",:Quantity"
                                 If lineRet.UnitOfMeasure <> "" Then .Parameters.Add(New OracleParameter("UnitOfMeasure", lineRet.UnitOfMeasure)) : oraInsertField &= ",UnitOfMeasure" : oraInsertParam &= ",:UnitOfMeasure"
                                 If lineRet.OverrideUOMSetRef_ListID <> "" Then .Parameters.Add(New OracleParameter("OverrideUOMSetRef_ListID", lineRet.OverrideUOMSetRef_ListID)) : oraInsertField &= ",OverrideUOMSetRef_ListID" : oraInsertParam &= ",:OverrideUOMSetRef_ListID"
                                 If lineRet.OverrideUOMSetRef_FullName <> "" Then .Parameters.Add(New OracleParameter("OverrideUOMSetRef_FullName", lineRet.OverrideUOMSetRef_FullName)) : oraInsertField &= ",OverrideUOMSetRef_FullName" : oraInsertParam &= ",:OverrideUOMSetRef_FullName"
-                                If lineRet.Rate <> "" Then .Parameters.Add(New OracleParameter("Rate", Convert.ToDecimal(lineRet.Rate))) : oraInsertField &= ",Rate" : oraInsertParam &= ",:Rate"
-                                If lineRet.RatePercent <> "" Then .Parameters.Add(New OracleParameter("RatePercent", Convert.ToDecimal(lineRet.RatePercent))) : oraInsertField &= ",RatePercent" : oraInsertParam &= ",:RatePercent"
+                                If lineRet.Rate <> "" Then .Parameters.Add(New OracleParameter("Rate", Convert.ToDecimal(lineRet.Rate, Globalization.CultureInfo.InvariantCulture))) : oraInsertField &= ",Rate" : oraInsertParam &= ",:Rate"
+                                If lineRet.RatePercent <> "" Then .Parameters.Add(New OracleParameter("RatePercent", Convert.ToDecimal(lineRet.RatePercent, Globalization.CultureInfo.InvariantCulture))) : oraInsertField &= ",RatePercent" : oraInsertParam &= ",:RatePercent"
                                 If lineRet.ClassRef_ListID <> "" Then .Parameters.Add(New OracleParameter("ClassRef_ListID", lineRet.ClassRef_ListID)) : oraInsertField &= ",ClassRef_ListID" : oraInsertParam &= ",:ClassRef_ListID"
                                 If lineRet.ClassRef_FullName <> "" Then .Parameters.Add(New OracleParameter("ClassRef_FullName", lineRet.ClassRef_FullName)) : oraInsertField &= ",ClassRef_FullName" : oraInsertParam &= ",:ClassRef_FullName"
-                                If lineRet.Amount <> "" Then .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(lineRet.Amount))) : oraInsertField &= ",Amount" : oraInsertParam &= ",:Amount"
-                                If lineRet.TaxAmount <> "" Then .Parameters.Add(New OracleParameter("TaxAmount", Convert.ToDecimal(lineRet.TaxAmount))) : oraInsertField &= ",TaxAmount" : oraInsertParam &= ",:TaxAmount"
+                                If lineRet.Amount <> "" Then .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(lineRet.Amount, Globalization.CultureInfo.InvariantCulture))) : oraInsertField &= ",Amount" : oraInsertParam &= ",:Amount"
+                                If lineRet.TaxAmount <> "" Then .Parameters.Add(New OracleParameter("TaxAmount", Convert.ToDecimal(lineRet.TaxAmount, Globalization.CultureInfo.InvariantCulture))) : oraInsertField &= ",TaxAmount" : oraInsertParam &= ",:TaxAmount"
                                 If lineRet.InvSiteRef_ListID <> "" Then .Parameters.Add(New OracleParameter("InvSiteRef_ListID", lineRet.InvSiteRef_ListID)) : oraInsertField &= ",InvSiteRef_ListID" : oraInsertParam &= ",:InvSiteRef_ListID"
                                 If lineRet.InvSiteRef_FullName <> "" Then .Parameters.Add(New OracleParameter("InvSiteRef_FullName", lineRet.InvSiteRef_FullName)) : oraInsertField &= ",InvSiteRef_FullName" : oraInsertParam &= ",:InvSiteRef_FullName"
                                 If lineRet.InvSiteLocRef_ListID <> "" Then .Parameters.Add(New OracleParameter("InvSiteLocRef_ListID", lineRet.InvSiteLocRef_ListID)) : oraInsertField &= ",InvSiteLocRef_ListID" : oraInsertParam &= ",:InvSiteLocRef_ListID"
@@ -552,6 +555,7 @@ Partial Public Class SalesReceipts
                             commandOracle.Dispose()
                         Next lineRet
                     Catch ex As Exception
+                        If commandOracle IsNot Nothing Then commandOracle.Dispose()
                         ' Logs the SQL of the line that threw. If the failure came before the
                         ' first line was built, the text is left over from the previous statement.
                         glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & receipt.TxnID & ". " & oraInsertCmd & " " & ex.Message, gMyName, False)
@@ -605,7 +609,7 @@ Partial Public Class SalesReceipts
                                 If groupRet.ItemGroupRef_FullName <> "" Then .Parameters.Add(New OracleParameter("ItemGroupRef_FullName", groupRet.ItemGroupRef_FullName)) : oraInsertField &= ",ItemGroupRef_FullName" : oraInsertParam &= ",:ItemGroupRef_FullName"
                                 ' Desc again maps to the Description column.
                                 If groupRet.Desc <> "" Then .Parameters.Add(New OracleParameter("Description", groupRet.Desc)) : oraInsertField &= ",Description" : oraInsertParam &= ",:Description"
-                                If groupRet.Quantity <> "" Then .Parameters.Add(New OracleParameter("Quantity", Convert.ToDecimal(groupRet.Quantity))) : oraInsertField &= ",Quantity" : oraInsertParam &= ",:Quantity"
+                                If groupRet.Quantity <> "" Then .Parameters.Add(New OracleParameter("Quantity", Convert.ToDecimal(groupRet.Quantity, Globalization.CultureInfo.InvariantCulture))) : oraInsertField &= ",Quantity" : oraInsertParam &= ",:Quantity"
                                 If groupRet.UnitOfMeasure <> "" Then .Parameters.Add(New OracleParameter("UnitOfMeasure", groupRet.UnitOfMeasure)) : oraInsertField &= ",UnitOfMeasure" : oraInsertParam &= ",:UnitOfMeasure"
                                 If groupRet.OverrideUOMSetRef_ListID <> "" Then .Parameters.Add(New OracleParameter("OverrideUOMSetRef_ListID", groupRet.OverrideUOMSetRef_ListID)) : oraInsertField &= ",OverrideUOMSetRef_ListID" : oraInsertParam &= ",:OverrideUOMSetRef_ListID"
                                 If groupRet.OverrideUOMSetRef_FullName <> "" Then .Parameters.Add(New OracleParameter("OverrideUOMSetRef_FullName", groupRet.OverrideUOMSetRef_FullName)) : oraInsertField &= ",OverrideUOMSetRef_FullName" : oraInsertParam &= ",:OverrideUOMSetRef_FullName"
@@ -613,7 +617,7 @@ Partial Public Class SalesReceipts
                                 If groupRet.IsPrintItemsInGroup <> "" Then .Parameters.Add(New OracleParameter("IsPrintItemsInGroup", groupRet.IsPrintItemsInGroup)) : oraInsertField &= ",IsPrintItemsInGroup" : oraInsertParam &= ",:IsPrintItemsInGroup"
                                 ' The group's TotalAmount is converted to Decimal like the line
                                 ' amounts.
-                                If groupRet.TotalAmount <> "" Then .Parameters.Add(New OracleParameter("TotalAmount", Convert.ToDecimal(groupRet.TotalAmount))) : oraInsertField &= ",TotalAmount" : oraInsertParam &= ",:TotalAmount"
+                                If groupRet.TotalAmount <> "" Then .Parameters.Add(New OracleParameter("TotalAmount", Convert.ToDecimal(groupRet.TotalAmount, Globalization.CultureInfo.InvariantCulture))) : oraInsertField &= ",TotalAmount" : oraInsertParam &= ",:TotalAmount"
                                 If groupRet.ServiceDate <> "" Then .Parameters.Add(New OracleParameter("ServiceDate", Convert.ToDateTime(groupRet.ServiceDate))) : oraInsertField &= ",ServiceDate" : oraInsertParam &= ",:ServiceDate"
 
                                 If groupRet.CustomField1 <> "" Then .Parameters.Add(New OracleParameter("CustomField1", groupRet.CustomField1)) : oraInsertField &= ",CustomField1" : oraInsertParam &= ",:CustomField1"
@@ -676,16 +680,16 @@ Partial Public Class SalesReceipts
                                     If lineRet.ItemRef_ListID <> "" Then .Parameters.Add(New OracleParameter("ItemRef_ListID", lineRet.ItemRef_ListID)) : oraInsertField &= ",ItemRef_ListID" : oraInsertParam &= ",:ItemRef_ListID"
                                     If lineRet.ItemRef_FullName <> "" Then .Parameters.Add(New OracleParameter("ItemRef_FullName", lineRet.ItemRef_FullName)) : oraInsertField &= ",ItemRef_FullName" : oraInsertParam &= ",:ItemRef_FullName"
                                     If lineRet.Desc <> "" Then .Parameters.Add(New OracleParameter("Description", lineRet.Desc)) : oraInsertField &= ",Description" : oraInsertParam &= ",:Description"
-                                    If lineRet.Quantity <> "" Then .Parameters.Add(New OracleParameter("Quantity", Convert.ToDecimal(lineRet.Quantity))) : oraInsertField &= ",Quantity" : oraInsertParam &= ",:Quantity"
+                                    If lineRet.Quantity <> "" Then .Parameters.Add(New OracleParameter("Quantity", Convert.ToDecimal(lineRet.Quantity, Globalization.CultureInfo.InvariantCulture))) : oraInsertField &= ",Quantity" : oraInsertParam &= ",:Quantity"
                                     If lineRet.UnitOfMeasure <> "" Then .Parameters.Add(New OracleParameter("UnitOfMeasure", lineRet.UnitOfMeasure)) : oraInsertField &= ",UnitOfMeasure" : oraInsertParam &= ",:UnitOfMeasure"
                                     If lineRet.OverrideUOMSetRef_ListID <> "" Then .Parameters.Add(New OracleParameter("OverrideUOMSetRef_ListID", lineRet.OverrideUOMSetRef_ListID)) : oraInsertField &= ",OverrideUOMSetRef_ListID" : oraInsertParam &= ",:OverrideUOMSetRef_ListID"
                                     If lineRet.OverrideUOMSetRef_FullName <> "" Then .Parameters.Add(New OracleParameter("OverrideUOMSetRef_FullName", lineRet.OverrideUOMSetRef_FullName)) : oraInsertField &= ",OverrideUOMSetRef_FullName" : oraInsertParam &= ",:OverrideUOMSetRef_FullName"
-                                    If lineRet.Rate <> "" Then .Parameters.Add(New OracleParameter("Rate", Convert.ToDecimal(lineRet.Rate))) : oraInsertField &= ",Rate" : oraInsertParam &= ",:Rate"
-                                    If lineRet.RatePercent <> "" Then .Parameters.Add(New OracleParameter("RatePercent", Convert.ToDecimal(lineRet.RatePercent))) : oraInsertField &= ",RatePercent" : oraInsertParam &= ",:RatePercent"
+                                    If lineRet.Rate <> "" Then .Parameters.Add(New OracleParameter("Rate", Convert.ToDecimal(lineRet.Rate, Globalization.CultureInfo.InvariantCulture))) : oraInsertField &= ",Rate" : oraInsertParam &= ",:Rate"
+                                    If lineRet.RatePercent <> "" Then .Parameters.Add(New OracleParameter("RatePercent", Convert.ToDecimal(lineRet.RatePercent, Globalization.CultureInfo.InvariantCulture))) : oraInsertField &= ",RatePercent" : oraInsertParam &= ",:RatePercent"
                                     If lineRet.ClassRef_ListID <> "" Then .Parameters.Add(New OracleParameter("ClassRef_ListID", lineRet.ClassRef_ListID)) : oraInsertField &= ",ClassRef_ListID" : oraInsertParam &= ",:ClassRef_ListID"
                                     If lineRet.ClassRef_FullName <> "" Then .Parameters.Add(New OracleParameter("ClassRef_FullName", lineRet.ClassRef_FullName)) : oraInsertField &= ",ClassRef_FullName" : oraInsertParam &= ",:ClassRef_FullName"
-                                    If lineRet.Amount <> "" Then .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(lineRet.Amount))) : oraInsertField &= ",Amount" : oraInsertParam &= ",:Amount"
-                                    If lineRet.TaxAmount <> "" Then .Parameters.Add(New OracleParameter("TaxAmount", Convert.ToDecimal(lineRet.TaxAmount))) : oraInsertField &= ",TaxAmount" : oraInsertParam &= ",:TaxAmount"
+                                    If lineRet.Amount <> "" Then .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(lineRet.Amount, Globalization.CultureInfo.InvariantCulture))) : oraInsertField &= ",Amount" : oraInsertParam &= ",:Amount"
+                                    If lineRet.TaxAmount <> "" Then .Parameters.Add(New OracleParameter("TaxAmount", Convert.ToDecimal(lineRet.TaxAmount, Globalization.CultureInfo.InvariantCulture))) : oraInsertField &= ",TaxAmount" : oraInsertParam &= ",:TaxAmount"
                                     If lineRet.InvSiteRef_ListID <> "" Then .Parameters.Add(New OracleParameter("InvSiteRef_ListID", lineRet.InvSiteRef_ListID)) : oraInsertField &= ",InvSiteRef_ListID" : oraInsertParam &= ",:InvSiteRef_ListID"
                                     If lineRet.InvSiteRef_FullName <> "" Then .Parameters.Add(New OracleParameter("InvSiteRef_FullName", lineRet.InvSiteRef_FullName)) : oraInsertField &= ",InvSiteRef_FullName" : oraInsertParam &= ",:InvSiteRef_FullName"
                                     If lineRet.InvSiteLocRef_ListID <> "" Then .Parameters.Add(New OracleParameter("InvSiteLocRef_ListID", lineRet.InvSiteLocRef_ListID)) : oraInsertField &= ",InvSiteLocRef_ListID" : oraInsertParam &= ",:InvSiteLocRef_ListID"
@@ -759,6 +763,7 @@ Partial Public Class SalesReceipts
                             Next lineRet
                         Next groupRet
                     Catch ex As Exception
+                        If commandOracle IsNot Nothing Then commandOracle.Dispose()
                         ' Same logging as the other passes. The failure skips the remaining groups
                         ' of this receipt only, and the next receipt is still processed.
                         glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & receipt.TxnID & ". " & oraInsertCmd & " " & ex.Message, gMyName, False)

@@ -35,6 +35,8 @@ Partial Public Class SalesReceipts
     Private mRecordCount As Integer = 0
     Private mResponseQueue As New Queue(Of String)
     Private mSalesReceiptParsedQueue As New Queue(Of List(Of SalesReceipt))
+    ' Set while RefreshFromQB writes rows, so the TxnID lookup runs even in an append mode.
+    Private mRefreshing As Boolean = False
 
 #Region "Populate"
     ''' <summary>
@@ -195,6 +197,7 @@ Partial Public Class SalesReceipts
         ' The loop length is taken from the count query result read before the thread starts.
         ' The thread later overwrites gtotalRecord, but that does not change recordsLeft.
         Dim recordsLeft = gtotalRecord
+        Dim thrdGetRec As Threading.Thread = Nothing
 
         Try
             mResponseQueue = New Queue(Of String)
@@ -215,7 +218,7 @@ Partial Public Class SalesReceipts
             ' The thread starts before the tables are prepared and the connection is opened,
             ' so fetching overlaps with that setup. No batch is written until AppendStartQuery
             ' has run.
-            Dim thrdGetRec As New Threading.Thread(AddressOf GetRecordsFromQb)
+            thrdGetRec = New Threading.Thread(AddressOf GetRecordsFromQb)
             thrdGetRec.Start()
             If gAppendData = "del" And gCreateTablesFromScratch Then
                 'Delete table from database then create
@@ -229,6 +232,7 @@ Partial Public Class SalesReceipts
 
             If Not OpenDatabaseConnection() Then
                 glog.LogEntry(gError, $"Error Populating SalesReceipt Table. NO database connection.", gMyName)
+                thrdGetRec.Abort()
                 RaiseEvent CancelEvent()
                 Return False
             End If
@@ -246,6 +250,12 @@ Partial Public Class SalesReceipts
                 End If
                 'Wait until there is something in the QB Parsed Queue
                 If mSalesReceiptParsedQueue.Count = 0 Then
+                    If Not thrdGetRec.IsAlive AndAlso mSalesReceiptParsedQueue.Count = 0 Then
+                        If mRecordCount >= gtotalRecord Then Exit While
+                        glog.LogEntry(gError, $"Populate Block MultiThreat SalesReceipt  Table. Reader stopped before all records were read.", gMyName)
+                        Return False
+                    End If
+                    Thread.Sleep(10)
                     Continue While
                 End If
                 RaiseEvent StatusEvent("Sending records to database")
@@ -273,6 +283,7 @@ Partial Public Class SalesReceipts
             Return True
 
         Catch ex As Exception
+            If thrdGetRec IsNot Nothing Then thrdGetRec.Abort()
             glog.LogEntry(gError, $"Populate Block MultiThreat SalesReceipt  Table. " & ex.Message, gMyName)
             NewError(TableNameQB, "PopulateBlockMultiThreat", ex.Message)
             TraceErrorSave(TableNameQB)
@@ -307,7 +318,7 @@ Partial Public Class SalesReceipts
             'Check to see if it needs more records
             While (mRecordCount < gtotalRecord)
                 If gCancel Then Exit Sub
-                While mResponseQueue.Count > 10
+                While mSalesReceiptParsedQueue.Count > 10
                     Thread.Sleep(100)
                 End While
                 GetRecordAndDataStart(TableNameQB, qbTableName.SalesReceipt, False, gIteratorID)
@@ -543,7 +554,9 @@ Partial Public Class SalesReceipts
                         gTxnLineItemIDKEY.Add(aSalesReceiptLineRet.ItemRef_ListID)
                     Next
                 Next
+                mRefreshing = True
                 SendResponseToDatabase(salesReceiptList)
+                mRefreshing = False
 
                 Return True
 
