@@ -15,6 +15,8 @@ Public Class SalesReps
     ''' TableNameQB names the qbXML messages and errors, while TableNameDB names the database table.
     ''' </summary>
     Public Const TableNameQB As String = "SalesRep"
+    ' Set while RefreshFromQB writes rows, so the ListID lookup runs even in delete append mode.
+    Private mRefreshing As Boolean = False
     Public Const TableNameDB As String = "salesrep"
     Public Const EnumTableName As Enumerations.qbTableName = Enumerations.qbTableName.SalesRep
     Public Const InsertAllows As Boolean = True
@@ -151,7 +153,7 @@ Public Class SalesReps
             ' With both arguments Nothing, the request carries no ListID elements.
             Dim listIDtoFind As New List(Of String)
             If IsNothing(ListIDs) = False Then
-                listIDtoFind = ListIDs
+                listIDtoFind = New List(Of String)(ListIDs)
             End If
             ' ListID is added after the ListIDs entries, so it is the last ListID in the request.
             If IsNothing(ListID) = False Then
@@ -224,7 +226,7 @@ Public Class SalesReps
 
             Dim FullNameToFind As New List(Of String)
             If IsNothing(FullNames) = False Then
-                FullNameToFind = FullNames
+                FullNameToFind = New List(Of String)(FullNames)
             End If
             ' FullName is added after the FullNames entries, so it is the last FullName in the
             ' request.
@@ -583,7 +585,7 @@ Public Class SalesReps
             Dim requestID As Integer = 1
             Dim tempSalesRepQBDB As New List(Of SalesRep)
             If IsNothing(_SalesRepList) = False Then
-                tempSalesRepQBDB = _SalesRepList
+                tempSalesRepQBDB = New List(Of SalesRep)(_SalesRepList)
             End If
             If IsNothing(_SalesRep) = False Then
                 tempSalesRepQBDB.Add(_SalesRep)
@@ -940,7 +942,9 @@ tryAnotherTime:
                 gtotalRecord = salesRepList.Count
                 gRecordSent = 0
 
+                mRefreshing = True
                 SendResponseToDatabase()
+                mRefreshing = False
 
                 Return True
 
@@ -1248,7 +1252,7 @@ tryAnotherTime:
             Else
                 ' When the pre-send check fails, the check text is stored as the response, so the
                 ' trace shows why nothing was sent.
-                gRequestXmlList.Add(Tuple.Create(_tempSalesRep.ListID, gXmlBuilder.GetXmlRequest))
+                gRequestXmlList.Add(Tuple.Create(_tempSalesRep.ListID, ""))
                 gResponseXmlList.Add(Tuple.Create(_tempSalesRep.ListID, errorRet))
                 glog.LogEntry(gError, "SalesRep table. ListID: " & _tempSalesRep.ListID & ". Error . " & errorRet, gMyName, False)
                 NewError(TableNameQB, "AddRecords", errorRet, gIDKEYUpdating, Nothing)
@@ -1342,7 +1346,7 @@ tryAnotherTime:
                     RaiseEvent StatusEvent("Error modifying record from QuickBooks...")
                 End If
             Else
-                gRequestXmlList.Add(Tuple.Create(_tempSalesRep.ListID, gXmlBuilder.GetXmlRequest))
+                gRequestXmlList.Add(Tuple.Create(_tempSalesRep.ListID, ""))
                 gResponseXmlList.Add(Tuple.Create(_tempSalesRep.ListID, errorRet1))
                 glog.LogEntry(gError, "SalesRep table. ListID: " & _tempSalesRep.ListID & ". Error . " & errorRet1, gMyName, False)
                 NewError(TableNameQB, "ModRecords", errorRet1, gIDKEYUpdating, Nothing)
@@ -1377,6 +1381,7 @@ tryAnotherTime:
 
         Catch ex As Exception
             glog.LogEntry(gError, "Error Sending SalesRep Response to database. " & ex.Message, gMyName, False)
+            NewError(TableNameQB, "SendResponseToDatabase", ex.Message, "", Nothing)
         End Try
     End Sub
     ''' <summary>
@@ -1406,7 +1411,7 @@ tryAnotherTime:
 
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     sqlstatement = "SELECT COUNT(*) FROM salesrep WHERE ListID = @ListID"
                     ' OLE DB binds parameters by position, not by name, so the order of
                     ' AddWithValue calls in each Access command must match the order the
@@ -1414,6 +1419,7 @@ tryAnotherTime:
                     commandAccess = New System.Data.OleDb.OleDbCommand(sqlstatement, oConnAccess)
                     commandAccess.Parameters.AddWithValue("@ListID", _tempSalesRep.ListID)
                     numrecords = commandAccess.ExecuteScalar
+                    commandAccess.Dispose()
                 End If
 
                 ' The row exists check decides between UPDATE and INSERT. numrecords is declared
@@ -1472,13 +1478,12 @@ tryAnotherTime:
                             End If
 
                             '----------------------------Finalize building the sqlQuery statement
-                            If _tempSalesRep.ListID <> "" Then
-                                ' ListID is added last because the WHERE clause is the last
-                                ' placeholder in the text, and OLE DB pairs values with
-                                ' placeholders by position.
-                                .AddWithValue("@ListID", _tempSalesRep.ListID)
-                                sqlstatement0 = sqlstatement0 & " WHERE ListID=@ListID"
-                            End If
+                            ' ListID is added last because the WHERE clause is the last
+                            ' placeholder in the text, and OLE DB pairs values with
+                            ' placeholders by position.
+                            .AddWithValue("@ListID", If(_tempSalesRep.ListID, ""))
+                            sqlstatement0 = sqlstatement0 & " WHERE ListID=@ListID"
+                            sqlstatement0 = sqlstatement0.Replace("UPDATE salesrep Set ,", "UPDATE salesrep Set ")
 
                         End With
                         .Connection = oConnAccess
@@ -1566,6 +1571,7 @@ tryAnotherTime:
                 End If
 
             Catch ex As Exception
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
                 ' One record's failure is logged with the SQL text built so far, and the loop
                 ' continues with the next record.
                 glog.LogEntry(gError, "Error Populating Access db. ListID:" & _tempSalesRep.ListID & ". " & sqlstatement0 & " " & ex.Message, gMyName, False)
@@ -1594,11 +1600,12 @@ tryAnotherTime:
 
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     sqlstatement = "SELECT COUNT(*) FROM salesrep WHERE ListID = @ListID"
                     commandSQL = New SqlCommand(sqlstatement, oConnSQL)
                     commandSQL.Parameters.AddWithValue("@ListID", _tempSalesRep.ListID)
                     numrecords = commandSQL.ExecuteScalar
+                    commandSQL.Dispose()
                 End If
 
                 ' UPDATE when a row with this ListID was counted, INSERT otherwise. The count
@@ -1649,10 +1656,9 @@ tryAnotherTime:
                             End If
 
                             '----------------------------Finalize building the sqlQuery statement
-                            If _tempSalesRep.ListID <> "" Then
-                                .AddWithValue("@ListID", _tempSalesRep.ListID)
-                                sqlstatement0 = sqlstatement0 & " WHERE ListID=@ListID"
-                            End If
+                            .AddWithValue("@ListID", If(_tempSalesRep.ListID, ""))
+                            sqlstatement0 = sqlstatement0 & " WHERE ListID=@ListID"
+                            sqlstatement0 = sqlstatement0.Replace("UPDATE salesrep Set ,", "UPDATE salesrep Set ")
 
                         End With
                         .Connection = oConnSQL
@@ -1735,6 +1741,7 @@ tryAnotherTime:
                 End If
 
             Catch ex As Exception
+                If commandSQL IsNot Nothing Then commandSQL.Dispose()
                 glog.LogEntry(gError, "Error Populating Sql server db. ListID:" & _tempSalesRep.ListID & ". " & sqlstatement0 & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
             End Try
@@ -1761,11 +1768,12 @@ tryAnotherTime:
 
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     sqlstatement = "SELECT COUNT(*) FROM salesrep WHERE ListID = @ListID"
                     commandMySQL = New MySqlCommand(sqlstatement, oConnMySQL)
                     commandMySQL.Parameters.AddWithValue("@ListID", _tempSalesRep.ListID)
                     numrecords = commandMySQL.ExecuteScalar
+                    commandMySQL.Dispose()
                 End If
 
                 ' UPDATE when a row with this ListID was counted, INSERT otherwise. The count
@@ -1816,10 +1824,9 @@ tryAnotherTime:
                             End If
 
                             '----------------------------Finalize building the sqlQuery statement
-                            If _tempSalesRep.ListID <> "" Then
-                                .AddWithValue("@ListID", _tempSalesRep.ListID)
-                                sqlstatement0 = sqlstatement0 & " WHERE ListID=@ListID"
-                            End If
+                            .AddWithValue("@ListID", If(_tempSalesRep.ListID, ""))
+                            sqlstatement0 = sqlstatement0 & " WHERE ListID=@ListID"
+                            sqlstatement0 = sqlstatement0.Replace("UPDATE salesrep Set ,", "UPDATE salesrep Set ")
 
                         End With
                         .Connection = oConnMySQL
@@ -1902,6 +1909,7 @@ tryAnotherTime:
                 End If
 
             Catch ex As Exception
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & _tempSalesRep.ListID & ". " & sqlstatement0 & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
             End Try
@@ -1928,13 +1936,14 @@ tryAnotherTime:
 
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     ' Oracle takes named binds with a colon prefix, and the parameter names are
                     ' given without it.
                     sqlstatement = "SELECT COUNT(*) FROM salesrep WHERE ListID = :ListID"
                     commandOracle = New OracleCommand(sqlstatement, oConnOracle)
                     commandOracle.Parameters.Add(New OracleParameter("ListID", _tempSalesRep.ListID))
                     numrecords = commandOracle.ExecuteScalar
+                    commandOracle.Dispose()
                 End If
 
                 ' UPDATE when a row with this ListID was counted, INSERT otherwise. The count
@@ -1989,10 +1998,9 @@ tryAnotherTime:
                             End If
 
                             '----------------------------Finalize building the sqlQuery statement
-                            If _tempSalesRep.ListID <> "" Then
-                                .Add(New OracleParameter("ListID", _tempSalesRep.ListID))
-                                sqlstatement0 = sqlstatement0 & " WHERE ListID=:ListID"
-                            End If
+                            .Add(New OracleParameter("ListID", If(_tempSalesRep.ListID, "")))
+                            sqlstatement0 = sqlstatement0 & " WHERE ListID=:ListID"
+                            sqlstatement0 = sqlstatement0.Replace("UPDATE salesrep Set ,", "UPDATE salesrep Set ")
 
                         End With
                         .Connection = oConnOracle
@@ -2076,6 +2084,7 @@ tryAnotherTime:
                 End If
 
             Catch ex As Exception
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
                 glog.LogEntry(gError, "Error Populating Oracle  db. ListID:" & _tempSalesRep.ListID & ". " & sqlstatement0 & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating Oracle  db", ex.Message, "", Nothing)
             End Try
