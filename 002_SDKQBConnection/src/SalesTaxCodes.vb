@@ -11,6 +11,8 @@ Imports Oracle.ManagedDataAccess.Client
 ''' To see SalesTaxCode table documentation click <a href="../html/Table_SalesTaxCode.htm">here</a>
 ''' </summary>
 Public Class SalesTaxCodes
+    ' Set while RefreshFromQB writes rows, so the ListID lookup runs even in append mode.
+    Private mRefreshing As Boolean = False
     ''' <summary>
     ''' QuickBooks proprietary table name: SalesTaxCode
     ''' </summary>
@@ -262,9 +264,7 @@ Public Class SalesTaxCodes
                 Return New List(Of SalesTaxCode)
             End If
             Dim temp_salesTaxCodeList As New List(Of String)
-            ' When ListIDs is passed, the same list object is used. ListID is appended to the
-            ' caller's list, and passing that list again repeats the ID.
-            If IsNothing(ListIDs) = False Then temp_salesTaxCodeList = ListIDs
+            If IsNothing(ListIDs) = False Then temp_salesTaxCodeList = New List(Of String)(ListIDs)
             ' An empty ListID is not Nothing and is sent as an empty ListID element. With both
             ' arguments Nothing, the request carries no ListID element.
             If IsNothing(ListID) = False Then temp_salesTaxCodeList.Add(ListID)
@@ -329,8 +329,7 @@ Public Class SalesTaxCodes
                 Return New List(Of SalesTaxCode)
             End If
             Dim temp_salesTaxCodeList As New List(Of String)
-            ' When FullNames is passed, FullName is appended to the caller's own list.
-            If IsNothing(FullNames) = False Then temp_salesTaxCodeList = FullNames
+            If IsNothing(FullNames) = False Then temp_salesTaxCodeList = New List(Of String)(FullNames)
             ' An empty FullName is still sent as an element. With both arguments Nothing, no
             ' FullName element is written.
             If IsNothing(FullName) = False Then temp_salesTaxCodeList.Add(FullName)
@@ -589,9 +588,7 @@ Public Class SalesTaxCodes
             Dim tempSalesTaxCodeList As New List(Of SalesTaxCode)
             Dim RequestID As Integer = 1
             Dim temp_SalesTaxCodeList As New List(Of SalesTaxCode)
-            ' When a list is passed, temp_SalesTaxCodeList is that same list object. Adding
-            ' _SalesTaxCode next therefore appends it to the caller's list.
-            If IsNothing(_SalesTaxCodeList) = False Then temp_SalesTaxCodeList = _SalesTaxCodeList
+            If IsNothing(_SalesTaxCodeList) = False Then temp_SalesTaxCodeList = New List(Of SalesTaxCode)(_SalesTaxCodeList)
             If IsNothing(_SalesTaxCode) = False Then temp_SalesTaxCodeList.Add(_SalesTaxCode)
             For Each _tempSalesTaxCode In temp_SalesTaxCodeList
                 Try
@@ -904,7 +901,9 @@ Public Class SalesTaxCodes
                     End If
                     gtotalRecord = salesTaxCodeList.Count
                     gRecordSent = 0
+                    mRefreshing = True
                     SendResponseToDatabase()
+                    mRefreshing = False
                     Return True
                 End If
             End If
@@ -1148,9 +1147,9 @@ Public Class SalesTaxCodes
                     RaiseEvent StatusEvent("Error adding record from QuickBooks...")
                 End If
             Else
-                ' On a validation failure the request entry holds whatever gXmlBuilder last held,
-                ' and the response entry holds the validation message.
-                gRequestXmlList.Add(System.Tuple.Create(Of String, String)(_tempSalesTaxCode.ListID, gXmlBuilder.GetXmlRequest()))
+                ' On a validation failure nothing is sent, so the request entry is empty and the
+                ' response entry holds the validation message.
+                gRequestXmlList.Add(System.Tuple.Create(Of String, String)(_tempSalesTaxCode.ListID, ""))
                 gResponseXmlList.Add(System.Tuple.Create(Of String, String)(_tempSalesTaxCode.ListID, ErrorQB))
                 glog.LogEntry(gError, "SalesTaxCode table. ListID: " & _tempSalesTaxCode.ListID & ". Error . " & ErrorQB, gMyName)
                 NewError(TableNameQB, "AddRecords", ErrorQB, gIDKEYUpdating)
@@ -1232,7 +1231,7 @@ Public Class SalesTaxCodes
             Else
                 ' On a failed EditSequence check, the response entry holds the check message
                 ' instead of a QuickBooks response.
-                gRequestXmlList.Add(System.Tuple.Create(Of String, String)(_tempSalesTaxCode.ListID, gXmlBuilder.GetXmlRequest()))
+                gRequestXmlList.Add(System.Tuple.Create(Of String, String)(_tempSalesTaxCode.ListID, ""))
                 gResponseXmlList.Add(System.Tuple.Create(Of String, String)(_tempSalesTaxCode.ListID, errorEditSequence))
                 glog.LogEntry(gError, "SalesTaxCode table. ListID: " & _tempSalesTaxCode.ListID & ". Error . " & errorEditSequence, gMyName)
                 NewError(TableNameQB, "ModRecords", errorEditSequence, gIDKEYUpdating)
@@ -1261,6 +1260,7 @@ Public Class SalesTaxCodes
             End Select
         Catch ex As Exception
             glog.LogEntry(gError, "Error Sending SalesTaxCode Response to database. " & ex.Message, gMyName)
+            NewError(TableNameQB, "SendResponseToDatabase", ex.Message, "", Nothing)
         End Try
     End Sub
     Private Sub AccessPopulate()
@@ -1282,16 +1282,18 @@ Public Class SalesTaxCodes
                     updateStr = ""
                     RaiseEvent StatusEvent("Sending to database: SalesTaxCode")
                     RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
-                    ' The existence check runs only when UserData is supported or gAppendData is
-                    ' empty. Otherwise count keeps its initial 0, and every record goes down the
-                    ' INSERT branch, for example after "del" has emptied the table.
-                    If gSupportUserDataField = True Or gAppendData = "" Then
+                    ' The existence check runs only when UserData is supported, gAppendData is empty
+                    ' or RefreshFromQB is writing. Otherwise count keeps its initial 0, and every
+                    ' record goes down the INSERT branch, for example after "del" has emptied the
+                    ' table.
+                    If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                         ' The Access provider treats @ListID as a positional marker. The single
                         ' parameter added next fills it whatever its name.
                         sql = "SELECT COUNT(*) FROM salestaxcode WHERE ListID = @ListID"
                         commandAccess = New OleDbCommand(sql, oConnAccess)
                         commandAccess.Parameters.AddWithValue("@ListID", If(element.ListID, ""))
                         count = commandAccess.ExecuteScalar
+                        commandAccess.Dispose()
                     End If
                     ' count is an Object. The comparison is resolved at run time against the
                     ' numeric type the provider returns from COUNT(*).
@@ -1364,14 +1366,13 @@ Public Class SalesTaxCodes
                             ' LSData is cleared on every update. The INSERT branch never sets it.
                             .Parameters.AddWithValue("@LSData", "")
                             updateStr = updateStr & ",LSData=@LSData"
+                            updateStr = updateStr.Replace("UPDATE salestaxcode Set ,", "UPDATE salestaxcode Set ")
                             If element.UserData <> "" Then
                                 .Parameters.AddWithValue("@UserData", element.UserData)
                                 updateStr = updateStr & ",UserData=@UserData"
                             End If
-                            If element.ListID <> "" Then
-                                .Parameters.AddWithValue("@ListID", element.ListID)
-                                updateStr = updateStr & " WHERE ListID=@ListID"
-                            End If
+                            .Parameters.AddWithValue("@ListID", If(element.ListID, ""))
+                            updateStr = updateStr & " WHERE ListID=@ListID"
                             .Connection = oConnAccess
                             .CommandType = CommandType.Text
                             .CommandText = updateStr
@@ -1456,7 +1457,7 @@ Public Class SalesTaxCodes
                                 insertFields = insertFields & ",UserData"
                                 insertValues = insertValues & ",@UserData"
                             End If
-                            updateStr = updateStr & insertFields & " ) VALUES ( " & insertValues & " )"
+                            updateStr = updateStr & insertFields.TrimStart(","c) & " ) VALUES ( " & insertValues.TrimStart(","c) & " )"
                             .Connection = oConnAccess
                             .CommandType = CommandType.Text
                             .CommandText = updateStr
@@ -1467,6 +1468,7 @@ Public Class SalesTaxCodes
                     End If
                 End If
             Catch ex As Exception
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
                 ' One failed record is logged with its SQL text, and the loop continues with the
                 ' next record.
                 glog.LogEntry(gError, "Error Populating Access db. ListID:" & element.ListID & ". " & updateStr & " " & ex.Message, gMyName)
@@ -1491,7 +1493,7 @@ Public Class SalesTaxCodes
                     updateStr = ""
                     RaiseEvent StatusEvent("Sending to database: SalesTaxCode")
                     RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
-                    If gSupportUserDataField = True Or gAppendData = "" Then
+                    If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                         sql = "SELECT COUNT(*) FROM salestaxcode WHERE ListID = @ListID"
                         ' SqlClient binds by name, so parameter order does not matter here. The
                         ' field order is kept the same as in the Access, MySQL and Oracle blocks
@@ -1499,6 +1501,7 @@ Public Class SalesTaxCodes
                         commandSQL = New SqlCommand(sql, oConnSQL)
                         commandSQL.Parameters.AddWithValue("@ListID", If(element.ListID, ""))
                         count = commandSQL.ExecuteScalar
+                        commandSQL.Dispose()
                     End If
                     If count > 0 Then
                         updateStr = "UPDATE salestaxcode Set "
@@ -1551,14 +1554,13 @@ Public Class SalesTaxCodes
                             End If
                             .Parameters.AddWithValue("@LSData", "")
                             updateStr = updateStr & ",LSData=@LSData"
+                            updateStr = updateStr.Replace("UPDATE salestaxcode Set ,", "UPDATE salestaxcode Set ")
                             If element.UserData <> "" Then
                                 .Parameters.AddWithValue("@UserData", element.UserData)
                                 updateStr = updateStr & ",UserData=@UserData"
                             End If
-                            If element.ListID <> "" Then
-                                .Parameters.AddWithValue("@ListID", element.ListID)
-                                updateStr = updateStr & " WHERE ListID=@ListID"
-                            End If
+                            .Parameters.AddWithValue("@ListID", If(element.ListID, ""))
+                            updateStr = updateStr & " WHERE ListID=@ListID"
                             .Connection = oConnSQL
                             .CommandType = CommandType.Text
                             .CommandText = updateStr
@@ -1638,7 +1640,7 @@ Public Class SalesTaxCodes
                                 insertFields = insertFields & ",UserData"
                                 insertValues = insertValues & ",@UserData"
                             End If
-                            updateStr = updateStr & insertFields & " ) VALUES ( " & insertValues & " )"
+                            updateStr = updateStr & insertFields.TrimStart(","c) & " ) VALUES ( " & insertValues.TrimStart(","c) & " )"
                             .Connection = oConnSQL
                             .CommandType = CommandType.Text
                             .CommandText = updateStr
@@ -1649,6 +1651,7 @@ Public Class SalesTaxCodes
                     End If
                 End If
             Catch ex As Exception
+                If commandSQL IsNot Nothing Then commandSQL.Dispose()
                 glog.LogEntry(gError, "Error Populating Sql server db. ListID:" & element.ListID & ". " & updateStr & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating Sql server db", ex.Message)
             End Try
@@ -1675,11 +1678,12 @@ Public Class SalesTaxCodes
                     updateStr = ""
                     RaiseEvent StatusEvent("Sending to database: SalesTaxCode")
                     RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
-                    If gSupportUserDataField = True Or gAppendData = "" Then
+                    If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                         sql = "SELECT COUNT(*) FROM salestaxcode WHERE ListID = @ListID"
                         commandMySQL = New MySqlCommand(sql, oConnMySQL)
                         commandMySQL.Parameters.AddWithValue("@ListID", If(element.ListID, ""))
                         count = commandMySQL.ExecuteScalar()
+                        commandMySQL.Dispose()
                     End If
                     If count > 0 Then
                         updateStr = "UPDATE salestaxcode Set "
@@ -1733,14 +1737,13 @@ Public Class SalesTaxCodes
                             End If
                             .Parameters.AddWithValue("@LSData", "")
                             updateStr = updateStr & ",LSData=@LSData"
+                            updateStr = updateStr.Replace("UPDATE salestaxcode Set ,", "UPDATE salestaxcode Set ")
                             If element.UserData <> "" Then
                                 .Parameters.AddWithValue("@UserData", element.UserData)
                                 updateStr = updateStr & ",UserData=@UserData"
                             End If
-                            If element.ListID <> "" Then
-                                .Parameters.AddWithValue("@ListID", element.ListID)
-                                updateStr = updateStr & " WHERE ListID=@ListID"
-                            End If
+                            .Parameters.AddWithValue("@ListID", If(element.ListID, ""))
+                            updateStr = updateStr & " WHERE ListID=@ListID"
                             .Connection = oConnMySQL
                             .CommandType = CommandType.Text
                             .CommandText = updateStr
@@ -1820,7 +1823,7 @@ Public Class SalesTaxCodes
                                 insertFields = insertFields & ",UserData"
                                 insertValues = insertValues & ",@UserData"
                             End If
-                            updateStr = updateStr & insertFields & " ) VALUES ( " & insertValues & " )"
+                            updateStr = updateStr & insertFields.TrimStart(","c) & " ) VALUES ( " & insertValues.TrimStart(","c) & " )"
                             .Connection = oConnMySQL
                             .CommandType = CommandType.Text
                             .CommandText = updateStr
@@ -1831,6 +1834,7 @@ Public Class SalesTaxCodes
                     End If
                 End If
             Catch ex As Exception
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & element.ListID & ". " & updateStr & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating MySQL server db", ex.Message)
             End Try
@@ -1857,7 +1861,7 @@ Public Class SalesTaxCodes
                     updateStr = ""
                     RaiseEvent StatusEvent("Sending to database: SalesTaxCode")
                     RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
-                    If gSupportUserDataField = True Or gAppendData = "" Then
+                    If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                         sql = "SELECT COUNT(*) FROM salestaxcode WHERE ListID = :ListID"
                         ' ODP.NET binds by position unless BindByName is set, and this class never
                         ' sets it. Parameters are therefore added in the order their :names appear
@@ -1865,6 +1869,7 @@ Public Class SalesTaxCodes
                         commandOracle = New OracleCommand(sql, oConnOracle)
                         commandOracle.Parameters.Add(New OracleParameter("ListID", If(element.ListID, "")))
                         count = commandOracle.ExecuteScalar()
+                        commandOracle.Dispose()
                     End If
                     If count > 0 Then
                         updateStr = "UPDATE salestaxcode Set "
@@ -1922,14 +1927,13 @@ Public Class SalesTaxCodes
                             End If
                             .Parameters.Add(New OracleParameter("LSData", ""))
                             updateStr = updateStr & ",LSData=:LSData"
+                            updateStr = updateStr.Replace("UPDATE salestaxcode Set ,", "UPDATE salestaxcode Set ")
                             If element.UserData <> "" Then
                                 .Parameters.Add(New OracleParameter("UserData", element.UserData))
                                 updateStr = updateStr & ",UserData=:UserData"
                             End If
-                            If element.ListID <> "" Then
-                                .Parameters.Add(New OracleParameter("ListID", element.ListID))
-                                updateStr = updateStr & " WHERE ListID=:ListID"
-                            End If
+                            .Parameters.Add(New OracleParameter("ListID", If(element.ListID, "")))
+                            updateStr = updateStr & " WHERE ListID=:ListID"
                             .Connection = oConnOracle
                             .CommandType = CommandType.Text
                             .CommandText = updateStr
@@ -2011,7 +2015,7 @@ Public Class SalesTaxCodes
                                 insertFields = insertFields & ",UserData"
                                 insertValues = insertValues & ",:UserData"
                             End If
-                            updateStr = updateStr & insertFields & " ) VALUES ( " & insertValues & " )"
+                            updateStr = updateStr & insertFields.TrimStart(","c) & " ) VALUES ( " & insertValues.TrimStart(","c) & " )"
                             .Connection = oConnOracle
                             .CommandType = CommandType.Text
                             .CommandText = updateStr
@@ -2022,6 +2026,7 @@ Public Class SalesTaxCodes
                     End If
                 End If
             Catch ex As Exception
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
                 glog.LogEntry(gError, "Error Populating Oracle  db. ListID:" & element.ListID & ". " & updateStr & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating Oracle  db", ex.Message)
             End Try
