@@ -203,6 +203,7 @@ Public Class SalesTaxPaymentChecks
         ' takes them from that queue and writes them to the database.
         Dim mIteratorID As String = ""
         Dim mRemainningCount As Integer = gtotalRecord
+        Dim workerThread As System.Threading.Thread = Nothing
         Try
             ' Both counters are reset before the worker starts, because the worker reads and
             ' advances mRecordCount in its loop condition.
@@ -218,7 +219,7 @@ Public Class SalesTaxPaymentChecks
             End If
 
             ' Database and QBQuery at the same time
-            Dim workerThread As System.Threading.Thread = New System.Threading.Thread(AddressOf GetRecordsFromQb)
+            workerThread = New System.Threading.Thread(AddressOf GetRecordsFromQb)
             workerThread.Start()
 
 
@@ -231,6 +232,7 @@ Public Class SalesTaxPaymentChecks
 
             'Open database connection
             If OpenDatabaseConnection() = False Then
+                workerThread.Abort()
                 glog.LogEntry(gError, "Error Populating SalesTaxPaymentCheck Table. NO database connection.", gMyName)
                 RaiseEvent CancelEvent()
                 Return False
@@ -246,7 +248,16 @@ Public Class SalesTaxPaymentChecks
                     RaiseEvent CancelEvent()
                     Return False
                 End If
+                ' While no block is ready the loop waits briefly. Once the worker has ended with
+                ' nothing left to write, the loop ends; a worker that failed before reading every
+                ' record ends the load without the end query.
                 If mSalesTaxPaymentCheckParsedQueue.Count = 0 Then
+                    If Not workerThread.IsAlive AndAlso mSalesTaxPaymentCheckParsedQueue.Count = 0 Then
+                        If mRecordCount >= gtotalRecord Then Exit While
+                        glog.LogEntry(gError, "Populate Block MultiThreat SalesTaxPaymentCheck  Table. Worker stopped before all records were read.", gMyName)
+                        Return False
+                    End If
+                    System.Threading.Thread.Sleep(10)
                     Continue While
                 End If
 
@@ -274,6 +285,9 @@ Public Class SalesTaxPaymentChecks
 
 
         Catch ex As Exception
+            If workerThread IsNot Nothing Then
+                workerThread.Abort()
+            End If
             glog.LogEntry(gError, "Populate Block MultiThreat SalesTaxPaymentCheck  Table. " & ex.Message, gMyName)
             NewError(TableNameQB, "PopulateBlockMultiThreat", ex.Message)
             TraceErrorSave(TableNameQB)
@@ -326,7 +340,7 @@ Public Class SalesTaxPaymentChecks
                 If gCancel Then Return
 
                 'To limit memory comsumption
-                While (mResponseQueue.Count > 10)
+                While (mSalesTaxPaymentCheckParsedQueue.Count > 10)
                     System.Threading.Thread.Sleep(100)
                 End While
 
@@ -881,7 +895,7 @@ Public Class SalesTaxPaymentChecks
                     RaiseEvent StatusEvent("Error adding record from QuickBooks...")
                 End If
             Else
-                gRequestXmlList.Add(Tuple.Create(_tempSalesTaxPaymentCheck.TxnID, gXmlBuilder.GetXmlRequest()))
+                gRequestXmlList.Add(Tuple.Create(_tempSalesTaxPaymentCheck.TxnID, ""))
 
                 ' The check's own message is stored as the response text in the trace.
                 gResponseXmlList.Add(Tuple.Create(_tempSalesTaxPaymentCheck.TxnID, mErrorString))
@@ -988,7 +1002,7 @@ Public Class SalesTaxPaymentChecks
                     RaiseEvent StatusEvent("Error modifying record from QuickBooks...")
                 End If
             Else
-                gRequestXmlList.Add(Tuple.Create(_tempSalesTaxPaymentCheck.TxnID, gXmlBuilder.GetXmlRequest()))
+                gRequestXmlList.Add(Tuple.Create(_tempSalesTaxPaymentCheck.TxnID, ""))
 
                 gResponseXmlList.Add(Tuple.Create(_tempSalesTaxPaymentCheck.TxnID, mResponseString))
                 glog.LogEntry(gError, "SalesTaxPaymentCheck table. TxnID: " & _tempSalesTaxPaymentCheck.TxnID & ". Error . " & mResponseString, gMyName)
@@ -1006,8 +1020,8 @@ Public Class SalesTaxPaymentChecks
 #Region "SendResponseToDatabase"
     ''' <summary>
     ''' Routes the list to the writer for the configured database. SQLOLE and SQLNCli share the
-    ''' SqlClient writer, and any other type writes nothing. Errors are logged and not passed
-    ''' on, so callers continue as if the write finished.
+    ''' SqlClient writer, and any other type writes nothing. Errors are logged and added to the
+    ''' error list.
     ''' </summary>
     Private Sub SendResponseToDatabase(_salesTaxPaymentCheckList As List(Of SalesTaxPaymentCheck))
         Try
@@ -1026,6 +1040,7 @@ Public Class SalesTaxPaymentChecks
 
         Catch ex As Exception
             glog.LogEntry(gError, "Error Sending SalesTaxPaymentCheck Response to database. " & ex.Message, gMyName)
+            NewError(TableNameQB, "SendResponseToDatabase", ex.Message, "")
         End Try
     End Sub
 #End Region
@@ -1128,7 +1143,7 @@ Public Class SalesTaxPaymentChecks
                         End If
 
                         If salesTaxPaymentCheck.Amount <> "" Then
-                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(salesTaxPaymentCheck.Amount))
+                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(salesTaxPaymentCheck.Amount, Globalization.CultureInfo.InvariantCulture))
                             strSql2 += ",Amount=@Amount"
                         End If
 
@@ -1214,10 +1229,9 @@ Public Class SalesTaxPaymentChecks
                         End If
 
 
-                        If salesTaxPaymentCheck.TxnID <> "" Then
-                            .Parameters.AddWithValue("@TxnID", salesTaxPaymentCheck.TxnID)
-                            strSql2 += " WHERE TxnID=@TxnID"
-                        End If
+                        .Parameters.AddWithValue("@TxnID", If(salesTaxPaymentCheck.TxnID, ""))
+                        strSql2 += " WHERE TxnID=@TxnID"
+                        strSql2 = strSql2.Replace("UPDATE salestaxpaymentcheck Set ,", "UPDATE salestaxpaymentcheck Set ")
                         .Connection = oConnAccess
                         .CommandType = CommandType.Text
                         .CommandText = strSql2
@@ -1297,7 +1311,7 @@ Public Class SalesTaxPaymentChecks
                         End If
 
                         If salesTaxPaymentCheck.Amount <> "" Then
-                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(salesTaxPaymentCheck.Amount))
+                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(salesTaxPaymentCheck.Amount, Globalization.CultureInfo.InvariantCulture))
                             strSqlFields += ",Amount"
                             strSqlValues += ",@Amount"
                         End If
@@ -1402,7 +1416,7 @@ Public Class SalesTaxPaymentChecks
                 End If
             Catch ex As Exception
                 glog.LogEntry(gError, "Error Populating Access db. TxnID:" & salesTaxPaymentCheck.TxnID & ". " & strSql2 & " " & ex.Message, gMyName)
-                NewError(TableNameQB, "Populating Access", ex.Message)
+                NewError(TableNameQB, "Populating Access", ex.Message, salesTaxPaymentCheck.TxnID)
             End Try
         Next
 
@@ -1456,13 +1470,13 @@ Public Class SalesTaxPaymentChecks
                                 End If
 
                                 If salesTaxPaymentCheckLine.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(salesTaxPaymentCheckLine.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(salesTaxPaymentCheckLine.Amount, Globalization.CultureInfo.InvariantCulture))
                                     strSqlFields += ",Amount"
                                     strSqlValues += ",@Amount"
                                 End If
 
                                 If salesTaxPaymentCheckLine.TaxAmount <> "" Then
-                                    .Parameters.AddWithValue("@TaxAmount", Convert.ToDecimal(salesTaxPaymentCheckLine.TaxAmount))
+                                    .Parameters.AddWithValue("@TaxAmount", Convert.ToDecimal(salesTaxPaymentCheckLine.TaxAmount, Globalization.CultureInfo.InvariantCulture))
                                     strSqlFields += ",TaxAmount"
                                     strSqlValues += ",@TaxAmount"
                                 End If
@@ -1490,7 +1504,7 @@ Public Class SalesTaxPaymentChecks
                         Next
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" & salesTaxPaymentCheck.TxnID & ". " & strSql2 & " " & ex.Message, gMyName)
-                        NewError(TableNameQB, "Populating Access", ex.Message)
+                        NewError(TableNameQB, "Populating Access", ex.Message, salesTaxPaymentCheck.TxnID)
                     End Try
                 End If
             Next
@@ -1577,7 +1591,7 @@ Public Class SalesTaxPaymentChecks
                         End If
 
                         If salesTaxPaymentCheck.Amount <> "" Then
-                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(salesTaxPaymentCheck.Amount))
+                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(salesTaxPaymentCheck.Amount, Globalization.CultureInfo.InvariantCulture))
                             strSql2 += ",Amount=@Amount"
                         End If
 
@@ -1661,10 +1675,9 @@ Public Class SalesTaxPaymentChecks
                         End If
 
 
-                        If salesTaxPaymentCheck.TxnID <> "" Then
-                            .Parameters.AddWithValue("@TxnID", salesTaxPaymentCheck.TxnID)
-                            strSql2 += " WHERE TxnID=@TxnID"
-                        End If
+                        .Parameters.AddWithValue("@TxnID", If(salesTaxPaymentCheck.TxnID, ""))
+                        strSql2 += " WHERE TxnID=@TxnID"
+                        strSql2 = strSql2.Replace("UPDATE salestaxpaymentcheck Set ,", "UPDATE salestaxpaymentcheck Set ")
                         .Connection = oConnSQL
                         .CommandType = CommandType.Text
                         .CommandText = strSql2
@@ -1741,7 +1754,7 @@ Public Class SalesTaxPaymentChecks
                         End If
 
                         If salesTaxPaymentCheck.Amount <> "" Then
-                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(salesTaxPaymentCheck.Amount))
+                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(salesTaxPaymentCheck.Amount, Globalization.CultureInfo.InvariantCulture))
                             strSqlFields += ",Amount"
                             strSqlValues += ",@Amount"
                         End If
@@ -1845,7 +1858,7 @@ Public Class SalesTaxPaymentChecks
                 End If
             Catch ex As Exception
                 glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & salesTaxPaymentCheck.TxnID & ". " & strSql2 & " " & ex.Message, gMyName)
-                NewError(TableNameQB, "Populating Sql server db", ex.Message)
+                NewError(TableNameQB, "Populating Sql server db", ex.Message, salesTaxPaymentCheck.TxnID)
             End Try
         Next
 
@@ -1893,13 +1906,13 @@ Public Class SalesTaxPaymentChecks
                                 End If
 
                                 If salesTaxPaymentCheckLine.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(salesTaxPaymentCheckLine.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(salesTaxPaymentCheckLine.Amount, Globalization.CultureInfo.InvariantCulture))
                                     strSqlFields += ",Amount"
                                     strSqlValues += ",@Amount"
                                 End If
 
                                 If salesTaxPaymentCheckLine.TaxAmount <> "" Then
-                                    .Parameters.AddWithValue("@TaxAmount", Convert.ToDecimal(salesTaxPaymentCheckLine.TaxAmount))
+                                    .Parameters.AddWithValue("@TaxAmount", Convert.ToDecimal(salesTaxPaymentCheckLine.TaxAmount, Globalization.CultureInfo.InvariantCulture))
                                     strSqlFields += ",TaxAmount"
                                     strSqlValues += ",@TaxAmount"
                                 End If
@@ -1924,7 +1937,7 @@ Public Class SalesTaxPaymentChecks
                         Next
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & salesTaxPaymentCheck.TxnID & ". " & strSql2 & " " & ex.Message, gMyName)
-                        NewError(TableNameQB, "Populating Sql server db", ex.Message)
+                        NewError(TableNameQB, "Populating Sql server db", ex.Message, salesTaxPaymentCheck.TxnID)
                     End Try
                 End If
             Next
@@ -2009,7 +2022,7 @@ Public Class SalesTaxPaymentChecks
                         End If
 
                         If salesTaxPaymentCheck.Amount <> "" Then
-                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(salesTaxPaymentCheck.Amount))
+                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(salesTaxPaymentCheck.Amount, Globalization.CultureInfo.InvariantCulture))
                             strSql2 += ",Amount=@Amount"
                         End If
 
@@ -2092,10 +2105,9 @@ Public Class SalesTaxPaymentChecks
                         End If
 
 
-                        If salesTaxPaymentCheck.TxnID <> "" Then
-                            .Parameters.AddWithValue("@TxnID", salesTaxPaymentCheck.TxnID)
-                            strSql2 += " WHERE TxnID=@TxnID"
-                        End If
+                        .Parameters.AddWithValue("@TxnID", If(salesTaxPaymentCheck.TxnID, ""))
+                        strSql2 += " WHERE TxnID=@TxnID"
+                        strSql2 = strSql2.Replace("UPDATE salestaxpaymentcheck Set ,", "UPDATE salestaxpaymentcheck Set ")
                         .Connection = oConnMySQL
                         .CommandType = CommandType.Text
                         .CommandText = strSql2
@@ -2172,7 +2184,7 @@ Public Class SalesTaxPaymentChecks
                         End If
 
                         If salesTaxPaymentCheck.Amount <> "" Then
-                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(salesTaxPaymentCheck.Amount))
+                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(salesTaxPaymentCheck.Amount, Globalization.CultureInfo.InvariantCulture))
                             strSqlFields += ",Amount"
                             strSqlValues += ",@Amount"
                         End If
@@ -2276,7 +2288,7 @@ Public Class SalesTaxPaymentChecks
                 End If
             Catch ex As Exception
                 glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & salesTaxPaymentCheck.TxnID & ". " & strSql2 & " " & ex.Message, gMyName)
-                NewError(TableNameQB, "Populating MySQL server db", ex.Message)
+                NewError(TableNameQB, "Populating MySQL server db", ex.Message, salesTaxPaymentCheck.TxnID)
             End Try
         Next
 
@@ -2322,13 +2334,13 @@ Public Class SalesTaxPaymentChecks
                                 End If
 
                                 If salesTaxPaymentCheckLine.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(salesTaxPaymentCheckLine.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(salesTaxPaymentCheckLine.Amount, Globalization.CultureInfo.InvariantCulture))
                                     strSqlFields += ",Amount"
                                     strSqlValues += ",@Amount"
                                 End If
 
                                 If salesTaxPaymentCheckLine.TaxAmount <> "" Then
-                                    .Parameters.AddWithValue("@TaxAmount", Convert.ToDecimal(salesTaxPaymentCheckLine.TaxAmount))
+                                    .Parameters.AddWithValue("@TaxAmount", Convert.ToDecimal(salesTaxPaymentCheckLine.TaxAmount, Globalization.CultureInfo.InvariantCulture))
                                     strSqlFields += ",TaxAmount"
                                     strSqlValues += ",@TaxAmount"
                                 End If
@@ -2353,7 +2365,7 @@ Public Class SalesTaxPaymentChecks
                         Next
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & salesTaxPaymentCheck.TxnID & ". " & strSql2 & " " & ex.Message, gMyName)
-                        NewError(TableNameQB, "Populating MySQL server db", ex.Message)
+                        NewError(TableNameQB, "Populating MySQL server db", ex.Message, salesTaxPaymentCheck.TxnID)
                     End Try
                 End If
             Next
@@ -2445,7 +2457,7 @@ Public Class SalesTaxPaymentChecks
                         End If
 
                         If salesTaxPaymentCheck.Amount <> "" Then
-                            .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(salesTaxPaymentCheck.Amount)))
+                            .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(salesTaxPaymentCheck.Amount, Globalization.CultureInfo.InvariantCulture)))
                             strSql2 += ",Amount=:Amount"
                         End If
 
@@ -2528,10 +2540,9 @@ Public Class SalesTaxPaymentChecks
                         End If
 
 
-                        If salesTaxPaymentCheck.TxnID <> "" Then
-                            .Parameters.Add(New OracleParameter("TxnID", salesTaxPaymentCheck.TxnID))
-                            strSql2 += " WHERE TxnID=:TxnID"
-                        End If
+                        .Parameters.Add(New OracleParameter("TxnID", If(salesTaxPaymentCheck.TxnID, "")))
+                        strSql2 += " WHERE TxnID=:TxnID"
+                        strSql2 = strSql2.Replace("UPDATE salestaxpaymentcheck Set ,", "UPDATE salestaxpaymentcheck Set ")
                         .Connection = oConnOracle
                         .CommandType = CommandType.Text
                         .CommandText = strSql2
@@ -2608,7 +2619,7 @@ Public Class SalesTaxPaymentChecks
                         End If
 
                         If salesTaxPaymentCheck.Amount <> "" Then
-                            .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(salesTaxPaymentCheck.Amount)))
+                            .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(salesTaxPaymentCheck.Amount, Globalization.CultureInfo.InvariantCulture)))
                             strSqlFields += ",Amount"
                             strSqlValues += ",:Amount"
                         End If
@@ -2712,7 +2723,7 @@ Public Class SalesTaxPaymentChecks
                 End If
             Catch ex As Exception
                 glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & salesTaxPaymentCheck.TxnID & ". " & strSql2 & " " & ex.Message, gMyName)
-                NewError(TableNameQB, "Populating Oracle  db", ex.Message)
+                NewError(TableNameQB, "Populating Oracle  db", ex.Message, salesTaxPaymentCheck.TxnID)
             End Try
         Next
 
@@ -2760,13 +2771,13 @@ Public Class SalesTaxPaymentChecks
                                 End If
 
                                 If salesTaxPaymentCheckLine.Amount <> "" Then
-                                    .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(salesTaxPaymentCheckLine.Amount)))
+                                    .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(salesTaxPaymentCheckLine.Amount, Globalization.CultureInfo.InvariantCulture)))
                                     strSqlFields += ",Amount"
                                     strSqlValues += ",:Amount"
                                 End If
 
                                 If salesTaxPaymentCheckLine.TaxAmount <> "" Then
-                                    .Parameters.Add(New OracleParameter("TaxAmount", Convert.ToDecimal(salesTaxPaymentCheckLine.TaxAmount)))
+                                    .Parameters.Add(New OracleParameter("TaxAmount", Convert.ToDecimal(salesTaxPaymentCheckLine.TaxAmount, Globalization.CultureInfo.InvariantCulture)))
                                     strSqlFields += ",TaxAmount"
                                     strSqlValues += ",:TaxAmount"
                                 End If
@@ -2793,7 +2804,7 @@ Public Class SalesTaxPaymentChecks
                         Next
                     Catch ex As Exception
                         glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & salesTaxPaymentCheck.TxnID & ". " & strSql2 & " " & ex.Message, gMyName)
-                        NewError(TableNameQB, "Populating Oracle  db", ex.Message)
+                        NewError(TableNameQB, "Populating Oracle  db", ex.Message, salesTaxPaymentCheck.TxnID)
                     End Try
                 End If
             Next
