@@ -9,6 +9,8 @@ Imports SDKDatabase
 Public Class ShipMethods
 
 #Region "Properties"
+    ' Set while RefreshFromQB writes rows, so the ListID lookup runs even in append mode.
+    Private mRefreshing As Boolean = False
     Public Const TableNameQB As String = "ShipMethod"
     Public Const TableNameDB As String = "shipmethod"
     Public Const EnumTableName As qbTableName = qbTableName.ShipMethod
@@ -220,7 +222,9 @@ Public Class ShipMethods
                 gtotalRecord = shipMethodList.Count
                 gRecordSent = 0
 
+                mRefreshing = True
                 SendResponseToDatabase()
+                mRefreshing = False
 
                 Return True
 
@@ -520,7 +524,7 @@ Public Class ShipMethods
             Else
                 ' A record that fails the checks is never sent. Its error text takes the place of
                 ' the response in the response list.
-                gRequestXmlList.Add(Tuple.Create(_tempShipMethod.ListID, gXmlBuilder.GetXmlRequest()))
+                gRequestXmlList.Add(Tuple.Create(_tempShipMethod.ListID, ""))
                 gResponseXmlList.Add(Tuple.Create(_tempShipMethod.ListID, ErrorString))
                 glog.LogEntry(gError, "ShipMethod table. ListID: " & _tempShipMethod.ListID & ". Error . " & ErrorString, gMyName)
                 NewError(TableNameQB, "AddRecords", ErrorString, gIDKEYUpdating)
@@ -538,7 +542,7 @@ Public Class ShipMethods
 #Region "Send Query Response to database"
     ''' <summary>
     ''' SQL Server and SQL Server Express share one writer, and any other DbType writes nothing. An
-    ''' exception here is only logged, not passed to NewError.
+    ''' exception here is logged and passed to NewError.
     ''' </summary>
     Private Sub SendResponseToDatabase()
         Try
@@ -557,6 +561,7 @@ Public Class ShipMethods
             End Select
         Catch ex As Exception
             glog.LogEntry(gError, "Error Sending ShipMethod Response to database. " & ex.Message, gMyName)
+            NewError(TableNameQB, "SendResponseToDatabase", ex.Message, "", Nothing)
         End Try
     End Sub
     Private Sub AccessPopulate()
@@ -582,7 +587,7 @@ Public Class ShipMethods
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
                 'Count records inside Database
                 'INSERT OR UPDATE RECORDS
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     strSelect = "SELECT COUNT(*) FROM shipmethod WHERE ListID = @ListID"
                     ' OLE DB ignores parameter names and binds by position, so in both statements
                     ' below each AddWithValue must come in the same order as its placeholder in
@@ -591,6 +596,7 @@ Public Class ShipMethods
                     commandAccess = New OleDb.OleDbCommand(strSelect, oConnAccess)
                     commandAccess.Parameters.AddWithValue("@ListID", _tmpShipMethod.ListID)
                     RecordCount = commandAccess.ExecuteScalar
+                    commandAccess.Dispose()
                 End If
 
                 If RecordCount > 0 Then
@@ -633,6 +639,7 @@ Public Class ShipMethods
                         'LSData
                         .Parameters.AddWithValue("@LSData", "")
                         strInsert = strInsert & ",LSData=@LSData"
+                        strInsert = strInsert.Replace("UPDATE shipmethod Set ,", "UPDATE shipmethod Set ")
                         ' UserData is written only when non-empty. Records parsed from a query
                         ' response never carry UserData, so populate and refresh keep the value
                         ' already stored. Only the add path in AddRecords fills it in.
@@ -641,10 +648,8 @@ Public Class ShipMethods
                             strInsert = strInsert & ",UserData=@UserData"
                         End If
 
-                        If _tmpShipMethod.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", _tmpShipMethod.ListID)
-                            strInsert = strInsert & " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(_tmpShipMethod.ListID, ""))
+                        strInsert = strInsert & " WHERE ListID=@ListID"
 
                         .Connection = oConnAccess
                         .CommandType = CommandType.Text
@@ -702,7 +707,7 @@ Public Class ShipMethods
                             strColumns = strColumns & ",UserData"
                             strValues = strValues & ",@UserData"
                         End If
-                        strInsert = strInsert & strColumns & " ) VALUES ( " & strValues & " )"
+                        strInsert = strInsert & strColumns.TrimStart(","c) & " ) VALUES ( " & strValues.TrimStart(","c) & " )"
                         .Connection = oConnAccess
                         .CommandType = CommandType.Text
                         .CommandText = strInsert
@@ -713,6 +718,7 @@ Public Class ShipMethods
                 End If
 
             Catch ex As Exception
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
                 ' A failure affects only this row: it is logged with the SQL built so far and the
                 ' loop moves on. Populate and RefreshFromQB still return True.
                 glog.LogEntry(gError, "Error Populating Access db. " & "ListID:" & _tmpShipMethod.ListID & ". " & strInsert & " " & ex.Message, gMyName)
@@ -740,11 +746,12 @@ Public Class ShipMethods
                 RaiseEvent StatusEvent("Sending to database: ShipMethod")
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
                 'Count records inside Database
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     strSelect = "SELECT COUNT(*) FROM shipmethod WHERE ListID = @ListID"
                     commandSQL = New SqlClient.SqlCommand(strSelect, oConnSQL)
                     commandSQL.Parameters.AddWithValue("@ListID", _tmpShipMethod.ListID)
                     RecordCount = commandSQL.ExecuteScalar
+                    commandSQL.Dispose()
                 End If
 
                 'INSERT OR UPDATE RECORDS
@@ -783,15 +790,14 @@ Public Class ShipMethods
                         'LSData
                         .Parameters.AddWithValue("@LSData", "")
                         strInsert = strInsert & ",LSData=@LSData"
+                        strInsert = strInsert.Replace("UPDATE shipmethod Set ,", "UPDATE shipmethod Set ")
                         If _tmpShipMethod.UserData <> "" Then
                             .Parameters.AddWithValue("@UserData", _tmpShipMethod.UserData)
                             strInsert = strInsert & ",UserData=@UserData"
                         End If
 
-                        If _tmpShipMethod.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", _tmpShipMethod.ListID)
-                            strInsert = strInsert & " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(_tmpShipMethod.ListID, ""))
+                        strInsert = strInsert & " WHERE ListID=@ListID"
 
                         .Connection = oConnSQL
                         .CommandType = CommandType.Text
@@ -849,7 +855,7 @@ Public Class ShipMethods
                             strColumns = strColumns & ",UserData"
                             strValues = strValues & ",@UserData"
                         End If
-                        strInsert = strInsert & strColumns & " ) VALUES ( " & strValues & " )"
+                        strInsert = strInsert & strColumns.TrimStart(","c) & " ) VALUES ( " & strValues.TrimStart(","c) & " )"
                         .Connection = oConnSQL
                         .CommandType = CommandType.Text
                         .CommandText = strInsert
@@ -860,6 +866,7 @@ Public Class ShipMethods
                 End If
 
             Catch ex As Exception
+                If commandSQL IsNot Nothing Then commandSQL.Dispose()
                 glog.LogEntry(gError, "Error Populating Sql server db. " & "ListID:" & _tmpShipMethod.ListID & ". " & strInsert & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating Sql server db", ex.Message, "")
             End Try
@@ -885,11 +892,12 @@ Public Class ShipMethods
                 RaiseEvent StatusEvent("Sending to database: ShipMethod")
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
                 'Count records inside Database
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     strSelect = "SELECT COUNT(*) FROM shipmethod WHERE ListID = @ListID"
                     commandMySQL = New MySql.Data.MySqlClient.MySqlCommand(strSelect, oConnMySQL)
                     commandMySQL.Parameters.AddWithValue("@ListID", _tmpShipMethod.ListID)
                     RecordCount = commandMySQL.ExecuteScalar
+                    commandMySQL.Dispose()
                 End If
 
                 'INSERT OR UPDATE RECORDS
@@ -928,15 +936,14 @@ Public Class ShipMethods
                         'LSData
                         .Parameters.AddWithValue("@LSData", "")
                         strInsert = strInsert & ",LSData=@LSData"
+                        strInsert = strInsert.Replace("UPDATE shipmethod Set ,", "UPDATE shipmethod Set ")
                         If _tmpShipMethod.UserData <> "" Then
                             .Parameters.AddWithValue("@UserData", _tmpShipMethod.UserData)
                             strInsert = strInsert & ",UserData=@UserData"
                         End If
 
-                        If _tmpShipMethod.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", _tmpShipMethod.ListID)
-                            strInsert = strInsert & " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(_tmpShipMethod.ListID, ""))
+                        strInsert = strInsert & " WHERE ListID=@ListID"
 
                         .Connection = oConnMySQL
                         .CommandType = CommandType.Text
@@ -994,7 +1001,7 @@ Public Class ShipMethods
                             strColumns = strColumns & ",UserData"
                             strValues = strValues & ",@UserData"
                         End If
-                        strInsert = strInsert & strColumns & " ) VALUES ( " & strValues & " )"
+                        strInsert = strInsert & strColumns.TrimStart(","c) & " ) VALUES ( " & strValues.TrimStart(","c) & " )"
                         .Connection = oConnMySQL
                         .CommandType = CommandType.Text
                         .CommandText = strInsert
@@ -1005,6 +1012,7 @@ Public Class ShipMethods
                 End If
 
             Catch ex As Exception
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 glog.LogEntry(gError, "Error Populating MySQL server db. " & "ListID:" & _tmpShipMethod.ListID & ". " & strInsert & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating MySQL server db", ex.Message, "")
             End Try
@@ -1030,7 +1038,7 @@ Public Class ShipMethods
                 RaiseEvent StatusEvent("Sending to database: ShipMethod")
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
                 'Count records inside Database
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     strSelect = "SELECT COUNT(*) FROM shipmethod WHERE ListID = :ListID"
                     ' ODP.NET binds parameters by position unless BindByName is set, and this code
                     ' never sets it. The Oracle parameters must therefore be added in the order
@@ -1038,6 +1046,7 @@ Public Class ShipMethods
                     commandOracle = New Oracle.ManagedDataAccess.Client.OracleCommand(strSelect, oConnOracle)
                     commandOracle.Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", _tmpShipMethod.ListID))
                     RecordCount = commandOracle.ExecuteScalar
+                    commandOracle.Dispose()
                 End If
 
                 'INSERT OR UPDATE RECORDS
@@ -1077,15 +1086,14 @@ Public Class ShipMethods
                         'LSData
                         .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("LSData", ""))
                         strInsert = strInsert & ",LSData=:LSData"
+                        strInsert = strInsert.Replace("UPDATE shipmethod Set ,", "UPDATE shipmethod Set ")
                         If _tmpShipMethod.UserData <> "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("UserData", _tmpShipMethod.UserData))
                             strInsert = strInsert & ",UserData=:UserData"
                         End If
 
-                        If _tmpShipMethod.ListID <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", _tmpShipMethod.ListID))
-                            strInsert = strInsert & " WHERE ListID=:ListID"
-                        End If
+                        .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", If(_tmpShipMethod.ListID, "")))
+                        strInsert = strInsert & " WHERE ListID=:ListID"
 
                         .Connection = oConnOracle
                         .CommandType = CommandType.Text
@@ -1143,7 +1151,7 @@ Public Class ShipMethods
                             strColumns = strColumns & ",UserData"
                             strValues = strValues & ",:UserData"
                         End If
-                        strInsert = strInsert & strColumns & " ) VALUES ( " & strValues & " )"
+                        strInsert = strInsert & strColumns.TrimStart(","c) & " ) VALUES ( " & strValues.TrimStart(","c) & " )"
                         .Connection = oConnOracle
                         .CommandType = CommandType.Text
                         .CommandText = strInsert
@@ -1154,6 +1162,7 @@ Public Class ShipMethods
                 End If
 
             Catch ex As Exception
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
                 glog.LogEntry(gError, "Error Populating Oracle  db. " & "ListID:" & _tmpShipMethod.ListID & ". " & strInsert & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating Oracle  db", ex.Message, "")
             End Try
