@@ -15,6 +15,8 @@ Public Class Templates
 
 #Region "Public Class Members"
     Public Const TableNameQB As String = "Template"
+    ' Set while RefreshFromQB writes rows, so the existence lookup runs whatever gAppendData holds.
+    Private mRefreshing As Boolean = False
     Public Const TableNameDB As String = "template"
     Public Const EnumTableName As qbTableName = qbTableName.TemplateQuery
     Public Const InsertAllows As Boolean = False
@@ -179,7 +181,9 @@ Public Class Templates
                 ' Unlike Populate, this never clears the table and makes no OpenDatabaseConnection
                 ' call. The connection must already be open, and existing rows are updated by
                 ' ListID.
+                mRefreshing = True
                 SendResponseToDatabase()
+                mRefreshing = False
                 Return True
 
             ElseIf gStatusMessage = "A query request did not find a matching object in QuickBooks" Then 'No new or modified records.
@@ -226,6 +230,7 @@ Public Class Templates
 
         Catch ex As Exception
             glog.LogEntry(gError, "Error Sending Template Response to database. " & ex.Message, gMyName)
+            NewError(TableNameQB, "SendResponseToDatabase", ex.Message, "", Nothing)
         End Try
     End Sub
 
@@ -253,15 +258,17 @@ Public Class Templates
                 RaiseEvent StatusEvent("Sending to database: Template")
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
-                ' The lookup runs only when gSupportUserDataField is set or gAppendData is empty.
-                ' With "del", the table was cleared or rebuilt just before this loop.
-                If gSupportUserDataField Or gAppendData = "" Then 'See if record is already in the database.
+                ' The lookup runs only when gSupportUserDataField is set, gAppendData is empty or a
+                ' refresh is writing. Otherwise, with "del", the table was cleared or rebuilt just
+                ' before this loop.
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then 'See if record is already in the database.
                     sqlQuery = "SELECT COUNT(*) FROM template WHERE ListID = @ListID"
                     commandAccess = New OleDbCommand(sqlQuery, oConnAccess)
                     ' A ListID of Nothing is sent as an empty string, so the parameter always
                     ' carries a value.
                     commandAccess.Parameters.AddWithValue("@ListID", If(LS.ListID, ""))
                     wcRecord = commandAccess.ExecuteScalar
+                    commandAccess.Dispose()
                 End If
 
                 ' ExecuteScalar returns an Object, so this comparison relies on late binding. When
@@ -286,6 +293,7 @@ Public Class Templates
                         '2022 R1.
                         .Parameters.AddWithValue("@LSData", "")
                         sqlInsert &= ",LSData=@LSData"
+                        sqlInsert = sqlInsert.Replace("UPDATE template Set ,", "UPDATE template Set ")
 
                         ' WalkTemplateRet never assigns UserData, so this line writes only what
                         ' the Template object holds by default.
@@ -294,7 +302,7 @@ Public Class Templates
                         ' OleDb binds parameters by position, not by name, so they must be added
                         ' in the same order their placeholders appear in the SQL text. ListID goes
                         ' last here because its placeholder sits in the WHERE clause at the end.
-                        If LS.ListID <> "" Then .Parameters.AddWithValue("@ListID", LS.ListID) : sqlInsert &= " WHERE ListID=@ListID"
+                        .Parameters.AddWithValue("@ListID", If(LS.ListID, "")) : sqlInsert &= " WHERE ListID=@ListID"
 
                         .Connection = oConnAccess
                         .CommandType = CommandType.Text
@@ -341,6 +349,7 @@ Public Class Templates
             Catch ex As Exception
                 ' One failing record is logged together with its SQL text, and the loop moves on
                 ' to the next record. A ListID of Nothing concatenates as an empty string.
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
                 glog.LogEntry(gError, "Error Populating Access db. ListID:" & LS.ListID & ". " & sqlInsert & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating Access", ex.Message)
             End Try
@@ -369,11 +378,12 @@ Public Class Templates
                 RaiseEvent StatusEvent("Sending to database: Template")
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
-                If gSupportUserDataField Or gAppendData = "" Then 'See if record is already in the database.
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then 'See if record is already in the database.
                     sqlQuery = "SELECT COUNT(*) FROM template WHERE ListID = @ListID"
                     commandSQL = New SqlClient.SqlCommand(sqlQuery, oConnSQL)
                     commandSQL.Parameters.AddWithValue("@ListID", If(LS.ListID, ""))
                     wcRecord = commandSQL.ExecuteScalar
+                    commandSQL.Dispose()
                 End If
 
                 If wcRecord > 0 Then 'Update.
@@ -391,10 +401,11 @@ Public Class Templates
                         '2022 R1.
                         .Parameters.AddWithValue("@LSData", "")
                         sqlInsert &= ",LSData=@LSData"
+                        sqlInsert = sqlInsert.Replace("UPDATE template Set ,", "UPDATE template Set ")
 
                         If LS.UserData <> "" Then .Parameters.AddWithValue("@UserData", LS.UserData) : sqlInsert &= ",UserData=@UserData"
 
-                        If LS.ListID <> "" Then .Parameters.AddWithValue("@ListID", LS.ListID) : sqlInsert &= " WHERE ListID=@ListID"
+                        .Parameters.AddWithValue("@ListID", If(LS.ListID, "")) : sqlInsert &= " WHERE ListID=@ListID"
 
                         .Connection = oConnSQL
                         .CommandType = CommandType.Text
@@ -433,6 +444,7 @@ Public Class Templates
                 End If
 
             Catch ex As Exception
+                If commandSQL IsNot Nothing Then commandSQL.Dispose()
                 glog.LogEntry(gError, "Error Populating Sql server db. ListID:" & LS.ListID & ". " & sqlInsert & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating Sql server db", ex.Message)
             End Try
@@ -460,11 +472,12 @@ Public Class Templates
                 RaiseEvent StatusEvent("Sending to database: Template")
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
-                If gSupportUserDataField Or gAppendData = "" Then 'See if record is already in the database.
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then 'See if record is already in the database.
                     sqlQuery = "SELECT COUNT(*) FROM template WHERE ListID = @ListID"
                     commandMySQL = New MySql.Data.MySqlClient.MySqlCommand(sqlQuery, oConnMySQL)
                     commandMySQL.Parameters.AddWithValue("@ListID", If(LS.ListID, ""))
                     wcRecord = commandMySQL.ExecuteScalar
+                    commandMySQL.Dispose()
                 End If
 
                 If wcRecord > 0 Then 'Update.
@@ -482,10 +495,11 @@ Public Class Templates
                         '2022 R1.
                         .Parameters.AddWithValue("@LSData", "")
                         sqlInsert &= ",LSData=@LSData"
+                        sqlInsert = sqlInsert.Replace("UPDATE template Set ,", "UPDATE template Set ")
 
                         If LS.UserData <> "" Then .Parameters.AddWithValue("@UserData", LS.UserData) : sqlInsert &= ",UserData=@UserData"
 
-                        If LS.ListID <> "" Then .Parameters.AddWithValue("@ListID", LS.ListID) : sqlInsert &= " WHERE ListID=@ListID"
+                        .Parameters.AddWithValue("@ListID", If(LS.ListID, "")) : sqlInsert &= " WHERE ListID=@ListID"
 
                         .Connection = oConnMySQL
                         .CommandType = CommandType.Text
@@ -524,6 +538,7 @@ Public Class Templates
                 End If
 
             Catch ex As Exception
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & LS.ListID & ". " & sqlInsert & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating MySQL server db", ex.Message)
             End Try
@@ -551,13 +566,14 @@ Public Class Templates
                 RaiseEvent StatusEvent("Sending to database: Template")
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
-                If gSupportUserDataField Or gAppendData = "" Then 'See if record is already in the database.
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then 'See if record is already in the database.
                     ' Oracle placeholders use a colon prefix, while the parameter objects are
                     ' named without it.
                     sqlQuery = "SELECT COUNT(*) FROM template WHERE ListID = :ListID"
                     commandOracle = New Oracle.ManagedDataAccess.Client.OracleCommand(sqlQuery, oConnOracle)
                     commandOracle.Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", If(LS.ListID, "")))
                     wcRecord = commandOracle.ExecuteScalar
+                    commandOracle.Dispose()
                 End If
 
                 If wcRecord > 0 Then 'Update.
@@ -577,13 +593,14 @@ Public Class Templates
                         '2022 R1.
                         .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("LSData", ""))
                         sqlInsert &= ",LSData=:LSData"
+                        sqlInsert = sqlInsert.Replace("UPDATE template Set ,", "UPDATE template Set ")
 
                         If LS.UserData <> "" Then .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("UserData", LS.UserData)) : sqlInsert &= ",UserData=:UserData"
 
                         ' With ODP.NET's default BindByName of False, Oracle parameters bind by
                         ' position. The order of these Add calls must therefore match the order of
                         ' the placeholders in the SQL text.
-                        If LS.ListID <> "" Then .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", LS.ListID)) : sqlInsert &= " WHERE ListID=:ListID"
+                        .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", If(LS.ListID, ""))) : sqlInsert &= " WHERE ListID=:ListID"
 
                         .Connection = oConnOracle
                         .CommandType = CommandType.Text
@@ -622,6 +639,7 @@ Public Class Templates
                 End If
 
             Catch ex As Exception
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
                 glog.LogEntry(gError, "Error Populating Oracle  db. ListID:" & LS.ListID & ". " & sqlInsert & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating Oracle  db", ex.Message)
             End Try
