@@ -17,6 +17,8 @@ Public Class Termss
     ''' table. The two differ only in case.
     ''' </summary>
     Public Const TableNameQB As String = "Terms"
+    ' Set while RefreshFromQB writes rows, so the existence lookup runs whatever gAppendData holds.
+    Private mRefreshing As Boolean = False
     Public Const TableNameDB As String = "terms"
     Public Const EnumTableName As Enumerations.qbTableName = Enumerations.qbTableName.qbTerms
     ''' <summary>
@@ -225,7 +227,9 @@ Public Class Termss
                     gRecordSent = 0
 
                     ' No OpenDatabaseConnection call precedes this send, unlike in Populate.
+                    mRefreshing = True
                     SendResponseToDatabase()
+                    mRefreshing = False
 
                     ' As in Populate, True only means the records were handed to the database
                     ' layer. Per-row failures and a mid-list cancel still return True.
@@ -311,9 +315,10 @@ Public Class Termss
                     OraclePopulate()
             End Select
         Catch ex As Exception
-            ' An exception that escapes a provider method ends up here. It is logged only, and
-            ' Populate or RefreshFromQB still returns True.
+            ' An exception that escapes a provider method ends up here. It is logged and added to
+            ' the error list, and Populate or RefreshFromQB still returns True.
             glog.LogEntry(gError, "Error Sending Terms Response to database. " & ex.Message, gMyName, False)
+            NewError(TableNameQB, "SendResponseToDatabase", ex.Message, "", Nothing)
         End Try
     End Sub
     ''' <summary>
@@ -341,10 +346,10 @@ Public Class Termss
                 query = ""
                 RaiseEvent StatusEvent("Sending to database: Terms")
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
-                ' The existence check runs only when user-data support is on or gAppendData is
-                ' empty. When neither holds, the query is skipped and the branch below uses the
+                ' The existence check runs only when user-data support is on, gAppendData is
+                ' empty or a refresh is writing. When none holds, the query is skipped and the branch below uses the
                 ' value recCount already has.
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     'See of primary key exists
                     queryCount = "SELECT COUNT(*) FROM terms WHERE ListID = @ListID"
                     commandAccess = New OleDb.OleDbCommand(queryCount, oConnAccess)
@@ -352,6 +357,7 @@ Public Class Termss
                     ' stored with an empty ListID.
                     commandAccess.Parameters.AddWithValue("@ListID", If(l_Terms.ListID, ""))
                     recCount = commandAccess.ExecuteScalar
+                    commandAccess.Dispose()
                 End If
                 ' ExecuteScalar returns a different numeric type for each provider, so recCount is
                 ' an Object and this comparison is late bound. Any positive count means the ListID
@@ -382,15 +388,14 @@ Public Class Termss
                         ' Inserts do not set it.
                         .Parameters.AddWithValue("@LSData", "")
                         query &= ",LSData=@LSData"
+                        query = query.Replace("UPDATE terms Set ,", "UPDATE terms Set ")
                         If l_Terms.UserData <> "" Then
                             .Parameters.AddWithValue("@UserData", l_Terms.UserData)
                             query &= ",UserData=@UserData"
                         End If
 
-                        If l_Terms.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", l_Terms.ListID)
-                            query &= " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(l_Terms.ListID, ""))
+                        query &= " WHERE ListID=@ListID"
                         .Connection = oConnAccess
                         .CommandType = CommandType.Text
                         .CommandText = query
@@ -451,6 +456,7 @@ Public Class Termss
                     ' the same value as the parent's.
                     commandAccess.Parameters.AddWithValue("@ListID", If(l_Terms.dateDrivenTerms.ListID, ""))
                     recCount = commandAccess.ExecuteScalar
+                    commandAccess.Dispose()
 
                     If recCount > 0 Then
                         query = "UPDATE datedriventerms Set "
@@ -500,20 +506,19 @@ Public Class Termss
                                 query &= ",DiscountDayOfMonth=@DiscountDayOfMonth"
                             End If
                             If l_Terms.dateDrivenTerms.DiscountPct <> "" Then
-                                ' Convert.ToDecimal parses with the current culture. "10.5" gives
-                                ' 10.5 where "." is the decimal separator.
-                                .Parameters.AddWithValue("@DiscountPct", Convert.ToDecimal(l_Terms.dateDrivenTerms.DiscountPct))
+                                ' Convert.ToDecimal parses with the invariant culture. "10.5" gives
+                                ' 10.5 on any machine.
+                                .Parameters.AddWithValue("@DiscountPct", Convert.ToDecimal(l_Terms.dateDrivenTerms.DiscountPct, Globalization.CultureInfo.InvariantCulture))
                                 query &= ",DiscountPct=@DiscountPct"
                             End If
                             ' As in the terms update, LSData is cleared on every update of an
                             ' existing row.
                             .Parameters.AddWithValue("@LSData", "")
                             query &= ",LSData=@LSData"
+                            query = query.Replace("UPDATE datedriventerms Set ,", "UPDATE datedriventerms Set ")
 
-                            If l_Terms.dateDrivenTerms.ListID <> "" Then
-                                .Parameters.AddWithValue("@ListID", l_Terms.dateDrivenTerms.ListID)
-                                query &= " WHERE ListID=@ListID"
-                            End If
+                            .Parameters.AddWithValue("@ListID", If(l_Terms.dateDrivenTerms.ListID, ""))
+                            query &= " WHERE ListID=@ListID"
                             .Connection = oConnAccess
                             .CommandType = CommandType.Text
                             .CommandText = query
@@ -574,7 +579,7 @@ Public Class Termss
                                 queryValues &= ",@DiscountDayOfMonth"
                             End If
                             If l_Terms.dateDrivenTerms.DiscountPct <> "" Then
-                                .Parameters.AddWithValue("@DiscountPct", Convert.ToDecimal(l_Terms.dateDrivenTerms.DiscountPct))
+                                .Parameters.AddWithValue("@DiscountPct", Convert.ToDecimal(l_Terms.dateDrivenTerms.DiscountPct, Globalization.CultureInfo.InvariantCulture))
                                 queryColumns &= ",DiscountPct"
                                 queryValues &= ",@DiscountPct"
                             End If
@@ -596,6 +601,7 @@ Public Class Termss
                     ' XML node.
                     commandAccess.Parameters.AddWithValue("@ListID", If(l_Terms.standardTerms.ListID, ""))
                     recCount = commandAccess.ExecuteScalar
+                    commandAccess.Dispose()
 
                     If recCount > 0 Then
                         query = "UPDATE standardterms Set "
@@ -631,16 +637,15 @@ Public Class Termss
                                 query &= ",StdDiscountDays=@StdDiscountDays"
                             End If
                             If l_Terms.standardTerms.DiscountPct <> "" Then
-                                .Parameters.AddWithValue("@DiscountPct", Convert.ToDecimal(l_Terms.standardTerms.DiscountPct))
+                                .Parameters.AddWithValue("@DiscountPct", Convert.ToDecimal(l_Terms.standardTerms.DiscountPct, Globalization.CultureInfo.InvariantCulture))
                                 query &= ",DiscountPct=@DiscountPct"
                             End If
                             .Parameters.AddWithValue("@LSData", "")
                             query &= ",LSData=@LSData"
+                            query = query.Replace("UPDATE standardterms Set ,", "UPDATE standardterms Set ")
 
-                            If l_Terms.standardTerms.ListID <> "" Then
-                                .Parameters.AddWithValue("@ListID", l_Terms.standardTerms.ListID)
-                                query &= " WHERE ListID=@ListID"
-                            End If
+                            .Parameters.AddWithValue("@ListID", If(l_Terms.standardTerms.ListID, ""))
+                            query &= " WHERE ListID=@ListID"
                             .Connection = oConnAccess
                             .CommandType = CommandType.Text
                             .CommandText = query
@@ -696,7 +701,7 @@ Public Class Termss
                                 queryValues &= ",@StdDiscountDays"
                             End If
                             If l_Terms.standardTerms.DiscountPct <> "" Then
-                                .Parameters.AddWithValue("@DiscountPct", Convert.ToDecimal(l_Terms.standardTerms.DiscountPct))
+                                .Parameters.AddWithValue("@DiscountPct", Convert.ToDecimal(l_Terms.standardTerms.DiscountPct, Globalization.CultureInfo.InvariantCulture))
                                 queryColumns &= ",DiscountPct"
                                 queryValues &= ",@DiscountPct"
                             End If
@@ -714,6 +719,7 @@ Public Class Termss
             Catch ex As Exception
                 ' This catch is per record. A failed statement is logged along with the query text
                 ' that was being built, and the loop continues with the next term.
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
                 glog.LogEntry(gError, "Error Populating Access db. ListID:" & l_Terms.ListID & ". " & query & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating Access", ex.Message, "", Nothing)
             End Try
@@ -741,7 +747,7 @@ Public Class Termss
                 query = ""
                 RaiseEvent StatusEvent("Sending to database: Terms")
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     'See of primary key exists
                     queryCount = "SELECT COUNT(*) FROM terms WHERE ListID = @ListID"
                     commandSQL = New SqlClient.SqlCommand(queryCount, oConnSQL)
@@ -749,6 +755,7 @@ Public Class Termss
                     ' value.
                     commandSQL.Parameters.AddWithValue("@ListID", If(l_Terms.ListID, ""))
                     recCount = commandSQL.ExecuteScalar
+                    commandSQL.Dispose()
                 End If
                 ' recCount is an Object compared through late binding, because the scalar type
                 ' depends on the provider. A positive count means update, otherwise insert.
@@ -767,15 +774,14 @@ Public Class Termss
                         End If
                         .Parameters.AddWithValue("@LSData", "")
                         query &= ",LSData=@LSData"
+                        query = query.Replace("UPDATE terms Set ,", "UPDATE terms Set ")
                         If l_Terms.UserData <> "" Then
                             .Parameters.AddWithValue("@UserData", l_Terms.UserData)
                             query &= ",UserData=@UserData"
                         End If
 
-                        If l_Terms.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", l_Terms.ListID)
-                            query &= " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(l_Terms.ListID, ""))
+                        query &= " WHERE ListID=@ListID"
                         .Connection = oConnSQL
                         .CommandType = CommandType.Text
                         .CommandText = query
@@ -825,6 +831,7 @@ Public Class Termss
                     commandSQL = New SqlClient.SqlCommand(queryCount, oConnSQL)
                     commandSQL.Parameters.AddWithValue("@ListID", If(l_Terms.dateDrivenTerms.ListID, ""))
                     recCount = commandSQL.ExecuteScalar
+                    commandSQL.Dispose()
 
                     If recCount > 0 Then
                         query = "UPDATE datedriventerms Set "
@@ -864,16 +871,15 @@ Public Class Termss
                                 query &= ",DiscountDayOfMonth=@DiscountDayOfMonth"
                             End If
                             If l_Terms.dateDrivenTerms.DiscountPct <> "" Then
-                                .Parameters.AddWithValue("@DiscountPct", Convert.ToDecimal(l_Terms.dateDrivenTerms.DiscountPct))
+                                .Parameters.AddWithValue("@DiscountPct", Convert.ToDecimal(l_Terms.dateDrivenTerms.DiscountPct, Globalization.CultureInfo.InvariantCulture))
                                 query &= ",DiscountPct=@DiscountPct"
                             End If
                             .Parameters.AddWithValue("@LSData", "")
                             query &= ",LSData=@LSData"
+                            query = query.Replace("UPDATE datedriventerms Set ,", "UPDATE datedriventerms Set ")
 
-                            If l_Terms.dateDrivenTerms.ListID <> "" Then
-                                .Parameters.AddWithValue("@ListID", l_Terms.dateDrivenTerms.ListID)
-                                query &= " WHERE ListID=@ListID"
-                            End If
+                            .Parameters.AddWithValue("@ListID", If(l_Terms.dateDrivenTerms.ListID, ""))
+                            query &= " WHERE ListID=@ListID"
                             .Connection = oConnSQL
                             .CommandType = CommandType.Text
                             .CommandText = query
@@ -934,7 +940,7 @@ Public Class Termss
                                 queryValues &= ",@DiscountDayOfMonth"
                             End If
                             If l_Terms.dateDrivenTerms.DiscountPct <> "" Then
-                                .Parameters.AddWithValue("@DiscountPct", Convert.ToDecimal(l_Terms.dateDrivenTerms.DiscountPct))
+                                .Parameters.AddWithValue("@DiscountPct", Convert.ToDecimal(l_Terms.dateDrivenTerms.DiscountPct, Globalization.CultureInfo.InvariantCulture))
                                 queryColumns &= ",DiscountPct"
                                 queryValues &= ",@DiscountPct"
                             End If
@@ -954,6 +960,7 @@ Public Class Termss
                     commandSQL = New SqlClient.SqlCommand(queryCount, oConnSQL)
                     commandSQL.Parameters.AddWithValue("@ListID", If(l_Terms.standardTerms.ListID, ""))
                     recCount = commandSQL.ExecuteScalar
+                    commandSQL.Dispose()
 
                     If recCount > 0 Then
                         query = "UPDATE standardterms Set "
@@ -989,16 +996,15 @@ Public Class Termss
                                 query &= ",StdDiscountDays=@StdDiscountDays"
                             End If
                             If l_Terms.standardTerms.DiscountPct <> "" Then
-                                .Parameters.AddWithValue("@DiscountPct", Convert.ToDecimal(l_Terms.standardTerms.DiscountPct))
+                                .Parameters.AddWithValue("@DiscountPct", Convert.ToDecimal(l_Terms.standardTerms.DiscountPct, Globalization.CultureInfo.InvariantCulture))
                                 query &= ",DiscountPct=@DiscountPct"
                             End If
                             .Parameters.AddWithValue("@LSData", "")
                             query &= ",LSData=@LSData"
+                            query = query.Replace("UPDATE standardterms Set ,", "UPDATE standardterms Set ")
 
-                            If l_Terms.standardTerms.ListID <> "" Then
-                                .Parameters.AddWithValue("@ListID", l_Terms.standardTerms.ListID)
-                                query &= " WHERE ListID=@ListID"
-                            End If
+                            .Parameters.AddWithValue("@ListID", If(l_Terms.standardTerms.ListID, ""))
+                            query &= " WHERE ListID=@ListID"
                             .Connection = oConnSQL
                             .CommandType = CommandType.Text
                             .CommandText = query
@@ -1054,7 +1060,7 @@ Public Class Termss
                                 queryValues &= ",@StdDiscountDays"
                             End If
                             If l_Terms.standardTerms.DiscountPct <> "" Then
-                                .Parameters.AddWithValue("@DiscountPct", Convert.ToDecimal(l_Terms.standardTerms.DiscountPct))
+                                .Parameters.AddWithValue("@DiscountPct", Convert.ToDecimal(l_Terms.standardTerms.DiscountPct, Globalization.CultureInfo.InvariantCulture))
                                 queryColumns &= ",DiscountPct"
                                 queryValues &= ",@DiscountPct"
                             End If
@@ -1072,6 +1078,7 @@ Public Class Termss
             Catch ex As Exception
                 ' Per-record catch: the failing record and its query text are logged, and the loop
                 ' continues with the next term.
+                If commandSQL IsNot Nothing Then commandSQL.Dispose()
                 glog.LogEntry(gError, "Error Populating Sql server db. ListID:" & l_Terms.ListID & ". " & query & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
             End Try
@@ -1098,7 +1105,7 @@ Public Class Termss
                 query = ""
                 RaiseEvent StatusEvent("Sending to database: Terms")
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     'See of primary key exists
                     queryCount = "SELECT COUNT(*) FROM terms WHERE ListID = @ListID"
                     commandMySQL = New MySql.Data.MySqlClient.MySqlCommand(queryCount, oConnMySQL)
@@ -1106,6 +1113,7 @@ Public Class Termss
                     ' value.
                     commandMySQL.Parameters.AddWithValue("@ListID", If(l_Terms.ListID, ""))
                     recCount = commandMySQL.ExecuteScalar
+                    commandMySQL.Dispose()
                 End If
                 ' MySQL returns COUNT(*) as a 64-bit value. The late-bound comparison still works
                 ' because recCount is an Object.
@@ -1124,15 +1132,14 @@ Public Class Termss
                         End If
                         .Parameters.AddWithValue("@LSData", "")
                         query &= ",LSData=@LSData"
+                        query = query.Replace("UPDATE terms Set ,", "UPDATE terms Set ")
                         If l_Terms.UserData <> "" Then
                             .Parameters.AddWithValue("@UserData", l_Terms.UserData)
                             query &= ",UserData=@UserData"
                         End If
 
-                        If l_Terms.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", l_Terms.ListID)
-                            query &= " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(l_Terms.ListID, ""))
+                        query &= " WHERE ListID=@ListID"
                         .Connection = oConnMySQL
                         .CommandType = CommandType.Text
                         .CommandText = query
@@ -1184,6 +1191,7 @@ Public Class Termss
                     commandMySQL = New MySql.Data.MySqlClient.MySqlCommand(queryCount, oConnMySQL)
                     commandMySQL.Parameters.AddWithValue("@ListID", If(l_Terms.dateDrivenTerms.ListID, ""))
                     recCount = commandMySQL.ExecuteScalar
+                    commandMySQL.Dispose()
 
                     If recCount > 0 Then
                         query = "UPDATE datedriventerms Set "
@@ -1223,16 +1231,15 @@ Public Class Termss
                                 query &= ",DiscountDayOfMonth=@DiscountDayOfMonth"
                             End If
                             If l_Terms.dateDrivenTerms.DiscountPct <> "" Then
-                                .Parameters.AddWithValue("@DiscountPct", Convert.ToDecimal(l_Terms.dateDrivenTerms.DiscountPct))
+                                .Parameters.AddWithValue("@DiscountPct", Convert.ToDecimal(l_Terms.dateDrivenTerms.DiscountPct, Globalization.CultureInfo.InvariantCulture))
                                 query &= ",DiscountPct=@DiscountPct"
                             End If
                             .Parameters.AddWithValue("@LSData", "")
                             query &= ",LSData=@LSData"
+                            query = query.Replace("UPDATE datedriventerms Set ,", "UPDATE datedriventerms Set ")
 
-                            If l_Terms.dateDrivenTerms.ListID <> "" Then
-                                .Parameters.AddWithValue("@ListID", l_Terms.dateDrivenTerms.ListID)
-                                query &= " WHERE ListID=@ListID"
-                            End If
+                            .Parameters.AddWithValue("@ListID", If(l_Terms.dateDrivenTerms.ListID, ""))
+                            query &= " WHERE ListID=@ListID"
                             .Connection = oConnMySQL
                             .CommandType = CommandType.Text
                             .CommandText = query
@@ -1293,7 +1300,7 @@ Public Class Termss
                                 queryValues &= ",@DiscountDayOfMonth"
                             End If
                             If l_Terms.dateDrivenTerms.DiscountPct <> "" Then
-                                .Parameters.AddWithValue("@DiscountPct", Convert.ToDecimal(l_Terms.dateDrivenTerms.DiscountPct))
+                                .Parameters.AddWithValue("@DiscountPct", Convert.ToDecimal(l_Terms.dateDrivenTerms.DiscountPct, Globalization.CultureInfo.InvariantCulture))
                                 queryColumns &= ",DiscountPct"
                                 queryValues &= ",@DiscountPct"
                             End If
@@ -1313,6 +1320,7 @@ Public Class Termss
                     commandMySQL = New MySql.Data.MySqlClient.MySqlCommand(queryCount, oConnMySQL)
                     commandMySQL.Parameters.AddWithValue("@ListID", If(l_Terms.standardTerms.ListID, ""))
                     recCount = commandMySQL.ExecuteScalar
+                    commandMySQL.Dispose()
 
                     If recCount > 0 Then
                         query = "UPDATE standardterms Set "
@@ -1348,16 +1356,15 @@ Public Class Termss
                                 query &= ",StdDiscountDays=@StdDiscountDays"
                             End If
                             If l_Terms.standardTerms.DiscountPct <> "" Then
-                                .Parameters.AddWithValue("@DiscountPct", Convert.ToDecimal(l_Terms.standardTerms.DiscountPct))
+                                .Parameters.AddWithValue("@DiscountPct", Convert.ToDecimal(l_Terms.standardTerms.DiscountPct, Globalization.CultureInfo.InvariantCulture))
                                 query &= ",DiscountPct=@DiscountPct"
                             End If
                             .Parameters.AddWithValue("@LSData", "")
                             query &= ",LSData=@LSData"
+                            query = query.Replace("UPDATE standardterms Set ,", "UPDATE standardterms Set ")
 
-                            If l_Terms.standardTerms.ListID <> "" Then
-                                .Parameters.AddWithValue("@ListID", l_Terms.standardTerms.ListID)
-                                query &= " WHERE ListID=@ListID"
-                            End If
+                            .Parameters.AddWithValue("@ListID", If(l_Terms.standardTerms.ListID, ""))
+                            query &= " WHERE ListID=@ListID"
                             .Connection = oConnMySQL
                             .CommandType = CommandType.Text
                             .CommandText = query
@@ -1413,7 +1420,7 @@ Public Class Termss
                                 queryValues &= ",@StdDiscountDays"
                             End If
                             If l_Terms.standardTerms.DiscountPct <> "" Then
-                                .Parameters.AddWithValue("@DiscountPct", Convert.ToDecimal(l_Terms.standardTerms.DiscountPct))
+                                .Parameters.AddWithValue("@DiscountPct", Convert.ToDecimal(l_Terms.standardTerms.DiscountPct, Globalization.CultureInfo.InvariantCulture))
                                 queryColumns &= ",DiscountPct"
                                 queryValues &= ",@DiscountPct"
                             End If
@@ -1431,6 +1438,7 @@ Public Class Termss
             Catch ex As Exception
                 ' Per-record catch: one bad record does not stop the rest. The query text built so
                 ' far is included in the log.
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & l_Terms.ListID & ". " & query & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
             End Try
@@ -1458,7 +1466,7 @@ Public Class Termss
                 query = ""
                 RaiseEvent StatusEvent("Sending to database: Terms")
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     'See of primary key exists
                     queryCount = "SELECT COUNT(*) FROM terms WHERE ListID = :ListID"
                     commandOracle = New Oracle.ManagedDataAccess.Client.OracleCommand(queryCount, oConnOracle)
@@ -1466,6 +1474,7 @@ Public Class Termss
                     ' the ":" prefix used in the SQL text.
                     commandOracle.Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", If(l_Terms.ListID, "")))
                     recCount = commandOracle.ExecuteScalar
+                    commandOracle.Dispose()
                 End If
                 ' ODP.NET returns COUNT(*) as a decimal type. The late-bound comparison still
                 ' treats any positive count as an existing row.
@@ -1488,15 +1497,14 @@ Public Class Termss
                         End If
                         .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("LSData", ""))
                         query &= ",LSData=:LSData"
+                        query = query.Replace("UPDATE terms Set ,", "UPDATE terms Set ")
                         If l_Terms.UserData <> "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("UserData", l_Terms.UserData))
                             query &= ",UserData=:UserData"
                         End If
 
-                        If l_Terms.ListID <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", l_Terms.ListID))
-                            query &= " WHERE ListID=:ListID"
-                        End If
+                        .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", If(l_Terms.ListID, "")))
+                        query &= " WHERE ListID=:ListID"
                         .Connection = oConnOracle
                         .CommandType = CommandType.Text
                         .CommandText = query
@@ -1548,6 +1556,7 @@ Public Class Termss
                     commandOracle = New Oracle.ManagedDataAccess.Client.OracleCommand(queryCount, oConnOracle)
                     commandOracle.Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", If(l_Terms.dateDrivenTerms.ListID, "")))
                     recCount = commandOracle.ExecuteScalar
+                    commandOracle.Dispose()
 
                     If recCount > 0 Then
                         query = "UPDATE datedriventerms Set "
@@ -1590,16 +1599,15 @@ Public Class Termss
                                 query &= ",DiscountDayOfMonth=:DiscountDayOfMonth"
                             End If
                             If l_Terms.dateDrivenTerms.DiscountPct <> "" Then
-                                .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("DiscountPct", Convert.ToDecimal(l_Terms.dateDrivenTerms.DiscountPct)))
+                                .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("DiscountPct", Convert.ToDecimal(l_Terms.dateDrivenTerms.DiscountPct, Globalization.CultureInfo.InvariantCulture)))
                                 query &= ",DiscountPct=:DiscountPct"
                             End If
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("LSData", ""))
                             query &= ",LSData=:LSData"
+                            query = query.Replace("UPDATE datedriventerms Set ,", "UPDATE datedriventerms Set ")
 
-                            If l_Terms.dateDrivenTerms.ListID <> "" Then
-                                .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", l_Terms.dateDrivenTerms.ListID))
-                                query &= " WHERE ListID=:ListID"
-                            End If
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", If(l_Terms.dateDrivenTerms.ListID, "")))
+                            query &= " WHERE ListID=:ListID"
                             .Connection = oConnOracle
                             .CommandType = CommandType.Text
                             .CommandText = query
@@ -1662,7 +1670,7 @@ Public Class Termss
                                 queryValues &= ",:DiscountDayOfMonth"
                             End If
                             If l_Terms.dateDrivenTerms.DiscountPct <> "" Then
-                                .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("DiscountPct", Convert.ToDecimal(l_Terms.dateDrivenTerms.DiscountPct)))
+                                .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("DiscountPct", Convert.ToDecimal(l_Terms.dateDrivenTerms.DiscountPct, Globalization.CultureInfo.InvariantCulture)))
                                 queryColumns &= ",DiscountPct"
                                 queryValues &= ",:DiscountPct"
                             End If
@@ -1682,6 +1690,7 @@ Public Class Termss
                     commandOracle = New Oracle.ManagedDataAccess.Client.OracleCommand(queryCount, oConnOracle)
                     commandOracle.Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", If(l_Terms.standardTerms.ListID, "")))
                     recCount = commandOracle.ExecuteScalar
+                    commandOracle.Dispose()
 
                     If recCount > 0 Then
                         query = "UPDATE standardterms Set "
@@ -1717,16 +1726,15 @@ Public Class Termss
                                 query &= ",StdDiscountDays=:StdDiscountDays"
                             End If
                             If l_Terms.standardTerms.DiscountPct <> "" Then
-                                .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("DiscountPct", Convert.ToDecimal(l_Terms.standardTerms.DiscountPct)))
+                                .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("DiscountPct", Convert.ToDecimal(l_Terms.standardTerms.DiscountPct, Globalization.CultureInfo.InvariantCulture)))
                                 query &= ",DiscountPct=:DiscountPct"
                             End If
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("LSData", ""))
                             query &= ",LSData=:LSData"
+                            query = query.Replace("UPDATE standardterms Set ,", "UPDATE standardterms Set ")
 
-                            If l_Terms.standardTerms.ListID <> "" Then
-                                .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", l_Terms.standardTerms.ListID))
-                                query &= " WHERE ListID=:ListID"
-                            End If
+                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", If(l_Terms.standardTerms.ListID, "")))
+                            query &= " WHERE ListID=:ListID"
                             .Connection = oConnOracle
                             .CommandType = CommandType.Text
                             .CommandText = query
@@ -1782,7 +1790,7 @@ Public Class Termss
                                 queryValues &= ",:StdDiscountDays"
                             End If
                             If l_Terms.standardTerms.DiscountPct <> "" Then
-                                .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("DiscountPct", Convert.ToDecimal(l_Terms.standardTerms.DiscountPct)))
+                                .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("DiscountPct", Convert.ToDecimal(l_Terms.standardTerms.DiscountPct, Globalization.CultureInfo.InvariantCulture)))
                                 queryColumns &= ",DiscountPct"
                                 queryValues &= ",:DiscountPct"
                             End If
@@ -1800,6 +1808,7 @@ Public Class Termss
             Catch ex As Exception
                 ' Per-record catch: the failure is logged with the ListID and the query text, and
                 ' the loop moves on to the next term.
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
                 glog.LogEntry(gError, "Error Populating Oracle   db. ListID:" & l_Terms.ListID & ". " & query & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating Oracle   db", ex.Message, "", Nothing)
             End Try
