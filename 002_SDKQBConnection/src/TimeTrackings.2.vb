@@ -254,7 +254,7 @@ Optional ByRef errorMsg As String = "") As List(Of TimeTracking)
 
             Dim _EntityNames As New List(Of String)
             If Not IsNothing(ListIDs) Then
-                _EntityNames = ListIDs
+                _EntityNames = New List(Of String)(ListIDs)
             End If
             ' The single ListID is appended after any entries from ListIDs, so it is sent
             ' last.
@@ -357,7 +357,7 @@ Optional ByRef errorMsg As String = "") As List(Of TimeTracking)
 
             Dim _EntityNames As New List(Of String)
             If Not IsNothing(FullNames) Then
-                _EntityNames = FullNames
+                _EntityNames = New List(Of String)(FullNames)
             End If
             ' The single FullName is appended after any entries from FullNames, so it is sent
             ' last.

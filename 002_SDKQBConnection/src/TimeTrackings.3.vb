@@ -29,10 +29,8 @@ Partial Public Class TimeTrackings
             Dim tempTimeTrackingParsedList As New List(Of TimeTracking)
             Dim requestID As Integer = 1
             Dim tempTimeTrackingList As List(Of TimeTracking) = New List(Of TimeTracking)()
-            ' The caller's list is used as it is, not copied, so a single _timeTracking passed
-            ' with it is appended to the caller's own list.
             If Not IsNothing(_timeTrackingList) Then
-                tempTimeTrackingList = _timeTrackingList
+                tempTimeTrackingList = New List(Of TimeTracking)(_timeTrackingList)
             End If
             If Not IsNothing(_timeTracking) Then tempTimeTrackingList.Add(_timeTracking)
 
@@ -393,6 +391,7 @@ Partial Public Class TimeTrackings
     ''' </summary>
     Private Function PopulateBlockMultiThreat()
         Dim TotalRecord As Integer = gtotalRecord
+        Dim TaskQbAccess As Threading.Thread = Nothing
         Try
             mResponseQueue = New Queue(Of String)
             mRecordCount = 0
@@ -405,7 +404,7 @@ Partial Public Class TimeTrackings
                 Return False
             End If
 
-            Dim TaskQbAccess As Threading.Thread = New Threading.Thread(AddressOf GetRecordsFromQb)
+            TaskQbAccess = New Threading.Thread(AddressOf GetRecordsFromQb)
             TaskQbAccess.Start()
 
             If gAppendData = "del" And gCreateTablesFromScratch Then
@@ -416,6 +415,7 @@ Partial Public Class TimeTrackings
 
             If Not OpenDatabaseConnection() Then
                 glog.LogEntry(gError, "Error Populating TimeTracking Table. NO database connection.", gMyName, False)
+                TaskQbAccess.Abort()
                 RaiseEvent CancelEvent()
                 Return False
             End If
@@ -430,8 +430,16 @@ Partial Public Class TimeTrackings
                     Return False
                 End If
 
-                ' Loops again without waiting until the fetch thread has queued a batch.
+                ' Waits briefly and loops again until the fetch thread has queued a batch. Once the
+                ' fetch thread has ended with nothing left to write, the loop ends; a fetch that
+                ' failed before reading every record ends the load without the end query.
                 If mTimeTrackingParsedQueue.Count = 0 Then
+                    If Not TaskQbAccess.IsAlive AndAlso mTimeTrackingParsedQueue.Count = 0 Then
+                        If mRecordCount >= gtotalRecord Then Exit While
+                        glog.LogEntry(gError, "Populate Block MultiThreat TimeTracking  Table. Fetch stopped before all records were read.", gMyName, False)
+                        Return False
+                    End If
+                    Threading.Thread.Sleep(10)
                     Continue While
                 End If
 
@@ -458,6 +466,7 @@ Partial Public Class TimeTrackings
             Return True
 
         Catch ex As Exception
+            If TaskQbAccess IsNot Nothing Then TaskQbAccess.Abort()
             glog.LogEntry(gError, "Populate Block MultiThreat TimeTracking  Table. " + ex.Message, gMyName, False)
             NewError(TableNameQB, "PopulateBlockMultiThreat", ex.Message, "", Nothing)
             TraceErrorSave(TableNameQB, "")
@@ -493,7 +502,7 @@ Partial Public Class TimeTrackings
                 If gCancel Then
                     Exit Sub
                 End If
-                While mResponseQueue.Count > 10
+                While mTimeTrackingParsedQueue.Count > 10
                     Threading.Thread.Sleep(100)
                 End While
                 GetRecordAndDataStart(TableNameQB, Enumerations.qbTableName.TimeTracking, False, gIteratorID)

@@ -210,6 +210,7 @@ Partial Public Class TimeTrackings
             End Select
         Catch ex As Exception
             glog.LogEntry(gError, "Error Sending TimeTracking Response to database. " & ex.Message, gMyName)
+            NewError(TableNameQB, "SendResponseToDatabase", ex.Message, "", Nothing)
         End Try
     End Sub
 

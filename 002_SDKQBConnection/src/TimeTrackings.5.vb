@@ -50,6 +50,7 @@ Partial Public Class TimeTrackings
                     ' A Nothing TxnID is looked up as empty text.
                     commandAccess.Parameters.AddWithValue("@TxnID", If(timeTracking.TxnID, ""))
                     vTimeTrackingId = commandAccess.ExecuteScalar()
+                    commandAccess.Dispose()
                 End If
 
                 ' ExecuteScalar returns an Object, so this comparison is late-bound. When the
@@ -116,7 +117,7 @@ Partial Public Class TimeTrackings
                             vSQLStringUpdate = vSQLStringUpdate & ",ItemServiceRef_FullName=@ItemServiceRef_FullName"
                         End If
                         If timeTracking.Rate <> "" Then
-                            .Parameters.AddWithValue("@Rate", Convert.ToDecimal(timeTracking.Rate))
+                            .Parameters.AddWithValue("@Rate", Convert.ToDecimal(timeTracking.Rate, Globalization.CultureInfo.InvariantCulture))
                             vSQLStringUpdate = vSQLStringUpdate & ",Rate=@Rate"
                         End If
                         If timeTracking.Duration <> "" Then
@@ -166,6 +167,7 @@ Partial Public Class TimeTrackings
                         ' insert path never writes it.
                         .Parameters.AddWithValue("@LSData", "")
                         vSQLStringUpdate = vSQLStringUpdate & ",LSData=@LSData"
+                        vSQLStringUpdate = vSQLStringUpdate.Replace("UPDATE timetracking Set ,", "UPDATE timetracking Set ")
                         If timeTracking.UserData <> "" Then
                             .Parameters.AddWithValue("@UserData", timeTracking.UserData)
                             vSQLStringUpdate = vSQLStringUpdate & ",UserData=@UserData"
@@ -174,10 +176,8 @@ Partial Public Class TimeTrackings
                         ' to line up with the WHERE placeholder that ends the text. Moving any
                         ' AddWithValue call out of step with its clause shifts every value after
                         ' it into the wrong column.
-                        If timeTracking.TxnID <> "" Then
-                            .Parameters.AddWithValue("@TxnID", timeTracking.TxnID)
-                            vSQLStringUpdate = vSQLStringUpdate & " WHERE TxnID=@TxnID"
-                        End If
+                        .Parameters.AddWithValue("@TxnID", If(timeTracking.TxnID, ""))
+                        vSQLStringUpdate = vSQLStringUpdate & " WHERE TxnID=@TxnID"
 
                         .Connection = Module_SDKCore.oConnAccess
                         .CommandType = CommandType.Text
@@ -267,7 +267,7 @@ Partial Public Class TimeTrackings
                             vSQLStringInsertValue = vSQLStringInsertValue & ",@ItemServiceRef_FullName"
                         End If
                         If timeTracking.Rate <> "" Then
-                            .Parameters.AddWithValue("@Rate", Convert.ToDecimal(timeTracking.Rate))
+                            .Parameters.AddWithValue("@Rate", Convert.ToDecimal(timeTracking.Rate, Globalization.CultureInfo.InvariantCulture))
                             vSQLStringInsert = vSQLStringInsert & ",Rate"
                             vSQLStringInsertValue = vSQLStringInsertValue & ",@Rate"
                         End If
@@ -330,7 +330,7 @@ Partial Public Class TimeTrackings
                         ' With only TxnID and Notes set, this gives: INSERT INTO timetracking (
                         ' TxnID,Notes ) VALUES ( @TxnID,@Notes ). Empty fields are left out, so
                         ' those columns take the table's defaults.
-                        vSQLStringUpdate = vSQLStringUpdate & vSQLStringInsert & " ) VALUES ( " & vSQLStringInsertValue & " )"
+                        vSQLStringUpdate = vSQLStringUpdate & vSQLStringInsert.TrimStart(","c) & " ) VALUES ( " & vSQLStringInsertValue.TrimStart(","c) & " )"
 
                         .Connection = Module_SDKCore.oConnAccess
                         .CommandType = CommandType.Text
@@ -345,6 +345,7 @@ Partial Public Class TimeTrackings
                     GlobalVariable.gRowsAdded = GlobalVariable.gRowsAdded + 1
                 End If
             Catch exc As Exception
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
                 ' vSQLStringUpdate holds the UPDATE or INSERT text for whichever branch ran, so
                 ' the log shows the statement that failed.
                 glog.LogEntry(gError, "Error Populating Access db. TxnID:" & timeTracking.TxnID & ". " & vSQLStringUpdate & " " & exc.Message, gMyName, False)

@@ -43,6 +43,7 @@ Partial Public Class TimeTrackings
                     ' fail, so a missing TxnID is sent as an empty string.
                     commandSQL.Parameters.AddWithValue("@TxnID", If(cTimeTracking.TxnID, ""))
                     myExist = commandSQL.ExecuteScalar()
+                    commandSQL.Dispose()
                 End If
                 ' ExecuteScalar returns the COUNT(*) boxed as an Object, and this comparison
                 ' relies on late binding to treat it as a number.
@@ -111,9 +112,9 @@ Partial Public Class TimeTrackings
                             mySQLUp += ",ItemServiceRef_FullName=@ItemServiceRef_FullName"
                         End If
                         If cTimeTracking.Rate <> "" Then
-                            ' Convert.ToDecimal uses the current culture, so the decimal separator
-                            ' in Rate must match it.
-                            .Parameters.AddWithValue("@Rate", Convert.ToDecimal(cTimeTracking.Rate))
+                            ' Convert.ToDecimal uses the invariant culture, so a period is the
+                            ' decimal separator in Rate on any machine.
+                            .Parameters.AddWithValue("@Rate", Convert.ToDecimal(cTimeTracking.Rate, Globalization.CultureInfo.InvariantCulture))
                             mySQLUp += ",Rate=@Rate"
                         End If
                         If cTimeTracking.Duration <> "" Then
@@ -163,15 +164,14 @@ Partial Public Class TimeTrackings
                         ' Inserts do not list LSData at all.
                         .Parameters.AddWithValue("@LSData", "")
                         mySQLUp += ",LSData=@LSData"
+                        mySQLUp = mySQLUp.Replace("UPDATE timetracking Set ,", "UPDATE timetracking Set ")
                         If cTimeTracking.UserData <> "" Then
                             .Parameters.AddWithValue("@UserData", cTimeTracking.UserData)
                             mySQLUp += ",UserData=@UserData"
                         End If
 
-                        If cTimeTracking.TxnID <> "" Then
-                            .Parameters.AddWithValue("@TxnID", cTimeTracking.TxnID)
-                            mySQLUp += " WHERE TxnID=@TxnID"
-                        End If
+                        .Parameters.AddWithValue("@TxnID", If(cTimeTracking.TxnID, ""))
+                        mySQLUp += " WHERE TxnID=@TxnID"
                         ' The command is created without a connection, so it is attached here
                         ' before execution.
                         .Connection = oConnSQL
@@ -253,7 +253,7 @@ Partial Public Class TimeTrackings
                             mySQLValues += ",@ItemServiceRef_FullName"
                         End If
                         If cTimeTracking.Rate <> "" Then
-                            .Parameters.AddWithValue("@Rate", Convert.ToDecimal(cTimeTracking.Rate))
+                            .Parameters.AddWithValue("@Rate", Convert.ToDecimal(cTimeTracking.Rate, Globalization.CultureInfo.InvariantCulture))
                             mySQLFields += ",Rate"
                             mySQLValues += ",@Rate"
                         End If
@@ -314,7 +314,7 @@ Partial Public Class TimeTrackings
                         End If
                         ' Example with TxnID "T1" and Rate "12.5": "INSERT INTO timetracking (
                         ' TxnID,Rate ) VALUES ( @TxnID,@Rate )", with @Rate passed as a Decimal.
-                        mySQLUp = mySQLUp & mySQLFields & " ) VALUES ( " & mySQLValues & " )"
+                        mySQLUp = mySQLUp & mySQLFields.TrimStart(","c) & " ) VALUES ( " & mySQLValues.TrimStart(","c) & " )"
                         .Connection = oConnSQL
                         .CommandType = CommandType.Text
                         .CommandText = mySQLUp
@@ -324,6 +324,7 @@ Partial Public Class TimeTrackings
                     gRowsAdded += 1
                 End If
             Catch ex As Exception
+                If commandSQL IsNot Nothing Then commandSQL.Dispose()
                 ' Both the partly or fully built SQL text and the TxnID are logged. Parameter
                 ' values are not, so the text alone does not show what was sent.
                 glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & cTimeTracking.TxnID & ". " & mySQLUp & " " & ex.Message, gMyName, False)

@@ -45,6 +45,7 @@ Partial Public Class TimeTrackings
                     commandMySQL = New MySqlCommand(commandText, oConnMySQL)
                     commandMySQL.Parameters.AddWithValue("@TxnID", _timeTracking.TxnID)
                     existingKey = commandMySQL.ExecuteScalar()
+                    commandMySQL.Dispose()
                 End If
 
                 ' existingKey is an Object holding the boxed COUNT(*) result, so this comparison
@@ -60,14 +61,15 @@ Partial Public Class TimeTrackings
                         ' leaves that column as it already is in the row rather than clearing it.
                         If _timeTracking.TimeCreated <> "" Then
                             ' Convert.ToDateTime, Integer.Parse, Convert.ToDecimal and
-                            ' Convert.ToBoolean throw on text they cannot read, and dates and
-                            ' numbers are read with the current culture. Such a record drops into
+                            ' Convert.ToBoolean throw on text they cannot read; dates are read with
+                            ' the current culture, decimals with the invariant one. Such a record drops into
                             ' the Catch below and nothing is written for it. Integer.Parse also
                             ' throws above 2147483647. Convert.ToBoolean accepts only "True" or
                             ' "False" in any letter case, not "1" or "0".
                             .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(_timeTracking.TimeCreated))
                             ' This is the only fragment without a leading comma. Every later one
-                            ' begins with a comma and assumes a column is already listed.
+                            ' begins with a comma, which is removed once the list is built when
+                            ' this one is absent.
                             commandText2 = commandText2 & "TimeCreated=@TimeCreated"
                         End If
                         If _timeTracking.TimeModified <> "" Then
@@ -111,7 +113,7 @@ Partial Public Class TimeTrackings
                             commandText2 = commandText2 & ",ItemServiceRef_FullName=@ItemServiceRef_FullName"
                         End If
                         If _timeTracking.Rate <> "" Then
-                            .Parameters.AddWithValue("@Rate", Convert.ToDecimal(_timeTracking.Rate))
+                            .Parameters.AddWithValue("@Rate", Convert.ToDecimal(_timeTracking.Rate, Globalization.CultureInfo.InvariantCulture))
                             commandText2 = commandText2 & ",Rate=@Rate"
                         End If
                         If _timeTracking.Duration <> "" Then
@@ -160,14 +162,13 @@ Partial Public Class TimeTrackings
                         ' whatever the row held. The insert path never sets it.
                         .Parameters.AddWithValue("@LSData", "")
                         commandText2 = commandText2 & ",LSData=@LSData"
+                        commandText2 = commandText2.Replace("UPDATE timetracking Set ,", "UPDATE timetracking Set ")
                         If _timeTracking.UserData <> "" Then
                             .Parameters.AddWithValue("@UserData", _timeTracking.UserData)
                             commandText2 = commandText2 & ",UserData=@UserData"
                         End If
-                        If _timeTracking.TxnID <> "" Then
-                            .Parameters.AddWithValue("@TxnID", _timeTracking.TxnID)
-                            commandText2 = commandText2 & " WHERE TxnID=@TxnID"
-                        End If
+                        .Parameters.AddWithValue("@TxnID", If(_timeTracking.TxnID, ""))
+                        commandText2 = commandText2 & " WHERE TxnID=@TxnID"
                         .Connection = oConnMySQL
                         .CommandType = CommandType.Text
                         .CommandText = commandText2
@@ -249,7 +250,7 @@ Partial Public Class TimeTrackings
                             commandText6 = commandText6 & ",@ItemServiceRef_FullName"
                         End If
                         If _timeTracking.Rate <> "" Then
-                            .Parameters.AddWithValue("@Rate", Convert.ToDecimal(_timeTracking.Rate))
+                            .Parameters.AddWithValue("@Rate", Convert.ToDecimal(_timeTracking.Rate, Globalization.CultureInfo.InvariantCulture))
                             commandText5 = commandText5 & ",Rate"
                             commandText6 = commandText6 & ",@Rate"
                         End If
@@ -310,7 +311,7 @@ Partial Public Class TimeTrackings
                         End If
                         ' With only TxnID and Notes filled, this gives "INSERT INTO timetracking (
                         ' TxnID,Notes ) VALUES ( @TxnID,@Notes )".
-                        commandText2 = commandText2 & commandText5 & " ) VALUES ( " & commandText6 & " )"
+                        commandText2 = commandText2 & commandText5.TrimStart(","c) & " ) VALUES ( " & commandText6.TrimStart(","c) & " )"
                         .Connection = oConnMySQL
                         .CommandType = CommandType.Text
                         .CommandText = commandText2
@@ -320,6 +321,7 @@ Partial Public Class TimeTrackings
                     GlobalVariable.gRowsAdded += 1
                 End If
             Catch ex As Exception
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 ' The logged SQL shows parameter names, not their values, and TxnID identifies the
                 ' record. After logging, the loop goes on with the next record.
                 glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & _timeTracking.TxnID & ". " & commandText2 & " " & ex.Message, gMyName, False)

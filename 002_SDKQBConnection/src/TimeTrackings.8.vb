@@ -47,13 +47,14 @@ Partial Public Class TimeTrackings
                     commandOracle = New OracleCommand(ssqlSel, oConnOracle)
                     commandOracle.Parameters.Add(New OracleParameter("TxnID", objRet.TxnID))
                     flagIfExist = commandOracle.ExecuteScalar()
+                    commandOracle.Dispose()
                 End If
 
                 ' ExecuteScalar returns COUNT(*) as an Object, so this comparison is late-bound.
                 If flagIfExist > 0 Then
 
-                    ' Only the TimeCreated fragment has no leading comma. The SET list is well
-                    ' formed only when TimeCreated is non-empty. With TimeCreated, Notes and TxnID
+                    ' Only the TimeCreated fragment has no leading comma. Without TimeCreated the
+                    ' leading comma is removed once the SET list is built. With TimeCreated, Notes and TxnID
                     ' filled, the text becomes "UPDATE timetracking Set
                     ' TimeCreated=:TimeCreated,Notes=:Notes,LSData=:LSData WHERE TxnID=:TxnID".
                     ssqlUpd = "UPDATE timetracking Set "
@@ -123,10 +124,10 @@ Partial Public Class TimeTrackings
                         End If
 
                         If objRet.Rate <> "" Then
-                            ' Rate is parsed as Decimal with the current culture. Text in a
+                            ' Rate is parsed as Decimal with the invariant culture. Text in a
                             ' different number format throws here, before any SQL runs for this
                             ' entry.
-                            .Parameters.Add(New OracleParameter("Rate", Convert.ToDecimal(objRet.Rate)))
+                            .Parameters.Add(New OracleParameter("Rate", Convert.ToDecimal(objRet.Rate, Globalization.CultureInfo.InvariantCulture)))
                             ssqlUpd = ssqlUpd + ",Rate=:Rate"
                         End If
 
@@ -186,6 +187,7 @@ Partial Public Class TimeTrackings
                         ' Inserts never name this column.
                         .Parameters.Add(New OracleParameter("LSData", ""))
                         ssqlUpd = ssqlUpd + ",LSData=:LSData"
+                        ssqlUpd = ssqlUpd.Replace("UPDATE timetracking Set ,", "UPDATE timetracking Set ")
                         If objRet.UserData <> "" Then
                             .Parameters.Add(New OracleParameter("UserData", objRet.UserData))
                             ssqlUpd = ssqlUpd + ",UserData=:UserData"
@@ -194,10 +196,8 @@ Partial Public Class TimeTrackings
 
                         ' TxnID is bound last because its placeholder sits at the end of the text,
                         ' after every SET fragment.
-                        If objRet.TxnID <> "" Then
-                            .Parameters.Add(New OracleParameter("TxnID", objRet.TxnID))
-                            ssqlUpd = ssqlUpd + " WHERE TxnID=:TxnID"
-                        End If
+                        .Parameters.Add(New OracleParameter("TxnID", If(objRet.TxnID, "")))
+                        ssqlUpd = ssqlUpd + " WHERE TxnID=:TxnID"
 
                         .Connection = oConnOracle
                         .CommandType = CommandType.Text
@@ -220,8 +220,8 @@ Partial Public Class TimeTrackings
                     With commandOracle
                         ' Positional binding applies here too, so each parameter must be added in
                         ' the same order as its column and placeholder. TxnID is the only fragment
-                        ' without a leading comma, so both lists are well formed only when TxnID
-                        ' is non-empty.
+                        ' without a leading comma; without TxnID both lists' leading comma is
+                        ' trimmed when the statement is put together.
                         .Parameters.Clear()
                         If objRet.TxnID <> "" Then
                             .Parameters.Add(New OracleParameter("TxnID", objRet.TxnID))
@@ -296,7 +296,7 @@ Partial Public Class TimeTrackings
                         End If
 
                         If objRet.Rate <> "" Then
-                            .Parameters.Add(New OracleParameter("Rate", Convert.ToDecimal(objRet.Rate)))
+                            .Parameters.Add(New OracleParameter("Rate", Convert.ToDecimal(objRet.Rate, Globalization.CultureInfo.InvariantCulture)))
                             sSQLCmd1 = sSQLCmd1 + ",Rate"
                             sSQLCmd2 = sSQLCmd2 + ",:Rate"
                         End If
@@ -370,7 +370,7 @@ Partial Public Class TimeTrackings
                         ' With only TxnID and Notes filled, this gives "INSERT INTO timetracking (
                         ' TxnID,Notes ) VALUES ( :TxnID,:Notes )". Empty fields are left out, so
                         ' their columns take the table defaults.
-                        ssqlUpd = ssqlUpd + sSQLCmd1 + " ) VALUES ( " + sSQLCmd2 + " )"
+                        ssqlUpd = ssqlUpd + sSQLCmd1.TrimStart(","c) + " ) VALUES ( " + sSQLCmd2.TrimStart(","c) + " )"
 
                         .Connection = oConnOracle
                         .CommandType = CommandType.Text
@@ -384,6 +384,7 @@ Partial Public Class TimeTrackings
                 End If
 
             Catch ex As Exception
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
 
                 ' The logged SQL is whatever text had been built when the error happened. On the
                 ' insert path, before the statement is complete, that is only the "INSERT INTO

@@ -153,7 +153,7 @@ Partial Public Class TimeTrackings
             Else
                 ' The precheck failed, so nothing was sent. The check's error text is recorded in
                 ' place of a reply, keeping the request and response lists paired by TxnID.
-                gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempTimeTracking.TxnID, gXmlBuilder.GetXmlRequest))
+                gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempTimeTracking.TxnID, ""))
                 gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempTimeTracking.TxnID, sError))
 
                 glog.LogEntry(gError, "TimeTracking table. TxnID: " & _tempTimeTracking.TxnID & ". Error . " & sError, gMyName)
@@ -245,7 +245,7 @@ Partial Public Class TimeTrackings
                     RaiseEvent StatusEvent("Error modifying record from QuickBooks...")
                 End If
             Else
-                gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempTimeTracking.TxnID, gXmlBuilder.GetXmlRequest))
+                gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempTimeTracking.TxnID, ""))
                 gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempTimeTracking.TxnID, sError))
 
                 glog.LogEntry(gError, "TimeTracking table. TxnID: " & _tempTimeTracking.TxnID & ". Error . " & sError, gMyName)

@@ -211,7 +211,7 @@ Partial Public Class TimeTrackings
 
             Dim lTxnIDs As New List(Of String)
             If Not IsNothing(TxnIDs) Then
-                lTxnIDs = TxnIDs
+                lTxnIDs = New List(Of String)(TxnIDs)
             End If
             ' An empty string is not Nothing, so it is sent as a TxnID element.
             If Not IsNothing(TxnID) Then
