@@ -31,6 +31,8 @@ Public Class ToDos
     Public Event CancelEvent()
 
     Public Const TableNameQB As String = "ToDo"
+    ' Set while RefreshFromQB writes rows, so the existence lookup runs whatever gAppendData holds.
+    Private mRefreshing As Boolean = False
     Public Const TableNameDB As String = "todo"
     Public Const EnumTableName As Enumerations.qbTableName = Enumerations.qbTableName.ToDo
     ''' <summary>
@@ -198,7 +200,9 @@ Public Class ToDos
                 gtotalRecord = toDoList.Count
                 gRecordSent = 0
 
+                mRefreshing = True
                 SendResponseToDatabase()
+                mRefreshing = False
                 Return True
             ElseIf gStatusMessage = "A query request did not find a matching object in QuickBooks" Then
                 glog.LogEntry(gInfo, "ToDo table records haven't changed since the last populate or refresh ran to the database.", gMyName, False)
@@ -483,7 +487,7 @@ Public Class ToDos
             Else
                 ' The check text is stored as the response, so this failure appears in
                 ' gResponseXmlList alongside the others.
-                gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempToDo.ListID, gXmlBuilder.GetXmlRequest))
+                gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempToDo.ListID, ""))
                 gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempToDo.ListID, flagCheckBeforeSend))
 
                 glog.LogEntry(gError, "ToDo table. ListID: " & _tempToDo.ListID & ". Error . " & flagCheckBeforeSend, gMyName, False)
@@ -573,7 +577,7 @@ Public Class ToDos
                     RaiseEvent StatusEvent("Error modifying record from QuickBooks...")
                 End If
             Else
-                gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempToDo.ListID, gXmlBuilder.GetXmlRequest))
+                gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempToDo.ListID, ""))
                 gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempToDo.ListID, strTxnPriceLevel))
 
                 glog.LogEntry(gError, "ToDo table. ListID: " & _tempToDo.ListID & ". Error . " & strTxnPriceLevel, gMyName, False)
@@ -608,6 +612,7 @@ Public Class ToDos
             End Select
         Catch ex As Exception
             glog.LogEntry(gError, "Error Sending ToDo Response to database. " & ex.Message, gMyName, False)
+            NewError(TableNameQB, "SendResponseToDatabase", ex.Message, "", Nothing)
         End Try
     End Sub
 
@@ -634,10 +639,10 @@ Public Class ToDos
                 RaiseEvent StatusEvent("Sending to database: ToDo")
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
-                ' The existence lookup runs only when gSupportUserDataField is True or gAppendData
-                ' is "". Otherwise count is not refreshed, and the row goes to the INSERT branch
+                ' The existence lookup runs only when gSupportUserDataField is True, gAppendData
+                ' is "" or a refresh is writing. Otherwise count is not refreshed, and the row goes to the INSERT branch
                 ' without a check.
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     cmd = "SELECT COUNT(*) FROM todo WHERE ListID = @ListID"
                     ' OleDb binds parameters by position, not by name, so the AddWithValue calls
                     ' must follow the order in which their placeholders appear in the SQL. Each
@@ -646,6 +651,7 @@ Public Class ToDos
                     commandAccess = New OleDbCommand(cmd, oConnAccess)
                     commandAccess.Parameters.AddWithValue("@ListID", toDoRecord.ListID)
                     count = commandAccess.ExecuteScalar
+                    commandAccess.Dispose()
                 End If
                 If count > 0 Then
                     sqlAP = "UPDATE todo Set "
@@ -731,6 +737,7 @@ Public Class ToDos
                         ' LSData is cleared on every update; the INSERT branches leave it out.
                         .Parameters.AddWithValue("@LSData", "")
                         sqlAP = sqlAP & ",LSData=@LSData"
+                        sqlAP = sqlAP.Replace("UPDATE todo Set ,", "UPDATE todo Set ")
                         ' Records parsed from QuickBooks never carry UserData, because WalkToDoRet
                         ' does not read it. A populate or refresh therefore keeps the UserData
                         ' already stored. AddRecords and ModRecords copy it in from the local row
@@ -739,10 +746,8 @@ Public Class ToDos
                             .Parameters.AddWithValue("@UserData", toDoRecord.UserData)
                             sqlAP = sqlAP & ",UserData=@UserData"
                         End If
-                        If toDoRecord.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", toDoRecord.ListID)
-                            sqlAP = sqlAP & " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(toDoRecord.ListID, ""))
+                        sqlAP = sqlAP & " WHERE ListID=@ListID"
 
                         .Connection = oConnAccess
                         .CommandType = CommandType.Text
@@ -875,6 +880,7 @@ Public Class ToDos
             Catch ex As Exception
                 ' The log line includes the SQL built so far, which shows which columns were
                 ' taken.
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
                 glog.LogEntry(gError, "Error Populating Access db. ListID:" & toDoRecord.ListID & ". " & sqlAP & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating Access", ex.Message, "", Nothing)
                 Continue For
@@ -907,11 +913,12 @@ Public Class ToDos
 
                 ' The lookup rule is the same as in AccessPopulate: when it is skipped, count
                 ' keeps its last value.
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     cmd = "SELECT COUNT(*) FROM todo WHERE ListID = @ListID"
                     commandSQL = New SqlCommand(cmd, oConnSQL)
                     commandSQL.Parameters.AddWithValue("@ListID", toDoRecord.ListID)
                     count = commandSQL.ExecuteScalar
+                    commandSQL.Dispose()
                 End If
                 If count > 0 Then
                     sqlS = "UPDATE todo Set "
@@ -992,14 +999,13 @@ Public Class ToDos
                         End If
                         .Parameters.AddWithValue("@LSData", "")
                         sqlS = sqlS & ",LSData=@LSData"
+                        sqlS = sqlS.Replace("UPDATE todo Set ,", "UPDATE todo Set ")
                         If toDoRecord.UserData <> "" Then
                             .Parameters.AddWithValue("@UserData", toDoRecord.UserData)
                             sqlS = sqlS & ",UserData=@UserData"
                         End If
-                        If toDoRecord.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", toDoRecord.ListID)
-                            sqlS = sqlS & " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(toDoRecord.ListID, ""))
+                        sqlS = sqlS & " WHERE ListID=@ListID"
                         .Connection = oConnSQL
                         .CommandType = CommandType.Text
                         .CommandText = sqlS
@@ -1127,6 +1133,7 @@ Public Class ToDos
                 End If
 
             Catch ex As Exception
+                If commandSQL IsNot Nothing Then commandSQL.Dispose()
                 glog.LogEntry(gError, "Error Populating Sql server db. ListID:" & toDoRecord.ListID & ". " & sqlS & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
                 Continue For
@@ -1159,11 +1166,12 @@ Public Class ToDos
 
                 ' The lookup rule is the same as in AccessPopulate: when it is skipped, count
                 ' keeps its last value.
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     cmd = "SELECT COUNT(*) FROM todo WHERE ListID = @ListID"
                     commandMySQL = New MySqlCommand(cmd, oConnMySQL)
                     commandMySQL.Parameters.AddWithValue("@ListID", toDoRecord.ListID)
                     count = commandMySQL.ExecuteScalar
+                    commandMySQL.Dispose()
                 End If
                 If count > 0 Then
                     sqlM = "UPDATE todo Set "
@@ -1244,14 +1252,13 @@ Public Class ToDos
                         End If
                         .Parameters.AddWithValue("@LSData", "")
                         sqlM = sqlM & ",LSData=@LSData"
+                        sqlM = sqlM.Replace("UPDATE todo Set ,", "UPDATE todo Set ")
                         If toDoRecord.UserData <> "" Then
                             .Parameters.AddWithValue("@UserData", toDoRecord.UserData)
                             sqlM = sqlM & ",UserData=@UserData"
                         End If
-                        If toDoRecord.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", toDoRecord.ListID)
-                            sqlM = sqlM & " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(toDoRecord.ListID, ""))
+                        sqlM = sqlM & " WHERE ListID=@ListID"
                         .Connection = oConnMySQL
                         .CommandType = CommandType.Text
                         .CommandText = sqlM
@@ -1379,6 +1386,7 @@ Public Class ToDos
                 End If
 
             Catch ex As Exception
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & toDoRecord.ListID & ". " & sqlM & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
                 Continue For
@@ -1408,11 +1416,12 @@ Public Class ToDos
 
                 ' The lookup rule is the same as in AccessPopulate: when it is skipped, count
                 ' keeps its last value.
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     cmd = "SELECT COUNT(*) FROM todo WHERE ListID = :ListID"
                     commandOracle = New OracleCommand(cmd, oConnOracle)
                     commandOracle.Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", toDoRecord.ListID))
                     count = commandOracle.ExecuteScalar
+                    commandOracle.Dispose()
                 End If
                 If count > 0 Then
                     sqlO = "UPDATE todo Set "
@@ -1496,14 +1505,13 @@ Public Class ToDos
                         ' LSData is cleared on update here too, and left out of the INSERT.
                         .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("LSData", ""))
                         sqlO = sqlO & ",LSData=:LSData"
+                        sqlO = sqlO.Replace("UPDATE todo Set ,", "UPDATE todo Set ")
                         If toDoRecord.UserData <> "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("UserData", toDoRecord.UserData))
                             sqlO = sqlO & ",UserData=:UserData"
                         End If
-                        If toDoRecord.ListID <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", toDoRecord.ListID))
-                            sqlO = sqlO & " WHERE ListID=:ListID"
-                        End If
+                        .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", If(toDoRecord.ListID, "")))
+                        sqlO = sqlO & " WHERE ListID=:ListID"
                         .Connection = oConnOracle
                         .CommandType = CommandType.Text
                         .CommandText = sqlO
@@ -1632,6 +1640,7 @@ Public Class ToDos
                 End If
 
             Catch ex As Exception
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
                 glog.LogEntry(gError, "Error Populating Oracle  db. ListID:" & toDoRecord.ListID & ". " & sqlO & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating Oracle  db", ex.Message, "", Nothing)
                 Continue For
