@@ -407,10 +407,10 @@ Partial Public Class Transactions
 
             Dim otherEntity As New List(Of qbEntityTypeFilter)
 
-            ' This assigns the caller's own list, not a copy, so the Add below also appends
-            ' EntityType to the list the caller passed in.
+            ' This assigns a copy of the caller's list, so the Add below does not change the
+            ' list the caller passed in.
             If Not IsNothing(EntityTypes) Then
-                otherEntity = EntityTypes
+                otherEntity = New List(Of qbEntityTypeFilter)(EntityTypes)
             End If
 
             ' EntityType is an enum value and is never Nothing, so it is always added. If it is

@@ -49,7 +49,7 @@ Partial Public Class Transactions
 
             Dim iFilterLists As New List(Of String)
             If Not IsNothing(ListIDs) Then
-                iFilterLists = ListIDs
+                iFilterLists = New List(Of String)(ListIDs)
             End If
             ' ListID is added after the ListIDs entries, and a value present in both is sent
             ' twice. If both are Nothing, the loop below writes nothing and
@@ -200,7 +200,7 @@ Partial Public Class Transactions
 
             Dim iFilterLists As New List(Of String)
             If Not IsNothing(FullNames) Then
-                iFilterLists = FullNames
+                iFilterLists = New List(Of String)(FullNames)
             End If
             ' FullName is added after the FullNames entries, and a name present in both is sent
             ' twice. If both are Nothing, TransactionEntityFilter is sent with no FullName inside.

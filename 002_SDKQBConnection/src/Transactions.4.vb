@@ -34,7 +34,7 @@ Partial Public Class Transactions
             Dim newListID = New List(Of String)
             ' Without this and the next line, the account filter has no IDs. A Nothing ListID is
             ' skipped, so only ListIDs are filtered.
-            If Not IsNothing(ListIDs) Then newListID = ListIDs
+            If Not IsNothing(ListIDs) Then newListID = New List(Of String)(ListIDs)
             If Not IsNothing(ListID) Then newListID.Add(ListID)
             gXmlBuilder = New XMLBLDR
             With gXmlBuilder
@@ -131,7 +131,7 @@ Partial Public Class Transactions
                 Return New List(Of Transaction)
             End If
             Dim newFullNames = New List(Of String)
-            If Not IsNothing(FullNames) Then newFullNames = FullNames
+            If Not IsNothing(FullNames) Then newFullNames = New List(Of String)(FullNames)
             If Not IsNothing(FullName) Then newFullNames.Add(FullName)
 
             gXmlBuilder = New XMLBLDR

@@ -20,6 +20,7 @@ Partial Public Class Transactions
     Private Function PopulateBlockMultiThreat()
         Dim Response As String = ""
         Dim loopValue As Integer = gtotalRecord
+        Dim t As Thread = Nothing
         Try
             mResponseQueue = New Queue(Of String)
             mRecordCount = 0
@@ -32,7 +33,7 @@ Partial Public Class Transactions
             End If
             ' The thread starts before the table is cleared or recreated, so the QuickBooks query
             ' overlaps the database preparation.
-            Dim t As New Thread(AddressOf GetRecordsFromQb)
+            t = New Thread(AddressOf GetRecordsFromQb)
             'start the thread which get the data from quickbook.
             t.Start()
 
@@ -46,6 +47,7 @@ Partial Public Class Transactions
 
             If Not OpenDatabaseConnection() Then
                 glog.LogEntry(gError, "Error Populating Transaction Table. NO database connection.", gMyName, False)
+                t.Abort()
                 RaiseEvent CancelEvent()
                 Return False
             End If
@@ -61,7 +63,18 @@ Partial Public Class Transactions
                         RaiseEvent CancelEvent()
                         Return False
                     End If
+                    If mTransactionParsedQueue.Count = 0 Then
+                        If Not t.IsAlive AndAlso mTransactionParsedQueue.Count = 0 Then Exit Do
+                        Thread.Sleep(10)
+                    End If
                 Loop While mTransactionParsedQueue.Count = 0
+                ' The producer has ended with nothing left to write: the load ends, without the
+                ' end query when the producer failed before reading every record.
+                If mTransactionParsedQueue.Count = 0 Then
+                    If mRecordCount >= gtotalRecord Then Exit Do
+                    glog.LogEntry(gError, "Populate Block MultiThreat Transaction  Table. Producer stopped before all records were read.", gMyName, False)
+                    Return False
+                End If
 
 
                 RaiseEvent StatusEvent("Sending records to database")
@@ -83,6 +96,7 @@ Partial Public Class Transactions
             Return True
 
         Catch ex As Exception
+            If t IsNot Nothing Then t.Abort()
             glog.LogEntry(gError, "Populate Block MultiThreat Transaction  Table. " & ex.Message, gMyName, False)
             Call NewError(TableNameQB, "PopulateBlockMultiThreat", ex.Message, "", Nothing)
             Call TraceErrorSave(TableNameQB, "")
@@ -117,8 +131,8 @@ Partial Public Class Transactions
             ' counted records reach the total.
             While mRecordCount < gtotalRecord
                 If gCancel Then Return
-                'wait until response nos is less than 10 then query the quickbook again
-                While mResponseQueue.Count > 10
+                'wait until parsed blocks are no more than 10 then query the quickbook again
+                While mTransactionParsedQueue.Count > 10
                     'sleep
                     Thread.Sleep(100)
                 End While
@@ -348,6 +362,7 @@ Partial Public Class Transactions
             End Select
         Catch ex As Exception
             glog.LogEntry(gError, "Error Sending Transaction Response to database. " & ex.Message, gMyName, False)
+            Call NewError(TableNameQB, "SendResponseToDatabase", ex.Message, "", Nothing)
         End Try
     End Sub
 

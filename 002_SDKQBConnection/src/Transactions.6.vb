@@ -47,6 +47,7 @@ Partial Public Class Transactions
                     ' ExecuteScalar returns an Object. The > 0 test below relies on late binding,
                     ' which Option Strict Off allows.
                     nRecCount = commandAccess.ExecuteScalar()
+                    commandAccess.Dispose()
                 End If
 
                 'Update or insert
@@ -66,8 +67,8 @@ Partial Public Class Transactions
                             ' it cannot read throws, and the Catch logs the record and moves on.
                             .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(_Transaction.TimeCreated))
                             ' This is the only SET item with no leading comma, and every later
-                            ' item starts with one. The statement parses only when TimeCreated is
-                            ' non-empty.
+                            ' item starts with one. Without TimeCreated the leading comma is
+                            ' removed once the list is built.
                             strSQL1 += "TimeCreated =@TimeCreated"
                         End If
                         If _Transaction.TimeModified <> "" Then
@@ -107,10 +108,10 @@ Partial Public Class Transactions
                             strSQL1 += ",RefNumber=@RefNumber"
                         End If
                         If _Transaction.Amount <> "" Then
-                            ' Convert.ToDecimal also uses the current culture. For example,
-                            ' "1234.50" reads as 1234.5 where the period is the decimal separator.
+                            ' Convert.ToDecimal uses the invariant culture. For example,
+                            ' "1234.50" reads as 1234.5 on any machine.
                             ' Unreadable text throws into the Catch.
-                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(_Transaction.Amount))
+                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(_Transaction.Amount, Globalization.CultureInfo.InvariantCulture))
                             strSQL1 += ",Amount=@Amount"
                         End If
                         If _Transaction.CurrencyRef_ListID <> "" Then
@@ -122,7 +123,7 @@ Partial Public Class Transactions
                             strSQL1 += ",CurrencyRef_FullName=@CurrencyRef_FullName"
                         End If
                         If _Transaction.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(_Transaction.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(_Transaction.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             strSQL1 += ",ExchangeRate=@ExchangeRate"
                         End If
                         If _Transaction.AmountInHomeCurrency <> "" Then
@@ -138,14 +139,13 @@ Partial Public Class Transactions
                         ' Every update clears LSData, whereas the insert branch never sets it.
                         .Parameters.AddWithValue("@LSData", "")
                         strSQL1 += ",LSData=@LSData"
+                        strSQL1 = strSQL1.Replace("UPDATE [transaction] Set ,", "UPDATE [transaction] Set ")
                         If _Transaction.UserData <> "" Then
                             .Parameters.AddWithValue("@UserData", _Transaction.UserData)
                             strSQL1 += ",UserData=@UserData"
                         End If
-                        If _Transaction.TxnID <> "" Then
-                            .Parameters.AddWithValue("@TxnID", _Transaction.TxnID)
-                            strSQL1 += " WHERE TxnID=@TxnID"
-                        End If
+                        .Parameters.AddWithValue("@TxnID", If(_Transaction.TxnID, ""))
+                        strSQL1 += " WHERE TxnID=@TxnID"
 
                         .Connection = oConnAccess
                         .CommandType = CommandType.Text
@@ -170,8 +170,8 @@ Partial Public Class Transactions
                         .Parameters.Clear()
 
                         ' TxnID is the only column added without a leading comma, and every later
-                        ' column starts with one. The column list is well formed only when TxnID
-                        ' is non-empty.
+                        ' column starts with one. Without TxnID the leading comma is trimmed when
+                        ' the statement is put together.
                         If _Transaction.TxnID <> "" Then
                             ' OleDb binds by position here too. The parameters must be added in
                             ' the same order as their placeholders appear in the VALUES list.
@@ -245,7 +245,7 @@ Partial Public Class Transactions
 
                         If _Transaction.Amount <> "" Then
                             'if numeric
-                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(_Transaction.Amount))
+                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(_Transaction.Amount, Globalization.CultureInfo.InvariantCulture))
                             strHead += ",Amount"
                             strTail += ",@Amount"
                         End If
@@ -264,14 +264,14 @@ Partial Public Class Transactions
 
                         If _Transaction.ExchangeRate <> "" Then
                             'if numeric
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(_Transaction.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(_Transaction.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             strHead += ",ExchangeRate"
                             strTail += ",@ExchangeRate"
                         End If
 
                         If _Transaction.AmountInHomeCurrency <> "" Then
                             'if numeric
-                            .Parameters.AddWithValue("@AmountInHomeCurrency", Convert.ToDecimal(_Transaction.AmountInHomeCurrency))
+                            .Parameters.AddWithValue("@AmountInHomeCurrency", Convert.ToDecimal(_Transaction.AmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             strHead += ",AmountInHomeCurrency"
                             strTail += ",@AmountInHomeCurrency"
                         End If
@@ -292,7 +292,7 @@ Partial Public Class Transactions
                         ' For example, with only TxnID and Amount set this builds INSERT INTO
                         ' [transaction] ( TxnID,Amount ) VALUES ( @TxnID,@Amount ). The two lists
                         ' line up because every If appends to both.
-                        strSQL1 += strHead + " ) VALUES ( " & strTail + " )"
+                        strSQL1 += strHead.TrimStart(","c) + " ) VALUES ( " & strTail.TrimStart(","c) + " )"
                         .Connection = oConnAccess
                         .CommandType = CommandType.Text
                         .CommandText = strSQL1
@@ -305,6 +305,7 @@ Partial Public Class Transactions
                 End If
 
             Catch ex As Exception
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
                 ' Failures are handled per record, and the loop continues with the next one.
                 ' Concatenating a Nothing TxnID adds an empty piece rather than throwing.
                 glog.LogEntry(gError, "Error Populating Access db. TxnID:" & _Transaction.TxnID & ". " & strSQL1 & " " & ex.Message, gMyName, False)
@@ -347,6 +348,7 @@ Partial Public Class Transactions
                     ' ExecuteScalar returns an Object. The > 0 test relies on late binding under
                     ' Option Strict Off.
                     nRecCount = commandSQL.ExecuteScalar()
+                    commandSQL.Dispose()
                 End If
 
                 If nRecCount > 0 Then
@@ -356,8 +358,8 @@ Partial Public Class Transactions
                         .Parameters.Clear()
                         If _Transaction.TimeCreated <> "" Then
                             .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(_Transaction.TimeCreated))
-                            ' This is the only SET item with no leading comma, so the statement
-                            ' parses only when TimeCreated is non-empty.
+                            ' This is the only SET item with no leading comma. Without TimeCreated
+                            ' the leading comma is removed once the list is built.
                             strSQL1 += "TimeCreated =@TimeCreated"
                         End If
                         If _Transaction.TimeModified <> "" Then
@@ -397,7 +399,7 @@ Partial Public Class Transactions
                             strSQL1 += ",RefNumber=@RefNumber"
                         End If
                         If _Transaction.Amount <> "" Then
-                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(_Transaction.Amount))
+                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(_Transaction.Amount, Globalization.CultureInfo.InvariantCulture))
                             strSQL1 += ",Amount=@Amount"
                         End If
                         If _Transaction.CurrencyRef_ListID <> "" Then
@@ -409,7 +411,7 @@ Partial Public Class Transactions
                             strSQL1 += ",CurrencyRef_FullName=@CurrencyRef_FullName"
                         End If
                         If _Transaction.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(_Transaction.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(_Transaction.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             strSQL1 += ",ExchangeRate=@ExchangeRate"
                         End If
                         If _Transaction.AmountInHomeCurrency <> "" Then
@@ -425,14 +427,13 @@ Partial Public Class Transactions
                         ' Every update clears LSData, whereas inserts never set it.
                         .Parameters.AddWithValue("@LSData", "")
                         strSQL1 += ",LSData=@LSData"
+                        strSQL1 = strSQL1.Replace("UPDATE [transaction] Set ,", "UPDATE [transaction] Set ")
                         If _Transaction.UserData <> "" Then
                             .Parameters.AddWithValue("@UserData", _Transaction.UserData)
                             strSQL1 += ",UserData=@UserData"
                         End If
-                        If _Transaction.TxnID <> "" Then
-                            .Parameters.AddWithValue("@TxnID", _Transaction.TxnID)
-                            strSQL1 += " WHERE TxnID=@TxnID"
-                        End If
+                        .Parameters.AddWithValue("@TxnID", If(_Transaction.TxnID, ""))
+                        strSQL1 += " WHERE TxnID=@TxnID"
 
                         .Connection = oConnSQL
                         .CommandType = CommandType.Text
@@ -454,8 +455,8 @@ Partial Public Class Transactions
                     With commandSQL
                         .Parameters.Clear()
 
-                        ' TxnID is the only column without a leading comma, so the lists are well
-                        ' formed only when TxnID is non-empty.
+                        ' TxnID is the only column without a leading comma. Without TxnID the
+                        ' lists' leading comma is trimmed when the statement is put together.
                         If _Transaction.TxnID <> "" Then
                             .Parameters.AddWithValue("@TxnID", _Transaction.TxnID)
                             strHead += "TxnID"
@@ -527,7 +528,7 @@ Partial Public Class Transactions
 
                         If _Transaction.Amount <> "" Then
                             'if numeric
-                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(_Transaction.Amount))
+                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(_Transaction.Amount, Globalization.CultureInfo.InvariantCulture))
                             strHead += ",Amount"
                             strTail += ",@Amount"
                         End If
@@ -546,14 +547,14 @@ Partial Public Class Transactions
 
                         If _Transaction.ExchangeRate <> "" Then
                             'if numeric
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(_Transaction.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(_Transaction.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             strHead += ",ExchangeRate"
                             strTail += ",@ExchangeRate"
                         End If
 
                         If _Transaction.AmountInHomeCurrency <> "" Then
                             'if numeric
-                            .Parameters.AddWithValue("@AmountInHomeCurrency", Convert.ToDecimal(_Transaction.AmountInHomeCurrency))
+                            .Parameters.AddWithValue("@AmountInHomeCurrency", Convert.ToDecimal(_Transaction.AmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             strHead += ",AmountInHomeCurrency"
                             strTail += ",@AmountInHomeCurrency"
                         End If
@@ -572,7 +573,7 @@ Partial Public Class Transactions
 
                         ' Builds INSERT INTO [transaction] ( cols ) VALUES ( params ), with both
                         ' lists filled in the same order by the Ifs above.
-                        strSQL1 += strHead + " ) VALUES ( " & strTail + " )"
+                        strSQL1 += strHead.TrimStart(","c) + " ) VALUES ( " & strTail.TrimStart(","c) + " )"
                         .Connection = oConnSQL
                         .CommandType = CommandType.Text
                         .CommandText = strSQL1
@@ -583,6 +584,7 @@ Partial Public Class Transactions
                 End If
 
             Catch ex As Exception
+                If commandSQL IsNot Nothing Then commandSQL.Dispose()
                 ' The failure is logged with this record's statement, and the loop carries on with
                 ' the next record.
                 glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & _Transaction.TxnID & ". " & strSQL1 & " " & ex.Message, gMyName, False)

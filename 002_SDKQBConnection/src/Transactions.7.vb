@@ -36,6 +36,7 @@ Partial Public Class Transactions
           commandMySQL = New MySql.Data.MySqlClient.MySqlCommand(sSQLCmd, oConnMySQL)
           commandMySQL.Parameters.AddWithValue("@TxnID", oTransaction.TxnID)
           irowCount = commandMySQL.ExecuteScalar()
+          commandMySQL.Dispose()
         End If
 
         ' irowCount is an Object holding the boxed COUNT(*) result, so this comparison is resolved
@@ -91,7 +92,7 @@ Partial Public Class Transactions
             End If
             If oTransaction.Amount <> "" Then
               ' Convert.ToDecimal throws on non-numeric text, which sends the record to the Catch.
-              .Parameters.AddWithValue("@Amount", Convert.ToDecimal(oTransaction.Amount))
+              .Parameters.AddWithValue("@Amount", Convert.ToDecimal(oTransaction.Amount, Globalization.CultureInfo.InvariantCulture))
               sSQLUpdate = sSQLUpdate & ",Amount=@Amount"
             End If
             If oTransaction.CurrencyRef_ListID <> "" Then
@@ -103,7 +104,7 @@ Partial Public Class Transactions
               sSQLUpdate = sSQLUpdate & ",CurrencyRef_FullName=@CurrencyRef_FullName"
             End If
             If oTransaction.ExchangeRate <> "" Then
-              .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(oTransaction.ExchangeRate))
+              .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(oTransaction.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
               sSQLUpdate = sSQLUpdate & ",ExchangeRate=@ExchangeRate"
             End If
             If oTransaction.AmountInHomeCurrency <> "" Then
@@ -117,14 +118,13 @@ Partial Public Class Transactions
             ' LSData is reset to an empty string on every update. The insert branch never sets it.
             .Parameters.AddWithValue("@LSData", "")
             sSQLUpdate = sSQLUpdate & ",LSData=@LSData"
+            sSQLUpdate = sSQLUpdate.Replace("UPDATE `transaction` Set ,", "UPDATE `transaction` Set ")
             If oTransaction.UserData <> "" Then
               .Parameters.AddWithValue("@UserData", oTransaction.UserData)
               sSQLUpdate = sSQLUpdate & ",UserData=@UserData"
             End If
-            If oTransaction.TxnID <> "" Then
-              .Parameters.AddWithValue("@TxnID", oTransaction.TxnID)
-              sSQLUpdate = sSQLUpdate & " WHERE TxnID=@TxnID"
-            End If
+            .Parameters.AddWithValue("@TxnID", If(oTransaction.TxnID, ""))
+            sSQLUpdate = sSQLUpdate & " WHERE TxnID=@TxnID"
 
             .Connection = oConnMySQL
             .CommandType = CommandType.Text
@@ -207,7 +207,7 @@ Partial Public Class Transactions
               sSQLValues = sSQLValues & ",@RefNumber"
             End If
             If oTransaction.Amount <> "" Then
-              .Parameters.AddWithValue("@Amount", Convert.ToDecimal(oTransaction.Amount))
+              .Parameters.AddWithValue("@Amount", Convert.ToDecimal(oTransaction.Amount, Globalization.CultureInfo.InvariantCulture))
               sSQLFields = sSQLFields & ",Amount"
               sSQLValues = sSQLValues & ",@Amount"
             End If
@@ -222,12 +222,12 @@ Partial Public Class Transactions
               sSQLValues = sSQLValues & ",@CurrencyRef_FullName"
             End If
             If oTransaction.ExchangeRate <> "" Then
-              .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(oTransaction.ExchangeRate))
+              .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(oTransaction.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
               sSQLFields = sSQLFields & ",ExchangeRate"
               sSQLValues = sSQLValues & ",@ExchangeRate"
             End If
             If oTransaction.AmountInHomeCurrency <> "" Then
-              .Parameters.AddWithValue("@AmountInHomeCurrency", Convert.ToDecimal(oTransaction.AmountInHomeCurrency))
+              .Parameters.AddWithValue("@AmountInHomeCurrency", Convert.ToDecimal(oTransaction.AmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
               sSQLFields = sSQLFields & ",AmountInHomeCurrency"
               sSQLValues = sSQLValues & ",@AmountInHomeCurrency"
             End If
@@ -243,7 +243,7 @@ Partial Public Class Transactions
             End If
             ' With only TxnID and Amount set, this gives "INSERT INTO `transaction` ( TxnID,Amount
             ' ) VALUES ( @TxnID,@Amount )". Columns left out get the table's defaults.
-            sSQLUpdate = sSQLUpdate & sSQLFields & " ) VALUES ( " & sSQLValues & " )"
+            sSQLUpdate = sSQLUpdate & sSQLFields.TrimStart(","c) & " ) VALUES ( " & sSQLValues.TrimStart(","c) & " )"
 
             .Connection = oConnMySQL
             .CommandType = CommandType.Text
@@ -257,6 +257,7 @@ Partial Public Class Transactions
         End If
 
       Catch ex As Exception
+        If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
         ' The log holds the statement text with its @ placeholders, not the parameter values. A
         ' failure on one record does not stop the rest.
         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & oTransaction.TxnID & ". " & sSQLUpdate & " " & ex.Message, gMyName, False)

@@ -51,6 +51,7 @@ Partial Public Class Transactions
                     commandOracle = New OracleCommand(Query, oConnOracle)
                     commandOracle.Parameters.Add(New OracleParameter("TxnID", Transaction.TxnID))
                     rowCount = commandOracle.ExecuteScalar()
+                    commandOracle.Dispose()
                 End If
 
                 ' rowCount is declared outside the loop, so when the count query is skipped the
@@ -75,8 +76,8 @@ Partial Public Class Transactions
                         ' Each later column adds a leading comma, so this column is the one that
                         ' opens the SET list.
                         If Transaction.TimeCreated <> "" Then
-                            ' Convert.ToDateTime and Convert.ToDecimal parse with the current
-                            ' culture. A value that does not parse throws, and the Catch below
+                            ' Convert.ToDateTime parses with the current culture, Convert.ToDecimal
+                            ' with the invariant one. A value that does not parse throws, and the Catch below
                             ' logs this record and moves on to the next one.
                             .Parameters.Add(New OracleParameter("TimeCreated", Convert.ToDateTime(Transaction.TimeCreated)))
                             RowQuery &= "TimeCreated =:TimeCreated"
@@ -120,7 +121,7 @@ Partial Public Class Transactions
                         End If
 
                         If Transaction.Amount <> "" Then
-                            .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(Transaction.Amount)))
+                            .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(Transaction.Amount, Globalization.CultureInfo.InvariantCulture)))
                             RowQuery &= ",Amount=:Amount"
                         End If
                         If Transaction.CurrencyRef_ListID <> "" Then
@@ -132,7 +133,7 @@ Partial Public Class Transactions
                             RowQuery &= ",CurrencyRef_FullName=:CurrencyRef_FullName"
                         End If
                         If Transaction.ExchangeRate <> "" Then
-                            .Parameters.Add(New OracleParameter("ExchangeRate", Convert.ToDecimal(Transaction.ExchangeRate)))
+                            .Parameters.Add(New OracleParameter("ExchangeRate", Convert.ToDecimal(Transaction.ExchangeRate, Globalization.CultureInfo.InvariantCulture)))
                             RowQuery &= ",ExchangeRate=:ExchangeRate"
                         End If
                         If Transaction.AmountInHomeCurrency <> "" Then
@@ -151,6 +152,7 @@ Partial Public Class Transactions
                         ' Oracle stores an empty string as NULL, so every update leaves LSData
                         ' NULL. The insert path does not set LSData.
                         RowQuery &= ",LSData=:LSData"
+                        RowQuery = RowQuery.Replace("UPDATE transaction Set ,", "UPDATE transaction Set ")
 
 
                         If Transaction.UserData <> "" Then
@@ -158,10 +160,8 @@ Partial Public Class Transactions
                             RowQuery &= ",UserData=:UserData"
                         End If
 
-                        If Transaction.TxnID <> "" Then
-                            .Parameters.Add(New OracleParameter("TxnID", Transaction.TxnID))
-                            RowQuery &= " WHERE TxnID=:TxnID"
-                        End If
+                        .Parameters.Add(New OracleParameter("TxnID", If(Transaction.TxnID, "")))
+                        RowQuery &= " WHERE TxnID=:TxnID"
 
                         .Connection = oConnOracle
                         .CommandType = CommandType.Text
@@ -250,7 +250,7 @@ Partial Public Class Transactions
                             ValueList &= ",:RefNumber"
                         End If
                         If Transaction.Amount <> "" Then
-                            .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(Transaction.Amount)))
+                            .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(Transaction.Amount, Globalization.CultureInfo.InvariantCulture)))
                             FieldList &= ",Amount"
                             ValueList &= ",:Amount"
                         End If
@@ -265,12 +265,12 @@ Partial Public Class Transactions
                             ValueList &= ",:CurrencyRef_FullName"
                         End If
                         If Transaction.ExchangeRate <> "" Then
-                            .Parameters.Add(New OracleParameter("ExchangeRate", Convert.ToDecimal(Transaction.ExchangeRate)))
+                            .Parameters.Add(New OracleParameter("ExchangeRate", Convert.ToDecimal(Transaction.ExchangeRate, Globalization.CultureInfo.InvariantCulture)))
                             FieldList &= ",ExchangeRate"
                             ValueList &= ",:ExchangeRate"
                         End If
                         If Transaction.AmountInHomeCurrency <> "" Then
-                            .Parameters.Add(New OracleParameter("AmountInHomeCurrency", Convert.ToDecimal(Transaction.AmountInHomeCurrency)))
+                            .Parameters.Add(New OracleParameter("AmountInHomeCurrency", Convert.ToDecimal(Transaction.AmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture)))
                             FieldList &= ",AmountInHomeCurrency"
                             ValueList &= ",:AmountInHomeCurrency"
                         End If
@@ -287,7 +287,7 @@ Partial Public Class Transactions
 
                         ' Example: with only TxnID and Amount set, this gives "INSERT INTO
                         ' transaction ( TxnID,Amount ) VALUES ( :TxnID,:Amount )".
-                        RowQuery &= FieldList & " ) VALUES ( " & ValueList & " )"
+                        RowQuery &= FieldList.TrimStart(","c) & " ) VALUES ( " & ValueList.TrimStart(","c) & " )"
 
                         .Connection = oConnOracle
                         .CommandType = CommandType.Text
@@ -301,6 +301,7 @@ Partial Public Class Transactions
                 End If
 
             Catch ex As Exception
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
                 glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" &
                                   Transaction.TxnID & ". " & RowQuery & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating Oracle  db", ex.Message)

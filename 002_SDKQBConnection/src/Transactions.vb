@@ -247,10 +247,10 @@ Partial Public Class Transactions
                 Return New List(Of Transaction)
             End If
 
-            ' listTxnID refers to the caller's TxnIDs list when one is given, so the Add below
-            ' also appends TxnID to that list.
+            ' listTxnID is a copy of the caller's TxnIDs list when one is given, so the Add below
+            ' does not change that list.
             Dim listTxnID = New List(Of String)
-            If Not IsNothing(TxnIDs) Then listTxnID = TxnIDs
+            If Not IsNothing(TxnIDs) Then listTxnID = New List(Of String)(TxnIDs)
             ' The single TxnID goes after the TxnIDs entries. If both are Nothing, the request
             ' carries no TxnID element.
             If Not IsNothing(TxnID) Then listTxnID.Add(TxnID)
@@ -350,10 +350,10 @@ Partial Public Class Transactions
                 Return New List(Of Transaction)
             End If
 
-            ' listRef refers to the caller's RefNumbers list when one is given, so the Add below
-            ' also appends RefNumber to that list.
+            ' listRef is a copy of the caller's RefNumbers list when one is given, so the Add
+            ' below does not change that list.
             Dim listRef = New List(Of String)
-            If Not IsNothing(RefNumbers) Then listRef = RefNumbers
+            If Not IsNothing(RefNumbers) Then listRef = New List(Of String)(RefNumbers)
             If Not IsNothing(RefNumber) Then listRef.Add(RefNumber)
 
             gXmlBuilder = New XMLBLDR
