@@ -203,6 +203,7 @@ Public Class TransferInventories
         ' per-query) times. Example: 1200 records at 500 per query gives 1200, 700, 200, then
         ' -300, which is three blocks.
         Dim totalToReceive As Integer = gtotalRecord
+        Dim getRecordsFromQbThread As Thread = Nothing
         Try
             ' The worker thread reads and writes these instance fields, so they are reset before
             ' it is started.
@@ -218,7 +219,7 @@ Public Class TransferInventories
             'Magic Happens here
 
             'create a thread for calling to QB and read the records
-            Dim getRecordsFromQbThread As New Thread(AddressOf GetRecordsFromQb)
+            getRecordsFromQbThread = New Thread(AddressOf GetRecordsFromQb)
             ' The worker starts before the table is cleared and the connection is opened, so the
             ' first QuickBooks request overlaps that setup. Nothing from the queue is written
             ' until the connection is open and AppendStartQuery has run.
@@ -232,6 +233,7 @@ Public Class TransferInventories
 
             If OpenDatabaseConnection() = False Then
                 'Error connecting
+                getRecordsFromQbThread.Abort()
                 glog.LogEntry(gError, "Error Populating TransferInventory Table. NO database connection.", gMyName, False)
                 RaiseEvent CancelEvent()
                 Return False
@@ -251,9 +253,17 @@ Public Class TransferInventories
                     Exit Function 'This is mandatory
                 End If 'This if statement is mandatory
 
-                ' With nothing parsed yet the loop goes straight round again without sleeping;
-                ' this thread keeps polling until the worker enqueues the next block.
+                ' With nothing parsed yet the loop waits briefly and goes round again; this
+                ' thread keeps polling until the worker enqueues the next block. Once the worker
+                ' has ended with nothing left to write, the loop ends; a worker that failed before
+                ' reading every record ends the load without the end query.
                 If mTransferInventoryParsedQueue.Count = 0 Then
+                    If Not getRecordsFromQbThread.IsAlive AndAlso mTransferInventoryParsedQueue.Count = 0 Then
+                        If mRecordCount >= gtotalRecord Then Exit While
+                        glog.LogEntry(gError, "Populate Block MultiThreat TransferInventory  Table. Worker stopped before all records were read.", gMyName, False)
+                        Return False
+                    End If
+                    Thread.Sleep(10)
                     Continue While
                 End If
 
@@ -279,6 +289,9 @@ Public Class TransferInventories
             Return True 'This is mandatory
 
         Catch ex As Exception
+            If getRecordsFromQbThread IsNot Nothing Then
+                getRecordsFromQbThread.Abort()
+            End If
             glog.LogEntry(gError, "Populate Block MultiThreat TransferInventory  Table. " & ex.Message, gMyName, False)
             NewError(TableNameQB, "PopulateBlockMultiThreat", ex.Message, "", Nothing)
             TraceErrorSave(TableNameQB, "")
@@ -324,7 +337,7 @@ Public Class TransferInventories
                 End If 'This if statement is mandatory
 
                 '---Start check if the queue is full---
-                While mResponseQueue.Count > 10
+                While mTransferInventoryParsedQueue.Count > 10
                     'pause a loop for around 100 milliseconds until something saved the queue
                     Thread.Sleep(100)
                 End While
@@ -335,7 +348,7 @@ Public Class TransferInventories
                 GetRecordAndDataStart(TableNameQB, EnumTableName, False, gIteratorID)
 
                 ' Each response is queued, traced through Peek and parsed through Dequeue in turn.
-                ' The wait above pauses in 100 ms steps while more than 10 raw responses are
+                ' The wait above pauses in 100 ms steps while more than 10 parsed blocks are
                 ' queued.
                 mResponseQueue.Enqueue(gResponse)
                 parsedList = New List(Of TransferInventory)
@@ -889,7 +902,7 @@ Public Class TransferInventories
                 End If
 
             Else
-                gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempTransferInventory.TxnID, gXmlBuilder.GetXmlRequest))
+                gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempTransferInventory.TxnID, ""))
                 gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempTransferInventory.TxnID, strErrorList))
                 glog.LogEntry(gError, "TransferInventory table. TxnID: " & _tempTransferInventory.TxnID & ". Error . " & strErrorList, gMyName, False)
                 NewError(TableNameQB, "AddRecords", strErrorList, gIDKEYUpdating, Nothing)
@@ -994,7 +1007,7 @@ Public Class TransferInventories
                 End If
             Else
 
-                gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempTransferInventory.TxnID, gXmlBuilder.GetXmlRequest))
+                gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempTransferInventory.TxnID, ""))
                 gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempTransferInventory.TxnID, strErrorList))
                 glog.LogEntry(gError, "TransferInventory table. TxnID: " & _tempTransferInventory.TxnID & ". Error . " & strErrorList, gMyName, False)
                 NewError(TableNameQB, "ModRecords", strErrorList, gIDKEYUpdating, Nothing)
@@ -1010,8 +1023,8 @@ Public Class TransferInventories
 
     ''' <summary>
     ''' Writes a parsed list to whichever database gDatabaseSchema names. Errors per item are logged
-    ''' inside the provider methods; anything escaping them is logged here and not passed to the
-    ''' caller.
+    ''' inside the provider methods; anything escaping them is logged here and added to the
+    ''' error list.
     ''' </summary>
     Private Sub SendResponseToDatabase(_transferInventoryList As List(Of TransferInventory))
         Try
@@ -1033,6 +1046,7 @@ Public Class TransferInventories
 
         Catch ex As Exception
             glog.LogEntry(gError, "Error Sending TransferInventory Response to database. " & ex.Message, gMyName, False)
+            NewError(TableNameQB, "SendResponseToDatabase", ex.Message, "", Nothing)
         End Try
     End Sub
 
@@ -1192,10 +1206,9 @@ Public Class TransferInventories
                         End If
 
                         'WHERE CLAUSE-------------------------------
-                        If Not Item.TxnID = "" Then
-                            .Parameters.AddWithValue("@TxnID", Item.TxnID)
-                            strSqlStatement = strSqlStatement & " WHERE TxnID=@TxnID"
-                        End If
+                        .Parameters.AddWithValue("@TxnID", If(Item.TxnID, ""))
+                        strSqlStatement = strSqlStatement & " WHERE TxnID=@TxnID"
+                        strSqlStatement = strSqlStatement.Replace("UPDATE transferinventory Set ,", "UPDATE transferinventory Set ")
 
                         .Connection = oConnAccess
                         .CommandType = CommandType.Text
@@ -1342,7 +1355,7 @@ Public Class TransferInventories
             Catch ex As Exception
 
                 glog.LogEntry(gError, "Error Populating Access db. TxnID:" & Item.TxnID & ". " & strSqlStatement & " " & ex.Message, gMyName, False)
-                NewError(TableNameQB, "Populating Access", ex.Message, "", Nothing)
+                NewError(TableNameQB, "Populating Access", ex.Message, Item.TxnID, Nothing)
             End Try
         Next
 
@@ -1400,7 +1413,7 @@ Public Class TransferInventories
                                 End If
 
                                 If Not subItem.QuantityTransferred = "" Then
-                                    .Parameters.AddWithValue("@QuantityTransferred", Convert.ToDecimal(subItem.QuantityTransferred))
+                                    .Parameters.AddWithValue("@QuantityTransferred", Convert.ToDecimal(subItem.QuantityTransferred, Globalization.CultureInfo.InvariantCulture))
                                     strColumns = strColumns & ",QuantityTransferred"
                                     strValues = strValues & ",@QuantityTransferred"
                                 End If
@@ -1469,7 +1482,7 @@ Public Class TransferInventories
                     Catch ex As Exception
 
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" & Item.TxnID & ". " & strSqlStatement & " " & ex.Message, gMyName, False)
-                        NewError(TableNameQB, "Populating Access", ex.Message, "", Nothing)
+                        NewError(TableNameQB, "Populating Access", ex.Message, Item.TxnID, Nothing)
                     End Try
                 End If
             Next
@@ -1616,10 +1629,9 @@ Public Class TransferInventories
                         End If
 
                         'WHERE CLAUSE-------------------------------
-                        If Not Item.TxnID = "" Then
-                            .Parameters.AddWithValue("@TxnID", Item.TxnID)
-                            strSqlStatement = strSqlStatement & " WHERE TxnID=@TxnID"
-                        End If
+                        .Parameters.AddWithValue("@TxnID", If(Item.TxnID, ""))
+                        strSqlStatement = strSqlStatement & " WHERE TxnID=@TxnID"
+                        strSqlStatement = strSqlStatement.Replace("UPDATE transferinventory Set ,", "UPDATE transferinventory Set ")
                         .Connection = oConnSQL
                         .CommandType = CommandType.Text
                         .CommandText = strSqlStatement
@@ -1758,7 +1770,7 @@ Public Class TransferInventories
             Catch ex As Exception
 
                 glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & Item.TxnID & ". " & strSqlStatement & " " & ex.Message, gMyName, False)
-                NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
+                NewError(TableNameQB, "Populating Sql server db", ex.Message, Item.TxnID, Nothing)
             End Try
         Next
 
@@ -1804,7 +1816,7 @@ Public Class TransferInventories
                                 End If
 
                                 If Not subItem.QuantityTransferred = "" Then
-                                    .Parameters.AddWithValue("@QuantityTransferred", Convert.ToDecimal(subItem.QuantityTransferred))
+                                    .Parameters.AddWithValue("@QuantityTransferred", Convert.ToDecimal(subItem.QuantityTransferred, Globalization.CultureInfo.InvariantCulture))
                                     strColumns = strColumns & ",QuantityTransferred"
                                     strValues = strValues & ",@QuantityTransferred"
                                 End If
@@ -1870,7 +1882,7 @@ Public Class TransferInventories
                     Catch ex As Exception
 
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & Item.TxnID & ". " & strSqlStatement & " " & ex.Message, gMyName, False)
-                        NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
+                        NewError(TableNameQB, "Populating Sql server db", ex.Message, Item.TxnID, Nothing)
                     End Try
                 End If
             Next
@@ -2012,10 +2024,9 @@ Public Class TransferInventories
                         End If
 
                         'WHERE CLAUSE-------------------------------
-                        If Not Item.TxnID = "" Then
-                            .Parameters.AddWithValue("@TxnID", Item.TxnID)
-                            strSqlStatement = strSqlStatement & " WHERE TxnID=@TxnID"
-                        End If
+                        .Parameters.AddWithValue("@TxnID", If(Item.TxnID, ""))
+                        strSqlStatement = strSqlStatement & " WHERE TxnID=@TxnID"
+                        strSqlStatement = strSqlStatement.Replace("UPDATE transferinventory Set ,", "UPDATE transferinventory Set ")
                         .Connection = oConnMySQL
                         .CommandType = CommandType.Text
                         .CommandText = strSqlStatement
@@ -2154,7 +2165,7 @@ Public Class TransferInventories
             Catch ex As Exception
 
                 glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & Item.TxnID & ". " & strSqlStatement & " " & ex.Message, gMyName, False)
-                NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
+                NewError(TableNameQB, "Populating MySQL server db", ex.Message, Item.TxnID, Nothing)
             End Try
         Next
 
@@ -2199,7 +2210,7 @@ Public Class TransferInventories
                                 End If
 
                                 If Not subItem.QuantityTransferred = "" Then
-                                    .Parameters.AddWithValue("@QuantityTransferred", Convert.ToDecimal(subItem.QuantityTransferred))
+                                    .Parameters.AddWithValue("@QuantityTransferred", Convert.ToDecimal(subItem.QuantityTransferred, Globalization.CultureInfo.InvariantCulture))
                                     strColumns = strColumns & ",QuantityTransferred"
                                     strValues = strValues & ",@QuantityTransferred"
                                 End If
@@ -2265,7 +2276,7 @@ Public Class TransferInventories
                     Catch ex As Exception
 
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & Item.TxnID & ". " & strSqlStatement & " " & ex.Message, gMyName, False)
-                        NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
+                        NewError(TableNameQB, "Populating MySQL server db", ex.Message, Item.TxnID, Nothing)
                     End Try
                 End If
             Next
@@ -2416,10 +2427,9 @@ Public Class TransferInventories
                         End If
 
                         'WHERE CLAUSE-------------------------------
-                        If Not Item.TxnID = "" Then
-                            .Parameters.Add(New OracleParameter("TxnID", Item.TxnID))
-                            strSqlStatement = strSqlStatement & " WHERE TxnID=:TxnID"
-                        End If
+                        .Parameters.Add(New OracleParameter("TxnID", If(Item.TxnID, "")))
+                        strSqlStatement = strSqlStatement & " WHERE TxnID=:TxnID"
+                        strSqlStatement = strSqlStatement.Replace("UPDATE transferinventory Set ,", "UPDATE transferinventory Set ")
                         .Connection = oConnOracle
                         .CommandType = CommandType.Text
                         .CommandText = strSqlStatement
@@ -2560,7 +2570,7 @@ Public Class TransferInventories
             Catch ex As Exception
 
                 glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & Item.TxnID & ". " & strSqlStatement & " " & ex.Message, gMyName, False)
-                NewError(TableNameQB, "Populating Oracle  db", ex.Message, "", Nothing)
+                NewError(TableNameQB, "Populating Oracle  db", ex.Message, Item.TxnID, Nothing)
             End Try
         Next
 
@@ -2607,7 +2617,7 @@ Public Class TransferInventories
                                 End If
 
                                 If Not subItem.QuantityTransferred = "" Then
-                                    .Parameters.Add(New OracleParameter("QuantityTransferred", Convert.ToDecimal(subItem.QuantityTransferred)))
+                                    .Parameters.Add(New OracleParameter("QuantityTransferred", Convert.ToDecimal(subItem.QuantityTransferred, Globalization.CultureInfo.InvariantCulture)))
                                     strColumns = strColumns & ",QuantityTransferred"
                                     strValues = strValues & ",:QuantityTransferred"
                                 End If
@@ -2673,7 +2683,7 @@ Public Class TransferInventories
                     Catch ex As Exception
 
                         glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & Item.TxnID & ". " & strSqlStatement & " " & ex.Message, gMyName, False)
-                        NewError(TableNameQB, "Populating Oracle  db", ex.Message, "", Nothing)
+                        NewError(TableNameQB, "Populating Oracle  db", ex.Message, Item.TxnID, Nothing)
                     End Try
                 End If
             Next
