@@ -126,6 +126,7 @@ Partial Public Class Transfers
         Dim _startRecord As String = ""
         ' Copied before the reader starts, because GetRecordsFromQb overwrites gtotalRecord.
         Dim _totRecord As Integer = gtotalRecord
+        Dim _thread As System.Threading.Thread = Nothing
         Try
             mResponseQueue = New Queue(Of String)
             mRecordCount = 0
@@ -137,7 +138,7 @@ Partial Public Class Transfers
             End If
             ' The reader starts before the table is cleared and the connection opened, so fetching
             ' from QuickBooks overlaps the database preparation.
-            Dim _thread As New System.Threading.Thread(AddressOf GetRecordsFromQb)
+            _thread = New System.Threading.Thread(AddressOf GetRecordsFromQb)
             _thread.Start()
             If gAppendData = "del" And gCreateTablesFromScratch Then
                 gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
@@ -146,6 +147,7 @@ Partial Public Class Transfers
             End If
 
             If Not OpenDatabaseConnection() Then
+                _thread.Abort()
                 glog.LogEntry(gError, "Error Populating Transfer Table. NO database connection.", gMyName, False)
                 RaiseEvent CancelEvent()
                 Return False
@@ -161,8 +163,17 @@ Partial Public Class Transfers
                     RaiseEvent CancelEvent()
                     Return False
                 End If
-                ' Waits for the reader by re-checking cancel and the queue on every pass.
+                ' Waits for the reader by re-checking cancel and the queue on every pass, with a
+                ' short sleep. Once the reader has ended with nothing left to write, the loop
+                ' ends; a reader that failed before reading every record ends the load without
+                ' the end query.
                 If mTransferParsedQueue.Count = 0 Then
+                    If Not _thread.IsAlive AndAlso mTransferParsedQueue.Count = 0 Then
+                        If mRecordCount >= gtotalRecord Then Exit Do
+                        glog.LogEntry(gError, "Populate Block MultiThreat Transfer  Table. Reader stopped before all records were read.", gMyName, False)
+                        Return False
+                    End If
+                    System.Threading.Thread.Sleep(10)
                     Continue Do
                 End If
                 RaiseEvent StatusEvent("Sending records to database")
@@ -182,6 +193,9 @@ Partial Public Class Transfers
             AppendEndQuery(TableNameDB)
             Return True
         Catch f As System.Exception
+            If _thread IsNot Nothing Then
+                _thread.Abort()
+            End If
             glog.LogEntry(gError, "Populate Block MultiThreat Transfer  Table. " & f.Message, gMyName, False)
             NewError(TableNameQB, "PopulateBlockMultiThreat", f.Message, "", Nothing)
             TraceErrorSave(TableNameQB, "")
@@ -215,8 +229,8 @@ Partial Public Class Transfers
                 If gCancel Then
                     Return
                 End If
-                ' Holds off the next request while more than 10 raw responses are queued.
-                Do While mResponseQueue.Count > 10
+                ' Holds off the next request while more than 10 parsed pages are queued.
+                Do While mTransferParsedQueue.Count > 10
                     System.Threading.Thread.Sleep(100)
                 Loop
 

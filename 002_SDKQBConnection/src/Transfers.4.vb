@@ -208,7 +208,7 @@ Partial Public Class Transfers
                     RaiseEvent StatusEvent("Error adding record from QuickBooks...")
                 End If
             Else
-                gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempTransfer.TxnID, gXmlBuilder.GetXmlRequest))
+                gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempTransfer.TxnID, ""))
                 gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempTransfer.TxnID, _Error))
                 glog.LogEntry(gError, "Transfer table. TxnID: " & _tempTransfer.TxnID & ". Error . " & _Error, gMyName, False)
                 NewError(TableNameQB, "AddRecords", _Error, gIDKEYUpdating, Nothing)
@@ -284,7 +284,7 @@ Partial Public Class Transfers
                     RaiseEvent StatusEvent("Error modifying record from QuickBooks...")
                 End If
             Else
-                gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempTransfer.TxnID, gXmlBuilder.GetXmlRequest))
+                gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempTransfer.TxnID, ""))
                 gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempTransfer.TxnID, _isErrorCode3200))
                 glog.LogEntry(gError, "Transfer table. TxnID: " & _tempTransfer.TxnID & ". Error . " & _isErrorCode3200, gMyName, False)
                 NewError(TableNameQB, "ModRecords", _isErrorCode3200, gIDKEYUpdating, Nothing)

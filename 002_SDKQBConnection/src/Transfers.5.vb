@@ -10,7 +10,8 @@ Partial Public Class Transfers
     ''' <summary>
     ''' Routes a parsed batch to the writer for the configured database type. Azure SQL uses the SQL
     ''' Server writer because both go through SqlClient. Any other type writes nothing. An exception
-    ''' that escapes a writer is only logged here; each writer already catches failures per record.
+    ''' that escapes a writer is logged and added to the error list here; each writer already
+    ''' catches failures per record.
     ''' </summary>
     Private Sub SendResponseToDatabase(_transferList As List(Of Transfer))
         Try
@@ -29,6 +30,7 @@ Partial Public Class Transfers
             End Select
         Catch f As System.Exception
             glog.LogEntry(gError, "Error Sending Transfer Response to database. " & f.Message, gMyName, False)
+            NewError(TableNameQB, "SendResponseToDatabase", f.Message, "", Nothing)
         End Try
     End Sub
 
@@ -68,6 +70,7 @@ Partial Public Class Transfers
                     ' Nothing becomes "" so the parameter always carries a value.
                     commandAccess.Parameters.AddWithValue("@TxnID", If(_transferTemp.TxnID, ""))
                     _count = commandAccess.ExecuteScalar
+                    commandAccess.Dispose()
                 End If
 
                 ' An existing TxnID is updated in place; otherwise the record is inserted. Empty
@@ -124,8 +127,9 @@ Partial Public Class Transfers
                         End If
                         'FromAccountBalance
                         If _transferTemp.FromAccountBalance <> "" Then
-                            ' CDec and CDate convert with the current culture settings.
-                            .Parameters.AddWithValue("@FromAccountBalance", CDec(_transferTemp.FromAccountBalance))
+                            ' Convert.ToDecimal uses the invariant culture; CDate converts with the
+                            ' current culture settings.
+                            .Parameters.AddWithValue("@FromAccountBalance", Convert.ToDecimal(_transferTemp.FromAccountBalance, Globalization.CultureInfo.InvariantCulture))
                             sqlPar = sqlPar & ",FromAccountBalance=@FromAccountBalance"
                         End If
                         'TransferToAccountRef_ListID
@@ -140,7 +144,7 @@ Partial Public Class Transfers
                         End If
                         'ToAccountBalance
                         If _transferTemp.ToAccountBalance <> "" Then
-                            .Parameters.AddWithValue("@ToAccountBalance", CDec(_transferTemp.ToAccountBalance))
+                            .Parameters.AddWithValue("@ToAccountBalance", Convert.ToDecimal(_transferTemp.ToAccountBalance, Globalization.CultureInfo.InvariantCulture))
                             sqlPar = sqlPar & ",ToAccountBalance=@ToAccountBalance"
                         End If
                         'ClassRef_ListID
@@ -155,7 +159,7 @@ Partial Public Class Transfers
                         End If
                         'Amount
                         If _transferTemp.Amount <> "" Then
-                            .Parameters.AddWithValue("@Amount", CDec(_transferTemp.Amount))
+                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(_transferTemp.Amount, Globalization.CultureInfo.InvariantCulture))
                             sqlPar = sqlPar & ",Amount=@Amount"
                         End If
                         'Memo
@@ -168,6 +172,7 @@ Partial Public Class Transfers
                         'new value field
                         .Parameters.AddWithValue("@LSData", "")
                         sqlPar = sqlPar & ",LSData=@LSData"
+                        sqlPar = sqlPar.Replace("UPDATE transfer Set ,", "UPDATE transfer Set ")
                         'UserData
                         If _transferTemp.UserData <> "" Then
                             ' UserData is only written when non-empty, so an update never blanks a
@@ -175,11 +180,8 @@ Partial Public Class Transfers
                             .Parameters.AddWithValue("@UserData", _transferTemp.UserData)
                             sqlPar = sqlPar & ",UserData=@UserData"
                         End If
-                        If _transferTemp.TxnID <> "" Then
-                            ' The WHERE clause is appended only when TxnID is non-empty.
-                            .Parameters.AddWithValue("@TxnID", _transferTemp.TxnID)
-                            sqlPar = sqlPar & " WHERE TxnID=@TxnID"
-                        End If
+                        .Parameters.AddWithValue("@TxnID", If(_transferTemp.TxnID, ""))
+                        sqlPar = sqlPar & " WHERE TxnID=@TxnID"
                         .Connection = oConnAccess
                         .CommandType = CommandType.Text
                         .CommandText = sqlPar
@@ -249,7 +251,7 @@ Partial Public Class Transfers
                         End If
                         'FromAccountBalance
                         If _transferTemp.FromAccountBalance <> "" Then
-                            .Parameters.AddWithValue("@FromAccountBalance", CDec(_transferTemp.FromAccountBalance))
+                            .Parameters.AddWithValue("@FromAccountBalance", Convert.ToDecimal(_transferTemp.FromAccountBalance, Globalization.CultureInfo.InvariantCulture))
                             _set = _set & ",FromAccountBalance"
                             _values = _values & ",@FromAccountBalance"
                         End If
@@ -267,7 +269,7 @@ Partial Public Class Transfers
                         End If
                         'ToAccountBalance
                         If _transferTemp.ToAccountBalance <> "" Then
-                            .Parameters.AddWithValue("@ToAccountBalance", CDec(_transferTemp.ToAccountBalance))
+                            .Parameters.AddWithValue("@ToAccountBalance", Convert.ToDecimal(_transferTemp.ToAccountBalance, Globalization.CultureInfo.InvariantCulture))
                             _set = _set & ",ToAccountBalance"
                             _values = _values & ",@ToAccountBalance"
                         End If
@@ -285,7 +287,7 @@ Partial Public Class Transfers
                         End If
                         'Amount
                         If _transferTemp.Amount <> "" Then
-                            .Parameters.AddWithValue("@Amount", CDec(_transferTemp.Amount))
+                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(_transferTemp.Amount, Globalization.CultureInfo.InvariantCulture))
                             _set = _set & ",Amount"
                             _values = _values & ",@Amount"
                         End If
@@ -301,7 +303,7 @@ Partial Public Class Transfers
                             _set = _set & ",UserData"
                             _values = _values & ",@UserData"
                         End If
-                        sqlPar = sqlPar & _set & " ) VALUES ( " & _values & " )"
+                        sqlPar = sqlPar & _set.TrimStart(","c) & " ) VALUES ( " & _values.TrimStart(","c) & " )"
                         .Connection = oConnAccess
                         .CommandType = CommandType.Text
                         .CommandText = sqlPar
@@ -313,6 +315,7 @@ Partial Public Class Transfers
                     gRowsAdded += 1
                 End If
             Catch f As Exception
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
                 ' The log shows the statement text with placeholders, not the values; sqlPar is
                 ' still empty when the lookup itself failed.
                 glog.LogEntry(gError, "Error Populating Access db. TxnID:" & _transferTemp.TxnID & ". " & sqlPar & " " & f.Message, gMyName, False)
@@ -354,6 +357,7 @@ Partial Public Class Transfers
                     ' Nothing becomes "" so the parameter is never left without a value.
                     commandSQL.Parameters.AddWithValue("@TxnID", If(_transferTemp.TxnID, ""))
                     _count = commandSQL.ExecuteScalar
+                    commandSQL.Dispose()
                 End If
 
                 ' COUNT(*) comes back from SqlClient as an Integer; a match means update,
@@ -403,7 +407,7 @@ Partial Public Class Transfers
                         End If
                         'FromAccountBalance
                         If _transferTemp.FromAccountBalance <> "" Then
-                            .Parameters.AddWithValue("@FromAccountBalance", CDec(_transferTemp.FromAccountBalance))
+                            .Parameters.AddWithValue("@FromAccountBalance", Convert.ToDecimal(_transferTemp.FromAccountBalance, Globalization.CultureInfo.InvariantCulture))
                             sqlPar = sqlPar & ",FromAccountBalance=@FromAccountBalance"
                         End If
                         'TransferToAccountRef_ListID
@@ -418,7 +422,7 @@ Partial Public Class Transfers
                         End If
                         'ToAccountBalance
                         If _transferTemp.ToAccountBalance <> "" Then
-                            .Parameters.AddWithValue("@ToAccountBalance", CDec(_transferTemp.ToAccountBalance))
+                            .Parameters.AddWithValue("@ToAccountBalance", Convert.ToDecimal(_transferTemp.ToAccountBalance, Globalization.CultureInfo.InvariantCulture))
                             sqlPar = sqlPar & ",ToAccountBalance=@ToAccountBalance"
                         End If
                         'ClassRef_ListID
@@ -433,7 +437,7 @@ Partial Public Class Transfers
                         End If
                         'Amount
                         If _transferTemp.Amount <> "" Then
-                            .Parameters.AddWithValue("@Amount", CDec(_transferTemp.Amount))
+                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(_transferTemp.Amount, Globalization.CultureInfo.InvariantCulture))
                             sqlPar = sqlPar & ",Amount=@Amount"
                         End If
                         'Memo
@@ -445,16 +449,14 @@ Partial Public Class Transfers
                         'new value field
                         .Parameters.AddWithValue("@LSData", "")
                         sqlPar = sqlPar & ",LSData=@LSData"
+                        sqlPar = sqlPar.Replace("UPDATE transfer Set ,", "UPDATE transfer Set ")
                         'UserData
                         If _transferTemp.UserData <> "" Then
                             .Parameters.AddWithValue("@UserData", _transferTemp.UserData)
                             sqlPar = sqlPar & ",UserData=@UserData"
                         End If
-                        If _transferTemp.TxnID <> "" Then
-                            ' The WHERE clause depends on TxnID being non-empty.
-                            .Parameters.AddWithValue("@TxnID", _transferTemp.TxnID)
-                            sqlPar = sqlPar & " WHERE TxnID=@TxnID"
-                        End If
+                        .Parameters.AddWithValue("@TxnID", If(_transferTemp.TxnID, ""))
+                        sqlPar = sqlPar & " WHERE TxnID=@TxnID"
                         .Connection = oConnSQL
                         .CommandType = CommandType.Text
                         .CommandText = sqlPar
@@ -521,7 +523,7 @@ Partial Public Class Transfers
                         End If
                         'FromAccountBalance
                         If _transferTemp.FromAccountBalance <> "" Then
-                            .Parameters.AddWithValue("@FromAccountBalance", CDec(_transferTemp.FromAccountBalance))
+                            .Parameters.AddWithValue("@FromAccountBalance", Convert.ToDecimal(_transferTemp.FromAccountBalance, Globalization.CultureInfo.InvariantCulture))
                             _set = _set & ",FromAccountBalance"
                             _values = _values & ",@FromAccountBalance"
                         End If
@@ -539,7 +541,7 @@ Partial Public Class Transfers
                         End If
                         'ToAccountBalance
                         If _transferTemp.ToAccountBalance <> "" Then
-                            .Parameters.AddWithValue("@ToAccountBalance", CDec(_transferTemp.ToAccountBalance))
+                            .Parameters.AddWithValue("@ToAccountBalance", Convert.ToDecimal(_transferTemp.ToAccountBalance, Globalization.CultureInfo.InvariantCulture))
                             _set = _set & ",ToAccountBalance"
                             _values = _values & ",@ToAccountBalance"
                         End If
@@ -557,7 +559,7 @@ Partial Public Class Transfers
                         End If
                         'Amount
                         If _transferTemp.Amount <> "" Then
-                            .Parameters.AddWithValue("@Amount", CDec(_transferTemp.Amount))
+                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(_transferTemp.Amount, Globalization.CultureInfo.InvariantCulture))
                             _set = _set & ",Amount"
                             _values = _values & ",@Amount"
                         End If
@@ -573,7 +575,7 @@ Partial Public Class Transfers
                             _set = _set & ",UserData"
                             _values = _values & ",@UserData"
                         End If
-                        sqlPar = sqlPar & _set & " ) VALUES ( " & _values & " )"
+                        sqlPar = sqlPar & _set.TrimStart(","c) & " ) VALUES ( " & _values.TrimStart(","c) & " )"
                         .Connection = oConnSQL
                         .CommandType = CommandType.Text
                         .CommandText = sqlPar
@@ -584,6 +586,7 @@ Partial Public Class Transfers
                     gRowsAdded += 1
                 End If
             Catch f As Exception
+                If commandSQL IsNot Nothing Then commandSQL.Dispose()
                 ' The statement text in the log helps tell a lookup failure (empty sqlPar) from a
                 ' write failure.
                 glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & _transferTemp.TxnID & ". " & sqlPar & " " & f.Message, gMyName, False)
@@ -622,6 +625,7 @@ Partial Public Class Transfers
                     commandMySQL = New MySqlCommand(sql, oConnMySQL)
                     commandMySQL.Parameters.AddWithValue("@TxnID", If(_transferTemp.TxnID, ""))
                     _count = commandMySQL.ExecuteScalar
+                    commandMySQL.Dispose()
                 End If
 
                 If _count > 0 Then
@@ -669,7 +673,7 @@ Partial Public Class Transfers
                         End If
                         'FromAccountBalance
                         If _transferTemp.FromAccountBalance <> "" Then
-                            .Parameters.AddWithValue("@FromAccountBalance", CDec(_transferTemp.FromAccountBalance))
+                            .Parameters.AddWithValue("@FromAccountBalance", Convert.ToDecimal(_transferTemp.FromAccountBalance, Globalization.CultureInfo.InvariantCulture))
                             sqlPar = sqlPar & ",FromAccountBalance=@FromAccountBalance"
                         End If
                         'TransferToAccountRef_ListID
@@ -684,7 +688,7 @@ Partial Public Class Transfers
                         End If
                         'ToAccountBalance
                         If _transferTemp.ToAccountBalance <> "" Then
-                            .Parameters.AddWithValue("@ToAccountBalance", CDec(_transferTemp.ToAccountBalance))
+                            .Parameters.AddWithValue("@ToAccountBalance", Convert.ToDecimal(_transferTemp.ToAccountBalance, Globalization.CultureInfo.InvariantCulture))
                             sqlPar = sqlPar & ",ToAccountBalance=@ToAccountBalance"
                         End If
                         'ClassRef_ListID
@@ -699,7 +703,7 @@ Partial Public Class Transfers
                         End If
                         'Amount
                         If _transferTemp.Amount <> "" Then
-                            .Parameters.AddWithValue("@Amount", CDec(_transferTemp.Amount))
+                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(_transferTemp.Amount, Globalization.CultureInfo.InvariantCulture))
                             sqlPar = sqlPar & ",Amount=@Amount"
                         End If
                         'Memo
@@ -712,16 +716,14 @@ Partial Public Class Transfers
                         'new value field
                         .Parameters.AddWithValue("@LSData", "")
                         sqlPar = sqlPar & ",LSData=@LSData"
+                        sqlPar = sqlPar.Replace("UPDATE transfer Set ,", "UPDATE transfer Set ")
                         'UserData
                         If _transferTemp.UserData <> "" Then
                             .Parameters.AddWithValue("@UserData", _transferTemp.UserData)
                             sqlPar = sqlPar & ",UserData=@UserData"
                         End If
-                        If _transferTemp.TxnID <> "" Then
-                            ' The WHERE clause depends on TxnID being non-empty.
-                            .Parameters.AddWithValue("@TxnID", _transferTemp.TxnID)
-                            sqlPar = sqlPar & " WHERE TxnID=@TxnID"
-                        End If
+                        .Parameters.AddWithValue("@TxnID", If(_transferTemp.TxnID, ""))
+                        sqlPar = sqlPar & " WHERE TxnID=@TxnID"
                         .Connection = oConnMySQL
                         .CommandType = CommandType.Text
                         .CommandText = sqlPar
@@ -788,7 +790,7 @@ Partial Public Class Transfers
                         End If
                         'FromAccountBalance
                         If _transferTemp.FromAccountBalance <> "" Then
-                            .Parameters.AddWithValue("@FromAccountBalance", CDec(_transferTemp.FromAccountBalance))
+                            .Parameters.AddWithValue("@FromAccountBalance", Convert.ToDecimal(_transferTemp.FromAccountBalance, Globalization.CultureInfo.InvariantCulture))
                             _set = _set & ",FromAccountBalance"
                             _values = _values & ",@FromAccountBalance"
                         End If
@@ -806,7 +808,7 @@ Partial Public Class Transfers
                         End If
                         'ToAccountBalance
                         If _transferTemp.ToAccountBalance <> "" Then
-                            .Parameters.AddWithValue("@ToAccountBalance", CDec(_transferTemp.ToAccountBalance))
+                            .Parameters.AddWithValue("@ToAccountBalance", Convert.ToDecimal(_transferTemp.ToAccountBalance, Globalization.CultureInfo.InvariantCulture))
                             _set = _set & ",ToAccountBalance"
                             _values = _values & ",@ToAccountBalance"
                         End If
@@ -824,7 +826,7 @@ Partial Public Class Transfers
                         End If
                         'Amount
                         If _transferTemp.Amount <> "" Then
-                            .Parameters.AddWithValue("@Amount", CDec(_transferTemp.Amount))
+                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(_transferTemp.Amount, Globalization.CultureInfo.InvariantCulture))
                             _set = _set & ",Amount"
                             _values = _values & ",@Amount"
                         End If
@@ -840,7 +842,7 @@ Partial Public Class Transfers
                             _set = _set & ",UserData"
                             _values = _values & ",@UserData"
                         End If
-                        sqlPar = sqlPar & _set & " ) VALUES ( " & _values & " )"
+                        sqlPar = sqlPar & _set.TrimStart(","c) & " ) VALUES ( " & _values.TrimStart(","c) & " )"
                         .Connection = oConnMySQL
                         .CommandType = CommandType.Text
                         .CommandText = sqlPar
@@ -851,6 +853,7 @@ Partial Public Class Transfers
                     gRowsAdded += 1
                 End If
             Catch f As Exception
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & _transferTemp.TxnID & ". " & sqlPar & " " & f.Message, gMyName, False)
                 NewError(TableNameQB, "Populating MySQL server db", f.Message, "", Nothing)
             End Try
@@ -891,6 +894,7 @@ Partial Public Class Transfers
                     commandOracle = New OracleCommand(sql, oConnOracle)
                     commandOracle.Parameters.Add(New OracleParameter("TxnID", If(_transferTemp.TxnID, "")))
                     _count = commandOracle.ExecuteScalar
+                    commandOracle.Dispose()
                 End If
 
                 If _count > 0 Then
@@ -940,7 +944,7 @@ Partial Public Class Transfers
                         End If
                         'FromAccountBalance
                         If _transferTemp.FromAccountBalance <> "" Then
-                            .Parameters.Add(New OracleParameter("FromAccountBalance", CDec(_transferTemp.FromAccountBalance)))
+                            .Parameters.Add(New OracleParameter("FromAccountBalance", Convert.ToDecimal(_transferTemp.FromAccountBalance, Globalization.CultureInfo.InvariantCulture)))
                             sqlPar = sqlPar & ",FromAccountBalance=:FromAccountBalance"
                         End If
                         'TransferToAccountRef_ListID
@@ -955,7 +959,7 @@ Partial Public Class Transfers
                         End If
                         'ToAccountBalance
                         If _transferTemp.ToAccountBalance <> "" Then
-                            .Parameters.Add(New OracleParameter("ToAccountBalance", CDec(_transferTemp.ToAccountBalance)))
+                            .Parameters.Add(New OracleParameter("ToAccountBalance", Convert.ToDecimal(_transferTemp.ToAccountBalance, Globalization.CultureInfo.InvariantCulture)))
                             sqlPar = sqlPar & ",ToAccountBalance=:ToAccountBalance"
                         End If
                         'ClassRef_ListID
@@ -970,7 +974,7 @@ Partial Public Class Transfers
                         End If
                         'Amount
                         If _transferTemp.Amount <> "" Then
-                            .Parameters.Add(New OracleParameter("Amount", CDec(_transferTemp.Amount)))
+                            .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(_transferTemp.Amount, Globalization.CultureInfo.InvariantCulture)))
                             sqlPar = sqlPar & ",Amount=:Amount"
                         End If
                         'Memo
@@ -982,17 +986,16 @@ Partial Public Class Transfers
                         'new value field
                         .Parameters.Add(New OracleParameter("LSData", ""))
                         sqlPar = sqlPar & ",LSData=:LSData"
+                        sqlPar = sqlPar.Replace("UPDATE transfer Set ,", "UPDATE transfer Set ")
                         'UserData
                         If _transferTemp.UserData <> "" Then
                             .Parameters.Add(New OracleParameter("UserData", _transferTemp.UserData))
                             sqlPar = sqlPar & ",UserData=:UserData"
                         End If
-                        If _transferTemp.TxnID <> "" Then
-                            ' Added last, so its position matches the WHERE placeholder at the end
-                            ' of the statement.
-                            .Parameters.Add(New OracleParameter("TxnID", _transferTemp.TxnID))
-                            sqlPar = sqlPar & " WHERE TxnID=:TxnID"
-                        End If
+                        ' Added last, so its position matches the WHERE placeholder at the end
+                        ' of the statement.
+                        .Parameters.Add(New OracleParameter("TxnID", If(_transferTemp.TxnID, "")))
+                        sqlPar = sqlPar & " WHERE TxnID=:TxnID"
                         .Connection = oConnOracle
                         .CommandType = CommandType.Text
                         .CommandText = sqlPar
@@ -1059,7 +1062,7 @@ Partial Public Class Transfers
                         End If
                         'FromAccountBalance
                         If _transferTemp.FromAccountBalance <> "" Then
-                            .Parameters.Add(New OracleParameter("FromAccountBalance", CDec(_transferTemp.FromAccountBalance)))
+                            .Parameters.Add(New OracleParameter("FromAccountBalance", Convert.ToDecimal(_transferTemp.FromAccountBalance, Globalization.CultureInfo.InvariantCulture)))
                             _set = _set & ",FromAccountBalance"
                             _values = _values & ",:FromAccountBalance"
                         End If
@@ -1077,7 +1080,7 @@ Partial Public Class Transfers
                         End If
                         'ToAccountBalance
                         If _transferTemp.ToAccountBalance <> "" Then
-                            .Parameters.Add(New OracleParameter("ToAccountBalance", CDec(_transferTemp.ToAccountBalance)))
+                            .Parameters.Add(New OracleParameter("ToAccountBalance", Convert.ToDecimal(_transferTemp.ToAccountBalance, Globalization.CultureInfo.InvariantCulture)))
                             _set = _set & ",ToAccountBalance"
                             _values = _values & ",:ToAccountBalance"
                         End If
@@ -1095,7 +1098,7 @@ Partial Public Class Transfers
                         End If
                         'Amount
                         If _transferTemp.Amount <> "" Then
-                            .Parameters.Add(New OracleParameter("Amount", CDec(_transferTemp.Amount)))
+                            .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(_transferTemp.Amount, Globalization.CultureInfo.InvariantCulture)))
                             _set = _set & ",Amount"
                             _values = _values & ",:Amount"
                         End If
@@ -1111,7 +1114,7 @@ Partial Public Class Transfers
                             _set = _set & ",UserData"
                             _values = _values & ",:UserData"
                         End If
-                        sqlPar = sqlPar & _set & " ) VALUES ( " & _values & " )"
+                        sqlPar = sqlPar & _set.TrimStart(","c) & " ) VALUES ( " & _values.TrimStart(","c) & " )"
                         .Connection = oConnOracle
                         .CommandType = CommandType.Text
                         .CommandText = sqlPar
@@ -1122,6 +1125,7 @@ Partial Public Class Transfers
                     gRowsAdded += 1
                 End If
             Catch f As Exception
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
                 glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & _transferTemp.TxnID & ". " & sqlPar & " " & f.Message, gMyName, False)
                 NewError(TableNameQB, "Populating Oracle  db", f.Message, "", Nothing)
             End Try
