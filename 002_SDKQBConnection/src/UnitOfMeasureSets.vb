@@ -517,7 +517,7 @@ Public Class UnitOfMeasureSets
 
 
             Else
-                gRequestXmlList.Add(Tuple.Create(_tempUnitOfMeasureSet.ListID, gXmlBuilder.GetXmlRequest))
+                gRequestXmlList.Add(Tuple.Create(_tempUnitOfMeasureSet.ListID, ""))
                 ' For a validation failure, the response slot holds the validation message,
                 ' because no QuickBooks response exists.
                 gResponseXmlList.Add(Tuple.Create(_tempUnitOfMeasureSet.ListID, errorMessage))
@@ -566,6 +566,7 @@ Public Class UnitOfMeasureSets
 
         Catch ex As Exception
             glog.LogEntry(gError, "Error Sending " & "UnitOfMeasureSet" & " Response to database. " & ex.Message, gMyName, False)
+            NewError(TableNameQB, "SendResponseToDatabase", ex.Message, "", Nothing)
 
         End Try
 
@@ -606,6 +607,7 @@ Public Class UnitOfMeasureSets
                     ' COUNT(*) comes back as a number boxed in an Object. The comparison below is
                     ' late-bound.
                     isRecordExist = commandAccess.ExecuteScalar()
+                    commandAccess.Dispose()
                 End If
 
                 If isRecordExist > 0 Then
@@ -669,6 +671,7 @@ Public Class UnitOfMeasureSets
                         ' never writes LSData, so a new row gets the column default.
                         .Parameters.AddWithValue("@LSData", "")
                         sqlStringInsert = sqlStringInsert & ",LSData=@LSData"
+                        sqlStringInsert = sqlStringInsert.Replace("Set ,", "Set ")
 
                         ' WalkUnitOfMeasureSetRet never reads UserData, so records parsed from
                         ' QuickBooks carry none and skip this clause. An existing UserData value
@@ -679,10 +682,8 @@ Public Class UnitOfMeasureSets
                             sqlStringInsert = sqlStringInsert & ",UserData=@UserData"
                         End If
 
-                        If tempItem.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", tempItem.ListID)
-                            sqlStringInsert = sqlStringInsert & " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(tempItem.ListID, ""))
+                        sqlStringInsert = sqlStringInsert & " WHERE ListID=@ListID"
 
                         .Connection = oConnAccess
                         .CommandType = CommandType.Text
@@ -777,7 +778,7 @@ Public Class UnitOfMeasureSets
                         End If
 
 
-                        sqlStringInsert = sqlStringInsert & sqlStringDataInsert & " ) " & "VALUES ( " & sqlStringDataValues & " )"
+                        sqlStringInsert = sqlStringInsert & sqlStringDataInsert.TrimStart(","c) & " ) " & "VALUES ( " & sqlStringDataValues.TrimStart(","c) & " )"
 
                         .Connection = oConnAccess
                         .CommandType = CommandType.Text
@@ -791,6 +792,7 @@ Public Class UnitOfMeasureSets
                     gRowsAdded = gRowsAdded + 1
                 End If
             Catch ex As Exception
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
                 glog.LogEntry(gError, "Error Populating Access db. " & "ListID:" & tempItem.ListID & ". " & sqlStringInsert & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating Access", ex.Message, "", Nothing)
             End Try
@@ -871,7 +873,7 @@ Public Class UnitOfMeasureSets
                                 End If
 
 
-                                sqlStringInsert = sqlStringInsert & sqlStringDataInsert & " ) " & "VALUES ( " & sqlStringDataValues & " )"
+                                sqlStringInsert = sqlStringInsert & sqlStringDataInsert.TrimStart(","c) & " ) " & "VALUES ( " & sqlStringDataValues.TrimStart(","c) & " )"
 
                                 .Connection = oConnAccess
                                 .CommandType = CommandType.Text
@@ -886,6 +888,7 @@ Public Class UnitOfMeasureSets
                         Next
 
                     Catch ex As Exception
+                        If commandAccess IsNot Nothing Then commandAccess.Dispose()
                         glog.LogEntry(gError, "Error Populating Access db. " & "ListID:" & tempUnitOfMeasureSet.ListID & ". " & sqlStringInsert & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Access", ex.Message, "", Nothing)
                     End Try
@@ -941,9 +944,9 @@ Public Class UnitOfMeasureSets
 
 
                                 If item.ConversionRatio <> "" Then
-                                    ' Convert.ToDecimal parses the text with the current culture's
+                                    ' Convert.ToDecimal parses the text with the invariant culture's
                                     ' decimal separator.
-                                    .Parameters.AddWithValue("@ConversionRatio", Convert.ToDecimal(item.ConversionRatio))
+                                    .Parameters.AddWithValue("@ConversionRatio", Convert.ToDecimal(item.ConversionRatio, Globalization.CultureInfo.InvariantCulture))
                                     sqlStringDataInsert = sqlStringDataInsert & ",ConversionRatio"
                                     sqlStringDataValues = sqlStringDataValues & ",@ConversionRatio"
                                 End If
@@ -963,7 +966,7 @@ Public Class UnitOfMeasureSets
                                 End If
 
 
-                                sqlStringInsert = sqlStringInsert & sqlStringDataInsert & " ) " & "VALUES ( " & sqlStringDataValues & " )"
+                                sqlStringInsert = sqlStringInsert & sqlStringDataInsert.TrimStart(","c) & " ) " & "VALUES ( " & sqlStringDataValues.TrimStart(","c) & " )"
 
                                 .Connection = oConnAccess
                                 .CommandType = CommandType.Text
@@ -978,6 +981,7 @@ Public Class UnitOfMeasureSets
                         Next
 
                     Catch ex As Exception
+                        If commandAccess IsNot Nothing Then commandAccess.Dispose()
                         glog.LogEntry(gError, "Error Populating Access db. " & "ListID:" & tempUnitOfMeasureSet.ListID & ". " & sqlStringInsert & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Access", ex.Message, "", Nothing)
                     End Try
@@ -1022,6 +1026,7 @@ Public Class UnitOfMeasureSets
                     commandSQL = New SqlClient.SqlCommand(sqlString, oConnSQL)
                     commandSQL.Parameters.AddWithValue("@ListID", If(tempItem.ListID, ""))
                     isRecordExist = commandSQL.ExecuteScalar()
+                    commandSQL.Dispose()
                 End If
 
 
@@ -1076,16 +1081,15 @@ Public Class UnitOfMeasureSets
 
                         .Parameters.AddWithValue("@LSData", "")
                         sqlStringInsert = sqlStringInsert & ",LSData=@LSData"
+                        sqlStringInsert = sqlStringInsert.Replace("Set ,", "Set ")
 
                         If tempItem.UserData <> "" Then
                             .Parameters.AddWithValue("@UserData", tempItem.UserData)
                             sqlStringInsert = sqlStringInsert & ",UserData=@UserData"
                         End If
 
-                        If tempItem.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", tempItem.ListID)
-                            sqlStringInsert = sqlStringInsert & " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(tempItem.ListID, ""))
+                        sqlStringInsert = sqlStringInsert & " WHERE ListID=@ListID"
 
                         .Connection = oConnSQL
                         .CommandType = CommandType.Text
@@ -1170,7 +1174,7 @@ Public Class UnitOfMeasureSets
                         End If
 
 
-                        sqlStringInsert = sqlStringInsert & sqlStringDataInsert & " ) " & "VALUES ( " & sqlStringDataValues & " )"
+                        sqlStringInsert = sqlStringInsert & sqlStringDataInsert.TrimStart(","c) & " ) " & "VALUES ( " & sqlStringDataValues.TrimStart(","c) & " )"
 
                         .Connection = oConnSQL
                         .CommandType = CommandType.Text
@@ -1184,6 +1188,7 @@ Public Class UnitOfMeasureSets
                     gRowsAdded = gRowsAdded + 1
                 End If
             Catch ex As Exception
+                If commandSQL IsNot Nothing Then commandSQL.Dispose()
                 glog.LogEntry(gError, "Error Populating Sql server db. " & "ListID:" & tempItem.ListID & ". " & sqlStringInsert & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
             End Try
@@ -1252,7 +1257,7 @@ Public Class UnitOfMeasureSets
                                 End If
 
 
-                                sqlStringInsert = sqlStringInsert & sqlStringDataInsert & " ) " & "VALUES ( " & sqlStringDataValues & " )"
+                                sqlStringInsert = sqlStringInsert & sqlStringDataInsert.TrimStart(","c) & " ) " & "VALUES ( " & sqlStringDataValues.TrimStart(","c) & " )"
 
                                 .Connection = oConnSQL
                                 .CommandType = CommandType.Text
@@ -1267,6 +1272,7 @@ Public Class UnitOfMeasureSets
                         Next
 
                     Catch ex As Exception
+                        If commandSQL IsNot Nothing Then commandSQL.Dispose()
                         glog.LogEntry(gError, "Error Populating Sql server db. " & "ListID:" & tempUnitOfMeasureSet.ListID & ". " & sqlStringInsert & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
                     End Try
@@ -1321,7 +1327,7 @@ Public Class UnitOfMeasureSets
 
 
                                 If item.ConversionRatio <> "" Then
-                                    .Parameters.AddWithValue("@ConversionRatio", Convert.ToDecimal(item.ConversionRatio))
+                                    .Parameters.AddWithValue("@ConversionRatio", Convert.ToDecimal(item.ConversionRatio, Globalization.CultureInfo.InvariantCulture))
                                     sqlStringDataInsert = sqlStringDataInsert & ",ConversionRatio"
                                     sqlStringDataValues = sqlStringDataValues & ",@ConversionRatio"
                                 End If
@@ -1341,7 +1347,7 @@ Public Class UnitOfMeasureSets
                                 End If
 
 
-                                sqlStringInsert = sqlStringInsert & sqlStringDataInsert & " ) " & "VALUES ( " & sqlStringDataValues & " )"
+                                sqlStringInsert = sqlStringInsert & sqlStringDataInsert.TrimStart(","c) & " ) " & "VALUES ( " & sqlStringDataValues.TrimStart(","c) & " )"
 
                                 .Connection = oConnSQL
                                 .CommandType = CommandType.Text
@@ -1356,6 +1362,7 @@ Public Class UnitOfMeasureSets
                         Next
 
                     Catch ex As Exception
+                        If commandSQL IsNot Nothing Then commandSQL.Dispose()
                         glog.LogEntry(gError, "Error Populating Sql server db. " & "ListID:" & tempUnitOfMeasureSet.ListID & ". " & sqlStringInsert & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
                     End Try
@@ -1396,6 +1403,7 @@ Public Class UnitOfMeasureSets
                     commandMySQL = New MySql.Data.MySqlClient.MySqlCommand(sqlString, oConnMySQL)
                     commandMySQL.Parameters.AddWithValue("@ListID", If(tempItem.ListID, ""))
                     isRecordExist = commandMySQL.ExecuteScalar()
+                    commandMySQL.Dispose()
                 End If
 
 
@@ -1450,16 +1458,15 @@ Public Class UnitOfMeasureSets
 
                         .Parameters.AddWithValue("@LSData", "")
                         sqlStringInsert = sqlStringInsert & ",LSData=@LSData"
+                        sqlStringInsert = sqlStringInsert.Replace("Set ,", "Set ")
 
                         If tempItem.UserData <> "" Then
                             .Parameters.AddWithValue("@UserData", tempItem.UserData)
                             sqlStringInsert = sqlStringInsert & ",UserData=@UserData"
                         End If
 
-                        If tempItem.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", tempItem.ListID)
-                            sqlStringInsert = sqlStringInsert & " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(tempItem.ListID, ""))
+                        sqlStringInsert = sqlStringInsert & " WHERE ListID=@ListID"
 
                         .Connection = oConnMySQL
                         .CommandType = CommandType.Text
@@ -1544,7 +1551,7 @@ Public Class UnitOfMeasureSets
                         End If
 
 
-                        sqlStringInsert = sqlStringInsert & sqlStringDataInsert & " ) " & "VALUES ( " & sqlStringDataValues & " )"
+                        sqlStringInsert = sqlStringInsert & sqlStringDataInsert.TrimStart(","c) & " ) " & "VALUES ( " & sqlStringDataValues.TrimStart(","c) & " )"
 
                         .Connection = oConnMySQL
                         .CommandType = CommandType.Text
@@ -1558,6 +1565,7 @@ Public Class UnitOfMeasureSets
                     gRowsAdded = gRowsAdded + 1
                 End If
             Catch ex As Exception
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 glog.LogEntry(gError, "Error Populating MySQL server db. " & "ListID:" & tempItem.ListID & ". " & sqlStringInsert & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
             End Try
@@ -1626,7 +1634,7 @@ Public Class UnitOfMeasureSets
                                 End If
 
 
-                                sqlStringInsert = sqlStringInsert & sqlStringDataInsert & " ) " & "VALUES ( " & sqlStringDataValues & " )"
+                                sqlStringInsert = sqlStringInsert & sqlStringDataInsert.TrimStart(","c) & " ) " & "VALUES ( " & sqlStringDataValues.TrimStart(","c) & " )"
 
                                 .Connection = oConnMySQL
                                 .CommandType = CommandType.Text
@@ -1641,6 +1649,7 @@ Public Class UnitOfMeasureSets
                         Next
 
                     Catch ex As Exception
+                        If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                         glog.LogEntry(gError, "Error Populating MySQL server db. " & "ListID:" & tempUnitOfMeasureSet.ListID & ". " & sqlStringInsert & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
                     End Try
@@ -1695,7 +1704,7 @@ Public Class UnitOfMeasureSets
 
 
                                 If item.ConversionRatio <> "" Then
-                                    .Parameters.AddWithValue("@ConversionRatio", Convert.ToDecimal(item.ConversionRatio))
+                                    .Parameters.AddWithValue("@ConversionRatio", Convert.ToDecimal(item.ConversionRatio, Globalization.CultureInfo.InvariantCulture))
                                     sqlStringDataInsert = sqlStringDataInsert & ",ConversionRatio"
                                     sqlStringDataValues = sqlStringDataValues & ",@ConversionRatio"
                                 End If
@@ -1715,7 +1724,7 @@ Public Class UnitOfMeasureSets
                                 End If
 
 
-                                sqlStringInsert = sqlStringInsert & sqlStringDataInsert & " ) " & "VALUES ( " & sqlStringDataValues & " )"
+                                sqlStringInsert = sqlStringInsert & sqlStringDataInsert.TrimStart(","c) & " ) " & "VALUES ( " & sqlStringDataValues.TrimStart(","c) & " )"
 
                                 .Connection = oConnMySQL
                                 .CommandType = CommandType.Text
@@ -1730,6 +1739,7 @@ Public Class UnitOfMeasureSets
                         Next
 
                     Catch ex As Exception
+                        If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                         glog.LogEntry(gError, "Error Populating MySQL server db. " & "ListID:" & tempUnitOfMeasureSet.ListID & ". " & sqlStringInsert & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
                     End Try
@@ -1776,6 +1786,7 @@ Public Class UnitOfMeasureSets
                     commandOracle = New OracleCommand(sqlString, oConnOracle)
                     commandOracle.Parameters.Add(New OracleParameter("ListID", If(tempItem.ListID, "")))
                     isRecordExist = commandOracle.ExecuteScalar()
+                    commandOracle.Dispose()
                 End If
 
 
@@ -1835,16 +1846,15 @@ Public Class UnitOfMeasureSets
 
                         .Parameters.Add(New OracleParameter("LSData", ""))
                         sqlStringInsert = sqlStringInsert & ",LSData=:LSData"
+                        sqlStringInsert = sqlStringInsert.Replace("Set ,", "Set ")
 
                         If tempItem.UserData <> "" Then
                             .Parameters.Add(New OracleParameter("UserData", tempItem.UserData))
                             sqlStringInsert = sqlStringInsert & ",UserData=:UserData"
                         End If
 
-                        If tempItem.ListID <> "" Then
-                            .Parameters.Add(New OracleParameter("ListID", tempItem.ListID))
-                            sqlStringInsert = sqlStringInsert & " WHERE ListID=:ListID"
-                        End If
+                        .Parameters.Add(New OracleParameter("ListID", If(tempItem.ListID, "")))
+                        sqlStringInsert = sqlStringInsert & " WHERE ListID=:ListID"
 
                         .Connection = oConnOracle
                         .CommandType = CommandType.Text
@@ -1931,7 +1941,7 @@ Public Class UnitOfMeasureSets
                         End If
 
 
-                        sqlStringInsert = sqlStringInsert & sqlStringDataInsert & " ) " & "VALUES ( " & sqlStringDataValues & " )"
+                        sqlStringInsert = sqlStringInsert & sqlStringDataInsert.TrimStart(","c) & " ) " & "VALUES ( " & sqlStringDataValues.TrimStart(","c) & " )"
 
                         .Connection = oConnOracle
                         .CommandType = CommandType.Text
@@ -1945,6 +1955,7 @@ Public Class UnitOfMeasureSets
                     gRowsAdded = gRowsAdded + 1
                 End If
             Catch ex As Exception
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
                 glog.LogEntry(gError, "Error Populating Oracle  db. " & "ListID:" & tempItem.ListID & ". " & sqlStringInsert & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating Oracle  db", ex.Message, "", Nothing)
             End Try
@@ -2014,7 +2025,7 @@ Public Class UnitOfMeasureSets
                                 End If
 
 
-                                sqlStringInsert = sqlStringInsert & sqlStringDataInsert & " ) " & "VALUES ( " & sqlStringDataValues & " )"
+                                sqlStringInsert = sqlStringInsert & sqlStringDataInsert.TrimStart(","c) & " ) " & "VALUES ( " & sqlStringDataValues.TrimStart(","c) & " )"
 
                                 .Connection = oConnOracle
                                 .CommandType = CommandType.Text
@@ -2029,6 +2040,7 @@ Public Class UnitOfMeasureSets
                         Next
 
                     Catch ex As Exception
+                        If commandOracle IsNot Nothing Then commandOracle.Dispose()
                         glog.LogEntry(gError, "Error Populating Oracle  db. " & "ListID:" & tempUnitOfMeasureSet.ListID & ". " & sqlStringInsert & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle  db", ex.Message, "", Nothing)
                     End Try
@@ -2083,7 +2095,7 @@ Public Class UnitOfMeasureSets
 
 
                                 If item.ConversionRatio <> "" Then
-                                    .Parameters.Add(New OracleParameter("ConversionRatio", Convert.ToDecimal(item.ConversionRatio)))
+                                    .Parameters.Add(New OracleParameter("ConversionRatio", Convert.ToDecimal(item.ConversionRatio, Globalization.CultureInfo.InvariantCulture)))
                                     sqlStringDataInsert = sqlStringDataInsert & ",ConversionRatio"
                                     sqlStringDataValues = sqlStringDataValues & ",:ConversionRatio"
                                 End If
@@ -2103,7 +2115,7 @@ Public Class UnitOfMeasureSets
                                 End If
 
 
-                                sqlStringInsert = sqlStringInsert & sqlStringDataInsert & " ) " & "VALUES ( " & sqlStringDataValues & " )"
+                                sqlStringInsert = sqlStringInsert & sqlStringDataInsert.TrimStart(","c) & " ) " & "VALUES ( " & sqlStringDataValues.TrimStart(","c) & " )"
 
                                 .Connection = oConnOracle
                                 .CommandType = CommandType.Text
@@ -2118,6 +2130,7 @@ Public Class UnitOfMeasureSets
                         Next
 
                     Catch ex As Exception
+                        If commandOracle IsNot Nothing Then commandOracle.Dispose()
                         glog.LogEntry(gError, "Error Populating Oracle  db. " & "ListID:" & tempUnitOfMeasureSet.ListID & ". " & sqlStringInsert & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle  db", ex.Message, "", Nothing)
                     End Try
