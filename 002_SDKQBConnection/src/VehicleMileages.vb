@@ -238,6 +238,7 @@ Public Class VehicleMileages
         ' This is a copy of the count from GetRecordCount. The worker overwrites gtotalRecord
         ' later, but the stop condition uses only this value.
         Dim tRecordFetch As Integer = gtotalRecord
+        Dim myThread As Thread = Nothing
         Try
             mResponseQueue = New Queue(Of String)
             mRecordCount = 0
@@ -253,7 +254,7 @@ Public Class VehicleMileages
             ' The worker starts before the table is reset and the connection is opened, so
             ' fetching from QuickBooks overlaps the database setup. Exceptions in the worker are
             ' caught inside GetRecordsFromQb and never reach this method.
-            Dim myThread = New Thread(AddressOf GetRecordsFromQb)
+            myThread = New Thread(AddressOf GetRecordsFromQb)
             myThread.Start()
 
             ' make decision to create new table
@@ -268,6 +269,7 @@ Public Class VehicleMileages
 
             ' try to open database connection
             If Not OpenDatabaseConnection() Then
+                myThread.Abort()
                 glog.LogEntry(gError, "Error Populating VehicleMileage Table. NO database connection.", gMyName)
                 RaiseEvent CancelEvent()
                 Return False
@@ -288,9 +290,17 @@ Public Class VehicleMileages
                 End If
 
                 ' In a Do...Loop While, Continue Do jumps to the While test. tRecordFetch is
-                ' unchanged, so this polls without pausing until the worker enqueues a block or
-                ' gCancel is set.
+                ' unchanged, so this polls with a short pause until the worker enqueues a block or
+                ' gCancel is set. Once the worker has ended with nothing left to write, the loop
+                ' ends; a worker that failed before reading every record ends the load without the
+                ' end query.
                 If mVehicleMileageParsedQueue.Count = 0 Then
+                    If Not myThread.IsAlive AndAlso mVehicleMileageParsedQueue.Count = 0 Then
+                        If mRecordCount >= gtotalRecord Then Exit Do
+                        glog.LogEntry(gError, "Populate Block MultiThreat VehicleMileage  Table. Worker stopped before all records were read.", gMyName)
+                        Return False
+                    End If
+                    Thread.Sleep(10)
                     Continue Do
                 End If
 
@@ -318,6 +328,9 @@ Public Class VehicleMileages
             AppendEndQuery(TableNameDB)
             Return True
         Catch ex As Exception
+            If myThread IsNot Nothing Then
+                myThread.Abort()
+            End If
             glog.LogEntry(gError, "Populate Block MultiThreat VehicleMileage  Table. " & ex.Message, gMyName)
             NewError(TableNameQB, "PopulateBlockMultiThreat", ex.Message, "")
             TraceErrorSave(TableNameQB)
@@ -359,11 +372,11 @@ Public Class VehicleMileages
                     Return
                 End If
 
-                ' pause while loop if more than 10 responses in queue
-                While mResponseQueue.Count > gTask.NumberQBQueryWait
-                    ' The limit comes from gTask.NumberQBQueryWait. Continue While restarts this
-                    ' inner While, so the thread waits here until the count drops to that limit.
-                    Continue While
+                ' pause while loop if more than 10 parsed blocks in queue
+                While mVehicleMileageParsedQueue.Count > gTask.NumberQBQueryWait
+                    ' The limit comes from gTask.NumberQBQueryWait. The thread waits here in
+                    ' 100 ms steps until the count drops to that limit.
+                    Thread.Sleep(100)
                 End While
 
                 ' get the next block from query
@@ -904,7 +917,7 @@ Public Class VehicleMileages
             Else
                 ' When validation fails, no request is built for this record. The reply side holds
                 ' the validation message instead of a reply from QuickBooks.
-                gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempVehicleMileage.TxnID, gXmlBuilder.GetXmlRequest))
+                gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempVehicleMileage.TxnID, ""))
                 gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempVehicleMileage.TxnID, _result))
                 glog.LogEntry(gError, "VehicleMileage table. TxnID: " & _tempVehicleMileage.TxnID & ". Error . " & _result, gMyName)
                 NewError(TableNameQB, "AddRecords", _result, gIDKEYUpdating)
@@ -927,7 +940,7 @@ Public Class VehicleMileages
     Private Sub SendResponseToDatabase(_vehicleMileageList As List(Of VehicleMileage))
 
         ' SQLServer and MSSQLServer share one writer. Any other DbType writes nothing and logs
-        ' nothing. Exceptions are logged here without a NewError entry.
+        ' nothing. Exceptions are logged here and recorded with NewError.
         Try
             'Populate of VehicleMileage in specific database
             Select Case gDatabaseSchema.DbType
@@ -945,6 +958,7 @@ Public Class VehicleMileages
 
         Catch ex As Exception
             glog.LogEntry(gError, "Error Sending VehicleMileage Response to database. " & ex.Message, gMyName)
+            NewError(TableNameQB, "SendResponseToDatabase", ex.Message, "")
         End Try
 
     End Sub
@@ -1084,17 +1098,17 @@ Public Class VehicleMileages
                         End If
 
                         If _vehicleMileage.OdometerStart <> "" Then
-                            .Parameters.AddWithValue("@OdometerStart", Convert.ToDecimal(_vehicleMileage.OdometerStart))
+                            .Parameters.AddWithValue("@OdometerStart", Convert.ToDecimal(_vehicleMileage.OdometerStart, Globalization.CultureInfo.InvariantCulture))
                             strSQL = strSQL & ",OdometerStart=@OdometerStart"
                         End If
 
                         If _vehicleMileage.OdometerEnd <> "" Then
-                            .Parameters.AddWithValue("@OdometerEnd", Convert.ToDecimal(_vehicleMileage.OdometerEnd))
+                            .Parameters.AddWithValue("@OdometerEnd", Convert.ToDecimal(_vehicleMileage.OdometerEnd, Globalization.CultureInfo.InvariantCulture))
                             strSQL = strSQL & ",OdometerEnd=@OdometerEnd"
                         End If
 
                         If _vehicleMileage.TotalMiles <> "" Then
-                            .Parameters.AddWithValue("@TotalMiles", Convert.ToDecimal(_vehicleMileage.TotalMiles))
+                            .Parameters.AddWithValue("@TotalMiles", Convert.ToDecimal(_vehicleMileage.TotalMiles, Globalization.CultureInfo.InvariantCulture))
                             strSQL = strSQL & ",TotalMiles=@TotalMiles"
                         End If
 
@@ -1109,22 +1123,22 @@ Public Class VehicleMileages
                         End If
 
                         If _vehicleMileage.StandardMileageRate <> "" Then
-                            .Parameters.AddWithValue("@StandardMileageRate", Convert.ToDecimal(_vehicleMileage.StandardMileageRate))
+                            .Parameters.AddWithValue("@StandardMileageRate", Convert.ToDecimal(_vehicleMileage.StandardMileageRate, Globalization.CultureInfo.InvariantCulture))
                             strSQL = strSQL & ",StandardMileageRate=@StandardMileageRate"
                         End If
 
                         If _vehicleMileage.StandardMileageTotalAmount <> "" Then
-                            .Parameters.AddWithValue("@StandardMileageTotalAmount", Convert.ToDecimal(_vehicleMileage.StandardMileageTotalAmount))
+                            .Parameters.AddWithValue("@StandardMileageTotalAmount", Convert.ToDecimal(_vehicleMileage.StandardMileageTotalAmount, Globalization.CultureInfo.InvariantCulture))
                             strSQL = strSQL & ",StandardMileageTotalAmount=@StandardMileageTotalAmount"
                         End If
 
                         If _vehicleMileage.BillableRate <> "" Then
-                            .Parameters.AddWithValue("@BillableRate", Convert.ToDecimal(_vehicleMileage.BillableRate))
+                            .Parameters.AddWithValue("@BillableRate", Convert.ToDecimal(_vehicleMileage.BillableRate, Globalization.CultureInfo.InvariantCulture))
                             strSQL = strSQL & ",BillableRate=@BillableRate"
                         End If
 
                         If _vehicleMileage.BillableAmount <> "" Then
-                            .Parameters.AddWithValue("@BillableAmount", Convert.ToDecimal(_vehicleMileage.BillableAmount))
+                            .Parameters.AddWithValue("@BillableAmount", Convert.ToDecimal(_vehicleMileage.BillableAmount, Globalization.CultureInfo.InvariantCulture))
                             strSQL = strSQL & ",BillableAmount=@BillableAmount"
                         End If
 
@@ -1140,12 +1154,10 @@ Public Class VehicleMileages
                             strSQL = strSQL & ",UserData=@UserData"
                         End If
 
-                        ' The WHERE clause is appended only for a non-empty TxnID, always after
-                        ' every SET fragment.
-                        If _vehicleMileage.TxnID <> "" Then
-                            .Parameters.AddWithValue("@TxnID", _vehicleMileage.TxnID)
-                            strSQL = strSQL & " WHERE TxnID=@TxnID"
-                        End If
+                        ' The WHERE clause is always appended, after every SET fragment.
+                        .Parameters.AddWithValue("@TxnID", If(_vehicleMileage.TxnID, ""))
+                        strSQL = strSQL & " WHERE TxnID=@TxnID"
+                        strSQL = strSQL.Replace("UPDATE vehiclemileage Set ,", "UPDATE vehiclemileage Set ")
 
                         .Connection = oConnAccess
                         .CommandType = CommandType.Text
@@ -1258,19 +1270,19 @@ Public Class VehicleMileages
                         End If
 
                         If _vehicleMileage.OdometerStart <> "" Then
-                            .Parameters.AddWithValue("@OdometerStart", Convert.ToDecimal(_vehicleMileage.OdometerStart))
+                            .Parameters.AddWithValue("@OdometerStart", Convert.ToDecimal(_vehicleMileage.OdometerStart, Globalization.CultureInfo.InvariantCulture))
                             strSQLInsFields += ",OdometerStart"
                             strSQLInsValues += ",@OdometerStart"
                         End If
 
                         If _vehicleMileage.OdometerEnd <> "" Then
-                            .Parameters.AddWithValue("@OdometerEnd", Convert.ToDecimal(_vehicleMileage.OdometerEnd))
+                            .Parameters.AddWithValue("@OdometerEnd", Convert.ToDecimal(_vehicleMileage.OdometerEnd, Globalization.CultureInfo.InvariantCulture))
                             strSQLInsFields += ",OdometerEnd"
                             strSQLInsValues += ",@OdometerEnd"
                         End If
 
                         If _vehicleMileage.TotalMiles <> "" Then
-                            .Parameters.AddWithValue("@TotalMiles", Convert.ToDecimal(_vehicleMileage.TotalMiles))
+                            .Parameters.AddWithValue("@TotalMiles", Convert.ToDecimal(_vehicleMileage.TotalMiles, Globalization.CultureInfo.InvariantCulture))
                             strSQLInsFields += ",TotalMiles"
                             strSQLInsValues += ",@TotalMiles"
                         End If
@@ -1288,25 +1300,25 @@ Public Class VehicleMileages
                         End If
 
                         If _vehicleMileage.StandardMileageRate <> "" Then
-                            .Parameters.AddWithValue("@StandardMileageRate", Convert.ToDecimal(_vehicleMileage.StandardMileageRate))
+                            .Parameters.AddWithValue("@StandardMileageRate", Convert.ToDecimal(_vehicleMileage.StandardMileageRate, Globalization.CultureInfo.InvariantCulture))
                             strSQLInsFields += ",StandardMileageRate"
                             strSQLInsValues += ",@StandardMileageRate"
                         End If
 
                         If _vehicleMileage.StandardMileageTotalAmount <> "" Then
-                            .Parameters.AddWithValue("@StandardMileageTotalAmount", Convert.ToDecimal(_vehicleMileage.StandardMileageTotalAmount))
+                            .Parameters.AddWithValue("@StandardMileageTotalAmount", Convert.ToDecimal(_vehicleMileage.StandardMileageTotalAmount, Globalization.CultureInfo.InvariantCulture))
                             strSQLInsFields += ",StandardMileageTotalAmount"
                             strSQLInsValues += ",@StandardMileageTotalAmount"
                         End If
 
                         If _vehicleMileage.BillableRate <> "" Then
-                            .Parameters.AddWithValue("@BillableRate", Convert.ToDecimal(_vehicleMileage.BillableRate))
+                            .Parameters.AddWithValue("@BillableRate", Convert.ToDecimal(_vehicleMileage.BillableRate, Globalization.CultureInfo.InvariantCulture))
                             strSQLInsFields += ",BillableRate"
                             strSQLInsValues += ",@BillableRate"
                         End If
 
                         If _vehicleMileage.BillableAmount <> "" Then
-                            .Parameters.AddWithValue("@BillableAmount", Convert.ToDecimal(_vehicleMileage.BillableAmount))
+                            .Parameters.AddWithValue("@BillableAmount", Convert.ToDecimal(_vehicleMileage.BillableAmount, Globalization.CultureInfo.InvariantCulture))
                             strSQLInsFields += ",BillableAmount"
                             strSQLInsValues += ",@BillableAmount"
                         End If
@@ -1337,7 +1349,7 @@ Public Class VehicleMileages
                 ' The SQL text is logged with the error so the failing statement can be seen. The
                 ' loop then moves on to the next record.
                 glog.LogEntry(gError, "Error Populating Access db. TxnID:" & _vehicleMileage.TxnID & ". " & strSQL & " " & ex.Message, gMyName)
-                NewError(TableNameQB, "Populating Access", ex.Message, "")
+                NewError(TableNameQB, "Populating Access", ex.Message, _vehicleMileage.TxnID)
             End Try
 
         Next
@@ -1458,17 +1470,17 @@ Public Class VehicleMileages
                         End If
 
                         If _vehicleMileage.OdometerStart <> "" Then
-                            .Parameters.AddWithValue("@OdometerStart", Convert.ToDecimal(_vehicleMileage.OdometerStart))
+                            .Parameters.AddWithValue("@OdometerStart", Convert.ToDecimal(_vehicleMileage.OdometerStart, Globalization.CultureInfo.InvariantCulture))
                             strSQL = strSQL & ",OdometerStart=@OdometerStart"
                         End If
 
                         If _vehicleMileage.OdometerEnd <> "" Then
-                            .Parameters.AddWithValue("@OdometerEnd", Convert.ToDecimal(_vehicleMileage.OdometerEnd))
+                            .Parameters.AddWithValue("@OdometerEnd", Convert.ToDecimal(_vehicleMileage.OdometerEnd, Globalization.CultureInfo.InvariantCulture))
                             strSQL = strSQL & ",OdometerEnd=@OdometerEnd"
                         End If
 
                         If _vehicleMileage.TotalMiles <> "" Then
-                            .Parameters.AddWithValue("@TotalMiles", Convert.ToDecimal(_vehicleMileage.TotalMiles))
+                            .Parameters.AddWithValue("@TotalMiles", Convert.ToDecimal(_vehicleMileage.TotalMiles, Globalization.CultureInfo.InvariantCulture))
                             strSQL = strSQL & ",TotalMiles=@TotalMiles"
                         End If
 
@@ -1483,22 +1495,22 @@ Public Class VehicleMileages
                         End If
 
                         If _vehicleMileage.StandardMileageRate <> "" Then
-                            .Parameters.AddWithValue("@StandardMileageRate", Convert.ToDecimal(_vehicleMileage.StandardMileageRate))
+                            .Parameters.AddWithValue("@StandardMileageRate", Convert.ToDecimal(_vehicleMileage.StandardMileageRate, Globalization.CultureInfo.InvariantCulture))
                             strSQL = strSQL & ",StandardMileageRate=@StandardMileageRate"
                         End If
 
                         If _vehicleMileage.StandardMileageTotalAmount <> "" Then
-                            .Parameters.AddWithValue("@StandardMileageTotalAmount", Convert.ToDecimal(_vehicleMileage.StandardMileageTotalAmount))
+                            .Parameters.AddWithValue("@StandardMileageTotalAmount", Convert.ToDecimal(_vehicleMileage.StandardMileageTotalAmount, Globalization.CultureInfo.InvariantCulture))
                             strSQL = strSQL & ",StandardMileageTotalAmount=@StandardMileageTotalAmount"
                         End If
 
                         If _vehicleMileage.BillableRate <> "" Then
-                            .Parameters.AddWithValue("@BillableRate", Convert.ToDecimal(_vehicleMileage.BillableRate))
+                            .Parameters.AddWithValue("@BillableRate", Convert.ToDecimal(_vehicleMileage.BillableRate, Globalization.CultureInfo.InvariantCulture))
                             strSQL = strSQL & ",BillableRate=@BillableRate"
                         End If
 
                         If _vehicleMileage.BillableAmount <> "" Then
-                            .Parameters.AddWithValue("@BillableAmount", Convert.ToDecimal(_vehicleMileage.BillableAmount))
+                            .Parameters.AddWithValue("@BillableAmount", Convert.ToDecimal(_vehicleMileage.BillableAmount, Globalization.CultureInfo.InvariantCulture))
                             strSQL = strSQL & ",BillableAmount=@BillableAmount"
                         End If
 
@@ -1513,10 +1525,9 @@ Public Class VehicleMileages
                             strSQL = strSQL & ",UserData=@UserData"
                         End If
 
-                        If _vehicleMileage.TxnID <> "" Then
-                            .Parameters.AddWithValue("@TxnID", _vehicleMileage.TxnID)
-                            strSQL = strSQL & " WHERE TxnID=@TxnID"
-                        End If
+                        .Parameters.AddWithValue("@TxnID", If(_vehicleMileage.TxnID, ""))
+                        strSQL = strSQL & " WHERE TxnID=@TxnID"
+                        strSQL = strSQL.Replace("UPDATE vehiclemileage Set ,", "UPDATE vehiclemileage Set ")
 
                         .Connection = oConnSQL
                         .CommandType = CommandType.Text
@@ -1627,19 +1638,19 @@ Public Class VehicleMileages
                         End If
 
                         If _vehicleMileage.OdometerStart <> "" Then
-                            .Parameters.AddWithValue("@OdometerStart", Convert.ToDecimal(_vehicleMileage.OdometerStart))
+                            .Parameters.AddWithValue("@OdometerStart", Convert.ToDecimal(_vehicleMileage.OdometerStart, Globalization.CultureInfo.InvariantCulture))
                             strSQLInsFields += ",OdometerStart"
                             strSQLInsValues += ",@OdometerStart"
                         End If
 
                         If _vehicleMileage.OdometerEnd <> "" Then
-                            .Parameters.AddWithValue("@OdometerEnd", Convert.ToDecimal(_vehicleMileage.OdometerEnd))
+                            .Parameters.AddWithValue("@OdometerEnd", Convert.ToDecimal(_vehicleMileage.OdometerEnd, Globalization.CultureInfo.InvariantCulture))
                             strSQLInsFields += ",OdometerEnd"
                             strSQLInsValues += ",@OdometerEnd"
                         End If
 
                         If _vehicleMileage.TotalMiles <> "" Then
-                            .Parameters.AddWithValue("@TotalMiles", Convert.ToDecimal(_vehicleMileage.TotalMiles))
+                            .Parameters.AddWithValue("@TotalMiles", Convert.ToDecimal(_vehicleMileage.TotalMiles, Globalization.CultureInfo.InvariantCulture))
                             strSQLInsFields += ",TotalMiles"
                             strSQLInsValues += ",@TotalMiles"
                         End If
@@ -1657,25 +1668,25 @@ Public Class VehicleMileages
                         End If
 
                         If _vehicleMileage.StandardMileageRate <> "" Then
-                            .Parameters.AddWithValue("@StandardMileageRate", Convert.ToDecimal(_vehicleMileage.StandardMileageRate))
+                            .Parameters.AddWithValue("@StandardMileageRate", Convert.ToDecimal(_vehicleMileage.StandardMileageRate, Globalization.CultureInfo.InvariantCulture))
                             strSQLInsFields += ",StandardMileageRate"
                             strSQLInsValues += ",@StandardMileageRate"
                         End If
 
                         If _vehicleMileage.StandardMileageTotalAmount <> "" Then
-                            .Parameters.AddWithValue("@StandardMileageTotalAmount", Convert.ToDecimal(_vehicleMileage.StandardMileageTotalAmount))
+                            .Parameters.AddWithValue("@StandardMileageTotalAmount", Convert.ToDecimal(_vehicleMileage.StandardMileageTotalAmount, Globalization.CultureInfo.InvariantCulture))
                             strSQLInsFields += ",StandardMileageTotalAmount"
                             strSQLInsValues += ",@StandardMileageTotalAmount"
                         End If
 
                         If _vehicleMileage.BillableRate <> "" Then
-                            .Parameters.AddWithValue("@BillableRate", Convert.ToDecimal(_vehicleMileage.BillableRate))
+                            .Parameters.AddWithValue("@BillableRate", Convert.ToDecimal(_vehicleMileage.BillableRate, Globalization.CultureInfo.InvariantCulture))
                             strSQLInsFields += ",BillableRate"
                             strSQLInsValues += ",@BillableRate"
                         End If
 
                         If _vehicleMileage.BillableAmount <> "" Then
-                            .Parameters.AddWithValue("@BillableAmount", Convert.ToDecimal(_vehicleMileage.BillableAmount))
+                            .Parameters.AddWithValue("@BillableAmount", Convert.ToDecimal(_vehicleMileage.BillableAmount, Globalization.CultureInfo.InvariantCulture))
                             strSQLInsFields += ",BillableAmount"
                             strSQLInsValues += ",@BillableAmount"
                         End If
@@ -1704,7 +1715,7 @@ Public Class VehicleMileages
             Catch ex As Exception
                 ' A failing record is logged with its SQL and skipped, and the loop continues.
                 glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & _vehicleMileage.TxnID & ". " & strSQL & " " & ex.Message, gMyName)
-                NewError(TableNameQB, "Populating Sql server db", ex.Message, "")
+                NewError(TableNameQB, "Populating Sql server db", ex.Message, _vehicleMileage.TxnID)
             End Try
 
         Next
@@ -1823,17 +1834,17 @@ Public Class VehicleMileages
                         End If
 
                         If _vehicleMileage.OdometerStart <> "" Then
-                            .Parameters.AddWithValue("@OdometerStart", Convert.ToDecimal(_vehicleMileage.OdometerStart))
+                            .Parameters.AddWithValue("@OdometerStart", Convert.ToDecimal(_vehicleMileage.OdometerStart, Globalization.CultureInfo.InvariantCulture))
                             strSQL = strSQL & ",OdometerStart=@OdometerStart"
                         End If
 
                         If _vehicleMileage.OdometerEnd <> "" Then
-                            .Parameters.AddWithValue("@OdometerEnd", Convert.ToDecimal(_vehicleMileage.OdometerEnd))
+                            .Parameters.AddWithValue("@OdometerEnd", Convert.ToDecimal(_vehicleMileage.OdometerEnd, Globalization.CultureInfo.InvariantCulture))
                             strSQL = strSQL & ",OdometerEnd=@OdometerEnd"
                         End If
 
                         If _vehicleMileage.TotalMiles <> "" Then
-                            .Parameters.AddWithValue("@TotalMiles", Convert.ToDecimal(_vehicleMileage.TotalMiles))
+                            .Parameters.AddWithValue("@TotalMiles", Convert.ToDecimal(_vehicleMileage.TotalMiles, Globalization.CultureInfo.InvariantCulture))
                             strSQL = strSQL & ",TotalMiles=@TotalMiles"
                         End If
 
@@ -1848,22 +1859,22 @@ Public Class VehicleMileages
                         End If
 
                         If _vehicleMileage.StandardMileageRate <> "" Then
-                            .Parameters.AddWithValue("@StandardMileageRate", Convert.ToDecimal(_vehicleMileage.StandardMileageRate))
+                            .Parameters.AddWithValue("@StandardMileageRate", Convert.ToDecimal(_vehicleMileage.StandardMileageRate, Globalization.CultureInfo.InvariantCulture))
                             strSQL = strSQL & ",StandardMileageRate=@StandardMileageRate"
                         End If
 
                         If _vehicleMileage.StandardMileageTotalAmount <> "" Then
-                            .Parameters.AddWithValue("@StandardMileageTotalAmount", Convert.ToDecimal(_vehicleMileage.StandardMileageTotalAmount))
+                            .Parameters.AddWithValue("@StandardMileageTotalAmount", Convert.ToDecimal(_vehicleMileage.StandardMileageTotalAmount, Globalization.CultureInfo.InvariantCulture))
                             strSQL = strSQL & ",StandardMileageTotalAmount=@StandardMileageTotalAmount"
                         End If
 
                         If _vehicleMileage.BillableRate <> "" Then
-                            .Parameters.AddWithValue("@BillableRate", Convert.ToDecimal(_vehicleMileage.BillableRate))
+                            .Parameters.AddWithValue("@BillableRate", Convert.ToDecimal(_vehicleMileage.BillableRate, Globalization.CultureInfo.InvariantCulture))
                             strSQL = strSQL & ",BillableRate=@BillableRate"
                         End If
 
                         If _vehicleMileage.BillableAmount <> "" Then
-                            .Parameters.AddWithValue("@BillableAmount", Convert.ToDecimal(_vehicleMileage.BillableAmount))
+                            .Parameters.AddWithValue("@BillableAmount", Convert.ToDecimal(_vehicleMileage.BillableAmount, Globalization.CultureInfo.InvariantCulture))
                             strSQL = strSQL & ",BillableAmount=@BillableAmount"
                         End If
 
@@ -1876,10 +1887,9 @@ Public Class VehicleMileages
                             strSQL = strSQL & ",UserData=@UserData"
                         End If
 
-                        If _vehicleMileage.TxnID <> "" Then
-                            .Parameters.AddWithValue("@TxnID", _vehicleMileage.TxnID)
-                            strSQL = strSQL & " WHERE TxnID=@TxnID"
-                        End If
+                        .Parameters.AddWithValue("@TxnID", If(_vehicleMileage.TxnID, ""))
+                        strSQL = strSQL & " WHERE TxnID=@TxnID"
+                        strSQL = strSQL.Replace("UPDATE vehiclemileage Set ,", "UPDATE vehiclemileage Set ")
 
                         .Connection = oConnMySQL
                         .CommandType = CommandType.Text
@@ -1990,19 +2000,19 @@ Public Class VehicleMileages
                         End If
 
                         If _vehicleMileage.OdometerStart <> "" Then
-                            .Parameters.AddWithValue("@OdometerStart", Convert.ToDecimal(_vehicleMileage.OdometerStart))
+                            .Parameters.AddWithValue("@OdometerStart", Convert.ToDecimal(_vehicleMileage.OdometerStart, Globalization.CultureInfo.InvariantCulture))
                             strSQLInsFields += ",OdometerStart"
                             strSQLInsValues += ",@OdometerStart"
                         End If
 
                         If _vehicleMileage.OdometerEnd <> "" Then
-                            .Parameters.AddWithValue("@OdometerEnd", Convert.ToDecimal(_vehicleMileage.OdometerEnd))
+                            .Parameters.AddWithValue("@OdometerEnd", Convert.ToDecimal(_vehicleMileage.OdometerEnd, Globalization.CultureInfo.InvariantCulture))
                             strSQLInsFields += ",OdometerEnd"
                             strSQLInsValues += ",@OdometerEnd"
                         End If
 
                         If _vehicleMileage.TotalMiles <> "" Then
-                            .Parameters.AddWithValue("@TotalMiles", Convert.ToDecimal(_vehicleMileage.TotalMiles))
+                            .Parameters.AddWithValue("@TotalMiles", Convert.ToDecimal(_vehicleMileage.TotalMiles, Globalization.CultureInfo.InvariantCulture))
                             strSQLInsFields += ",TotalMiles"
                             strSQLInsValues += ",@TotalMiles"
                         End If
@@ -2020,25 +2030,25 @@ Public Class VehicleMileages
                         End If
 
                         If _vehicleMileage.StandardMileageRate <> "" Then
-                            .Parameters.AddWithValue("@StandardMileageRate", Convert.ToDecimal(_vehicleMileage.StandardMileageRate))
+                            .Parameters.AddWithValue("@StandardMileageRate", Convert.ToDecimal(_vehicleMileage.StandardMileageRate, Globalization.CultureInfo.InvariantCulture))
                             strSQLInsFields += ",StandardMileageRate"
                             strSQLInsValues += ",@StandardMileageRate"
                         End If
 
                         If _vehicleMileage.StandardMileageTotalAmount <> "" Then
-                            .Parameters.AddWithValue("@StandardMileageTotalAmount", Convert.ToDecimal(_vehicleMileage.StandardMileageTotalAmount))
+                            .Parameters.AddWithValue("@StandardMileageTotalAmount", Convert.ToDecimal(_vehicleMileage.StandardMileageTotalAmount, Globalization.CultureInfo.InvariantCulture))
                             strSQLInsFields += ",StandardMileageTotalAmount"
                             strSQLInsValues += ",@StandardMileageTotalAmount"
                         End If
 
                         If _vehicleMileage.BillableRate <> "" Then
-                            .Parameters.AddWithValue("@BillableRate", Convert.ToDecimal(_vehicleMileage.BillableRate))
+                            .Parameters.AddWithValue("@BillableRate", Convert.ToDecimal(_vehicleMileage.BillableRate, Globalization.CultureInfo.InvariantCulture))
                             strSQLInsFields += ",BillableRate"
                             strSQLInsValues += ",@BillableRate"
                         End If
 
                         If _vehicleMileage.BillableAmount <> "" Then
-                            .Parameters.AddWithValue("@BillableAmount", Convert.ToDecimal(_vehicleMileage.BillableAmount))
+                            .Parameters.AddWithValue("@BillableAmount", Convert.ToDecimal(_vehicleMileage.BillableAmount, Globalization.CultureInfo.InvariantCulture))
                             strSQLInsFields += ",BillableAmount"
                             strSQLInsValues += ",@BillableAmount"
                         End If
@@ -2067,7 +2077,7 @@ Public Class VehicleMileages
             Catch ex As Exception
                 ' A failing record is logged with its SQL and skipped, and the loop continues.
                 glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & _vehicleMileage.TxnID & ". " & strSQL & " " & ex.Message, gMyName)
-                NewError(TableNameQB, "Populating MySQL server db", ex.Message, "")
+                NewError(TableNameQB, "Populating MySQL server db", ex.Message, _vehicleMileage.TxnID)
             End Try
 
         Next
@@ -2195,17 +2205,17 @@ Public Class VehicleMileages
                         End If
 
                         If _vehicleMileage.OdometerStart <> "" Then
-                            .Parameters.Add(New OracleParameter("OdometerStart", Convert.ToDecimal(_vehicleMileage.OdometerStart)))
+                            .Parameters.Add(New OracleParameter("OdometerStart", Convert.ToDecimal(_vehicleMileage.OdometerStart, Globalization.CultureInfo.InvariantCulture)))
                             strSQL = strSQL & ",OdometerStart=:OdometerStart"
                         End If
 
                         If _vehicleMileage.OdometerEnd <> "" Then
-                            .Parameters.Add(New OracleParameter("OdometerEnd", Convert.ToDecimal(_vehicleMileage.OdometerEnd)))
+                            .Parameters.Add(New OracleParameter("OdometerEnd", Convert.ToDecimal(_vehicleMileage.OdometerEnd, Globalization.CultureInfo.InvariantCulture)))
                             strSQL = strSQL & ",OdometerEnd=:OdometerEnd"
                         End If
 
                         If _vehicleMileage.TotalMiles <> "" Then
-                            .Parameters.Add(New OracleParameter("TotalMiles", Convert.ToDecimal(_vehicleMileage.TotalMiles)))
+                            .Parameters.Add(New OracleParameter("TotalMiles", Convert.ToDecimal(_vehicleMileage.TotalMiles, Globalization.CultureInfo.InvariantCulture)))
                             strSQL = strSQL & ",TotalMiles=:TotalMiles"
                         End If
 
@@ -2220,22 +2230,22 @@ Public Class VehicleMileages
                         End If
 
                         If _vehicleMileage.StandardMileageRate <> "" Then
-                            .Parameters.Add(New OracleParameter("StandardMileageRate", Convert.ToDecimal(_vehicleMileage.StandardMileageRate)))
+                            .Parameters.Add(New OracleParameter("StandardMileageRate", Convert.ToDecimal(_vehicleMileage.StandardMileageRate, Globalization.CultureInfo.InvariantCulture)))
                             strSQL = strSQL & ",StandardMileageRate=:StandardMileageRate"
                         End If
 
                         If _vehicleMileage.StandardMileageTotalAmount <> "" Then
-                            .Parameters.Add(New OracleParameter("StandardMileageTotalAmount", Convert.ToDecimal(_vehicleMileage.StandardMileageTotalAmount)))
+                            .Parameters.Add(New OracleParameter("StandardMileageTotalAmount", Convert.ToDecimal(_vehicleMileage.StandardMileageTotalAmount, Globalization.CultureInfo.InvariantCulture)))
                             strSQL = strSQL & ",StandardMileageTotalAmount=:StandardMileageTotalAmount"
                         End If
 
                         If _vehicleMileage.BillableRate <> "" Then
-                            .Parameters.Add(New OracleParameter("BillableRate", Convert.ToDecimal(_vehicleMileage.BillableRate)))
+                            .Parameters.Add(New OracleParameter("BillableRate", Convert.ToDecimal(_vehicleMileage.BillableRate, Globalization.CultureInfo.InvariantCulture)))
                             strSQL = strSQL & ",BillableRate=:BillableRate"
                         End If
 
                         If _vehicleMileage.BillableAmount <> "" Then
-                            .Parameters.Add(New OracleParameter("BillableAmount", Convert.ToDecimal(_vehicleMileage.BillableAmount)))
+                            .Parameters.Add(New OracleParameter("BillableAmount", Convert.ToDecimal(_vehicleMileage.BillableAmount, Globalization.CultureInfo.InvariantCulture)))
                             strSQL = strSQL & ",BillableAmount=:BillableAmount"
                         End If
 
@@ -2250,10 +2260,9 @@ Public Class VehicleMileages
 
                         ' As with the other providers, the WHERE fragment must stay last so the
                         ' positional TxnID parameter lines up.
-                        If _vehicleMileage.TxnID <> "" Then
-                            .Parameters.Add(New OracleParameter("TxnID", _vehicleMileage.TxnID))
-                            strSQL = strSQL & " WHERE TxnID=:TxnID"
-                        End If
+                        .Parameters.Add(New OracleParameter("TxnID", If(_vehicleMileage.TxnID, "")))
+                        strSQL = strSQL & " WHERE TxnID=:TxnID"
+                        strSQL = strSQL.Replace("UPDATE vehiclemileage Set ,", "UPDATE vehiclemileage Set ")
 
                         .Connection = oConnOracle
                         .CommandType = CommandType.Text
@@ -2366,19 +2375,19 @@ Public Class VehicleMileages
                         End If
 
                         If _vehicleMileage.OdometerStart <> "" Then
-                            .Parameters.Add(New OracleParameter("OdometerStart", Convert.ToDecimal(_vehicleMileage.OdometerStart)))
+                            .Parameters.Add(New OracleParameter("OdometerStart", Convert.ToDecimal(_vehicleMileage.OdometerStart, Globalization.CultureInfo.InvariantCulture)))
                             strSQLInsFields += ",OdometerStart"
                             strSQLInsValues += ",:OdometerStart"
                         End If
 
                         If _vehicleMileage.OdometerEnd <> "" Then
-                            .Parameters.Add(New OracleParameter("OdometerEnd", Convert.ToDecimal(_vehicleMileage.OdometerEnd)))
+                            .Parameters.Add(New OracleParameter("OdometerEnd", Convert.ToDecimal(_vehicleMileage.OdometerEnd, Globalization.CultureInfo.InvariantCulture)))
                             strSQLInsFields += ",OdometerEnd"
                             strSQLInsValues += ",:OdometerEnd"
                         End If
 
                         If _vehicleMileage.TotalMiles <> "" Then
-                            .Parameters.Add(New OracleParameter("TotalMiles", Convert.ToDecimal(_vehicleMileage.TotalMiles)))
+                            .Parameters.Add(New OracleParameter("TotalMiles", Convert.ToDecimal(_vehicleMileage.TotalMiles, Globalization.CultureInfo.InvariantCulture)))
                             strSQLInsFields += ",TotalMiles"
                             strSQLInsValues += ",:TotalMiles"
                         End If
@@ -2396,25 +2405,25 @@ Public Class VehicleMileages
                         End If
 
                         If _vehicleMileage.StandardMileageRate <> "" Then
-                            .Parameters.Add(New OracleParameter("StandardMileageRate", Convert.ToDecimal(_vehicleMileage.StandardMileageRate)))
+                            .Parameters.Add(New OracleParameter("StandardMileageRate", Convert.ToDecimal(_vehicleMileage.StandardMileageRate, Globalization.CultureInfo.InvariantCulture)))
                             strSQLInsFields += ",StandardMileageRate"
                             strSQLInsValues += ",:StandardMileageRate"
                         End If
 
                         If _vehicleMileage.StandardMileageTotalAmount <> "" Then
-                            .Parameters.Add(New OracleParameter("StandardMileageTotalAmount", Convert.ToDecimal(_vehicleMileage.StandardMileageTotalAmount)))
+                            .Parameters.Add(New OracleParameter("StandardMileageTotalAmount", Convert.ToDecimal(_vehicleMileage.StandardMileageTotalAmount, Globalization.CultureInfo.InvariantCulture)))
                             strSQLInsFields += ",StandardMileageTotalAmount"
                             strSQLInsValues += ",:StandardMileageTotalAmount"
                         End If
 
                         If _vehicleMileage.BillableRate <> "" Then
-                            .Parameters.Add(New OracleParameter("BillableRate", Convert.ToDecimal(_vehicleMileage.BillableRate)))
+                            .Parameters.Add(New OracleParameter("BillableRate", Convert.ToDecimal(_vehicleMileage.BillableRate, Globalization.CultureInfo.InvariantCulture)))
                             strSQLInsFields += ",BillableRate"
                             strSQLInsValues += ",:BillableRate"
                         End If
 
                         If _vehicleMileage.BillableAmount <> "" Then
-                            .Parameters.Add(New OracleParameter("BillableAmount", Convert.ToDecimal(_vehicleMileage.BillableAmount)))
+                            .Parameters.Add(New OracleParameter("BillableAmount", Convert.ToDecimal(_vehicleMileage.BillableAmount, Globalization.CultureInfo.InvariantCulture)))
                             strSQLInsFields += ",BillableAmount"
                             strSQLInsValues += ",:BillableAmount"
                         End If
@@ -2443,7 +2452,7 @@ Public Class VehicleMileages
             Catch ex As Exception
                 ' A failing record is logged with its SQL and skipped, and the loop continues.
                 glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & _vehicleMileage.TxnID & ". " & strSQL & " " & ex.Message, gMyName)
-                NewError(TableNameQB, "Populating Oracle  db", ex.Message, "")
+                NewError(TableNameQB, "Populating Oracle  db", ex.Message, _vehicleMileage.TxnID)
             End Try
 
         Next
