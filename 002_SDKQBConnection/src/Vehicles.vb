@@ -487,9 +487,8 @@ Public Class Vehicles
                     End If
                 End If
             Else
-                ' No request was built for this record, so GetXmlRequest returns whatever the
-                ' builder currently holds.
-                gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempVehicle.ListID, gXmlBuilder.GetXmlRequest))
+                ' No request was built for this record, so an empty request is stored.
+                gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempVehicle.ListID, ""))
                 gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempVehicle.ListID, checkError))
                 glog.LogEntry(gError, "Vehicle table. ListID: " & _tempVehicle.ListID & ". Error . " & checkError, gMyName, False)
                 NewError(TableNameQB, "AddRecords", checkError, gIDKEYUpdating, Nothing)
@@ -582,7 +581,7 @@ Public Class Vehicles
                     RaiseEvent StatusEvent("Error modifying record from QuickBooks...")
                 End If
             Else
-                gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempVehicle.ListID, gXmlBuilder.GetXmlRequest))
+                gRequestXmlList.Add(Tuple.Create(Of String, String)(_tempVehicle.ListID, ""))
                 gResponseXmlList.Add(Tuple.Create(Of String, String)(_tempVehicle.ListID, checkError))
                 glog.LogEntry(gError, "Vehicle table. ListID: " & _tempVehicle.ListID & ". Error . " & checkError, gMyName, False)
                 NewError(TableNameQB, "ModRecords", checkError, gIDKEYUpdating, Nothing)
@@ -596,7 +595,7 @@ Public Class Vehicles
 #End Region
     ''' <summary>
     ''' SQLServer and SqlServerDeluxe share one writer. Any other DbType writes nothing.
-    ''' Exceptions are only logged here; NewError is not called.
+    ''' Exceptions are logged here and added to the error list.
     ''' </summary>
     Private Sub SendResponseToDatabase()
         Try
@@ -614,6 +613,7 @@ Public Class Vehicles
             End Select
         Catch ex As Exception
             glog.LogEntry(gError, "Error Sending Vehicle Response to database. " & ex.Message, gMyName, False)
+            NewError(TableNameQB, "SendResponseToDatabase", ex.Message, "", Nothing)
         End Try
     End Sub
     ''' <summary>
@@ -648,6 +648,7 @@ Public Class Vehicles
                     commandAccess = New OleDb.OleDbCommand(SqlString, oConnAccess)
                     commandAccess.Parameters.AddWithValue("@ListID", Vehicle.ListID)
                     RecordCount = commandAccess.ExecuteScalar()
+                    commandAccess.Dispose()
                 End If
                 ' RecordCount is an Object, so this late-bound comparison works with whatever
                 ' numeric type the provider returns for COUNT(*). If the count query was
@@ -697,15 +698,14 @@ Public Class Vehicles
                         ' branch does not set it at all.
                         .Parameters.AddWithValue("@LSData", "")
                         Sql = Sql & ",LSData=@LSData"
+                        Sql = Sql.Replace("UPDATE vehicle Set ,", "UPDATE vehicle Set ")
                         If Vehicle.UserData <> "" Then
                             .Parameters.AddWithValue("@UserData", Vehicle.UserData)
                             Sql = Sql & ",UserData=@UserData"
                         End If
                         ' WHERE is appended last, so it must stay after every SET item.
-                        If Vehicle.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", Vehicle.ListID)
-                            Sql = Sql & " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(Vehicle.ListID, ""))
+                        Sql = Sql & " WHERE ListID=@ListID"
                         .Connection = oConnAccess
                         .CommandType = CommandType.Text
                         .CommandText = Sql
@@ -767,7 +767,7 @@ Public Class Vehicles
                             SqlFields = SqlFields & ",UserData"
                             SqlValues = SqlValues & ",@UserData"
                         End If
-                        Sql = Sql & SqlFields & " ) VALUES ( " & SqlValues & " )"
+                        Sql = Sql & SqlFields.TrimStart(","c) & " ) VALUES ( " & SqlValues.TrimStart(","c) & " )"
                         .Connection = oConnAccess
                         .CommandType = CommandType.Text
                         .CommandText = Sql
@@ -779,6 +779,7 @@ Public Class Vehicles
 
                 End If
             Catch ex As Exception
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
                 ' The partial SQL text is logged to show which statement failed.
                 glog.LogEntry(gError, "Error Populating Access db. ListID:" & Vehicle.ListID & ". " & Sql & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating Access", ex.Message, "", Nothing)
@@ -814,6 +815,7 @@ Public Class Vehicles
                     commandSQL = New SqlCommand(SqlString, oConnSQL)
                     commandSQL.Parameters.AddWithValue("@ListID", Vehicle.ListID)
                     RecordCount = commandSQL.ExecuteScalar()
+                    commandSQL.Dispose()
                 End If
                 ' Same late-bound count check as in AccessPopulate. It stays 0 for every
                 ' record when the count query is skipped.
@@ -849,14 +851,13 @@ Public Class Vehicles
                         End If
                         .Parameters.AddWithValue("@LSData", "")
                         Sql = Sql & ",LSData=@LSData"
+                        Sql = Sql.Replace("UPDATE vehicle Set ,", "UPDATE vehicle Set ")
                         If Vehicle.UserData <> "" Then
                             .Parameters.AddWithValue("@UserData", Vehicle.UserData)
                             Sql = Sql & ",UserData=@UserData"
                         End If
-                        If Vehicle.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", Vehicle.ListID)
-                            Sql = Sql & " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(Vehicle.ListID, ""))
+                        Sql = Sql & " WHERE ListID=@ListID"
                         .Connection = oConnSQL
                         .CommandType = CommandType.Text
                         .CommandText = Sql
@@ -913,7 +914,7 @@ Public Class Vehicles
                             SqlFields = SqlFields & ",UserData"
                             SqlValues = SqlValues & ",@UserData"
                         End If
-                        Sql = Sql & SqlFields & " ) VALUES ( " & SqlValues & " )"
+                        Sql = Sql & SqlFields.TrimStart(","c) & " ) VALUES ( " & SqlValues.TrimStart(","c) & " )"
                         .Connection = oConnSQL
                         .CommandType = CommandType.Text
                         .CommandText = Sql
@@ -923,6 +924,7 @@ Public Class Vehicles
                     gRowsAdded += 1
                 End If
             Catch ex As Exception
+                If commandSQL IsNot Nothing Then commandSQL.Dispose()
                 glog.LogEntry(gError, "Error Populating Sql server db. ListID:" & Vehicle.ListID & ". " & Sql & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
                 Continue For
@@ -956,6 +958,7 @@ Public Class Vehicles
                     commandMySQL = New MySqlCommand(SqlString, oConnMySQL)
                     commandMySQL.Parameters.AddWithValue("@ListID", Vehicle.ListID)
                     RecordCount = commandMySQL.ExecuteScalar()
+                    commandMySQL.Dispose()
                 End If
                 ' Same late-bound count check as in AccessPopulate.
                 If RecordCount > 0 Then
@@ -992,14 +995,13 @@ Public Class Vehicles
                         End If
                         .Parameters.AddWithValue("@LSData", "")
                         Sql = Sql & ",LSData=@LSData"
+                        Sql = Sql.Replace("UPDATE vehicle Set ,", "UPDATE vehicle Set ")
                         If Vehicle.UserData <> "" Then
                             .Parameters.AddWithValue("@UserData", Vehicle.UserData)
                             Sql = Sql & ",UserData=@UserData"
                         End If
-                        If Vehicle.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", Vehicle.ListID)
-                            Sql = Sql & " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(Vehicle.ListID, ""))
+                        Sql = Sql & " WHERE ListID=@ListID"
                         .Connection = oConnMySQL
                         .CommandType = CommandType.Text
                         .CommandText = Sql
@@ -1056,7 +1058,7 @@ Public Class Vehicles
                             SqlFields = SqlFields & ",UserData"
                             SqlValues = SqlValues & ",@UserData"
                         End If
-                        Sql = Sql & SqlFields & " ) VALUES ( " & SqlValues & " )"
+                        Sql = Sql & SqlFields.TrimStart(","c) & " ) VALUES ( " & SqlValues.TrimStart(","c) & " )"
                         .Connection = oConnMySQL
                         .CommandType = CommandType.Text
                         .CommandText = Sql
@@ -1066,6 +1068,7 @@ Public Class Vehicles
                     gRowsAdded += 1
                 End If
             Catch ex As Exception
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & Vehicle.ListID & ". " & Sql & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
                 Continue For
@@ -1101,6 +1104,7 @@ Public Class Vehicles
                     commandOracle = New OracleCommand(SqlString, oConnOracle)
                     commandOracle.Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", Vehicle.ListID))
                     RecordCount = commandOracle.ExecuteScalar()
+                    commandOracle.Dispose()
                 End If
                 ' Same late-bound count check as in AccessPopulate.
                 If RecordCount > 0 Then
@@ -1140,14 +1144,13 @@ Public Class Vehicles
                         End If
                         .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("LSData", ""))
                         Sql = Sql & ",LSData=:LSData"
+                        Sql = Sql.Replace("UPDATE vehicle Set ,", "UPDATE vehicle Set ")
                         If Vehicle.UserData <> "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("UserData", Vehicle.UserData))
                             Sql = Sql & ",UserData=:UserData"
                         End If
-                        If Vehicle.ListID <> "" Then
-                            .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", Vehicle.ListID))
-                            Sql = Sql & " WHERE ListID=:ListID"
-                        End If
+                        .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", If(Vehicle.ListID, "")))
+                        Sql = Sql & " WHERE ListID=:ListID"
                         .Connection = oConnOracle
                         .CommandType = CommandType.Text
                         .CommandText = Sql
@@ -1206,7 +1209,7 @@ Public Class Vehicles
                             SqlFields = SqlFields & ",UserData"
                             SqlValues = SqlValues & ",:UserData"
                         End If
-                        Sql = Sql & SqlFields & " ) VALUES ( " & SqlValues & " )"
+                        Sql = Sql & SqlFields.TrimStart(","c) & " ) VALUES ( " & SqlValues.TrimStart(","c) & " )"
                         .Connection = oConnOracle
                         .CommandType = CommandType.Text
                         .CommandText = Sql
@@ -1216,6 +1219,7 @@ Public Class Vehicles
                     gRowsAdded += 1
                 End If
             Catch ex As Exception
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
                 glog.LogEntry(gError, "Error Populating Oracle  db. ListID:" & Vehicle.ListID & ". " & Sql & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating Oracle  db", ex.Message, "", Nothing)
                 Continue For
