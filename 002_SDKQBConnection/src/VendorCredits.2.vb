@@ -361,7 +361,7 @@ Partial Public Class VendorCredits
                 End If
 
             Else
-                gRequestXmlList.Add(Tuple.Create(_tempVendorCredit.TxnID, gXmlBuilder.GetXmlRequest))
+                gRequestXmlList.Add(Tuple.Create(_tempVendorCredit.TxnID, ""))
                 gResponseXmlList.Add(Tuple.Create(_tempVendorCredit.TxnID, errorStr))
                 glog.LogEntry(gError, "VendorCredit table. TxnID: " & _tempVendorCredit.TxnID & ". Error . " & errorStr, gMyName)
                 NewError(TableNameQB, "AddRecords", errorStr, gIDKEYUpdating)
@@ -468,7 +468,7 @@ Partial Public Class VendorCredits
                 End If
 
             Else
-                gRequestXmlList.Add(Tuple.Create(_tempVendorCredit.TxnID, gXmlBuilder.GetXmlRequest))
+                gRequestXmlList.Add(Tuple.Create(_tempVendorCredit.TxnID, ""))
                 gResponseXmlList.Add(Tuple.Create(_tempVendorCredit.TxnID, errorStrAgg))
                 glog.LogEntry(gError, "VendorCredit table. TxnID: " & _tempVendorCredit.TxnID & ". Error . " & errorStrAgg, gMyName)
                 NewError(TableNameQB, "ModRecords", errorStrAgg, gIDKEYUpdating)

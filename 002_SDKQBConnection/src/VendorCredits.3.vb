@@ -28,8 +28,9 @@ Partial Public Class VendorCredits
             End Select
 
         Catch ex As Exception
-            ' The failure is logged, not rethrown, so the caller cannot tell the transfer failed.
+            ' The failure is logged and added to the error list.
             glog.LogEntry(gError, "Error Sending VendorCredit Response to database. " & ex.Message, gMyName, False)
+            NewError(TableNameQB, "SendResponseToDatabase", ex.Message, "", Nothing)
         End Try
     End Sub
 

@@ -60,6 +60,7 @@ Partial Public Class VendorCredits
                     ' A Nothing TxnID is passed as an empty string rather than as a null value.
                     commandAccess.Parameters.AddWithValue("@TxnID", If(itm.TxnID, ""))
                     rowCount = commandAccess.ExecuteScalar()
+                    commandAccess.Dispose()
                 End If
 
                 ' rowCount is an Object holding the boxed result of ExecuteScalar, so this
@@ -154,10 +155,9 @@ Partial Public Class VendorCredits
                         End If
 
                         If itm.CreditAmount <> "" Then
-                            ' Convert.ToDecimal reads the text with the current culture. "1234.50"
-                            ' gives 1234.50 where "." is the decimal separator, and may be read
-                            ' differently or rejected under a culture that uses ",".
-                            .Parameters.AddWithValue("@CreditAmount", Convert.ToDecimal(itm.CreditAmount))
+                            ' Convert.ToDecimal reads the text with the invariant culture, so
+                            ' "1234.50" gives 1234.50 on any machine.
+                            .Parameters.AddWithValue("@CreditAmount", Convert.ToDecimal(itm.CreditAmount, Globalization.CultureInfo.InvariantCulture))
                             commandString += ",CreditAmount=@CreditAmount"
                         End If
 
@@ -172,12 +172,12 @@ Partial Public Class VendorCredits
                         End If
 
                         If itm.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(itm.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(itm.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             commandString += ",ExchangeRate=@ExchangeRate"
                         End If
 
                         If itm.CreditAmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@CreditAmountInHomeCurrency", Convert.ToDecimal(itm.CreditAmountInHomeCurrency))
+                            .Parameters.AddWithValue("@CreditAmountInHomeCurrency", Convert.ToDecimal(itm.CreditAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             commandString += ",CreditAmountInHomeCurrency=@CreditAmountInHomeCurrency"
                         End If
 
@@ -198,7 +198,7 @@ Partial Public Class VendorCredits
 
 
                         If itm.OpenAmount <> "" Then
-                            .Parameters.AddWithValue("@OpenAmount", Convert.ToDecimal(itm.OpenAmount))
+                            .Parameters.AddWithValue("@OpenAmount", Convert.ToDecimal(itm.OpenAmount, Globalization.CultureInfo.InvariantCulture))
                             commandString += ",OpenAmount=@OpenAmount"
                         End If
 
@@ -211,6 +211,7 @@ Partial Public Class VendorCredits
                         ' table's default for it.
                         .Parameters.AddWithValue("@LSData", "")
                         commandString += ",LSData=@LSData"
+                        commandString = commandString.Replace("UPDATE vendorcredit Set ,", "UPDATE vendorcredit Set ")
 
                         If itm.UserData <> "" Then
                             .Parameters.AddWithValue("@UserData", itm.UserData)
@@ -219,10 +220,8 @@ Partial Public Class VendorCredits
 
 
                         ' TxnID is bound last because its placeholder is the last one in the text.
-                        If itm.TxnID <> "" Then
-                            .Parameters.AddWithValue("@TxnID", itm.TxnID)
-                            commandString += " WHERE TxnID=@TxnID"
-                        End If
+                        .Parameters.AddWithValue("@TxnID", If(itm.TxnID, ""))
+                        commandString += " WHERE TxnID=@TxnID"
 
 
                         ' No transaction is set on the command, so each statement stands alone
@@ -335,7 +334,7 @@ Partial Public Class VendorCredits
                         End If
 
                         If itm.CreditAmount <> "" Then
-                            .Parameters.AddWithValue("@CreditAmount", Convert.ToDecimal(itm.CreditAmount))
+                            .Parameters.AddWithValue("@CreditAmount", Convert.ToDecimal(itm.CreditAmount, Globalization.CultureInfo.InvariantCulture))
                             commandHeader += ",CreditAmount"
                             commandData += ",@CreditAmount"
                         End If
@@ -353,13 +352,13 @@ Partial Public Class VendorCredits
                         End If
 
                         If itm.ExchangeRate <> "" Then
-                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(itm.ExchangeRate))
+                            .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(itm.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                             commandHeader += ",ExchangeRate"
                             commandData += ",@ExchangeRate"
                         End If
 
                         If itm.CreditAmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@CreditAmountInHomeCurrency", Convert.ToDecimal(itm.CreditAmountInHomeCurrency))
+                            .Parameters.AddWithValue("@CreditAmountInHomeCurrency", Convert.ToDecimal(itm.CreditAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             commandHeader += ",CreditAmountInHomeCurrency"
                             commandData += ",@CreditAmountInHomeCurrency"
                         End If
@@ -381,7 +380,7 @@ Partial Public Class VendorCredits
 
 
                         If itm.OpenAmount <> "" Then
-                            .Parameters.AddWithValue("@OpenAmount", Convert.ToDecimal(itm.OpenAmount))
+                            .Parameters.AddWithValue("@OpenAmount", Convert.ToDecimal(itm.OpenAmount, Globalization.CultureInfo.InvariantCulture))
                             commandHeader += ",OpenAmount"
                             commandData += ",@OpenAmount"
                         End If
@@ -416,6 +415,7 @@ Partial Public Class VendorCredits
                 End If
 
             Catch ex As Exception
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
                 ' The log line carries the SQL text but none of the parameter values. After
                 ' logging, the loop continues with the next item, so one bad credit does not stop
                 ' the batch.
@@ -491,7 +491,7 @@ Partial Public Class VendorCredits
                                 End If
 
                                 If itmR.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(itmR.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(itmR.Amount, Globalization.CultureInfo.InvariantCulture))
                                     commandHeader += ",Amount"
                                     commandData += ",@Amount"
                                 End If
@@ -523,6 +523,7 @@ Partial Public Class VendorCredits
                             commandAccess.Dispose()
                         Next
                     Catch ex As Exception
+                        If commandAccess IsNot Nothing Then commandAccess.Dispose()
                         ' One catch covers the whole linked-transaction list of a credit. The rest
                         ' of that credit's links are skipped after a failure, and the next credit
                         ' is still processed.
@@ -578,11 +579,11 @@ Partial Public Class VendorCredits
                                     commandData += ",@AccountRef_FullName"
                                 End If
 
-                                ' The amount goes through Convert.ToDecimal with the current
+                                ' The amount goes through Convert.ToDecimal with the invariant
                                 ' culture. Unreadable text throws and skips the rest of this
                                 ' credit's expense lines.
                                 If itmR.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(itmR.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(itmR.Amount, Globalization.CultureInfo.InvariantCulture))
                                     commandHeader += ",Amount"
                                     commandData += ",@Amount"
                                 End If
@@ -763,6 +764,7 @@ Partial Public Class VendorCredits
                             commandAccess.Dispose()
                         Next
                     Catch ex As Exception
+                        If commandAccess IsNot Nothing Then commandAccess.Dispose()
                         ' A failure on one expense line skips the remaining lines of that credit
                         ' only.
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" + itmA.TxnID + ". " + commandString + " " + ex.Message, gMyName)
@@ -873,9 +875,9 @@ Partial Public Class VendorCredits
                                 End If
 
                                 ' Quantity is stored as a decimal, so fractional quantities such
-                                ' as "2.5" are kept. Text the current culture cannot read throws.
+                                ' as "2.5" are kept. Text the invariant culture cannot read throws.
                                 If itmR.Quantity <> "" Then
-                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(itmR.Quantity))
+                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(itmR.Quantity, Globalization.CultureInfo.InvariantCulture))
                                     commandHeader += ",Quantity"
                                     commandData += ",@Quantity"
                                 End If
@@ -891,13 +893,13 @@ Partial Public Class VendorCredits
                                 ' one can throw on unreadable text and skip the rest of this
                                 ' credit's item lines.
                                 If itmR.Cost <> "" Then
-                                    .Parameters.AddWithValue("@Cost", Convert.ToDecimal(itmR.Cost))
+                                    .Parameters.AddWithValue("@Cost", Convert.ToDecimal(itmR.Cost, Globalization.CultureInfo.InvariantCulture))
                                     commandHeader += ",Cost"
                                     commandData += ",@Cost"
                                 End If
 
                                 If itmR.Amount <> "" Then
-                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(itmR.Amount))
+                                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(itmR.Amount, Globalization.CultureInfo.InvariantCulture))
                                     commandHeader += ",Amount"
                                     commandData += ",@Amount"
                                 End If
@@ -1078,6 +1080,7 @@ Partial Public Class VendorCredits
                             commandAccess.Dispose()
                         Next
                     Catch ex As Exception
+                        If commandAccess IsNot Nothing Then commandAccess.Dispose()
                         ' One catch per credit covers all of its item lines.
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" + itmA.TxnID + ". " + commandString + " " + ex.Message, gMyName)
                         NewError(TableNameQB, "Populating Access", ex.Message)
@@ -1152,7 +1155,7 @@ Partial Public Class VendorCredits
                                 End If
 
                                 If itmR.Quantity <> "" Then
-                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(itmR.Quantity))
+                                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(itmR.Quantity, Globalization.CultureInfo.InvariantCulture))
                                     commandHeader += ",Quantity"
                                     commandData += ",@Quantity"
                                 End If
@@ -1163,10 +1166,10 @@ Partial Public Class VendorCredits
                                     commandData += ",@UnitOfMeasure"
                                 End If
 
-                                ' TotalAmount is parsed with the current culture like the other
+                                ' TotalAmount is parsed with the invariant culture like the other
                                 ' amounts.
                                 If itmR.TotalAmount <> "" Then
-                                    .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(itmR.TotalAmount))
+                                    .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(itmR.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                                     commandHeader += ",TotalAmount"
                                     commandData += ",@TotalAmount"
                                 End If
@@ -1376,7 +1379,7 @@ Partial Public Class VendorCredits
                                     End If
 
                                     If itmR2.Quantity <> "" Then
-                                        .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(itmR2.Quantity))
+                                        .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(itmR2.Quantity, Globalization.CultureInfo.InvariantCulture))
                                         commandHeader += ",Quantity"
                                         commandData += ",@Quantity"
                                     End If
@@ -1389,13 +1392,13 @@ Partial Public Class VendorCredits
 
 
                                     If itmR2.Cost <> "" Then
-                                        .Parameters.AddWithValue("@Cost", Convert.ToDecimal(itmR2.Cost))
+                                        .Parameters.AddWithValue("@Cost", Convert.ToDecimal(itmR2.Cost, Globalization.CultureInfo.InvariantCulture))
                                         commandHeader += ",Cost"
                                         commandData += ",@Cost"
                                     End If
 
                                     If itmR2.Amount <> "" Then
-                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(itmR2.Amount))
+                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(itmR2.Amount, Globalization.CultureInfo.InvariantCulture))
                                         commandHeader += ",Amount"
                                         commandData += ",@Amount"
                                     End If
@@ -1575,6 +1578,7 @@ Partial Public Class VendorCredits
                             Next
                         Next
                     Catch ex As Exception
+                        If commandAccess IsNot Nothing Then commandAccess.Dispose()
                         ' A single catch covers a credit's groups and all their nested lines. A
                         ' failure in a nested line skips the remaining nested lines and groups of
                         ' that credit.

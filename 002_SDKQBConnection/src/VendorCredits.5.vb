@@ -56,6 +56,7 @@ Partial Public Class VendorCredits
           ' Nothing, so the parameter always has a value.
           commandSQL.Parameters.AddWithValue("@TxnID", If(o.TxnID, ""))
           RecordCount = commandSQL.ExecuteScalar()
+          commandSQL.Dispose()
         End If
 
         ' Any positive count takes the UPDATE path. Zero, or the initial 0, takes the INSERT path.
@@ -124,9 +125,9 @@ Partial Public Class VendorCredits
               SQLText = SQLText & ",TxnDate=@TxnDate"
             End If
             If o.CreditAmount <> "" Then
-              ' Convert.ToDecimal also uses the current culture, so the decimal separator in the
-              ' source text must match it.
-              .Parameters.AddWithValue("@CreditAmount", Convert.ToDecimal(o.CreditAmount))
+              ' Convert.ToDecimal uses the invariant culture, so the dot decimal separator in the
+              ' source text reads the same on any machine.
+              .Parameters.AddWithValue("@CreditAmount", Convert.ToDecimal(o.CreditAmount, Globalization.CultureInfo.InvariantCulture))
               SQLText = SQLText & ",CreditAmount=@CreditAmount"
             End If
             If o.CurrencyRef_ListID <> "" Then
@@ -138,11 +139,11 @@ Partial Public Class VendorCredits
               SQLText = SQLText & ",CurrencyRef_FullName=@CurrencyRef_FullName"
             End If
             If o.ExchangeRate <> "" Then
-              .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(o.ExchangeRate))
+              .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(o.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
               SQLText = SQLText & ",ExchangeRate=@ExchangeRate"
             End If
             If o.CreditAmountInHomeCurrency <> "" Then
-              .Parameters.AddWithValue("@CreditAmountInHomeCurrency", Convert.ToDecimal(o.CreditAmountInHomeCurrency))
+              .Parameters.AddWithValue("@CreditAmountInHomeCurrency", Convert.ToDecimal(o.CreditAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
               SQLText = SQLText & ",CreditAmountInHomeCurrency=@CreditAmountInHomeCurrency"
             End If
             If o.RefNumber <> "" Then
@@ -156,7 +157,7 @@ Partial Public Class VendorCredits
               SQLText = SQLText & ",[Memo]=@FooMemo"
             End If
             If o.OpenAmount <> "" Then
-              .Parameters.AddWithValue("@OpenAmount", Convert.ToDecimal(o.OpenAmount))
+              .Parameters.AddWithValue("@OpenAmount", Convert.ToDecimal(o.OpenAmount, Globalization.CultureInfo.InvariantCulture))
               SQLText = SQLText & ",OpenAmount=@OpenAmount"
             End If
             If o.ExternalGUID <> "" Then
@@ -167,16 +168,15 @@ Partial Public Class VendorCredits
             ' insert path never writes LSData.
             .Parameters.AddWithValue("@LSData", "")
             SQLText = SQLText & ",LSData=@LSData"
+            SQLText = SQLText.Replace("UPDATE vendorcredit Set ,", "UPDATE vendorcredit Set ")
             If o.UserData <> "" Then
               .Parameters.AddWithValue("@UserData", o.UserData)
               SQLText = SQLText & ",UserData=@UserData"
             End If
             ' The WHERE clause keys on the same TxnID that the count lookup above used to find the
             ' row.
-            If o.TxnID <> "" Then
-              .Parameters.AddWithValue("@TxnID", o.TxnID)
-              SQLText = SQLText & " WHERE TxnID=@TxnID"
-            End If
+            .Parameters.AddWithValue("@TxnID", If(o.TxnID, ""))
+            SQLText = SQLText & " WHERE TxnID=@TxnID"
             .Connection = oConnSQL
             .CommandType = CommandType.Text
             ' Example: with TimeCreated and TxnID set, this gives "UPDATE vendorcredit Set
@@ -265,7 +265,7 @@ Partial Public Class VendorCredits
               SqlValues = SqlValues & ",@TxnDate"
             End If
             If o.CreditAmount <> "" Then
-              .Parameters.AddWithValue("@CreditAmount", Convert.ToDecimal(o.CreditAmount))
+              .Parameters.AddWithValue("@CreditAmount", Convert.ToDecimal(o.CreditAmount, Globalization.CultureInfo.InvariantCulture))
               SQLFields = SQLFields & ",CreditAmount"
               SqlValues = SqlValues & ",@CreditAmount"
             End If
@@ -280,12 +280,12 @@ Partial Public Class VendorCredits
               SqlValues = SqlValues & ",@CurrencyRef_FullName"
             End If
             If o.ExchangeRate <> "" Then
-              .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(o.ExchangeRate))
+              .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(o.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
               SQLFields = SQLFields & ",ExchangeRate"
               SqlValues = SqlValues & ",@ExchangeRate"
             End If
             If o.CreditAmountInHomeCurrency <> "" Then
-              .Parameters.AddWithValue("@CreditAmountInHomeCurrency", Convert.ToDecimal(o.CreditAmountInHomeCurrency))
+              .Parameters.AddWithValue("@CreditAmountInHomeCurrency", Convert.ToDecimal(o.CreditAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
               SQLFields = SQLFields & ",CreditAmountInHomeCurrency"
               SqlValues = SqlValues & ",@CreditAmountInHomeCurrency"
             End If
@@ -300,7 +300,7 @@ Partial Public Class VendorCredits
               SqlValues = SqlValues & ",@FooMemo"
             End If
             If o.OpenAmount <> "" Then
-              .Parameters.AddWithValue("@OpenAmount", Convert.ToDecimal(o.OpenAmount))
+              .Parameters.AddWithValue("@OpenAmount", Convert.ToDecimal(o.OpenAmount, Globalization.CultureInfo.InvariantCulture))
               SQLFields = SQLFields & ",OpenAmount"
               SqlValues = SqlValues & ",@OpenAmount"
             End If
@@ -327,6 +327,7 @@ Partial Public Class VendorCredits
         End If
 
       Catch ex As Exception
+          If commandSQL IsNot Nothing Then commandSQL.Dispose()
         ' One failing credit is logged with its TxnID and the SQL text built so far, and the loop
         ' then moves on to the next credit. SQLText is reset at the top of each iteration, so the
         ' log shows only this credit's statement.
@@ -394,7 +395,7 @@ Partial Public Class VendorCredits
                               SqlValues = SqlValues & ",@LinkType"
                           End If
                           If a.Amount <> "" Then
-                              .Parameters.AddWithValue("@Amount", Convert.ToDecimal(a.Amount))
+                              .Parameters.AddWithValue("@Amount", Convert.ToDecimal(a.Amount, Globalization.CultureInfo.InvariantCulture))
                               SQLFields = SQLFields & ",Amount"
                               SqlValues = SqlValues & ",@Amount"
                           End If
@@ -424,6 +425,7 @@ Partial Public Class VendorCredits
                   Next
 
           Catch ex As Exception
+              If commandSQL IsNot Nothing Then commandSQL.Dispose()
             ' A failure stops the remaining children of this credit only. The next credit's
             ' children are still processed.
             glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & apVC.TxnID & ". " & SQLText & " " & ex.Message, gMyName, False)
@@ -470,7 +472,7 @@ Partial Public Class VendorCredits
                               SqlValues = SqlValues & ",@AccountRef_FullName"
                           End If
                           If a.Amount <> "" Then
-                              .Parameters.AddWithValue("@Amount", Convert.ToDecimal(a.Amount))
+                              .Parameters.AddWithValue("@Amount", Convert.ToDecimal(a.Amount, Globalization.CultureInfo.InvariantCulture))
                               SQLFields = SQLFields & ",Amount"
                               SqlValues = SqlValues & ",@Amount"
                           End If
@@ -623,6 +625,7 @@ Partial Public Class VendorCredits
                   Next
 
           Catch ex As Exception
+              If commandSQL IsNot Nothing Then commandSQL.Dispose()
             ' As with linked transactions, the expense lines deleted for this credit are not
             ' restored when a later insert fails.
             glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & apVC.TxnID & ". " & SQLText & " " & ex.Message, gMyName, False)
@@ -716,7 +719,7 @@ Partial Public Class VendorCredits
                   SqlValues = SqlValues & ",@FooDesc"
                 End If
                 If li.Quantity <> "" Then
-                  .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(li.Quantity))
+                  .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(li.Quantity, Globalization.CultureInfo.InvariantCulture))
                   SQLFields = SQLFields & ",Quantity"
                   SqlValues = SqlValues & ",@Quantity"
                 End If
@@ -726,12 +729,12 @@ Partial Public Class VendorCredits
                   SqlValues = SqlValues & ",@UnitOfMeasure"
                 End If
                 If li.Cost <> "" Then
-                  .Parameters.AddWithValue("@Cost", Convert.ToDecimal(li.Cost))
+                  .Parameters.AddWithValue("@Cost", Convert.ToDecimal(li.Cost, Globalization.CultureInfo.InvariantCulture))
                   SQLFields = SQLFields & ",Cost"
                   SqlValues = SqlValues & ",@Cost"
                 End If
                 If li.Amount <> "" Then
-                  .Parameters.AddWithValue("@Amount", Convert.ToDecimal(li.Amount))
+                  .Parameters.AddWithValue("@Amount", Convert.ToDecimal(li.Amount, Globalization.CultureInfo.InvariantCulture))
                   SQLFields = SQLFields & ",Amount"
                   SqlValues = SqlValues & ",@Amount"
                 End If
@@ -882,6 +885,7 @@ Partial Public Class VendorCredits
             Next
 
           Catch ex As Exception
+              If commandSQL IsNot Nothing Then commandSQL.Dispose()
             glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & apVC.TxnID & ". " & SQLText & " " & ex.Message, gMyName, False)
             NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
           End Try
@@ -944,7 +948,7 @@ Partial Public Class VendorCredits
                   SqlValues = SqlValues & ",@FooDesc"
                 End If
                 If ig.Quantity <> "" Then
-                  .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(ig.Quantity))
+                  .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(ig.Quantity, Globalization.CultureInfo.InvariantCulture))
                   SQLFields = SQLFields & ",Quantity"
                   SqlValues = SqlValues & ",@Quantity"
                 End If
@@ -954,7 +958,7 @@ Partial Public Class VendorCredits
                   SqlValues = SqlValues & ",@UnitOfMeasure"
                 End If
                 If ig.TotalAmount <> "" Then
-                  .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(ig.TotalAmount))
+                  .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(ig.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                   SQLFields = SQLFields & ",TotalAmount"
                   SqlValues = SqlValues & ",@TotalAmount"
                 End If
@@ -1130,7 +1134,7 @@ Partial Public Class VendorCredits
                     SqlValues = SqlValues & ",@FooDesc"
                   End If
                   If li.Quantity <> "" Then
-                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(li.Quantity))
+                    .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(li.Quantity, Globalization.CultureInfo.InvariantCulture))
                     SQLFields = SQLFields & ",Quantity"
                     SqlValues = SqlValues & ",@Quantity"
                   End If
@@ -1140,12 +1144,12 @@ Partial Public Class VendorCredits
                     SqlValues = SqlValues & ",@UnitOfMeasure"
                   End If
                   If li.Cost <> "" Then
-                    .Parameters.AddWithValue("@Cost", Convert.ToDecimal(li.Cost))
+                    .Parameters.AddWithValue("@Cost", Convert.ToDecimal(li.Cost, Globalization.CultureInfo.InvariantCulture))
                     SQLFields = SQLFields & ",Cost"
                     SqlValues = SqlValues & ",@Cost"
                   End If
                   If li.Amount <> "" Then
-                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(li.Amount))
+                    .Parameters.AddWithValue("@Amount", Convert.ToDecimal(li.Amount, Globalization.CultureInfo.InvariantCulture))
                     SQLFields = SQLFields & ",Amount"
                     SqlValues = SqlValues & ",@Amount"
                   End If
@@ -1299,6 +1303,7 @@ Partial Public Class VendorCredits
             Next
 
           Catch ex As Exception
+              If commandSQL IsNot Nothing Then commandSQL.Dispose()
             ' Errors from a group line or any of its nested item lines end up here. The message
             ' carries the credit's TxnID and the last statement built.
             glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & apVC.TxnID & ". " & SQLText & " " & ex.Message, gMyName, False)

@@ -75,6 +75,7 @@ Partial Public Class VendorCredits
                         ' SQL text.
                         commandMySQL.Parameters.AddWithValue("@TxnID", vendorCredit.TxnID)
                         ldocount = commandMySQL.ExecuteScalar
+                        commandMySQL.Dispose()
                     End If
 
                     ' Option Strict Off lets the Object be compared with > at run time. Any count
@@ -100,10 +101,9 @@ Partial Public Class VendorCredits
                                 ' settings. Unparseable text throws, and the credit is skipped.
                                 .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(vendorCredit.TimeCreated))
                                 ' TimeCreated is the only SET item written without a leading
-                                ' comma, and every later item starts with one. The SET list is
-                                ' well-formed only when TimeCreated is non-empty, giving "Set
+                                ' comma, and every later item starts with one, giving "Set
                                 ' TimeCreated=@TimeCreated,TimeModified=...". When it is empty,
-                                ' the list begins with ",".
+                                ' the leading "," is removed after LSData is added.
                                 lSQLInsert = lSQLInsert & "TimeCreated=@TimeCreated"
                             End If
 
@@ -163,11 +163,10 @@ Partial Public Class VendorCredits
                             End If
 
                             If vendorCredit.CreditAmount <> "" Then
-                                ' Convert.ToDecimal parses with the current thread culture. Under
-                                ' a culture whose decimal mark is a comma, the dot is a group
-                                ' separator, so "12.50" is read as 1250. Text that does not parse
+                                ' Convert.ToDecimal parses with the invariant culture, so "12.50"
+                                ' is read as 12.50 on any machine. Text that does not parse
                                 ' throws, and the whole credit is skipped through the catch below.
-                                .Parameters.AddWithValue("@CreditAmount", Convert.ToDecimal(vendorCredit.CreditAmount))
+                                .Parameters.AddWithValue("@CreditAmount", Convert.ToDecimal(vendorCredit.CreditAmount, Globalization.CultureInfo.InvariantCulture))
                                 lSQLInsert = lSQLInsert & ",CreditAmount=@CreditAmount"
                             End If
 
@@ -182,12 +181,12 @@ Partial Public Class VendorCredits
                             End If
 
                             If vendorCredit.ExchangeRate <> "" Then
-                                .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(vendorCredit.ExchangeRate))
+                                .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(vendorCredit.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                                 lSQLInsert = lSQLInsert & ",ExchangeRate=@ExchangeRate"
                             End If
 
                             If vendorCredit.CreditAmountInHomeCurrency <> "" Then
-                                .Parameters.AddWithValue("@CreditAmountInHomeCurrency", Convert.ToDecimal(vendorCredit.CreditAmountInHomeCurrency))
+                                .Parameters.AddWithValue("@CreditAmountInHomeCurrency", Convert.ToDecimal(vendorCredit.CreditAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                                 lSQLInsert = lSQLInsert & ",CreditAmountInHomeCurrency=@CreditAmountInHomeCurrency"
                             End If
 
@@ -201,7 +200,7 @@ Partial Public Class VendorCredits
                             End If
 
                             If vendorCredit.OpenAmount <> "" Then
-                                .Parameters.AddWithValue("@OpenAmount", Convert.ToDecimal(vendorCredit.OpenAmount))
+                                .Parameters.AddWithValue("@OpenAmount", Convert.ToDecimal(vendorCredit.OpenAmount, Globalization.CultureInfo.InvariantCulture))
                                 lSQLInsert = lSQLInsert & ",OpenAmount=@OpenAmount"
                             End If
 
@@ -218,6 +217,7 @@ Partial Public Class VendorCredits
                             ' field is blank.
                             .Parameters.AddWithValue("@LSData", "")
                             lSQLInsert = lSQLInsert & ",LSData=@LSData"
+                            lSQLInsert = lSQLInsert.Replace("UPDATE vendorcredit Set ,", "UPDATE vendorcredit Set ")
 
                             If vendorCredit.UserData <> "" Then
                                 .Parameters.AddWithValue("@UserData", vendorCredit.UserData)
@@ -225,15 +225,12 @@ Partial Public Class VendorCredits
                             End If
 
 
-                            ' The WHERE clause is appended only when TxnID is non-empty, and it
-                            ' must come after every SET item. TxnID is the only filter on this
-                            ' statement, so this path relies on a credit reaching here with a
-                            ' TxnID. A full statement looks like "UPDATE vendorcredit Set
+                            ' The WHERE clause is always appended, and it must come after every
+                            ' SET item. TxnID is the only filter on this statement. A full
+                            ' statement looks like "UPDATE vendorcredit Set
                             ' TimeCreated=@TimeCreated,LSData=@LSData WHERE TxnID=@TxnID".
-                            If vendorCredit.TxnID <> "" Then
-                                .Parameters.AddWithValue("@TxnID", vendorCredit.TxnID)
-                                lSQLInsert = lSQLInsert & " WHERE TxnID=@TxnID"
-                            End If
+                            .Parameters.AddWithValue("@TxnID", If(vendorCredit.TxnID, ""))
+                            lSQLInsert = lSQLInsert & " WHERE TxnID=@TxnID"
 
                             ' This method never opens or closes oConnMySQL. Connector/NET throws
                             ' when a command runs on a closed connection, so the connection must
@@ -335,7 +332,7 @@ Partial Public Class VendorCredits
                                 lSQLValues = lSQLValues & ",@TxnDate"
                             End If
                             If vendorCredit.CreditAmount <> "" Then
-                                .Parameters.AddWithValue("@CreditAmount", Convert.ToDecimal(vendorCredit.CreditAmount))
+                                .Parameters.AddWithValue("@CreditAmount", Convert.ToDecimal(vendorCredit.CreditAmount, Globalization.CultureInfo.InvariantCulture))
                                 lSQLFields = lSQLFields & ",CreditAmount"
                                 lSQLValues = lSQLValues & ",@CreditAmount"
                             End If
@@ -352,12 +349,12 @@ Partial Public Class VendorCredits
                             End If
 
                             If vendorCredit.ExchangeRate <> "" Then
-                                .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(vendorCredit.ExchangeRate))
+                                .Parameters.AddWithValue("@ExchangeRate", Convert.ToDecimal(vendorCredit.ExchangeRate, Globalization.CultureInfo.InvariantCulture))
                                 lSQLFields = lSQLFields & ",ExchangeRate"
                                 lSQLValues = lSQLValues & ",@ExchangeRate"
                             End If
                             If vendorCredit.CreditAmountInHomeCurrency <> "" Then
-                                .Parameters.AddWithValue("@CreditAmountInHomeCurrency", Convert.ToDecimal(vendorCredit.CreditAmountInHomeCurrency))
+                                .Parameters.AddWithValue("@CreditAmountInHomeCurrency", Convert.ToDecimal(vendorCredit.CreditAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                                 lSQLFields = lSQLFields & ",CreditAmountInHomeCurrency"
                                 lSQLValues = lSQLValues & ",@CreditAmountInHomeCurrency"
                             End If
@@ -374,7 +371,7 @@ Partial Public Class VendorCredits
                             End If
 
                             If vendorCredit.OpenAmount <> "" Then
-                                .Parameters.AddWithValue("@OpenAmount", Convert.ToDecimal(vendorCredit.OpenAmount))
+                                .Parameters.AddWithValue("@OpenAmount", Convert.ToDecimal(vendorCredit.OpenAmount, Globalization.CultureInfo.InvariantCulture))
                                 lSQLFields = lSQLFields & ",OpenAmount"
                                 lSQLValues = lSQLValues & ",@OpenAmount"
                             End If
@@ -416,8 +413,9 @@ Partial Public Class VendorCredits
                     ' Failures are caught per credit, so one bad record is logged and the loop
                     ' goes on with the next one. The logged text contains the statement with
                     ' parameter names such as @Memo, not the values that were bound. The command
-                    ' that failed is left undisposed, because Dispose is skipped when
+                    ' that failed is disposed here, because Dispose is skipped when
                     ' ExecuteNonQuery throws.
+                    If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                     glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & vendorCredit.TxnID & ". " & lSQLInsert & " " & ex.Message, gMyName, False)
                     NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
                 End Try
@@ -510,7 +508,7 @@ Partial Public Class VendorCredits
                                     End If
 
                                     If linkedTxn.Amount <> "" Then
-                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(linkedTxn.Amount))
+                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(linkedTxn.Amount, Globalization.CultureInfo.InvariantCulture))
                                         lSQLFields = lSQLFields & ",Amount"
                                         lSQLValues = lSQLValues & ",@Amount"
                                     End If
@@ -541,6 +539,7 @@ Partial Public Class VendorCredits
                                 commandMySQL.Dispose()
                             Next
                         Catch ex As Exception
+                            If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                             ' One Try covers the delete and the whole inner loop. A failing line
                             ' stops the rest of this credit's lines. Lines inserted before it
                             ' stay, and the rows already deleted are not restored. The next credit
@@ -607,7 +606,7 @@ Partial Public Class VendorCredits
                                         lSQLValues = lSQLValues & ",@AccountRef_FullName"
                                     End If
                                     If expenseLineRet.Amount <> "" Then
-                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(expenseLineRet.Amount))
+                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(expenseLineRet.Amount, Globalization.CultureInfo.InvariantCulture))
                                         lSQLFields = lSQLFields & ",Amount"
                                         lSQLValues = lSQLValues & ",@Amount"
                                     End If
@@ -764,6 +763,7 @@ Partial Public Class VendorCredits
                                 commandMySQL.Dispose()
                             Next
                         Catch ex As Exception
+                            If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                             glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & vendorCredit.TxnID & ". " & lSQLInsert & " " & ex.Message, gMyName, False)
                             NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
                         End Try
@@ -876,7 +876,7 @@ Partial Public Class VendorCredits
                                         lSQLValues = lSQLValues & ",@Description"
                                     End If
                                     If itemLineRet.Quantity <> "" Then
-                                        .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(itemLineRet.Quantity))
+                                        .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(itemLineRet.Quantity, Globalization.CultureInfo.InvariantCulture))
                                         lSQLFields = lSQLFields & ",Quantity"
                                         lSQLValues = lSQLValues & ",@Quantity"
                                     End If
@@ -886,12 +886,12 @@ Partial Public Class VendorCredits
                                         lSQLValues = lSQLValues & ",@UnitOfMeasure"
                                     End If
                                     If itemLineRet.Cost <> "" Then
-                                        .Parameters.AddWithValue("@Cost", Convert.ToDecimal(itemLineRet.Cost))
+                                        .Parameters.AddWithValue("@Cost", Convert.ToDecimal(itemLineRet.Cost, Globalization.CultureInfo.InvariantCulture))
                                         lSQLFields = lSQLFields & ",Cost"
                                         lSQLValues = lSQLValues & ",@Cost"
                                     End If
                                     If itemLineRet.Amount <> "" Then
-                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(itemLineRet.Amount))
+                                        .Parameters.AddWithValue("@Amount", Convert.ToDecimal(itemLineRet.Amount, Globalization.CultureInfo.InvariantCulture))
                                         lSQLFields = lSQLFields & ",Amount"
                                         lSQLValues = lSQLValues & ",@Amount"
                                     End If
@@ -1047,6 +1047,7 @@ Partial Public Class VendorCredits
                                 commandMySQL.Dispose()
                             Next
                         Catch ex As Exception
+                            If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                             glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & vendorCredit.TxnID & ". " & lSQLInsert & " " & ex.Message, gMyName, False)
                             NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
                         End Try
@@ -1127,7 +1128,7 @@ Partial Public Class VendorCredits
                                         lSQLValues = lSQLValues & ",@Description"
                                     End If
                                     If itemGroupLineRet.Quantity <> "" Then
-                                        .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(itemGroupLineRet.Quantity))
+                                        .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(itemGroupLineRet.Quantity, Globalization.CultureInfo.InvariantCulture))
                                         lSQLFields = lSQLFields & ",Quantity"
                                         lSQLValues = lSQLValues & ",@Quantity"
                                     End If
@@ -1137,7 +1138,7 @@ Partial Public Class VendorCredits
                                         lSQLValues = lSQLValues & ",@UnitOfMeasure"
                                     End If
                                     If itemGroupLineRet.TotalAmount <> "" Then
-                                        .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(itemGroupLineRet.TotalAmount))
+                                        .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(itemGroupLineRet.TotalAmount, Globalization.CultureInfo.InvariantCulture))
                                         lSQLFields = lSQLFields & ",TotalAmount"
                                         lSQLValues = lSQLValues & ",@TotalAmount"
                                     End If
@@ -1328,7 +1329,7 @@ Partial Public Class VendorCredits
                                             lSQLValues = lSQLValues & ",@Description"
                                         End If
                                         If itemLineRet.Quantity <> "" Then
-                                            .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(itemLineRet.Quantity))
+                                            .Parameters.AddWithValue("@Quantity", Convert.ToDecimal(itemLineRet.Quantity, Globalization.CultureInfo.InvariantCulture))
                                             lSQLFields = lSQLFields & ",Quantity"
                                             lSQLValues = lSQLValues & ",@Quantity"
                                         End If
@@ -1338,12 +1339,12 @@ Partial Public Class VendorCredits
                                             lSQLValues = lSQLValues & ",@UnitOfMeasure"
                                         End If
                                         If itemLineRet.Cost <> "" Then
-                                            .Parameters.AddWithValue("@Cost", Convert.ToDecimal(itemLineRet.Cost))
+                                            .Parameters.AddWithValue("@Cost", Convert.ToDecimal(itemLineRet.Cost, Globalization.CultureInfo.InvariantCulture))
                                             lSQLFields = lSQLFields & ",Cost"
                                             lSQLValues = lSQLValues & ",@Cost"
                                         End If
                                         If itemLineRet.Amount <> "" Then
-                                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(itemLineRet.Amount))
+                                            .Parameters.AddWithValue("@Amount", Convert.ToDecimal(itemLineRet.Amount, Globalization.CultureInfo.InvariantCulture))
                                             lSQLFields = lSQLFields & ",Amount"
                                             lSQLValues = lSQLValues & ",@Amount"
                                         End If
@@ -1498,6 +1499,7 @@ Partial Public Class VendorCredits
 
                             Next
                         Catch ex As Exception
+                            If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                             ' A failure in a group row or in one of its item lines stops the rest
                             ' of this credit's groups. The logged statement is whichever one was
                             ' built last.

@@ -62,6 +62,7 @@ Partial Public Class VendorCredits
                         ' and named binding give the same result here.
                         commandOracle.Parameters.Add(New OracleParameter("TxnID", vCredit.TxnID))
                         vCount = commandOracle.ExecuteScalar()
+                        commandOracle.Dispose()
                     End If
                     ' Any count above zero takes the update path. Because the WHERE clause filters
                     ' only on TxnID, every row carrying that TxnID is changed.
@@ -142,12 +143,10 @@ Partial Public Class VendorCredits
                                 vInsertQuery = vInsertQuery & ",TxnDate=:TxnDate"
                             End If
                             If vCredit.CreditAmount <> "" Then
-                                ' Convert.ToDecimal also parses with the current culture. Where
-                                ' the decimal separator is a period, "150.25" becomes 150.25.
-                                ' Under a culture that uses a comma for decimals and a period for
-                                ' grouping, the same text is read as 15025. The source text must
-                                ' follow the number format of the machine running this code.
-                                .Parameters.Add(New OracleParameter("CreditAmount", Convert.ToDecimal(vCredit.CreditAmount)))
+                                ' Convert.ToDecimal parses with the invariant culture, so
+                                ' "150.25" becomes 150.25 whatever the number format of the
+                                ' machine running this code.
+                                .Parameters.Add(New OracleParameter("CreditAmount", Convert.ToDecimal(vCredit.CreditAmount, Globalization.CultureInfo.InvariantCulture)))
                                 vInsertQuery = vInsertQuery & ",CreditAmount=:CreditAmount"
                             End If
                             If vCredit.CurrencyRef_ListID <> "" Then
@@ -160,7 +159,7 @@ Partial Public Class VendorCredits
                             End If
                             If vCredit.ExchangeRate <> "" Then
                                 ' ExchangeRate is converted the same way as the amounts.
-                                .Parameters.Add(New OracleParameter("ExchangeRate", Convert.ToDecimal(vCredit.ExchangeRate)))
+                                .Parameters.Add(New OracleParameter("ExchangeRate", Convert.ToDecimal(vCredit.ExchangeRate, Globalization.CultureInfo.InvariantCulture)))
                                 vInsertQuery = vInsertQuery & ",ExchangeRate=:ExchangeRate"
                             End If
                             ' CreditAmountInHomeCurrency is stored as sent. It is not recomputed
@@ -168,7 +167,7 @@ Partial Public Class VendorCredits
                             ' of 1.25 is not turned into 125 by this code; whatever value the
                             ' source gives is written.
                             If vCredit.CreditAmountInHomeCurrency <> "" Then
-                                .Parameters.Add(New OracleParameter("CreditAmountInHomeCurrency", Convert.ToDecimal(vCredit.CreditAmountInHomeCurrency)))
+                                .Parameters.Add(New OracleParameter("CreditAmountInHomeCurrency", Convert.ToDecimal(vCredit.CreditAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture)))
                                 vInsertQuery = vInsertQuery & ",CreditAmountInHomeCurrency=:CreditAmountInHomeCurrency"
                             End If
                             If vCredit.RefNumber <> "" Then
@@ -182,7 +181,7 @@ Partial Public Class VendorCredits
                             ' OpenAmount is also taken as sent and is not derived from
                             ' CreditAmount or from the linked transactions.
                             If vCredit.OpenAmount <> "" Then
-                                .Parameters.Add(New OracleParameter("OpenAmount", Convert.ToDecimal(vCredit.OpenAmount)))
+                                .Parameters.Add(New OracleParameter("OpenAmount", Convert.ToDecimal(vCredit.OpenAmount, Globalization.CultureInfo.InvariantCulture)))
                                 vInsertQuery = vInsertQuery & ",OpenAmount=:OpenAmount"
                             End If
                             If vCredit.ExternalGUID <> "" Then
@@ -196,6 +195,7 @@ Partial Public Class VendorCredits
                             ' column default.
                             .Parameters.Add(New OracleParameter("LSData", ""))
                             vInsertQuery = vInsertQuery & ",LSData=:LSData"
+                            vInsertQuery = vInsertQuery.Replace("UPDATE vendorcredit Set ,", "UPDATE vendorcredit Set ")
 
                             ' UserData is only written when non-empty, so an existing value
                             ' survives an update that carries none.
@@ -207,10 +207,8 @@ Partial Public Class VendorCredits
                             ' TxnID is added last because its placeholder is the last one in the
                             ' text, inside the WHERE clause. With positional binding, this block
                             ' has to stay after every SET column.
-                            If vCredit.TxnID <> "" Then
-                                .Parameters.Add(New OracleParameter("TxnID", vCredit.TxnID))
-                                vInsertQuery = vInsertQuery & " WHERE TxnID=:TxnID"
-                            End If
+                            .Parameters.Add(New OracleParameter("TxnID", If(vCredit.TxnID, "")))
+                            vInsertQuery = vInsertQuery & " WHERE TxnID=:TxnID"
                             ' Connection and text are set after the parameters. The parameter
                             ' order is what binding follows, not the order in which properties are
                             ' set.
@@ -311,10 +309,10 @@ Partial Public Class VendorCredits
                                 vParamaters = vParamaters & ",TxnDate"
                                 vValues = vValues & ",:TxnDate"
                             End If
-                            ' The decimal fields use the same culture-dependent conversion as the
+                            ' The decimal fields use the same invariant-culture conversion as the
                             ' update path, so both paths read the same text as the same value.
                             If vCredit.CreditAmount <> "" Then
-                                .Parameters.Add(New OracleParameter("CreditAmount", Convert.ToDecimal(vCredit.CreditAmount)))
+                                .Parameters.Add(New OracleParameter("CreditAmount", Convert.ToDecimal(vCredit.CreditAmount, Globalization.CultureInfo.InvariantCulture)))
                                 vParamaters = vParamaters & ",CreditAmount"
                                 vValues = vValues & ",:CreditAmount"
                             End If
@@ -329,12 +327,12 @@ Partial Public Class VendorCredits
                                 vValues = vValues & ",:CurrencyRef_FullName"
                             End If
                             If vCredit.ExchangeRate <> "" Then
-                                .Parameters.Add(New OracleParameter("ExchangeRate", Convert.ToDecimal(vCredit.ExchangeRate)))
+                                .Parameters.Add(New OracleParameter("ExchangeRate", Convert.ToDecimal(vCredit.ExchangeRate, Globalization.CultureInfo.InvariantCulture)))
                                 vParamaters = vParamaters & ",ExchangeRate"
                                 vValues = vValues & ",:ExchangeRate"
                             End If
                             If vCredit.CreditAmountInHomeCurrency <> "" Then
-                                .Parameters.Add(New OracleParameter("CreditAmountInHomeCurrency", Convert.ToDecimal(vCredit.CreditAmountInHomeCurrency)))
+                                .Parameters.Add(New OracleParameter("CreditAmountInHomeCurrency", Convert.ToDecimal(vCredit.CreditAmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture)))
                                 vParamaters = vParamaters & ",CreditAmountInHomeCurrency"
                                 vValues = vValues & ",:CreditAmountInHomeCurrency"
                             End If
@@ -349,7 +347,7 @@ Partial Public Class VendorCredits
                                 vValues = vValues & ",:Memo"
                             End If
                             If vCredit.OpenAmount <> "" Then
-                                .Parameters.Add(New OracleParameter("OpenAmount", Convert.ToDecimal(vCredit.OpenAmount)))
+                                .Parameters.Add(New OracleParameter("OpenAmount", Convert.ToDecimal(vCredit.OpenAmount, Globalization.CultureInfo.InvariantCulture)))
                                 vParamaters = vParamaters & ",OpenAmount"
                                 vValues = vValues & ",:OpenAmount"
                             End If
@@ -386,6 +384,7 @@ Partial Public Class VendorCredits
                 End If
 
             Catch ex As Exception
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
                 ' The logged statement contains placeholders, not the bound values, and the TxnID
                 ' identifies which credit failed. vInsertQuery was cleared at the start of this
                 ' credit, so a failure in the existence check logs an empty statement.
@@ -466,9 +465,9 @@ Partial Public Class VendorCredits
                                         vValues = vValues & ",:LinkType"
                                     End If
                                     If _LinkedTxn.Amount <> "" Then
-                                        ' Amount is converted with the current culture, and
+                                        ' Amount is converted with the invariant culture, and
                                         ' unreadable text ends this credit's linked transactions.
-                                        .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(_LinkedTxn.Amount)))
+                                        .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(_LinkedTxn.Amount, Globalization.CultureInfo.InvariantCulture)))
                                         vParamaters = vParamaters & ",Amount"
                                         vValues = vValues & ",:Amount"
                                     End If
@@ -502,6 +501,7 @@ Partial Public Class VendorCredits
                             Next
                         End If
                     Catch ex As Exception
+                        If commandOracle IsNot Nothing Then commandOracle.Dispose()
                         ' At this point vInsertQuery is the last statement built for this credit.
                         ' If the delete itself failed, it still holds a statement from earlier
                         ' work.
@@ -555,11 +555,11 @@ Partial Public Class VendorCredits
                                         vParamaters = vParamaters & ",AccountRef_FullName"
                                         vValues = vValues & ",:AccountRef_FullName"
                                     End If
-                                    ' Amount is converted to decimal with the current culture,
+                                    ' Amount is converted to decimal with the invariant culture,
                                     ' like the header amounts. Unreadable text ends this credit's
                                     ' expense lines at that row.
                                     If _ExpenseLineRet.Amount <> "" Then
-                                        .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(_ExpenseLineRet.Amount)))
+                                        .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(_ExpenseLineRet.Amount, Globalization.CultureInfo.InvariantCulture)))
                                         vParamaters = vParamaters & ",Amount"
                                         vValues = vValues & ",:Amount"
                                     End If
@@ -723,6 +723,7 @@ Partial Public Class VendorCredits
                             Next
                         End If
                     Catch ex As Exception
+                        If commandOracle IsNot Nothing Then commandOracle.Dispose()
                         ' The catch covers the whole expense list of one credit, so the next
                         ' credit's lines are still attempted.
                         glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & vCredit.TxnID & ". " & vInsertQuery & " " & ex.Message, gMyName, False)
@@ -824,7 +825,7 @@ Partial Public Class VendorCredits
                                     ' with quantity 2 and cost 10 stores whatever Amount the
                                     ' source sent.
                                     If _ItemLineRet.Quantity <> "" Then
-                                        .Parameters.Add(New OracleParameter("Quantity", Convert.ToDecimal(_ItemLineRet.Quantity)))
+                                        .Parameters.Add(New OracleParameter("Quantity", Convert.ToDecimal(_ItemLineRet.Quantity, Globalization.CultureInfo.InvariantCulture)))
                                         vParamaters = vParamaters & ",Quantity"
                                         vValues = vValues & ",:Quantity"
                                     End If
@@ -834,12 +835,12 @@ Partial Public Class VendorCredits
                                         vValues = vValues & ",:UnitOfMeasure"
                                     End If
                                     If _ItemLineRet.Cost <> "" Then
-                                        .Parameters.Add(New OracleParameter("Cost", Convert.ToDecimal(_ItemLineRet.Cost)))
+                                        .Parameters.Add(New OracleParameter("Cost", Convert.ToDecimal(_ItemLineRet.Cost, Globalization.CultureInfo.InvariantCulture)))
                                         vParamaters = vParamaters & ",Cost"
                                         vValues = vValues & ",:Cost"
                                     End If
                                     If _ItemLineRet.Amount <> "" Then
-                                        .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(_ItemLineRet.Amount)))
+                                        .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(_ItemLineRet.Amount, Globalization.CultureInfo.InvariantCulture)))
                                         vParamaters = vParamaters & ",Amount"
                                         vValues = vValues & ",:Amount"
                                     End If
@@ -999,6 +1000,7 @@ Partial Public Class VendorCredits
                             Next
                         End If
                     Catch ex As Exception
+                        If commandOracle IsNot Nothing Then commandOracle.Dispose()
                         ' A failure stops the remaining direct item lines for this credit only.
                         glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & vCredit.TxnID & ". " & vInsertQuery & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle  db", ex.Message, "", Nothing)
@@ -1066,7 +1068,7 @@ Partial Public Class VendorCredits
                                         vValues = vValues & ",:Description"
                                     End If
                                     If _ItemGroupLineRet.Quantity <> "" Then
-                                        .Parameters.Add(New OracleParameter("Quantity", Convert.ToDecimal(_ItemGroupLineRet.Quantity)))
+                                        .Parameters.Add(New OracleParameter("Quantity", Convert.ToDecimal(_ItemGroupLineRet.Quantity, Globalization.CultureInfo.InvariantCulture)))
                                         vParamaters = vParamaters & ",Quantity"
                                         vValues = vValues & ",:Quantity"
                                     End If
@@ -1078,7 +1080,7 @@ Partial Public Class VendorCredits
                                     ' TotalAmount is stored as sent and is not summed from the
                                     ' nested item lines.
                                     If _ItemGroupLineRet.TotalAmount <> "" Then
-                                        .Parameters.Add(New OracleParameter("TotalAmount", Convert.ToDecimal(_ItemGroupLineRet.TotalAmount)))
+                                        .Parameters.Add(New OracleParameter("TotalAmount", Convert.ToDecimal(_ItemGroupLineRet.TotalAmount, Globalization.CultureInfo.InvariantCulture)))
                                         vParamaters = vParamaters & ",TotalAmount"
                                         vValues = vValues & ",:TotalAmount"
                                     End If
@@ -1263,11 +1265,11 @@ Partial Public Class VendorCredits
                                             vParamaters = vParamaters & ",Description"
                                             vValues = vValues & ",:Description"
                                         End If
-                                        ' Quantity, Cost and Amount are converted with the current
+                                        ' Quantity, Cost and Amount are converted with the invariant
                                         ' culture, and unreadable text ends this credit's group
                                         ' pass.
                                         If _ItemLineRet.Quantity <> "" Then
-                                            .Parameters.Add(New OracleParameter("Quantity", Convert.ToDecimal(_ItemLineRet.Quantity)))
+                                            .Parameters.Add(New OracleParameter("Quantity", Convert.ToDecimal(_ItemLineRet.Quantity, Globalization.CultureInfo.InvariantCulture)))
                                             vParamaters = vParamaters & ",Quantity"
                                             vValues = vValues & ",:Quantity"
                                         End If
@@ -1277,12 +1279,12 @@ Partial Public Class VendorCredits
                                             vValues = vValues & ",:UnitOfMeasure"
                                         End If
                                         If _ItemLineRet.Cost <> "" Then
-                                            .Parameters.Add(New OracleParameter("Cost", Convert.ToDecimal(_ItemLineRet.Cost)))
+                                            .Parameters.Add(New OracleParameter("Cost", Convert.ToDecimal(_ItemLineRet.Cost, Globalization.CultureInfo.InvariantCulture)))
                                             vParamaters = vParamaters & ",Cost"
                                             vValues = vValues & ",:Cost"
                                         End If
                                         If _ItemLineRet.Amount <> "" Then
-                                            .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(_ItemLineRet.Amount)))
+                                            .Parameters.Add(New OracleParameter("Amount", Convert.ToDecimal(_ItemLineRet.Amount, Globalization.CultureInfo.InvariantCulture)))
                                             vParamaters = vParamaters & ",Amount"
                                             vValues = vValues & ",:Amount"
                                         End If
@@ -1440,6 +1442,7 @@ Partial Public Class VendorCredits
                             Next
                         End If
                     Catch ex As Exception
+                        If commandOracle IsNot Nothing Then commandOracle.Dispose()
                         ' A failure anywhere in a group stops the remaining groups and nested
                         ' lines for this credit. Groups already written stay, and the next credit
                         ' is still processed.

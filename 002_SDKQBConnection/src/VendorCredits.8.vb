@@ -1012,10 +1012,9 @@ Partial Public Class VendorCredits
                                         ' their group link, so they can be traced to the credit
                                         ' directly.
                                         rptObjItemLineRet.PARENT_IDKEY = nObj.TxnID
-                                        ' This reads rptObjItemLineRet.TxnLineID, which is only
-                                        ' set near the top of this block. The assignment has to
-                                        ' stay after the TxnLineID lookup.
-                                        rptObjItemLineRet.GroupPARENT_IDKEY = rptObjItemLineRet.TxnLineID
+                                        ' This reads the enclosing group's TxnLineID, so each
+                                        ' nested line is tied to its group.
+                                        rptObjItemLineRet.GroupPARENT_IDKEY = rptObjItemGroupLineRetList.TxnLineID
                                         ' Numbering of nested lines restarts at 1 in every group.
                                         ' For example, the second ItemLineRet inside any group
                                         ' gets SeqNum 2, whatever its position in the whole

@@ -148,6 +148,7 @@ Partial Public Class VendorCredits
         ' Each dequeued batch counts as a full AmountRecordsPerQuery. For example, 2500 records at
         ' 1000 per query go 2500, 1500, 500, -500, so the loop ends after the third batch.
         Dim tempRecordCount As Integer = gtotalRecord 'Will use field as a placeholder until it is populated by GetRecordsFromQb thread 
+        Dim gGetrecordAndDataStartThread As Threading.Thread = Nothing
 
         Try
             'Initialize
@@ -162,7 +163,7 @@ Partial Public Class VendorCredits
             End If
             ' The producer starts before the table is cleared and the connection opened, so
             ' fetching overlaps that setup.
-            Dim gGetrecordAndDataStartThread As New Threading.Thread(AddressOf GetRecordsFromQb)
+            gGetrecordAndDataStartThread = New Threading.Thread(AddressOf GetRecordsFromQb)
             gGetrecordAndDataStartThread.Start()
 
 
@@ -180,6 +181,7 @@ Partial Public Class VendorCredits
 
             If OpenDatabaseConnection() = False Then
                 Call glog.LogEntry(gError, "Error Populating VendorCredit Table. NO database connection.", gMyName, False)
+                gGetrecordAndDataStartThread.Abort()
                 RaiseEvent CancelEvent()
                 Return False
             End If
@@ -196,9 +198,17 @@ Partial Public Class VendorCredits
                     Return False
                 End If
 
-                ' Nothing has been parsed yet, so the queue is checked again until the producer
-                ' enqueues a batch.
+                ' Nothing has been parsed yet, so the queue is checked again after a short wait
+                ' until the producer enqueues a batch. Once the producer has ended with nothing
+                ' left to write, the loop ends; a producer that failed before reading every record
+                ' ends the load without the end query.
                 If mVendorCreditParsedQueue.Count = 0 Then
+                    If Not gGetrecordAndDataStartThread.IsAlive AndAlso mVendorCreditParsedQueue.Count = 0 Then
+                        If mRecordCount >= gtotalRecord Then Exit Do
+                        Call glog.LogEntry(gError, "Populate Block MultiThreat VendorCredit  Table. Reader stopped before all records were read.", gMyName, False)
+                        Return False
+                    End If
+                    Threading.Thread.Sleep(10)
                     Continue Do
                 End If
 
@@ -227,6 +237,9 @@ Partial Public Class VendorCredits
 
             Return True
         Catch ex As Exception
+            If gGetrecordAndDataStartThread IsNot Nothing Then
+                gGetrecordAndDataStartThread.Abort()
+            End If
 
             Call glog.LogEntry(gError, "Populate Block MultiThreat VendorCredit  Table. " & ex.Message, gMyName, False)
             Call NewError(TableNameQB, "PopulateBlockMultiThreat", ex.Message, "", Nothing)
@@ -279,8 +292,8 @@ Partial Public Class VendorCredits
                     Exit Sub
                 End If
 
-                'Check the Response Queue size If > 10, sleep for 100 ms and continue
-                While mResponseQueue.Count > 10
+                'Check the Parsed Queue size If > 10, sleep for 100 ms and continue
+                While mVendorCreditParsedQueue.Count > 10
                     Threading.Thread.Sleep(100)
                 End While
 
