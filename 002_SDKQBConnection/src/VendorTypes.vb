@@ -544,7 +544,7 @@ Public Class VendorTypes
                 End If
             Else
                 'add the debug xml request/reason to the tuple list
-                gRequestXmlList.Add(Tuple.Create(_tempVendorType.ListID, gXmlBuilder.GetXmlRequest))
+                gRequestXmlList.Add(Tuple.Create(_tempVendorType.ListID, ""))
                 ' The reason text fills the response slot, so the failure is stored against this
                 ' ListID in the same way as a QuickBooks reply.
                 gResponseXmlList.Add(Tuple.Create(_tempVendorType.ListID, _reason))
@@ -564,7 +564,7 @@ Public Class VendorTypes
 #Region "Send Response to Database. CANNOT MODIFY"
     ''' <summary>
     ''' SQLNative shares the SQL Server path. A DbType not listed writes nothing, and an exception
-    ''' here is only logged.
+    ''' here is logged and added to the error list.
     ''' </summary>
     Private Sub SendResponseToDatabase()
         Try
@@ -582,6 +582,7 @@ Public Class VendorTypes
             End Select
         Catch ex As Exception
             glog.LogEntry(gError, "Error Sending VendorType Response to database. " & ex.Message, gMyName, False)
+            NewError(TableNameQB, "SendResponseToDatabase", ex.Message, "", Nothing)
         End Try
     End Sub
 #End Region
@@ -621,6 +622,7 @@ Public Class VendorTypes
                     ' a value.
                     commandAccess.Parameters.AddWithValue("@ListID", If(oVendortype.ListID, ""))
                     rowCount = commandAccess.ExecuteScalar
+                    commandAccess.Dispose()
 
                 End If
 
@@ -681,6 +683,7 @@ Public Class VendorTypes
                         ' LSData is reset to an empty string on every update, but the INSERT
                         ' branch never writes it.
                         Insert = Insert & ",LSData=@LSData"
+                        Insert = Insert.Replace("UPDATE vendortype Set ,", "UPDATE vendortype Set ")
                         'handles userdata if gsupportuserdatafield is true
                         If oVendortype.UserData <> "" Then
                             ' WalkVendorTypeRet never fills UserData, so an update from QuickBooks
@@ -690,10 +693,8 @@ Public Class VendorTypes
                             Insert = Insert & ",UserData=@UserData"
                         End If
 
-                        If oVendortype.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", oVendortype.ListID)
-                            Insert = Insert & " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(oVendortype.ListID, ""))
+                        Insert = Insert & " WHERE ListID=@ListID"
 
                         .Connection = oConnAccess
                         .CommandType = CommandType.Text
@@ -772,7 +773,7 @@ Public Class VendorTypes
 
                         ' With only ListID and Name set, this gives: INSERT INTO vendortype (
                         ' ListID,Name ) VALUES ( @ListID,@Name ).
-                        Insert = Insert & fields & " ) VALUES ( " & vals & " )"
+                        Insert = Insert & fields.TrimStart(","c) & " ) VALUES ( " & vals.TrimStart(","c) & " )"
                         .Connection = oConnAccess
                         .CommandType = CommandType.Text
                         .CommandText = Insert
@@ -782,6 +783,7 @@ Public Class VendorTypes
                     gRowsAdded = gRowsAdded + 1
                 End If
             Catch ex As Exception
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
                 'Log Errors Here
                 glog.LogEntry(gError, "Error Populating Access db. ListID:" & oVendortype.ListID & _
                               ". " & Insert & " " & ex.Message, gMyName, False)
@@ -825,6 +827,7 @@ Public Class VendorTypes
                     commandSQL = New SqlClient.SqlCommand(SQLServerCmdString, oConnSQL)
                     commandSQL.Parameters.AddWithValue("@ListID", If(oVendortype.ListID, ""))
                     rowCount = commandSQL.ExecuteScalar
+                    commandSQL.Dispose()
 
                 End If
 
@@ -876,16 +879,15 @@ Public Class VendorTypes
                         'Add records during database refresh to fill in the LSData field
                         .Parameters.AddWithValue("@LSData", "")
                         Insert = Insert & ",LSData=@LSData"
+                        Insert = Insert.Replace("UPDATE vendortype Set ,", "UPDATE vendortype Set ")
                         'handles userdata if gsupportuserdatafield is true
                         If oVendortype.UserData <> "" Then
                             .Parameters.AddWithValue("@UserData", oVendortype.UserData)
                             Insert = Insert & ",UserData=@UserData"
                         End If
 
-                        If oVendortype.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", oVendortype.ListID)
-                            Insert = Insert & " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(oVendortype.ListID, ""))
+                        Insert = Insert & " WHERE ListID=@ListID"
 
                         .Connection = oConnSQL
                         .CommandType = CommandType.Text
@@ -958,7 +960,7 @@ Public Class VendorTypes
                             vals = vals & ",@UserData"
                         End If
 
-                        Insert = Insert & fields & " ) VALUES ( " & vals & " )"
+                        Insert = Insert & fields.TrimStart(","c) & " ) VALUES ( " & vals.TrimStart(","c) & " )"
                         .Connection = oConnSQL
                         .CommandType = CommandType.Text
                         .CommandText = Insert
@@ -968,6 +970,7 @@ Public Class VendorTypes
                     gRowsAdded = gRowsAdded + 1
                 End If
             Catch ex As Exception
+                If commandSQL IsNot Nothing Then commandSQL.Dispose()
                 'Log Errors Here
                 glog.LogEntry(gError, "Error Populating Sql server db. ListID:" & oVendortype.ListID & _
                               ". " & Insert & " " & ex.Message, gMyName, False)
@@ -1009,6 +1012,7 @@ Public Class VendorTypes
                     commandMySQL = New MySqlCommand(MySQLServerCmdString, oConnMySQL)
                     commandMySQL.Parameters.AddWithValue("@ListID", If(oVendortype.ListID, ""))
                     rowCount = commandMySQL.ExecuteScalar
+                    commandMySQL.Dispose()
 
                 End If
 
@@ -1058,16 +1062,15 @@ Public Class VendorTypes
                         'Add records during database refresh to fill in the LSData field
                         .Parameters.AddWithValue("@LSData", "")
                         Insert = Insert & ",LSData=@LSData"
+                        Insert = Insert.Replace("UPDATE vendortype Set ,", "UPDATE vendortype Set ")
                         'handles userdata if gsupportuserdatafield is true
                         If oVendortype.UserData <> "" Then
                             .Parameters.AddWithValue("@UserData", oVendortype.UserData)
                             Insert = Insert & ",UserData=@UserData"
                         End If
 
-                        If oVendortype.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", oVendortype.ListID)
-                            Insert = Insert & " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(oVendortype.ListID, ""))
+                        Insert = Insert & " WHERE ListID=@ListID"
 
                         .Connection = oConnMySQL
                         .CommandType = CommandType.Text
@@ -1141,7 +1144,7 @@ Public Class VendorTypes
                         End If
 
 
-                        Insert = Insert & fields & " ) VALUES ( " & vals & " )"
+                        Insert = Insert & fields.TrimStart(","c) & " ) VALUES ( " & vals.TrimStart(","c) & " )"
                         .Connection = oConnMySQL
                         .CommandType = CommandType.Text
                         .CommandText = Insert
@@ -1151,6 +1154,7 @@ Public Class VendorTypes
                     gRowsAdded = gRowsAdded + 1
                 End If
             Catch ex As Exception
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 'Log Errors Here
                 glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & oVendortype.ListID & _
                               ". " & Insert & " " & ex.Message, gMyName, False)
@@ -1192,6 +1196,7 @@ Public Class VendorTypes
                     commandOracle = New OracleCommand(oracleCmdString, oConnOracle)
                     commandOracle.Parameters.Add(New OracleParameter("ListID", If(oVendortype.ListID, "")))
                     rowCount = commandOracle.ExecuteScalar
+                    commandOracle.Dispose()
 
                 End If
 
@@ -1249,16 +1254,15 @@ Public Class VendorTypes
                         'Add records during database refresh to fill in the LSData field
                         .Parameters.Add(New OracleParameter("LSData", ""))
                         Insert = Insert & ",LSData=:LSData"
+                        Insert = Insert.Replace("UPDATE vendortype Set ,", "UPDATE vendortype Set ")
                         'handles userdata if gsupportuserdatafield is true
                         If oVendortype.UserData <> "" Then
                             .Parameters.Add(New OracleParameter("UserData", oVendortype.UserData))
                             Insert = Insert & ",UserData=:UserData"
                         End If
 
-                        If oVendortype.ListID <> "" Then
-                            .Parameters.Add(New OracleParameter("ListID", oVendortype.ListID))
-                            Insert = Insert & " WHERE ListID=:ListID"
-                        End If
+                        .Parameters.Add(New OracleParameter("ListID", If(oVendortype.ListID, "")))
+                        Insert = Insert & " WHERE ListID=:ListID"
                         .Connection = oConnOracle
                         .CommandType = CommandType.Text
                         .CommandText = Insert
@@ -1335,7 +1339,7 @@ Public Class VendorTypes
                             vals = vals & ",:UserData"
                         End If
 
-                        Insert = Insert & fields & " ) VALUES ( " & vals & " )"
+                        Insert = Insert & fields.TrimStart(","c) & " ) VALUES ( " & vals.TrimStart(","c) & " )"
                         .Connection = oConnOracle
                         .CommandType = CommandType.Text
                         .CommandText = Insert
@@ -1345,6 +1349,7 @@ Public Class VendorTypes
                     gRowsAdded = gRowsAdded + 1
                 End If
             Catch ex As Exception
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
                 'Log Errors Here
                 glog.LogEntry(gError, "Error Populating Oracle  db. ListID:" & oVendortype.ListID & _
                               ". " & Insert & " " & ex.Message, gMyName, False)
