@@ -64,6 +64,7 @@ Partial Public Class Vendors
                     ' If the same ListID is stored twice it is 2, and the UPDATE below then
                     ' rewrites every matching row.
                     recordcount = commandSQL.ExecuteScalar()
+                    commandSQL.Dispose()
                 End If
 
                 ' Existing rows are patched, not replaced. Only fields that carry text are
@@ -282,11 +283,9 @@ Partial Public Class Vendors
                             commandSQLText = commandSQLText & ",TermsRef_FullName=@TermsRef_FullName"
                         End If
                         If vendor1.CreditLimit <> "" Then
-                            ' Convert.ToDecimal uses the current culture's separators. Under
-                            ' en-US, "1234.50" gives 1234.50, while text whose decimal separator
-                            ' differs from the current culture's may be read as a different number
-                            ' or throw.
-                            .Parameters.AddWithValue("@CreditLimit", Convert.ToDecimal(vendor1.CreditLimit))
+                            ' Convert.ToDecimal uses the invariant culture's separators, so
+                            ' "1234.50" gives 1234.50 whatever the machine's culture.
+                            .Parameters.AddWithValue("@CreditLimit", Convert.ToDecimal(vendor1.CreditLimit, System.Globalization.CultureInfo.InvariantCulture))
                             commandSQLText = commandSQLText & ",CreditLimit=@CreditLimit"
                         End If
                         If vendor1.VendorTaxIdent <> "" Then
@@ -298,7 +297,7 @@ Partial Public Class Vendors
                             commandSQLText = commandSQLText & ",IsVendorEligibleFor1099=@IsVendorEligibleFor1099"
                         End If
                         If vendor1.Balance <> "" Then
-                            .Parameters.AddWithValue("@Balance", Convert.ToDecimal(vendor1.Balance))
+                            .Parameters.AddWithValue("@Balance", Convert.ToDecimal(vendor1.Balance, System.Globalization.CultureInfo.InvariantCulture))
                             commandSQLText = commandSQLText & ",Balance=@Balance"
                         End If
                         If vendor1.BillingRateRef_ListID <> "" Then
@@ -457,10 +456,9 @@ Partial Public Class Vendors
                         ' The WHERE clause is appended after all SET items. A new column
                         ' assignment must therefore be added above this block; anything appended
                         ' after it would land behind the WHERE clause.
-                        If vendor1.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", vendor1.ListID)
-                            commandSQLText = commandSQLText & " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(vendor1.ListID, ""))
+                        commandSQLText = commandSQLText & " WHERE ListID=@ListID"
+                        commandSQLText = commandSQLText.Replace("UPDATE vendor Set ,", "UPDATE vendor Set ")
 
                         ' Connection and text are set only after every parameter is added. Each If
                         ' adds the @name to the text and the matching entry to Parameters
@@ -745,7 +743,7 @@ Partial Public Class Vendors
                             values = values & ",@TermsRef_FullName"
                         End If
                         If vendor1.CreditLimit <> "" Then
-                            .Parameters.AddWithValue("@CreditLimit", Convert.ToDecimal(vendor1.CreditLimit))
+                            .Parameters.AddWithValue("@CreditLimit", Convert.ToDecimal(vendor1.CreditLimit, System.Globalization.CultureInfo.InvariantCulture))
                             fields = fields & ",CreditLimit"
                             values = values & ",@CreditLimit"
                         End If
@@ -760,7 +758,7 @@ Partial Public Class Vendors
                             values = values & ",@IsVendorEligibleFor1099"
                         End If
                         If vendor1.Balance <> "" Then
-                            .Parameters.AddWithValue("@Balance", Convert.ToDecimal(vendor1.Balance))
+                            .Parameters.AddWithValue("@Balance", Convert.ToDecimal(vendor1.Balance, System.Globalization.CultureInfo.InvariantCulture))
                             fields = fields & ",Balance"
                             values = values & ",@Balance"
                         End If
@@ -964,6 +962,7 @@ Partial Public Class Vendors
                     gRowsAdded = gRowsAdded + 1
                 End If
             Catch ex As Exception
+                If commandSQL IsNot Nothing Then commandSQL.Dispose()
                 ' An exception for one vendor is logged with its ListID and the SQL text built so
                 ' far, then passed to NewError, and the loop goes on with the next vendor. When a
                 ' conversion throws partway through, the text is incomplete. For an UPDATE it
@@ -1058,6 +1057,7 @@ Partial Public Class Vendors
 
                         Next
                     Catch ex As Exception
+                        If commandSQL IsNot Nothing Then commandSQL.Dispose()
                         ' The logged statement is whatever commandSQLText held last. If the delete
                         ' call fails, that is the text from an earlier statement, possibly one for
                         ' another vendor.
@@ -1104,6 +1104,7 @@ Partial Public Class Vendors
                             ' The count is read on the contact's ListID before the contact row is
                             ' inserted.
                             recordcount = commandSQL.ExecuteScalar()  'check if record already exist
+                            commandSQL.Dispose()
 
                             fields = ""
                             values = ""
@@ -1237,6 +1238,7 @@ Partial Public Class Vendors
 
                         Next
                     Catch ex As Exception
+                        If commandSQL IsNot Nothing Then commandSQL.Dispose()
                         ' The logged ListID is always the vendor's, even when the failing row is
                         ' one of its contacts or a contact's detail.
                         glog.LogEntry(gError, "Error Populating Sql server db. ListID:" & vendor1.ListID & ". " & commandSQLText & " " & ex.Message, gMyName, False)
@@ -1331,6 +1333,7 @@ Partial Public Class Vendors
 
                         Next
                     Catch ex As Exception
+                        If commandSQL IsNot Nothing Then commandSQL.Dispose()
                         ' The logged text is the last statement built. A failure in the delete
                         ' call or in Integer.Parse can therefore log the text of an earlier note.
                         glog.LogEntry(gError, "Error Populating Sql server db. ListID:" & vendor1.ListID & ". " & commandSQLText & " " & ex.Message, gMyName, False)
@@ -1414,6 +1417,7 @@ Partial Public Class Vendors
 
                         Next
                     Catch ex As Exception
+                        If commandSQL IsNot Nothing Then commandSQL.Dispose()
                         ' One failing prefill row stops the rest for this vendor, and the next
                         ' vendor continues.
                         glog.LogEntry(gError, "Error Populating Sql server db. ListID:" & vendor1.ListID & ". " & commandSQLText & " " & ex.Message, gMyName, False)

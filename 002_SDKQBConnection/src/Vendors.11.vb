@@ -56,6 +56,7 @@ Partial Public Class Vendors
                     ' COUNT(*) comes back boxed in an Object. The comparison below relies on late
                     ' binding to compare it with zero.
                     recCount = commandMySQL.ExecuteScalar
+                    commandMySQL.Dispose()
                 End If
                 ' A count above zero means a row with this ListID exists and is updated. Otherwise
                 ' a new row is inserted.
@@ -380,9 +381,9 @@ Partial Public Class Vendors
 
 
                         If objVendor.CreditLimit <> "" Then
-                            ' Convert.ToDecimal follows the current culture, so whether "1,500.00"
-                            ' parses depends on the machine's decimal and group separators.
-                            .Parameters.AddWithValue("@CreditLimit", Convert.ToDecimal(objVendor.CreditLimit))
+                            ' Convert.ToDecimal follows the invariant culture, so "1,500.00"
+                            ' parses the same whatever the machine's decimal and group separators.
+                            .Parameters.AddWithValue("@CreditLimit", Convert.ToDecimal(objVendor.CreditLimit, System.Globalization.CultureInfo.InvariantCulture))
                             ActionsString = ActionsString & ",CreditLimit=@CreditLimit"
                         End If
 
@@ -400,7 +401,7 @@ Partial Public Class Vendors
 
 
                         If objVendor.Balance <> "" Then
-                            .Parameters.AddWithValue("@Balance", Convert.ToDecimal(objVendor.Balance))
+                            .Parameters.AddWithValue("@Balance", Convert.ToDecimal(objVendor.Balance, System.Globalization.CultureInfo.InvariantCulture))
                             ActionsString = ActionsString & ",Balance=@Balance"
                         End If
 
@@ -635,10 +636,9 @@ Partial Public Class Vendors
 
                         ' The row to change is found by ListID alone. The same key drives the
                         ' existence check above and the child-table deletes further down.
-                        If objVendor.ListID <> "" Then
-                            .Parameters.AddWithValue("@ListID", objVendor.ListID)
-                            ActionsString = ActionsString & " WHERE ListID=@ListID"
-                        End If
+                        .Parameters.AddWithValue("@ListID", If(objVendor.ListID, ""))
+                        ActionsString = ActionsString & " WHERE ListID=@ListID"
+                        ActionsString = ActionsString.Replace("UPDATE vendor Set ,", "UPDATE vendor Set ")
 
                         ' ExecuteNonQuery needs oConnMySQL to be open already. This method never
                         ' opens or closes it.
@@ -1081,7 +1081,7 @@ Partial Public Class Vendors
 
                         If objVendor.CreditLimit <> "" Then
 
-                            .Parameters.AddWithValue("@CreditLimit", Convert.ToDecimal(objVendor.CreditLimit))
+                            .Parameters.AddWithValue("@CreditLimit", Convert.ToDecimal(objVendor.CreditLimit, System.Globalization.CultureInfo.InvariantCulture))
                             sFieldStr = sFieldStr & ",CreditLimit"
                             sValueStr = sValueStr & ",@CreditLimit"
 
@@ -1105,7 +1105,7 @@ Partial Public Class Vendors
 
                         If objVendor.Balance <> "" Then
 
-                            .Parameters.AddWithValue("@Balance", Convert.ToDecimal(objVendor.Balance))
+                            .Parameters.AddWithValue("@Balance", Convert.ToDecimal(objVendor.Balance, System.Globalization.CultureInfo.InvariantCulture))
                             sFieldStr = sFieldStr & ",Balance"
                             sValueStr = sValueStr & ",@Balance"
 
@@ -1422,6 +1422,7 @@ Partial Public Class Vendors
                     gRowsAdded = gRowsAdded + 1
                 End If
             Catch excepError As Exception
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 ' The log line carries the ListID and the SQL text built so far, with placeholders
                 ' instead of values. The catch covers the whole vendor, including parse failures
                 ' before any SQL ran. In that case the logged text is only the start of a
@@ -1526,6 +1527,7 @@ Partial Public Class Vendors
 
                         Next
                     Catch excepError As Exception
+                        If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                         glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & objVendor.ListID & ". " & ActionsString & " " & excepError.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL server db", excepError.Message, "",
                                  Nothing)
@@ -1556,6 +1558,7 @@ Partial Public Class Vendors
                             commandMySQL = New MySql.Data.MySqlClient.MySqlCommand(strSQL, oConnMySQL)
                             commandMySQL.Parameters.AddWithValue("@ListID", itm.ListID)
                             recCount = commandMySQL.ExecuteScalar
+                            commandMySQL.Dispose()
                             sFieldStr = ""
                             sValueStr = ""
                             ActionsString = "INSERT INTO contactsret ( "
@@ -1730,6 +1733,7 @@ Partial Public Class Vendors
                             Next
                         Next
                     Catch excepError As Exception
+                        If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                         glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & objVendor.ListID & ". " & ActionsString & " " & excepError.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL server db", excepError.Message, "",
                                  Nothing)
@@ -1819,6 +1823,7 @@ Partial Public Class Vendors
 
                         Next
                     Catch excepError As Exception
+                        If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                         glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & objVendor.ListID & ". " & ActionsString & " " & excepError.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL server db", excepError.Message, "",
                                  Nothing)
@@ -1891,6 +1896,7 @@ Partial Public Class Vendors
 
                         Next
                     Catch excepError As Exception
+                        If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                         ' The logged ListID is always the vendor's, even when the failing row is a
                         ' nested item.
                         glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & objVendor.ListID & ". " & ActionsString & " " & excepError.Message, gMyName, False)

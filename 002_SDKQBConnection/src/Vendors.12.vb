@@ -46,6 +46,7 @@ Partial Public Class Vendors
                     commandOracle = New OracleCommand(strSQL, oConnOracle)
                     commandOracle.Parameters.Add(New OracleParameter("ListID", vendor.ListID))
                     idblCount = commandOracle.ExecuteScalar
+                    commandOracle.Dispose()
                 End If
                 ' Any count above zero takes the UPDATE path, so several rows sharing one ListID
                 ' would all be updated by the single WHERE ListID statement below.
@@ -320,11 +321,10 @@ Partial Public Class Vendors
                             strI1 = strI1 & ",TermsRef_FullName=:TermsRef_FullName"
                         End If
 
-                        ' Convert.ToDecimal also uses the current culture. Under a culture whose
-                        ' decimal separator is a comma, the text "12.50" parses as 1250, because
-                        ' the dot is read as a group separator.
+                        ' Convert.ToDecimal uses the invariant culture, so the text "12.50"
+                        ' parses as 12.5 even under a culture whose decimal separator is a comma.
                         If vendor.CreditLimit <> "" Then
-                            .Parameters.Add(New OracleParameter("CreditLimit", Convert.ToDecimal(vendor.CreditLimit)))
+                            .Parameters.Add(New OracleParameter("CreditLimit", Convert.ToDecimal(vendor.CreditLimit, System.Globalization.CultureInfo.InvariantCulture)))
                             strI1 = strI1 & ",CreditLimit=:CreditLimit"
                         End If
 
@@ -338,10 +338,10 @@ Partial Public Class Vendors
                             strI1 = strI1 & ",IsVendorEligibleFor1099=:IsVendorEligibleFor1099"
                         End If
 
-                        ' Balance goes through the same culture-dependent decimal conversion as
+                        ' Balance goes through the same invariant-culture decimal conversion as
                         ' CreditLimit, and unparsable text fails the whole vendor.
                         If vendor.Balance <> "" Then
-                            .Parameters.Add(New OracleParameter("Balance", Convert.ToDecimal(vendor.Balance)))
+                            .Parameters.Add(New OracleParameter("Balance", Convert.ToDecimal(vendor.Balance, System.Globalization.CultureInfo.InvariantCulture)))
                             strI1 = strI1 & ",Balance=:Balance"
                         End If
 
@@ -546,10 +546,9 @@ Partial Public Class Vendors
                         ' ListID is added last because its placeholder is the last one in the
                         ' text, which the positional binding above requires. The WHERE clause
                         ' exists only when ListID is non-empty.
-                        If vendor.ListID <> "" Then
-                            .Parameters.Add(New OracleParameter("ListID", vendor.ListID))
-                            strI1 = strI1 & " WHERE ListID=:ListID"
-                        End If
+                        .Parameters.Add(New OracleParameter("ListID", If(vendor.ListID, "")))
+                        strI1 = strI1 & " WHERE ListID=:ListID"
+                        strI1 = strI1.Replace("UPDATE vendor Set ,", "UPDATE vendor Set ")
 
                         ' The connection, type and text are set after all parameters have been
                         ' gathered, because the text is complete only at this point.
@@ -560,7 +559,8 @@ Partial Public Class Vendors
                     ' gRowsUpdated is raised once per statement that runs without error, whatever
                     ' number of rows the UPDATE actually touched.
                     commandOracle.ExecuteNonQuery()
-                    ' Dispose is reached only when ExecuteNonQuery returns normally.
+                    ' Dispose is reached here when ExecuteNonQuery returns normally, and in the
+                    ' Catch otherwise.
                     commandOracle.Dispose()
                     gRowsUpdated += 1
                 Else
@@ -885,9 +885,9 @@ Partial Public Class Vendors
                         End If
 
                         ' CreditLimit is bound as a Decimal, so it is subject to the same
-                        ' culture-dependent parsing as on the update path.
+                        ' invariant-culture parsing as on the update path.
                         If vendor.CreditLimit <> "" Then
-                            .Parameters.Add(New OracleParameter("CreditLimit", Convert.ToDecimal(vendor.CreditLimit)))
+                            .Parameters.Add(New OracleParameter("CreditLimit", Convert.ToDecimal(vendor.CreditLimit, System.Globalization.CultureInfo.InvariantCulture)))
                             strI2 += ",CreditLimit"
                             strI3 += ",:CreditLimit"
                         End If
@@ -905,7 +905,7 @@ Partial Public Class Vendors
                         End If
 
                         If vendor.Balance <> "" Then
-                            .Parameters.Add(New OracleParameter("Balance", Convert.ToDecimal(vendor.Balance)))
+                            .Parameters.Add(New OracleParameter("Balance", Convert.ToDecimal(vendor.Balance, System.Globalization.CultureInfo.InvariantCulture)))
                             strI2 += ",Balance"
                             strI3 += ",:Balance"
                         End If
@@ -1147,6 +1147,7 @@ Partial Public Class Vendors
                     gRowsAdded += 1
                 End If
             Catch ex As Exception
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
                 ' strI1 holds the statement text being built or run, so the log shows its shape.
                 ' The values themselves are bound and do not appear in it.
                 glog.LogEntry(gError, "Error Populating Oracle  db. ListID:" & vendor.ListID & ". " & strI1 & " " & ex.Message, gMyName, False)
@@ -1230,6 +1231,7 @@ Partial Public Class Vendors
                         Next
 
                     Catch ex As Exception
+                        If commandOracle IsNot Nothing Then commandOracle.Dispose()
                         ' A failure here stops the remaining children of this vendor only. The
                         ' next vendor's children are still processed.
                         glog.LogEntry(gError, "Error Populating Oracle  db. ListID:" & vendor.ListID & ". " & strI1 & " " & ex.Message, gMyName, False)
@@ -1259,6 +1261,7 @@ Partial Public Class Vendors
                             commandOracle = New OracleCommand(strSQL, oConnOracle)
                             commandOracle.Parameters.Add(New OracleParameter("ListID", contactsret.ListID))
                             idblCount = commandOracle.ExecuteScalar
+                            commandOracle.Dispose()
                             strI2 = "" : strI3 = ""
                             ' Each contact is inserted as a new row after the delete above, with
                             ' columns chosen by the same non-empty rule as the vendor insert.
@@ -1384,6 +1387,7 @@ Partial Public Class Vendors
                         Next
 
                     Catch ex As Exception
+                        If commandOracle IsNot Nothing Then commandOracle.Dispose()
                         ' A failure in a contact or in its nested rows skips the rest of this
                         ' vendor's contacts. Contacts already inserted stay in place.
                         glog.LogEntry(gError, "Error Populating Oracle  db. ListID:" & vendor.ListID & ". " & strI1 & " " & ex.Message, gMyName, False)
@@ -1454,6 +1458,7 @@ Partial Public Class Vendors
                         Next
 
                     Catch ex As Exception
+                        If commandOracle IsNot Nothing Then commandOracle.Dispose()
                         glog.LogEntry(gError, "Error Populating Oracle  db. ListID:" & vendor.ListID & ". " & strI1 & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle  db", ex.Message, "", Nothing)
                     End Try
@@ -1516,6 +1521,7 @@ Partial Public Class Vendors
                         Next
 
                     Catch ex As Exception
+                        If commandOracle IsNot Nothing Then commandOracle.Dispose()
                         ' Logged and recorded the same way as the vendor-level errors, and the
                         ' pass continues with the next vendor.
                         glog.LogEntry(gError, "Error Populating Oracle  db. ListID:" & vendor.ListID & ". " & strI1 & " " & ex.Message, gMyName, False)

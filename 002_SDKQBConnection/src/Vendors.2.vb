@@ -176,10 +176,9 @@ Partial Public Class Vendors
                 Else
                     Dim xList As New List(Of String)
                     If Not IsNothing(ListIDs) Then
-                        ' xList now refers to the caller's list, so the ListID below is appended
-                        ' to that list as well, and a list reused across calls grows by one entry
-                        ' per call.
-                        xList = ListIDs
+                        ' xList is a copy of the caller's list, so the ListID below is not
+                        ' appended to the list the caller passed in.
+                        xList = New List(Of String)(ListIDs)
                     End If
                     If Not IsNothing(ListID) Then
                         xList.Add(ListID)
@@ -255,10 +254,9 @@ Partial Public Class Vendors
                 Else
                     Dim xList As New List(Of String)
                     If Not IsNothing(FullNames) Then
-                        ' xList now refers to the caller's list, so the FullName below is appended
-                        ' to that list as well, and a list reused across calls grows by one entry
-                        ' per call.
-                        xList = FullNames
+                        ' xList is a copy of the caller's list, so the FullName below is not
+                        ' appended to the list the caller passed in.
+                        xList = New List(Of String)(FullNames)
                     End If
                     If Not IsNothing(FullName) Then
                         xList.Add(FullName)

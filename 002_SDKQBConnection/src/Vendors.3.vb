@@ -286,11 +286,11 @@ Partial Public Class Vendors
             End If
 
             Dim AccountsToQuery As New List(Of String)
-            ' AccountsToQuery takes the ListIDs list itself rather than a copy, so ListID is added
-            ' to the end of that same list. If both ListIDs and ListID are Nothing, the
+            ' AccountsToQuery takes a copy of the ListIDs list, so ListID is added to the end of
+            ' the copy, not of the caller's list. If both ListIDs and ListID are Nothing, the
             ' ClassFilter aggregate is written with no ListID inside it.
             If Not IsNothing(ListIDs) Then
-                AccountsToQuery = ListIDs
+                AccountsToQuery = New List(Of String)(ListIDs)
             End If
 
             If Not IsNothing(ListID) Then
@@ -387,11 +387,11 @@ Partial Public Class Vendors
             End If
 
             Dim AccountsToQuery As New List(Of String)
-            ' AccountsToQuery takes the FullNames list itself rather than a copy, so FullName is
-            ' added to the end of that same list. If both are Nothing, the ClassFilter aggregate
-            ' is written with no FullName inside it.
+            ' AccountsToQuery takes a copy of the FullNames list, so FullName is added to the end
+            ' of the copy, not of the caller's list. If both are Nothing, the ClassFilter
+            ' aggregate is written with no FullName inside it.
             If Not IsNothing(FullNames) Then
-                AccountsToQuery = FullNames
+                AccountsToQuery = New List(Of String)(FullNames)
             End If
 
             If Not IsNothing(FullName) Then

@@ -20,10 +20,10 @@ Partial Public Class Vendors
             Dim _vendorListWithStatus As New List(Of Vendor)
             Dim _requestId As Integer = 1
             Dim _tempVendorList As New List(Of Vendor)
-            ' The caller's list is used as is, not copied, so a vendor passed in _Vendor is also
-            ' appended to the caller's list.
+            ' The caller's list is copied, so a vendor passed in _Vendor is not appended to the
+            ' caller's list.
             If Not IsNothing(_VendorList) Then
-                _tempVendorList = _VendorList
+                _tempVendorList = New List(Of Vendor)(_VendorList)
             End If
 
             If Not IsNothing(_Vendor) Then
@@ -206,7 +206,7 @@ Start:          BuildXmlTableHeaderModRq(TableNameQB, _requestId)
                     GetAttributesFromModRs("DataExt")
 
                     If gStatusSeverity = "Error" Then
-                        NewError(TableNameQB, "UpdateCustomFields", gStatusSeverity, _sendVendor.ListID, errorList)
+                        NewError(TableNameQB, "UpdateCustomFields", gStatusMessage, _sendVendor.ListID, errorList)
                     End If
                     ' Set even when severity was Error, so the vendor is still read back
                     ' afterwards.

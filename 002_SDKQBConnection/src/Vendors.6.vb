@@ -16,6 +16,7 @@ Partial Public Class Vendors
         Dim lstrIteratorID As String = ""
 
         Dim lintRecordRemaining As Integer = gtotalRecord
+        Dim thrQuery As Thread = Nothing
         Try
 
             mResponseQueue = New Queue(Of String)
@@ -29,7 +30,7 @@ Partial Public Class Vendors
             End If
 
 
-            Dim thrQuery As Thread = New Thread(AddressOf GetRecordsFromQb)
+            thrQuery = New Thread(AddressOf GetRecordsFromQb)
             thrQuery.Start()
 
             ' In "del" mode the table is either recreated or emptied before any batch is written.
@@ -45,6 +46,7 @@ Partial Public Class Vendors
 
             If OpenDatabaseConnection() = False Then
                 glog.LogEntry(gError, "Error Populating Vendor Table. NO database connection.", gMyName, False)
+                thrQuery.Abort()
                 RaiseEvent CancelEvent()
                 Return False
             End If
@@ -59,9 +61,17 @@ Partial Public Class Vendors
                     Return False
                 End If
 
-                ' When no parsed batch is waiting yet, control jumps straight to Loop. The
-                ' remaining count is not checked again until a batch has been written.
+                ' When no parsed batch is waiting yet, control waits briefly and jumps straight to
+                ' Loop. The remaining count is not checked again until a batch has been written.
+                ' Once the reader has ended with nothing left to write, the loop ends; a reader
+                ' that failed before reading every record ends the load without the end query.
                 If mVendorParsedQueue.Count = 0 Then
+                    If Not thrQuery.IsAlive AndAlso mVendorParsedQueue.Count = 0 Then
+                        If mRecordCount >= gtotalRecord Then GoTo FinishProcessingQueue
+                        glog.LogEntry(gError, "Populate Block MultiThreat Vendor  Table. Reader stopped before all records were read.", gMyName, False)
+                        Return False
+                    End If
+                    Thread.Sleep(10)
                     GoTo WaitForMoreRecords
                 End If
 
@@ -101,6 +111,7 @@ FinishProcessingQueue:
 
 
         Catch excep As Exception
+            If thrQuery IsNot Nothing Then thrQuery.Abort()
             glog.LogEntry(gError, "Populate Block MultiThreat Vendor  Table. " & excep.Message, gMyName, False)
             NewError(Vendors.TableNameQB, "PopulateBlockMultiThreat", excep.Message, "", Nothing)
             TraceErrorSave(TableNameQB, "")
@@ -136,8 +147,8 @@ FinishProcessingQueue:
                 If gCancel = True Then
                     Exit Sub
                 End If
-                ' The reader pauses while more than 10 raw responses are queued.
-                Do While mResponseQueue.Count > 10
+                ' The reader pauses while more than 10 parsed batches are queued.
+                Do While mVendorParsedQueue.Count > 10
                     Thread.Sleep(100)
                 Loop
                 ' Passing False with gIteratorID continues the iterator opened by the first call

@@ -453,9 +453,9 @@ Partial Public Class Vendors
                                 End If
                             Catch ex As Exception
                                 'Call error function
-                                NewError(TableNameQB, "AddRecords", gStatusMessage & ". Custom Field: " & CustomField, gIDKEYUpdating, Nothing)
+                                NewError(TableNameQB, "AddRecords", ex.Message & ". Custom Field: " & CustomField, gIDKEYUpdating, Nothing)
                                 'Writing to log error message
-                                glog.LogEntry(gError, "Error modifying record. Table: " + TableNameQB + ". " + gStatusMessage & ". Custom Field: " & CustomField, gMyName, False)
+                                glog.LogEntry(gError, "Error modifying record. Table: " + TableNameQB + ". " + ex.Message & ". Custom Field: " & CustomField, gMyName, False)
                                 'increase X
                                 X += 1
                             End Try
@@ -489,7 +489,7 @@ Partial Public Class Vendors
                                 RaiseEvent StatusEvent("Record refreshed on the database...")
                             Else
                                 'testing the message of object not found in quickbooks
-                                If gStatusMessage = "A query request didn't find a matching object in QuickBooks" Then
+                                If gStatusMessage = "A query request did not find a matching object in QuickBooks" Then
                                     'Writing to log error message
                                     glog.LogEntry(gWarning, "Vendor is empty or not supported for your version of QuickBooks. " + gStatusMessage, gMyName, False)
                                 End If
@@ -515,7 +515,7 @@ Partial Public Class Vendors
                 End If
             Else
                 'Add request and response to the list
-                gRequestXmlList.Add(Tuple.Create(_tempVendor.ListID, gXmlBuilder.GetXmlRequest()))
+                gRequestXmlList.Add(Tuple.Create(_tempVendor.ListID, ""))
                 ' Nothing was sent to QuickBooks for this vendor, so the response entry holds the
                 ' validation message instead.
                 gResponseXmlList.Add(Tuple.Create(_tempVendor.ListID, tempString))

@@ -91,8 +91,8 @@ RECHECK:
                                     n += 1
                                 End If
                             Catch ex As Exception
-                                NewError(TableNameQB, "ModRecords", gStatusMessage & ". Custom Field: " & _customFieldName, gIDKEYUpdating, Nothing)
-                                glog.LogEntry(gError, "Error modifying record. Table: Vendor. " & gStatusMessage & ". Custom Field: " & _customFieldName, gMyName, False)
+                                NewError(TableNameQB, "ModRecords", ex.Message & ". Custom Field: " & _customFieldName, gIDKEYUpdating, Nothing)
+                                glog.LogEntry(gError, "Error modifying record. Table: Vendor. " & ex.Message & ". Custom Field: " & _customFieldName, gMyName, False)
                                 n += 1
                             End Try
                         Next
@@ -137,7 +137,7 @@ RECHECK:
                     End If
                 End If
             Else
-                gRequestXmlList.Add(Tuple.Create(_tempVendor.ListID, gXmlBuilder.GetXmlRequest))
+                gRequestXmlList.Add(Tuple.Create(_tempVendor.ListID, ""))
                 ' The validation message is logged in place of a QuickBooks response, because
                 ' nothing was sent.
                 gResponseXmlList.Add(Tuple.Create(_tempVendor.ListID, isOk))
@@ -154,7 +154,7 @@ RECHECK:
 
     ''' <summary>
     ''' SQLServerExpress shares the SQL Server path, and any other DbType writes nothing. Exceptions
-    ''' are logged and swallowed, so the caller still reports the record as refreshed.
+    ''' are logged and added to the error list, and not rethrown.
     ''' </summary>
     Private Sub SendResponseToDatabase(ByVal _vendorList As List(Of Vendor))
         Try
@@ -174,6 +174,7 @@ RECHECK:
 
         Catch ex As Exception
             glog.LogEntry(gError, "Error Sending Vendor Response to database. " & ex.Message, gMyName, False)
+            NewError(TableNameQB, "SendResponseToDatabase", ex.Message, "", Nothing)
         End Try
     End Sub
 

@@ -54,6 +54,7 @@ Partial Public Class Vendors
                         ' as an empty string rather than sent as a null parameter.
                         commandAccess.Parameters.AddWithValue("@ListID", If(vendorItem.ListID, ""))
                         numRecords = commandAccess.ExecuteScalar()
+                        commandAccess.Dispose()
                     End If
                     ' numRecords is an Object holding the boxed count from ExecuteScalar. With
                     ' Option Strict Off, the comparison with 0 is resolved at run time.
@@ -127,14 +128,12 @@ Partial Public Class Vendors
                             If vendorItem.VendorTypeRef_FullName <> "" Then .Parameters.AddWithValue("@VendorTypeRef_FullName", vendorItem.VendorTypeRef_FullName) : sqlCommand &= ",VendorTypeRef_FullName=@VendorTypeRef_FullName"
                             If vendorItem.TermsRef_ListID <> "" Then .Parameters.AddWithValue("@TermsRef_ListID", vendorItem.TermsRef_ListID) : sqlCommand &= ",TermsRef_ListID=@TermsRef_ListID"
                             If vendorItem.TermsRef_FullName <> "" Then .Parameters.AddWithValue("@TermsRef_FullName", vendorItem.TermsRef_FullName) : sqlCommand &= ",TermsRef_FullName=@TermsRef_FullName"
-                            ' Convert.ToDecimal parses with the current culture. "1234.50" reads
-                            ' as 1234.5 where the dot is the decimal separator, but the same text
-                            ' is read differently under a culture that uses the comma for
-                            ' decimals.
-                            If vendorItem.CreditLimit <> "" Then .Parameters.AddWithValue("@CreditLimit", Convert.ToDecimal(vendorItem.CreditLimit)) : sqlCommand &= ",CreditLimit=@CreditLimit"
+                            ' Convert.ToDecimal parses with the invariant culture, so "1234.50"
+                            ' reads as 1234.5 whatever the machine's decimal separator.
+                            If vendorItem.CreditLimit <> "" Then .Parameters.AddWithValue("@CreditLimit", Convert.ToDecimal(vendorItem.CreditLimit, System.Globalization.CultureInfo.InvariantCulture)) : sqlCommand &= ",CreditLimit=@CreditLimit"
                             If vendorItem.VendorTaxIdent <> "" Then .Parameters.AddWithValue("@VendorTaxIdent", vendorItem.VendorTaxIdent) : sqlCommand &= ",VendorTaxIdent=@VendorTaxIdent"
                             If vendorItem.IsVendorEligibleFor1099 <> "" Then .Parameters.AddWithValue("@IsVendorEligibleFor1099", Convert.ToBoolean(vendorItem.IsVendorEligibleFor1099)) : sqlCommand &= ",IsVendorEligibleFor1099=@IsVendorEligibleFor1099"
-                            If vendorItem.Balance <> "" Then .Parameters.AddWithValue("@Balance", Convert.ToDecimal(vendorItem.Balance)) : sqlCommand &= ",Balance=@Balance"
+                            If vendorItem.Balance <> "" Then .Parameters.AddWithValue("@Balance", Convert.ToDecimal(vendorItem.Balance, System.Globalization.CultureInfo.InvariantCulture)) : sqlCommand &= ",Balance=@Balance"
                             If vendorItem.BillingRateRef_ListID <> "" Then .Parameters.AddWithValue("@BillingRateRef_ListID", vendorItem.BillingRateRef_ListID) : sqlCommand &= ",BillingRateRef_ListID=@BillingRateRef_ListID"
                             If vendorItem.BillingRateRef_FullName <> "" Then .Parameters.AddWithValue("@BillingRateRef_FullName", vendorItem.BillingRateRef_FullName) : sqlCommand &= ",BillingRateRef_FullName=@BillingRateRef_FullName"
                             If vendorItem.ExternalGUID <> "" Then .Parameters.AddWithValue("@ExternalGUID", vendorItem.ExternalGUID) : sqlCommand &= ",ExternalGUID=@ExternalGUID"
@@ -181,7 +180,8 @@ Partial Public Class Vendors
                             ' placeholder that ends the statement. Any new SET column must be
                             ' appended above this line, with its AddWithValue call and its text
                             ' fragment in the same relative order.
-                            If vendorItem.ListID <> "" Then .Parameters.AddWithValue("@ListID", vendorItem.ListID) : sqlCommand &= " WHERE ListID=@ListID"
+                            .Parameters.AddWithValue("@ListID", If(vendorItem.ListID, "")) : sqlCommand &= " WHERE ListID=@ListID"
+                            sqlCommand = sqlCommand.Replace("UPDATE vendor Set ,", "UPDATE vendor Set ")
                             .Connection = oConnAccess
                             .CommandType = CommandType.Text
                             .CommandText = sqlCommand
@@ -258,10 +258,10 @@ Partial Public Class Vendors
                             If vendorItem.VendorTypeRef_FullName <> "" Then .Parameters.AddWithValue("@VendorTypeRef_FullName", vendorItem.VendorTypeRef_FullName) : sqlColumns &= ",VendorTypeRef_FullName" : sqlParameters &= ",@VendorTypeRef_FullName"
                             If vendorItem.TermsRef_ListID <> "" Then .Parameters.AddWithValue("@TermsRef_ListID", vendorItem.TermsRef_ListID) : sqlColumns &= ",TermsRef_ListID" : sqlParameters &= ",@TermsRef_ListID"
                             If vendorItem.TermsRef_FullName <> "" Then .Parameters.AddWithValue("@TermsRef_FullName", vendorItem.TermsRef_FullName) : sqlColumns &= ",TermsRef_FullName" : sqlParameters &= ",@TermsRef_FullName"
-                            If vendorItem.CreditLimit <> "" Then .Parameters.AddWithValue("@CreditLimit", Convert.ToDecimal(vendorItem.CreditLimit)) : sqlColumns &= ",CreditLimit" : sqlParameters &= ",@CreditLimit"
+                            If vendorItem.CreditLimit <> "" Then .Parameters.AddWithValue("@CreditLimit", Convert.ToDecimal(vendorItem.CreditLimit, System.Globalization.CultureInfo.InvariantCulture)) : sqlColumns &= ",CreditLimit" : sqlParameters &= ",@CreditLimit"
                             If vendorItem.VendorTaxIdent <> "" Then .Parameters.AddWithValue("@VendorTaxIdent", vendorItem.VendorTaxIdent) : sqlColumns &= ",VendorTaxIdent" : sqlParameters &= ",@VendorTaxIdent"
                             If vendorItem.IsVendorEligibleFor1099 <> "" Then .Parameters.AddWithValue("@IsVendorEligibleFor1099", Convert.ToBoolean(vendorItem.IsVendorEligibleFor1099)) : sqlColumns &= ",IsVendorEligibleFor1099" : sqlParameters &= ",@IsVendorEligibleFor1099"
-                            If vendorItem.Balance <> "" Then .Parameters.AddWithValue("@Balance", Convert.ToDecimal(vendorItem.Balance)) : sqlColumns &= ",Balance" : sqlParameters &= ",@Balance"
+                            If vendorItem.Balance <> "" Then .Parameters.AddWithValue("@Balance", Convert.ToDecimal(vendorItem.Balance, System.Globalization.CultureInfo.InvariantCulture)) : sqlColumns &= ",Balance" : sqlParameters &= ",@Balance"
                             If vendorItem.BillingRateRef_ListID <> "" Then .Parameters.AddWithValue("@BillingRateRef_ListID", vendorItem.BillingRateRef_ListID) : sqlColumns &= ",BillingRateRef_ListID" : sqlParameters &= ",@BillingRateRef_ListID"
                             If vendorItem.BillingRateRef_FullName <> "" Then .Parameters.AddWithValue("@BillingRateRef_FullName", vendorItem.BillingRateRef_FullName) : sqlColumns &= ",BillingRateRef_FullName" : sqlParameters &= ",@BillingRateRef_FullName"
                             If vendorItem.ExternalGUID <> "" Then .Parameters.AddWithValue("@ExternalGUID", vendorItem.ExternalGUID) : sqlColumns &= ",ExternalGUID" : sqlParameters &= ",@ExternalGUID"
@@ -313,6 +313,7 @@ Partial Public Class Vendors
                         gRowsAdded += 1
                     End If
                 Catch ex As Exception
+                    If commandAccess IsNot Nothing Then commandAccess.Dispose()
                     ' When the failure came from a conversion, sqlCommand is only partly built.
                     ' The logged text then shows how far the statement had got, along with the
                     ' vendor's ListID.
@@ -376,6 +377,7 @@ Partial Public Class Vendors
                                 commandAccess.Dispose()
                             Next
                         Catch ex As Exception
+                            If commandAccess IsNot Nothing Then commandAccess.Dispose()
                             glog.LogEntry(gError, "Error Populating Access db. ListID:" & vendorItem.ListID & ". " & sqlCommand & " " & ex.Message, gMyName, False)
                             NewError(TableNameQB, "Populating Access", ex.Message, "", Nothing)
                         End Try
@@ -408,6 +410,7 @@ Partial Public Class Vendors
                                 commandAccess = New System.Data.OleDb.OleDbCommand(activeRecsql, oConnAccess)
                                 commandAccess.Parameters.AddWithValue("@ListID", If(contactItem.ListID, ""))
                                 numRecords = commandAccess.ExecuteScalar()
+                                commandAccess.Dispose()
 
                                 sqlColumns = ""
                                 sqlParameters = ""
@@ -463,6 +466,7 @@ Partial Public Class Vendors
                                 Next
                             Next
                         Catch ex As Exception
+                            If commandAccess IsNot Nothing Then commandAccess.Dispose()
                             glog.LogEntry(gError, "Error Populating Access db. ListID:" & vendorItem.ListID & ". " & sqlCommand & " " & ex.Message, gMyName, False)
                             NewError(TableNameQB, "Populating Access", ex.Message, "", Nothing)
                         End Try
@@ -515,6 +519,7 @@ Partial Public Class Vendors
                                 commandAccess.Dispose()
                             Next
                         Catch ex As Exception
+                            If commandAccess IsNot Nothing Then commandAccess.Dispose()
                             glog.LogEntry(gError, "Error Populating Access db. ListID:" & vendorItem.ListID & ". " & sqlCommand & " " & ex.Message, gMyName, False)
                             NewError(TableNameQB, "Populating Access", ex.Message, "", Nothing)
                         End Try
@@ -570,6 +575,7 @@ Partial Public Class Vendors
                                 commandAccess.Dispose()
                             Next
                         Catch ex As Exception
+                            If commandAccess IsNot Nothing Then commandAccess.Dispose()
                             glog.LogEntry(gError, "Error Populating Access db. ListID:" & vendorItem.ListID & ". " & sqlCommand & " " & ex.Message, gMyName, False)
                             NewError(TableNameQB, "Populating Access", ex.Message, "", Nothing)
                         End Try
