@@ -38,9 +38,9 @@ Partial Public Class ARRefundCreditCards
                 gRecordSent += 1
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
-                ' The existence check runs only when gSupportUserDataField is set or gAppendData
-                ' is empty. VB's Or evaluates both operands.
-                If gSupportUserDataField Or gAppendData = "" Then
+                ' The existence check runs only when gSupportUserDataField is set, gAppendData
+                ' is empty or a refresh is writing. VB's Or evaluates both operands.
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     'First find out if the record exit before we create new one
                     cntRecord = "SELECT COUNT(*) FROM arrefundcreditcard WHERE TxnID = :TxnID"
                     ' oConnOracle must already be open. None of the commands in this method open

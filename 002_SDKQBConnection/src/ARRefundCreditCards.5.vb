@@ -183,7 +183,9 @@ Partial Public Class ARRefundCreditCards
                 gtotalRecord = aRRefundCreditCardList.Count
                 gRecordSent = 0
 
+                mRefreshing = True
                 SendResponseToDatabase(aRRefundCreditCardList)
+                mRefreshing = False
                 Return True
             ElseIf gStatusMessage = "A query request did not find a matching object in QuickBooks" Then
                 glog.LogEntry(gInfo, "ARRefundCreditCard table records haven't changed since the last populate or refresh ran to the database.", gMyName, False)

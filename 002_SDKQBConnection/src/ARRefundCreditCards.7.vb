@@ -33,10 +33,10 @@ Partial Public Class ARRefundCreditCards
                 gRecordSent = gRecordSent + 1
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
-                ' Or evaluates both sides. When neither condition holds, no lookup runs and cntRec
-                ' keeps its earlier value. If both flags stay that way for the whole call, cntRec
+                ' Or evaluates both sides. When no condition holds, no lookup runs and cntRec
+                ' keeps its earlier value. If the flags stay that way for the whole call, cntRec
                 ' stays 0 and every record takes the insert path.
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     sSqlSelect = "SELECT COUNT(*) FROM arrefundcreditcard WHERE TxnID = @TxnID"
                     commandAccess = New OleDbCommand(sSqlSelect, oConnAccess)
                     ' A TxnID of Nothing is sent as an empty string so the parameter has a value.

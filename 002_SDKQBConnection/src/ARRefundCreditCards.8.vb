@@ -37,8 +37,8 @@ Partial Public Class ARRefundCreditCards
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
                 'Check if this record exist in db
-                If gSupportUserDataField = True Or gAppendData = "" Then
-                    ' The count is refreshed only when one of these two flags holds. Otherwise no
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
+                    ' The count is refreshed only when one of these conditions holds. Otherwise no
                     ' lookup runs, and recordCount keeps its value from the declaration or from an
                     ' earlier record. That value is 0 unless a previous lookup changed it, and
                     ' with 0 the record takes the INSERT path.

@@ -50,7 +50,7 @@ Partial Public Class ARRefundCreditCards
                 ' The existence lookup runs only under this condition. When it is skipped,
                 ' errornum is left unchanged: it is 0 before the first record, otherwise the count
                 ' read for an earlier record. That value alone then picks update or insert.
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     queryString = "SELECT COUNT(*) FROM arrefundcreditcard WHERE TxnID = @TxnID"
                     commandMySQL = New MySqlCommand(queryString, oConnMySQL)
                     commandMySQL.Parameters.AddWithValue("@TxnID", cust.TxnID)

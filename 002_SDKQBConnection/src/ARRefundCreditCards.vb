@@ -34,6 +34,8 @@ Partial Public Class ARRefundCreditCards
     Private mResponseQueue As New Queue(Of String)
     Private mRecordCount As Integer = 0
     Private mARRefundCreditCardParsedQueue As New Queue(Of List(Of ARRefundCreditCard))
+    ' Set while RefreshFromQB writes rows, so the TxnID lookup runs even in an append mode.
+    Private mRefreshing As Boolean = False
 
     ''' <summary>
     ''' This replaces the list rather than clearing it. A list obtained earlier from
