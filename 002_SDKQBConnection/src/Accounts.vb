@@ -40,6 +40,8 @@ Public Class Accounts
     ''' methods record errors through NewError without naming it.
     ''' </summary>
     Private errorList As List(Of ErrorClass) = New List(Of ErrorClass)
+    ' Set while RefreshFromQB writes rows, so the ListID lookup runs even in an append mode.
+    Private mRefreshing As Boolean = False
     ''' <summary>
     '''  ClearErrorList
     ''' </summary>
@@ -1136,7 +1138,9 @@ Public Class Accounts
                 ' reply.
                 gtotalRecord = accountList.Count
                 gRecordSent = 0
+                mRefreshing = True
                 SendResponseToDatabase()
+                mRefreshing = False
 
                 Return True
             Else
@@ -1571,13 +1575,14 @@ Public Class Accounts
                 RaiseEvent StatusEvent("Sending to database: Account")
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     _sql = "SELECT COUNT(*) FROM account WHERE ListID = @ListID"
                     commandAccess = New OleDb.OleDbCommand(_sql, oConnAccess)
                     ' If turns a ListID of Nothing into an empty string, so the parameter always
                     ' has a value.
                     commandAccess.Parameters.AddWithValue("@ListID", If(_temp.ListID, ""))
                     _count = commandAccess.ExecuteScalar()
+                    commandAccess.Dispose()
                 End If
 
                 ' _count holds whatever ExecuteScalar returned as an Object. Comparing it with 0
@@ -1879,6 +1884,7 @@ Public Class Accounts
                     GlobalVariable.gRowsAdded += 1
                 End If
             Catch ex As Exception
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
                 glog.LogEntry(gError, "Error Populating Access db. ListID:" & _temp.ListID & ". " & _sqlCommand & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating Access", ex.Message, _temp.ListID)
             End Try
@@ -1906,13 +1912,14 @@ Public Class Accounts
                 gRecordSent += 1
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     _sql = "SELECT COUNT(*) FROM account WHERE ListID = @ListID"
                     ' The lookup command is made on oConnSQL. The write command below is created
                     ' without a connection and gets oConnSQL before it runs.
                     commandSQL = New SqlClient.SqlCommand(_sql, oConnSQL)
                     commandSQL.Parameters.AddWithValue("@ListID", If(_temp.ListID, ""))
                     _count = commandSQL.ExecuteScalar()
+                    commandSQL.Dispose()
                 End If
 
                 If _count > 0 Then 'record exists/update
@@ -2183,6 +2190,7 @@ Public Class Accounts
 
                 End If
             Catch ex As Exception
+                If commandSQL IsNot Nothing Then commandSQL.Dispose()
                 glog.LogEntry(gError, "Error Populating SQL Server db. ListID:" & _temp.ListID & ". " & _sqlCommand & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating SQL Server", ex.Message, _temp.ListID)
             End Try
@@ -2208,11 +2216,12 @@ Public Class Accounts
                 gRecordSent += 1
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     _sql = "SELECT COUNT(*) FROM account WHERE ListID = @ListID"
                     commandMySQL = New MySql.Data.MySqlClient.MySqlCommand(_sql, oConnMySQL)
                     commandMySQL.Parameters.AddWithValue("@ListID", If(_temp.ListID, ""))
                     _count = commandMySQL.ExecuteScalar()
+                    commandMySQL.Dispose()
                 End If
                 If _count > 0 Then 'record exists/update
                     _sqlCommand = "UPDATE account Set "
@@ -2479,6 +2488,7 @@ Public Class Accounts
                     GlobalVariable.gRowsAdded += 1
                 End If
             Catch ex As Exception
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 glog.LogEntry(gError, "Error Populating MySQL Server db. ListID:" & _temp.ListID & ". " & _sqlCommand & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating MySQL Server", ex.Message, _temp.ListID)
             End Try
@@ -2503,12 +2513,13 @@ Public Class Accounts
                 gRecordSent += 1
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     ' The lookup uses ":ListID" because Oracle does not accept "@" placeholders.
                     _sql = "SELECT COUNT(*) FROM account WHERE ListID = :ListID"
                     commandOracle = New Oracle.ManagedDataAccess.Client.OracleCommand(_sql, oConnOracle)
                     commandOracle.Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", If(_temp.ListID, "")))
                     _count = commandOracle.ExecuteScalar()
+                    commandOracle.Dispose()
                 End If
 
                 If _count > 0 Then 'record exists/update
@@ -2784,6 +2795,7 @@ Public Class Accounts
                     GlobalVariable.gRowsAdded += 1
                 End If
             Catch ex As Exception
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
                 glog.LogEntry(gError, "Error Populating Oracle db. ListID:" & _temp.ListID & ". " & _sqlCommand & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating Oracle db", ex.Message, _temp.ListID)
             End Try
