@@ -36,9 +36,10 @@ Partial Public Class BillPaymentChecks
                     Exit Sub
                 End If
 
-                ' The existence lookup runs only when one of these settings holds. Otherwise Count
-                ' keeps its initial 0, and every record goes down the INSERT branch.
-                If gSupportUserDataField Or gAppendData = "" Then
+                ' The existence lookup runs only when one of these settings holds or a refresh is
+                ' writing. Otherwise Count keeps its initial 0, and every record goes down the
+                ' INSERT branch.
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     filter = "SELECT COUNT(*) FROM billpaymentcheck WHERE TxnID = @TxnID"
                     If commandAccess IsNot Nothing Then commandAccess.Dispose()
                     commandAccess = New OleDbCommand(filter, oConnAccess)

@@ -53,8 +53,8 @@ Partial Public Class BillPaymentChecks
                 End If
 
                 ' -----------------------------------------------------
-                ' Checks whether this record already exists, when UserData field is supported or no data is appended.
-                If (gSupportUserDataField = True Or gAppendData = "") Then
+                ' Checks whether this record already exists, when UserData field is supported, no data is appended or a refresh is writing.
+                If (gSupportUserDataField = True Or gAppendData = "" Or mRefreshing) Then
                     sqlStr = "SELECT COUNT(*) FROM billpaymentcheck WHERE TxnID = @TxnID"
                     ' The command runs on the shared oConnSQL, which must already be open, because
                     ' SqlCommand does not open it. COUNT(*) returns 0 rather than no row when
@@ -62,6 +62,7 @@ Partial Public Class BillPaymentChecks
                     commandSQL = New SqlCommand(sqlStr, oConnSQL)
                     commandSQL.Parameters.AddWithValue("@TxnID", _billPaymentCheck.TxnID)
                     recordFound = commandSQL.ExecuteScalar()
+                    commandSQL.Dispose()
                 End If
 
                 ' -------------------------------------------------------------------------
@@ -497,6 +498,7 @@ Partial Public Class BillPaymentChecks
                 ' is whatever insertSQL held when the exception was thrown. That text may be
                 ' partial, or still the previous record's statement if the failure came before it
                 ' was rebuilt.
+                If commandSQL IsNot Nothing Then commandSQL.Dispose()
                 glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & _billPaymentCheck.TxnID & ". " & insertSQL & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating Sql server db", ex.Message, _billPaymentCheck.TxnID, Nothing)
             End Try
@@ -653,6 +655,7 @@ Partial Public Class BillPaymentChecks
                             ' parent in place, and no row counter tracks child rows.
                             commandSQL.ExecuteNonQuery()
                         Catch ex As Exception
+                            If commandSQL IsNot Nothing Then commandSQL.Dispose()
                             glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & appliedTotxnRetChild.TxnID & ". " & insertSQL & " " & ex.Message, gMyName, False)
                             NewError("AppliedToTxnRet", "Populating Sql server db", ex.Message, appliedTotxnRetChild.TxnID, Nothing)
                         End Try

@@ -40,8 +40,8 @@ Partial Public Class BillPaymentChecks
                 End If
 
                 ' VB's Or evaluates both operands. The existence check runs when user data fields
-                ' are supported or when gAppendData is empty.
-                If gSupportUserDataField Or gAppendData = "" Then
+                ' are supported, when gAppendData is empty or when a refresh is writing.
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     ' TxnID is passed as a parameter and not spliced into the SQL text.
                     sql = "SELECT COUNT(*) FROM billpaymentcheck WHERE TxnID = @TxnID"
                     ' Each statement gets a new command on the shared oConnMySQL. That connection
@@ -49,6 +49,7 @@ Partial Public Class BillPaymentChecks
                     commandMySQL = New MySql.Data.MySqlClient.MySqlCommand(sql, oConnMySQL)
                     commandMySQL.Parameters.AddWithValue("@TxnID", paymentCheck.TxnID)
                     recordExist = commandMySQL.ExecuteScalar()
+                    commandMySQL.Dispose()
                 End If
 
                 ' recordExist holds the boxed COUNT(*) result from ExecuteScalar, so this compare
@@ -481,6 +482,7 @@ Partial Public Class BillPaymentChecks
             Catch ex As Exception
                 ' The logged text holds the SQL with parameter names, not their values. A failure
                 ' is recorded and the loop continues with the next payment.
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & paymentCheck.TxnID & ". " & sqlstmt & " " & ex.Message, gMyName, False)
 
                 Dim oEr As List(Of ErrorClass) = Nothing
@@ -654,6 +656,7 @@ Partial Public Class BillPaymentChecks
                         Catch ex As Exception
                             ' A failing child row is logged with its own TxnID and the SQL text,
                             ' then the loop continues with the next child.
+                            If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                             glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & appliedTxn.TxnID & ". " & sqlstmt & " " & ex.Message, gMyName, False)
 
                             Dim oEr As List(Of ErrorClass) = Nothing

@@ -36,9 +36,10 @@ Partial Public Class BillPaymentChecks
                     Exit Sub
                 End If
 
-                ' The existence lookup runs only when user data fields are supported or nothing is
-                ' being appended. Its result chooses between UPDATE and INSERT.
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                ' The existence lookup runs only when user data fields are supported, nothing is
+                ' being appended or a refresh is writing. Its result chooses between UPDATE and
+                ' INSERT.
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     ' check if record already exist
                     sqlcmd1 = "SELECT COUNT(*) FROM billpaymentcheck WHERE TxnID = :TxnID"
                     commandOracle = New Oracle.ManagedDataAccess.Client.OracleCommand(sqlcmd1, oConnOracle)

@@ -18,6 +18,8 @@ Partial Public Class BillPaymentChecks
     Private mResponseQueue As New Queue(Of String)
     Private mRecordCount As Integer = 0
     Private mBillPaymentCheckParsedQueue As New Queue(Of List(Of BillPaymentCheck))
+    ' Set while RefreshFromQB writes rows, so the TxnID lookup runs even in an append mode.
+    Private mRefreshing As Boolean = False
 
     ''' <summary>
     ''' Full load of the table. The batched paths are used only when the record count parses and
@@ -374,7 +376,9 @@ Partial Public Class BillPaymentChecks
                 End If
                 gtotalRecord = billPaymentCheckList.Count
                 gRecordSent = 0
+                mRefreshing = True
                 SendResponseToDatabase(billPaymentCheckList)
+                mRefreshing = False
                 Return True
             End If
             ' Not-found here means nothing changed since the last populate or refresh. Both forms
