@@ -44,6 +44,8 @@ Public Class BillPaymentCreditCards
     Private mResponseQueue As New Queue(Of String)
     Private mRecordCount As Integer = 0
     Private mBillPaymentCreditCardParsedQueue As New Queue(Of List(Of BillPaymentCreditCard))
+    ' Set while RefreshFromQB writes rows, so the TxnID lookup runs even in an append mode.
+    Private mRefreshing As Boolean = False
 
     ''' <summary>
     ''' Full load of the BillPaymentCreditCard table from QB. It asks for a record count first. When
@@ -494,7 +496,9 @@ Public Class BillPaymentCreditCards
                 gtotalRecord = billPaymentCreditCardList.Count
                 gRecordSent = 0
 
+                mRefreshing = True
                 SendResponseToDatabase(billPaymentCreditCardList)
+                mRefreshing = False
                 Return True
             End If
 
@@ -931,14 +935,16 @@ Public Class BillPaymentCreditCards
                     Return
                 End If
 
-                ' The existence check runs only when gSupportUserDataField is set or gAppendData
-                ' is empty. Otherwise recordCount keeps the 0 it was declared with for the whole
-                ' list, so every row goes to the INSERT branch and no existing TxnID is looked up.
-                If gSupportUserDataField Or gAppendData = "" Then
+                ' The existence check runs only when gSupportUserDataField is set, gAppendData
+                ' is empty or a refresh is writing. Otherwise recordCount keeps the 0 it was
+                ' declared with for the whole list, so every row goes to the INSERT branch and no
+                ' existing TxnID is looked up.
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     quickBooksCount = "SELECT COUNT(*) FROM billpaymentcreditcard WHERE TxnID = @TxnID"
                     commandAccess = New OleDb.OleDbCommand(quickBooksCount, oConnAccess)
                     commandAccess.Parameters.AddWithValue("@TxnID", vbillPaymentCreditCard.TxnID)
                     recordCount = commandAccess.ExecuteScalar
+                    commandAccess.Dispose()
                 End If
 
                 If recordCount > 0 Then
@@ -1181,6 +1187,7 @@ Public Class BillPaymentCreditCards
                     gRowsAdded = gRowsAdded + 1
                 End If
             Catch ex As Exception
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
                 glog.LogEntry(gError, "Error Populating Access db. TxnID:" & vbillPaymentCreditCard.TxnID & ". " & UpdateSQL & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating Access", ex.Message, vbillPaymentCreditCard.TxnID)
             End Try
@@ -1308,6 +1315,7 @@ Public Class BillPaymentCreditCards
                             End With
                             commandAccess.ExecuteNonQuery()
                         Catch ex As Exception
+                            If commandAccess IsNot Nothing Then commandAccess.Dispose()
                             glog.LogEntry(gError, "Error Populating Access db. TxnID:" & vappliedToTxnRet.TxnID & ". " & UpdateSQL & " " & ex.Message, gMyName)
                             NewError("AppliedToTxnRet", "Populating Access", ex.Message, vappliedToTxnRet.TxnID)
                         End Try
@@ -1347,13 +1355,15 @@ Public Class BillPaymentCreditCards
                     Return
                 End If
 
-                ' The same rule applies as in AccessPopulate. Without gSupportUserDataField and
-                ' with a non-empty gAppendData, recordCount stays 0 and every row is inserted.
-                If gSupportUserDataField Or gAppendData = "" Then
+                ' The same rule applies as in AccessPopulate. Without gSupportUserDataField, with
+                ' a non-empty gAppendData and outside a refresh, recordCount stays 0 and every row
+                ' is inserted.
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     quickBooksCount = "SELECT COUNT(*) FROM billpaymentcreditcard WHERE TxnID = @TxnID"
                     commandSQL = New SqlClient.SqlCommand(quickBooksCount, oConnSQL)
                     commandSQL.Parameters.AddWithValue("@TxnID", vbillPaymentCreditCard.TxnID)
                     recordCount = commandSQL.ExecuteScalar
+                    commandSQL.Dispose()
                 End If
 
                 If recordCount > 0 Then
@@ -1575,6 +1585,7 @@ Public Class BillPaymentCreditCards
                     gRowsAdded = gRowsAdded + 1
                 End If
             Catch ex As Exception
+                If commandSQL IsNot Nothing Then commandSQL.Dispose()
                 glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & vbillPaymentCreditCard.TxnID & ". " & UpdateSQL & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating Sql server db", ex.Message, vbillPaymentCreditCard.TxnID)
             End Try
@@ -1690,6 +1701,7 @@ Public Class BillPaymentCreditCards
                             End With
                             commandSQL.ExecuteNonQuery()
                         Catch ex As Exception
+                            If commandSQL IsNot Nothing Then commandSQL.Dispose()
                             glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & vappliedToTxnRet.TxnID & ". " & UpdateSQL & " " & ex.Message, gMyName)
                             NewError("AppliedToTxnRet", "Populating Sql server db", ex.Message, vappliedToTxnRet.TxnID)
                         End Try
@@ -1727,13 +1739,15 @@ Public Class BillPaymentCreditCards
                     Return
                 End If
 
-                ' The same rule applies as in AccessPopulate. Without gSupportUserDataField and
-                ' with a non-empty gAppendData, recordCount stays 0 and every row is inserted.
-                If gSupportUserDataField Or gAppendData = "" Then
+                ' The same rule applies as in AccessPopulate. Without gSupportUserDataField, with
+                ' a non-empty gAppendData and outside a refresh, recordCount stays 0 and every row
+                ' is inserted.
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     quickBooksCount = "SELECT COUNT(*) FROM billpaymentcreditcard WHERE TxnID = @TxnID"
                     commandMySQL = New MySql.Data.MySqlClient.MySqlCommand(quickBooksCount, oConnMySQL)
                     commandMySQL.Parameters.AddWithValue("@TxnID", vbillPaymentCreditCard.TxnID)
                     recordCount = commandMySQL.ExecuteScalar
+                    commandMySQL.Dispose()
                 End If
 
                 If recordCount > 0 Then
@@ -1953,6 +1967,7 @@ Public Class BillPaymentCreditCards
                     gRowsAdded = gRowsAdded + 1
                 End If
             Catch ex As Exception
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & vbillPaymentCreditCard.TxnID & ". " & UpdateSQL & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating MySQL server db", ex.Message, vbillPaymentCreditCard.TxnID)
             End Try
@@ -2068,6 +2083,7 @@ Public Class BillPaymentCreditCards
                             End With
                             commandMySQL.ExecuteNonQuery()
                         Catch ex As Exception
+                            If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                             glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & vappliedToTxnRet.TxnID & ". " & UpdateSQL & " " & ex.Message, gMyName)
                             NewError("AppliedToTxnRet", "Populating MySQL server db", ex.Message, vappliedToTxnRet.TxnID)
                         End Try
@@ -2105,13 +2121,15 @@ Public Class BillPaymentCreditCards
                     Return
                 End If
 
-                ' The same rule applies as in AccessPopulate. Without gSupportUserDataField and
-                ' with a non-empty gAppendData, recordCount stays 0 and every row is inserted.
-                If gSupportUserDataField Or gAppendData = "" Then
+                ' The same rule applies as in AccessPopulate. Without gSupportUserDataField, with
+                ' a non-empty gAppendData and outside a refresh, recordCount stays 0 and every row
+                ' is inserted.
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     quickBooksCount = "SELECT COUNT(*) FROM billpaymentcreditcard WHERE TxnID = :TxnID"
                     commandOracle = New Oracle.ManagedDataAccess.Client.OracleCommand(quickBooksCount, oConnOracle)
                     commandOracle.Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TxnID", vbillPaymentCreditCard.TxnID))
                     recordCount = commandOracle.ExecuteScalar
+                    commandOracle.Dispose()
                 End If
 
                 If recordCount > 0 Then
@@ -2338,6 +2356,7 @@ Public Class BillPaymentCreditCards
                     gRowsAdded = gRowsAdded + 1
                 End If
             Catch ex As Exception
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
                 glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & vbillPaymentCreditCard.TxnID & ". " & UpdateSQL & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating Oracle  db", ex.Message, vbillPaymentCreditCard.TxnID)
             End Try
@@ -2455,6 +2474,7 @@ Public Class BillPaymentCreditCards
                             End With
                             commandOracle.ExecuteNonQuery()
                         Catch ex As Exception
+                            If commandOracle IsNot Nothing Then commandOracle.Dispose()
                             glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & vappliedToTxnRet.TxnID & ". " & UpdateSQL & " " & ex.Message, gMyName)
                             NewError("AppliedToTxnRet", "Populating Oracle  db", ex.Message, vappliedToTxnRet.TxnID)
                         End Try
