@@ -12,6 +12,8 @@ Imports Oracle.ManagedDataAccess.Client
 ''' </summary>
 Public Class BillingRates
     Public billingRateList As List(Of BillingRate)
+    ' Set while RefreshFromQB writes rows, so the ListID lookup runs even in an append mode.
+    Private mRefreshing As Boolean = False
     Public Const TableNameQB As String = "BillingRate"
     Public Const TableNameDB As String = "billingrate"
     Public Const EnumTableName As qbTableName = qbTableName.BillingRates
@@ -214,7 +216,9 @@ Public Class BillingRates
                 ' Unlike Populate, no connection is opened and no table is cleared here. The
                 ' populate routines use the existing connection objects and their update-or-insert
                 ' logic.
+                mRefreshing = True
                 SendResponseToDatabase()
+                mRefreshing = False
                 Return True
             Else
                 ' A no-match reply means nothing changed since the last run. It is logged as
@@ -517,11 +521,11 @@ Public Class BillingRates
                     RaiseEvent CancelEvent()
                     Exit Sub
                 End If
-                ' The existence check runs only when user data is supported or gAppendData is
-                ' empty. When it is skipped, _Count keeps its initial 0 for every row, so each
-                ' rate goes straight to INSERT. In Populate, "del" mode empties the table before
-                ' this runs.
-                If gSupportUserDataField Or gAppendData = "" Then
+                ' The existence check runs only when user data is supported, gAppendData is
+                ' empty or a refresh is writing. When it is skipped, _Count keeps its initial 0
+                ' for every row, so each rate goes straight to INSERT. In Populate, "del" mode
+                ' empties the table before this runs.
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     _sqlCommandSelect = "SELECT COUNT(*) FROM billingrate WHERE ListID = @ListID"
                     commandAccess = New System.Data.OleDb.OleDbCommand(_sqlCommandSelect, oConnAccess)
                     ' An empty string is passed when ListID is Nothing, so the parameter always
@@ -774,7 +778,7 @@ Public Class BillingRates
                     Exit Sub
                 End If
 
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     _sqlCommandSelect = "SELECT COUNT(*) FROM billingrate WHERE ListID = @ListID"
                     commandSQL = New System.Data.SqlClient.SqlCommand(_sqlCommandSelect, oConnSQL)
                     commandSQL.Parameters.AddWithValue("@ListID", If(_billingRateItem.ListID, ""))
@@ -1001,7 +1005,7 @@ Public Class BillingRates
                     Exit Sub
                 End If
 
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     _sqlCommandSelect = "SELECT COUNT(*) FROM billingrate WHERE ListID = @ListID"
                     commandMySQL = New MySqlCommand(_sqlCommandSelect, oConnMySQL)
                     commandMySQL.Parameters.AddWithValue("@ListID", If(_billingRateItem.ListID, ""))
@@ -1225,7 +1229,7 @@ Public Class BillingRates
                 gRecordSent += 1
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     ' Oracle placeholders take a colon prefix, while the OracleParameter names are
                     ' given without it.
                     _sqlCommandSelect = "SELECT COUNT(*) FROM billingrate WHERE ListID = :ListID"
