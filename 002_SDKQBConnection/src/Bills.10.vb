@@ -48,11 +48,11 @@ Partial Public Class Bills
                 End If
 
                 '>> Create a record try
-                If (gSupportUserDataField = True) Or (gAppendData = "") Then
-                    ' The lookup runs only when gSupportUserDataField is True or gAppendData is
-                    ' empty. When it is skipped, recordCount keeps the value left by the previous
-                    ' bill. For the first bill that value is the initial 0, which sends the bill
-                    ' down the insert path.
+                If (gSupportUserDataField = True) Or (gAppendData = "") Or mRefreshing Then
+                    ' The lookup runs only when gSupportUserDataField is True, gAppendData is
+                    ' empty or a refresh is writing. When it is skipped, recordCount keeps the
+                    ' value left by the previous bill. For the first bill that value is the initial
+                    ' 0, which sends the bill down the insert path.
                     sql = "SELECT COUNT(*) FROM bill WHERE TxnID = :TxnID"
                     ' commandOracle is declared outside this method and replaced with a new
                     ' command for every statement. Parameters from an earlier statement are

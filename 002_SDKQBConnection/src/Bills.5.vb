@@ -553,7 +553,9 @@ Partial Public Class Bills
                 gtotalRecord = billList.Count
                 gRecordSent = 0
 
+                mRefreshing = True
                 SendResponseToDatabase(billList)
+                mRefreshing = False
 
                 Return True
             End If

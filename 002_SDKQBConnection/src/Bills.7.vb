@@ -34,10 +34,11 @@ Partial Public Class Bills
                     Exit Sub
                 End If
 
-                ' The existence check runs only when user data fields are supported or gAppendData
-                ' is empty. Otherwise no lookup runs, and the branch below uses whatever iCount
-                ' already holds: 0 from its declaration, or the count from an earlier bill.
-                If gSupportUserDataField Or gAppendData = "" Then
+                ' The existence check runs only when user data fields are supported, gAppendData
+                ' is empty or a refresh is writing. Otherwise no lookup runs, and the branch below
+                ' uses whatever iCount already holds: 0 from its declaration, or the count from an
+                ' earlier bill.
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     SQLcmd = "SELECT COUNT(*) FROM bill WHERE TxnID = @TxnID"
                     ' The command runs on the shared oConnAccess, which must already be open.
                     ' ADO.NET throws on a closed connection, and the Catch treats that as a

@@ -45,7 +45,7 @@ Partial Public Class Bills
                 End If
 
                 'Checking if record already exist in  db
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     ' TxnID alone decides whether the bill is updated or inserted. COUNT(*)
                     ' returns 0 when no row matches.
                     query = "SELECT COUNT(*) FROM bill WHERE TxnID = @TxnID"

@@ -42,9 +42,9 @@ Partial Public Class Bills
                 End If
 
                 ' Or evaluates both operands. The existence lookup runs when user data fields are
-                ' supported or when gAppendData is empty, and only then is iCnt refreshed for this
-                ' bill.
-                If gSupportUserDataField Or gAppendData = "" Then
+                ' supported, when gAppendData is empty or when a refresh is writing, and only then
+                ' is iCnt refreshed for this bill.
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     sqlString = "SELECT COUNT(*) FROM bill WHERE TxnID = @TxnID"
                     commandMySQL = New MySqlCommand(sqlString, oConnMySQL)
                     ' The TxnID parameter is bound even when TxnID is empty, so the count is then

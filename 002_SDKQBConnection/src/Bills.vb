@@ -32,6 +32,8 @@ Partial Public Class Bills
     Private mResponseQueue As Queue(Of String) = New Queue(Of String)
     Private mBillParsedQueue As Queue(Of List(Of Bill)) = New Queue(Of List(Of Bill))
     Private mRecordCount As Integer = 0
+    ' Set while RefreshFromQB writes rows, so the TxnID lookup runs even in an append mode.
+    Private mRefreshing As Boolean = False
 
 #End Region
 
