@@ -12,6 +12,8 @@ Imports System.Threading
 Public Class BuildAssemblies
     Public buildAssemblyList As New List(Of BuildAssembly)
     Public buildAssemblyListToUpd As New List(Of BuildAssembly)
+    ' Set while RefreshFromQB writes rows, so the TxnID lookup runs even in an append mode.
+    Private mRefreshing As Boolean = False
 
     Public Const TableNameQB = "BuildAssembly"
     ''' <summary>
@@ -501,7 +503,9 @@ Public Class BuildAssemblies
                 ' Progress for a refresh counts only the changed records in this response.
                 gtotalRecord = buildAssemblyList.Count
                 gRecordSent = 0
+                mRefreshing = True
                 SendResponseToDatabase(buildAssemblyList)
+                mRefreshing = False
                 Return True
             End If
 
@@ -987,10 +991,10 @@ Retry:
                     Exit Sub
                 End If
 
-                ' The existence lookup runs only when UserData is supported or gAppendData is
-                ' empty. Otherwise ctr stays 0 for the whole call, so every record is inserted
-                ' without a lookup.
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                ' The existence lookup runs only when UserData is supported, gAppendData is
+                ' empty or a refresh is writing. Otherwise ctr stays 0 for the whole call, so every
+                ' record is inserted without a lookup.
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     sql = "SELECT COUNT(*) FROM buildassembly WHERE TxnID = @TxnID"
                     commandAccess = New OleDb.OleDbCommand(sql, oConnAccess)
                     ' A Nothing TxnID is sent as an empty string so the parameter always has a
@@ -998,6 +1002,7 @@ Retry:
                     commandAccess.Parameters.AddWithValue("@TxnID", If(buildRecord.TxnID, ""))
                     ' ctr is inferred as Integer, and the COUNT result is converted on assignment.
                     ctr = commandAccess.ExecuteScalar()
+                    commandAccess.Dispose()
                 End If
 
                 If ctr > 0 Then
@@ -1270,6 +1275,7 @@ Retry:
             Catch ex As Exception
                 ' The logged text includes the SQL that was built, so the statement that failed
                 ' can be read from the log.
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
                 glog.LogEntry(gError, "Error Populating Access db. TxnID:" & buildRecord.TxnID & ". " & sql1 & " " & ex.Message, gMyName, False)
 
                 NewError(TableNameQB, "Populating Access", ex.Message, buildRecord.TxnID, Nothing)
@@ -1391,6 +1397,7 @@ Retry:
                             End With
                             commandAccess.ExecuteNonQuery()
                         Catch ex As Exception
+                            If commandAccess IsNot Nothing Then commandAccess.Dispose()
                             glog.LogEntry(gError, "Error Populating Access db. TxnID:" & buildRecord.TxnID & ". " & sql1 & " " & ex.Message, gMyName, False)
                             NewError("ComponentItemLineRet", "Populating Access", ex.Message, buildRecord.TxnID, Nothing)
                         End Try
@@ -1425,13 +1432,14 @@ Retry:
 
                 ' The same lookup rule as for Access: when the lookup is skipped, ctr stays 0 and
                 ' every record is inserted.
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     sql = "SELECT COUNT(*) FROM buildassembly WHERE TxnID = @TxnID"
                     commandSQL = New SqlClient.SqlCommand(sql, oConnSQL)
                     ' SqlClient binds by name, so parameter order does not matter here. A Nothing
                     ' TxnID is sent as an empty string.
                     commandSQL.Parameters.AddWithValue("@TxnID", If(buildRecord.TxnID, ""))
                     ctr = commandSQL.ExecuteScalar()
+                    commandSQL.Dispose()
                 End If
 
                 If ctr > 0 Then
@@ -1682,6 +1690,7 @@ Retry:
                     gRowsAdded = gRowsAdded + 1
                 End If
             Catch ex As Exception
+                If commandSQL IsNot Nothing Then commandSQL.Dispose()
                 glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & buildRecord.TxnID & ". " & sql1 & " " & ex.Message, gMyName, False)
 
                 NewError(TableNameQB, "Populating Sql server db", ex.Message, buildRecord.TxnID, Nothing)
@@ -1795,6 +1804,7 @@ Retry:
                             End With
                             commandSQL.ExecuteNonQuery()
                         Catch ex As Exception
+                            If commandSQL IsNot Nothing Then commandSQL.Dispose()
                             glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & buildRecord.TxnID & ". " & sql1 & " " & ex.Message, gMyName, False)
                             NewError("ComponentItemLineRet", "Populating Sql server db", ex.Message, buildRecord.TxnID, Nothing)
                         End Try
@@ -1829,13 +1839,14 @@ Retry:
 
                 ' The same lookup rule as for the other providers: when skipped, ctr stays 0 and
                 ' every record is inserted.
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     sql = "SELECT COUNT(*) FROM buildassembly WHERE TxnID = @TxnID"
                     commandMySQL = New MySql.Data.MySqlClient.MySqlCommand(sql, oConnMySQL)
                     commandMySQL.Parameters.AddWithValue("@TxnID", If(buildRecord.TxnID, ""))
                     ' MySQL returns COUNT as a 64-bit value, which is narrowed to Integer on
                     ' assignment.
                     ctr = commandMySQL.ExecuteScalar()
+                    commandMySQL.Dispose()
                 End If
 
                 If ctr > 0 Then
@@ -2087,6 +2098,7 @@ Retry:
                     gRowsAdded = gRowsAdded + 1
                 End If
             Catch ex As Exception
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & buildRecord.TxnID & ". " & sql1 & " " & ex.Message, gMyName, False)
 
                 NewError(TableNameQB, "Populating MySQL server db", ex.Message, buildRecord.TxnID, Nothing)
@@ -2200,6 +2212,7 @@ Retry:
                             End With
                             commandMySQL.ExecuteNonQuery()
                         Catch ex As Exception
+                            If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                             glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & buildRecord.TxnID & ". " & sql1 & " " & ex.Message, gMyName, False)
                             NewError("ComponentItemLineRet", "Populating MySQL server db", ex.Message, buildRecord.TxnID, Nothing)
                         End Try
@@ -2234,11 +2247,12 @@ Retry:
 
                 ' Oracle placeholders use ":" and the parameter names leave it out. When the
                 ' lookup is skipped, ctr stays 0 and every record is inserted.
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     sql = "SELECT COUNT(*) FROM buildassembly WHERE TxnID = :TxnID"
                     commandOracle = New Oracle.ManagedDataAccess.Client.OracleCommand(sql, oConnOracle)
                     commandOracle.Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TxnID", If(buildRecord.TxnID, "")))
                     ctr = commandOracle.ExecuteScalar()
+                    commandOracle.Dispose()
                 End If
 
                 If ctr > 0 Then
@@ -2497,6 +2511,7 @@ Retry:
                     gRowsAdded = gRowsAdded + 1
                 End If
             Catch ex As Exception
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
                 glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & buildRecord.TxnID & ". " & sql1 & " " & ex.Message, gMyName, False)
 
                 NewError(TableNameQB, "Populating Oracle  db", ex.Message, buildRecord.TxnID, Nothing)
@@ -2612,6 +2627,7 @@ Retry:
                             End With
                             commandOracle.ExecuteNonQuery()
                         Catch ex As Exception
+                            If commandOracle IsNot Nothing Then commandOracle.Dispose()
                             glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & buildRecord.TxnID & ". " & sql1 & " " & ex.Message, gMyName, False)
                             NewError("ComponentItemLineRet", "Populating Oracle  db", ex.Message, buildRecord.TxnID, Nothing)
                         End Try
