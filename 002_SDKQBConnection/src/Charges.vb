@@ -36,6 +36,8 @@ Public Class Charges
     Private mResponseQueue As New Queue(Of String)
     Private mRecordCount As Integer = 0
     Private mChargeParsedQueue As New Queue(Of List(Of Charge))
+    ' Set while RefreshFromQB writes rows, so the TxnID lookup runs even in an append mode.
+    Private mRefreshing As Boolean = False
     ''' <summary>
     ''' Loads every charge into the table. It asks for the record count first. Above
     ''' gTask.AmountRecordsPerQuery, loading is handed to a paged loader; otherwise a single request
@@ -506,7 +508,9 @@ Public Class Charges
                 ' Progress counts against the changed charges actually parsed.
                 gtotalRecord = chargeList.Count
                 gRecordSent = 0
+                mRefreshing = True
                 SendResponseToDatabase(chargeList)
+                mRefreshing = False
                 Return True
             End If
 
@@ -982,16 +986,17 @@ Public Class Charges
                 End If
 
                 'Check if the record is already inserted to the database
-                If gSupportUserDataField = True Or gAppendData = "" Then
-                    ' The existence check runs only when the UserData field is supported or
-                    ' gAppendData is empty. In every other mode no lookup is made and each charge
-                    ' is inserted as a new row.
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
+                    ' The existence check runs only when the UserData field is supported,
+                    ' gAppendData is empty or a refresh is writing. In every other mode no lookup is
+                    ' made and each charge is inserted as a new row.
                     sql = "SELECT COUNT(*) FROM charge WHERE TxnID = @TxnID"
                     commandAccess = New OleDb.OleDbCommand(sql, oConnAccess)
                     ' If(..., "") sends an empty string in place of Nothing, so the parameter
                     ' always carries a value, even for a charge that arrived without a TxnID.
                     commandAccess.Parameters.AddWithValue("@TxnID", If(_tempCharge.TxnID, ""))
                     recordCount = commandAccess.ExecuteScalar
+                    commandAccess.Dispose()
                 End If
 
                 ' The test above does not change inside the loop, so either every charge gets the
@@ -1384,6 +1389,7 @@ Public Class Charges
                     gRowsAdded = gRowsAdded + 1
                 End If
             Catch ex As Exception
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
                 glog.LogEntry(gError, "Error Populating Access db. TxnID:" & _tempCharge.TxnID & ". " & sql & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating Access", ex.Message, _tempCharge.TxnID)
             End Try
@@ -1476,6 +1482,7 @@ Public Class Charges
                             ' Each child insert has its own Try. A failed link is logged under
                             ' "LinkedTxn" with the child's TxnID, and the remaining links of the
                             ' same charge are still inserted.
+                            If commandAccess IsNot Nothing Then commandAccess.Dispose()
                             glog.LogEntry(gError, "Error Populating Access db. TxnID:" & _tempLinkedTxn.TxnID & ". " & sql & " " & ex.Message, gMyName)
                             NewError("LinkedTxn", "Populating Access", ex.Message, _tempLinkedTxn.TxnID)
                         End Try
@@ -1506,7 +1513,7 @@ Public Class Charges
                 End If
 
                 ' Check if the record is already inserted to the database
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     sql = "SELECT COUNT(*) FROM charge WHERE TxnID = @TxnID"
                     ' SqlCommand binds @-parameters by name, so the order of AddWithValue calls
                     ' does not affect which value reaches which placeholder in this writer.
@@ -1516,6 +1523,7 @@ Public Class Charges
                     ' skipped, and because the test does not change inside the loop, that means
                     ' every charge is then inserted.
                     recordCount = commandSQL.ExecuteScalar
+                    commandSQL.Dispose()
                 End If
 
                 If recordCount > 0 Then
@@ -1882,6 +1890,7 @@ Public Class Charges
                 End If
 
             Catch ex As Exception
+                If commandSQL IsNot Nothing Then commandSQL.Dispose()
                 glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & _tempCharge.TxnID & ". " & sql & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating Sql server db", ex.Message, _tempCharge.TxnID)
             End Try
@@ -1967,6 +1976,7 @@ Public Class Charges
                         commandSQL.ExecuteNonQuery()
                         commandSQL.Dispose()
                     Catch ex As Exception
+                        If commandSQL IsNot Nothing Then commandSQL.Dispose()
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & _tempLinkedTxn.TxnID & ". " & sql & " " & ex.Message, gMyName)
                         NewError("LinkedTxn", "Populating Sql server db", ex.Message, _tempLinkedTxn.TxnID)
                     End Try
@@ -1996,12 +2006,13 @@ Public Class Charges
                 End If
 
                 'Check if the record is already inserted to the database
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     sql = "SELECT COUNT(*) FROM charge WHERE TxnID = @TxnID"
                     ' MySqlCommand accepts the same @-named placeholders and binds them by name.
                     commandMySQL = New MySql.Data.MySqlClient.MySqlCommand(sql, oConnMySQL)
                     commandMySQL.Parameters.AddWithValue("@TxnID", If(_tempCharge.TxnID, ""))
                     recordCount = commandMySQL.ExecuteScalar
+                    commandMySQL.Dispose()
                 End If
 
                 If recordCount > 0 Then
@@ -2338,6 +2349,7 @@ Public Class Charges
                     gRowsAdded = gRowsAdded + 1
                 End If
             Catch ex As Exception
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & _tempCharge.TxnID & ". " & sql & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating MySQL server db", ex.Message, _tempCharge.TxnID)
             End Try
@@ -2419,6 +2431,7 @@ Public Class Charges
                             commandMySQL.ExecuteNonQuery()
                             commandMySQL.Dispose()
                         Catch ex As Exception
+                            If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                             glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & _tempLinkedTxn.TxnID & ". " & sql & " " & ex.Message, gMyName)
                             NewError("LinkedTxn", "Populating MySQL server db", ex.Message, _tempLinkedTxn.TxnID)
                         End Try
@@ -2447,7 +2460,7 @@ Public Class Charges
                 End If
 
                 'Check if the record is already inserted to the database
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     ' Oracle placeholders use a colon prefix. The OracleParameter names below omit
                     ' the colon and must otherwise match the placeholder text exactly.
                     sql = "SELECT COUNT(*) FROM charge WHERE TxnID = :TxnID"
@@ -2456,6 +2469,7 @@ Public Class Charges
                     ' the parameter bound to a value.
                     commandOracle.Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TxnID", If(_tempCharge.TxnID, "")))
                     recordCount = commandOracle.ExecuteScalar
+                    commandOracle.Dispose()
                 End If
 
                 If recordCount > 0 Then
@@ -2797,6 +2811,7 @@ Public Class Charges
                     gRowsAdded = gRowsAdded + 1
                 End If
             Catch ex As Exception
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
                 glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & _tempCharge.TxnID & ". " & sql & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating Oracle  db", ex.Message, _tempCharge.TxnID)
             End Try
@@ -2881,6 +2896,7 @@ Public Class Charges
                             commandOracle.ExecuteNonQuery()
                             commandOracle.Dispose()
                         Catch ex As Exception
+                            If commandOracle IsNot Nothing Then commandOracle.Dispose()
                             glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & _tempLinkedTxn.TxnID & ". " & sql & " " & ex.Message, gMyName)
                             NewError("LinkedTxn", "Populating Oracle  db", ex.Message, _tempLinkedTxn.TxnID)
                         End Try
