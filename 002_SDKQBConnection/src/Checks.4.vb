@@ -47,7 +47,7 @@ Partial Public Class Checks
                 End If
 
                 ' check whether the record is there already (in case populate was done earlier and something changed)
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     ' COUNT(*) always returns exactly one row, 0 when no TxnID matches, so
                     ' ExecuteScalar yields a number here rather than Nothing. [check] is bracketed
                     ' because CHECK is a reserved word in Access SQL.

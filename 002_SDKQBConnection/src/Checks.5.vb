@@ -44,10 +44,10 @@ Partial Public Class Checks
 					Exit Sub
 				End If
 
-				' The existence lookup runs only when user data fields are supported or
-				' gAppendData is empty. Its count decides between the UPDATE and INSERT paths
-				' below.
-				If gSupportUserDataField Or gAppendData = "" Then
+				' The existence lookup runs only when user data fields are supported,
+				' gAppendData is empty or a refresh is writing. Its count decides between the UPDATE
+				' and INSERT paths below.
+				If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
 					setValueSELECT = "SELECT COUNT(*) FROM [check] WHERE TxnID = @TxnID"
 					commandSQL = New SqlCommand(setValueSELECT, oConnSQL)
 					' If() turns a Nothing TxnID into an empty string, so the lookup always sends

@@ -37,10 +37,10 @@ Partial Public Class Checks
                     Exit Sub
                 End If
 
-                ' The existence query runs only when one of these two flags holds. Otherwise
+                ' The existence query runs only when one of these three flags holds. Otherwise
                 ' iRecordCount is never refreshed and stays at its initial 0, so every check takes
                 ' the insert path.
-                If gSupportUserDataField = True Or (gAppendData = "") Then
+                If gSupportUserDataField = True Or (gAppendData = "") Or mRefreshing Then
                     ' `check` is quoted with backticks because CHECK is a reserved word in MySQL,
                     ' and the statement would not parse without them. TxnID is the key that
                     ' decides between update and insert.

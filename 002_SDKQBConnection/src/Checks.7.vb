@@ -50,9 +50,10 @@ Partial Public Class Checks
                     Exit Sub
                 End If
 
-                ' The count lookup runs only when user-data support is on or there is no append
-                ' data. The Or is not short-circuiting, but both operands are plain flag tests.
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                ' The count lookup runs only when user-data support is on, there is no append
+                ' data or a refresh is writing. The Or is not short-circuiting, but both operands
+                ' are plain flag tests.
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     selectCommand = "SELECT COUNT(*) FROM checks WHERE TxnID = :TxnID"
                     commandOracle = New OracleCommand(selectCommand, oConnOracle)
                     ' OracleCommand binds parameters by position unless BindByName is set to True,

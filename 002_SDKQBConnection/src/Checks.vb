@@ -24,6 +24,8 @@ Partial Public Class Checks
     ''' block.
     ''' </summary>
     Private mCheckParsedQueue As New Queue(Of List(Of Check))
+    ' Set while RefreshFromQB writes rows, so the TxnID lookup runs even in an append mode.
+    Private mRefreshing As Boolean = False
 
     ''' <summary>
     ''' This routine will first query the check table from QuickBooks.
@@ -459,7 +461,9 @@ Partial Public Class Checks
                 gtotalRecord = checkList.Count
                 gRecordSent = 0
 
+                mRefreshing = True
                 SendResponseToDatabase(checkList)
+                mRefreshing = False
 
                 Return True
             Else
