@@ -37,11 +37,11 @@ Partial Public Class CreditCardCharges
                     Exit Sub
                 End If
 
-                ' The existence check runs only when gSupportUserDataField is True or gAppendData
-                ' is empty. Otherwise iCount stays at its earlier value and the charge takes the
-                ' insert path. A TxnID that already exists locally then meets whatever key rule
-                ' the table has, and any failure is caught below.
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                ' The existence check runs only when gSupportUserDataField is True, gAppendData
+                ' is empty or a refresh is writing. Otherwise iCount stays at its earlier value and
+                ' the charge takes the insert path. A TxnID that already exists locally then meets
+                ' whatever key rule the table has, and any failure is caught below.
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     sSqlCmd2 = "SELECT COUNT(*) FROM creditcardcharge WHERE TxnID = @TxnID"
                     ' oConnAccess is shared by every command in this method and must be open
                     ' before the call, since ExecuteScalar and ExecuteNonQuery need an open

@@ -38,12 +38,12 @@ Partial Public Class CreditCardCharges
                     RaiseEvent CancelEvent()
                     Exit Sub
                 End If
-                ' The existence lookup runs only when gSupportUserDataField is set or gAppendData
-                ' is empty. When it is skipped, gRecordCount keeps whatever it already held. On
-                ' the first record that is 0, so the record is inserted. On a later record it is
-                ' the count from an earlier record's lookup, and that old count decides between
-                ' update and insert for this one.
-                If gSupportUserDataField Or gAppendData = "" Then
+                ' The existence lookup runs only when gSupportUserDataField is set, gAppendData
+                ' is empty or a refresh is writing. When it is skipped, gRecordCount keeps whatever
+                ' it already held. On the first record that is 0, so the record is inserted. On a
+                ' later record it is the count from an earlier record's lookup, and that old count
+                ' decides between update and insert for this one.
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     ' The lookup keeps its text in query rather than sqlquery, so the Catch
                     ' message never shows this statement.
                     query = "SELECT COUNT(*) FROM creditcardcharge WHERE TxnID = @TxnID"

@@ -50,10 +50,10 @@ Partial Public Class CreditCardCharges
                     Exit Sub
                 End If
 
-                ' The COUNT lookup runs when user-data support is on or gAppendData is empty. In
-                ' every other case no row is looked up, and the UPDATE/INSERT choice rests on
-                ' whatever mysqlCount already holds.
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                ' The COUNT lookup runs when user-data support is on, gAppendData is empty or a
+                ' refresh is writing. In every other case no row is looked up, and the
+                ' UPDATE/INSERT choice rests on whatever mysqlCount already holds.
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     'If transaction is already there, we don't to check by txnid. We just need to add the data.
                     strSelect = "SELECT COUNT(*) FROM creditcardcharge WHERE TxnID = @TxnID"
                     commandMySQL = New MySqlCommand(strSelect, oConnMySQL)

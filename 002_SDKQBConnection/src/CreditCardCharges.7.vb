@@ -17,9 +17,9 @@ Partial Public Class CreditCardCharges
         Dim sqlFieldList As String = ""
         Dim sqlValueList As String = ""
         ' count is declared once, outside the loop, and is only reassigned when the existence
-        ' lookup runs. When gSupportUserDataField is False and gAppendData is not empty, no
-        ' lookup runs. The UPDATE or INSERT choice then uses the value left over from the
-        ' previous charge, or 0 for the first charge, which selects INSERT.
+        ' lookup runs. When gSupportUserDataField is False, gAppendData is not empty and no
+        ' refresh is writing, no lookup runs. The UPDATE or INSERT choice then uses the value left
+        ' over from the previous charge, or 0 for the first charge, which selects INSERT.
         Dim count As Object = 0
 
         ' Each charge is handled in its own Try, so a failing charge is logged and recorded,
@@ -40,9 +40,10 @@ Partial Public Class CreditCardCharges
                     Exit Sub
                 End If
 
-                ' The existence lookup runs only when gSupportUserDataField is True or
-                ' gAppendData is empty. Or, unlike OrElse, evaluates both operands.
-                If gSupportUserDataField Or gAppendData = "" Then
+                ' The existence lookup runs only when gSupportUserDataField is True,
+                ' gAppendData is empty or a refresh is writing. Or, unlike OrElse, evaluates both
+                ' operands.
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     ' COUNT(*) never returns NULL. It gives 0 when no row has this TxnID and
                     ' the number of matching rows otherwise.
                     Query = "SELECT COUNT(*) FROM creditcardcharge WHERE TxnID = :TxnID"

@@ -22,6 +22,8 @@ Partial Public Class CreditCardCharges
     ''' PopulateBlockMultiThreat, which dequeues them.
     ''' </summary>
     Private mCreditCardChargeParsedQueue As New Queue(Of List(Of CreditCardCharge))
+    ' Set while RefreshFromQB writes rows, so the TxnID lookup runs even in an append mode.
+    Private mRefreshing As Boolean = False
 
     Public Function Populate() As Boolean
         Try
@@ -407,7 +409,9 @@ Partial Public Class CreditCardCharges
                 ' records being sent.
                 gtotalRecord = creditCardChargeList.Count
                 gRecordSent = 0
+                mRefreshing = True
                 SendResponseToDatabase(creditCardChargeList)
+                mRefreshing = False
 
                 Return (True)
             ElseIf gStatusMessage = "A query request did not find a matching object in QuickBooks" Then
