@@ -38,7 +38,7 @@ Partial Public Class CreditCardCredits
                     Exit Sub
                 End If
                 'check to see if row already exists
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     sField = "SELECT COUNT(*) FROM creditcardcredit WHERE " & "TxnID = @TxnID"
                     commandAccess = New OleDbCommand(sField, oConnAccess)
                     ' If turns a Nothing TxnID into an empty string so the parameter always

@@ -56,12 +56,12 @@ Partial Public Class CreditCardCredits
                 '#####################################################################
 
 
-                If (gSupportUserDataField = True) Or gAppendData = "" Then
-                    ' The existence check runs only when gSupportUserDataField is True or
-                    ' gAppendData is empty. When the check is skipped, ItemCount is not refreshed.
-                    ' The choice between update and insert then follows whatever ItemCount last
-                    ' held: 0 before any count has run, otherwise the count from the most recent
-                    ' record that ran the query.
+                If (gSupportUserDataField = True) Or gAppendData = "" Or mRefreshing Then
+                    ' The existence check runs only when gSupportUserDataField is True,
+                    ' gAppendData is empty or a refresh is writing. When the check is skipped,
+                    ' ItemCount is not refreshed. The choice between update and insert then follows
+                    ' whatever ItemCount last held: 0 before any count has run, otherwise the count
+                    ' from the most recent record that ran the query.
                     querecounterstring = "SELECT COUNT(*) FROM " & MainTableName & " WHERE TxnID = @TxnID"
                     commandSQL = New SqlCommand(querecounterstring, oConnSQL)
                     ' The If() turns a Nothing TxnID into an empty string, so the parameter always

@@ -49,7 +49,7 @@ Partial Public Class CreditCardCredits
                 End If
 
                 'Check if record exist 
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     ' Existence is decided by TxnID alone. Any count above 0 leads to an update,
                     ' even if duplicate TxnID rows exist.
                     sql = "SELECT COUNT(*) FROM creditcardcredit WHERE TxnID = @TxnID"

@@ -51,12 +51,12 @@ Partial Public Class CreditCardCredits
                         Exit Sub
                     End If
 
-                    ' The existence query runs only when gSupportUserDataField is True or
-                    ' gAppendData is empty. VB's Or evaluates both sides, so both globals are
-                    ' always read. When neither condition holds, no query runs and iCount keeps
-                    ' the value the previous record left in it, which is 0 before any query has
-                    ' run.
-                    If gSupportUserDataField = True Or gAppendData = "" Then
+                    ' The existence query runs only when gSupportUserDataField is True,
+                    ' gAppendData is empty or a refresh is writing. VB's Or evaluates every side, so
+                    ' the globals are always read. When no condition holds, no query runs and iCount
+                    ' keeps the value the previous record left in it, which is 0 before any query
+                    ' has run.
+                    If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                         strSql = "SELECT COUNT(*) FROM creditcardcredit WHERE TxnID = :TxnID"
 
                         commandOracle = New Global.Oracle.ManagedDataAccess.Client.OracleCommand(strSql, oConnOracle)

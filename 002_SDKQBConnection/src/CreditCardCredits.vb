@@ -7,6 +7,8 @@ Partial Public Class CreditCardCredits
     Public creditCardCreditList As Generic.List(Of CreditCardCredit) = New Generic.List(Of CreditCardCredit)
     Public creditCardCreditListToUpd As Generic.List(Of CreditCardCredit) = New Generic.List(Of CreditCardCredit)
     Public Const TableNameQB As String = "CreditCardCredit"
+    ' Set while RefreshFromQB writes rows, so the TxnID lookup runs even in an append mode.
+    Private mRefreshing As Boolean = False
     Public Const TableNameDB As String = "creditcardcredit"
     Public Const EnumTableName As Enumerations.qbTableName = Enumerations.qbTableName.CreditCardCredit
     Public Const InsertAllows As Boolean = True
@@ -423,7 +425,9 @@ Partial Public Class CreditCardCredits
                 ' All records are accumulated in RecordList, so send bulk data to database
                 gtotalRecord = creditCardCreditList.Count
                 gRecordSent = 0
+                mRefreshing = True
                 SendResponseToDatabase(creditCardCreditList)
+                mRefreshing = False
                 Return True
 
             Else
