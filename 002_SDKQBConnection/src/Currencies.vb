@@ -22,6 +22,8 @@ Public Class Currencies
     Public currencyList As New List(Of Currency)
 
     Public Const TableNameQB As String = "Currency"
+    ' Set while RefreshFromQB writes rows, so the ListID lookup runs even in an append mode.
+    Private mRefreshing As Boolean = False
     Public Const TableNameDB As String = "currency"
     Public Const EnumTableName As qbTableName = qbTableName.Currency
 
@@ -937,7 +939,9 @@ intuitTID:
 
                     ' Unlike Populate, this neither clears the table nor opens the connection.
                     ' Each record is updated or inserted by ListID.
+                    mRefreshing = True
                     SendResponseToDatabase()
+                    mRefreshing = False
                     Return True
                 End If
             End If
@@ -1342,9 +1346,9 @@ intuitTID:
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
                 'Applies for any type of Tran Manipulation.
-                If gSupportUserDataField = True Or gAppendData = "" Then
-                    ' The count query runs only when UserData is supported or the append option is
-                    ' empty. Otherwise the existing-row check is skipped.
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
+                    ' The count query runs only when UserData is supported, the append option is
+                    ' empty or a refresh is writing. Otherwise the existing-row check is skipped.
                     strPopulate = "SELECT COUNT(*) FROM [currency] WHERE ListID = @ListID"
                     commandAccess = New OleDbCommand(strPopulate, oConnAccess)
                     ' A Nothing ListID is sent as an empty string so the parameter always carries
@@ -1574,7 +1578,7 @@ intuitTID:
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
                 'Applies for any type of Tran Manipulation.
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     ' SqlCommand binds parameters by name, so the order they are added in does not
                     ' matter here.
                     strPopulate = "SELECT COUNT(*) FROM [currency] WHERE ListID = @ListID"
@@ -1786,7 +1790,7 @@ intuitTID:
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
                 'Applies for any type of Tran Manipulation.
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     ' MySQL quotes the table name with backticks. Its parameters bind by name, so
                     ' their order does not matter here.
                     strPopulate = "SELECT COUNT(*) FROM `currency` WHERE ListID = @ListID"
@@ -1997,7 +2001,7 @@ intuitTID:
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
                 'Applies for any type of Tran Manipulation.
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     ' Oracle placeholders use a colon prefix, and the table name is not quoted.
                     strPopulate = "SELECT COUNT(*) FROM currency WHERE ListID = :ListID"
                     commandOracle = New OADB.OracleCommand(strPopulate, oConnOracle)
