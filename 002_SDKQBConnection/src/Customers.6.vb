@@ -47,8 +47,10 @@ Partial Public Class Customers
                 Return False
             End If
             AppendStartQuery(TableNameDB)
-            ' Polls the parsed queue without sleeping. Leaving the loop needs a cancel, enough
-            ' blocks to use up maxReturned, or the querier thread ending with nothing left queued.
+            ' Polls the parsed queue, waiting briefly while it is empty. Leaving the loop needs a
+            ' cancel, enough blocks to use up maxReturned, or the querier thread ending with nothing
+            ' left queued; a querier that stopped before reading every record ends the load without
+            ' the end query.
             Do While True
                 If gCancel = True Then
                     ' Aborting the querier lands in its catch, which returns silently because of
@@ -58,6 +60,8 @@ Partial Public Class Customers
                     Return False
                 End If
                 If Not mThreadQuerier.IsAlive AndAlso mCustomerParsedQueue.Count = 0 Then
+                    If mRecordCount >= gtotalRecord Then Exit Do
+                    glog.LogEntry(gError, "Populate Block MultiThreat Customer  Table. Reader stopped before all records were read.", gMyName, False)
                     Return False
                 End If
                 If mCustomerParsedQueue.Count > 0 Then
@@ -78,6 +82,8 @@ Partial Public Class Customers
                     If maxReturned <= 0 Then
                         Exit Do
                     End If
+                Else
+                    Thread.Sleep(10)
                 End If
             Loop
 
