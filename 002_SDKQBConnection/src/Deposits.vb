@@ -27,6 +27,8 @@ Public Class Deposits
     Public Const UpdateAllows As Boolean = True
     Public Const DeleteAllows As Boolean = True
     Public Const FullPopulate As Boolean = False
+    ' Set while RefreshFromQB writes rows, so the TxnID lookup runs even in append mode.
+    Private mRefreshing As Boolean = False
 #End Region
 #Region "Multi-threading variables."
 
@@ -580,7 +582,9 @@ Public Class Deposits
                 ' the changed records only.
                 gtotalRecord = depositList.Count
                 gRecordSent = 0
+                mRefreshing = True
                 SendResponseToDatabase(depositList)
+                mRefreshing = False
 
                 Return True
             End If
@@ -1153,7 +1157,7 @@ ModifyAgain:
                 'The flag variable gSupportUserDataField is use to change this selection, in case the Accounting application has userdata field,
                 'we can avoid performing this selection that is time consuming.
                 'gAppendData = "app" returns something different than "",that mean the table is in not full refresh mode.
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     'A "Select count(*)" is the fastest way to check if a record already exist on the database.
                     'But it only works with Access and Sqlserver. if we want to support multiple database, we need to use the recordcount 
                     'property "commandAccess.ExecuteScalar"
@@ -1163,6 +1167,7 @@ ModifyAgain:
                     ' Nothing. A record without a TxnID then counts 0 matches and goes to INSERT.
                     commandAccess.Parameters.AddWithValue("@TxnID", If(tempDeposit.TxnID, ""))
                     recordCount = commandAccess.ExecuteScalar
+                    commandAccess.Dispose()
                 End If
 
                 'modify record by TxnID=
@@ -1361,6 +1366,7 @@ ModifyAgain:
                     gRowsAdded += 1
                 End If
             Catch ex As Exception
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
                 glog.LogEntry(gError, "Error Populating Access db. TxnID:" & tempDeposit.TxnID & ". " & SQLRecord & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating Access", ex.Message, tempDeposit.TxnID)
             End Try
@@ -1456,6 +1462,7 @@ ModifyAgain:
                         Next
 
                     Catch ex As Exception
+                        If commandAccess IsNot Nothing Then commandAccess.Dispose()
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" & tablerecord.TxnID & ". " & SQLRecord & " " & ex.Message, gMyName)
                         NewError(TableNameQB, "Populating Access", ex.Message, tablerecord.TxnID)
                     End Try
@@ -1591,6 +1598,7 @@ ModifyAgain:
                         Next
 
                     Catch ex As Exception
+                        If commandAccess IsNot Nothing Then commandAccess.Dispose()
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" & tablerecord.TxnID & ". " & SQLRecord & " " & ex.Message, gMyName)
                         NewError(TableNameQB, "Populating Access", ex.Message, tablerecord.TxnID)
                     End Try
@@ -1626,7 +1634,7 @@ ModifyAgain:
                 'The flag variable gSupportUserDataField is use to change this selection, in case the Accounting application has userdata field,
                 'we can avoid performing this selection that is time consuming.
                 'gAppendData = "app" returns something different than "",that mean the table is in not full refresh mode.
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     'A "Select count(*)" is the fastest way to check if a record already exist on the database.
                     'But it only works with Access and Sqlserver. if we want to support multiple database, we need to use the recordcount 
                     'property "commandSQL.ExecuteScalar"
@@ -1636,6 +1644,7 @@ ModifyAgain:
                     ' SQL Server returns COUNT(*) as an Integer. The Object recordCount holds it
                     ' as is.
                     recordCount = commandSQL.ExecuteScalar
+                    commandSQL.Dispose()
                 End If
 
                 'modify record by TxnID=
@@ -1818,6 +1827,7 @@ ModifyAgain:
                     gRowsAdded += 1
                 End If
             Catch ex As Exception
+                If commandSQL IsNot Nothing Then commandSQL.Dispose()
                 glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & tempDeposit.TxnID & ". " & SQLRecord & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating Sql server db", ex.Message, tempDeposit.TxnID)
             End Try
@@ -1903,6 +1913,7 @@ ModifyAgain:
                         Next
 
                     Catch ex As Exception
+                        If commandSQL IsNot Nothing Then commandSQL.Dispose()
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & tablerecord.TxnID & ". " & SQLRecord & " " & ex.Message, gMyName)
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, tablerecord.TxnID)
                     End Try
@@ -2036,6 +2047,7 @@ ModifyAgain:
                         Next
 
                     Catch ex As Exception
+                        If commandSQL IsNot Nothing Then commandSQL.Dispose()
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & tablerecord.TxnID & ". " & SQLRecord & " " & ex.Message, gMyName)
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, tablerecord.TxnID)
                     End Try
@@ -2071,7 +2083,7 @@ ModifyAgain:
                 'The flag variable gSupportUserDataField is use to change this selection, in case the Accounting application has userdata field,
                 'we can avoid performing this selection that is time consuming.
                 'gAppendData = "app" returns something different than "",that mean the table is in not full refresh mode.
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     'A "Select count(*)" is the fastest way to check if a record already exist on the database.
                     'But it only works with Access and Sqlserver. if we want to support multiple database, we need to use the recordcount 
                     'property "commandMySQL.ExecuteScalar"
@@ -2081,6 +2093,7 @@ ModifyAgain:
                     ' MySQL returns COUNT(*) as a 64-bit integer. recordCount, declared as Object,
                     ' accepts it, and the comparison below still works.
                     recordCount = commandMySQL.ExecuteScalar
+                    commandMySQL.Dispose()
                 End If
 
                 'modify record by TxnID=
@@ -2262,6 +2275,7 @@ ModifyAgain:
                     gRowsAdded += 1
                 End If
             Catch ex As Exception
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & tempDeposit.TxnID & ". " & SQLRecord & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating MySQL server db", ex.Message, tempDeposit.TxnID)
             End Try
@@ -2347,6 +2361,7 @@ ModifyAgain:
                         Next
 
                     Catch ex As Exception
+                        If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & tablerecord.TxnID & ". " & SQLRecord & " " & ex.Message, gMyName)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, tablerecord.TxnID)
                     End Try
@@ -2480,6 +2495,7 @@ ModifyAgain:
                         Next
 
                     Catch ex As Exception
+                        If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & tablerecord.TxnID & ". " & SQLRecord & " " & ex.Message, gMyName)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, tablerecord.TxnID)
                     End Try
@@ -2519,7 +2535,7 @@ ModifyAgain:
                 'The flag variable gSupportUserDataField is use to change this selection, in case the Accounting application has userdata field,
                 'we can avoid performing this selection that is time consuming.
                 'gAppendData = "app" returns something different than "",that mean the table is in not full refresh mode.
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     'A "Select count(*)" is the fastest way to check if a record already exist on the database.
                     'But it only works with Access and Sqlserver. if we want to support multiple database, we need to use the recordcount 
                     'property "commandOracle.ExecuteScalar"
@@ -2529,6 +2545,7 @@ ModifyAgain:
                     ' ODP.NET returns the Oracle NUMBER from COUNT(*) as a Decimal. The late-bound
                     ' "> 0" test handles it like the other providers' integers.
                     recordCount = commandOracle.ExecuteScalar
+                    commandOracle.Dispose()
                 End If
 
                 'modify record by TxnID=
@@ -2717,6 +2734,7 @@ ModifyAgain:
                     gRowsAdded += 1
                 End If
             Catch ex As Exception
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
                 glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & tempDeposit.TxnID & ". " & SQLRecord & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating Oracle  db", ex.Message, tempDeposit.TxnID)
             End Try
@@ -2800,6 +2818,7 @@ ModifyAgain:
                         Next
 
                     Catch ex As Exception
+                        If commandOracle IsNot Nothing Then commandOracle.Dispose()
                         glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & tablerecord.TxnID & ". " & SQLRecord & " " & ex.Message, gMyName)
                         NewError(TableNameQB, "Populating Oracle  db", ex.Message, tablerecord.TxnID)
                     End Try
@@ -2933,6 +2952,7 @@ ModifyAgain:
                         Next
 
                     Catch ex As Exception
+                        If commandOracle IsNot Nothing Then commandOracle.Dispose()
                         glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & tablerecord.TxnID & ". " & SQLRecord & " " & ex.Message, gMyName)
                         NewError(TableNameQB, "Populating Oracle  db", ex.Message, tablerecord.TxnID)
                     End Try
