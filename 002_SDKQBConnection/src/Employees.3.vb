@@ -245,7 +245,9 @@ Partial Public Class Employees
                 End If
                 gtotalRecord = employeeList.Count
                 gRecordSent = 0
+                mRefreshing = True
                 SendResponseToDatabase(employeeList)
+                mRefreshing = False
                 Return True
             End If
             ' Both forms of the no-match message mean nothing changed, so they are logged as info

@@ -54,9 +54,10 @@ Partial Public Class Employees
                 RaiseEvent StatusEvent("Sending to database: Employee")
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
-                ' The existence check runs only when gSupportUserDataField is set or gAppendData
-                ' is empty. Otherwise result is not touched for this employee.
-                If gSupportUserDataField Or gAppendData = "" Then
+                ' The existence check runs only when gSupportUserDataField is set, gAppendData
+                ' is empty or a refresh is writing. Otherwise result is not touched for this
+                ' employee.
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
 
                     SQLstring = "SELECT COUNT(*) FROM employee WHERE ListID = @ListID"
                     commandAccess = New System.Data.OleDb.OleDbCommand(SQLstring, oConnAccess)

@@ -47,9 +47,9 @@ Partial Public Class Employees
                 ' Progress is reported as records sent over gtotalRecord, for example 25 of 200.
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
-                ' The existence lookup runs only when gSupportUserDataField is set or gAppendData
-                ' is empty.
-                If gSupportUserDataField Or gAppendData = "" Then
+                ' The existence lookup runs only when gSupportUserDataField is set, gAppendData
+                ' is empty or a refresh is writing.
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     selectSQL = "SELECT COUNT(*) FROM employee WHERE ListID = @ListID"
                     commandSQL = New SqlCommand(selectSQL, oConnSQL)
                     ' A Nothing ListID is sent as an empty string. SqlClient treats a parameter

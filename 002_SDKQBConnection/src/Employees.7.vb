@@ -44,8 +44,9 @@ Partial Public Class Employees
                 RaiseEvent StatusEvent("Sending to database: Employee")
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
                 ' The COUNT lookup decides between UPDATE (count above zero) and INSERT (zero). It
-                ' is run only when gSupportUserDataField is True or gAppendData is empty.
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                ' is run only when gSupportUserDataField is True, gAppendData is empty or a refresh
+                ' is writing.
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     MySQLSelect = "SELECT COUNT(*) FROM employee WHERE ListID = @ListID"
                     ' ListID goes in as a parameter, not as part of the text. The shared
                     ' commandMySQL field is replaced here and again before the UPDATE or INSERT,

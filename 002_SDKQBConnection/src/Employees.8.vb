@@ -49,10 +49,10 @@ Partial Public Class Employees
             RaiseEvent StatusEvent("Sending to database: " & "Employee")
             ' Reports overall progress as gRecordSent out of gtotalRecord.
             RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
-            ' The existence check runs only when gSupportUserDataField is set or gAppendData is
-            ' empty. Otherwise salesrepcount keeps whatever value it last held, and that value
-            ' alone picks UPDATE or INSERT.
-            If gSupportUserDataField Or gAppendData = "" Then
+            ' The existence check runs only when gSupportUserDataField is set, gAppendData is
+            ' empty or a refresh is writing. Otherwise salesrepcount keeps whatever value it last
+            ' held, and that value alone picks UPDATE or INSERT.
+            If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                sqlcount = "SELECT COUNT(*) FROM employee WHERE ListID = :ListID"
                commandOracle = New OracleCommand(sqlcount, oConnOracle)
                ' This command uses its own ListID parameter. The one added to the UPDATE or INSERT

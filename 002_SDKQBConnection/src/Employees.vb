@@ -29,6 +29,8 @@ Partial Public Class Employees
 
     'Private
     Private errorList As New List(Of ErrorClass)
+    ' Set while RefreshFromQB writes rows, so the ListID lookup runs even in append mode.
+    Private mRefreshing As Boolean = False
 
 #End Region 'Declaration
 
