@@ -34,9 +34,9 @@ Partial Public Class Estimates
 
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
-                ' The COUNT runs only when user data fields are supported or no append data is
-                ' set. Otherwise iExist is not refreshed for this estimate.
-                If gSupportUserDataField Or gAppendData = "" Then
+                ' The COUNT runs only when user data fields are supported, no append data is
+                ' set or a refresh is writing. Otherwise iExist is not refreshed for this estimate.
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     iSQLSelect = "SELECT COUNT(*) FROM estimate WHERE TxnID = @TxnID"
                     'check if in SDK database
                     commandSQL = New SqlClient.SqlCommand(iSQLSelect, oConnSQL)

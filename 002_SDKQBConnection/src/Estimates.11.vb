@@ -48,7 +48,7 @@ Partial Public Class Estimates
 
                 ' The existence lookup runs only under this condition. Otherwise the branch below
                 ' relies on the SqlValue described where it is declared.
-                If gSupportUserDataField = True Or gAppendData = "" Then   'do not overwrite the record file of assigned UserData value
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then   'do not overwrite the record file of assigned UserData value
 
                     ' COUNT(*) is used because only whether the TxnID is present matters here. The
                     ' TxnID is passed as a parameter, not concatenated into the text.

@@ -21,7 +21,7 @@ Partial Public Class Estimates
                 RaiseEvent StatusEvent("Sending to database: " + "Estimate")
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
-                If (gSupportUserDataField = True) Or (gAppendData = "") Then
+                If (gSupportUserDataField = True) Or (gAppendData = "") Or mRefreshing Then
                     strOraSQLTest = "SELECT COUNT(*) FROM estimate WHERE TxnID = :TxnID"
                     commandOracle = New Oracle.ManagedDataAccess.Client.OracleCommand(strOraSQLTest, oConnOracle)
                     commandOracle.Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TxnID", pEstimateRet.TxnID))

@@ -455,7 +455,9 @@ Partial Public Class Estimates
 
                 gtotalRecord = estimateList.Count
                 gRecordSent = 0
+                mRefreshing = True
                 SendResponseToDatabase(estimateList)
+                mRefreshing = False
                 Return True
             End If
 

@@ -39,10 +39,10 @@ Partial Public Class Estimates
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
 
-                ' The existence lookup runs only when user data is supported or no append mode is
-                ' set. If both flags stay fixed for the run and the lookup is skipped, _id keeps
-                ' its starting 0 and every estimate takes the insert branch.
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                ' The existence lookup runs only when user data is supported, no append mode is
+                ' set or a refresh is writing. If all three flags stay fixed for the run and the lookup
+                ' is skipped, _id keeps its starting 0 and every estimate takes the insert branch.
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     query = "SELECT COUNT(*) FROM estimate WHERE TxnID = @TxnID"
                     commandAccess = New OleDbCommand(query, oConnAccess)
                     ' A null TxnID is passed as an empty string so the parameter always carries a

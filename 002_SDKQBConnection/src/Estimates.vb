@@ -33,6 +33,8 @@ Partial Public Class Estimates
     Public Event ErrorEvent As ErrorEventEventHandler
 
     Private errorList As New List(Of ErrorClass)
+    ' Set while RefreshFromQB writes rows, so the TxnID lookup runs even in append mode.
+    Private mRefreshing As Boolean = False
 
     Private mResponseQueue As New Queue(Of String)
 
