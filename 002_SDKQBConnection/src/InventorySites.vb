@@ -33,6 +33,8 @@ Public Class InventorySites
     Public Const UpdateAllows As Boolean = True
     Public Const DeleteAllows As Boolean = False
     Public Const FullPopulate As Boolean = True
+    ' Set while RefreshFromQB writes rows, so the ListID lookup runs even in append mode.
+    Private mRefreshing As Boolean = False
     ' Status Event to call UI information about the insert or update 
     Public Event StatusEvent(_Status As String)
     ' Record Event to call UI information about each record been  inserted or updated
@@ -198,7 +200,9 @@ Public Class InventorySites
                 gtotalRecord = inventorySiteList.Count
                 gRecordSent = 0
                 ' We always have to send the answer to the DB 
+                mRefreshing = True
                 SendResponseToDatabase()
+                mRefreshing = False
                 Return True
             Else
                 ' Here this message means no site changed since the last populate or refresh, so
@@ -632,10 +636,10 @@ Public Class InventorySites
                 ' gRowsUpdated grows by 8.
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
                 ' First search if the record already exists 
-                If gSupportUserDataField Or (gAppendData = "") Then
-                    ' The existence check runs only when the table keeps user data or gAppendData
-                    ' is empty. Otherwise _totalCount is never updated in this call and every
-                    ' record is inserted.
+                If gSupportUserDataField Or (gAppendData = "") Or mRefreshing Then
+                    ' The existence check runs only when the table keeps user data, gAppendData
+                    ' is empty or a refresh is writing. Otherwise _totalCount is never updated in this
+                    ' call and every record is inserted.
                     _sqlCmd = "SELECT COUNT(*) FROM inventorysite WHERE ListID = @ListID"
                     commandAccess = New OleDbCommand(_sqlCmd, oConnAccess)
                     ' A Nothing ListID is bound as an empty string rather than DBNull.
@@ -1006,8 +1010,9 @@ Public Class InventorySites
                 ' still moves the count forward.
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
                 ' First search if the record already exists 
-                If gSupportUserDataField Or (gAppendData = "") Then
-                    ' This check runs only when the table keeps user data or gAppendData is empty.
+                If gSupportUserDataField Or (gAppendData = "") Or mRefreshing Then
+                    ' This check runs only when the table keeps user data, gAppendData is empty or
+                    ' a refresh is writing.
                     ' Otherwise every record in this call takes the INSERT branch.
                     _sqlCmd = "SELECT COUNT(*) FROM inventorysite WHERE ListID = @ListID"
                     commandSQL = New SqlCommand(_sqlCmd, oConnSQL)
@@ -1366,8 +1371,9 @@ Public Class InventorySites
                 ' still moves the count forward.
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
                 ' First search if the record already exists 
-                If gSupportUserDataField Or (gAppendData = "") Then
-                    ' This check runs only when the table keeps user data or gAppendData is empty.
+                If gSupportUserDataField Or (gAppendData = "") Or mRefreshing Then
+                    ' This check runs only when the table keeps user data, gAppendData is empty or
+                    ' a refresh is writing.
                     ' Otherwise every record in this call takes the INSERT branch.
                     _sqlCmd = "SELECT COUNT(*) FROM inventorysite WHERE ListID = @ListID"
                     commandMySQL = New MySqlCommand(_sqlCmd, oConnMySQL)
@@ -1726,8 +1732,9 @@ Public Class InventorySites
                 ' still moves the count forward.
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
                 ' First search if the record already exists 
-                If gSupportUserDataField Or (gAppendData = "") Then
-                    ' This check runs only when the table keeps user data or gAppendData is empty.
+                If gSupportUserDataField Or (gAppendData = "") Or mRefreshing Then
+                    ' This check runs only when the table keeps user data, gAppendData is empty or
+                    ' a refresh is writing.
                     ' Otherwise every record in this call takes the INSERT branch. Oracle uses
                     ' :name placeholders, and the OracleParameter name is given without the colon.
                     _sqlCmd = "SELECT COUNT(*) FROM inventorysite WHERE ListID = :ListID"
