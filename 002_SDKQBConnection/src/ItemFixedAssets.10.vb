@@ -48,9 +48,10 @@ Partial Public Class ItemFixedAssets
                 ' count shown includes the item still being sent.
                 RaiseEvent StatusEvent("Sending to database: ItemFixedAsset")
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
-                ' The existence count runs only when user data fields are supported or gAppendData
-                ' is empty. In every other case no count is taken for this item.
-                If (gSupportUserDataField = True) Or (gAppendData = "") Then
+                ' The existence count runs only when user data fields are supported, gAppendData
+                ' is empty or a refresh is writing. In every other case no count is taken for this
+                ' item.
+                If (gSupportUserDataField = True) Or (gAppendData = "") Or mRefreshing Then
                     ' The count tells whether this asset already has a row, with ListID bound as a
                     ' parameter rather than placed in the text.
                     querystring = "SELECT COUNT(*) FROM itemfixedasset WHERE ListID = :ListID"

@@ -479,9 +479,12 @@ Partial Public Class ItemFixedAssets
                 End If
 
                 ' An empty queue means the reader has not produced the next block yet, so the loop
-                ' checks again without counting anything.
+                ' checks again without counting anything. Once the reader has ended with nothing
+                ' left to write, the loop ends; a reader that stopped before reading every record
+                ' ends the load without the end query.
                 If mItemFixedAssetParsedQueue.Count = 0 Then
                     If Not MultiThread.IsAlive AndAlso mItemFixedAssetParsedQueue.Count = 0 Then
+                        If mRecordCount >= gtotalRecord Then Exit Do
                         glog.LogEntry(gError, "Error Populating ItemFixedAsset Table. QuickBooks reading stopped before all records were received.", gMyName)
                         Return False
                     End If

@@ -178,7 +178,9 @@ Partial Public Class ItemFixedAssets
                 ' table.
                 gtotalRecord = itemFixedAssetList.Count
                 gRecordSent = 0
+                mRefreshing = True
                 SendResponseToDatabase(itemFixedAssetList)
+                mRefreshing = False
 
                 Return True
 

@@ -28,7 +28,7 @@ Partial Public Class ItemFixedAssets
                 ' When this check is skipped, gUpdateCount is not re-queried and keeps its last
                 ' value, which is 0 before any query has run. If no query ever runs, every record
                 ' goes to the insert branch.
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     sqlCheck = "SELECT COUNT(*) FROM itemfixedasset WHERE ListID = @ListID"
                     commandAccess = New OleDbCommand(sqlCheck, oConnAccess)
                     commandAccess.Parameters.AddWithValue("@ListID", sINF.ListID)

@@ -50,7 +50,7 @@ Partial Public Class ItemFixedAssets
 
                 ' The existence check runs only under this condition. Otherwise iCount keeps its
                 ' last value and decides between update and insert.
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     sSQLCountCmd = "SELECT COUNT(*) FROM itemfixedasset WHERE ListID = @ListID"
                     ' oConnSQL must already be open, because SqlCommand does not open its
                     ' connection.

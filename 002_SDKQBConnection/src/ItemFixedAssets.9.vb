@@ -44,9 +44,9 @@ Partial Public Class ItemFixedAssets
                 ' moves it.
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
-                ' The existence check runs only when user data fields are supported or no append
-                ' mode is set.
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                ' The existence check runs only when user data fields are supported, no append
+                ' mode is set or a refresh is writing.
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     'Check if the record already exists in the database.
                     selectSqlstm = "SELECT COUNT(*) FROM itemfixedasset WHERE ListID = @ListID"
                     ' Any count above 0 sends the record to the update branch.

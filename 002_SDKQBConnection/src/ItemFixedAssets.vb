@@ -27,6 +27,8 @@ Partial Public Class ItemFixedAssets
     Public Event CancelEvent()
     Public Event ErrorEvent(_Message As String)
     Private errorList As New List(Of ErrorClass)
+    ' Set while RefreshFromQB writes rows, so the ListID lookup runs even in append mode.
+    Private mRefreshing As Boolean = False
 
     ''' <summary>
     ''' The list is replaced, not cleared, so a list already taken from GetErrorList keeps its
