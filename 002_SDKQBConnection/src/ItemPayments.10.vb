@@ -44,9 +44,9 @@ Partial Public Class ItemPayments
                 RaiseEvent StatusEvent("Sending to database: ItemPayment")
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
-                ' The count query only runs when gSupportUserDataField is True or gAppendData is
-                ' empty.
-                If (gSupportUserDataField = True) Or (gAppendData = "") Then
+                ' The count query only runs when gSupportUserDataField is True, gAppendData is
+                ' empty or a refresh is writing.
+                If (gSupportUserDataField = True) Or (gAppendData = "") Or mRefreshing Then
                     selectCMD = "SELECT COUNT(*) FROM itempayment" & " WHERE ListID = :ListID"
                     commandOracle = New OracleCommand(selectCMD, oConnOracle)
                     commandOracle.Parameters.Add(New OracleParameter("ListID", ip.ListID))

@@ -358,6 +358,7 @@ Partial Public Class ItemPayments
 
                 If mItemPaymentParsedQueue.Count = 0 Then
                     If Not firstQueue.IsAlive AndAlso mItemPaymentParsedQueue.Count = 0 Then
+                        If mRecordCount >= gtotalRecord Then Exit While
                         glog.LogEntry(gError, "Populate Block MultiThreat ItemPayment  Table. QuickBooks fetch ended before all blocks were received.", gMyName, False)
                         Return False
                     End If

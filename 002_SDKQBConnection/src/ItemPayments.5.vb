@@ -53,7 +53,9 @@ Partial Public Class ItemPayments
                 ' Progress counters are reset so RecordEvent counts run against this batch only.
                 gtotalRecord = itemPaymentList.Count
                 gRecordSent = 0
+                mRefreshing = True
                 SendResponseToDatabase(itemPaymentList)
+                mRefreshing = False
                 Return True
             Else
                 ' No matching object means nothing changed since the last run; it is logged as

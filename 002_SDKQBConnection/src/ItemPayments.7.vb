@@ -46,7 +46,7 @@ Partial Public Class ItemPayments
                 RaiseEvent StatusEvent("Sending to database: ItemPayment")
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     CountSql = "SELECT COUNT(*) FROM itempayment" & " WHERE " & "ListID = @ListID"
                     commandAccess = New OleDbCommand(CountSql, oConnAccess)
                     ' A null ListID is sent as an empty string, so the count then matches rows

@@ -34,9 +34,9 @@ Partial Public Class ItemPayments
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
                 'check if the record already exist
-                If gSupportUserDataField Or gAppendData = "" Then
-                    ' The existence check by ListID runs only when gSupportUserDataField is true
-                    ' or gAppendData is empty.
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
+                    ' The existence check by ListID runs only when gSupportUserDataField is true,
+                    ' gAppendData is empty or a refresh is writing.
                     sSql = "SELECT COUNT(*) FROM itempayment WHERE ListID = @ListID"
                     commandSQL = New SqlClient.SqlCommand(sSql, oConnSQL)
                     ' A Nothing ListID is sent as an empty string, so the query still runs.

@@ -42,7 +42,7 @@ Partial Public Class ItemPayments
 
                 ' Both globals are always read here, because Or does not short-circuit. The
                 ' existence query runs only under this condition.
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     sqlquery = "SELECT COUNT(*) FROM itempayment WHERE ListID = @ListID"
                     commandMySQL = New MySqlCommand(sqlquery, oConnMySQL)
                     commandMySQL.Parameters.AddWithValue("@ListID", itemPayment.ListID)

@@ -19,6 +19,8 @@ Partial Public Class ItemPayments
 
     'interface
     Private mRecordCount As Integer = 0
+    ' Set while RefreshFromQB writes rows, so the ListID lookup runs even in append mode.
+    Private mRefreshing As Boolean = False
 
     'used for displays
     Public itemPaymentList As New List(Of ItemPayment)
