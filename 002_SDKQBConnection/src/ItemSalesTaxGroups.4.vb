@@ -281,9 +281,12 @@ Partial Public Class ItemSalesTaxGroups
                Return False
             End If
             ' No parsed block is ready yet, so the loop checks again until the fetch thread
-            ' enqueues one or ends.
+            ' enqueues one or ends. Once it has ended with nothing left to write, the loop ends;
+            ' a fetch that failed before reading every record ends the load without the end query.
             If mItemSalesTaxGroupParsedQueue.Count = 0 Then
                If Not GetRecordsFromQbThread.IsAlive AndAlso mItemSalesTaxGroupParsedQueue.Count = 0 Then
+                  If mRecordCount >= gtotalRecord Then Exit Do
+                  glog.LogEntry(gError, "Populate Block MultiThreat ItemSalesTaxGroup  Table. Reader stopped before all records were read.", gMyName, False)
                   Return False
                End If
                Thread.Sleep(100)

@@ -69,7 +69,9 @@ Partial Public Class ItemSalesTaxGroups
                 gtotalRecord = itemSalesTaxGroupList.Count
                 gRecordSent = 0
 
+                mRefreshing = True
                 SendResponseToDatabase(itemSalesTaxGroupList)
+                mRefreshing = False
 
                 Return True
             ElseIf gStatusMessage = "A query request did not find a matching object in QuickBooks" Then

@@ -180,7 +180,7 @@ Partial Public Class ItemSalesTaxGroups
                 ' The existence check runs only when one of these conditions holds. Otherwise
                 ' recordNumber keeps the value from the previous record, or 0 for the first, which
                 ' sends that record to INSERT.
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     InsertCommand = "SELECT COUNT(*) FROM " & TableNameDB & " WHERE ListID = @ListID"
                     ' OleDb parameters bind by position, not by name. In every command below, the
                     ' AddWithValue calls must stay in the same order as their placeholders in the

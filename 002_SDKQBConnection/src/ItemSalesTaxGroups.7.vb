@@ -36,7 +36,7 @@ Partial Public Class ItemSalesTaxGroups
                     RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
                     ' The existence check runs only in these modes. Otherwise nothing refreshes
                     ' myCount here.
-                    If gSupportUserDataField Or gAppendData = "" Then
+                    If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                         'Query db to see if record exist
                         sqlcmdSub2 = "SELECT COUNT(*) FROM itemsalestaxgroup WHERE ListID = @ListID"
                         commandSQL = New SqlCommand(sqlcmdSub2, oConnSQL)

@@ -39,7 +39,7 @@ Partial Public Class ItemSalesTaxGroups
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
                 ' With the check skipped, no count is taken and the branch below follows RecCount.
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     objectMySQLCmd = "SELECT COUNT(*) FROM " & TableNameDB & " WHERE ListID = @ListID"
                     commandMySQL = New MySqlCommand(objectMySQLCmd, oConnMySQL)
                     commandMySQL.Parameters.AddWithValue("@ListID", _itemSalesTaxGroup.ListID)

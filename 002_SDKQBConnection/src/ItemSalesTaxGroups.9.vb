@@ -28,10 +28,10 @@ Partial Public Class ItemSalesTaxGroups
                     SQLcmd = ""
                     RaiseEvent StatusEvent("Sending to database: ItemSalesTaxGroup")
                     RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
-                    ' The existence check runs only when user data fields are supported or nothing
-                    ' is being appended. Count starts at 0, so when the check is skipped on the
+                    ' The existence check runs only when user data fields are supported, nothing
+                    ' is being appended or a refresh is writing. Count starts at 0, so when the check is skipped on the
                     ' first record, that record is inserted.
-                    If gSupportUserDataField = True Or gAppendData = "" Then
+                    If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                         'check if there is a record
                         Query = "SELECT COUNT(*) FROM itemsalestaxgroup WHERE ListID = :ListID"
                         commandOracle = New Oracle.ManagedDataAccess.Client.OracleCommand(Query, oConnOracle)

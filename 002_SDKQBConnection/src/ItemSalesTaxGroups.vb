@@ -18,6 +18,8 @@ Partial Public Class ItemSalesTaxGroups
     ''' The name used in qbXML request and response tags.
     ''' </summary>
     Public Const TableNameQB As String = "ItemSalesTaxGroup"
+    ' Set while RefreshFromQB writes rows, so the existence lookup runs whatever gAppendData holds.
+    Private mRefreshing As Boolean = False
     ''' <summary>
     ''' The lower-case name of the matching database table.
     ''' </summary>
