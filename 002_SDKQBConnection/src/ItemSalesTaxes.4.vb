@@ -590,7 +590,9 @@ Partial Public Class ItemSalesTaxes
                 gRecordSent = 0
 
                 'Send all the records to the database
+                mRefreshing = True
                 SendResponseToDatabase(itemSalesTaxList)
+                mRefreshing = False
 
                 ' A refresh writes only the changed records. There is no table clear and no
                 ' AppendStartQuery or AppendEndQuery pair.

@@ -39,7 +39,7 @@ Partial Public Class ItemSalesTaxes
                 RaiseEvent StatusEvent("Sending to database: " & TableNameQB)
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     sSQL = "SELECT COUNT(*) FROM " & TableNameDB & " WHERE ListID = @ListID"
                     commandAccess = New OleDbCommand(sSQL, oConnAccess)
                     ' If(so.ListID, "") makes sure the lookup always binds a string. A record with

@@ -60,10 +60,10 @@ Partial Public Class ItemSalesTaxes
                 RaiseEvent StatusEvent("Sending to database: ItemSalesTax")
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
-                ' The existence check runs only when gSupportUserDataField is set or gAppendData
-                ' is empty. When it is skipped, lCount keeps the previous item's result, or 0
+                ' The existence check runs only when gSupportUserDataField is set, gAppendData
+                ' is empty or a refresh is writing. When it is skipped, lCount keeps the previous item's result, or 0
                 ' before any check. If it is skipped for every item, each item is inserted.
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     lSQLCmd = "SELECT COUNT(*) FROM " & TableNameDB & " WHERE ListID = @ListID"
                     commandSQL = New SqlCommand(lSQLCmd, oConnSQL)
                     ' A null ListID is looked up as an empty string.

@@ -37,7 +37,7 @@ Partial Public Class ItemSalesTaxes
                 RaiseEvent StatusEvent("Sending to database: " & TableNameQB)
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
                 'Look for existing record if not sending as log or updating just this item
-                If gSupportUserDataField Or (gAppendData = "") Then
+                If gSupportUserDataField Or (gAppendData = "") Or mRefreshing Then
                     querystringCount = "SELECT COUNT(*) FROM " & TableNameDB & " WHERE ListID = @ListID"
                     commandMySQL = New MySqlCommand(querystringCount, oConnMySQL)
                     commandMySQL.Parameters.AddWithValue("@ListID", itemSalesTax.ListID)

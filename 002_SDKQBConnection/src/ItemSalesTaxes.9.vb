@@ -50,7 +50,7 @@ Partial Public Class ItemSalesTaxes
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
                 'check to see it record is already on database
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     mySQL = "SELECT COUNT(*) FROM itemsalestax WHERE ListID = :ListID"
                     commandOracle = New OracleCommand(mySQL, oConnOracle)
                     commandOracle.Parameters.Add(New OracleParameter("ListID", itemSalesTax.ListID))

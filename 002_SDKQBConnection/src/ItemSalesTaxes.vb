@@ -6,6 +6,8 @@ Partial Public Class ItemSalesTaxes
     Public StatusSeverity As String = ""
     Public StatusMessage As String = ""
     Public Const TableNameQB As String = "ItemSalesTax"
+    ' Set while RefreshFromQB writes rows, so the existence lookup runs whatever gAppendData holds.
+    Private mRefreshing As Boolean = False
     Public Const TableNameDB As String = "itemsalestax"
     Public Const EnumTableName As qbTableName = qbTableName.ItemSalesTax
     Public Const InsertAllows As Boolean = True
