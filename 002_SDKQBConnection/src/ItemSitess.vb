@@ -18,6 +18,8 @@ Public Class ItemSitess
 
     'Database and QuickBooks name
     Public Const TableNameQB As String = "ItemSites"
+    ' Set while RefreshFromQB writes rows, so the existence lookup runs whatever gAppendData holds.
+    Private mRefreshing As Boolean = False
 
     ''' <summary>
     ''' The SQL text in the populate routines spells itemsites literally. This constant only
@@ -717,7 +719,9 @@ Public Class ItemSitess
                 ' Progress totals use the parsed count.
                 gtotalRecord = itemSitesList.Count
                 gRecordSent = 0
+                mRefreshing = True
                 Call SendResponseToDatabase(itemSitesList)
+                mRefreshing = False
 
                 Return True
 
@@ -803,7 +807,7 @@ Public Class ItemSitess
                 'Count record count. 
                 '1. If true update records. 
                 '2. If not then add records.
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     sql = "SELECT COUNT(*) FROM itemsites WHERE ListID = @ListID"
                     commandAccess = New OleDb.OleDbCommand(sql, oConnAccess)
                     ' A Nothing ListID is sent as an empty string. The count then matches no
@@ -811,6 +815,7 @@ Public Class ItemSitess
                     ' the INSERT branch.
                     commandAccess.Parameters.AddWithValue("@ListID", If(itemSites.ListID, ""))
                     CountRecords = commandAccess.ExecuteScalar
+                    commandAccess.Dispose()
                 End If
 
                 ' CountRecords is an Object, so this is a late-bound comparison. It accepts
@@ -1154,6 +1159,7 @@ Public Class ItemSitess
             Catch ex As Exception
                 ' The log line carries the SQL text with its placeholders, not the parameter
                 ' values.
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
                 glog.LogEntry(gError, "Error Populating Access db. ListID:" & itemSites.ListID & ". " & sqlUpdate & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating Access", ex.Message, itemSites.ListID, Nothing)
             End Try
@@ -1215,6 +1221,7 @@ Public Class ItemSitess
                 commandAccess.Dispose()
 
             Catch ex As Exception
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
                 glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & itemSites.ListID & ". " & sqlUpdate & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating MySQL server db", ex.Message, itemSites.ListID, Nothing)
             End Try
@@ -1253,11 +1260,12 @@ Public Class ItemSitess
                 'Count record count. 
                 '1. If true update records. 
                 '2. If not then add records.
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     sql = "SELECT COUNT(*) FROM itemsites WHERE ListID = @ListID"
                     commandSQL = New SqlClient.SqlCommand(sql, oConnSQL)
                     commandSQL.Parameters.AddWithValue("@ListID", If(itemSites.ListID, ""))
                     CountRecords = commandSQL.ExecuteScalar
+                    commandSQL.Dispose()
                 End If
 
                 ' SqlClient returns COUNT(*) as an Int32, which the late-bound comparison accepts.
@@ -1580,6 +1588,7 @@ Public Class ItemSitess
                 End If
 
             Catch ex As Exception
+                If commandSQL IsNot Nothing Then commandSQL.Dispose()
                 glog.LogEntry(gError, "Error Populating Sql server db. ListID:" & itemSites.ListID & ". " & sqlUpdate & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating Sql server db", ex.Message, itemSites.ListID, Nothing)
             End Try
@@ -1634,6 +1643,7 @@ Public Class ItemSitess
                 commandSQL.Dispose()
 
             Catch ex As Exception
+                If commandSQL IsNot Nothing Then commandSQL.Dispose()
                 glog.LogEntry(gError, "Error Populating Sql server db. ListID:" & itemSites.ListID & ". " & sqlUpdate & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating Sql server db", ex.Message, itemSites.ListID, Nothing)
             End Try
@@ -1671,11 +1681,12 @@ Public Class ItemSitess
                 'Count record count. 
                 '1. If true update records. 
                 '2. If not then add records.
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     sql = "SELECT COUNT(*) FROM itemsites WHERE ListID = @ListID"
                     commandMySQL = New MySqlClient.MySqlCommand(sql, oConnMySQL)
                     commandMySQL.Parameters.AddWithValue("@ListID", If(itemSites.ListID, ""))
                     CountRecords = commandMySQL.ExecuteScalar
+                    commandMySQL.Dispose()
                 End If
 
                 ' MySql.Data returns COUNT(*) as a 64-bit integer, which the late-bound comparison
@@ -1999,6 +2010,7 @@ Public Class ItemSitess
                 End If
 
             Catch ex As Exception
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & itemSites.ListID & ". " & sqlUpdate & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating MySQL server db", ex.Message, itemSites.ListID, Nothing)
             End Try
@@ -2053,6 +2065,7 @@ Public Class ItemSitess
                 commandMySQL.Dispose()
 
             Catch ex As Exception
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & itemSites.ListID & ". " & sqlUpdate & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating MySQL server db", ex.Message, itemSites.ListID, Nothing)
             End Try
@@ -2092,13 +2105,14 @@ Public Class ItemSitess
                 'Count record count. 
                 '1. If true update records. 
                 '2. If not then add records.
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     sql = "SELECT COUNT(*) FROM itemsites WHERE ListID = :ListID"
                     commandOracle = New Oracle.ManagedDataAccess.Client.OracleCommand(sql, oConnOracle)
                     commandOracle.Parameters.Add(New OracleParameter("ListID", If(itemSites.ListID, "")))
                     ' Oracle returns COUNT(*) as a NUMBER, which arrives as a Decimal; the
                     ' late-bound comparison accepts it.
                     CountRecords = commandOracle.ExecuteScalar
+                    commandOracle.Dispose()
                 End If
 
                 If CountRecords > 0 Then
@@ -2429,6 +2443,7 @@ Public Class ItemSitess
                 End If
 
             Catch ex As Exception
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
                 glog.LogEntry(gError, "Error Populating Oracle  db. ListID:" & itemSites.ListID & ". " & sqlUpdate & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating Oracle  db", ex.Message, itemSites.ListID, Nothing)
             End Try
@@ -2485,6 +2500,7 @@ Public Class ItemSitess
                 commandOracle.Dispose()
 
             Catch ex As Exception
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
                 glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & itemSites.ListID & ". " & sqlUpdate & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating MySQL server db", ex.Message, itemSites.ListID, Nothing)
             End Try
