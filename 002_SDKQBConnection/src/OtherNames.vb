@@ -20,6 +20,8 @@ Public Class OtherNames
   Public otherNameListToUpd As New List(Of OtherName)
 
   Public Const TableNameQB As String = "OtherName"
+  ' Set while RefreshFromQB writes rows, so the existence lookup runs whatever gAppendData holds.
+  Private mRefreshing As Boolean = False
   Public Const TableNameDB As String = "othername"
 
   Public Const EnumTableName As qbTableName = 21
@@ -271,7 +273,9 @@ Public Class OtherNames
 
         ' No table reset happens here. Each changed record updates its row if the ListID exists,
         ' or is inserted otherwise.
+        mRefreshing = True
         SendResponseToDatabase()
+        mRefreshing = False
 
         Return True
       End If
@@ -744,11 +748,12 @@ TOP:
         ' The row count by ListID runs only when this condition holds. The condition cannot change
         ' inside the loop, so when it is false ret0 stays at its initial 0 and every record is
         ' inserted.
-        If (gSupportUserDataField Or gAppendData = "") Then
+        If (gSupportUserDataField Or gAppendData = "" Or mRefreshing) Then
           tempQuery = "SELECT COUNT(*) FROM othername" & " WHERE ListID = @ListID"
           commandAccess = New Data.OleDb.OleDbCommand(tempQuery, oConnAccess)
           commandAccess.Parameters.AddWithValue("@ListID", otherName.ListID)
           ret0 = commandAccess.ExecuteScalar
+          commandAccess.Dispose()
         End If
 
 
@@ -1195,6 +1200,7 @@ TOP:
       Catch ex As Exception
         ' The log includes the statement text built so far, which helps match a failure to the
         ' columns sent.
+        If commandAccess IsNot Nothing Then commandAccess.Dispose()
         glog.LogEntry(gError, "Error Populating Access db. ListID:" & otherName.ListID & ". " & tempQuery2 & " " & ex.Message, gMyName, False)
         NewError(TableNameQB, "Populating Access", ex.Message, otherName.ListID, Nothing)
       End Try
@@ -1227,11 +1233,12 @@ TOP:
 
         ' Same rule as AccessPopulate: when the condition is false, no count is taken and every
         ' record goes down the INSERT branch.
-        If (gSupportUserDataField Or gAppendData = "") Then
+        If (gSupportUserDataField Or gAppendData = "" Or mRefreshing) Then
           tempQuery = "SELECT COUNT(*) FROM othername" & " WHERE ListID = @ListID"
           commandSQL = New SqlClient.SqlCommand(tempQuery, oConnSQL)
           commandSQL.Parameters.AddWithValue("@ListID", otherName.ListID)
           ret0 = commandSQL.ExecuteScalar
+          commandSQL.Dispose()
         End If
 
 
@@ -1658,6 +1665,7 @@ TOP:
         End If
 
       Catch ex As Exception
+        If commandSQL IsNot Nothing Then commandSQL.Dispose()
         glog.LogEntry(gError, "Error Populating Sql server db. ListID:" & otherName.ListID & ". " & tempQuery2 & " " & ex.Message, gMyName, False)
         NewError(TableNameQB, "Populating Sql server db", ex.Message, otherName.ListID, Nothing)
       End Try
@@ -1690,11 +1698,12 @@ TOP:
 
         ' Same rule as AccessPopulate: when the condition is false, ret0 stays 0 and every record
         ' is inserted.
-        If (gSupportUserDataField Or gAppendData = "") Then
+        If (gSupportUserDataField Or gAppendData = "" Or mRefreshing) Then
           tempQuery = "SELECT COUNT(*) FROM othername" & " WHERE ListID = @ListID"
           commandMySQL = New MySql.Data.MySqlClient.MySqlCommand(tempQuery, oConnMySQL)
           commandMySQL.Parameters.AddWithValue("@ListID", otherName.ListID)
           ret0 = commandMySQL.ExecuteScalar()
+          commandMySQL.Dispose()
         End If
 
 
@@ -2121,6 +2130,7 @@ TOP:
         End If
 
       Catch ex As Exception
+        If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
         glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & otherName.ListID & ". " & tempQuery2 & " " & ex.Message, gMyName, False)
         NewError(TableNameQB, "Populating MySQL server db", ex.Message, otherName.ListID, Nothing)
       End Try
@@ -2154,11 +2164,12 @@ TOP:
         ' Same rule as AccessPopulate: when the condition is false, ret0 stays 0 and every record
         ' is inserted. The placeholder is written :ListID, while the parameter name is given
         ' without the colon.
-        If (gSupportUserDataField Or gAppendData = "") Then
+        If (gSupportUserDataField Or gAppendData = "" Or mRefreshing) Then
           tempQuery = "SELECT COUNT(*) FROM othername" & " WHERE ListID = :ListID"
           commandOracle = New Oracle.ManagedDataAccess.Client.OracleCommand(tempQuery, oConnOracle)
           commandOracle.Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("ListID", otherName.ListID))
           ret0 = commandOracle.ExecuteScalar()
+          commandOracle.Dispose()
         End If
 
 
@@ -2593,6 +2604,7 @@ TOP:
         End If
 
       Catch ex As Exception
+        If commandOracle IsNot Nothing Then commandOracle.Dispose()
         glog.LogEntry(gError, "Error Populating Oracle  db. ListID:" & otherName.ListID & ". " & tempQuery2 & " " & ex.Message, gMyName, False)
         NewError(TableNameQB, "Populating Oracle  db", ex.Message, otherName.ListID, Nothing)
       End Try
