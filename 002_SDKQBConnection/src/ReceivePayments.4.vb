@@ -37,9 +37,9 @@ Partial Public Class ReceivePayments
                 tSQL = ""
                 RaiseEvent StatusEvent("Sending to database: ReceivePayment")
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
-                ' The existence check runs only when gSupportUserDataField is True or gAppendData
-                ' is empty. Otherwise no count query is made for this payment.
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                ' The existence check runs only when gSupportUserDataField is True, gAppendData
+                ' is empty or a refresh is writing. Otherwise no count query is made for this payment.
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     'check to see if the record is there
                     tSQL1 = "SELECT COUNT(*) FROM receivepayment WHERE TxnID = @TxnID"
                     ' The command is the shared commandAccess field, replaced for each statement.

@@ -40,7 +40,7 @@ Partial Public Class ReceivePayments
                 RaiseEvent StatusEvent("Sending to database: ReceivePayment")
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     strSQLExists = "SELECT COUNT(*) FROM receivepayment WHERE TxnID = @TxnID"
                     commandSQL = New SqlClient.SqlCommand(strSQLExists, oConnSQL)
                     commandSQL.Parameters.AddWithValue("@TxnID", oReceivePayment.TxnID)

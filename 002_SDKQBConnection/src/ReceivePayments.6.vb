@@ -39,10 +39,10 @@ Partial Public Class ReceivePayments
                 sSQLcmdMySQL = ""
                 RaiseEvent StatusEvent("Sending to database: ReceivePayment")
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
-                ' The existence check runs only when one of these two settings holds. When neither
+                ' The existence check runs only when one of these two settings holds or a refresh is writing. When none
                 ' holds, the count is never queried in this method and stays at its initial 0, so
                 ' every payment goes down the insert path.
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     '     mySQL part
                     'Check for existing record in DB by using the Count of TxnID values that matches ours
                     sSQLcmdMySQL1 = "SELECT COUNT(*) FROM receivepayment WHERE TxnID = @TxnID"

@@ -57,9 +57,9 @@ Partial Public Class ReceivePayments
                     RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
                     'Check if record already exist
-                    If gSupportUserDataField Or gAppendData = "" Then
-                        ' The existence check runs only when gSupportUserDataField is set or
-                        ' gAppendData is empty. VB's Or evaluates both sides.
+                    If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
+                        ' The existence check runs only when gSupportUserDataField is set,
+                        ' gAppendData is empty or a refresh is writing. VB's Or evaluates both sides.
                         sqlTable = "SELECT COUNT(*) FROM receivepayment WHERE TxnID = :TxnID"
                         commandOracle = New Oracle.ManagedDataAccess.Client.OracleCommand(sqlTable, oConnOracle)
                         ' A Nothing TxnID is sent as an empty string. Oracle treats the empty

@@ -15,6 +15,8 @@ Partial Public Class ReceivePayments
     ''' database table it is copied into.
     ''' </summary>
     Public Const TableNameQB As String = "ReceivePayment"
+    ' Set while RefreshFromQB writes rows, so the existence lookup runs whatever gAppendData holds.
+    Private mRefreshing As Boolean = False
     Public Const TableNameDB As String = "receivepayment"
     Public Const EnumTableName As qbTableName = qbTableName.ReceivePayment
     Public Const InsertAllows As Boolean = True ' Do we allow inserts
@@ -601,7 +603,9 @@ Partial Public Class ReceivePayments
                 gtotalRecord = receivePaymentList.Count
                 gRecordSent = 0
                 ' Send parsed response to  the database
+                mRefreshing = True
                 SendResponseToDatabase(receivePaymentList)
+                mRefreshing = False
 
                 Return True
 
