@@ -19,6 +19,8 @@ Public Class SalesTaxPaymentChecks
     ''' side uses the lowercase TableNameDB.
     ''' </summary>
     Public Const TableNameQB As String = "SalesTaxPaymentCheck"
+    ' Set while RefreshFromQB writes rows, so the existence lookup runs whatever gAppendData holds.
+    Private mRefreshing As Boolean = False
     Public Const TableNameDB As String = "salestaxpaymentcheck"
     Public Const EnumTableName As qbTableName = qbTableName.qbSalesTaxPaymentCheck
     Public Const InsertAllows As Boolean = True
@@ -558,7 +560,9 @@ Public Class SalesTaxPaymentChecks
                 gtotalRecord = salesTaxPaymentCheckList.Count
                 gRecordSent = 0
                 'Send records to database
+                mRefreshing = True
                 SendResponseToDatabase(salesTaxPaymentCheckList)
+                mRefreshing = False
                 Return True
             End If
             ' Two forms of the no-match message are accepted. Both mean nothing changed since
@@ -1059,7 +1063,7 @@ Public Class SalesTaxPaymentChecks
         Dim strSqlFields As String = ""
         Dim strSqlValues As String = ""
         ' Declared outside the loop and set only when the existence lookup runs. When
-        ' gSupportUserDataField is False and gAppendData is not empty, it stays 0 and every
+        ' gSupportUserDataField is False, gAppendData is not empty and no refresh is writing, it stays 0 and every
         ' record is inserted without a lookup.
         Dim mExist As Object = 0
 
@@ -1073,13 +1077,14 @@ Public Class SalesTaxPaymentChecks
                 strSql2 = ""
                 RaiseEvent StatusEvent("Sending to database: SalesTaxPaymentCheck")
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
-                ' The lookup runs when user data is kept or when gAppendData is empty. In
+                ' The lookup runs when user data is kept, when gAppendData is empty or during a refresh. In
                 ' those cases an existing TxnID leads to an UPDATE instead of a second row.
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     strSql = "SELECT COUNT(*) FROM salestaxpaymentcheck WHERE TxnID = @TxnID"
                     commandAccess = New OleDbCommand(strSql, oConnAccess)
                     commandAccess.Parameters.AddWithValue("@TxnID", If(salesTaxPaymentCheck.TxnID, ""))
                     mExist = commandAccess.ExecuteScalar
+                    commandAccess.Dispose()
                 End If
                 ' mExist is an Object, so this comparison is late-bound and accepts whichever
                 ' numeric type the provider returns for COUNT(*).
@@ -1415,6 +1420,7 @@ Public Class SalesTaxPaymentChecks
                     gRowsAdded += 1
                 End If
             Catch ex As Exception
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
                 glog.LogEntry(gError, "Error Populating Access db. TxnID:" & salesTaxPaymentCheck.TxnID & ". " & strSql2 & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating Access", ex.Message, salesTaxPaymentCheck.TxnID)
             End Try
@@ -1503,6 +1509,7 @@ Public Class SalesTaxPaymentChecks
                             commandAccess.Dispose()
                         Next
                     Catch ex As Exception
+                        If commandAccess IsNot Nothing Then commandAccess.Dispose()
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" & salesTaxPaymentCheck.TxnID & ". " & strSql2 & " " & ex.Message, gMyName)
                         NewError(TableNameQB, "Populating Access", ex.Message, salesTaxPaymentCheck.TxnID)
                     End Try
@@ -1536,13 +1543,14 @@ Public Class SalesTaxPaymentChecks
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
                 ' Same existence rule as the Access writer: without the lookup, mExist stays 0
                 ' and every record is inserted.
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     strSql = "SELECT COUNT(*) FROM salestaxpaymentcheck WHERE TxnID = @TxnID"
                     commandSQL = New SqlCommand(strSql, oConnSQL)
                     ' A Nothing TxnID is sent as an empty string, so the parameter always has
                     ' a value.
                     commandSQL.Parameters.AddWithValue("@TxnID", If(salesTaxPaymentCheck.TxnID, ""))
                     mExist = commandSQL.ExecuteScalar
+                    commandSQL.Dispose()
                 End If
                 If mExist > 0 Then
                     strSql2 = "UPDATE salestaxpaymentcheck Set "
@@ -1857,6 +1865,7 @@ Public Class SalesTaxPaymentChecks
                     gRowsAdded += 1
                 End If
             Catch ex As Exception
+                If commandSQL IsNot Nothing Then commandSQL.Dispose()
                 glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & salesTaxPaymentCheck.TxnID & ". " & strSql2 & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating Sql server db", ex.Message, salesTaxPaymentCheck.TxnID)
             End Try
@@ -1936,6 +1945,7 @@ Public Class SalesTaxPaymentChecks
                             commandSQL.Dispose()
                         Next
                     Catch ex As Exception
+                        If commandSQL IsNot Nothing Then commandSQL.Dispose()
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & salesTaxPaymentCheck.TxnID & ". " & strSql2 & " " & ex.Message, gMyName)
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, salesTaxPaymentCheck.TxnID)
                     End Try
@@ -1967,13 +1977,14 @@ Public Class SalesTaxPaymentChecks
                 strSql2 = ""
                 RaiseEvent StatusEvent("Sending to database: SalesTaxPaymentCheck")
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     strSql = "SELECT COUNT(*) FROM salestaxpaymentcheck WHERE TxnID = @TxnID"
                     commandMySQL = New MySqlCommand(strSql, oConnMySQL)
                     commandMySQL.Parameters.AddWithValue("@TxnID", If(salesTaxPaymentCheck.TxnID, ""))
                     ' MySQL returns COUNT(*) as a 64-bit integer, which the late-bound
                     ' comparison below handles like the other providers' types.
                     mExist = commandMySQL.ExecuteScalar
+                    commandMySQL.Dispose()
                 End If
                 If mExist > 0 Then
                     strSql2 = "UPDATE salestaxpaymentcheck Set "
@@ -2287,6 +2298,7 @@ Public Class SalesTaxPaymentChecks
                     gRowsAdded += 1
                 End If
             Catch ex As Exception
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & salesTaxPaymentCheck.TxnID & ". " & strSql2 & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating MySQL server db", ex.Message, salesTaxPaymentCheck.TxnID)
             End Try
@@ -2364,6 +2376,7 @@ Public Class SalesTaxPaymentChecks
                             commandMySQL.Dispose()
                         Next
                     Catch ex As Exception
+                        If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & salesTaxPaymentCheck.TxnID & ". " & strSql2 & " " & ex.Message, gMyName)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, salesTaxPaymentCheck.TxnID)
                     End Try
@@ -2395,7 +2408,7 @@ Public Class SalesTaxPaymentChecks
                 strSql2 = ""
                 RaiseEvent StatusEvent("Sending to database: SalesTaxPaymentCheck")
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     strSql = "SELECT COUNT(*) FROM salestaxpaymentcheck WHERE TxnID = :TxnID"
                     commandOracle = New OracleCommand(strSql, oConnOracle)
                     ' The parameter name has no colon; the colon appears only in the SQL text.
@@ -2403,6 +2416,7 @@ Public Class SalesTaxPaymentChecks
                     ' Oracle returns COUNT(*) as a decimal number, and the late-bound
                     ' comparison below accepts it as it does the other providers' types.
                     mExist = commandOracle.ExecuteScalar
+                    commandOracle.Dispose()
                 End If
                 If mExist > 0 Then
                     strSql2 = "UPDATE salestaxpaymentcheck Set "
@@ -2722,6 +2736,7 @@ Public Class SalesTaxPaymentChecks
                     gRowsAdded += 1
                 End If
             Catch ex As Exception
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
                 glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & salesTaxPaymentCheck.TxnID & ". " & strSql2 & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating Oracle  db", ex.Message, salesTaxPaymentCheck.TxnID)
             End Try
@@ -2803,6 +2818,7 @@ Public Class SalesTaxPaymentChecks
                             commandOracle.Dispose()
                         Next
                     Catch ex As Exception
+                        If commandOracle IsNot Nothing Then commandOracle.Dispose()
                         glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & salesTaxPaymentCheck.TxnID & ". " & strSql2 & " " & ex.Message, gMyName)
                         NewError(TableNameQB, "Populating Oracle  db", ex.Message, salesTaxPaymentCheck.TxnID)
                     End Try
