@@ -152,7 +152,9 @@ Partial Public Class TimeTrackings
                 gtotalRecord = timeTrackingList.Count
                 gRecordSent = 0
 
+                mRefreshing = True
                 SendResponseToDatabase(timeTrackingList)
+                mRefreshing = False
                 Return True
 
             ElseIf gStatusMessage = "A query request did not find a matching object in QuickBooks" Then

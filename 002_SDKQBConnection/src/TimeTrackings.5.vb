@@ -42,9 +42,9 @@ Partial Public Class TimeTrackings
                     RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
                 End If
 
-                ' The existence lookup runs only when gSupportUserDataField is set or gAppendData
-                ' is empty.
-                If gSupportUserDataField Or gAppendData = "" Then
+                ' The existence lookup runs only when gSupportUserDataField is set, gAppendData
+                ' is empty or a refresh is writing.
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     vSQLString = "SELECT COUNT(*) FROM timetracking WHERE TxnID = @TxnID"
                     commandAccess = New OleDbCommand(vSQLString, Module_SDKCore.oConnAccess)
                     ' A Nothing TxnID is looked up as empty text.

@@ -35,7 +35,7 @@ Partial Public Class TimeTrackings
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
                 'check if doesnot exist & update
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
 
                     mySQL = "SELECT COUNT(*) FROM timetracking WHERE TxnID = @TxnID"
                     commandSQL = New SqlCommand(mySQL, oConnSQL)

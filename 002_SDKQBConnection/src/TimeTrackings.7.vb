@@ -37,10 +37,10 @@ Partial Public Class TimeTrackings
                 RaiseEvent StatusEvent("Sending to database: " & TableNameQB)
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
-                ' The existence check runs only when user data is supported or nothing is being
-                ' appended. Otherwise no SELECT is issued and the branch below relies on the count
+                ' The existence check runs only when user data is supported, nothing is being
+                ' appended or a refresh is writing. Otherwise no SELECT is issued and the branch below relies on the count
                 ' left from earlier.
-                If gSupportUserDataField = True Or gAppendData = "" Then 'support UserData
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then 'support UserData
                     commandText = "SELECT COUNT(*) FROM timetracking WHERE TxnID = @TxnID"
                     commandMySQL = New MySqlCommand(commandText, oConnMySQL)
                     commandMySQL.Parameters.AddWithValue("@TxnID", _timeTracking.TxnID)

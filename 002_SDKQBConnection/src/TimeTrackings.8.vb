@@ -39,10 +39,10 @@ Partial Public Class TimeTrackings
                 RaiseEvent StatusEvent("Sending to database: TimeTracking")
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
-                ' The existence check runs only when user data fields are supported or no append
-                ' mode is set. Otherwise the choice between update and insert rests on the
+                ' The existence check runs only when user data fields are supported, no append
+                ' mode is set or a refresh is writing. Otherwise the choice between update and insert rests on the
                 ' previous value of flagIfExist.
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     ssqlSel = "SELECT COUNT(*) FROM timetracking WHERE TxnID = :TxnID"
                     commandOracle = New OracleCommand(ssqlSel, oConnOracle)
                     commandOracle.Parameters.Add(New OracleParameter("TxnID", objRet.TxnID))
