@@ -293,7 +293,9 @@ Partial Public Class Transactions
                 ' Progress counters are reset to the size of the refresh set, not the full table.
                 gtotalRecord = transactionList.Count
                 gRecordSent = 0
+                mRefreshing = True
                 Call SendResponseToDatabase(transactionList)
+                mRefreshing = False
                 Return True
             ElseIf gStatusMessage = "A query request did not find a matching object in QuickBooks" Then
                 glog.LogEntry(gInfo, "Transaction table records haven't changed since the last populate or refresh ran to the database.", gMyName, False)

@@ -36,7 +36,7 @@ Partial Public Class Transactions
                 RaiseEvent StatusEvent("Sending to database: Transaction")
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     strSQL = "SELECT COUNT(*) " &
                         "FROM [transaction] " &
                         "WHERE TxnID = @TxnID"
@@ -339,7 +339,7 @@ Partial Public Class Transactions
                 RaiseEvent StatusEvent("Sending to database: Transaction")
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     strSQL = "SELECT COUNT(*) " &
                     "FROM [transaction] " &
                     "WHERE TxnID = @TxnID"

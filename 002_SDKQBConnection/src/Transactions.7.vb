@@ -29,9 +29,9 @@ Partial Public Class Transactions
         RaiseEvent StatusEvent("Sending to database: Transaction")
         RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
-        ' When gSupportUserDataField is false and gAppendData is not empty, no existence query
-        ' runs for this record.
-        If gSupportUserDataField Or gAppendData = "" Then
+        ' When gSupportUserDataField is false, gAppendData is not empty and no refresh is writing,
+        ' no existence query runs for this record.
+        If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
           sSQLCmd = "SELECT COUNT(*) FROM `transaction` WHERE TxnID = @TxnID"
           commandMySQL = New MySql.Data.MySqlClient.MySqlCommand(sSQLCmd, oConnMySQL)
           commandMySQL.Parameters.AddWithValue("@TxnID", oTransaction.TxnID)

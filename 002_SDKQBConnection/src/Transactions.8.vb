@@ -42,9 +42,9 @@ Partial Public Class Transactions
                 ' update the progress bar
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
-                ' The existence check runs only when gSupportUserDataField is set or gAppendData
-                ' is empty. Otherwise no SELECT is issued for this record.
-                If gSupportUserDataField Or gAppendData = "" Then
+                ' The existence check runs only when gSupportUserDataField is set, gAppendData
+                ' is empty or a refresh is writing. Otherwise no SELECT is issued for this record.
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     Query = "SELECT COUNT(*) FROM transaction " &
                                 "WHERE TxnID = :TxnID"
 

@@ -19,6 +19,8 @@ Partial Public Class Transactions
     Public Const FullPopulate As Boolean = True ' QODBC doesn't return all but only the main roots (1st level elements)
 
     Dim mRecordCount As Integer = 0
+    ' Set while RefreshFromQB writes rows, so the TxnID lookup runs whatever gAppendData holds.
+    Private mRefreshing As Boolean = False
 
     Public StatusCode As String = ""
     Public StatusSeverity As String = ""
