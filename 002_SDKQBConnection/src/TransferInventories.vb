@@ -31,6 +31,8 @@ Public Class TransferInventories
 
     'Only for this child
     Private mRecordCount As Integer = 0
+    ' Set while RefreshFromQB writes rows, so the TxnID lookup runs whatever gAppendData holds.
+    Private mRefreshing As Boolean = False
     ''' <summary>
     ''' Raw responses and parsed blocks used only by PopulateBlockMultiThreat and its worker thread:
     ''' the worker enqueues parsed blocks and the main loop dequeues them.
@@ -557,8 +559,10 @@ Public Class TransferInventories
                 gRecordSent = 0
 
                 'fill the database
+                mRefreshing = True
                 ' ReSharper disable once UnusedVariable
                 SendResponseToDatabase(transferInventoryList) 'This method is mandatory
+                mRefreshing = False
                 Return True 'This is mandatory
 
             ElseIf gStatusMessage = "A query request did not find a matching object in QuickBooks" Then 'This if statement is mandatory
@@ -1076,18 +1080,19 @@ Public Class TransferInventories
 
                 RaiseEvent StatusEvent("Sending to database: TransferInventory")
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
-                ' The existence lookup runs only when the user-data field is supported or
-                ' gAppendData is empty. Otherwise no SELECT is issued and the item goes straight
+                ' The existence lookup runs only when the user-data field is supported,
+                ' gAppendData is empty or a refresh is writing. Otherwise no SELECT is issued and the item goes straight
                 ' to the INSERT branch.
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     Sql = "SELECT COUNT(*) FROM transferinventory WHERE TxnID = @TxnID"
                     commandAccess = New OleDbCommand(Sql, oConnAccess)
                     commandAccess.Parameters.AddWithValue("@TxnID", If(Item.TxnID, ""))
                     RecordCount = commandAccess.ExecuteScalar()
+                    commandAccess.Dispose()
                 End If
                 ' RecordCount is an Object, so this comparison is late-bound and accepts whatever
                 ' numeric type the provider returns for COUNT(*). It is declared once per call;
-                ' because the lookup condition above uses only globals, either every item in the
+                ' because the lookup condition above does not change within a call, either every item in the
                 ' list is looked up or none is, and with none RecordCount stays 0 and every item
                 ' is inserted.
                 If RecordCount > 0 Then
@@ -1354,6 +1359,7 @@ Public Class TransferInventories
                 End If
             Catch ex As Exception
 
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
                 glog.LogEntry(gError, "Error Populating Access db. TxnID:" & Item.TxnID & ". " & strSqlStatement & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating Access", ex.Message, Item.TxnID, Nothing)
             End Try
@@ -1481,6 +1487,7 @@ Public Class TransferInventories
 
                     Catch ex As Exception
 
+                        If commandAccess IsNot Nothing Then commandAccess.Dispose()
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" & Item.TxnID & ". " & strSqlStatement & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Access", ex.Message, Item.TxnID, Nothing)
                     End Try
@@ -1520,11 +1527,12 @@ Public Class TransferInventories
 
                 ' Same rule as Access: the lookup runs for every item or for none, and with none
                 ' every item is inserted.
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     Sql = "SELECT COUNT(*) FROM transferinventory WHERE TxnID = @TxnID"
                     commandSQL = New SqlCommand(Sql, oConnSQL)
                     commandSQL.Parameters.AddWithValue("@TxnID", If(Item.TxnID, ""))
                     RecordCount = commandSQL.ExecuteScalar()
+                    commandSQL.Dispose()
                 End If
                 ' Late-bound comparison on the scalar from SqlCommand, whatever its numeric type.
                 If RecordCount > 0 Then
@@ -1769,6 +1777,7 @@ Public Class TransferInventories
                 End If
             Catch ex As Exception
 
+                If commandSQL IsNot Nothing Then commandSQL.Dispose()
                 glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & Item.TxnID & ". " & strSqlStatement & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating Sql server db", ex.Message, Item.TxnID, Nothing)
             End Try
@@ -1881,6 +1890,7 @@ Public Class TransferInventories
 
                     Catch ex As Exception
 
+                        If commandSQL IsNot Nothing Then commandSQL.Dispose()
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & Item.TxnID & ". " & strSqlStatement & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, Item.TxnID, Nothing)
                     End Try
@@ -1912,13 +1922,14 @@ Public Class TransferInventories
                 'Test the presence of a record
                 RaiseEvent StatusEvent("Sending to database: TransferInventory")
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
-                ' Same lookup rule: it depends only on globals, so it runs for every item or for
+                ' Same lookup rule: it does not change within a call, so it runs for every item or for
                 ' none.
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     Sql = "SELECT COUNT(*) FROM transferinventory WHERE TxnID = @TxnID"
                     commandMySQL = New MySqlCommand(Sql, oConnMySQL)
                     commandMySQL.Parameters.AddWithValue("@TxnID", If(Item.TxnID, ""))
                     RecordCount = commandMySQL.ExecuteScalar()
+                    commandMySQL.Dispose()
                 End If
                 ' Late-bound comparison on the scalar from MySqlCommand, whatever its numeric
                 ' type.
@@ -2164,6 +2175,7 @@ Public Class TransferInventories
                 End If
             Catch ex As Exception
 
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & Item.TxnID & ". " & strSqlStatement & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating MySQL server db", ex.Message, Item.TxnID, Nothing)
             End Try
@@ -2275,6 +2287,7 @@ Public Class TransferInventories
 
                     Catch ex As Exception
 
+                        If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & Item.TxnID & ". " & strSqlStatement & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, Item.TxnID, Nothing)
                     End Try
@@ -2309,13 +2322,14 @@ Public Class TransferInventories
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
                 ' Same lookup rule as the other providers; without it RecordCount stays 0 and
                 ' every item is inserted.
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     ' :TxnID is the Oracle placeholder form; the parameter below is named without
                     ' the colon.
                     Sql = "SELECT COUNT(*) FROM transferinventory WHERE TxnID = :TxnID"
                     commandOracle = New OracleCommand(Sql, oConnOracle)
                     commandOracle.Parameters.Add(New OracleParameter("TxnID", If(Item.TxnID, "")))
                     RecordCount = commandOracle.ExecuteScalar()
+                    commandOracle.Dispose()
                 End If
                 ' Late-bound comparison on the scalar from OracleCommand, whatever its numeric
                 ' type.
@@ -2569,6 +2583,7 @@ Public Class TransferInventories
                 End If
             Catch ex As Exception
 
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
                 glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & Item.TxnID & ". " & strSqlStatement & " " & ex.Message, gMyName, False)
                 NewError(TableNameQB, "Populating Oracle  db", ex.Message, Item.TxnID, Nothing)
             End Try
@@ -2682,6 +2697,7 @@ Public Class TransferInventories
 
                     Catch ex As Exception
 
+                        If commandOracle IsNot Nothing Then commandOracle.Dispose()
                         glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & Item.TxnID & ". " & strSqlStatement & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle  db", ex.Message, Item.TxnID, Nothing)
                     End Try
