@@ -58,7 +58,9 @@ Partial Public Class Transfers
                 ' Progress is reported against the number of changed records returned.
                 gtotalRecord = transferList.Count
                 gRecordSent = 0
+                mRefreshing = True
                 SendResponseToDatabase(transferList)
+                mRefreshing = False
                 Return True
             End If
 

@@ -62,9 +62,9 @@ Partial Public Class Transfers
                 sqlPar = ""
                 RaiseEvent StatusEvent("Sending to database: Transfer")
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
-                ' The existence check runs only when gSupportUserDataField is set or gAppendData
-                ' is empty; otherwise _count is not refreshed for this record.
-                If gSupportUserDataField Or gAppendData = "" Then
+                ' The existence check runs only when gSupportUserDataField is set, gAppendData
+                ' is empty or a refresh is writing; otherwise _count is not refreshed for this record.
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     sql = "SELECT COUNT(*) FROM transfer WHERE TxnID = @TxnID"
                     commandAccess = New OleDbCommand(sql, oConnAccess)
                     ' Nothing becomes "" so the parameter always carries a value.
@@ -349,9 +349,9 @@ Partial Public Class Transfers
                 sqlPar = ""
                 RaiseEvent StatusEvent("Sending to database: Transfer")
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
-                ' Lookup only when gSupportUserDataField is set or gAppendData is empty; otherwise
+                ' Lookup only when gSupportUserDataField is set, gAppendData is empty or a refresh is writing; otherwise
                 ' _count is not refreshed for this record.
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     sql = "SELECT COUNT(*) FROM transfer WHERE TxnID = @TxnID"
                     commandSQL = New SqlCommand(sql, oConnSQL)
                     ' Nothing becomes "" so the parameter is never left without a value.
@@ -618,9 +618,9 @@ Partial Public Class Transfers
                 sqlPar = ""
                 RaiseEvent StatusEvent("Sending to database: Transfer")
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
-                ' Lookup only when gSupportUserDataField is set or gAppendData is empty; otherwise
+                ' Lookup only when gSupportUserDataField is set, gAppendData is empty or a refresh is writing; otherwise
                 ' _count is not refreshed.
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     sql = "SELECT COUNT(*) FROM transfer WHERE TxnID = @TxnID"
                     commandMySQL = New MySqlCommand(sql, oConnMySQL)
                     commandMySQL.Parameters.AddWithValue("@TxnID", If(_transferTemp.TxnID, ""))
@@ -884,9 +884,9 @@ Partial Public Class Transfers
                 sqlPar = ""
                 RaiseEvent StatusEvent("Sending to database: Transfer")
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
-                ' Lookup only when gSupportUserDataField is set or gAppendData is empty; otherwise
+                ' Lookup only when gSupportUserDataField is set, gAppendData is empty or a refresh is writing; otherwise
                 ' _count is not refreshed.
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     sql = "SELECT COUNT(*) FROM transfer WHERE TxnID = :TxnID"
                     ' OracleCommand binds by position unless BindByName is set, which it is not
                     ' here. The order of Parameters must therefore match the order of the

@@ -21,6 +21,8 @@ Partial Public Class Transfers
     Public Const DeleteAllows As Boolean = True
     Public Const FullPopulate As Boolean = True
     Private mRecordCount As Integer = 0
+    ' Set while RefreshFromQB writes rows, so the TxnID lookup runs whatever gAppendData holds.
+    Private mRefreshing As Boolean = False
 
     Public Event StatusEvent As StatusEventEventHandler
     Public Event RecordEvent As RecordEventEventHandler
