@@ -29,6 +29,8 @@ Public Class UnitOfMeasureSets
     Public Const UpdateAllows = False
     Public Const DeleteAllows = False
     Public Const FullPopulate = True
+    ' Set while RefreshFromQB writes rows, so the ListID lookup runs whatever gAppendData holds.
+    Private mRefreshing As Boolean = False
 
 #Region "Event Declarations for Status and error messages"
     ''' <summary>
@@ -229,7 +231,9 @@ Public Class UnitOfMeasureSets
                     gRecordSent = 0
                     ' Refresh never clears the table. Each returned set updates its row by ListID
                     ' or is inserted, and child rows are replaced per set.
+                    mRefreshing = True
                     SendResponseToDatabase()
+                    mRefreshing = False
                     Return True
 
                 End If
@@ -599,7 +603,7 @@ Public Class UnitOfMeasureSets
                 'This select statement is correctly done for Access, SQL Server and MySQL. It's not correctly done for Oracle. Oracle data need a owner prior to the database
                 'table name. For most cases, the owner is the user provided to login to the database.
 
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     sqlString = "SELECT COUNT(*) FROM " & TableNameDB & " WHERE ListID = @ListID"
                     commandAccess = New OleDbCommand(sqlString, oConnAccess)
                     commandAccess.Parameters.AddWithValue("@ListID", If(tempItem.ListID, ""))
@@ -1021,7 +1025,7 @@ Public Class UnitOfMeasureSets
                 'This select statement is correctly done for Access, SQL Server and MySQL. It's not correctly done for Oracle. Oracle data need a owner prior to the database
                 'table name. For most cases, the owner is the user provided to login to the database.
 
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     sqlString = "SELECT COUNT(*) FROM " & TableNameDB & " WHERE ListID = @ListID"
                     commandSQL = New SqlClient.SqlCommand(sqlString, oConnSQL)
                     commandSQL.Parameters.AddWithValue("@ListID", If(tempItem.ListID, ""))
@@ -1398,7 +1402,7 @@ Public Class UnitOfMeasureSets
                 'This select statement is correctly done for Access, SQL Server and MySQL. It's not correctly done for Oracle. Oracle data need a owner prior to the database
                 'table name. For most cases, the owner is the user provided to login to the database.
 
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     sqlString = "SELECT COUNT(*) FROM " & TableNameDB & " WHERE ListID = @ListID"
                     commandMySQL = New MySql.Data.MySqlClient.MySqlCommand(sqlString, oConnMySQL)
                     commandMySQL.Parameters.AddWithValue("@ListID", If(tempItem.ListID, ""))
@@ -1779,7 +1783,7 @@ Public Class UnitOfMeasureSets
                 'This select statement is correctly done for Access, SQL Server And MySQL. It's not correctly done for Oracle. Oracle data need a owner prior to the database
                 'table name. For most cases, the owner is the user provided to login to the database.
 
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     ' Oracle placeholders use a colon prefix. The OracleParameter name is given
                     ' without it.
                     sqlString = "SELECT COUNT(*) FROM " & TableNameDB & " WHERE ListID = :ListID"
