@@ -59,6 +59,8 @@ Public Class VehicleMileages
     ''' decide when to stop.
     ''' </summary>
     Private mRecordCount As Integer = 0
+    ' Set while RefreshFromQB writes rows, so the TxnID lookup runs whatever gAppendData holds.
+    Private mRefreshing As Boolean = False
 
 #End Region
 
@@ -589,7 +591,9 @@ Public Class VehicleMileages
                 gtotalRecord = vehicleMileageList.Count
                 gRecordSent = 0
 
+                mRefreshing = True
                 SendResponseToDatabase(vehicleMileageList)
+                mRefreshing = False
 
                 Return True
 
@@ -993,11 +997,11 @@ Public Class VehicleMileages
                 RaiseEvent StatusEvent("Sending to database: " & TableNameQB)
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
-                ' The existence check runs only when UserData is supported or gAppendData is "".
-                ' Both are globals that stay fixed during the loop, so either every record is
-                ' looked up or none is. With "del" and no UserData support, exist stays 0 and
+                ' The existence check runs only when UserData is supported, gAppendData is "" or a
+                ' refresh is writing. These stay fixed during the loop, so either every record is
+                ' looked up or none is. With "del", no UserData support and no refresh, exist stays 0 and
                 ' every record is inserted into the emptied table.
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
 
                     ' The literal table name matches TableNameDB. Changing the constant does not
                     ' change this SQL.
@@ -1007,6 +1011,7 @@ Public Class VehicleMileages
                     ' string.
                     commandAccess.Parameters.AddWithValue("@TxnID", If(_vehicleMileage.TxnID, ""))
                     exist = commandAccess.ExecuteScalar()
+                    commandAccess.Dispose()
 
                 End If
 
@@ -1348,6 +1353,7 @@ Public Class VehicleMileages
             Catch ex As Exception
                 ' The SQL text is logged with the error so the failing statement can be seen. The
                 ' loop then moves on to the next record.
+                If commandAccess IsNot Nothing Then commandAccess.Dispose()
                 glog.LogEntry(gError, "Error Populating Access db. TxnID:" & _vehicleMileage.TxnID & ". " & strSQL & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating Access", ex.Message, _vehicleMileage.TxnID)
             End Try
@@ -1382,14 +1388,15 @@ Public Class VehicleMileages
                 RaiseEvent StatusEvent("Sending to database: " & TableNameQB)
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
-                ' The lookup runs for every record or for none, depending on the same globals as
+                ' The lookup runs for every record or for none, depending on the same settings as
                 ' the Access version.
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
 
                     strSelect = "SELECT COUNT(*) FROM vehiclemileage WHERE TxnID = @TxnID"
                     commandSQL = New SqlCommand(strSelect, oConnSQL)
                     commandSQL.Parameters.AddWithValue("@TxnID", If(_vehicleMileage.TxnID, ""))
                     exist = commandSQL.ExecuteScalar()
+                    commandSQL.Dispose()
 
                 End If
 
@@ -1714,6 +1721,7 @@ Public Class VehicleMileages
 
             Catch ex As Exception
                 ' A failing record is logged with its SQL and skipped, and the loop continues.
+                If commandSQL IsNot Nothing Then commandSQL.Dispose()
                 glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & _vehicleMileage.TxnID & ". " & strSQL & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating Sql server db", ex.Message, _vehicleMileage.TxnID)
             End Try
@@ -1748,14 +1756,15 @@ Public Class VehicleMileages
                 RaiseEvent StatusEvent("Sending to database: " & TableNameQB)
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
-                ' The lookup runs for every record or for none, depending on the same globals as
+                ' The lookup runs for every record or for none, depending on the same settings as
                 ' the Access version.
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
 
                     strSelect = "SELECT COUNT(*) FROM vehiclemileage WHERE TxnID = @TxnID"
                     commandMySQL = New MySqlCommand(strSelect, oConnMySQL)
                     commandMySQL.Parameters.AddWithValue("@TxnID", If(_vehicleMileage.TxnID, ""))
                     exist = commandMySQL.ExecuteScalar()
+                    commandMySQL.Dispose()
 
                 End If
 
@@ -2076,6 +2085,7 @@ Public Class VehicleMileages
 
             Catch ex As Exception
                 ' A failing record is logged with its SQL and skipped, and the loop continues.
+                If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & _vehicleMileage.TxnID & ". " & strSQL & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating MySQL server db", ex.Message, _vehicleMileage.TxnID)
             End Try
@@ -2110,9 +2120,9 @@ Public Class VehicleMileages
                 RaiseEvent StatusEvent("Sending to database: " & TableNameQB)
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
-                ' The lookup runs for every record or for none, depending on the same globals as
+                ' The lookup runs for every record or for none, depending on the same settings as
                 ' the Access version.
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
 
                     ' Oracle placeholders use ":" where the other providers use "@".
                     strSelect = "SELECT COUNT(*) FROM vehiclemileage WHERE TxnID = :TxnID"
@@ -2122,6 +2132,7 @@ Public Class VehicleMileages
                     ' it late bound.
                     commandOracle.Parameters.Add(New OracleParameter("TxnID", If(_vehicleMileage.TxnID, "")))
                     exist = commandOracle.ExecuteScalar()
+                    commandOracle.Dispose()
 
                 End If
 
@@ -2451,6 +2462,7 @@ Public Class VehicleMileages
 
             Catch ex As Exception
                 ' A failing record is logged with its SQL and skipped, and the loop continues.
+                If commandOracle IsNot Nothing Then commandOracle.Dispose()
                 glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & _vehicleMileage.TxnID & ". " & strSQL & " " & ex.Message, gMyName)
                 NewError(TableNameQB, "Populating Oracle  db", ex.Message, _vehicleMileage.TxnID)
             End Try
