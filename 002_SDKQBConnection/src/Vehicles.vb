@@ -22,6 +22,8 @@ Public Class Vehicles
     ''' together.
     ''' </summary>
     Public Const TableNameQB As String = "Vehicle"
+    ' Set while RefreshFromQB writes rows, so the existence lookup runs whatever gAppendData holds.
+    Private mRefreshing As Boolean = False
     Public Const TableNameDB As String = "vehicle"
     Public Const EnumTableName As qbTableName = qbTableName.Vehicle
     Public Const InsertAllows As Boolean = True
@@ -231,7 +233,9 @@ Public Class Vehicles
                 'There is not need to delete the record from the database since QB could 
                 'just modified the record and not delete it. If QB deleted a record that information
                 'is taken care of by HandlesDeletedListFromQB.
+                mRefreshing = True
                 SendResponseToDatabase()
+                mRefreshing = False
                 Return True
 
             ElseIf gStatusMessage = "A query request did not find a matching object in QuickBooks" Then
@@ -643,7 +647,7 @@ Public Class Vehicles
 
                 'Check record EXISTS
                 'UPDATE OPERATION
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     SqlString = "SELECT COUNT(*) FROM vehicle WHERE ListID = @ListID"
                     commandAccess = New OleDb.OleDbCommand(SqlString, oConnAccess)
                     commandAccess.Parameters.AddWithValue("@ListID", Vehicle.ListID)
@@ -810,7 +814,7 @@ Public Class Vehicles
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
                 'Check record EXISTS
                 'UPDATE OPERATION
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     SqlString = "SELECT COUNT(*) FROM vehicle WHERE ListID = @ListID"
                     commandSQL = New SqlCommand(SqlString, oConnSQL)
                     commandSQL.Parameters.AddWithValue("@ListID", Vehicle.ListID)
@@ -953,7 +957,7 @@ Public Class Vehicles
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
                 'Check record EXISTS
                 'UPDATE OPERATION
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     SqlString = "SELECT COUNT(*) FROM vehicle WHERE ListID = @ListID"
                     commandMySQL = New MySqlCommand(SqlString, oConnMySQL)
                     commandMySQL.Parameters.AddWithValue("@ListID", Vehicle.ListID)
@@ -1097,7 +1101,7 @@ Public Class Vehicles
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
                 'Check record EXISTS
                 'UPDATE OPERATION
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     ' The parameter name is given without the colon; the colon appears only in
                     ' the SQL text.
                     SqlString = "SELECT COUNT(*) FROM vehicle WHERE ListID = :ListID"
