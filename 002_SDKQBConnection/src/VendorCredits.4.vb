@@ -48,10 +48,10 @@ Partial Public Class VendorCredits
                 RaiseEvent StatusEvent("Sending to database: VendorCredit")
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
-                ' The existence check runs only when gSupportUserDataField is set or gAppendData
-                ' is empty. In every other case the update-or-insert choice rests on whatever
+                ' The existence check runs only when gSupportUserDataField is set, gAppendData
+                ' is empty or a refresh is writing. In every other case the update-or-insert choice rests on whatever
                 ' rowCount already holds.
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     strQuery = "SELECT COUNT(*) FROM vendorcredit WHERE TxnID = ?"
 
                     ' Each statement gets a fresh OleDbCommand in the shared commandAccess field,

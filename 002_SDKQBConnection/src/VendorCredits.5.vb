@@ -49,7 +49,7 @@ Partial Public Class VendorCredits
         ' The lookup runs only when one of these flags allows it. When it is skipped, RecordCount
         ' keeps the value from the previous credit (0 for the first one), and the UPDATE/INSERT
         ' choice below follows that value.
-        If gSupportUserDataField Or gAppendData = "" Then
+        If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
           SQL = "SELECT COUNT(*) FROM vendorcredit WHERE TxnID = @TxnID"
           commandSQL = New SqlCommand(SQL, oConnSQL)
           ' If(o.TxnID, "") sends an empty string rather than a null reference when TxnID is

@@ -55,13 +55,13 @@ Partial Public Class VendorCredits
                     RaiseEvent StatusEvent("Sending to database: VendorCredit")
                     RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
-                    ' The condition reads as gSupportUserDataField Or (gAppendData = "") because =
+                    ' The condition reads as gSupportUserDataField Or (gAppendData = "") Or mRefreshing because =
                     ' binds tighter than Or. VB's Or is not short-circuit, so both operands are
                     ' always evaluated. When the condition is false, no lookup runs. ldocount then
                     ' keeps whatever the previous credit left in it, and that value alone picks
                     ' UPDATE or INSERT below. Before any lookup has run it is 0, which selects
                     ' INSERT.
-                    If gSupportUserDataField Or gAppendData = "" Then
+                    If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
 
                         lSQLstring =
             "SELECT COUNT(*) FROM vendorcredit WHERE TxnID = @TxnID"

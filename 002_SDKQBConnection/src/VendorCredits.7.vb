@@ -50,10 +50,10 @@ Partial Public Class VendorCredits
                     ' Progress is raised once per credit, ahead of the write, so the display can
                     ' run one record ahead of what has actually been stored.
                     RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
-                    ' The lookup runs only when gSupportUserDataField is set or gAppendData is
-                    ' empty. When neither holds, no query runs and vCount keeps the value it
+                    ' The lookup runs only when gSupportUserDataField is set, gAppendData is
+                    ' empty or a refresh is writing. When none holds, no query runs and vCount keeps the value it
                     ' already has.
-                    If gSupportUserDataField Or gAppendData = "" Then
+                    If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                         ' COUNT(*) always returns exactly one row, so ExecuteScalar returns a
                         ' number and never Nothing for this query.
                         vQuery = "SELECT COUNT(*) FROM vendorcredit WHERE TxnID = :TxnID"

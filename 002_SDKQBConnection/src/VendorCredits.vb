@@ -4,6 +4,8 @@ Partial Public Class VendorCredits
     Public vendorCreditList As New List(Of VendorCredit)
     Public vendorCreditListToUpd As New List(Of VendorCredit)
     Public Const TableNameQB As String = "VendorCredit"
+    ' Set while RefreshFromQB writes rows, so the existence lookup runs whatever gAppendData holds.
+    Private mRefreshing As Boolean = False
     Public Const TableNameDB As String = "vendorcredit"
     Public Const EnumTableName As Enumerations.qbTableName = Enumerations.qbTableName.VendorCredit
     Public Const InsertAllows As Boolean = True
@@ -500,7 +502,9 @@ Partial Public Class VendorCredits
                 Next
 
 
+                mRefreshing = True
                 SendResponseToDatabase(vendorCreditList)
+                mRefreshing = False
 
                 Return True
             End If
