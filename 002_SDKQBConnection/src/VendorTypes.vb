@@ -25,6 +25,8 @@ Public Class VendorTypes
 
     'TableNameQB is the name of the table inside quickbooks. Change if necessary eg. change TimeSheet to TimeSheetActivity.
     Public Const TableNameQB As String = "VendorType"
+    ' Set while RefreshFromQB writes rows, so the existence lookup runs whatever gAppendData holds.
+    Private mRefreshing As Boolean = False
 
     'TableNameDB is the name of the table inside the database. Change if necessary.
     Public Const TableNameDB As String = "vendortype"
@@ -241,7 +243,9 @@ Public Class VendorTypes
                 ' populate methods.
                 gtotalRecord = vendorTypeList.Count
                 gRecordSent = 0
+                mRefreshing = True
                 SendResponseToDatabase()
+                mRefreshing = False
 
                 Return True
             End If
@@ -613,7 +617,7 @@ Public Class VendorTypes
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
                 'If gsupportuserdatafield is true then check if the record already exist by searching with ListID
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     'check if the row already exist
                     AccessCmdString = "SELECT COUNT(*) FROM vendortype WHERE " & _
                                                 "ListID = @ListID"
@@ -820,7 +824,7 @@ Public Class VendorTypes
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
                 'If gsupportuserdatafield is true then check if the record already exist by searching with ListID
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     'check if the row already exist
                     SQLServerCmdString = "SELECT COUNT(*) FROM vendortype WHERE " & _
                                                 "ListID = @ListID"
@@ -1005,7 +1009,7 @@ Public Class VendorTypes
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
                 'If gsupportuserdatafield is true then check if the record already exist by searching with ListID
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     'check if the row already exist
                     MySQLServerCmdString = "SELECT COUNT(*) FROM vendortype WHERE " & _
                                                 "ListID = @ListID"
@@ -1189,7 +1193,7 @@ Public Class VendorTypes
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
                 'If gsupportuserdatafield is true then check if the record already exist by searching with ListID
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     'check if the row already exist
                     oracleCmdString = "SELECT COUNT(*) FROM vendortype WHERE " & _
                                                 "ListID = :ListID"
