@@ -49,7 +49,7 @@ Partial Public Class Vendors
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
 
                 'Check first if record already in Database
-                If gSupportUserDataField Or gAppendData = "" Then
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     command1 = "SELECT COUNT(*) FROM vendor WHERE ListID = @ListID"
                     ' commandSQL is not declared in this method. Each statement here assigns it a
                     ' new SqlCommand, so parameters added for one statement never carry into the

@@ -45,9 +45,9 @@ Partial Public Class Vendors
                 ' Progress reports gRecordSent against gtotalRecord. This method reads
                 ' gtotalRecord but never sets it.
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
-                ' The existence check runs only when user data fields are supported or gAppendData
-                ' is empty.
-                If gSupportUserDataField Or gAppendData = "" Then
+                ' The existence check runs only when user data fields are supported, gAppendData
+                ' is empty or a refresh is writing.
+                If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     strSQL = "SELECT COUNT(*) FROM vendor WHERE ListID = @ListID"
                     ' commandMySQL is a shared field. Each new command built in this method
                     ' replaces the previous reference.

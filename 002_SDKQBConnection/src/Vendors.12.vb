@@ -37,9 +37,9 @@ Partial Public Class Vendors
                 strI1 = ""
                 RaiseEvent StatusEvent("Sending to database: Vendor")
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
-                ' The ListID lookup runs only when gSupportUserDataField is True or gAppendData is
-                ' empty. Its count decides between the UPDATE branch and the INSERT branch.
-                If gSupportUserDataField = True Or gAppendData = "" Then
+                ' The ListID lookup runs only when gSupportUserDataField is True, gAppendData is
+                ' empty or a refresh is writing. Its count decides between the UPDATE branch and the INSERT branch.
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     ' ListID is passed as a bind parameter rather than concatenated, so quotes or
                     ' other characters in the identifier cannot change the statement.
                     strSQL = "SELECT COUNT(*) FROM vendor WHERE ListID = :ListID"

@@ -346,7 +346,9 @@ FinishProcessingQueue:
                 ' Progress is measured against the changed records only.
                 gtotalRecord = vendorList.Count
                 gRecordSent = 0
+                mRefreshing = True
                 SendResponseToDatabase(vendorList)
+                mRefreshing = False
 
                 Return True
 

@@ -43,11 +43,11 @@ Partial Public Class Vendors
                     ' Reports the position against gtotalRecord; for example, 5 of 120 once the
                     ' fifth vendor starts.
                     RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
-                    ' The existence check runs only when gSupportUserDataField is set or
-                    ' gAppendData is empty. When the check is skipped, numRecords keeps the value
+                    ' The existence check runs only when gSupportUserDataField is set,
+                    ' gAppendData is empty or a refresh is writing. When the check is skipped, numRecords keeps the value
                     ' left by the previous vendor, or 0 for the first one. That value alone then
                     ' decides between update and insert below.
-                    If gSupportUserDataField Or gAppendData = "" Then
+                    If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                         activeRecsql = "SELECT COUNT(*) FROM vendor WHERE ListID = @ListID"
                         commandAccess = New System.Data.OleDb.OleDbCommand(activeRecsql, oConnAccess)
                         ' If returns "" when ListID is Nothing, so a missing ListID is looked up

@@ -5,6 +5,8 @@ Partial Public Class Vendors
 
 #Region "Constants"
     Public Const TableNameQB As String = "Vendor"
+    ' Set while RefreshFromQB writes rows, so the existence lookup runs whatever gAppendData holds.
+    Private mRefreshing As Boolean = False
     Public Const TableNameDB As String = "vendor"
     Public Const EnumTableName As Enumerations.qbTableName = Enumerations.qbTableName.Vendor
     Public Const InsertAllows As Boolean = True
