@@ -52,18 +52,21 @@ Public Class DatabaseJobsTests
         Return Query(sql, database).Rows.Cast(Of DataRow).Select(Function(r) If(IsDBNull(r(0)), "NULL", CStr(r(0)))).ToArray()
     End Function
 
+    ' A known customer without TimeCreated is updated too: its SET list then starts at TimeModified.
     <Fact>
     Public Sub Populate_UpdatesKnownCustomersAndInsertsNewOnes()
         Dim database As String = "sdksync_populate"
-        Dim companyFile As String = NewCompanyFile("Sync", CustomerRet("10-1", "Joe Widgets"), CustomerRet("20-1", "Ann Bolts"))
+        Dim sam As XElement = CustomerRet("30-1", "Sam Tools")
+        sam.Element("TimeCreated").Remove()
+        Dim companyFile As String = NewCompanyFile("Sync", CustomerRet("10-1", "Joe Widgets"), CustomerRet("20-1", "Ann Bolts"), sam)
         Try
             OpenDatabase(database)
-            Execute("INSERT INTO customer (ListID, Name) VALUES ('10-1', 'Joe'), ('99-1', 'Kept Ltd')", database)
+            Execute("INSERT INTO customer (ListID, Name) VALUES ('10-1', 'Joe'), ('30-1', 'Sam'), ('99-1', 'Kept Ltd')", database)
             QBSession.Open(companyFile)
 
             Assert.True(New Customers().Populate())
 
-            Assert.Equal({"10-1 Joe Widgets 1", "20-1 Ann Bolts 1", "99-1 Kept Ltd"},
+            Assert.Equal({"10-1 Joe Widgets 1", "20-1 Ann Bolts 1", "30-1 Sam Tools 1", "99-1 Kept Ltd"},
                          Column("SELECT CONCAT_WS(' ', ListID, Name, IsActive) FROM customer ORDER BY ListID", database))
         Finally
             Finish(companyFile, database)
@@ -83,26 +86,6 @@ Public Class DatabaseJobsTests
             Assert.True(New Customers().Populate())
 
             Assert.Equal({"10-1 Depot 1 Dock Rd"}, Column("SELECT CONCAT_WS(' ', PARENT_IDKEY, Name, Addr1) FROM shiptoaddressret", database))
-        Finally
-            Finish(companyFile, database)
-        End Try
-    End Sub
-
-    ' A customer stored without TimeCreated is updated too: the SET list then starts at TimeModified.
-    <Fact>
-    Public Sub Populate_UpdatesAKnownCustomerThatHasNoTimeCreated()
-        Dim database As String = "sdksync_no_timecreated"
-        Dim joe As XElement = CustomerRet("10-1", "Joe Widgets")
-        joe.Element("TimeCreated").Remove()
-        Dim companyFile As String = NewCompanyFile("Sync", joe)
-        Try
-            OpenDatabase(database)
-            Execute("INSERT INTO customer (ListID, Name) VALUES ('10-1', 'Joe')", database)
-            QBSession.Open(companyFile)
-
-            Assert.True(New Customers().Populate())
-
-            Assert.Equal({"10-1 Joe Widgets"}, Column("SELECT CONCAT_WS(' ', ListID, Name) FROM customer", database))
         Finally
             Finish(companyFile, database)
         End Try
