@@ -89,6 +89,7 @@ Public Class JournalEntry
 
 			If TxnDate <> "" Then If xb.QBFormatDate(TxnDate) <> "" Then xb.CreateElement("TxnDate", xb.QBFormatDate(TxnDate))
 			If RefNumber <> "" Then xb.CreateElement("RefNumber", RefNumber)
+			If IsAdjustment <> "" Then xb.CreateElement("IsAdjustment", xb.QBFormatBoolean(IsAdjustment))
 			If IsHomeCurrencyAdjustment <> "" And Not IsHomeCurrencyAdjustment = "False" Then
 				xb.CreateElement("IsHomeCurrencyAdjustment", xb.QBFormatBoolean(IsHomeCurrencyAdjustment))
 			Else
@@ -104,17 +105,13 @@ Public Class JournalEntry
 
 			If ExternalGUID <> "" Then xb.CreateElement("ExternalGUID", ExternalGUID)
 
-			If journalDebitLineRetList.Count = 1 Then
-				For Each jDeb In journalDebitLineRetList
-					jDeb.BuildXml_AddRq()
-				Next
-			Else
-				If journalCreditLineRetList.Count = 1 Then
-					For Each jCred In journalCreditLineRetList
-						jCred.BuildXml_AddRq()
-					Next
-				End If
-			End If
+			For Each jDeb In journalDebitLineRetList
+				jDeb.BuildXml_AddRq()
+			Next
+
+			For Each jCred In journalCreditLineRetList
+				jCred.BuildXml_AddRq()
+			Next
 			xb = Nothing
 
 			BuildXml_AddRq = ""
