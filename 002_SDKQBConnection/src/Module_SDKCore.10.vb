@@ -350,6 +350,7 @@ Partial Public Module Module_SDKCore
 
             .EndAggregate("DataExt")
         End With
+        Return True
     End Function
 
     ''' <summary>
