@@ -304,14 +304,17 @@ Partial Public Module Module_SDKCore
         End Try
     End Sub
     Private Sub DataExtDefPopulateSql(_tableNameDB As String, _PARENT_IDKEY As String, _tempDataExtRetList As List(Of DataExtRet))
+        Dim tranSQL As SqlClient.SqlTransaction = Nothing
         Try
 
             ' Delete first
             Dim deleteSQL As String = "DELETE FROM " & _tableNameDB & " WHERE PARENT_IDKEY=@PARENT_IDKEY"
 
+            tranSQL = oConnSQL.BeginTransaction()
             commandSQL = New SqlClient.SqlCommand(deleteSQL, oConnSQL)
             With commandSQL
                 .Connection = oConnSQL
+                .Transaction = tranSQL
                 .CommandType = CommandType.Text
                 .CommandText = deleteSQL
                 .Parameters.Clear()
@@ -331,6 +334,7 @@ Partial Public Module Module_SDKCore
                 commandSQL = New SqlClient.SqlCommand(insertSQL, oConnSQL)
                 With commandSQL
                     .Connection = oConnSQL
+                    .Transaction = tranSQL
                     .CommandType = CommandType.Text
                     .CommandText = insertSQL
                     .Parameters.Clear()
@@ -348,23 +352,28 @@ Partial Public Module Module_SDKCore
                 commandSQL.Dispose()
                 SeqNumCount = SeqNumCount + 1
             Next
+            tranSQL.Commit()
 
         Catch ex As Exception
             glog.LogEntry(gError, "Error populating DataExtDef. Table: " & _tableNameDB & ex.Message, gMyName, False)
             Call NewError("ModuleDLL", "DataExtDefPopulateSql", ex.Message, "", Nothing)
+            If tranSQL IsNot Nothing Then tranSQL.Rollback()
         End Try
 
 
     End Sub
     Private Sub DataExtDefPopulateMySql(_tableNameDB As String, _PARENT_IDKEY As String, _tempDataExtRetList As List(Of DataExtRet))
+        Dim tranMySQL As MySql.Data.MySqlClient.MySqlTransaction = Nothing
         Try
 
             ' Delete first
             Dim deleteSQL As String = "DELETE FROM " & _tableNameDB & " WHERE PARENT_IDKEY=@PARENT_IDKEY"
 
+            tranMySQL = oConnMySQL.BeginTransaction()
             commandMySQL = New MySql.Data.MySqlClient.MySqlCommand(deleteSQL, oConnMySQL)
             With commandMySQL
                 .Connection = oConnMySQL
+                .Transaction = tranMySQL
                 .CommandType = CommandType.Text
                 .CommandText = deleteSQL
                 .Parameters.Clear()
@@ -383,6 +392,7 @@ Partial Public Module Module_SDKCore
                 commandMySQL = New MySql.Data.MySqlClient.MySqlCommand(insertSQL, oConnMySQL)
                 With commandMySQL
                     .Connection = oConnMySQL
+                    .Transaction = tranMySQL
                     .CommandType = CommandType.Text
                     .CommandText = insertSQL
                     .Parameters.Clear()
@@ -397,23 +407,28 @@ Partial Public Module Module_SDKCore
                 commandMySQL.Dispose()
                 SeqNumCount = SeqNumCount + 1
             Next
+            tranMySQL.Commit()
 
         Catch ex As Exception
             glog.LogEntry(gError, "Error populating DataExtDef. Table: " & _tableNameDB & ex.Message, gMyName, False)
             Call NewError("ModuleDLL", "DataExtDeDataExtDefPopulateMySqlfPopulateSql", ex.Message, "", Nothing)
+            If tranMySQL IsNot Nothing Then tranMySQL.Rollback()
         End Try
 
 
     End Sub
     Private Sub DataExtDefPopulateAccess(_tableNameDB As String, _PARENT_IDKEY As String, _tempDataExtRetList As List(Of DataExtRet))
+        Dim tranAccess As OleDbTransaction = Nothing
         Try
 
             ' Delete first
             Dim deleteSQL As String = "DELETE FROM " & _tableNameDB & " WHERE PARENT_IDKEY=@PARENT_IDKEY"
 
+            tranAccess = oConnAccess.BeginTransaction()
             commandAccess = New OleDbCommand(deleteSQL, oConnAccess)
             With commandAccess
                 .Connection = oConnAccess
+                .Transaction = tranAccess
                 .CommandType = CommandType.Text
                 .CommandText = deleteSQL
                 .Parameters.Clear()
@@ -433,6 +448,7 @@ Partial Public Module Module_SDKCore
                 commandAccess = New OleDbCommand(insertSQL, oConnAccess)
                 With commandAccess
                     .Connection = oConnAccess
+                    .Transaction = tranAccess
                     .CommandType = CommandType.Text
                     .CommandText = insertSQL
                     .Parameters.Clear()
@@ -449,10 +465,12 @@ Partial Public Module Module_SDKCore
                 commandAccess.Dispose()
                 SeqNumCount = SeqNumCount + 1
             Next
+            tranAccess.Commit()
 
         Catch ex As Exception
             glog.LogEntry(gError, "Error populating DataExtDef. Table: " & _tableNameDB & ex.Message, gMyName, False)
             Call NewError("ModuleDLL", "DataExtDefPopulateAccess", ex.Message, "", Nothing)
+            If tranAccess IsNot Nothing Then tranAccess.Rollback()
         End Try
 
     End Sub
