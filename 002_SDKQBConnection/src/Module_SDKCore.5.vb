@@ -53,6 +53,7 @@ Partial Public Module Module_SDKCore
             Next
 
         Catch ex As Exception
+            If commandOracle IsNot Nothing Then commandOracle.Dispose()
             glog.LogEntry(gError, "Error populating DataExtDef. Table: " & _tableNameDB & ex.Message, gMyName, False)
             NewError("ModuleDLL", "DataExtDefPopulateOracle", ex.Message, "", Nothing)
         End Try
@@ -538,11 +539,11 @@ Partial Public Module Module_SDKCore
                 gTable.TableNameEnumValue <> qbTableName.qbList Then
 
                     ' This list of tables without ActiveStatus is longer than the one in the count
-                    ' methods (it adds Estimate, Unit, DataExtDef and List). Unlike them, it also
-                    ' sends modified-date bounds for ListDel.
+                    ' methods (it adds Estimate, Unit, DataExtDef and List). Like them, it sends
+                    ' no modified-date bounds for ListDel.
                     gXmlBuilder.CreateElement("ActiveStatus", "All")
 
-                    If gTask.DateMacro = 0 Then
+                    If gTask.DateMacro = 0 And gTable.TableNameEnumValue <> qbTableName.qbListDel Then
                         If gTask.FromDate <> "" And gTask.FromDate <> "0001-01-01T00:00:00" Then gXmlBuilder.CreateElement("FromModifiedDate", gTask.FromDate)
                         If gTask.ToDate <> "" And gTask.ToDate <> "0001-01-01T00:00:00" Then gXmlBuilder.CreateElement("ToModifiedDate", gTask.ToDate)
                     End If
