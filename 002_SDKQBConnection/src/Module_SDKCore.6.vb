@@ -56,10 +56,14 @@ Partial Public Module Module_SDKCore
             gXmlBuilder.EndAggregate("TxnDelRq")
 
             gResponse = gXmlBuilder.NewSendRequest
-            ' An empty reply skips parsing. gStatusCode, gStatusSeverity and gStatusMessage then
-            ' keep the values left by the previous request.
+            ' An empty reply (the request could not be sent) sets the status globals to an error,
+            ' so the values left by the previous request are not read as this delete's outcome.
             If gResponse <> "" Then
                 GetAttributesFromDeleteTxnRq()
+            Else
+                gStatusCode = -1
+                gStatusSeverity = "Error"
+                gStatusMessage = gResponseQBError
             End If
             ' gOperationResult, which a failed delete writes to the row, gets the QuickBooks error
             ' text when there is one, and the severity otherwise.
@@ -72,6 +76,9 @@ Partial Public Module Module_SDKCore
         Catch ex As Exception
             glog.LogEntry(gError, "Error deleting record from QuickBooks. Table: " & _tableNameQB & ". " & ex.Message, gMyName, False)
             NewError(_tableNameQB, "DeleteTxnRecordFromQB", ex.Message, "")
+            gStatusCode = -1
+            gStatusSeverity = "Error"
+            gStatusMessage = ex.Message
         End Try
 
     End Sub
@@ -94,9 +101,13 @@ Partial Public Module Module_SDKCore
             gXmlBuilder.EndAggregate("ListDelRq")
 
             gResponse = gXmlBuilder.NewSendRequest
-            ' An empty reply skips parsing, so the status globals keep their previous values.
+            ' An empty reply (the request could not be sent) sets the status globals to an error.
             If gResponse <> "" Then
                 GetAttributesFromDeleteListRq()
+            Else
+                gStatusCode = -1
+                gStatusSeverity = "Error"
+                gStatusMessage = gResponseQBError
             End If
             ' gOperationResult, which a failed delete writes to the row, gets the QuickBooks error
             ' text when there is one, and the severity otherwise.
@@ -109,6 +120,9 @@ Partial Public Module Module_SDKCore
         Catch ex As Exception
             glog.LogEntry(gError, "Error deleting record from QuickBooks. Table: " & _tableNameQB & ". " & ex.Message, gMyName, False)
             NewError(_tableNameQB, "DeleteListRecordFromQB", ex.Message, "")
+            gStatusCode = -1
+            gStatusSeverity = "Error"
+            gStatusMessage = ex.Message
         End Try
 
     End Sub
@@ -130,14 +144,21 @@ Partial Public Module Module_SDKCore
             gXmlBuilder.EndAggregate("DataExtDefDelRq")
 
             gResponse = gXmlBuilder.NewSendRequest
-            ' An empty reply skips parsing, so the status globals keep their previous values.
+            ' An empty reply (the request could not be sent) sets the status globals to an error.
             If gResponse <> "" Then
                 GetAttributesFromDeleteDataExtDefRq()
+            Else
+                gStatusCode = -1
+                gStatusSeverity = "Error"
+                gStatusMessage = gResponseQBError
             End If
 
         Catch ex As Exception
             glog.LogEntry(gError, "Error deleting record from QuickBooks. Table: DataExtDef. " & ex.Message, gMyName, False)
             NewError("ModuleDLL", "DeleteDataExtDefRecordFromQB", ex.Message, "")
+            gStatusCode = -1
+            gStatusSeverity = "Error"
+            gStatusMessage = ex.Message
         End Try
 
     End Sub
