@@ -30,12 +30,11 @@ Partial Public Module Module_SDKCore
             ' closes any of the connections.
             commandSQL.ExecuteNonQuery()
 
-            commandSQL.Dispose()
-
-
         Catch ex As Exception
             glog.LogEntry(gError, ex.Message & ". Method: DeleteDataExtDefRecordFromDBSql", gMyName, False)
             NewError("ModuleDLL", "DeleteDataExtDefRecordFromDBSql", ex.Message, "", Nothing)
+        Finally
+            If commandSQL IsNot Nothing Then commandSQL.Dispose()
         End Try
     End Sub
 
@@ -94,11 +93,11 @@ Partial Public Module Module_SDKCore
             ' never assigned and keeps the value the caller passed in.
             _RecordDeleted = (commandAccess.ExecuteNonQuery) <> 0
 
-            commandAccess.Dispose()
-
         Catch ex As Exception
             glog.LogEntry(gError, ex.Message & ". Method: DeleteListRecordFromDBAccess", gMyName, False)
             NewError("ModuleDLL", "DeleteListRecordFromDBAccess", ex.Message, "", Nothing)
+        Finally
+            If commandAccess IsNot Nothing Then commandAccess.Dispose()
         End Try
     End Sub
 
@@ -122,11 +121,11 @@ Partial Public Module Module_SDKCore
 
             _RecordDeleted = (commandMySQL.ExecuteNonQuery) <> 0
 
-            commandMySQL.Dispose()
-
         Catch ex As Exception
             glog.LogEntry(gError, ex.Message & ". Method: DeleteListRecordFromDBMySql", gMyName, False)
             NewError("ModuleDLL", "DeleteListRecordFromDBMySql", ex.Message, "", Nothing)
+        Finally
+            If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
         End Try
     End Sub
 
@@ -153,10 +152,11 @@ Partial Public Module Module_SDKCore
             End With
 
             _RecordDeleted = (commandOracle.ExecuteNonQuery) <> 0
-            commandOracle.Dispose()
         Catch ex As Exception
             glog.LogEntry(gError, ex.Message & ". Method: DeleteListRecordFromDBOracle", gMyName, False)
             NewError("ModuleDLL", "DeleteListRecordFromDBOracle", ex.Message, "", Nothing)
+        Finally
+            If commandOracle IsNot Nothing Then commandOracle.Dispose()
         End Try
     End Sub
 
@@ -180,11 +180,11 @@ Partial Public Module Module_SDKCore
 
             _RecordDeleted = (commandSQL.ExecuteNonQuery) <> 0
 
-            commandSQL.Dispose()
-
         Catch ex As Exception
             glog.LogEntry(gError, ex.Message & ". Method: DeleteListRecordFromDBSql", gMyName, False)
             NewError("ModuleDLL", "DeleteListRecordFromDBSql", ex.Message, "", Nothing)
+        Finally
+            If commandSQL IsNot Nothing Then commandSQL.Dispose()
         End Try
     End Sub
 
@@ -233,11 +233,12 @@ Partial Public Module Module_SDKCore
 
             commandAccess.ExecuteNonQuery()
 
-            commandAccess.Dispose()
         Catch ex As Exception
             glog.LogEntry(gError, ex.Message & ". Method: DeleteChildRecordFromDBAccess", gMyName, False)
             ' The parent key is passed to NewError so the failing parent can be identified.
             NewError("ModuleDLL", "DeleteChildRecordFromDBAccess", ex.Message, _PARENT_IDKEY, Nothing)
+        Finally
+            If commandAccess IsNot Nothing Then commandAccess.Dispose()
         End Try
     End Sub
 
@@ -262,10 +263,11 @@ Partial Public Module Module_SDKCore
 
             commandMySQL.ExecuteNonQuery()
 
-            commandMySQL.Dispose()
         Catch ex As Exception
             glog.LogEntry(gError, ex.Message & ". Method: DeleteChildRecordFromDBMySql", gMyName, False)
             NewError("ModuleDLL", "DeleteChildRecordFromDBMySql", ex.Message, _PARENT_IDKEY, Nothing)
+        Finally
+            If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
         End Try
     End Sub
 
@@ -289,10 +291,11 @@ Partial Public Module Module_SDKCore
 
             commandOracle.ExecuteNonQuery()
 
-            commandOracle.Dispose()
         Catch ex As Exception
             glog.LogEntry(gError, ex.Message & ". Method: DeleteChildRecordFromDBOracle", gMyName, False)
             NewError("ModuleDLL", "DeleteChildRecordFromDBOracle", ex.Message, _PARENT_IDKEY, Nothing)
+        Finally
+            If commandOracle IsNot Nothing Then commandOracle.Dispose()
         End Try
     End Sub
 
@@ -316,10 +319,11 @@ Partial Public Module Module_SDKCore
 
             commandSQL.ExecuteNonQuery()
 
-            commandSQL.Dispose()
         Catch ex As Exception
             glog.LogEntry(gError, ex.Message & ". Method: DeleteChildRecordFromDBSql", gMyName, False)
             NewError("ModuleDLL", "DeleteChildRecordFromDBSql", ex.Message, _PARENT_IDKEY, Nothing)
+        Finally
+            If commandSQL IsNot Nothing Then commandSQL.Dispose()
         End Try
     End Sub
 
@@ -365,14 +369,14 @@ Partial Public Module Module_SDKCore
 
             commandAccess.ExecuteNonQuery()
 
-            commandAccess.Dispose()
-
         Catch ex As Exception
             ' With _LogError False, a failure is swallowed with no log entry and no NewError.
             If _LogError Then
                 glog.LogEntry(gError, ex.Message & ". Method: DeleteRecordFromDBAccess", gMyName, False)
                 NewError("ModuleDLL", "DeleteRecordFromDBAccess", ex.Message, "", Nothing)
             End If
+        Finally
+            If commandAccess IsNot Nothing Then commandAccess.Dispose()
         End Try
     End Sub
 
@@ -396,13 +400,13 @@ Partial Public Module Module_SDKCore
 
             commandMySQL.ExecuteNonQuery()
 
-            commandMySQL.Dispose()
-
         Catch ex As Exception
             If _LogError Then
                 glog.LogEntry(gError, ex.Message & ". Method: DeleteRecordFromDBMySql", gMyName, False)
                 NewError("ModuleDLL", "DeleteRecordFromDBMySql", ex.Message, "", Nothing)
             End If
+        Finally
+            If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
         End Try
     End Sub
 
@@ -426,13 +430,13 @@ Partial Public Module Module_SDKCore
 
             commandOracle.ExecuteNonQuery()
 
-            commandOracle.Dispose()
-
         Catch ex As Exception
             If _LogError Then
                 glog.LogEntry(gError, ex.Message & ". Method: DeleteRecordFromDBOracle", gMyName, False)
                 NewError("ModuleDLL", "DeleteRecordFromDBOracle", ex.Message, "", Nothing)
             End If
+        Finally
+            If commandOracle IsNot Nothing Then commandOracle.Dispose()
         End Try
     End Sub
 
@@ -457,13 +461,13 @@ Partial Public Module Module_SDKCore
 
             commandSQL.ExecuteNonQuery()
 
-            commandSQL.Dispose()
-
         Catch ex As Exception
             If _LogError Then
                 glog.LogEntry(gError, ex.Message & ". Method: DeleteRecordFromDBSql", gMyName, False)
                 NewError("ModuleDLL", "DeleteRecordFromDBSql", ex.Message, "", Nothing)
             End If
+        Finally
+            If commandSQL IsNot Nothing Then commandSQL.Dispose()
         End Try
     End Sub
 
