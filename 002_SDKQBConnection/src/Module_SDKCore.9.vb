@@ -90,6 +90,7 @@ Partial Public Module Module_SDKCore
                 .Parameters.Add(New OracleParameter("PARENT_IDKEY", _PARENT_IDKEY))
             End With
             rowsAffected = commandOracle.ExecuteNonQuery()
+            commandOracle.Dispose()
         Catch ex As Exception
             glog.LogEntry(gError, ex.Message, gMyName, False)
             NewError("ModuleDLL", "AppendStartQueryOracleChild", ex.Message, "", Nothing)
@@ -223,6 +224,7 @@ Partial Public Module Module_SDKCore
                 .Parameters.Add(New OracleParameter("PARENT_IDKEY", _GroupPARENT_IDKEY))
             End With
             rowsAffected = commandOracle.ExecuteNonQuery()
+            commandOracle.Dispose()
         Catch ex As Exception
             glog.LogEntry(gError, ex.Message, gMyName, False)
             NewError("ModuleDLL", "AppendStartQueryOracleChildGroup", ex.Message, "", Nothing)
@@ -244,7 +246,7 @@ Partial Public Module Module_SDKCore
                 .CommandText = _executeString
                 .Parameters.Clear()
                 .Parameters.AddWithValue("@LSData", gAppendData)
-                .Parameters.AddWithValue("@GroupPARENT_IDKEY ", _GroupPARENT_IDKEY)
+                .Parameters.AddWithValue("@GroupPARENT_IDKEY", _GroupPARENT_IDKEY)
             End With
             rowsAffected = commandMySQL.ExecuteNonQuery()
             commandMySQL.Dispose()
@@ -350,6 +352,7 @@ Partial Public Module Module_SDKCore
                 .Parameters.Add(New OracleParameter("PARENT_IDKEY", _ListID))
             End With
             rowsAffected = commandOracle.ExecuteNonQuery()
+            commandOracle.Dispose()
         Catch ex As Exception
             glog.LogEntry(gError, ex.Message, gMyName, False)
             NewError("ModuleDLL", "AppendStartQueryOracleSubTableListID", ex.Message, "", Nothing)
