@@ -269,15 +269,18 @@ Public Class PayrollItemWages
             dataReaderObject = GetDataRecordsToAddByTableName(TableNameDB)
 
             If dataReaderObject IsNot Nothing Then
-                Do While dataReaderObject.Read()
-                    Dim _tempPayrollItemWage = New PayrollItemWage
-                    'Reads the record from the database and populates the PayrollItemWage object
-                    _tempPayrollItemWage.SetDataFromDB(dataReaderObject)
-                    payrollItemWageListToUpd.Add(_tempPayrollItemWage)
-                Loop
-                ' Each reader is closed before the variable is reused. A reader left open
-                ' keeps its connection busy for the next query.
-                dataReaderObject.Close()
+                Try
+                    Do While dataReaderObject.Read()
+                        Dim _tempPayrollItemWage = New PayrollItemWage
+                        'Reads the record from the database and populates the PayrollItemWage object
+                        _tempPayrollItemWage.SetDataFromDB(dataReaderObject)
+                        payrollItemWageListToUpd.Add(_tempPayrollItemWage)
+                    Loop
+                Finally
+                    ' Each reader is closed before the variable is reused. A reader left open
+                    ' keeps its connection busy for the next query.
+                    dataReaderObject.Close()
+                End Try
             End If
 
             dataReaderObject = GetDataRecordsToDeleteByTableName(TableNameDB)
@@ -421,20 +424,23 @@ Public Class PayrollItemWages
                     gRecordAdded += 1
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
                     If gRefreshDatabase Then
-                        ' The row is removed by the ListID it was read with and then rebuilt
-                        ' from the AddRs. The stored values are therefore the ones QuickBooks
-                        ' returned.
-                        DeleteListRecordFromDB(TableNameDB, _tempPayrollItemWage.ListID, False)
-
                         ' SendResponseToDatabase writes every item in payrollItemWageList. The
                         ' list is replaced so it holds only the record parsed from this
                         ' response.
                         payrollItemWageList = New List(Of PayrollItemWage)
                         WalkPayrollItemWageQueryRs(payrollItemWageList, gResponse, True)
+                        ' The item is in QuickBooks now; when the reply held no record, the row
+                        ' kept under the local ListID is marked so that it is not added again.
+                        If payrollItemWageList.Count = 0 Then SetOperationFieldListID(TableNameDB, _tempPayrollItemWage.ListID)
                         ' First throws when the response holds no PayrollItemWageRet, and that
-                        ' lands in the Catch below. Parsed records carry no UserData, so the
-                        ' value read from the database is put back.
+                        ' lands in the Catch below before the local row is touched. Parsed
+                        ' records carry no UserData, so the value read from the database is put
+                        ' back.
                         payrollItemWageList.First.UserData = gUserData
+                        ' The row is removed by the ListID it was read with and then rebuilt
+                        ' from the AddRs. The stored values are therefore the ones QuickBooks
+                        ' returned.
+                        DeleteListRecordFromDB(TableNameDB, _tempPayrollItemWage.ListID, False)
                         SendResponseToDatabase()
                         ' Set after the database refresh so that "Added" replaces the result
                         ' recorded above.
