@@ -82,10 +82,10 @@ Public Class PriceLevelPerItemRet
             If ItemRef_ListID = "" And ItemRef_FullName = "" Then
                 BeforeSend = BeforeSend & "To add a PriceLevelPerItemRet record, you need to enter the ItemRef ListID or FullName."
             End If
-            ' This passes if any one of CustomPrice, CustomPricePercent, AdjustPercentage or
-            ' AdjustRelativeTo is filled, matching the branches in BuildXml_AddRq.
+            ' This passes if CustomPrice or CustomPricePercent is filled, or if both AdjustPercentage
+            ' and AdjustRelativeTo are filled, matching the branches in BuildXml_AddRq.
             If CustomPrice = "" And CustomPricePercent = "" Then
-                If AdjustPercentage = "" And AdjustRelativeTo = "" Then
+                If AdjustPercentage = "" Or AdjustRelativeTo = "" Then
                     BeforeSend = BeforeSend & "To add a PriceLevelPerItemRet record, you need to enter the AdjustPercentage and AdjustRelativeTo."
                 End If
             End If
@@ -102,7 +102,7 @@ Public Class PriceLevelPerItemRet
                 BeforeSend = BeforeSend & "To update a PriceLevelPerItemRet record, you need to enter the ItemRef ListID or FullName."
             End If
             If CustomPrice = "" And CustomPricePercent = "" Then
-                If AdjustPercentage = "" And AdjustRelativeTo = "" Then
+                If AdjustPercentage = "" Or AdjustRelativeTo = "" Then
                     BeforeSend = BeforeSend & "To update a PriceLevelPerItemRet record, you need to enter the AdjustPercentage and AdjustRelativeTo."
                 End If
             End If
