@@ -250,11 +250,11 @@ Partial Public Class PurchaseOrders
             With gXmlBuilder
                 .NewClear()
                 .OpenAggregateOnly("PurchaseOrderQueryRq", "", "", "")
+                If MaxReturned > 0 Then .CreateElement("MaxReturned", CStr(MaxReturned))
                 .OpenAggregateOnly("RefNumberRangeFilter", "", "", "")
                 .CreateElement("FromRefNumber", FromRefNumber)
                 .CreateElement("ToRefNumber", ToRefNumber)
                 .EndAggregate("RefNumberRangeFilter")
-                If MaxReturned > 0 Then .CreateElement("MaxReturned", CStr(MaxReturned))
                 If IncludeLineItems = True Then .CreateElement("IncludeLineItems", "1")
                 If IncludeLinkedTxns = True Then .CreateElement("IncludeLinkedTxns", "1")
                 If PaidStatus <> qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
