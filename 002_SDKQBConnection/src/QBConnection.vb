@@ -115,7 +115,7 @@ Public Class QBConnection
 
             Dim SuppXmlVersions As String()
             ' Takes the last supported qbXML version, which assumes the list ends with the newest.
-            SuppXmlVersions = gmyRqPro(gTicket)
+            SuppXmlVersions = gmyRqPro.QBXMLVersionsForSession(gTicket)
             gQBXmlVersion = SuppXmlVersions.Last
 
             gQBVersion = gmyRqPro.MajorVersion
@@ -139,6 +139,14 @@ Public Class QBConnection
             ' Also stored globally so Get_ConnectionErrorMessage can return it later.
             gConnectionErrorMessage = ex.Message
             returnMsg = gConnectionErrorMessage
+            Try
+                gmyRqPro.EndSession(gTicket)
+            Catch
+            End Try
+            Try
+                gmyRqPro.CloseConnection()
+            Catch
+            End Try
             gConnected = False
             Return False
 
