@@ -103,40 +103,45 @@ Public Class DepositLineRet
         Try
             With gXmlBuilder
                 .OpenAggregateOnly("DepositLineAdd", "", "", "")
-                ' When both the ListID and the FullName are empty, the whole EntityRef aggregate
-                ' is left out.
-                If EntityRef_ListID <> "" Or EntityRef_FullName <> "" Then
-                    .OpenAggregateOnly("EntityRef", "", "", "")
-                    If EntityRef_ListID <> "" Then .CreateElement("ListID", EntityRef_ListID)
-                    ' FullName is written only when ListID is empty, so each reference carries
-                    ' exactly one identifier and ListID wins.
-                    If EntityRef_FullName <> "" And EntityRef_ListID = "" Then .CreateElement("FullName", EntityRef_FullName)
-                    .EndAggregate("EntityRef")
+                If TxnID <> "" Then
+                    .CreateElement("PaymentTxnID", TxnID)
+                    If PaymentTxnLineID <> "" Then .CreateElement("PaymentTxnLineID", PaymentTxnLineID)
+                Else
+                    ' When both the ListID and the FullName are empty, the whole EntityRef aggregate
+                    ' is left out.
+                    If EntityRef_ListID <> "" Or EntityRef_FullName <> "" Then
+                        .OpenAggregateOnly("EntityRef", "", "", "")
+                        If EntityRef_ListID <> "" Then .CreateElement("ListID", EntityRef_ListID)
+                        ' FullName is written only when ListID is empty, so each reference carries
+                        ' exactly one identifier and ListID wins.
+                        If EntityRef_FullName <> "" And EntityRef_ListID = "" Then .CreateElement("FullName", EntityRef_FullName)
+                        .EndAggregate("EntityRef")
+                    End If
+                    If AccountRef_ListID <> "" Or AccountRef_FullName <> "" Then
+                        .OpenAggregateOnly("AccountRef", "", "", "")
+                        If AccountRef_ListID <> "" Then .CreateElement("ListID", AccountRef_ListID)
+                        If AccountRef_FullName <> "" And AccountRef_ListID = "" Then .CreateElement("FullName", AccountRef_FullName)
+                        .EndAggregate("AccountRef")
+                    End If
+                    ' Empty fields are left out of the request rather than sent as empty elements.
+                    If Memo <> "" Then .CreateElement("Memo", Memo)
+                    If CheckNumber <> "" Then .CreateElement("CheckNumber", CheckNumber)
+                    If PaymentMethodRef_ListID <> "" Or PaymentMethodRef_FullName <> "" Then
+                        .OpenAggregateOnly("PaymentMethodRef", "", "", "")
+                        If PaymentMethodRef_ListID <> "" Then .CreateElement("ListID", PaymentMethodRef_ListID)
+                        If PaymentMethodRef_FullName <> "" And PaymentMethodRef_ListID = "" Then .CreateElement("FullName", PaymentMethodRef_FullName)
+                        .EndAggregate("PaymentMethodRef")
+                    End If
+                    If ClassRef_ListID <> "" Or ClassRef_FullName <> "" Then
+                        .OpenAggregateOnly("ClassRef", "", "", "")
+                        If ClassRef_ListID <> "" Then .CreateElement("ListID", ClassRef_ListID)
+                        If ClassRef_FullName <> "" And ClassRef_ListID = "" Then .CreateElement("FullName", ClassRef_FullName)
+                        .EndAggregate("ClassRef")
+                    End If
+                    ' Amount is stored as text and parsed here with the current culture. Text that
+                    ' Decimal.Parse rejects goes to the Catch below.
+                    If Amount <> "" Then .CreateElement("Amount", .QBFormatDecimalTotal(Decimal.Parse(Amount)))
                 End If
-                If AccountRef_ListID <> "" Or AccountRef_FullName <> "" Then
-                    .OpenAggregateOnly("AccountRef", "", "", "")
-                    If AccountRef_ListID <> "" Then .CreateElement("ListID", AccountRef_ListID)
-                    If AccountRef_FullName <> "" And AccountRef_ListID = "" Then .CreateElement("FullName", AccountRef_FullName)
-                    .EndAggregate("AccountRef")
-                End If
-                ' Empty fields are left out of the request rather than sent as empty elements.
-                If Memo <> "" Then .CreateElement("Memo", Memo)
-                If CheckNumber <> "" Then .CreateElement("CheckNumber", CheckNumber)
-                If PaymentMethodRef_ListID <> "" Or PaymentMethodRef_FullName <> "" Then
-                    .OpenAggregateOnly("PaymentMethodRef", "", "", "")
-                    If PaymentMethodRef_ListID <> "" Then .CreateElement("ListID", PaymentMethodRef_ListID)
-                    If PaymentMethodRef_FullName <> "" And PaymentMethodRef_ListID = "" Then .CreateElement("FullName", PaymentMethodRef_FullName)
-                    .EndAggregate("PaymentMethodRef")
-                End If
-                If ClassRef_ListID <> "" Or ClassRef_FullName <> "" Then
-                    .OpenAggregateOnly("ClassRef", "", "", "")
-                    If ClassRef_ListID <> "" Then .CreateElement("ListID", ClassRef_ListID)
-                    If ClassRef_FullName <> "" And ClassRef_ListID = "" Then .CreateElement("FullName", ClassRef_FullName)
-                    .EndAggregate("ClassRef")
-                End If
-                ' Amount is stored as text and parsed here with the current culture. Text that
-                ' Decimal.Parse rejects goes to the Catch below.
-                If Amount <> "" Then .CreateElement("Amount", .QBFormatDecimalTotal(Decimal.Parse(Amount)))
                 .EndAggregate("DepositLineAdd")
             End With
         Catch ex As Exception
