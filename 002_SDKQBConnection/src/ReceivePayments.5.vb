@@ -731,8 +731,8 @@ Partial Public Class ReceivePayments
         If gSupportSubTablesPopulate = True Then
             'INSERTS SUBTABLES
             For Each oReceivePayment In _receivePaymentList
-                ' A payment with no applied transactions is skipped entirely. It gets no cancel
-                ' check, no progress event and no child changes.
+                ' A payment with no applied transactions gets no cancel check and no progress
+                ' event. The Else branch below only clears its existing applied rows.
                 If oReceivePayment.appliedToTxnRetList.Count > 0 Then
                     Try
                         ' In this pass the cancel flag is checked only for payments that have
@@ -745,8 +745,8 @@ Partial Public Class ReceivePayments
 
                         ' This runs once per payment, before any of its applied rows are inserted,
                         ' and is keyed by the payment's TxnID. Payments with an empty applied list
-                        ' never reach this line, so their existing appliedtotxnret rows are left
-                        ' untouched.
+                        ' have their existing appliedtotxnret rows cleared in the Else branch
+                        ' below instead.
                         DeleteChildRecordFromDB("appliedtotxnret", oReceivePayment.TxnID)
 
                         RaiseEvent StatusEvent("Sending to database: AppliedToTxnRet")
@@ -946,6 +946,15 @@ Partial Public Class ReceivePayments
                         ' last one built, which may belong to a linked row rather than an applied
                         ' row.
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & oReceivePayment.TxnID & ". " & strSQL & " " & ex.Message, gMyName, False)
+                        'Logger entry
+                        NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
+                        'Error logging
+                    End Try
+                Else
+                    Try
+                        DeleteChildRecordFromDB("appliedtotxnret", oReceivePayment.TxnID)
+                    Catch ex As Exception
+                        glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & oReceivePayment.TxnID & ". " & ex.Message, gMyName, False)
                         'Logger entry
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
                         'Error logging
