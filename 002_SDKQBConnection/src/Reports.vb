@@ -169,9 +169,9 @@ Public Class Reports
         End Try
     End Function
     ''' <summary>
-    ''' Save writes the file in two passes. An XmlWriter first lays down the empty root and Reports
-    ''' element. The file is then reloaded into an XmlDocument, one Report element is appended under
-    ''' Reports for each entry in reportListToRun, and the document is saved over the same path.
+    ''' Save builds the file in two passes. An XmlWriter first lays down the empty root and Reports
+    ''' element in memory. That is then loaded into an XmlDocument, one Report element is appended under
+    ''' Reports for each entry in reportListToRun, and the document is saved to the path.
     ''' With an empty reportListToRun the file ends up with an empty Reports element, which Load
     ''' reads back as no reports.
     ''' </summary>
@@ -182,11 +182,11 @@ Public Class Reports
             Dim _xmlDoc As New XmlDocument
             Dim _xSettings As New XmlWriterSettings()
             _xSettings.Indent = True
-            ' XmlWriter.Create replaces any existing file at this path. From here until the final
-            ' _xmlDoc.Save, the file on disk holds only the empty ConfigReport/Reports skeleton,
-            ' so an exception in between leaves that skeleton as the saved state. The folder under
-            ' appDataPath must already exist, or this call throws and nothing is written.
-            Dim _xwriter As XmlWriter = XmlWriter.Create(_xmlFileName, _xSettings)
+            ' The skeleton is written to memory, so the file on disk is left as it was until the
+            ' final _xmlDoc.Save. The folder under appDataPath must already exist, or that call
+            ' throws and nothing is written.
+            Dim _skeleton As New IO.MemoryStream()
+            Dim _xwriter As XmlWriter = XmlWriter.Create(_skeleton, _xSettings)
 
             ' Begin document
             _xwriter.WriteStartDocument()
@@ -205,8 +205,9 @@ Public Class Reports
             ' Close the XmlTextWriter
             _xwriter.Close()
 
-            If IO.File.Exists(_xmlFileName) Then
-                _xmlDoc.Load(_xmlFileName)
+            If _skeleton.Length > 0 Then
+                _skeleton.Position = 0
+                _xmlDoc.Load(_skeleton)
 
                 ' This path depends on the skeleton written above. The root is named
                 ' "ConfigReport" and its child takes the value of ClassName, so ClassName must
@@ -280,8 +281,8 @@ Public Class Reports
 
                     ' Save expects each report in reportListToRun to carry a ReportFilters object
                     ' whose list properties are set, because their Count is read below. If one is
-                    ' missing, the loop raises, the catch only logs it, and the file keeps just
-                    ' the skeleton.
+                    ' missing, the loop raises, the catch only logs it, and the file on disk is
+                    ' left as it was.
                     Dim reportFilters As New ReportFilter()
                     reportFilters = rep.ReportFilters
 
@@ -561,13 +562,13 @@ Public Class Reports
 
                     _root.AppendChild(xmlNode)
                 Next
-                ' This overwrites the skeleton at the same path with the full document.
+                ' This writes the full document over any existing file at the path.
                 _xmlDoc.Save(_xmlFileName)
                 _xmlDoc.Clone()
             End If
         Catch ex As Exception
             ' Failures here are only logged. The caller gets no signal that the file was not
-            ' written or holds only the skeleton.
+            ' written.
             glog.LogEntry(gError, ex.Message, gMyName, False)
         End Try
     End Sub
