@@ -128,6 +128,10 @@ Partial Public Class SalesOrders
                 .NewClear()
                 .OpenAggregateOnly("SalesOrderQueryRq", "", "", "")
 
+                If MaxReturned > 0 Then
+                    .CreateElement("MaxReturned", MaxReturned)
+                End If
+
                 '001 OpenAggregateOnly
                 .OpenAggregateOnly("RefNumberFilter", "", "", "")
 
@@ -136,9 +140,6 @@ Partial Public Class SalesOrders
                 .CreateElement("MatchCriterion", gEnum.GetQBEnumByEnumType(EnumType.qbMatchCriterion).GetEnumXMLtagByCode(MatchCriterion))
                 .CreateElement("RefNumber", RefNumber)
                 .EndAggregate("RefNumberFilter")
-                If MaxReturned > 0 Then
-                    .CreateElement("MaxReturned", MaxReturned)
-                End If
                 If IncludeLineItems = True Then .CreateElement("IncludeLineItems", "1")
                 If IncludeLinkedTxns = True Then .CreateElement("IncludeLinkedTxns", "1")
                 If PaidStatus <> qbPaidStatus.All Then
@@ -212,6 +213,10 @@ Partial Public Class SalesOrders
                 .NewClear()
                 .OpenAggregateOnly("SalesOrderQueryRq", "", "", "")
 
+                If MaxReturned > 0 Then
+                    .CreateElement("MaxReturned", MaxReturned)
+                End If
+
                 '001 OpenAggregateOnly
                 .OpenAggregateOnly("RefNumberRangeFilter", "", "", "")
 
@@ -220,9 +225,6 @@ Partial Public Class SalesOrders
                 .CreateElement("FromRefNumber", FromRefNumber)
                 .CreateElement("ToRefNumber", ToRefNumber)
                 .EndAggregate("RefNumberRangeFilter")
-                If MaxReturned > 0 Then
-                    .CreateElement("MaxReturned", MaxReturned)
-                End If
                 If IncludeLineItems = True Then .CreateElement("IncludeLineItems", "1")
                 If IncludeLinkedTxns = True Then .CreateElement("IncludeLinkedTxns", "1")
                 If PaidStatus <> qbPaidStatus.All Then
@@ -290,6 +292,7 @@ Partial Public Class SalesOrders
             Module_SDKCore.DeleteTxnRecordFromQB(TxnID, TableNameQB)
 
             If gError <> "" Then
+                errorMsg = "Error: " + gError + ". StatusMessage: " + gStatusMessage
                 RaiseEvent ErrorEvent("SalesOrder table: Error: " + gError + ". StatusMessage: " + gStatusMessage)
                 Return False
             End If
@@ -297,7 +300,8 @@ Partial Public Class SalesOrders
             ' A non-empty gResponseQBError means the response itself reported an error, even when
             ' the call set no gError.
             If gResponseQBError <> "" Then
-                RaiseEvent ErrorEvent("SalesOrder table: Error: " + gError + ". StatusMessage: " + gStatusMessage)
+                errorMsg = "Error: " + gResponseQBError + ". StatusMessage: " + gStatusMessage
+                RaiseEvent ErrorEvent("SalesOrder table: Error: " + gResponseQBError + ". StatusMessage: " + gStatusMessage)
                 Return False
             End If
 
@@ -306,12 +310,15 @@ Partial Public Class SalesOrders
                 RaiseEvent StatusEvent("Record deleted.TxnID: " + TxnID)
                 Return True
             Else
+                errorMsg = "Error: " + gError + ". StatusMessage: " + gStatusMessage
                 RaiseEvent ErrorEvent("SalesOrder table: Error: " + gError + ". StatusMessage: " + gStatusMessage)
                 Return False
             End If
 
         Catch ex As Exception
-            ' An exception gives False without raising ErrorEvent and leaves errorMsg unchanged.
+            ' An exception gives False, raises ErrorEvent and sets errorMsg.
+            errorMsg = "SalesOrder table. ErrorExceptionMessage: " + ex.Message
+            RaiseEvent ErrorEvent("SalesOrder table. ErrorExceptionMessage: " + ex.Message)
             Return False
         End Try
 
