@@ -45,6 +45,7 @@ Partial Public Class SalesOrders
 
         Dim gSalesOrder As SalesOrder
         Dim gSalesOrderLineRet As SalesOrderLineRet
+        Dim gSalesOrderLineGroupRet As SalesOrderLineGroupRet
         Dim i As Integer
 
         Try
@@ -108,12 +109,20 @@ Partial Public Class SalesOrders
             End If
 
             For Each gSalesOrder In salesOrderListToUpd
-                ' Lines come only from salesorderlineret, matched on the order's TxnID.
+                ' Lines come from salesorderlineret and groups from salesorderlinegroupret, both
+                ' matched on the order's TxnID.
                 dataReaderObject = GetDataRecordsByTableChildName("salesorderlineret", gSalesOrder.TxnID)
                 Do While dataReaderObject.Read()
                     gSalesOrderLineRet = New SalesOrderLineRet()
                     gSalesOrderLineRet.SetDataFromDB(dataReaderObject)
                     gSalesOrder.salesOrderLineRetList.Add(gSalesOrderLineRet)
+                Loop
+                dataReaderObject.Close()
+                dataReaderObject = GetDataRecordsByTableChildName("salesorderlinegroupret", gSalesOrder.TxnID)
+                Do While dataReaderObject.Read()
+                    gSalesOrderLineGroupRet = New SalesOrderLineGroupRet()
+                    gSalesOrderLineGroupRet.SetDataFromDB(dataReaderObject)
+                    gSalesOrder.salesOrderLineGroupRetList.Add(gSalesOrderLineGroupRet)
                 Loop
                 dataReaderObject.Close()
                 If gCancel = True Then
