@@ -68,8 +68,8 @@ Partial Public Class SalesReceipts
 
                     ' Build Lines
                     If _tempSalesReceipt.BuildXml_ModRq() <> "" Then
-                        ' A non-empty result from building the lines leaves the method without
-                        ' logging an error or recording a result.
+                        ' A non-empty result from building the lines leaves the method here; nothing is
+                        ' sent. BuildXml_ModRq has already logged and recorded the error.
                         Exit Sub
                     End If
 
