@@ -1261,13 +1261,24 @@ Partial Public Class SalesReceipts
                             sqlSubParams = sqlSubParams & ",@CCTRI_TxnAuthorizationStamp"
                         End If
 
-                        ' Other and ExternalGUID are assigned in the UPDATE but have no entries in
-                        ' this INSERT column list. A newly inserted receipt gets no value for them
-                        ' from this code, while an updated one does.
+                        ' Other and ExternalGUID follow CCTRI_ClientTransID in this INSERT, in the
+                        ' same order and with the same rules as in the UPDATE.
                         If oSalesReceipt.CCTRI_ClientTransID <> "" Then
                             .Parameters.AddWithValue("@CCTRI_ClientTransID", oSalesReceipt.CCTRI_ClientTransID)
                             sqlSubString = sqlSubString & ",CCTRI_ClientTransID"
                             sqlSubParams = sqlSubParams & ",@CCTRI_ClientTransID"
+                        End If
+
+                        If oSalesReceipt.Other <> "" Then
+                            .Parameters.AddWithValue("@Other", oSalesReceipt.Other)
+                            sqlSubString = sqlSubString & ",Other"
+                            sqlSubParams = sqlSubParams & ",@Other"
+                        End If
+
+                        If oSalesReceipt.ExternalGUID <> "" Then
+                            .Parameters.AddWithValue("@ExternalGUID", oSalesReceipt.ExternalGUID)
+                            sqlSubString = sqlSubString & ",ExternalGUID"
+                            sqlSubParams = sqlSubParams & ",@ExternalGUID"
                         End If
 
                         ' Custom fields 1 to 15 are stored as text, without conversion. Each one
