@@ -33,8 +33,8 @@ Partial Public Class SalesReceipts
                     Return
                 End If
 
-                ' The leading // searches the whole document, not only gResponseNode.
-                Dim aTxnNodeList As XmlNodeList = gResponseNode.SelectNodes("//SalesReceiptRet")
+                ' Only the receipts under gResponseNode are read.
+                Dim aTxnNodeList As XmlNodeList = gResponseNode.SelectNodes("SalesReceiptRet")
                 Dim iTxn As Integer
                 For iTxn = 0 To aTxnNodeList.Count - 1
                     ' Receipts already added stay in the list when cancelled.
