@@ -70,6 +70,7 @@ Public Class Tasks
         Try
             Dim Task As New Task
             Task = ItemExists(_TaskName)
+            If Task Is Nothing OrElse _ToPosition < 0 OrElse _ToPosition >= tasks.Count Then Exit Sub
             tasks.Remove(Task)
             tasks.Insert(_ToPosition, Task)
         Catch ex As Exception
@@ -123,7 +124,7 @@ Public Class Tasks
     End Sub
     ''' <summary>
     ''' Writes only when the file already exists, and the file must contain /ConfigFile/Tasks.
-    ''' Without that node, AppendChild throws, the error is logged and nothing is saved.
+    ''' Without that node, an exception is thrown, the error is logged and nothing is saved.
     ''' </summary>
     Public Sub Save(ByVal configFilePath As String)
         Try
@@ -133,9 +134,12 @@ Public Class Tasks
                 configDoc.Load(configFilePath)
                 Dim tasksNode As XmlNode = configDoc.DocumentElement _
                             .SelectSingleNode("/ConfigFile/Tasks")
-                ' Existing Task elements are left in place, so saving twice adds a second copy of
-                ' each. Load keeps the first copy by name and reports the rest through
-                ' _DuplicateRecords.
+                ' Existing Task elements are removed first, so the file holds exactly the
+                ' tasks in the current list.
+                Dim oldTaskNodes As XmlNodeList = tasksNode.SelectNodes("Task")
+                For i As Integer = oldTaskNodes.Count - 1 To 0 Step -1
+                    tasksNode.RemoveChild(oldTaskNodes(i))
+                Next
                 For Each item In tasks
                     Dim newNode As XmlElement
                     newNode = configDoc.CreateElement("Task")
