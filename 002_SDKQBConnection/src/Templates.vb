@@ -111,6 +111,11 @@ Public Class Templates
                 ' Per-record errors are caught inside the populate routines. This method still
                 ' returns True when some records failed.
                 SendResponseToDatabase()
+                ' A cancel stops the writer early; AppendEndQuery would then delete the rows not
+                ' yet rewritten, so it is skipped.
+                If gCancel Then
+                    Return False
+                End If
                 AppendEndQuery(TableNameDB)
                 Return True
 
