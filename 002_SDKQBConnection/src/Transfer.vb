@@ -86,6 +86,18 @@ Public Class Transfer
                 TransferFromAccountRef_FullName = dr.Item("TransferFromAccountRef_FullName")
             End If
 
+            If IsDBNull(dr.Item("TransferToAccountRef_ListID")) Then
+                TransferToAccountRef_ListID = ""
+            Else
+                TransferToAccountRef_ListID = dr.Item("TransferToAccountRef_ListID")
+            End If
+
+            If IsDBNull(dr.Item("TransferToAccountRef_FullName")) Then
+                TransferToAccountRef_FullName = ""
+            Else
+                TransferToAccountRef_FullName = dr.Item("TransferToAccountRef_FullName")
+            End If
+
             If IsDBNull(dr.Item("ToAccountBalance")) Then
                 ToAccountBalance = ""
             Else
