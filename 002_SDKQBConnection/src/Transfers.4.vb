@@ -97,6 +97,7 @@ Partial Public Class Transfers
             Return True
 
         Catch f As System.Exception
+            If dataReaderObject IsNot Nothing AndAlso Not dataReaderObject.IsClosed Then dataReaderObject.Close()
             glog.LogEntry(gError, "Error Updating QuickBooks Transfer table. " & f.Message, gMyName, False)
             NewError(TableNameQB, "UpdateQB", f.Message, "", Nothing)
             Return False
