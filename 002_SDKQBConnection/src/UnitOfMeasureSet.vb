@@ -139,9 +139,9 @@ Public Class UnitOfMeasureSet
 
                 If BaseUnitName <> "" Then lBldr.CreateElement("Name", BaseUnitName)
 
-                lBldr.EndAggregate("BaseUnit")
-
                 If BaseUnitAbbreviation <> "" Then lBldr.CreateElement("Abbreviation", BaseUnitAbbreviation)
+
+                lBldr.EndAggregate("BaseUnit")
             End If
 
             ' Sorting replaces the stored list, so the new order stays after this call. All
