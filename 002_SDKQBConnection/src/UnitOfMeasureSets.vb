@@ -447,7 +447,7 @@ Public Class UnitOfMeasureSets
                 BuildXmlTableHeaderAddRq(TableNameQB, _requestID)
 
                 ' A non-empty result from BuildXml_AddRq stops this record here, before the footer
-                ' is added or anything is sent.
+                ' is added or anything is sent. BuildXml_AddRq has already logged and recorded the error.
                 If _tempUnitOfMeasureSet.BuildXml_AddRq <> "" Then
                     Exit Try
                 End If
@@ -2249,6 +2249,10 @@ Public Class UnitOfMeasureSets
 
                 If Not (UnitOfMeasureSetRet.SelectSingleNode("./Name") Is Nothing) Then
                     .Name = UnitOfMeasureSetRet.SelectSingleNode("./Name").InnerText
+                End If
+
+                If Not (UnitOfMeasureSetRet.SelectSingleNode("./IsActive") Is Nothing) Then
+                    .IsActive = UnitOfMeasureSetRet.SelectSingleNode("./IsActive").InnerText
                 End If
 
                 If Not (UnitOfMeasureSetRet.SelectSingleNode("./UnitOfMeasureType") Is Nothing) Then
