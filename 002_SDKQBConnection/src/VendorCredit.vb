@@ -256,7 +256,6 @@ Public Class VendorCredit
 
             For Each ItemLineRet In itemLineRetList
                 ItemLineRet.CheckBeforeSend_ModRq(errormessage)
-                Exit For
             Next
 
             Return errormessage
