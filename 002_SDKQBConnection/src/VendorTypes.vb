@@ -323,23 +323,29 @@ Public Class VendorTypes
             ' below sends every add before any delete.
             dataReaderObject = Module_SDKCore.GetDataRecordsToAddByTableName(TableNameDB)
             If dataReaderObject IsNot Nothing Then
-                While dataReaderObject.Read
-                    oRecord = New VendorType
-                    oRecord.SetDataFromDB(dataReaderObject)
-                    vendorTypeListToUpd.Add(oRecord)
-                End While
-                dataReaderObject.Close()
+                Try
+                    While dataReaderObject.Read
+                        oRecord = New VendorType
+                        oRecord.SetDataFromDB(dataReaderObject)
+                        vendorTypeListToUpd.Add(oRecord)
+                    End While
+                Finally
+                    dataReaderObject.Close()
+                End Try
             End If
 
             'Get the records to delete in the database according to the "LIKE DELETE%"
             dataReaderObject = GetDataRecordsToDeleteByTableName(TableNameDB)
             If dataReaderObject IsNot Nothing Then
-                While dataReaderObject.Read
-                    oRecord = New VendorType
-                    oRecord.SetDataFromDB(dataReaderObject)
-                    vendorTypeListToUpd.Add(oRecord)
-                End While
-                dataReaderObject.Close()
+                Try
+                    While dataReaderObject.Read
+                        oRecord = New VendorType
+                        oRecord.SetDataFromDB(dataReaderObject)
+                        vendorTypeListToUpd.Add(oRecord)
+                    End While
+                Finally
+                    dataReaderObject.Close()
+                End Try
             End If
 
             RaiseEvent StatusEvent("Database queried") 'Trigger Main_form4 to Display QB Status
