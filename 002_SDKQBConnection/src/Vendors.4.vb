@@ -340,6 +340,7 @@ Partial Public Class Vendors
                 .Notes = _Notes
                 .AccountNumber = _AccountNumber
                 .VendorTypeRef_ListID = _VendorTypeRef_ListID
+                .VendorTypeRef_FullName = _VendorTypeRef_FullName
                 .TermsRef_ListID = _TermsRef_ListID
                 .TermsRef_FullName = _TermsRef_FullName
                 .CreditLimit = _CreditLimit
