@@ -372,26 +372,6 @@ Partial Public Class Vendors
                         gRecordAdded += 1
                         'raise the record event
                         RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
-                        'Delete Child Records from database
-                        If gRefreshDatabase Then
-                            'Delete Child Records from database
-                            DeleteChildRecordFromDB("additionalcontactret", _tempVendor.ListID)
-                            'Delete Child Records from database
-                            DeleteChildRecordFromDB("prefillaccountret", _tempVendor.ListID)
-                            'delete regional subtable data
-                            For Each tempChild In _tempVendor.contactsRetList
-                                'delete regional subtable data first
-                                DeleteChildRecordFromDB("additionalcontactret", tempChild.ListID)
-                            Next
-                            'Delete Child Records from database
-                            DeleteChildRecordFromDB("contactsret", _tempVendor.ListID)
-                            'Delete Child Records from database
-                            DeleteChildRecordFromDB("additionalnotesret", _tempVendor.ListID)
-                            'Delete record from database
-                            DeleteListRecordFromDB(TableNameDB, _tempVendor.ListID, False)
-                            'send the event of starting to update
-                            RaiseEvent StatusEvent("Record deleted on the database...")
-                        End If
                         'Instantiate the populateList object
                         vendorList = New List(Of Vendor)
                         'Populate newly added record
@@ -476,6 +456,23 @@ Partial Public Class Vendors
                                 WalkVendorQueryRs(vendorList, gResponse, False, False)
                                 'populated the userData
                                 vendorList.First.UserData = gUserData
+                                'Delete Child Records from database
+                                DeleteChildRecordFromDB("additionalcontactret", _tempVendor.ListID)
+                                'Delete Child Records from database
+                                DeleteChildRecordFromDB("prefillaccountret", _tempVendor.ListID)
+                                'delete regional subtable data
+                                For Each tempChild In _tempVendor.contactsRetList
+                                    'delete regional subtable data first
+                                    DeleteChildRecordFromDB("additionalcontactret", tempChild.ListID)
+                                Next
+                                'Delete Child Records from database
+                                DeleteChildRecordFromDB("contactsret", _tempVendor.ListID)
+                                'Delete Child Records from database
+                                DeleteChildRecordFromDB("additionalnotesret", _tempVendor.ListID)
+                                'Delete record from database
+                                DeleteListRecordFromDB(TableNameDB, _tempVendor.ListID, False)
+                                'send the event of starting to update
+                                RaiseEvent StatusEvent("Record deleted on the database...")
                                 'Send response of query to database
                                 SendResponseToDatabase(vendorList)
                                 'Set gOperation - If added so, update the database returned id_key to avoid a new record to quickbooks
@@ -497,6 +494,9 @@ Partial Public Class Vendors
                                 glog.LogEntry(gError, "Error Populating  Vendor  " + " Table. " + gStatusMessage, gMyName, False)
                                 'Call error function
                                 NewError(TableNameQB, "Populating", gStatusMessage, gIDKEYUpdating, Nothing)
+                                ' The vendor is in QuickBooks now; the row kept under the local ListID is
+                                ' marked so that it is not added again.
+                                SetOperationFieldListID(TableNameDB, _tempVendor.ListID)
                             End If
                         Else
                             'Writing to log info message
