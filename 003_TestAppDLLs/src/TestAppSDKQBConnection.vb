@@ -229,10 +229,10 @@ Public Class TestAppSDKQBConnection
             'These are the Customer records. 
             Dim customer1 As New Customer
 
-            ' The path comes from the saved entry that matches the selected row's name, so this
+            ' The path comes from the selected row's Company Path column, so this
             ' connects to that specific file rather than the active window. Only SelectedItems(0)
             ' is used because MultiSelect is False.
-            If ConnectToQuickBooks(gConfig.companyFiles.CompanyFileByName(lvCompanyFiles.SelectedItems(0).Text).CompanyPath) = False Then
+            If ConnectToQuickBooks(lvCompanyFiles.SelectedItems(0).SubItems(1).Text) = False Then
                 Exit Sub
             End If
 
@@ -456,6 +456,7 @@ Public Class TestAppSDKQBConnection
             'Close the QuickBooks connection
             CloseQBConnection()
         Catch ex As Exception
+            CloseQBConnection()
             MessageBox.Show(ex.Message, AppName, MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub
@@ -500,6 +501,7 @@ Public Class TestAppSDKQBConnection
             'Close the QuickBooks connection
             CloseQBConnection()
         Catch ex As Exception
+            CloseQBConnection()
             Cursor = Cursors.Default
             MessageBox.Show(ex.Message, AppName, MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
