@@ -566,12 +566,12 @@ Partial Public Module Module_SDKCore
             ' False, and any other count, such as 1 or 2, gives True. If an exception is raised,
             ' the Catch runs instead and _RecordDeleted keeps whatever value the caller passed in.
             _RecordDeleted = commandAccess.ExecuteNonQuery
-            ' Dispose is reached only after a successful execute. The command lives in a module
-            ' field shared by every delete, so two deletes running at once would overwrite each
-            ' other's command.
+            ' The command lives in a module field shared by every delete, so two deletes running
+            ' at once would overwrite each other's command.
             commandAccess.Dispose()
 
         Catch ex As Exception
+            If commandAccess IsNot Nothing Then commandAccess.Dispose()
             glog.LogEntry(gError, ex.Message & ". Method: DeleteTxnRecordFromDBAccess", gMyName, False)
             NewError("ModuleDLL", "DeleteTxnRecordFromDBAccess", ex.Message, "")
         End Try
@@ -615,6 +615,7 @@ Partial Public Module Module_SDKCore
             commandMySQL.Dispose()
 
         Catch ex As Exception
+            If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
             glog.LogEntry(gError, ex.Message & ". Method: DeleteTxnRecordFromDBMySql", gMyName, False)
             NewError("ModuleDLL", "DeleteTxnRecordFromDBMySql", ex.Message, "")
         End Try
@@ -660,6 +661,7 @@ Partial Public Module Module_SDKCore
             commandOracle.Dispose()
 
         Catch ex As Exception
+            If commandOracle IsNot Nothing Then commandOracle.Dispose()
             glog.LogEntry(gError, ex.Message & ". Method: DeleteTxnRecordFromDBOracle", gMyName, False)
             NewError("ModuleDLL", "DeleteTxnRecordFromDBOracle", ex.Message, "")
         End Try
@@ -704,6 +706,7 @@ Partial Public Module Module_SDKCore
             commandSQL.Dispose()
 
         Catch ex As Exception
+            If commandSQL IsNot Nothing Then commandSQL.Dispose()
             glog.LogEntry(gError, ex.Message & ". Method: DeleteTxnRecordFromDBSql", gMyName, False)
             NewError("ModuleDLL", "DeleteTxnRecordFromDBSql", ex.Message, "")
         End Try
@@ -776,6 +779,7 @@ Partial Public Module Module_SDKCore
             commandAccess.Dispose()
 
         Catch ex As Exception
+            If commandAccess IsNot Nothing Then commandAccess.Dispose()
             glog.LogEntry(gError, ex.Message & ". Method: DeleteDataExtDefRecordFromDBAccess", gMyName, False)
             NewError("ModuleDLL", "DeleteDataExtDefRecordFromDBAccess", ex.Message, "")
         End Try
@@ -807,6 +811,7 @@ Partial Public Module Module_SDKCore
             commandMySQL.Dispose()
 
         Catch ex As Exception
+            If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
             glog.LogEntry(gError, ex.Message & ". Method: DeleteDataExtDefRecordFromDBMySql", gMyName, False)
             NewError("ModuleDLL", "DeleteDataExtDefRecordFromDBMySql", ex.Message, "")
         End Try
@@ -841,6 +846,7 @@ Partial Public Module Module_SDKCore
             commandOracle.Dispose()
 
         Catch ex As Exception
+            If commandOracle IsNot Nothing Then commandOracle.Dispose()
             glog.LogEntry(gError, ex.Message & ". Method: DeleteDataExtDefRecordFromDBOracle", gMyName, False)
             NewError("ModuleDLL", "DeleteDataExtDefRecordFromDBOracle", ex.Message, "")
         End Try
