@@ -355,6 +355,7 @@ Partial Public Module Module_SDKCore
             tranSQL.Commit()
 
         Catch ex As Exception
+            If commandSQL IsNot Nothing Then commandSQL.Dispose()
             glog.LogEntry(gError, "Error populating DataExtDef. Table: " & _tableNameDB & ex.Message, gMyName, False)
             Call NewError("ModuleDLL", "DataExtDefPopulateSql", ex.Message, "", Nothing)
             If tranSQL IsNot Nothing Then tranSQL.Rollback()
@@ -410,6 +411,7 @@ Partial Public Module Module_SDKCore
             tranMySQL.Commit()
 
         Catch ex As Exception
+            If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
             glog.LogEntry(gError, "Error populating DataExtDef. Table: " & _tableNameDB & ex.Message, gMyName, False)
             Call NewError("ModuleDLL", "DataExtDeDataExtDefPopulateMySqlfPopulateSql", ex.Message, "", Nothing)
             If tranMySQL IsNot Nothing Then tranMySQL.Rollback()
@@ -468,6 +470,7 @@ Partial Public Module Module_SDKCore
             tranAccess.Commit()
 
         Catch ex As Exception
+            If commandAccess IsNot Nothing Then commandAccess.Dispose()
             glog.LogEntry(gError, "Error populating DataExtDef. Table: " & _tableNameDB & ex.Message, gMyName, False)
             Call NewError("ModuleDLL", "DataExtDefPopulateAccess", ex.Message, "", Nothing)
             If tranAccess IsNot Nothing Then tranAccess.Rollback()
