@@ -272,6 +272,7 @@ Public Class TestAppSDKQBConnection
             'Close the QuickBooks connection
             CloseQBConnection()
         Catch ex As Exception
+            CloseQBConnection()
             MessageBox.Show(ex.Message, AppName, MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub
@@ -288,7 +289,7 @@ Public Class TestAppSDKQBConnection
             ' puts the cursor back to Default.
             Cursor = Cursors.WaitCursor
             'Connect to QuickBooks. First line of code to call to make all other API calls below work. 
-            If ConnectToQuickBooks(gConfig.companyFiles.CompanyFileByName(lvCompanyFiles.SelectedItems(0).Text).CompanyPath) = False Then
+            If ConnectToQuickBooks(lvCompanyFiles.SelectedItems(0).SubItems(1).Text) = False Then
                 Cursor = Cursors.Default
                 Exit Sub
             End If
@@ -322,6 +323,7 @@ Public Class TestAppSDKQBConnection
             'Close the QuickBooks connection
             CloseQBConnection()
         Catch ex As Exception
+            CloseQBConnection()
             Cursor = Cursors.Default
             MessageBox.Show(ex.Message, AppName, MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
@@ -335,7 +337,7 @@ Public Class TestAppSDKQBConnection
             End If
             Cursor = Cursors.WaitCursor
             'Connect to QuickBooks. First line of code to call to make all other API calls below work. 
-            If ConnectToQuickBooks(gConfig.companyFiles.CompanyFileByName(lvCompanyFiles.SelectedItems(0).Text).CompanyPath) = False Then
+            If ConnectToQuickBooks(lvCompanyFiles.SelectedItems(0).SubItems(1).Text) = False Then
                 Cursor = Cursors.Default
                 Exit Sub
             End If
@@ -373,6 +375,7 @@ Public Class TestAppSDKQBConnection
             'Close the QuickBooks connection
             CloseQBConnection()
         Catch ex As Exception
+            CloseQBConnection()
             Cursor = Cursors.Default
             MessageBox.Show(ex.Message, AppName, MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
@@ -385,7 +388,7 @@ Public Class TestAppSDKQBConnection
                 Exit Sub
             End If
             'Connect to QuickBooks. First line of code to call to make all other API calls below work. 
-            If ConnectToQuickBooks(gConfig.companyFiles.CompanyFileByName(lvCompanyFiles.SelectedItems(0).Text).CompanyPath) = False Then
+            If ConnectToQuickBooks(lvCompanyFiles.SelectedItems(0).SubItems(1).Text) = False Then
                 Exit Sub
             End If
 
@@ -471,7 +474,7 @@ Public Class TestAppSDKQBConnection
             End If
             Cursor = Cursors.WaitCursor
             'Connect to QuickBooks. First line of code to call to make all other API calls below work. 
-            If ConnectToQuickBooks(gConfig.companyFiles.CompanyFileByName(lvCompanyFiles.SelectedItems(0).Text).CompanyPath) = False Then
+            If ConnectToQuickBooks(lvCompanyFiles.SelectedItems(0).SubItems(1).Text) = False Then
                 Cursor = Cursors.Default
                 Exit Sub
             End If
@@ -516,7 +519,7 @@ Public Class TestAppSDKQBConnection
                 Exit Sub
             End If
             'Connect to QuickBooks. 
-            If ConnectToQuickBooks(gConfig.companyFiles.CompanyFileByName(lvCompanyFiles.SelectedItems(0).Text).CompanyPath) = False Then
+            If ConnectToQuickBooks(lvCompanyFiles.SelectedItems(0).SubItems(1).Text) = False Then
                 Exit Sub
             End If
 
@@ -557,6 +560,7 @@ Public Class TestAppSDKQBConnection
             'Close the QuickBooks connection
             CloseQBConnection()
         Catch ex As Exception
+            CloseQBConnection()
             MessageBox.Show(ex.Message, AppName, MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub
