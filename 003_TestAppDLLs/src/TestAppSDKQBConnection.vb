@@ -194,10 +194,10 @@ Public Class TestAppSDKQBConnection
             For i = 0 To lvCompanyFiles.SelectedItems.Count - 1
                 Select Case MessageBox.Show("Are you sure you want to delete: " & lvCompanyFiles.SelectedItems(i).Text & "?", gMyName, MessageBoxButtons.YesNo, MessageBoxIcon.Warning)
                     Case DialogResult.Yes
-                        ' The row's text is the company name, so the saved entry is found by name.
-                        ' The config is changed and saved before the row is removed, so the file
-                        ' on disk is updated first.
-                        gConfig.companyFiles.Remove(gConfig.companyFiles.CompanyFileByName(lvCompanyFiles.SelectedItems(i).Text).CompanyName)
+                        ' The saved entry is found by the row's Company Path column, as names can
+                        ' repeat. The config is changed and saved before the row is removed, so
+                        ' the file on disk is updated first.
+                        gConfig.companyFiles.companyFiles.Remove(gConfig.companyFiles.ItemExistsByCompanyPath(lvCompanyFiles.SelectedItems(i).SubItems(1).Text))
                         SaveConfiguration()
                         ' The row is removed by its own Index, after the config has already been
                         ' saved without it.
