@@ -238,18 +238,18 @@ Public Class Deposits
             XmlThread = New Threading.Thread(AddressOf GetRecordsFromQb)
             XmlThread.Start()
 
-            'Add the database saving here
-            If gAppendData = "del" And gCreateTablesFromScratch Then
-                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
-            ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
-                DeleteRecordFromDB(TableNameDB)
-            End If
-
             If Not OpenDatabaseConnection() Then
                 XmlThread.Abort()
                 glog.LogEntry(gError, "Error Populating Deposit Table. NO database connection.", gMyName)
                 RaiseEvent CancelEvent()
                 Return False
+            End If
+
+            'Add the database saving here
+            If gAppendData = "del" And gCreateTablesFromScratch Then
+                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
+            ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
+                DeleteRecordFromDB(TableNameDB)
             End If
 
             AppendStartQuery(TableNameDB)
@@ -434,18 +434,18 @@ Public Class Deposits
             End If
 
 
-            ' The table is cleared once, before the first page is written. Later pages are added
-            ' to what is already there.
-            If gAppendData = "del" And gCreateTablesFromScratch Then
-                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
-            ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
-                DeleteRecordFromDB(TableNameDB)
-            End If
-
             If Not OpenDatabaseConnection() Then
                 glog.LogEntry(gError, "Error Populating Deposit Table. NO database connection.", gMyName)
                 RaiseEvent CancelEvent()
                 Return False
+            End If
+
+            ' The table is cleared once, before the first page is written and only once the
+            ' connection is open. Later pages are added to what is already there.
+            If gAppendData = "del" And gCreateTablesFromScratch Then
+                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
+            ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
+                DeleteRecordFromDB(TableNameDB)
             End If
 
             AppendStartQuery(TableNameDB)
