@@ -411,6 +411,27 @@ Public Class DatabaseJobsTests
         End Try
     End Sub
 
+    ' A deposit line that names only the payment it deposits (its TxnID) sends that payment.
+    <Fact>
+    Public Sub DepositTable_UpdateQBSendsThePaymentOfALine()
+        Dim database As String = "sdksync_deposit_update"
+        Dim companyFile As String = NewCompanyFile("Sync")
+        Try
+            OpenDatabase(database)
+            QBSession.Open(companyFile)
+            Execute("INSERT INTO deposit (TxnID, DepositToAccountRef_FullName, Operation) VALUES ('D-1', 'Checking', 'add')", database)
+            Execute("INSERT INTO depositlineret (TxnID, PARENT_IDKEY) VALUES ('P-1', 'D-1')", database)
+            gCurrentTableNameDB = "deposit"
+
+            Assert.True(New Deposits().UpdateQB())
+
+            QBSession.Close()
+            Assert.Equal("P-1", CStr(XElement.Load(companyFile).Element("DepositRet")?.Element("DepositLineRet")?.Element("PaymentTxnID")))
+        Finally
+            Finish(companyFile, database)
+        End Try
+    End Sub
+
     ' qbXML amounts always have a dot, whatever the culture of the machine, and a line of an item group is tied to
     ' the group's line.
     <Fact>
