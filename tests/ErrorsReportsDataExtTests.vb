@@ -133,6 +133,13 @@ Public Class ErrorsReportsDataExtTests
             Assert.Equal(aging.AllowsReportAsOf, back.AllowsReportAsOf)
             Assert.Equal({"Joe Widgets", "Acme"}, back.ReportFilters.EntityFullNameList)
             Assert.Equal(Enumerations.qbReportDateMacro.ThisMonth, back.ReportFilters.ReportDateMacro)
+
+            ' A save that stops on a report without filters leaves the saved reports in the file.
+            reports.reportListToRun.Add(New Report With {.ReportDisplayName = "No filters", .ReportFilters = Nothing})
+            reports.Save()
+            Dim again As New Reports
+            again.Load()
+            Assert.Equal("ar_aging", again.GetReportToRunByDisplayName("AR aging")?.DatabaseTableName)
         Finally
             If kept Is Nothing Then File.Delete(reportFile) Else File.WriteAllText(reportFile, kept)
             If madeFolder Then Directory.Delete(Path.Combine(appDataPath, "IxlaTra"), True)
