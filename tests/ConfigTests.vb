@@ -84,6 +84,12 @@ Public Class ConfigTests
         Assert.Equal({"Invoice"}, nightly.TablesNotRun)
         Assert.Equal("Monday Wednesday", String.Join(" ", nightly.DaysOfTheWeek))
         Assert.Equal(RunTaskEvery.NoRecurringSchedule, loaded.tasks.ItemExists("Once").RunTaskEvery)
+
+        ' The task list saved again into the same config file replaces the tasks the file held.
+        loaded.tasks.ItemExists("Nightly").DatabaseName = "Archive"
+        loaded.tasks.tasks.RemoveAll(Function(t) t.Name = "Once")
+        loaded.tasks.Save(loaded.configFilePath)
+        Assert.Equal({"Nightly Archive"}, LoadedConfig().tasks.tasks.Select(Function(t) t.Name & " " & t.DatabaseName))
     End Sub
 
     ''' <summary>
