@@ -877,7 +877,7 @@ Partial Public Class SalesOrders
                         ' at the same point. For example, with only TxnID and TxnDate set, the
                         ' result is "INSERT INTO salesorder ( TxnID,TxnDate ) VALUES (
                         ' @TxnID,@TxnDate )".
-                        update_sql = update_sql + Sqlcolumns + " ) VALUES ( " + SqlValues + " )"
+                        update_sql = update_sql + Sqlcolumns.TrimStart(","c) + " ) VALUES ( " + SqlValues.TrimStart(","c) + " )"
                         .Connection = oConnSQL
                         .CommandType = CommandType.Text
                         .CommandText = update_sql
@@ -1000,7 +1000,7 @@ Partial Public Class SalesOrders
                                 End If
                                 ' Same pairing rule as the salesorder INSERT. TxnID must stay
                                 ' first because it is the only column without a leading comma.
-                                update_sql = update_sql + Sqlcolumns + " ) VALUES ( " + SqlValues + " )"
+                                update_sql = update_sql + Sqlcolumns.TrimStart(","c) + " ) VALUES ( " + SqlValues.TrimStart(","c) + " )"
                                 .Connection = oConnSQL
                                 .CommandType = CommandType.Text
                                 .CommandText = update_sql
@@ -1281,7 +1281,7 @@ Partial Public Class SalesOrders
                                 End If
                                 ' The column and value lists pair by position, with TxnLineID
                                 ' first.
-                                update_sql = update_sql + Sqlcolumns + " ) VALUES ( " + SqlValues + " )"
+                                update_sql = update_sql + Sqlcolumns.TrimStart(","c) + " ) VALUES ( " + SqlValues.TrimStart(","c) + " )"
                                 .Connection = oConnSQL
                                 .CommandType = CommandType.Text
                                 .CommandText = update_sql
@@ -1458,7 +1458,7 @@ Partial Public Class SalesOrders
                                     Sqlcolumns = Sqlcolumns & ",SeqNum"
                                     SqlValues = SqlValues & ",@SeqNum"
                                 End If
-                                update_sql = update_sql + Sqlcolumns + " ) VALUES ( " + SqlValues + " )"
+                                update_sql = update_sql + Sqlcolumns.TrimStart(","c) + " ) VALUES ( " + SqlValues.TrimStart(","c) + " )"
                                 .Connection = oConnSQL
                                 .CommandType = CommandType.Text
                                 .CommandText = update_sql
@@ -1708,7 +1708,7 @@ Partial Public Class SalesOrders
                                     End If
                                     ' The same pairing rule applies: columns and values are joined
                                     ' in step, by position.
-                                    update_sql = update_sql + Sqlcolumns + " ) VALUES ( " + SqlValues + " )"
+                                    update_sql = update_sql + Sqlcolumns.TrimStart(","c) + " ) VALUES ( " + SqlValues.TrimStart(","c) + " )"
                                     .Connection = oConnSQL
                                     .CommandType = CommandType.Text
                                     .CommandText = update_sql

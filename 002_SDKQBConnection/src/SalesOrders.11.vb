@@ -598,7 +598,8 @@ Partial Public Class SalesOrders
                         '
                         If _repo.TxnID <> "" Then
                             ' TxnID opens both lists without a leading comma and every later
-                            ' column adds one, so the INSERT text assumes TxnID is present.
+                            ' column adds one; the comma left in front when TxnID is empty is
+                            ' trimmed.
                             .Parameters.AddWithValue("@TxnID", _repo.TxnID)
                             field1 &= "TxnID"
                             field2 &= "@TxnID"
@@ -1086,7 +1087,7 @@ Partial Public Class SalesOrders
 
                         ' Example with only TxnID and RefNumber set: "INSERT INTO salesorder (
                         ' TxnID,RefNumber ) VALUES ( @TxnID,@RefNumber )".
-                        sql &= field1 & " ) VALUES ( " & field2 & " )"
+                        sql &= field1.TrimStart(","c) & " ) VALUES ( " & field2.TrimStart(","c) & " )"
                         '
                         'create command object
                         '
@@ -1252,8 +1253,8 @@ Partial Public Class SalesOrders
                                 ' Example with TxnID, TxnType and Amount set: "INSERT INTO
                                 ' linkedtxnret ( TxnID,TxnType,Amount ) VALUES (
                                 ' @TxnID,@TxnType,@Amount )". TxnID carries no leading comma here
-                                ' either, so it is assumed present.
-                                sql &= field1 & " ) VALUES ( " & field2 & " )"
+                                ' either, and a leading comma is trimmed.
+                                sql &= field1.TrimStart(","c) & " ) VALUES ( " & field2.TrimStart(","c) & " )"
                                 '
                                 'create command object
                                 '
@@ -1343,8 +1344,8 @@ Partial Public Class SalesOrders
                                 .Parameters.Clear()
 
 
-                                ' TxnLineID opens both lists without a leading comma, so it is
-                                ' assumed present.
+                                ' TxnLineID opens both lists without a leading comma; a leading
+                                ' comma is trimmed.
                                 If _salesOrderRet.TxnLineID <> "" Then
                                     .Parameters.AddWithValue("@TxnLineID", _salesOrderRet.TxnLineID)
                                     field1 &= "TxnLineID"
@@ -1618,7 +1619,7 @@ Partial Public Class SalesOrders
                                 ' Example with TxnLineID, ItemRef_ListID and Quantity set: "INSERT
                                 ' INTO salesorderlineret ( TxnLineID,ItemRef_ListID,Quantity )
                                 ' VALUES ( @TxnLineID,@ItemRef_ListID,@Quantity )".
-                                sql &= field1 & " ) VALUES ( " & field2 & " )"
+                                sql &= field1.TrimStart(","c) & " ) VALUES ( " & field2.TrimStart(","c) & " )"
                                 '
                                 'create command object
                                 '
@@ -1707,8 +1708,8 @@ Partial Public Class SalesOrders
 
                                 If _salesOrderLineGroupRet.TxnLineID <> "" Then
                                     .Parameters.AddWithValue("@TxnLineID", _salesOrderLineGroupRet.TxnLineID)
-                                    ' TxnLineID opens both lists without a leading comma, so it is
-                                    ' assumed present.
+                                    ' TxnLineID opens both lists without a leading comma; a leading
+                                    ' comma is trimmed.
                                     field1 &= "TxnLineID"
                                     field2 &= "@TxnLineID"
                                 End If
@@ -1863,7 +1864,7 @@ Partial Public Class SalesOrders
                                 ' Example with TxnLineID and Quantity set: "INSERT INTO
                                 ' salesorderlinegroupret ( TxnLineID,Quantity ) VALUES (
                                 ' @TxnLineID,@Quantity )".
-                                sql &= field1 & " ) VALUES ( " & field2 & " )"
+                                sql &= field1.TrimStart(","c) & " ) VALUES ( " & field2.TrimStart(","c) & " )"
                                 '
                                 'create command object
                                 '
@@ -1903,8 +1904,8 @@ Partial Public Class SalesOrders
                                     '
                                     .Parameters.Clear()
 
-                                    ' TxnLineID again opens both lists without a comma, so it is
-                                    ' assumed present.
+                                    ' TxnLineID again opens both lists without a comma; a leading
+                                    ' comma is trimmed.
                                     If _salesOrderRet.TxnLineID <> "" Then
                                         .Parameters.AddWithValue("@TxnLineID", _salesOrderRet.TxnLineID)
                                         field1 &= "TxnLineID"
@@ -2166,7 +2167,7 @@ Partial Public Class SalesOrders
 
                                     ' The statement has the same shape as a top-level line's; the
                                     ' stored row differs only in the values bound.
-                                    sql &= field1 & " ) VALUES ( " & field2 & " )"
+                                    sql &= field1.TrimStart(","c) & " ) VALUES ( " & field2.TrimStart(","c) & " )"
                                     '
                                     'create command object
                                     '

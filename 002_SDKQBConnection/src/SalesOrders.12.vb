@@ -479,9 +479,8 @@ Partial Public Class SalesOrders
                     With commandOracle
                         .Parameters.Clear()
                         ' TxnID is the only entry appended without a leading comma in both the
-                        ' column list and the VALUES list. The INSERT as built therefore depends
-                        ' on TxnID being non-empty, just as the existence check and the update's
-                        ' WHERE clause use it.
+                        ' column list and the VALUES list; the comma left in front when TxnID is
+                        ' empty is trimmed.
                         If mySalesOrder.TxnID <> "" Then
                             .Parameters.Add(New OracleParameter("TxnID", mySalesOrder.TxnID))
                             strSQLInsertPart1 = strSQLInsertPart1 & "TxnID"
@@ -900,7 +899,7 @@ Partial Public Class SalesOrders
                         ' produces INSERT INTO salesorder ( TxnID,TxnDate,TotalAmount ) VALUES (
                         ' :TxnID,:TxnDate,:TotalAmount ), with three parameters added in that
                         ' order. Columns that are not named take their table defaults.
-                        strSQL = strSQL & strSQLInsertPart1 & " ) VALUES ( " & strSQLInsertPart2 & " )"
+                        strSQL = strSQL & strSQLInsertPart1.TrimStart(","c) & " ) VALUES ( " & strSQLInsertPart2.TrimStart(","c) & " )"
                         .Connection = oConnOracle
                         .CommandType = CommandType.Text
                         .CommandText = strSQL
@@ -964,8 +963,7 @@ Partial Public Class SalesOrders
                             With commandOracle
                                 .Parameters.Clear()
                                 ' The linked transaction's TxnID goes first and has no leading
-                                ' comma in either list, so each linked row needs a non-empty TxnID
-                                ' for the statement to be well formed.
+                                ' comma in either list; a leading comma is trimmed.
                                 If myLinkedTxn.TxnID <> "" Then
                                     .Parameters.Add(New OracleParameter("TxnID", myLinkedTxn.TxnID))
                                     strSQLInsertPart1 = strSQLInsertPart1 & "TxnID"
@@ -1018,7 +1016,7 @@ Partial Public Class SalesOrders
                                 ' TxnID,TxnType,Amount,SeqNum ) VALUES (
                                 ' :TxnID,:TxnType,:Amount,:SeqNum ). The 0 is written because only
                                 ' -1 is left out.
-                                strSQL = strSQL & strSQLInsertPart1 & " ) VALUES ( " & strSQLInsertPart2 & " )"
+                                strSQL = strSQL & strSQLInsertPart1.TrimStart(","c) & " ) VALUES ( " & strSQLInsertPart2.TrimStart(","c) & " )"
                                 .Connection = oConnOracle
                                 .CommandType = CommandType.Text
                                 .CommandText = strSQL
@@ -1295,7 +1293,7 @@ Partial Public Class SalesOrders
                                     strSQLInsertPart1 = strSQLInsertPart1 & ",SeqNum"
                                     strSQLInsertPart2 = strSQLInsertPart2 & ",:SeqNum"
                                 End If
-                                strSQL = strSQL & strSQLInsertPart1 & " ) VALUES ( " & strSQLInsertPart2 & " )"
+                                strSQL = strSQL & strSQLInsertPart1.TrimStart(","c) & " ) VALUES ( " & strSQLInsertPart2.TrimStart(","c) & " )"
                                 .Connection = oConnOracle
                                 .CommandType = CommandType.Text
                                 .CommandText = strSQL
@@ -1471,7 +1469,7 @@ Partial Public Class SalesOrders
                                     strSQLInsertPart1 = strSQLInsertPart1 & ",SeqNum"
                                     strSQLInsertPart2 = strSQLInsertPart2 & ",:SeqNum"
                                 End If
-                                strSQL = strSQL & strSQLInsertPart1 & " ) VALUES ( " & strSQLInsertPart2 & " )"
+                                strSQL = strSQL & strSQLInsertPart1.TrimStart(","c) & " ) VALUES ( " & strSQLInsertPart2.TrimStart(","c) & " )"
                                 .Connection = oConnOracle
                                 .CommandType = CommandType.Text
                                 .CommandText = strSQL
@@ -1719,7 +1717,7 @@ Partial Public Class SalesOrders
                                     ' TxnLineID,ItemRef_ListID,Amount,SeqNum ) VALUES (
                                     ' :TxnLineID,:ItemRef_ListID,:Amount,:SeqNum ), with SeqNum
                                     ' bound as the string "2".
-                                    strSQL = strSQL & strSQLInsertPart1 & " ) VALUES ( " & strSQLInsertPart2 & " )"
+                                    strSQL = strSQL & strSQLInsertPart1.TrimStart(","c) & " ) VALUES ( " & strSQLInsertPart2.TrimStart(","c) & " )"
                                     .Connection = oConnOracle
                                     .CommandType = CommandType.Text
                                     .CommandText = strSQL

@@ -865,7 +865,7 @@ Partial Public Class SalesOrders
                         ' "INSERT INTO salesorder ( TxnID,TxnDate,[Memo] ) VALUES (
                         ' @TxnID,@TxnDate,@FooMemo )". Columns whose values are empty are left
                         ' out, so the row gets the table's default or Null for them.
-                        _SQLcmd &= _PartialSQLs & " ) VALUES ( " & _PartialSQLv & " )"
+                        _SQLcmd &= _PartialSQLs.TrimStart(","c) & " ) VALUES ( " & _PartialSQLv.TrimStart(","c) & " )"
                         .Connection = oConnAccess
                         .CommandType = CommandType.Text
                         .CommandText = _SQLcmd
@@ -979,7 +979,7 @@ Partial Public Class SalesOrders
                                 ' becomes "INSERT INTO linkedtxnret ( TxnID,TxnType,SeqNum )
                                 ' VALUES ( @TxnID,@TxnType,@SeqNum )", with "2" bound to the last
                                 ' slot.
-                                _SQLcmd &= _PartialSQLs & " ) VALUES ( " & _PartialSQLv & " )"
+                                _SQLcmd &= _PartialSQLs.TrimStart(","c) & " ) VALUES ( " & _PartialSQLv.TrimStart(","c) & " )"
                                 .Connection = oConnAccess
                                 .CommandType = CommandType.Text
                                 .CommandText = _SQLcmd
@@ -1263,7 +1263,7 @@ Partial Public Class SalesOrders
                                 ' TxnLineID,ItemRef_ListID,Quantity ) VALUES (
                                 ' @TxnLineID,@ItemRef_ListID,@Quantity )", with Quantity bound as
                                 ' the decimal 2.
-                                _SQLcmd &= _PartialSQLs & " ) VALUES ( " & _PartialSQLv & " )"
+                                _SQLcmd &= _PartialSQLs.TrimStart(","c) & " ) VALUES ( " & _PartialSQLv.TrimStart(","c) & " )"
                                 .Connection = oConnAccess
                                 .CommandType = CommandType.Text
                                 .CommandText = _SQLcmd
@@ -1449,7 +1449,7 @@ Partial Public Class SalesOrders
                                 ' TxnLineID,ItemGroupRef_ListID,IsPrintItemsInGroup ) VALUES (
                                 ' @TxnLineID,@ItemGroupRef_ListID,@IsPrintItemsInGroup )", with
                                 ' the Boolean True in the last slot.
-                                _SQLcmd &= _PartialSQLs & " ) VALUES ( " & _PartialSQLv & " )"
+                                _SQLcmd &= _PartialSQLs.TrimStart(","c) & " ) VALUES ( " & _PartialSQLv.TrimStart(","c) & " )"
                                 .Connection = oConnAccess
                                 .CommandType = CommandType.Text
                                 .CommandText = _SQLcmd
@@ -1695,7 +1695,7 @@ Partial Public Class SalesOrders
                                     ' with only TxnLineID and Desc set gives "INSERT INTO
                                     ' salesorderlineret ( TxnLineID,[Desc] ) VALUES (
                                     ' @TxnLineID,@FooDesc )".
-                                    _SQLcmd &= _PartialSQLs & " ) VALUES ( " & _PartialSQLv & " )"
+                                    _SQLcmd &= _PartialSQLs.TrimStart(","c) & " ) VALUES ( " & _PartialSQLv.TrimStart(","c) & " )"
                                     .Connection = oConnAccess
                                     .CommandType = CommandType.Text
                                     .CommandText = _SQLcmd
