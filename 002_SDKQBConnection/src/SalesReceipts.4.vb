@@ -1115,7 +1115,7 @@ Partial Public Class SalesReceipts
                         ' salesreceipt ( TxnID,TxnDate ) VALUES ( @TxnID,@TxnDate )". Only column
                         ' names and placeholders enter the SQL text; values travel only as
                         ' parameters.
-                        myInsertQuery &= myColumn & " ) VALUES ( " & myParameter & " )"
+                        myInsertQuery &= myColumn.TrimStart(","c) & " ) VALUES ( " & myParameter.TrimStart(","c) & " )"
                         .Connection = oConnAccess
                         .CommandType = CommandType.Text
                         .CommandText = myInsertQuery
@@ -1530,7 +1530,7 @@ Partial Public Class SalesReceipts
                                 End If
                                 ' The statement shape matches the receipt insert: columns and
                                 ' placeholders in the same order, with TxnLineID first.
-                                myInsertQuery &= myColumn & " ) VALUES ( " & myParameter & " )"
+                                myInsertQuery &= myColumn.TrimStart(","c) & " ) VALUES ( " & myParameter.TrimStart(","c) & " )"
                                 .Connection = oConnAccess
                                 .CommandType = CommandType.Text
                                 .CommandText = myInsertQuery
@@ -1739,7 +1739,7 @@ Partial Public Class SalesReceipts
                                     myColumn &= ",SeqNum"
                                     myParameter &= ",@SeqNum"
                                 End If
-                                myInsertQuery &= myColumn & " ) VALUES ( " & myParameter & " )"
+                                myInsertQuery &= myColumn.TrimStart(","c) & " ) VALUES ( " & myParameter.TrimStart(","c) & " )"
                                 .Connection = oConnAccess
                                 .CommandType = CommandType.Text
                                 .CommandText = myInsertQuery
@@ -2103,7 +2103,7 @@ Partial Public Class SalesReceipts
                                         myColumn &= ",SeqNum"
                                         myParameter &= ",@SeqNum"
                                     End If
-                                    myInsertQuery &= myColumn & " ) VALUES ( " & myParameter & " )"
+                                    myInsertQuery &= myColumn.TrimStart(","c) & " ) VALUES ( " & myParameter.TrimStart(","c) & " )"
                                     .Connection = oConnAccess
                                     .CommandType = CommandType.Text
                                     .CommandText = myInsertQuery

@@ -1386,7 +1386,7 @@ Partial Public Class SalesReceipts
                         ' produces "INSERT INTO salesreceipt ( TxnID,TimeCreated,RefNumber )
                         ' VALUES ( @TxnID,@TimeCreated,@RefNumber )". Omitted columns get whatever
                         ' the table supplies for a missing column.
-                        sqlString = sqlString & sqlSubString & " ) VALUES ( " & sqlSubParams & " )"
+                        sqlString = sqlString & sqlSubString.TrimStart(","c) & " ) VALUES ( " & sqlSubParams.TrimStart(","c) & " )"
 
                         ' The insert command is bound to oConnSQL only after its text is complete.
                         .Connection = oConnSQL
@@ -1932,7 +1932,7 @@ Partial Public Class SalesReceipts
                                 ' produces "INSERT INTO salesreceiptlineret (
                                 ' TxnLineID,Quantity,SeqNum ) VALUES (
                                 ' @TxnLineID,@Quantity,@SeqNum )", with @SeqNum bound as "2".
-                                sqlString = sqlString & sqlSubString & " ) VALUES ( " & sqlSubParams & " )"
+                                sqlString = sqlString & sqlSubString.TrimStart(","c) & " ) VALUES ( " & sqlSubParams.TrimStart(","c) & " )"
 
                                 ' Line commands share oConnSQL and run one at a time, in list
                                 ' order.
@@ -2209,7 +2209,7 @@ Partial Public Class SalesReceipts
                                 ' The group row is inserted before its nested lines are cleared
                                 ' and rewritten. If the group INSERT throws, the nested lines of
                                 ' that group are never touched.
-                                sqlString = sqlString & sqlSubString & " ) VALUES ( " & sqlSubParams & " )"
+                                sqlString = sqlString & sqlSubString.TrimStart(","c) & " ) VALUES ( " & sqlSubParams.TrimStart(","c) & " )"
 
                                 ' The group command uses the same oConnSQL as every other
                                 ' statement in this method.
@@ -2662,7 +2662,7 @@ Partial Public Class SalesReceipts
                                     ' top-level lines and go into the same table. Any column added
                                     ' to one INSERT for salesreceiptlineret needs the same change
                                     ' in the other.
-                                    sqlString = sqlString & sqlSubString & " ) VALUES ( " & sqlSubParams & " )"
+                                    sqlString = sqlString & sqlSubString.TrimStart(","c) & " ) VALUES ( " & sqlSubParams.TrimStart(","c) & " )"
 
                                     ' Nested line commands share oConnSQL. Because each statement
                                     ' runs on its own, a failure leaves earlier rows in place.

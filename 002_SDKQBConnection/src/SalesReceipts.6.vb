@@ -1055,7 +1055,7 @@ Partial Public Class SalesReceipts
                         ' parameter. Example: with only TxnID and TimeCreated present this gives
                         ' "INSERT INTO salesreceipt ( TxnID,TimeCreated ) VALUES (
                         ' @TxnID,@TimeCreated )".
-                        liSql = liSql & k & " ) VALUES ( " & v & " )"
+                        liSql = liSql & k.TrimStart(","c) & " ) VALUES ( " & v.TrimStart(","c) & " )"
 
                         .Connection = oConnMySQL
                         .CommandType = CommandType.Text
@@ -1464,7 +1464,7 @@ Partial Public Class SalesReceipts
 
                                 ' Column and value lists are built in lockstep; each present field
                                 ' adds one name to k and one parameter to v.
-                                liSql = liSql & k & " ) VALUES ( " & v & " )"
+                                liSql = liSql & k.TrimStart(","c) & " ) VALUES ( " & v.TrimStart(","c) & " )"
 
                                 .Connection = oConnMySQL
                                 .CommandType = CommandType.Text
@@ -1669,7 +1669,7 @@ Partial Public Class SalesReceipts
                                     k = k & ",SeqNum"
                                     v = v & ",@SeqNum"
                                 End If
-                                liSql = liSql & k & " ) VALUES ( " & v & " )"
+                                liSql = liSql & k.TrimStart(","c) & " ) VALUES ( " & v.TrimStart(","c) & " )"
 
                                 .Connection = oConnMySQL
                                 .CommandType = CommandType.Text
@@ -2035,7 +2035,7 @@ Partial Public Class SalesReceipts
                                     ' One INSERT per nested line. If this throws, the remaining
                                     ' nested lines and the remaining groups of this receipt are
                                     ' skipped.
-                                    liSql = liSql & k & " ) VALUES ( " & v & " )"
+                                    liSql = liSql & k.TrimStart(","c) & " ) VALUES ( " & v.TrimStart(","c) & " )"
 
                                     .Connection = oConnMySQL
                                     .CommandType = CommandType.Text

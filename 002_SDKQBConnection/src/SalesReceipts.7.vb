@@ -378,7 +378,7 @@ Partial Public Class SalesReceipts
 
                         ' Closes the statement by joining the two lists. Both must hold the same
                         ' number of entries, or Oracle rejects the statement.
-                        oraInsertCmd &= oraInsertField & " ) VALUES ( " & oraInsertParam & " )"
+                        oraInsertCmd &= oraInsertField.TrimStart(","c) & " ) VALUES ( " & oraInsertParam.TrimStart(","c) & " )"
 
                         .Connection = oConnOracle
                         .CommandType = CommandType.Text
@@ -542,7 +542,7 @@ Partial Public Class SalesReceipts
                                 ' Example: a line with only TxnLineID, Amount and SeqNum 2 gives
                                 ' INSERT INTO salesreceiptlineret ( TxnLineID,Amount,SeqNum )
                                 ' VALUES ( :TxnLineID,:Amount,:SeqNum ).
-                                oraInsertCmd &= oraInsertField & " ) VALUES ( " & oraInsertParam & " )"
+                                oraInsertCmd &= oraInsertField.TrimStart(","c) & " ) VALUES ( " & oraInsertParam.TrimStart(","c) & " )"
 
                                 .Connection = oConnOracle
                                 .CommandType = CommandType.Text
@@ -646,7 +646,7 @@ Partial Public Class SalesReceipts
                                 ' gives INSERT INTO salesreceiptlinegroupret (
                                 ' TxnLineID,TotalAmount,SeqNum ) VALUES (
                                 ' :TxnLineID,:TotalAmount,:SeqNum ).
-                                oraInsertCmd &= oraInsertField & " ) VALUES ( " & oraInsertParam & " )"
+                                oraInsertCmd &= oraInsertField.TrimStart(","c) & " ) VALUES ( " & oraInsertParam.TrimStart(","c) & " )"
 
                                 .Connection = oConnOracle
                                 .CommandType = CommandType.Text
@@ -749,7 +749,7 @@ Partial Public Class SalesReceipts
                                     ' A SeqNum of -1 again leaves the column out.
                                     If lineRet.SeqNum <> -1 Then .Parameters.Add(New OracleParameter("SeqNum", lineRet.SeqNum.ToString)) : oraInsertField &= ",SeqNum" : oraInsertParam &= ",:SeqNum"
 
-                                    oraInsertCmd &= oraInsertField & " ) VALUES ( " & oraInsertParam & " )"
+                                    oraInsertCmd &= oraInsertField.TrimStart(","c) & " ) VALUES ( " & oraInsertParam.TrimStart(","c) & " )"
 
                                     .Connection = oConnOracle
                                     .CommandType = CommandType.Text
