@@ -465,8 +465,8 @@ Partial Public Class SalesReceipts
                             .Parameters.AddWithValue("@CCTRI_ClientTransID", ml.CCTRI_ClientTransID)
                             myInsertQuery &= ",CCTRI_ClientTransID=@CCTRI_ClientTransID"
                         End If
-                        ' The insert branch lists neither Other nor ExternalGUID, so these two
-                        ' columns are set only when an existing row is updated.
+                        ' Other and ExternalGUID are written only when non-empty, in both the
+                        ' update and the insert branch.
                         If ml.Other <> "" Then
                             .Parameters.AddWithValue("@Other", ml.Other)
                             myInsertQuery &= ",Other=@Other"
@@ -1027,8 +1027,18 @@ Partial Public Class SalesReceipts
                             myColumn &= ",CCTRI_ClientTransID"
                             myParameter &= ",@CCTRI_ClientTransID"
                         End If
+                        If ml.Other <> "" Then
+                            .Parameters.AddWithValue("@Other", ml.Other)
+                            myColumn &= ",Other"
+                            myParameter &= ",@Other"
+                        End If
+                        If ml.ExternalGUID <> "" Then
+                            .Parameters.AddWithValue("@ExternalGUID", ml.ExternalGUID)
+                            myColumn &= ",ExternalGUID"
+                            myParameter &= ",@ExternalGUID"
+                        End If
                         ' Custom fields are copied as text when present. After them, the insert
-                        ' lists only UserData: Other, ExternalGUID and LSData are not listed here.
+                        ' lists only UserData: LSData is not listed here.
                         If ml.CustomField1 <> "" Then
                             .Parameters.AddWithValue("@CustomField1", ml.CustomField1)
                             myColumn &= ",CustomField1"

@@ -427,8 +427,8 @@ Partial Public Class SalesReceipts
                             .Parameters.AddWithValue("@CCTRI_ClientTransID", pSalesReceipt.CCTRI_ClientTransID)
                             liSql = liSql & ",CCTRI_ClientTransID=@CCTRI_ClientTransID"
                         End If
-                        ' Other and ExternalGUID appear only in this UPDATE list; the INSERT
-                        ' branch below does not write them.
+                        ' Other and ExternalGUID are written here and also by the INSERT
+                        ' branch below.
                         If pSalesReceipt.Other <> "" Then
                             .Parameters.AddWithValue("@Other", pSalesReceipt.Other)
                             liSql = liSql & ",Other=@Other"
@@ -968,6 +968,16 @@ Partial Public Class SalesReceipts
                             .Parameters.AddWithValue("@CCTRI_ClientTransID", pSalesReceipt.CCTRI_ClientTransID)
                             k = k & ",CCTRI_ClientTransID"
                             v = v & ",@CCTRI_ClientTransID"
+                        End If
+                        If pSalesReceipt.Other <> "" Then
+                            .Parameters.AddWithValue("@Other", pSalesReceipt.Other)
+                            k = k & ",Other"
+                            v = v & ",@Other"
+                        End If
+                        If pSalesReceipt.ExternalGUID <> "" Then
+                            .Parameters.AddWithValue("@ExternalGUID", pSalesReceipt.ExternalGUID)
+                            k = k & ",ExternalGUID"
+                            v = v & ",@ExternalGUID"
                         End If
                         If pSalesReceipt.CustomField1 <> "" Then
                             .Parameters.AddWithValue("@CustomField1", pSalesReceipt.CustomField1)

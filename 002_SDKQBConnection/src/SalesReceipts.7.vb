@@ -196,8 +196,8 @@ Partial Public Class SalesReceipts
                         If receipt.CCTRI_TxnAuthorizationTime <> "" Then .Parameters.Add(New OracleParameter("CCTRI_TxnAuthorizationTime", Convert.ToDateTime(receipt.CCTRI_TxnAuthorizationTime))) : oraInsertCmd &= ",CCTRI_TxnAuthorizationTime=:CCTRI_TxnAuthorizationTime"
                         If receipt.CCTRI_TxnAuthorizationStamp <> "" Then .Parameters.Add(New OracleParameter("CCTRI_TxnAuthorizationStamp", receipt.CCTRI_TxnAuthorizationStamp)) : oraInsertCmd &= ",CCTRI_TxnAuthorizationStamp=:CCTRI_TxnAuthorizationStamp"
                         If receipt.CCTRI_ClientTransID <> "" Then .Parameters.Add(New OracleParameter("CCTRI_ClientTransID", receipt.CCTRI_ClientTransID)) : oraInsertCmd &= ",CCTRI_ClientTransID=:CCTRI_ClientTransID"
-                        ' Other and ExternalGUID are written only in this update branch. The
-                        ' insert branch below has no lines for them.
+                        ' Other and ExternalGUID are written here and also by the insert branch
+                        ' below.
                         If receipt.Other <> "" Then .Parameters.Add(New OracleParameter("Other", receipt.Other)) : oraInsertCmd &= ",Other=:Other"
                         If receipt.ExternalGUID <> "" Then .Parameters.Add(New OracleParameter("ExternalGUID", receipt.ExternalGUID)) : oraInsertCmd &= ",ExternalGUID=:ExternalGUID"
 
@@ -357,6 +357,8 @@ Partial Public Class SalesReceipts
                         If receipt.CCTRI_TxnAuthorizationTime <> "" Then .Parameters.Add(New OracleParameter("CCTRI_TxnAuthorizationTime", Convert.ToDateTime(receipt.CCTRI_TxnAuthorizationTime))) : oraInsertField &= ",CCTRI_TxnAuthorizationTime" : oraInsertParam &= ",:CCTRI_TxnAuthorizationTime"
                         If receipt.CCTRI_TxnAuthorizationStamp <> "" Then .Parameters.Add(New OracleParameter("CCTRI_TxnAuthorizationStamp", receipt.CCTRI_TxnAuthorizationStamp)) : oraInsertField &= ",CCTRI_TxnAuthorizationStamp" : oraInsertParam &= ",:CCTRI_TxnAuthorizationStamp"
                         If receipt.CCTRI_ClientTransID <> "" Then .Parameters.Add(New OracleParameter("CCTRI_ClientTransID", receipt.CCTRI_ClientTransID)) : oraInsertField &= ",CCTRI_ClientTransID" : oraInsertParam &= ",:CCTRI_ClientTransID"
+                        If receipt.Other <> "" Then .Parameters.Add(New OracleParameter("Other", receipt.Other)) : oraInsertField &= ",Other" : oraInsertParam &= ",:Other"
+                        If receipt.ExternalGUID <> "" Then .Parameters.Add(New OracleParameter("ExternalGUID", receipt.ExternalGUID)) : oraInsertField &= ",ExternalGUID" : oraInsertParam &= ",:ExternalGUID"
                         If receipt.CustomField1 <> "" Then .Parameters.Add(New OracleParameter("CustomField1", receipt.CustomField1)) : oraInsertField &= ",CustomField1" : oraInsertParam &= ",:CustomField1"
                         If receipt.CustomField2 <> "" Then .Parameters.Add(New OracleParameter("CustomField2", receipt.CustomField2)) : oraInsertField &= ",CustomField2" : oraInsertParam &= ",:CustomField2"
                         If receipt.CustomField3 <> "" Then .Parameters.Add(New OracleParameter("CustomField3", receipt.CustomField3)) : oraInsertField &= ",CustomField3" : oraInsertParam &= ",:CustomField3"
