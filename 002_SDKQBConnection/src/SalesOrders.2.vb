@@ -128,6 +128,7 @@ Partial Public Class SalesOrders
             If FromTxnDate >= ToTxnDate Then
                 errorMsg = "Error: FromModifiedDate cannot be bigger or equal than ToModifiedDate"
                 RaiseEvent ErrorEvent(TableNameQB & " table: Error: FromModifiedDate cannot be bigger or equal than ToModifiedDate")
+                Return New List(Of SalesOrder)
             End If
 
             ' From here on the shared field is replaced, as in the modified-date query.
