@@ -210,7 +210,7 @@ Partial Public Class SalesOrders
                             'Return the last added record with the update ID of the record inserted into QB
                             tSalesOrderList(tSalesOrderList.Count - 1).UserData = gUserData
                         End If
-                    Else
+                    ElseIf gResponse <> "" Or gResponseQBError <> "" Then
                         NewError(TableNameQB, "UpdateQuickBooks", gResponseQBError, tempSalesOrder.TxnID, errorList)
                     End If
 
