@@ -309,20 +309,6 @@ Partial Public Class SalesOrders
                     gRecordAdded = gRecordAdded + 1
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
 
-
-                    If gRefreshDatabase = True Then
-                        ' The local rows are removed under the database's TxnID. The refreshed
-                        ' copy is saved later under the TxnID read from the add response.
-                        DeleteTxnRecordFromDB(TableNameDB, _tempSalesOrder.TxnID, wasDeletedTxnRecordFromDB)
-                        DeleteChildRecordFromDB("linkedtxnret", _tempSalesOrder.TxnID)
-                        DeleteChildRecordFromDB("salesorderlineret", _tempSalesOrder.TxnID)
-                        DeleteChildRecordFromDB("salesorderlinegroupret", _tempSalesOrder.TxnID)
-                        For Each gSalesOrderLineGroupRet In _tempSalesOrder.salesOrderLineGroupRetList
-                            DeleteChildRecordFromDB("salesorderlineret", gSalesOrderLineGroupRet.TxnLineID)
-                        Next
-                        RaiseEvent StatusEvent("Record deleted on the database...")
-                    End If
-
                     salesOrderList = New List(Of SalesOrder)
                     ' First throws if the response holds no order. The outer Catch then records
                     ' it.
@@ -383,6 +369,16 @@ Partial Public Class SalesOrders
                             ' UserData is copied from the database row held in gUserData before
                             ' saving.
                             salesOrderList.First.UserData = gUserData
+                            ' The local rows under the database's TxnID are removed only once the
+                            ' refresh has returned the record to write back under its new TxnID.
+                            DeleteTxnRecordFromDB(TableNameDB, _tempSalesOrder.TxnID, wasDeletedTxnRecordFromDB)
+                            DeleteChildRecordFromDB("linkedtxnret", _tempSalesOrder.TxnID)
+                            DeleteChildRecordFromDB("salesorderlineret", _tempSalesOrder.TxnID)
+                            DeleteChildRecordFromDB("salesorderlinegroupret", _tempSalesOrder.TxnID)
+                            For Each gSalesOrderLineGroupRet In _tempSalesOrder.salesOrderLineGroupRetList
+                                DeleteChildRecordFromDB("salesorderlineret", gSalesOrderLineGroupRet.TxnLineID)
+                            Next
+                            RaiseEvent StatusEvent("Record deleted on the database...")
                             SendResponseToDatabase(salesOrderList)
                             gOperationResult = "Added"
                             SetOperationFieldTxnID(TableNameDB, salesOrderList.First.TxnID)
@@ -393,7 +389,9 @@ Partial Public Class SalesOrders
                             End If
                             glog.LogEntry(gError, "Error Populating  SalesOrder   Table. " + gStatusMessage, gMyName)
                             NewError(TableNameQB, "Populating", gStatusMessage, gIDKEYUpdating)
-
+                            ' The order is in QuickBooks now; the row kept under the local TxnID is
+                            ' marked so that it is not added again.
+                            SetOperationFieldTxnID(TableNameDB, _tempSalesOrder.TxnID)
                         End If
                     Else
                         glog.LogEntry(gWarning, "This task only updates to QuickBooks. Database won't be refreshed", gMyName)
