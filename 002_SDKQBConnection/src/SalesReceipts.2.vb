@@ -248,20 +248,6 @@ Partial Public Class SalesReceipts
                     If gStatusSeverity <> "Error" And gResponse <> "" Then
                         gRecordAdded = gRecordAdded + 1
                         RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
-                        If gRefreshDatabase Then
-                            Dim _fromTxnRecordConverted As Boolean = False
-                            ' QuickBooks assigns the TxnID on add, so the local header, line and
-                            ' group rows still sit under the local TxnID. They are removed here,
-                            ' and the refresh below writes QuickBooks' copy under the new TxnID
-                            ' taken from the response.
-                            DeleteTxnRecordFromDB(TableNameDB, _tempSalesReceipt.TxnID, _fromTxnRecordConverted)
-                            DeleteChildRecordFromDB("salesreceiptlineret", _tempSalesReceipt.TxnID)
-                            DeleteChildRecordFromDB("salesreceiptlinegroupret", _tempSalesReceipt.TxnID)
-                            For Each _tempSalesReceiptLineGroupRet As SalesReceiptLineGroupRet In _tempSalesReceipt.salesReceiptLineGroupRetList
-                                DeleteChildRecordFromDB("salesreceiptlineret", _tempSalesReceiptLineGroupRet.TxnLineID)
-                            Next
-                            RaiseEvent StatusEvent("Record deleted on the database...")
-                        End If
 
                         salesReceiptList = New List(Of SalesReceipt)
                         WalkSalesReceiptQueryRs(salesReceiptList, gResponse, True, False)
@@ -321,6 +307,18 @@ Partial Public Class SalesReceipts
                                 ' The source row's UserData is copied onto the refreshed record
                                 ' before it is written.
                                 salesReceiptList.First.UserData = gUserData
+                                Dim _fromTxnRecordConverted As Boolean = False
+                                ' QuickBooks assigns the TxnID on add, so the local header, line
+                                ' and group rows still sit under the local TxnID. They are removed
+                                ' only once the refresh has returned QuickBooks' copy, which is
+                                ' written under the new TxnID.
+                                DeleteTxnRecordFromDB(TableNameDB, _tempSalesReceipt.TxnID, _fromTxnRecordConverted)
+                                DeleteChildRecordFromDB("salesreceiptlineret", _tempSalesReceipt.TxnID)
+                                DeleteChildRecordFromDB("salesreceiptlinegroupret", _tempSalesReceipt.TxnID)
+                                For Each _tempSalesReceiptLineGroupRet As SalesReceiptLineGroupRet In _tempSalesReceipt.salesReceiptLineGroupRetList
+                                    DeleteChildRecordFromDB("salesreceiptlineret", _tempSalesReceiptLineGroupRet.TxnLineID)
+                                Next
+                                RaiseEvent StatusEvent("Record deleted on the database...")
                                 SendResponseToDatabase(salesReceiptList)
                                 gOperationResult = "Added"
                                 SetOperationFieldTxnID(TableNameDB, salesReceiptList.First.TxnID)
@@ -332,6 +330,9 @@ Partial Public Class SalesReceipts
                                 End If
                                 glog.LogEntry(gError, "Error Populating " & " SalesReceipt " & "  Table. " & gStatusMessage, gMyName, False)
                                 NewError(TableNameQB, "Populating", gStatusMessage, gIDKEYUpdating, Nothing)
+                                ' The receipt is in QuickBooks now; the row kept under the local
+                                ' TxnID is marked so that it is not added again.
+                                SetOperationFieldTxnID(TableNameDB, _tempSalesReceipt.TxnID)
                             End If
                         Else
                             glog.LogEntry(gWarning, "This task only updates to QuickBooks. Database won't be refreshed", gMyName, False)
