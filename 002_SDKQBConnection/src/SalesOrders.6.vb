@@ -161,6 +161,12 @@ Partial Public Class SalesOrders
                         Return False
                     End If
 
+                    If Not OpenDatabaseConnection() Then
+                        glog.LogEntry(gError, "Error Populating SalesOrder Table. NO database connection.", gMyName, False)
+                        RaiseEvent CancelEvent()
+                        Return False
+                    End If
+
                     AppendStartQuery(TableNameDB)
 
                     ' With "del", the header table and both line tables are reset together, so no
@@ -175,18 +181,15 @@ Partial Public Class SalesOrders
                         DeleteRecordFromDB("salesorderlinegroupret", True)
                     End If
 
-                    If Not OpenDatabaseConnection() Then
-                        glog.LogEntry(gError, "Error Populating SalesOrder Table. NO database connection.", gMyName, False)
-                        RaiseEvent CancelEvent()
-                        Return False
-                    End If
-
                     ' The total is reset to the parsed count so that progress follows the records
                     ' actually sent.
                     gtotalRecord = salesOrderList.Count
                     gRecordSent = 0
                     SendResponseToDatabase(salesOrderList)
                     AppendEndQuery(TableNameDB)
+                    If gCancel Then
+                        Return False
+                    End If
                     Return True
 
                 End If
@@ -236,6 +239,27 @@ Partial Public Class SalesOrders
             NewThread = New Thread(AddressOf GetRecordsFromQb)
             NewThread.Start()
 
+            If Not OpenDatabaseConnection() Then
+                glog.LogEntry(gError, "Error Populating SalesOrder Table. NO database connection.", gMyName, False)
+                NewThread.Abort()
+                RaiseEvent CancelEvent()
+                Return False
+            End If
+
+            ' The tables are cleared only once the first block has been read from QuickBooks.
+            Do While mSalesOrderParsedQueue.Count = 0 AndAlso NewThread.IsAlive
+                If gCancel Then
+                    NewThread.Abort()
+                    RaiseEvent CancelEvent()
+                    Return False
+                End If
+                Thread.Sleep(10)
+            Loop
+            If mSalesOrderParsedQueue.Count = 0 Then
+                glog.LogEntry(gError, "Populate Block MultiThreat SalesOrder  Table. No records received from QuickBooks.", gMyName, False)
+                Return False
+            End If
+
             If gAppendData = "del" And gCreateTablesFromScratch = True Then
                 gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
                 gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, "salesorderlineret", gConnectionString)
@@ -244,14 +268,6 @@ Partial Public Class SalesOrders
                 DeleteRecordFromDB(TableNameDB, True)
                 DeleteRecordFromDB("salesorderlineret", True)
                 DeleteRecordFromDB("salesorderlinegroupret", True)
-            End If
-
-
-            If Not OpenDatabaseConnection() Then
-                glog.LogEntry(gError, "Error Populating SalesOrder Table. NO database connection.", gMyName, False)
-                NewThread.Abort()
-                RaiseEvent CancelEvent()
-                Return False
             End If
 
             AppendStartQuery(TableNameDB)
@@ -300,6 +316,9 @@ Partial Public Class SalesOrders
 
             AppendEndQuery(TableNameDB)
 
+            If gCancel Then
+                Return False
+            End If
             Return True
 
         Catch ex As Exception
@@ -324,6 +343,10 @@ Partial Public Class SalesOrders
         Try
 
             GetRecordAndDataStart(TableNameQB, qbTableName.SalesOrder, True)
+            If gResponse = "" Then
+                glog.LogEntry(gError, "ErrorGetRecordsFromQb SalesOrder  Table. " & gStatusMessage, gMyName)
+                Exit Sub
+            End If
             mResponseQueue.Enqueue(gresponse)
             ' The total is the first block plus what the iterator reports as remaining. For
             ' example, 1000 returned and 1500 remaining give 2500, and the loop below fetches
@@ -402,6 +425,16 @@ Partial Public Class SalesOrders
             End If
 
 
+            If gResponse = "" Then
+                glog.LogEntry(gError, "SalesOrder: " & gStatusMessage, gMyName)
+                Return False
+            End If
+            GetAttributes(TableNameQB)
+            If gStatusCode <> "0" Then
+                glog.LogEntry(gError, "Error Populating Block SalesOrder  Table. " & gStatusMessage, gMyName)
+                Return False
+            End If
+
             WalkSalesOrderQueryRs(salesOrderList)
 
             RaiseEvent StatusEvent("Sending records to database")
@@ -411,6 +444,11 @@ Partial Public Class SalesOrders
                 Return False
             End If
 
+            If Not OpenDatabaseConnection() Then
+                glog.LogEntry(gError, "Error Populating SalesOrder Table. NO database connection.", gMyName)
+                RaiseEvent CancelEvent()
+                Return False
+            End If
 
             If gAppendData = "del" And gCreateTablesFromScratch = True Then
                 gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
@@ -420,12 +458,6 @@ Partial Public Class SalesOrders
                 DeleteRecordFromDB(TableNameDB, True)
                 DeleteRecordFromDB("salesorderlineret", True)
                 DeleteRecordFromDB("salesorderlinegroupret", True)
-            End If
-
-            If Not OpenDatabaseConnection() Then
-                glog.LogEntry(gError, "Error Populating SalesOrder Table. NO database connection.", gMyName)
-                RaiseEvent CancelEvent()
-                Return False
             End If
 
             AppendStartQuery(TableNameDB)
@@ -480,6 +512,9 @@ Partial Public Class SalesOrders
 
             AppendEndQuery(TableNameDB)
 
+            If gCancel Then
+                Return False
+            End If
             Return True
 
         Catch ex As Exception
@@ -558,6 +593,9 @@ Partial Public Class SalesOrders
                 mRefreshing = True
                 SendResponseToDatabase(salesOrderList)
                 mRefreshing = False
+                If gCancel Then
+                    Return False
+                End If
                 Return True
 
             Else
