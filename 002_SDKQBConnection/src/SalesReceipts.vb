@@ -135,6 +135,12 @@ Partial Public Class SalesReceipts
                         Return False
                     End If
 
+                    If Not OpenDatabaseConnection() Then
+                        glog.LogEntry(gError, $"Error Populating SalesReceipt Table. NO database connection.", gMyName)
+                        RaiseEvent CancelEvent()
+                        Return False
+                    End If
+
                     Call AppendStartQuery(TableNameDB)
 
                     ' "del" empties both the header table and its "lineret" line table, either
@@ -148,14 +154,6 @@ Partial Public Class SalesReceipts
                         DeleteRecordFromDB(TableNameDB & "lineret")
                     End If
 
-                    ' The tables have already been recreated or emptied by this point. If the
-                    ' connection fails, the method returns with them empty.
-                    If Not OpenDatabaseConnection() Then
-                        glog.LogEntry(gError, $"Error Populating SalesReceipt Table. NO database connection.", gMyName)
-                        RaiseEvent CancelEvent()
-                        Return False
-                    End If
-
                     ' Progress restarts against the number of records actually parsed, not the
                     ' count query result.
                     gtotalRecord = salesReceiptList.Count
@@ -165,6 +163,9 @@ Partial Public Class SalesReceipts
                     ' Pairs with AppendStartQuery. Both bracket the sends for this table.
                     AppendEndQuery(TableNameDB)
 
+                    If gCancel Then
+                        Return False
+                    End If
                     Return True
                 End If
             End If
@@ -220,6 +221,25 @@ Partial Public Class SalesReceipts
             ' has run.
             thrdGetRec = New Threading.Thread(AddressOf GetRecordsFromQb)
             thrdGetRec.Start()
+            If Not OpenDatabaseConnection() Then
+                glog.LogEntry(gError, $"Error Populating SalesReceipt Table. NO database connection.", gMyName)
+                thrdGetRec.Abort()
+                RaiseEvent CancelEvent()
+                Return False
+            End If
+            ' The tables are cleared only once the first batch has been read from QuickBooks.
+            While mSalesReceiptParsedQueue.Count = 0 AndAlso thrdGetRec.IsAlive
+                If gCancel Then
+                    thrdGetRec.Abort()
+                    RaiseEvent CancelEvent()
+                    Return False
+                End If
+                Thread.Sleep(10)
+            End While
+            If mSalesReceiptParsedQueue.Count = 0 Then
+                glog.LogEntry(gError, $"Populate Block MultiThreat SalesReceipt  Table. No records received from QuickBooks.", gMyName)
+                Return False
+            End If
             If gAppendData = "del" And gCreateTablesFromScratch Then
                 'Delete table from database then create
                 gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
@@ -228,13 +248,6 @@ Partial Public Class SalesReceipts
                 'Just wipes the table so it is empty.
                 DeleteRecordFromDB(TableNameDB)
                 DeleteRecordFromDB(TableNameDB & "lineret")
-            End If
-
-            If Not OpenDatabaseConnection() Then
-                glog.LogEntry(gError, $"Error Populating SalesReceipt Table. NO database connection.", gMyName)
-                thrdGetRec.Abort()
-                RaiseEvent CancelEvent()
-                Return False
             End If
             Call AppendStartQuery(TableNameDB)
             While True
@@ -280,6 +293,9 @@ Partial Public Class SalesReceipts
 
             Call AppendEndQuery(TableNameDB)
 
+            If gCancel Then
+                Return False
+            End If
             Return True
 
         Catch ex As Exception
@@ -301,6 +317,10 @@ Partial Public Class SalesReceipts
         Try
             ' True starts a new iterator. Later calls pass gIteratorID to continue it.
             GetRecordAndDataStart(TableNameQB, qbTableName.SalesReceipt, True)
+            If gResponse = "" Then
+                glog.LogEntry(gError, $"ErrorGetRecordsFromQb SalesReceipt  Table. " & gStatusMessage, gMyName)
+                Exit Sub
+            End If
             mResponseQueue.Enqueue(gResponse)
             ' Total is this batch plus what the iterator reports as remaining. For example,
             ' 1000 returned and 1500 remaining gives 2500.
@@ -371,6 +391,15 @@ Partial Public Class SalesReceipts
                 Return False
             End If
 
+            If gResponse = "" Then
+                glog.LogEntry(gError, $"SalesReceipt: " & gStatusMessage, gMyName)
+                Return False
+            End If
+            GetAttributes(TableNameQB)
+            If gStatusCode <> "0" Then
+                glog.LogEntry(gError, $"Error Populating Block SalesReceipt  Table. " & gStatusMessage, gMyName)
+                Return False
+            End If
             '*******************************************************************
             '                   Parse data from response
             '
@@ -386,6 +415,11 @@ Partial Public Class SalesReceipts
                 RaiseEvent CancelEvent()
                 Return False
             End If
+            If Not OpenDatabaseConnection() Then
+                glog.LogEntry(gError, $"Error Populating SalesReceipt Table. NO database connection.", gMyName)
+                RaiseEvent CancelEvent()
+                Return False
+            End If
             If gAppendData = "del" And gCreateTablesFromScratch Then
                 'Delete table from database then create
                 gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
@@ -394,11 +428,6 @@ Partial Public Class SalesReceipts
                 'Just wipes the table so it is empty.
                 DeleteRecordFromDB(TableNameDB)
                 DeleteRecordFromDB(TableNameDB & "lineret")
-            End If
-            If Not OpenDatabaseConnection() Then
-                glog.LogEntry(gError, $"Error Populating SalesReceipt Table. NO database connection.", gMyName)
-                RaiseEvent CancelEvent()
-                Return False
             End If
 
             Call AppendStartQuery(TableNameDB)
@@ -461,6 +490,9 @@ Partial Public Class SalesReceipts
             End While
             Call AppendEndQuery(TableNameDB)
 
+            If gCancel Then
+                Return False
+            End If
             Return True
         Catch ex As Exception
             glog.LogEntry(gError, $"Error Populating Block SalesReceipt  Table. " & ex.Message, gMyName)
@@ -558,6 +590,9 @@ Partial Public Class SalesReceipts
                 SendResponseToDatabase(salesReceiptList)
                 mRefreshing = False
 
+                If gCancel Then
+                    Return False
+                End If
                 Return True
 
             Else
