@@ -184,6 +184,9 @@ Partial Public Class SalesOrders
             Return True
 
         Catch ex As Exception
+            If dataReaderObject IsNot Nothing AndAlso Not dataReaderObject.IsClosed Then
+                dataReaderObject.Close()
+            End If
             glog.LogEntry(gError, "Error Updating QuickBooks SalesOrder table. " + ex.Message, gMyName)
             NewError(TableNameQB, "UpdateQB", ex.Message, "")
             Return False
