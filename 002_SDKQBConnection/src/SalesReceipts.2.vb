@@ -148,6 +148,9 @@ Partial Public Class SalesReceipts
             TraceUpdateSave(TableNameQB)
             Return True
         Catch ex As Exception
+            If dataReaderObject IsNot Nothing AndAlso Not dataReaderObject.IsClosed Then
+                dataReaderObject.Close()
+            End If
             glog.LogEntry(gError, "Error Updating QuickBooks SalesReceipt table. " & ex.Message, gMyName, False)
             NewError(TableNameQB, "UpdateQB", ex.Message, "", Nothing)
             Return False
