@@ -32,9 +32,8 @@ Partial Public Class SalesOrders
                     Return
                 End If
 
-                ' The leading "//" searches the whole loaded document, not just the response node,
-                ' so every SalesOrderRet in the reply is walked.
-                Dim nodeList As XmlNodeList = gResponseNode.SelectNodes("//" & "SalesOrderRet")
+                ' Only the orders under gResponseNode are read.
+                Dim nodeList As XmlNodeList = gResponseNode.SelectNodes("SalesOrderRet")
 
                 Dim rCount As Integer
                 For rCount = 0 To nodeList.Count - 1
