@@ -461,4 +461,47 @@ Public Class DatabaseJobsTests
         End Try
     End Sub
 
+    ' A receipt stored for the first time takes the INSERT: its Other and ExternalGUID are kept as on an UPDATE.
+    <Fact>
+    Public Sub SalesReceiptTable_PopulateStoresOtherAndExternalGUIDOfANewReceipt()
+        Dim database As String = "sdksync_salesreceipt"
+        Dim companyFile As String = NewCompanyFile("Sync", New XElement("SalesReceiptRet", New XElement("TxnID", "R1-1"),
+            New XElement("TimeCreated", "2024-01-02T10:00:00+00:00"), New XElement("TimeModified", "2024-01-02T10:00:00+00:00"),
+            New XElement("EditSequence", "1704189600"), New XElement("TxnDate", "2024-01-02"), New XElement("Other", "Counter 2"),
+            New XElement("ExternalGUID", "{6B29FC40-CA47-1067-B31D-00DD010662DA}")))
+        Try
+            OpenDatabase(database)
+            QBSession.Open(companyFile)
+
+            Assert.True(New SalesReceipts().Populate())
+
+            Assert.Equal({"R1-1 Counter 2 {6B29FC40-CA47-1067-B31D-00DD010662DA}"}, Column("SELECT CONCAT_WS(' ', TxnID, Other, ExternalGUID) FROM salesreceipt", database))
+        Finally
+            Finish(companyFile, database)
+        End Try
+    End Sub
+
+    ' An order row marked add is sent with the line group stored for it in salesorderlinegroupret.
+    <Fact>
+    Public Sub SalesOrderTable_UpdateQBAddsTheOrderWithItsLineGroup()
+        Dim database As String = "sdksync_salesorder_group"
+        Dim companyFile As String = NewCompanyFile("Sync")
+        Try
+            OpenDatabase(database)
+            Execute("INSERT INTO salesorder (TxnID, CustomerRef_FullName, Operation) VALUES ('SO-LOCAL', 'Joe Widgets', 'add')", database)
+            Execute("INSERT INTO salesorderlinegroupret (TxnLineID, ItemGroupRef_FullName, PARENT_IDKEY) VALUES ('-1', 'Kit', 'SO-LOCAL')", database)
+            QBSession.Open(companyFile)
+            gCurrentTableNameDB = "salesorder"
+
+            Assert.True(New SalesOrders().UpdateQB())
+
+            QBSession.Close()
+            Dim stored As XElement = XElement.Load(companyFile).Element("SalesOrderRet")
+            Assert.NotNull(stored)
+            Assert.Equal("Kit", CStr(stored.Element("SalesOrderLineGroupRet")?.Element("ItemGroupRef")?.Element("FullName")))
+        Finally
+            Finish(companyFile, database)
+        End Try
+    End Sub
+
 End Class
