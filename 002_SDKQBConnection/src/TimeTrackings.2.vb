@@ -33,6 +33,7 @@ Optional ByRef errorMsg As String = "") As List(Of TimeTracking)
             If Date.Compare(FromTxnDate, ToTxnDate) >= 0 Then
                 errorMsg = "Error: FromModifiedDate cannot be bigger or equal than ToModifiedDate"
                 RaiseEvent ErrorEvent("TimeTracking table: Error: FromModifiedDate cannot be bigger or equal than ToModifiedDate")
+                Return New List(Of TimeTracking)
             End If
 
             ' The list is created before the cancel check and the request, so even a cancelled
