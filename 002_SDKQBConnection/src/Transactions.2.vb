@@ -220,12 +220,12 @@ Partial Public Class Transactions
                 Return New List(Of Transaction)
             End If
 
-            ' This branch sets errorMsg and raises ErrorEvent but has no Return, so the query
-            ' below is still sent with these dates. The message text names the modified-date
-            ' parameters.
+            ' This branch sets errorMsg, raises ErrorEvent and returns an empty list. The message
+            ' text names the modified-date parameters.
             If FromTxnDate >= ToTxnDate Then
                 errorMsg = "Error: FromModifiedDate cannot be bigger or equal than ToModifiedDate"
                 RaiseEvent ErrorEvent("Transaction table: Error: FromModifiedDate cannot be bigger or equal than ToModifiedDate")
+                Return New List(Of Transaction)
             End If
 
             transactionList = New List(Of Transaction)
