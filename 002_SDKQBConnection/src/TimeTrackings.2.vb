@@ -535,12 +535,14 @@ Optional ByRef errorMsg As String = ""
 
             'Verify connection with QuickBooks
             If gError <> "" Then
+                errorMsg = "Error: " & gError & ". StatusMessage: " & gStatusMessage
                 RaiseEvent ErrorEvent("TimeTracking table: Error: " & gError & ". StatusMessage: " & gStatusMessage)
                 Return False
             End If
             'Verify the QuickBooks response
             If gResponseQBError <> "" Then
-                RaiseEvent ErrorEvent("TimeTracking table: Error: " & gError & ". StatusMessage: " & gStatusMessage)
+                errorMsg = "Error: " & gResponseQBError & ". StatusMessage: " & gStatusMessage
+                RaiseEvent ErrorEvent("TimeTracking table: Error: " & gResponseQBError & ". StatusMessage: " & gStatusMessage)
                 Return False
             End If
 
@@ -551,11 +553,14 @@ Optional ByRef errorMsg As String = ""
                 RaiseEvent StatusEvent("Record deleted.TxnID: " & TxnID)
                 Return True
             Else
+                errorMsg = "Error: " & gError & ". StatusMessage: " & gStatusMessage
                 RaiseEvent ErrorEvent("TimeTracking table: Error: " & gError & ". StatusMessage: " & gStatusMessage)
                 Return False
             End If
 
         Catch ex As Exception
+            errorMsg = "TimeTracking table. ErrorExceptionMessage: " & ex.Message
+            RaiseEvent ErrorEvent("TimeTracking table. ErrorExceptionMessage: " & ex.Message)
             Return False
         End Try
     End Function
