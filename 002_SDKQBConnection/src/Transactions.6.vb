@@ -127,7 +127,7 @@ Partial Public Class Transactions
                             strSQL1 += ",ExchangeRate=@ExchangeRate"
                         End If
                         If _Transaction.AmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@AmountInHomeCurrency", _Transaction.AmountInHomeCurrency)
+                            .Parameters.AddWithValue("@AmountInHomeCurrency", Convert.ToDecimal(_Transaction.AmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             strSQL1 += ",AmountInHomeCurrency=@AmountInHomeCurrency"
                         End If
                         If _Transaction.Memo <> "" Then
@@ -415,7 +415,7 @@ Partial Public Class Transactions
                             strSQL1 += ",ExchangeRate=@ExchangeRate"
                         End If
                         If _Transaction.AmountInHomeCurrency <> "" Then
-                            .Parameters.AddWithValue("@AmountInHomeCurrency", _Transaction.AmountInHomeCurrency)
+                            .Parameters.AddWithValue("@AmountInHomeCurrency", Convert.ToDecimal(_Transaction.AmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
                             strSQL1 += ",AmountInHomeCurrency=@AmountInHomeCurrency"
                         End If
                         If _Transaction.Memo <> "" Then

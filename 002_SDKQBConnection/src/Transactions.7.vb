@@ -108,7 +108,7 @@ Partial Public Class Transactions
               sSQLUpdate = sSQLUpdate & ",ExchangeRate=@ExchangeRate"
             End If
             If oTransaction.AmountInHomeCurrency <> "" Then
-              .Parameters.AddWithValue("@AmountInHomeCurrency", oTransaction.AmountInHomeCurrency)
+              .Parameters.AddWithValue("@AmountInHomeCurrency", Convert.ToDecimal(oTransaction.AmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture))
               sSQLUpdate = sSQLUpdate & ",AmountInHomeCurrency=@AmountInHomeCurrency"
             End If
             If oTransaction.Memo <> "" Then

@@ -137,7 +137,7 @@ Partial Public Class Transactions
                             RowQuery &= ",ExchangeRate=:ExchangeRate"
                         End If
                         If Transaction.AmountInHomeCurrency <> "" Then
-                            .Parameters.Add(New OracleParameter("AmountInHomeCurrency", Transaction.AmountInHomeCurrency))
+                            .Parameters.Add(New OracleParameter("AmountInHomeCurrency", Convert.ToDecimal(Transaction.AmountInHomeCurrency, Globalization.CultureInfo.InvariantCulture)))
                             RowQuery &= ",AmountInHomeCurrency=:AmountInHomeCurrency"
                         End If
 
