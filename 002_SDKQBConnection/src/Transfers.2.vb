@@ -74,19 +74,20 @@ Partial Public Class Transfers
                         Return False
                     End If
 
-                    ' The table is only cleared after QuickBooks has answered with status 0, so a
-                    ' failed query leaves existing rows in place. With gCreateTablesFromScratch
-                    ' the table is recreated, otherwise its rows are deleted.
+                    ' The table is only cleared after QuickBooks has answered with status 0 and
+                    ' the connection is open, so a failed query or connection leaves existing rows
+                    ' in place. With gCreateTablesFromScratch the table is recreated, otherwise its
+                    ' rows are deleted.
+                    If Not OpenDatabaseConnection() Then
+                        glog.LogEntry(gError, "Error Populating Transfer Table. NO database connection.", gMyName, False)
+                        RaiseEvent CancelEvent()
+                        Return False
+                    End If
                     AppendStartQuery(TableNameDB)
                     If gAppendData = "del" And gCreateTablesFromScratch Then
                         gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
                     ElseIf gAppendData = "del" And Not gCreateTablesFromScratch Then
                         DeleteRecordFromDB(TableNameDB, True)
-                    End If
-                    If Not OpenDatabaseConnection() Then
-                        glog.LogEntry(gError, "Error Populating Transfer Table. NO database connection.", gMyName, False)
-                        RaiseEvent CancelEvent()
-                        Return False
                     End If
 
                     ' gtotalRecord held the QuickBooks count until now; progress is reported
@@ -136,14 +137,21 @@ Partial Public Class Transfers
                 RaiseEvent CancelEvent()
                 Return False
             End If
-            ' The reader starts before the table is cleared and the connection opened, so fetching
-            ' from QuickBooks overlaps the database preparation.
+            ' The table is cleared only once the reader has parsed the first page and the
+            ' connection is open, so a failed query or connection leaves existing rows in place.
             _thread = New System.Threading.Thread(AddressOf GetRecordsFromQb)
             _thread.Start()
-            If gAppendData = "del" And gCreateTablesFromScratch Then
-                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
-            ElseIf gAppendData = "del" And Not gCreateTablesFromScratch Then
-                DeleteRecordFromDB(TableNameDB, True)
+            Do While mTransferParsedQueue.Count = 0 AndAlso _thread.IsAlive
+                If gCancel Then
+                    _thread.Abort()
+                    RaiseEvent CancelEvent()
+                    Return False
+                End If
+                System.Threading.Thread.Sleep(10)
+            Loop
+            If mTransferParsedQueue.Count = 0 Then
+                glog.LogEntry(gError, "Populate Block MultiThreat Transfer  Table. No records received from QuickBooks.", gMyName, False)
+                Return False
             End If
 
             If Not OpenDatabaseConnection() Then
@@ -151,6 +159,11 @@ Partial Public Class Transfers
                 glog.LogEntry(gError, "Error Populating Transfer Table. NO database connection.", gMyName, False)
                 RaiseEvent CancelEvent()
                 Return False
+            End If
+            If gAppendData = "del" And gCreateTablesFromScratch Then
+                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
+            ElseIf gAppendData = "del" And Not gCreateTablesFromScratch Then
+                DeleteRecordFromDB(TableNameDB, True)
             End If
             AppendStartQuery(TableNameDB)
             ' Example: 2500 records at 1000 per page give 2500, 1500, 500, then -500, which is
@@ -211,6 +224,11 @@ Partial Public Class Transfers
         Dim _transferListTmp As New List(Of Transfer)
         Try
             GetRecordAndDataStart(TableNameQB, EnumTableName, True, "")
+            If gResponse <> "" Then GetAttributes(TableNameQB)
+            If gResponse = "" OrElse gStatusCode <> "0" Then
+                glog.LogEntry(gError, "ErrorGetRecordsFromQb Transfer  Table. " & gStatusMessage, gMyName, False)
+                Return
+            End If
             mResponseQueue.Enqueue(gResponse)
             ' Example: 1000 returned on the first page with 1500 remaining gives a total of 2500.
             gtotalRecord = CInt(gRetCount) + CInt(gIteratorRemainingCount)
@@ -274,6 +292,12 @@ Partial Public Class Transfers
                 Return False
             End If
 
+            ' The first reply is checked, and the connection opened, before the table is cleared.
+            If gResponse <> "" Then GetAttributes(TableNameQB)
+            If gResponse = "" OrElse gStatusCode <> "0" Then
+                glog.LogEntry(gError, "Error Populating Block Transfer  Table. " & gStatusMessage, gMyName, False)
+                Return False
+            End If
 
             ' The first page is parsed before the table is cleared or the connection opened.
             WalkTransferQueryRs(transferList)
@@ -284,15 +308,15 @@ Partial Public Class Transfers
                 Return False
             End If
 
-            If gAppendData = "del" And gCreateTablesFromScratch Then
-                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
-            ElseIf gAppendData = "del" And Not gCreateTablesFromScratch Then
-                DeleteRecordFromDB(TableNameDB, True)
-            End If
             If Not OpenDatabaseConnection() Then
                 glog.LogEntry(gError, "Error Populating Transfer Table. NO database connection.", gMyName, False)
                 RaiseEvent CancelEvent()
                 Return False
+            End If
+            If gAppendData = "del" And gCreateTablesFromScratch Then
+                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
+            ElseIf gAppendData = "del" And Not gCreateTablesFromScratch Then
+                DeleteRecordFromDB(TableNameDB, True)
             End If
             AppendStartQuery(TableNameDB)
             SendResponseToDatabase(transferList)
