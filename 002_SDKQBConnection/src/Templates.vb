@@ -89,6 +89,15 @@ Public Class Templates
                 ' Reset here so that progress counts from 1 when sending starts.
                 gRecordSent = 0
 
+                ' The connection is opened before the clear step, so a failed connection leaves the
+                ' table as it was.
+                ' If it fails, a cancel is raised and the run returns False.
+                If OpenDatabaseConnection() = False Then
+                    glog.LogEntry(gError, "Error Populating Template Table. NO database connection.", gMyName)
+                    RaiseEvent CancelEvent()
+                    Return False
+                End If
+
                 'Delete current data for this table from database.
                 AppendStartQuery(TableNameDB)
                 ' With "del", existing data is removed first: the table is rebuilt when
@@ -98,14 +107,6 @@ Public Class Templates
                     gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
                 ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
                     DeleteRecordFromDB(TableNameDB, True)
-                End If
-
-                ' The connection is opened after the clear step and before any record is written.
-                ' If it fails, a cancel is raised and the run returns False.
-                If OpenDatabaseConnection() = False Then
-                    glog.LogEntry(gError, "Error Populating Template Table. NO database connection.", gMyName)
-                    RaiseEvent CancelEvent()
-                    Return False
                 End If
 
                 ' Per-record errors are caught inside the populate routines. This method still
