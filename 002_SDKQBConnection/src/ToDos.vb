@@ -101,6 +101,15 @@ Public Class ToDos
                     gtotalRecord = toDoList.Count
                     gRecordSent = 0
 
+                    ' This is opened before the clear step, so a failed connection leaves the table as
+                    ' it was. The populate methods below use the provider connection directly and need
+                    ' it open.
+                    If OpenDatabaseConnection() = False Then
+                        glog.LogEntry(gError, "Error Populating ToDo Table. NO database connection.", gMyName, False)
+                        RaiseEvent CancelEvent()
+                        Return False
+                    End If
+
                     AppendStartQuery(TableNameDB)
                     ' The table is cleared only after QuickBooks answered with status "0" and the
                     ' reply was parsed, so a failed query never empties it. "del" combined with
@@ -111,14 +120,6 @@ Public Class ToDos
                         gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
                     ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
                         DeleteRecordFromDB(TableNameDB, True)
-                    End If
-
-                    ' This is opened after the clear step. The populate methods below use the
-                    ' provider connection directly and need it open.
-                    If OpenDatabaseConnection() = False Then
-                        glog.LogEntry(gError, "Error Populating ToDo Table. NO database connection.", gMyName, False)
-                        RaiseEvent CancelEvent()
-                        Return False
                     End If
 
                     SendResponseToDatabase()
