@@ -349,16 +349,16 @@ Partial Public Class TimeTrackings
 
                     AppendStartQuery(TableNameDB)
 
-                    If gAppendData = "del" And gCreateTablesFromScratch Then
-                        gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
-                    ElseIf gAppendData = "del" And Not gCreateTablesFromScratch Then
-                        DeleteRecordFromDB(TableNameDB, True)
-                    End If
-
                     If Not OpenDatabaseConnection() Then
                         glog.LogEntry(gError, "Error Populating TimeTracking Table. NO database connection.", gMyName, False)
                         RaiseEvent CancelEvent()
                         Return False
+                    End If
+
+                    If gAppendData = "del" And gCreateTablesFromScratch Then
+                        gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
+                    ElseIf gAppendData = "del" And Not gCreateTablesFromScratch Then
+                        DeleteRecordFromDB(TableNameDB, True)
                     End If
                     'Populate Table
                     gtotalRecord = timeTrackingList.Count
@@ -386,8 +386,8 @@ Partial Public Class TimeTrackings
     End Function
     ''' <summary>
     ''' Works as a consumer. GetRecordsFromQb fetches and parses pages on another thread while this
-    ''' one clears the table, opens the database and writes each parsed batch. Fetching has already
-    ''' started when the table is deleted or recreated.
+    ''' one clears the table, opens the database and writes each parsed batch. The table is deleted
+    ''' or recreated only after the first page has arrived.
     ''' </summary>
     Private Function PopulateBlockMultiThreat()
         Dim TotalRecord As Integer = gtotalRecord
@@ -406,11 +406,19 @@ Partial Public Class TimeTrackings
 
             TaskQbAccess = New Threading.Thread(AddressOf GetRecordsFromQb)
             TaskQbAccess.Start()
-
-            If gAppendData = "del" And gCreateTablesFromScratch Then
-                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
-            ElseIf gAppendData = "del" And Not gCreateTablesFromScratch Then
-                DeleteRecordFromDB(TableNameDB, True)
+            ' The table is cleared only once the first page has been parsed and the connection is
+            ' open, so a failed query or connection leaves the existing rows in place.
+            Do While mTimeTrackingParsedQueue.Count = 0 AndAlso TaskQbAccess.IsAlive
+                If gCancel Then
+                    TaskQbAccess.Abort()
+                    RaiseEvent CancelEvent()
+                    Return False
+                End If
+                Threading.Thread.Sleep(10)
+            Loop
+            If mTimeTrackingParsedQueue.Count = 0 Then
+                glog.LogEntry(gError, "Populate Block MultiThreat TimeTracking  Table. No records received from QuickBooks.", gMyName, False)
+                Return False
             End If
 
             If Not OpenDatabaseConnection() Then
@@ -418,6 +426,12 @@ Partial Public Class TimeTrackings
                 TaskQbAccess.Abort()
                 RaiseEvent CancelEvent()
                 Return False
+            End If
+
+            If gAppendData = "del" And gCreateTablesFromScratch Then
+                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
+            ElseIf gAppendData = "del" And Not gCreateTablesFromScratch Then
+                DeleteRecordFromDB(TableNameDB, True)
             End If
 
             AppendStartQuery(TableNameDB)
@@ -482,6 +496,11 @@ Partial Public Class TimeTrackings
         Dim parsedList As New List(Of TimeTracking)
         Try
             GetRecordAndDataStart(TableNameQB, Enumerations.qbTableName.TimeTracking, True, "")
+            If gResponse <> "" Then GetAttributes(TableNameQB)
+            If gResponse = "" OrElse gStatusCode <> "0" Then
+                glog.LogEntry(gError, "ErrorGetRecordsFromQb TimeTracking  Table. " & gStatusMessage, gMyName, False)
+                Exit Sub
+            End If
 
             mResponseQueue.Enqueue(gResponse)
             ' The total is recomputed from the first page of the iterator. It then bounds the loop

@@ -24,25 +24,32 @@ Partial Public Class TimeTrackings
                 RaiseEvent CancelEvent()
                 Return False
             End If
+            ' The first reply is checked before the table is cleared.
+            If gResponse <> "" Then GetAttributes(TableNameQB)
+            If gResponse = "" OrElse gStatusCode <> "0" Then
+                glog.LogEntry(gError, "Error Populating Block TimeTracking  Table. " & gStatusMessage, gMyName)
+                Return False
+            End If
             WalkTimeTrackingQueryRs(timeTrackingList)
             RaiseEvent StatusEvent("Sending records to database")
             If gCancel = True Then
                 RaiseEvent CancelEvent()
                 Return False
             End If
+            ' The connection is opened before the table is recreated or cleared, so a failed
+            ' connection leaves it as it was.
+            If OpenDatabaseConnection() = False Then
+                glog.LogEntry(gError, "Error Populating TimeTracking Table. NO database connection.", gMyName)
+                RaiseEvent CancelEvent()
+                Return False
+            End If
+
             ' In "del" mode the table is either rebuilt or emptied before loading. Any other
             ' gAppendData value appends to the existing rows.
             If (gAppendData = "del" And gCreateTablesFromScratch = True) Then
                 gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
             ElseIf (gAppendData = "del" And gCreateTablesFromScratch = False) Then
                 DeleteRecordFromDB(TableNameDB)
-            End If
-
-            ' The connection is opened only after the table has been recreated or cleared.
-            If OpenDatabaseConnection() = False Then
-                glog.LogEntry(gError, "Error Populating TimeTracking Table. NO database connection.", gMyName)
-                RaiseEvent CancelEvent()
-                Return False
             End If
 
             AppendStartQuery(TableNameDB)
