@@ -406,17 +406,18 @@ Partial Public Class Transactions
                     End If
                     AppendStartQuery(TableNameDB)
 
+                    If OpenDatabaseConnection() = False Then
+                        glog.LogEntry(gError, "Error Populating Transaction Table. NO database connection.", gMyName, False)
+                        RaiseEvent CancelEvent()
+                        Return False
+                    End If
+
                     ' With "del", the table is either recreated or emptied before the insert. Any
                     ' other value appends to the existing rows.
                     If gAppendData = "del" And gCreateTablesFromScratch Then
                         gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
                     ElseIf gAppendData = "del" And Not gCreateTablesFromScratch Then
                         DeleteRecordFromDB(TableNameDB, True)
-                    End If
-                    If OpenDatabaseConnection() = False Then
-                        glog.LogEntry(gError, "Error Populating Transaction Table. NO database connection.", gMyName, False)
-                        RaiseEvent CancelEvent()
-                        Return False
                     End If
                     ' The total is reset to the rows actually fetched, so progress is measured
                     ' against what is sent, not the earlier count.

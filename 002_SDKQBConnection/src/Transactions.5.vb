@@ -31,18 +31,22 @@ Partial Public Class Transactions
                 RaiseEvent CancelEvent()
                 Return False
             End If
-            ' The thread starts before the table is cleared or recreated, so the QuickBooks query
-            ' overlaps the database preparation.
+            ' The table is cleared or recreated only once the first block has been parsed and the
+            ' connection is open, so a failed query or connection leaves the existing rows in place.
             t = New Thread(AddressOf GetRecordsFromQb)
             'start the thread which get the data from quickbook.
             t.Start()
-
-            ' In "del" mode, existing rows are removed before loading, either by recreating the
-            ' table or by deleting its records.
-            If gAppendData = "del" And gCreateTablesFromScratch = True Then
-                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
-            ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
-                DeleteRecordFromDB(TableNameDB, True)
+            Do While mTransactionParsedQueue.Count = 0 AndAlso t.IsAlive
+                If gCancel Then
+                    t.Abort()
+                    RaiseEvent CancelEvent()
+                    Return False
+                End If
+                Thread.Sleep(10)
+            Loop
+            If mTransactionParsedQueue.Count = 0 Then
+                glog.LogEntry(gError, "Populate Block MultiThreat Transaction  Table. No records received from QuickBooks.", gMyName, False)
+                Return False
             End If
 
             If Not OpenDatabaseConnection() Then
@@ -50,6 +54,14 @@ Partial Public Class Transactions
                 t.Abort()
                 RaiseEvent CancelEvent()
                 Return False
+            End If
+
+            ' In "del" mode, existing rows are removed before loading, either by recreating the
+            ' table or by deleting its records.
+            If gAppendData = "del" And gCreateTablesFromScratch = True Then
+                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
+            ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
+                DeleteRecordFromDB(TableNameDB, True)
             End If
             ' AppendStartQuery runs before any block is sent. AppendEndQuery runs only after the
             ' last block, and no path that returns False reaches it.
@@ -112,6 +124,11 @@ Partial Public Class Transactions
 
         Try
             Call GetRecordAndDataStart(TableNameQB, qbTableName.TRANSACTION, True, "")
+            If gResponse <> "" Then Call GetAttributes(TableNameQB)
+            If gResponse = "" OrElse gStatusCode <> "0" Then
+                glog.LogEntry(gError, "ErrorGetRecordsFromQb Transaction  Table. " & gStatusMessage, gMyName, False)
+                Return
+            End If
 
             'add to the response queue.
             mResponseQueue.Enqueue(gResponse)
@@ -180,6 +197,12 @@ Partial Public Class Transactions
                 RaiseEvent CancelEvent()
                 Return False
             End If
+            ' The first reply is checked, and the connection opened, before the table is cleared.
+            If gResponse <> "" Then Call GetAttributes(TableNameQB)
+            If gResponse = "" OrElse gStatusCode <> "0" Then
+                glog.LogEntry(gError, "Error Populating Block Transaction  Table. " & gStatusMessage, gMyName, False)
+                Return False
+            End If
 
             Call WalkTransactionQueryRs(transactionList, gResponse)  ' Store response in object list
             RaiseEvent StatusEvent("Sending records to database")
@@ -187,16 +210,16 @@ Partial Public Class Transactions
                 RaiseEvent CancelEvent()
                 Return False
             End If
-            If gAppendData = "del" And gCreateTablesFromScratch = True Then
-                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
-            ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
-                DeleteRecordFromDB(TableNameDB, True)
-            End If
-
             If Not OpenDatabaseConnection() Then
                 glog.LogEntry(gError, "Error Populating Transaction Table. NO database connection.", gMyName, False)
                 RaiseEvent CancelEvent()
                 Return False
+            End If
+
+            If gAppendData = "del" And gCreateTablesFromScratch = True Then
+                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
+            ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
+                DeleteRecordFromDB(TableNameDB, True)
             End If
             AppendStartQuery(TableNameDB)
             Call SendResponseToDatabase(transactionList)
