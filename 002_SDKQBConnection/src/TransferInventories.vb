@@ -138,6 +138,16 @@ Public Class TransferInventories
                         Exit Function  'This is mandatory
                     End If 'This if statement is mandatory
 
+                    'Open database connection
+                    If OpenDatabaseConnection() = False Then 'This if statement is mandatory
+                        'Error connecting
+                        glog.LogEntry(gError, "Error Populating TransferInventory Table. NO database connection.", gMyName, False)
+                        ' CancelEvent is raised for a failed connection as well, so listeners
+                        ' receive the same event as for a user cancel.
+                        RaiseEvent CancelEvent() 'This Event Raising is mandatory
+                        Return False 'This is mandatory
+                        Exit Function  'This is mandatory
+                    End If 'This if statement is mandatory
                     '****************************************
                     'ADO.Net Population
                     AppendStartQuery(TableNameDB) 'This method is mandatory
@@ -148,16 +158,6 @@ Public Class TransferInventories
                         gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString) 'This method is mandatory
                     ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then 'This if statement is mandatory
                         DeleteRecordFromDB(TableNameDB, True) 'This method is mandatory
-                    End If 'This if statement is mandatory
-                    'Open database connection
-                    If OpenDatabaseConnection() = False Then 'This if statement is mandatory
-                        'Error connecting
-                        glog.LogEntry(gError, "Error Populating TransferInventory Table. NO database connection.", gMyName, False)
-                        ' CancelEvent is raised for a failed connection as well, so listeners
-                        ' receive the same event as for a user cancel.
-                        RaiseEvent CancelEvent() 'This Event Raising is mandatory
-                        Return False 'This is mandatory
-                        Exit Function  'This is mandatory
                     End If 'This if statement is mandatory
 
                     ' The progress total is reset to the parsed count so RecordEvent ends at the
@@ -222,16 +222,22 @@ Public Class TransferInventories
 
             'create a thread for calling to QB and read the records
             getRecordsFromQbThread = New Thread(AddressOf GetRecordsFromQb)
-            ' The worker starts before the table is cleared and the connection is opened, so the
-            ' first QuickBooks request overlaps that setup. Nothing from the queue is written
-            ' until the connection is open and AppendStartQuery has run.
+            ' The table is cleared only once the worker has parsed the first block and the
+            ' connection is open, so a failed query or connection leaves the existing rows in
+            ' place. Nothing from the queue is written until AppendStartQuery has run.
             getRecordsFromQbThread.Start()
-
-            If gAppendData = "del" And gCreateTablesFromScratch = True Then 'This if statement is mandatory
-                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString) 'This method is mandatory
-            ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then 'This if statement is mandatory
-                DeleteRecordFromDB(TableNameDB, True) 'This method is mandatory
-            End If 'This if statement is mandatory
+            Do While mTransferInventoryParsedQueue.Count = 0 AndAlso getRecordsFromQbThread.IsAlive
+                If gCancel = True Then
+                    getRecordsFromQbThread.Abort()
+                    RaiseEvent CancelEvent()
+                    Return False
+                End If
+                Thread.Sleep(10)
+            Loop
+            If mTransferInventoryParsedQueue.Count = 0 Then
+                glog.LogEntry(gError, "Populate Block MultiThreat TransferInventory  Table. No records received from QuickBooks.", gMyName, False)
+                Return False
+            End If
 
             If OpenDatabaseConnection() = False Then
                 'Error connecting
@@ -241,6 +247,12 @@ Public Class TransferInventories
                 Return False
                 Exit Function
             End If
+
+            If gAppendData = "del" And gCreateTablesFromScratch = True Then 'This if statement is mandatory
+                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString) 'This method is mandatory
+            ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then 'This if statement is mandatory
+                DeleteRecordFromDB(TableNameDB, True) 'This method is mandatory
+            End If 'This if statement is mandatory
             AppendStartQuery(TableNameDB)
 
             'Wait until all data inside of queue are saved before end the query and the thread
@@ -312,6 +324,11 @@ Public Class TransferInventories
         Try
             'Magic happens here
             GetRecordAndDataStart(TableNameQB, EnumTableName, True, "")
+            If gResponse <> "" Then GetAttributes(TableNameQB)
+            If gResponse = "" OrElse gStatusCode <> "0" Then
+                glog.LogEntry(gError, "ErrorGetRecordsFromQb TransferInventory  Table. " & gStatusMessage, gMyName, False)
+                Exit Sub
+            End If
             mResponseQueue.Enqueue(gResponse)
             'Warning!!! The Next rows are very important and they works perfectly on big volumes of Data
             gtotalRecord = Integer.Parse(gRetCount) + Integer.Parse(gIteratorRemainingCount)
@@ -403,6 +420,12 @@ Public Class TransferInventories
                 Return False 'This is mandatory
                 Exit Function 'This is mandatory
             End If 'This if statement is mandatory
+            ' The first reply is checked, and the connection opened, before the table is cleared.
+            If gResponse <> "" Then GetAttributes(TableNameQB)
+            If gResponse = "" OrElse gStatusCode <> "0" Then
+                glog.LogEntry(gError, "Error Populating Block TransferInventory  Table. " & gStatusMessage, gMyName, False)
+                Return False
+            End If
 
             WalkTransferInventoryQueryRs(transferInventoryList)
 
@@ -413,12 +436,6 @@ Public Class TransferInventories
                 Exit Function 'This is mandatory
             End If 'This if statement is mandatory
 
-            'Populate the database first offset by the first block
-            If gAppendData = "del" And gCreateTablesFromScratch = True Then 'This if statement is mandatory
-                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
-            ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then 'This if statement is mandatory
-                DeleteRecordFromDB(TableNameDB, True) 'This method is mandatory
-            End If
             'Open database connection
             If OpenDatabaseConnection() = False Then 'This if statement is mandatory
                 'Error connecting
@@ -427,6 +444,12 @@ Public Class TransferInventories
                 Return False 'This is mandatory
                 Exit Function  'This is mandatory
             End If 'This if statement is mandatory
+            'Populate the database first offset by the first block
+            If gAppendData = "del" And gCreateTablesFromScratch = True Then 'This if statement is mandatory
+                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
+            ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then 'This if statement is mandatory
+                DeleteRecordFromDB(TableNameDB, True) 'This method is mandatory
+            End If
             AppendStartQuery(TableNameDB) 'This method is mandatory
 
             ' ReSharper disable once UnusedVariable
