@@ -364,6 +364,9 @@ Partial Public Class TimeTrackings
                     gtotalRecord = timeTrackingList.Count
                     gRecordSent = 0
                     SendResponseToDatabase(timeTrackingList)
+                    If gCancel Then
+                        Return False
+                    End If
                     AppendEndQuery(TableNameDB)
                     Return True
                 End If
@@ -476,6 +479,9 @@ Partial Public Class TimeTrackings
                 End If
             End While
 
+            If gCancel Then
+                Return False
+            End If
             AppendEndQuery(TableNameDB)
             Return True
 

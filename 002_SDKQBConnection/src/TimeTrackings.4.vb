@@ -93,6 +93,9 @@ Partial Public Class TimeTrackings
 
             End While
             ' This runs only after the last batch has been sent.
+            If gCancel Then
+                Return False
+            End If
             AppendEndQuery(TableNameDB)
             Return True
 
@@ -162,6 +165,9 @@ Partial Public Class TimeTrackings
                 mRefreshing = True
                 SendResponseToDatabase(timeTrackingList)
                 mRefreshing = False
+                If gCancel Then
+                    Return False
+                End If
                 Return True
 
             ElseIf gStatusMessage = "A query request did not find a matching object in QuickBooks" Then
