@@ -424,6 +424,9 @@ Partial Public Class Transactions
                     gTotalRecord = transactionList.Count
                     gRecordSent = 0
                     SendResponseToDatabase(transactionList)
+                    If gCancel Then
+                        Return False
+                    End If
                     AppendEndQuery(TableNameDB)
                     Return True
                 End If

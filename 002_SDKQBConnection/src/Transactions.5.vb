@@ -104,6 +104,9 @@ Partial Public Class Transactions
                 Call SendResponseToDatabase(transactionList)
                 transactionList = New List(Of Transaction)
             Loop While loopValue > 0
+            If gCancel Then
+                Return False
+            End If
             Call AppendEndQuery(TableNameDB)
             Return True
 
@@ -256,6 +259,9 @@ Partial Public Class Transactions
                 TracePopulateSave(TableNameQB, mRecordCount.ToString)
             End While
 
+            If gCancel Then
+                Return False
+            End If
             Call AppendEndQuery(TableNameDB)
             Return True
         Catch ex As Exception
@@ -319,6 +325,9 @@ Partial Public Class Transactions
                 mRefreshing = True
                 Call SendResponseToDatabase(transactionList)
                 mRefreshing = False
+                If gCancel Then
+                    Return False
+                End If
                 Return True
             ElseIf gStatusMessage = "A query request did not find a matching object in QuickBooks" Then
                 glog.LogEntry(gInfo, "Transaction table records haven't changed since the last populate or refresh ran to the database.", gMyName, False)
