@@ -96,6 +96,9 @@ Partial Public Class Transfers
                     gRecordSent = 0
                     SendResponseToDatabase(transferList)
 
+                    If gCancel Then
+                        Return False
+                    End If
                     AppendEndQuery(TableNameDB)
 
                     Return True
@@ -203,6 +206,9 @@ Partial Public Class Transfers
                 transferList = New List(Of Transfer)
             Loop
 
+            If gCancel Then
+                Return False
+            End If
             AppendEndQuery(TableNameDB)
             Return True
         Catch f As System.Exception
@@ -355,6 +361,9 @@ Partial Public Class Transfers
 
             Loop
 
+            If gCancel Then
+                Return False
+            End If
             AppendEndQuery(TableNameDB)
 
             Return True

@@ -61,6 +61,9 @@ Partial Public Class Transfers
                 mRefreshing = True
                 SendResponseToDatabase(transferList)
                 mRefreshing = False
+                If gCancel Then
+                    Return False
+                End If
                 Return True
             End If
 
