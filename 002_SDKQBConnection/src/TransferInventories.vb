@@ -167,6 +167,9 @@ Public Class TransferInventories
                     'fill the database
                     ' ReSharper disable once UnusedVariable
                     SendResponseToDatabase(transferInventoryList) 'This method is mandatory
+                    If gCancel Then
+                        Return False
+                    End If
                     AppendEndQuery(TableNameDB) 'This method is mandatory
                     Return True 'This is mandatory
                 End If 'This if statement is mandatory
@@ -299,6 +302,9 @@ Public Class TransferInventories
                 transferInventoryList = New List(Of TransferInventory)
             End While
 
+            If gCancel Then
+                Return False
+            End If
             AppendEndQuery(TableNameDB) 'This method is mandatory
             Return True 'This is mandatory
 
@@ -505,6 +511,9 @@ Public Class TransferInventories
                 TracePopulateSave(TableNameQB, mRecordCount.ToString) 'This Trace method is mandatory and adjust your gResponse data
             Loop
             'No more pending element enter the SQL instruction and close the connection
+            If gCancel Then
+                Return False
+            End If
             AppendEndQuery(TableNameDB) 'This method is mandatory
             Return True 'This is mandatory
         Catch ex As Exception
@@ -586,6 +595,9 @@ Public Class TransferInventories
                 ' ReSharper disable once UnusedVariable
                 SendResponseToDatabase(transferInventoryList) 'This method is mandatory
                 mRefreshing = False
+                If gCancel Then
+                    Return False
+                End If
                 Return True 'This is mandatory
 
             ElseIf gStatusMessage = "A query request did not find a matching object in QuickBooks" Then 'This if statement is mandatory
