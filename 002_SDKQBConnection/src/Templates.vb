@@ -190,6 +190,9 @@ Public Class Templates
                 mRefreshing = True
                 SendResponseToDatabase()
                 mRefreshing = False
+                If gCancel Then
+                    Return False
+                End If
                 Return True
 
             ElseIf gStatusMessage = "A query request did not find a matching object in QuickBooks" Then 'No new or modified records.
