@@ -123,6 +123,9 @@ Public Class ToDos
                     End If
 
                     SendResponseToDatabase()
+                    If gCancel Then
+                        Return False
+                    End If
                     AppendEndQuery(TableNameDB)
                     Return True
                 End If
@@ -204,6 +207,9 @@ Public Class ToDos
                 mRefreshing = True
                 SendResponseToDatabase()
                 mRefreshing = False
+                If gCancel Then
+                    Return False
+                End If
                 Return True
             ElseIf gStatusMessage = "A query request did not find a matching object in QuickBooks" Then
                 glog.LogEntry(gInfo, "ToDo table records haven't changed since the last populate or refresh ran to the database.", gMyName, False)
