@@ -512,6 +512,7 @@ Partial Public Class TimeTrackings
         Catch ex As Exception
             ' Failures here come from reading the lists or the table counts, so nothing has been
             ' sent to QuickBooks yet.
+            If dataReaderObject IsNot Nothing AndAlso Not dataReaderObject.IsClosed Then dataReaderObject.Close()
             glog.LogEntry(gError, "Error Updating QuickBooks TimeTracking table. " + ex.Message, gMyName)
             NewError(TableNameQB, "UpdateQB", ex.Message)
             Return False
