@@ -794,6 +794,7 @@ Public Class TransferInventories
             TraceUpdateSave(TableNameQB) 'This Trace method is mandatory and adjust your gResponse data
             Return True 'This is mandatory
         Catch ex As Exception
+            If dataReaderObject IsNot Nothing AndAlso Not dataReaderObject.IsClosed Then dataReaderObject.Close()
             glog.LogEntry(gError, "Error Updating QuickBooks TransferInventory table. " & ex.Message, gMyName, False)
             NewError(TableNameQB, "UpdateQB", ex.Message, "", Nothing)
             Return False
