@@ -115,6 +115,54 @@ Public Class DatabaseJobsTests
         End Try
     End Sub
 
+    ' A cancel during the write ends the load with False and keeps the marked rows the writer did not reach.
+    <Fact>
+    Public Sub TemplatePopulate_CancelledWithAMarkerKeepsTheRowsNotReached()
+        Dim database As String = "sdksync_template_cancel"
+        Dim companyFile As String = NewCompanyFile("Sync",
+            New XElement("TemplateRet", New XElement("ListID", "T1-1"), New XElement("Name", "Invoice A"), New XElement("IsActive", "true")),
+            New XElement("TemplateRet", New XElement("ListID", "T2-1"), New XElement("Name", "Invoice B"), New XElement("IsActive", "true")))
+        Dim templates As New Templates
+        AddHandler templates.RecordEvent, Sub(sent As Integer, total As Integer) gCancel = True
+        Try
+            OpenDatabase(database)
+            Execute("INSERT INTO template (ListID, Name) VALUES ('T2-1', 'Invoice B')", database)
+            gAppendData = "run-9"
+            QBSession.Open(companyFile)
+
+            Assert.False(templates.Populate())
+
+            Assert.Equal({"T1-1", "T2-1"}, Column("SELECT ListID FROM template ORDER BY ListID", database))
+        Finally
+            gCancel = False
+            Finish(companyFile, database)
+        End Try
+    End Sub
+
+    ' In "del" mode the table is cleared only once the database connection is open.
+    <Fact>
+    Public Sub TransferPopulateInBlocks_KeepsTheRowsWhenTheConnectionFails()
+        Dim database As String = "sdksync_transfer_noconn"
+        Dim companyFile As String = NewCompanyFile("Sync",
+            New XElement("TransferRet", New XElement("TxnID", "X1-1"), New XElement("TxnDate", "2024-01-02"), New XElement("Amount", "5.00")),
+            New XElement("TransferRet", New XElement("TxnID", "X2-1"), New XElement("TxnDate", "2024-01-03"), New XElement("Amount", "7.00")))
+        Try
+            OpenDatabase(database)
+            Execute("INSERT INTO transfer (TxnID) VALUES ('X1-1'), ('X2-1')", database)
+            gAppendData = "del"
+            gPopulateMultiThreading = True
+            gTask.AmountRecordsPerQuery = 1
+            QBSession.Open(companyFile)
+            gDatabaseSchema.DbName = database & "_missing"
+
+            Assert.False(New Transfers().Populate())
+
+            Assert.Equal({"X1-1", "X2-1"}, Column("SELECT TxnID FROM transfer ORDER BY TxnID", database))
+        Finally
+            Finish(companyFile, database)
+        End Try
+    End Sub
+
     <Fact>
     Public Sub RefreshFromQB_WritesChangedCustomersAndRemovesDeletedOnes()
         Dim database As String = "sdksync_refresh"
