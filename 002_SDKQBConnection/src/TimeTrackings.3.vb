@@ -69,9 +69,10 @@ Partial Public Class TimeTrackings
                     End If
 
                     ' gResponse stays empty when validation or XML building stopped before
-                    ' sending. Such records are logged here and skipped.
+                    ' sending. Such records are skipped; a validation failure was already recorded
+                    ' by AddSetRecords or UpdateRecords, so it gets no second, empty error here.
                     If gResponse = "" Or gResponseQBError <> "" Or gStatusCode <> "0" Then
-                        NewError(TableNameQB, "UpdateQuickBooks", gResponseQBError, tempTimeTracking.TxnID, errorList)
+                        If gResponse <> "" Or gResponseQBError <> "" Then NewError(TableNameQB, "UpdateQuickBooks", gResponseQBError, tempTimeTracking.TxnID, errorList)
                         requestID += 1
                         Continue For
                     End If
