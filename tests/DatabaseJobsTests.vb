@@ -164,6 +164,26 @@ Public Class DatabaseJobsTests
     End Sub
 
     <Fact>
+    Public Sub TransferTable_UpdateQBAddSendsTheDestinationAccount()
+        Dim database As String = "sdksync_transfer_add"
+        Dim companyFile As String = NewCompanyFile("Sync")
+        Try
+            OpenDatabase(database)
+            Execute("INSERT INTO transfer (TxnID, TxnDate, TransferFromAccountRef_ListID, TransferToAccountRef_ListID, Amount, Operation) " &
+                    "VALUES ('new', '2024-01-02', 'A1-1', 'A2-1', 5, 'add')", database)
+            gCurrentTableNameDB = "transfer"
+            QBSession.Open(companyFile)
+
+            Assert.True(New Transfers().UpdateQB())
+
+            QBSession.Close()
+            Assert.Equal("A2-1", CStr(XElement.Load(companyFile).Element("TransferRet")?.Element("TransferToAccountRef")?.Element("ListID")))
+        Finally
+            Finish(companyFile, database)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub RefreshFromQB_WritesChangedCustomersAndRemovesDeletedOnes()
         Dim database As String = "sdksync_refresh"
         Dim changed As XElement = CustomerRet("20-1", "Ann Bolts Ltd")
