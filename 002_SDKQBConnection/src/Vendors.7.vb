@@ -223,6 +223,7 @@ Partial Public Class Vendors
             'Return true to finish the modification
             Return True
         Catch ex As Exception
+            If dataReaderObject IsNot Nothing AndAlso Not dataReaderObject.IsClosed Then dataReaderObject.Close()
             'Writing to log error message
             glog.LogEntry(gError, "Error Updating QuickBooks " + TableNameQB + " table. " + ex.Message, gMyName, False)
             'Call error function
