@@ -308,6 +308,16 @@ Partial Public Class VendorCredits
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
 
                     If gRefreshDatabase Then
+                        vendorCreditList = New List(Of VendorCredit)
+
+                        ' The list is rebuilt from the response, so First is the credit just
+                        ' added. If parsing yields no record, First throws and the catch below
+                        ' logs it, and the local rows below are kept.
+                        WalkVendorCreditQueryRs(vendorCreditList, gResponse, True, False)
+
+                        'Added for exporting user data value from BC to QuickBooks.
+                        vendorCreditList.First.UserData = gUserData
+
                         Dim result As Boolean = False
                         ' After an add, QuickBooks assigns its own TxnID. The local row and
                         ' its child rows, still keyed by the old TxnID, are removed before the
@@ -326,16 +336,6 @@ Partial Public Class VendorCredits
                         Next
 
                         RaiseEvent StatusEvent("Record deleted on the database...")
-
-                        vendorCreditList = New List(Of VendorCredit)
-
-                        ' The list is rebuilt from the response, so First is the credit just
-                        ' added. If parsing yields no record, First throws and the catch below
-                        ' logs it.
-                        WalkVendorCreditQueryRs(vendorCreditList, gResponse, True, False)
-
-                        'Added for exporting user data value from BC to QuickBooks.
-                        vendorCreditList.First.UserData = gUserData
 
                         ' UserData is restored above from gUserData, which UpdateQB took from
                         ' this record before the request, so the refreshed row keeps the local
