@@ -512,10 +512,6 @@ Public Class VendorTypes
                         'now that the record has been added to quickbooks, delete it from the database if refresh database is true
                         'if we need to refresh the database
                         If gRefreshDatabase Then
-                            'set delete flag to true because there are records here that will be replaced with add list or delete already
-                            'if we need to refresh the database we want those records to be gone and replaced with the new ListID and EditSequence
-                            DeleteListRecordFromDB(TableNameDB, _tempVendorType.ListID, False)
-
                             ' The list is replaced, so whatever Populate or RefreshFromQB left in
                             ' vendorTypeList is gone. SendResponseToDatabase below writes only the
                             ' record parsed from this add reply.
@@ -523,10 +519,13 @@ Public Class VendorTypes
                             ' This parses the VendorTypeAddRs node, which gives the ListID and
                             ' EditSequence QuickBooks assigned. If the reply held no
                             ' VendorTypeRet, First on the next line throws and the outer Catch
-                            ' logs it, with the database row already deleted above.
+                            ' logs it, before the database row is deleted below.
                             WalkVendorTypeQueryRs(vendorTypeList, gResponse, True)
                             'add these user data to the first record (should only be one record for add)
                             vendorTypeList.First.UserData = gUserData
+                            'set delete flag to true because there are records here that will be replaced with add list or delete already
+                            'if we need to refresh the database we want those records to be gone and replaced with the new ListID and EditSequence
+                            DeleteListRecordFromDB(TableNameDB, _tempVendorType.ListID, False)
                             ' UserData was copied from gUserData, which UpdateQB set from this
                             ' record before the call, so the value survives the change of ListID.
                             SendResponseToDatabase()
