@@ -459,12 +459,6 @@ Public Class Vehicles
                         gRecordAdded += 1
                         RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
                         If gRefreshDatabase Then
-                            ' The local row is removed under the ListID it had before the add.
-                            ' The row rebuilt from the AddRs reply is then written by
-                            ' SendResponseToDatabase, so the record is not stored twice.
-                            DeleteListRecordFromDB(TableNameDB, _tempVehicle.ListID, False)
-                            RaiseEvent StatusEvent("Record deleted on the database...")
-
                             ' SendResponseToDatabase always writes vehicleList. The list is
                             ' therefore replaced with only the record from this reply before
                             ' the call.
@@ -474,6 +468,12 @@ Public Class Vehicles
                             ' from the database row is put back from gUserData so it survives
                             ' the rewrite.
                             vehicleList.First.UserData = gUserData
+                            ' The local row is removed under the ListID it had before the add.
+                            ' The row rebuilt from the AddRs reply is then written by
+                            ' SendResponseToDatabase, so the record is not stored twice.
+                            DeleteListRecordFromDB(TableNameDB, _tempVehicle.ListID, False)
+                            RaiseEvent StatusEvent("Record deleted on the database...")
+
                             SendResponseToDatabase()
 
                             gOperationResult = "Added"
