@@ -876,14 +876,10 @@ Public Class VehicleMileages
                         gRecordAdded += 1
                         RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
 
-                        ' The row stored under the local TxnID is deleted. It is then re-inserted
-                        ' from the AddRs reply, which carries the TxnID QuickBooks assigned, and
-                        ' the operation flag is set on that new ID.
+                        ' The row stored under the local TxnID is deleted once the AddRs reply has
+                        ' been parsed. It is then re-inserted from that reply, which carries the
+                        ' TxnID QuickBooks assigned, and the operation flag is set on that new ID.
                         If gRefreshDatabase = True Then
-                            'Delete the record from the database.
-                            DeleteTxnRecordFromDB(TableNameDB, _tempVehicleMileage.TxnID, False)
-                            RaiseEvent StatusEvent("Record deleted on the database...")
-
                             ' The class-level list is replaced, so whatever a populate run left in
                             ' it is discarded.
                             vehicleMileageList = New List(Of VehicleMileage)
@@ -894,6 +890,9 @@ Public Class VehicleMileages
                             ' parse raises into the outer Catch. UserData is copied back because
                             ' the parser never reads it from QuickBooks.
                             vehicleMileageList.First.UserData = gUserData
+                            'Delete the record from the database.
+                            DeleteTxnRecordFromDB(TableNameDB, _tempVehicleMileage.TxnID, False)
+                            RaiseEvent StatusEvent("Record deleted on the database...")
 
                             SendResponseToDatabase(vehicleMileageList)
                             gOperationResult = "Added"
