@@ -22,7 +22,7 @@ Public Class Vehicles
     ''' together.
     ''' </summary>
     Public Const TableNameQB As String = "Vehicle"
-    ' Set while RefreshFromQB writes rows, so the existence lookup runs whatever gAppendData holds.
+    ' Set while RefreshFromQB or a modify's refresh writes rows, so the existence lookup runs whatever gAppendData holds.
     Private mRefreshing As Boolean = False
     Public Const TableNameDB As String = "vehicle"
     Public Const EnumTableName As qbTableName = qbTableName.Vehicle
@@ -572,7 +572,9 @@ Public Class Vehicles
                         ' carry it.
                         vehicleList.First.UserData = gUserData
 
+                        mRefreshing = True
                         SendResponseToDatabase()
+                        mRefreshing = False
 
                         SetOperationFieldListID(TableNameDB, vehicleList.First.ListID)
                         RaiseEvent StatusEvent("Record refreshed on the database...")
