@@ -110,7 +110,9 @@ RECHECK:
                                 'add userdata
                                 vendorList.First.UserData = gUserData
 
+                                mRefreshing = True
                                 SendResponseToDatabase(vendorList)
+                                mRefreshing = False
                                 SetOperationFieldListID(TableNameDB, recordListID)
                                 RaiseEvent StatusEvent("Record refreshed on the database...")
                             Else

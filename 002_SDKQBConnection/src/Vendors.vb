@@ -5,7 +5,7 @@ Partial Public Class Vendors
 
 #Region "Constants"
     Public Const TableNameQB As String = "Vendor"
-    ' Set while RefreshFromQB writes rows, so the existence lookup runs whatever gAppendData holds.
+    ' Set while RefreshFromQB or a modify's refresh writes rows, so the existence lookup runs whatever gAppendData holds.
     Private mRefreshing As Boolean = False
     Public Const TableNameDB As String = "vendor"
     Public Const EnumTableName As Enumerations.qbTableName = Enumerations.qbTableName.Vendor
