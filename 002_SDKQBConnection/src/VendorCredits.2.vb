@@ -451,7 +451,9 @@ Partial Public Class VendorCredits
                         'Added for exporting user data value from BC to QuickBooks.
                         vendorCreditList.First.UserData = gUserData
 
+                        mRefreshing = True
                         SendResponseToDatabase(vendorCreditList)
+                        mRefreshing = False
 
                         SetOperationFieldTxnID(TableNameDB, vendorCreditList.First.TxnID)
 

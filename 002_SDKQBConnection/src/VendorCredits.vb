@@ -4,7 +4,7 @@ Partial Public Class VendorCredits
     Public vendorCreditList As New List(Of VendorCredit)
     Public vendorCreditListToUpd As New List(Of VendorCredit)
     Public Const TableNameQB As String = "VendorCredit"
-    ' Set while RefreshFromQB writes rows, so the existence lookup runs whatever gAppendData holds.
+    ' Set while RefreshFromQB or a modify's refresh writes rows, so the existence lookup runs whatever gAppendData holds.
     Private mRefreshing As Boolean = False
     Public Const TableNameDB As String = "vendorcredit"
     Public Const EnumTableName As Enumerations.qbTableName = Enumerations.qbTableName.VendorCredit
