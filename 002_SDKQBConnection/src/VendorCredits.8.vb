@@ -948,23 +948,34 @@ Partial Public Class VendorCredits
                                             Dim j As Integer = 0
 
                                             ' Entries are walked by position as in the other
-                                            ' lines. The branches below decide which CustomField
-                                            ' each index writes.
+                                            ' lines, each index writing its own CustomField.
                                             For j = 0 To DataExtRetList4.Count - 1
 
                                                 Dim DataExtRet4 As XmlNode = DataExtRetList4.Item(j)
 
                                                 If j = 0 Then
+                                                    'Get value of DataExtName
+                                                    .CustomField1 = DataExtRet4.SelectSingleNode("./DataExtName").InnerText() + ":" + DataExtRet4.SelectSingleNode("./DataExtValue").InnerText()
 
                                                 ElseIf j = 1 Then
+                                                    'Get value of DataExtName
+                                                    .CustomField2 = DataExtRet4.SelectSingleNode("./DataExtName").InnerText() + ":" + DataExtRet4.SelectSingleNode("./DataExtValue").InnerText()
 
                                                 ElseIf j = 2 Then
+                                                    'Get value of DataExtName
+                                                    .CustomField3 = DataExtRet4.SelectSingleNode("./DataExtName").InnerText() + ":" + DataExtRet4.SelectSingleNode("./DataExtValue").InnerText()
 
                                                 ElseIf j = 3 Then
+                                                    'Get value of DataExtName
+                                                    .CustomField4 = DataExtRet4.SelectSingleNode("./DataExtName").InnerText() + ":" + DataExtRet4.SelectSingleNode("./DataExtValue").InnerText()
 
                                                 ElseIf j = 4 Then
+                                                    'Get value of DataExtName
+                                                    .CustomField5 = DataExtRet4.SelectSingleNode("./DataExtName").InnerText() + ":" + DataExtRet4.SelectSingleNode("./DataExtValue").InnerText()
 
                                                 ElseIf j = 5 Then
+                                                    'Get value of DataExtName
+                                                    .CustomField6 = DataExtRet4.SelectSingleNode("./DataExtName").InnerText() + ":" + DataExtRet4.SelectSingleNode("./DataExtValue").InnerText()
 
                                                 ElseIf j = 6 Then
                                                     'Get value of DataExtName
