@@ -166,8 +166,8 @@ Partial Public Class Vendors
         End Try
     End Function
     ''' <summary>
-    ''' Returns True only when no error text was set and the status code is "0". errorMsg is written
-    ''' only when there is no connection. Other failures are reported through ErrorEvent alone.
+    ''' Returns True only when no error text was set and the status code is "0". Every failure sets
+    ''' errorMsg and raises ErrorEvent.
     ''' </summary>
     Public Function DeleteVendorFromQuickBooksByListID(ByVal ListID As String, Optional ByRef errorMsg As String = "") As Boolean
         Try
@@ -183,23 +183,27 @@ Partial Public Class Vendors
             ' Three separate signals are checked in turn: the error text, a QuickBooks error in
             ' the response, and the status code. Any one of them fails the delete.
             If gError <> "" Then
+                errorMsg = "Error: " & gError & ". StatusMessage: " & gStatusMessage
                 RaiseEvent ErrorEvent("Vendor table: Error: " & gError & ". StatusMessage: " & gStatusMessage)
                 Return False
             End If
             'Any errors get out
             If gResponseQBError <> "" Then
-                RaiseEvent ErrorEvent("Vendor table: Error: " & gError & ". StatusMessage: " & gStatusMessage)
+                errorMsg = "Error: " & gResponseQBError & ". StatusMessage: " & gStatusMessage
+                RaiseEvent ErrorEvent("Vendor table: Error: " & gResponseQBError & ". StatusMessage: " & gStatusMessage)
                 Return False
             End If
             If gStatusCode = "0" Then
                 RaiseEvent StatusEvent("Record deleted.ListID: " + ListID)
                 Return True
             Else
+                errorMsg = "Error: " & gError & ". StatusMessage: " & gStatusMessage
                 RaiseEvent ErrorEvent("Vendor table: Error: " & gError & ". StatusMessage: " & gStatusMessage)
                 Return False
             End If
         Catch e As Exception
-            ' An exception returns False without raising ErrorEvent and without setting errorMsg.
+            errorMsg = "Vendor table. ErrorExceptionMessage: " & e.Message
+            RaiseEvent ErrorEvent("Vendor table. ErrorExceptionMessage: " & e.Message)
             Return False
         End Try
     End Function
