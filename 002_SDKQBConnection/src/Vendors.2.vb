@@ -95,14 +95,14 @@ Partial Public Class Vendors
                     With gXmlBuilder
                         .NewClear()
                         .OpenAggregateOnly("VendorQueryRq", "", "", "")
-                        ' ActiveStatus is always sent, and its default All is written through the
-                        ' same enum-to-tag lookup.
-                        .CreateElement("ActiveStatus", gEnum.GetQBEnumByEnumType((Enumerations.EnumType.qbActiveStatus)).GetEnumXMLtagByCode(ActiveStatus))
                         ' Zero or a negative value leaves MaxReturned out, so this request places
-                        ' no cap on the reply.
+                        ' no cap on the reply. The schema puts MaxReturned before ActiveStatus.
                         If MaxReturned > 0 Then
                             .CreateElement("MaxReturned", MaxReturned)
                         End If
+                        ' ActiveStatus is always sent, and its default All is written through the
+                        ' same enum-to-tag lookup.
+                        .CreateElement("ActiveStatus", gEnum.GetQBEnumByEnumType((Enumerations.EnumType.qbActiveStatus)).GetEnumXMLtagByCode(ActiveStatus))
                         ' The balance filter is written only when both an operator and a non-empty
                         ' amount are given; either one alone is ignored.
                         If BalanceFilter <> Enumerations.qbOperator.None And Balance <> "" Then
