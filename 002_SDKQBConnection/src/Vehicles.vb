@@ -115,6 +115,13 @@ Public Class Vehicles
                     End If
                     gtotalRecord = vehicleList.Count
                     gRecordSent = 0
+                    ' The connection is opened before the table is rebuilt or emptied, so a
+                    ' failed connection leaves the table as it was.
+                    If Not OpenDatabaseConnection() Then
+                        glog.LogEntry(gError, "Error Populating Vehicle Table. NO database connection.", gMyName, False)
+                        RaiseEvent CancelEvent()
+                        Return False
+                    End If
                     ' Rows are deleted or the table rebuilt only after a status "0" response
                     ' has been parsed. A failed or cancelled query therefore leaves the
                     ' existing table untouched.
@@ -132,18 +139,14 @@ Public Class Vehicles
                         ' the populate methods.
                         DeleteRecordFromDB(TableNameDB, True)
                     End If
-                    ' The connection is opened only after the table is rebuilt or emptied.
-                    ' CreateTable is given the connection string directly.
-                    If Not OpenDatabaseConnection() Then
-                        glog.LogEntry(gError, "Error Populating Vehicle Table. NO database connection.", gMyName, False)
-                        RaiseEvent CancelEvent()
-                        Return False
-                    End If
                     'Update the database
                     SendResponseToDatabase()
                     ' AppendEndQuery is reached only on this success path. The earlier returns
                     ' after AppendStartQuery do not call it.
                     AppendEndQuery(TableNameDB)
+                    If gCancel Then
+                        Return False
+                    End If
                     Return True
                 End If
             End If
@@ -236,6 +239,9 @@ Public Class Vehicles
                 mRefreshing = True
                 SendResponseToDatabase()
                 mRefreshing = False
+                If gCancel Then
+                    Return False
+                End If
                 Return True
 
             ElseIf gStatusMessage = "A query request did not find a matching object in QuickBooks" Then
