@@ -123,6 +123,13 @@ Public Class VendorTypes
                     ' of this count, for example 3 of 12.
                     gtotalRecord = vendorTypeList.Count
                     gRecordSent = 0
+                    ' The connection is opened before the table is cleared or recreated. A
+                    ' failure here cancels the run and leaves the table as it was.
+                    If OpenDatabaseConnection() = False Then
+                        glog.LogEntry(gError, "Error Populating VendorType Table. NO database connection.", gMyName, False)
+                        RaiseEvent CancelEvent()                    'Send Cancel signal to mainForm
+                        Return False
+                    End If
                     AppendStartQuery(TableNameDB)
                     ' With "del" the table is emptied first: it is recreated when
                     ' gCreateTablesFromScratch is set, and its rows are deleted otherwise. Any
@@ -133,15 +140,11 @@ Public Class VendorTypes
                     ElseIf gAppendData = "del" And Not gCreateTablesFromScratch Then
                         DeleteRecordFromDB(TableNameDB, True)
                     End If
-                    ' The connection is opened after the table has been cleared or recreated. A
-                    ' failure here cancels the run.
-                    If OpenDatabaseConnection() = False Then
-                        glog.LogEntry(gError, "Error Populating VendorType Table. NO database connection.", gMyName, False)
-                        RaiseEvent CancelEvent()                    'Send Cancel signal to mainForm
-                        Return False
-                    End If
                     SendResponseToDatabase()
                     AppendEndQuery(TableNameDB)
+                    If gCancel Then
+                        Return False
+                    End If
                     Return True
                 End If
             End If
@@ -247,6 +250,9 @@ Public Class VendorTypes
                 SendResponseToDatabase()
                 mRefreshing = False
 
+                If gCancel Then
+                    Return False
+                End If
                 Return True
             End If
 
