@@ -170,6 +170,12 @@ Public Class VehicleMileages
                         Return False
                     End If
 
+                    ' The connection is checked before the table is cleared, so a failed connection leaves it as it was.
+                    If Not OpenDatabaseConnection() Then
+                        glog.LogEntry(gError, "Error Populating VehicleMileage Table. NO database connection.", gMyName)
+                        RaiseEvent CancelEvent()
+                        Return False
+                    End If
                     AppendStartQuery(TableNameDB)
 
                     ' *** If this code gets executed, it deletes ALL records from the database!
@@ -184,12 +190,6 @@ Public Class VehicleMileages
                         DeleteRecordFromDB(TableNameDB, True)
                     End If
 
-                    ' *** Send the new or updated records to the database.
-                    If Not OpenDatabaseConnection() Then
-                        glog.LogEntry(gError, "Error Populating VehicleMileage Table. NO database connection.", gMyName)
-                        RaiseEvent CancelEvent()
-                        Return False
-                    End If
 
                     ' Progress is reported against the parsed list size rather than the count
                     ' reported by QuickBooks.
@@ -202,6 +202,9 @@ Public Class VehicleMileages
 
                     AppendEndQuery(TableNameDB)
 
+                    If gCancel Then
+                        Return False
+                    End If
                     Return True
 
                 End If
@@ -259,6 +262,13 @@ Public Class VehicleMileages
             myThread = New Thread(AddressOf GetRecordsFromQb)
             myThread.Start()
 
+            ' try to open database connection
+            If Not OpenDatabaseConnection() Then
+                myThread.Abort()
+                glog.LogEntry(gError, "Error Populating VehicleMileage Table. NO database connection.", gMyName)
+                RaiseEvent CancelEvent()
+                Return False
+            End If
             ' make decision to create new table
             If (gAppendData = "del") And (gCreateTablesFromScratch) Then
                 ' In this path the table is dropped or emptied as soon as the worker starts,
@@ -269,13 +279,6 @@ Public Class VehicleMileages
                 DeleteRecordFromDB(TableNameDB, True)
             End If
 
-            ' try to open database connection
-            If Not OpenDatabaseConnection() Then
-                myThread.Abort()
-                glog.LogEntry(gError, "Error Populating VehicleMileage Table. NO database connection.", gMyName)
-                RaiseEvent CancelEvent()
-                Return False
-            End If
 
             AppendStartQuery(TableNameDB)
 
@@ -328,6 +331,9 @@ Public Class VehicleMileages
             Loop While tRecordFetch > 0
 
             AppendEndQuery(TableNameDB)
+            If gCancel Then
+                Return False
+            End If
             Return True
         Catch ex As Exception
             If myThread IsNot Nothing Then
@@ -443,6 +449,12 @@ Public Class VehicleMileages
                 Return False
             End If
 
+            ' The connection is checked before the table is cleared, so a failed connection leaves it as it was.
+            If Not OpenDatabaseConnection() Then
+                glog.LogEntry(gError, "Error Populating VehicleMileage Table. NO database connection.", gMyName)
+                RaiseEvent CancelEvent()
+                Return False
+            End If
             ' *** If this code gets executed, it deletes ALL records from the database!
             ' *** Only available if running as administrator!!
             If (gAppendData = "del") And (gCreateTablesFromScratch) Then
@@ -453,12 +465,6 @@ Public Class VehicleMileages
                 DeleteRecordFromDB(TableNameDB, True)
             End If
 
-            ' *** Send the new or updated records to the database.
-            If Not OpenDatabaseConnection() Then
-                glog.LogEntry(gError, "Error Populating VehicleMileage Table. NO database connection.", gMyName)
-                RaiseEvent CancelEvent()
-                Return False
-            End If
 
             ' *** Start appending records to a temp file for import
             AppendStartQuery(TableNameDB)
@@ -516,6 +522,9 @@ Public Class VehicleMileages
             ' *** Log that we are done
             AppendEndQuery(TableNameDB)
 
+            If gCancel Then
+                Return False
+            End If
             Return True
 
         Catch ex As Exception
@@ -595,6 +604,9 @@ Public Class VehicleMileages
                 SendResponseToDatabase(vehicleMileageList)
                 mRefreshing = False
 
+                If gCancel Then
+                    Return False
+                End If
                 Return True
 
             Else
