@@ -95,6 +95,11 @@ Partial Public Class VendorCredits
                         RaiseEvent CancelEvent()
                         Return False
                     End If
+                    If OpenDatabaseConnection() = False Then
+                        Call glog.LogEntry(gError, "Error Populating VendorCredit Table. NO database connection.", gMyName, False)
+                        RaiseEvent CancelEvent()
+                        Return False
+                    End If
                     Call AppendStartQuery(TableNameDB)
                     'Create or Delete records from the database here
 
@@ -107,11 +112,6 @@ Partial Public Class VendorCredits
                         Call DeleteRecordFromDB(TableNameDB, True)
                     End If
 
-                    If OpenDatabaseConnection() = False Then
-                        Call glog.LogEntry(gError, "Error Populating VendorCredit Table. NO database connection.", gMyName, False)
-                        RaiseEvent CancelEvent()
-                        Return False
-                    End If
 
                     ' Progress totals are reset to the parsed list size, so the count from
                     ' GetRecordCount is not used for progress here.
@@ -119,6 +119,9 @@ Partial Public Class VendorCredits
                     gRecordSent = 0
                     SendResponseToDatabase(vendorCreditList)
                     Call AppendEndQuery(TableNameDB)
+                    If gCancel Then
+                        Return False
+                    End If
                     Return True
                 End If
             End If
@@ -174,6 +177,12 @@ Partial Public Class VendorCredits
             'the end of the program. 
             'Create or Delete records from the database here
 
+            If OpenDatabaseConnection() = False Then
+                Call glog.LogEntry(gError, "Error Populating VendorCredit Table. NO database connection.", gMyName, False)
+                gGetrecordAndDataStartThread.Abort()
+                RaiseEvent CancelEvent()
+                Return False
+            End If
             'Delete the records in the database of this type, or clear table if full populate.
             If gAppendData = "del" And gCreateTablesFromScratch Then
                 gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
@@ -181,12 +190,6 @@ Partial Public Class VendorCredits
                 Call DeleteRecordFromDB(TableNameDB, True)
             End If
 
-            If OpenDatabaseConnection() = False Then
-                Call glog.LogEntry(gError, "Error Populating VendorCredit Table. NO database connection.", gMyName, False)
-                gGetrecordAndDataStartThread.Abort()
-                RaiseEvent CancelEvent()
-                Return False
-            End If
 
             Call AppendStartQuery(TableNameDB)
 
@@ -237,6 +240,9 @@ Partial Public Class VendorCredits
 
             Call AppendEndQuery(TableNameDB)
 
+            If gCancel Then
+                Return False
+            End If
             Return True
         Catch ex As Exception
             If gGetrecordAndDataStartThread IsNot Nothing Then
@@ -368,6 +374,11 @@ Partial Public Class VendorCredits
             End If
             'Create or Delete records from the database here
 
+            If OpenDatabaseConnection() = False Then
+                Call glog.LogEntry(gError, "Error Populating VendorCredit Table. NO database connection.", gMyName, False)
+                RaiseEvent CancelEvent()
+                Return False
+            End If
             'Delete the records in the database of this type, or clear table if full populate.
             If gAppendData = "del" And gCreateTablesFromScratch Then
                 ' In this path the table is cleared after the first page arrives, so a cancel
@@ -377,11 +388,6 @@ Partial Public Class VendorCredits
                 Call DeleteRecordFromDB(TableNameDB, True)
             End If
 
-            If OpenDatabaseConnection() = False Then
-                Call glog.LogEntry(gError, "Error Populating VendorCredit Table. NO database connection.", gMyName, False)
-                RaiseEvent CancelEvent()
-                Return False
-            End If
 
             Call AppendStartQuery(TableNameDB)
             SendResponseToDatabase(vendorCreditList)
@@ -427,6 +433,9 @@ Partial Public Class VendorCredits
 
             End While
             Call AppendEndQuery(TableNameDB)
+            If gCancel Then
+                Return False
+            End If
             Return True
 
         Catch ex As Exception
@@ -506,6 +515,9 @@ Partial Public Class VendorCredits
                 SendResponseToDatabase(vendorCreditList)
                 mRefreshing = False
 
+                If gCancel Then
+                    Return False
+                End If
                 Return True
             End If
 
