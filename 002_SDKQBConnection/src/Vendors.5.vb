@@ -484,6 +484,11 @@ Start:          BuildXmlTableHeaderModRq(TableNameQB, _requestId)
                         Return False
                     End If
 
+                    If Not OpenDatabaseConnection() Then
+                        glog.LogEntry(gError, "Error Populating Vendor Table. NO database connection.", gMyName, False)
+                        RaiseEvent CancelEvent()
+                        Return False
+                    End If
                     AppendStartQuery(TableNameDB)
                     ' With gAppendData "del" the table is either recreated or emptied before
                     ' loading. Any other value appends to the existing rows.
@@ -493,11 +498,6 @@ Start:          BuildXmlTableHeaderModRq(TableNameQB, _requestId)
                         DeleteRecordFromDB(TableNameDB, True)
                     End If
 
-                    If Not OpenDatabaseConnection() Then
-                        glog.LogEntry(gError, "Error Populating Vendor Table. NO database connection.", gMyName, False)
-                        RaiseEvent CancelEvent()
-                        Return False
-                    End If
 
                     ' The total is reset to the parsed count so progress while sending is measured
                     ' against records actually read.
@@ -507,6 +507,9 @@ Start:          BuildXmlTableHeaderModRq(TableNameQB, _requestId)
                     SendResponseToDatabase(vendorList)
                     AppendEndQuery(TableNameDB)
 
+                    If gCancel Then
+                        Return False
+                    End If
                     Return True
                 End If
 

@@ -33,6 +33,12 @@ Partial Public Class Vendors
             thrQuery = New Thread(AddressOf GetRecordsFromQb)
             thrQuery.Start()
 
+            If OpenDatabaseConnection() = False Then
+                glog.LogEntry(gError, "Error Populating Vendor Table. NO database connection.", gMyName, False)
+                thrQuery.Abort()
+                RaiseEvent CancelEvent()
+                Return False
+            End If
             ' In "del" mode the table is either recreated or emptied before any batch is written.
             ' The reader thread is already fetching at this point.
             If gAppendData = "del" And gCreateTablesFromScratch = True Then
@@ -44,12 +50,6 @@ Partial Public Class Vendors
 
             End If
 
-            If OpenDatabaseConnection() = False Then
-                glog.LogEntry(gError, "Error Populating Vendor Table. NO database connection.", gMyName, False)
-                thrQuery.Abort()
-                RaiseEvent CancelEvent()
-                Return False
-            End If
 
             AppendStartQuery(TableNameDB)
 
@@ -107,6 +107,9 @@ FinishProcessingQueue:
 
 
             AppendEndQuery(TableNameDB)
+            If gCancel Then
+                Return False
+            End If
             Return True
 
 
@@ -211,6 +214,11 @@ FinishProcessingQueue:
                 Return False
             End If
 
+            If OpenDatabaseConnection() = False Then
+                glog.LogEntry(gError, "Error Populating Vendor Table. NO database connection.", gMyName, False)
+                RaiseEvent CancelEvent()
+                Return False
+            End If
             If gAppendData = "del" And gCreateTablesFromScratch = True Then
                 gDatabaseDLL.CreateTable _
                     (gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
@@ -220,11 +228,6 @@ FinishProcessingQueue:
 
             End If
 
-            If OpenDatabaseConnection() = False Then
-                glog.LogEntry(gError, "Error Populating Vendor Table. NO database connection.", gMyName, False)
-                RaiseEvent CancelEvent()
-                Return False
-            End If
 
             AppendStartQuery(TableNameDB)
 
@@ -273,6 +276,9 @@ FinishProcessingQueue:
 
             AppendEndQuery(TableNameDB)
 
+            If gCancel Then
+                Return False
+            End If
             Return True
 
         Catch excep As Exception
@@ -350,6 +356,9 @@ FinishProcessingQueue:
                 SendResponseToDatabase(vendorList)
                 mRefreshing = False
 
+                If gCancel Then
+                    Return False
+                End If
                 Return True
 
             ElseIf gStatusMessage = "A query request did not find a matching object in QuickBooks" Then
