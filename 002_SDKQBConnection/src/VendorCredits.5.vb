@@ -351,9 +351,10 @@ Partial Public Class VendorCredits
               RaiseEvent CancelEvent()
               Exit Sub
             End If
-            ' Existing child rows are deleted before the new ones are inserted, and no transaction
-            ' wraps the pair. If an insert fails partway, the deleted rows stay gone and only the
-            ' rows inserted before the failure remain.
+            ' Existing child rows are deleted before the new ones are inserted, and a transaction
+            ' wraps the pair. If an insert fails partway, the delete and the earlier inserts are
+            ' rolled back.
+            ExecSQLServerTxnText("BEGIN TRANSACTION")
             DeleteChildRecordFromDB("linkedtxnret", apVC.TxnID)
             RaiseEvent StatusEvent("Sending to database: LinkedTxn")
             ' Progress restarts for each credit's list. For example, three linked transactions
@@ -423,9 +424,14 @@ Partial Public Class VendorCredits
                       commandSQL.ExecuteNonQuery()
                       commandSQL.Dispose()
                   Next
+            ExecSQLServerTxnText("COMMIT TRANSACTION")
 
           Catch ex As Exception
               If commandSQL IsNot Nothing Then commandSQL.Dispose()
+            Try
+              ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
+            Catch
+            End Try
             ' A failure stops the remaining children of this credit only. The next credit's
             ' children are still processed.
             glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & apVC.TxnID & ". " & SQLText & " " & ex.Message, gMyName, False)
@@ -443,6 +449,7 @@ Partial Public Class VendorCredits
             End If
             ' The credit's expense lines are cleared by its TxnID before being re-inserted, just
             ' as linked transactions are.
+            ExecSQLServerTxnText("BEGIN TRANSACTION")
             DeleteChildRecordFromDB("expenselineret", apVC.TxnID)
             RaiseEvent StatusEvent("Sending to database: ExpenseLineRet")
             Dim count As Long = 0
@@ -623,10 +630,15 @@ Partial Public Class VendorCredits
                       commandSQL.ExecuteNonQuery()
                       commandSQL.Dispose()
                   Next
+            ExecSQLServerTxnText("COMMIT TRANSACTION")
 
           Catch ex As Exception
               If commandSQL IsNot Nothing Then commandSQL.Dispose()
-            ' As with linked transactions, the expense lines deleted for this credit are not
+            Try
+              ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
+            Catch
+            End Try
+            ' As with linked transactions, the expense lines deleted for this credit are
             ' restored when a later insert fails.
             glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & apVC.TxnID & ". " & SQLText & " " & ex.Message, gMyName, False)
             NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
@@ -643,6 +655,7 @@ Partial Public Class VendorCredits
             End If
             ' This pass clears only the credit's direct item lines by TxnID. Item lines belonging
             ' to groups are cleared later, per group line.
+            ExecSQLServerTxnText("BEGIN TRANSACTION")
             DeleteChildRecordFromDB("itemlineret", apVC.TxnID)
             RaiseEvent StatusEvent("Sending to database: ItemLineRet")
             Dim count As Long = 0
@@ -883,9 +896,14 @@ Partial Public Class VendorCredits
               commandSQL.ExecuteNonQuery()
               commandSQL.Dispose()
             Next
+            ExecSQLServerTxnText("COMMIT TRANSACTION")
 
           Catch ex As Exception
               If commandSQL IsNot Nothing Then commandSQL.Dispose()
+            Try
+              ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
+            Catch
+            End Try
             glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & apVC.TxnID & ". " & SQLText & " " & ex.Message, gMyName, False)
             NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
           End Try
@@ -901,6 +919,7 @@ Partial Public Class VendorCredits
             End If
             ' Group lines for the credit are cleared by its TxnID before each group line is
             ' re-inserted below.
+            ExecSQLServerTxnText("BEGIN TRANSACTION")
             DeleteChildRecordFromDB("itemgrouplineret", apVC.TxnID)
             RaiseEvent StatusEvent("Sending to database: ItemGroupLine")
             Dim count As Long = 0
@@ -1301,9 +1320,14 @@ Partial Public Class VendorCredits
               Next
 
             Next
+            ExecSQLServerTxnText("COMMIT TRANSACTION")
 
           Catch ex As Exception
               If commandSQL IsNot Nothing Then commandSQL.Dispose()
+            Try
+              ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
+            Catch
+            End Try
             ' Errors from a group line or any of its nested item lines end up here. The message
             ' carries the credit's TxnID and the last statement built.
             glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & apVC.TxnID & ". " & SQLText & " " & ex.Message, gMyName, False)
@@ -1315,6 +1339,12 @@ Partial Public Class VendorCredits
 
     End If
 
+  End Sub
+
+  Private Sub ExecSQLServerTxnText(ByVal text As String)
+    Using cmd As New SqlCommand(text, oConnSQL)
+      cmd.ExecuteNonQuery()
+    End Using
   End Sub
 
 #End Region
