@@ -451,6 +451,7 @@ Partial Public Class VendorCredits
                             ' The delete runs before any insert for this credit, so rewriting a
                             ' credit replaces its rows rather than adding a second copy. Putting
                             ' it after the inserts would remove the rows just written.
+                            ExecMySQLTxnText("START TRANSACTION")
                             DeleteChildRecordFromDB("linkedtxnret", vendorCredit.TxnID)
 
                             RaiseEvent StatusEvent("Sending to database: LinkedTxn")
@@ -538,12 +539,17 @@ Partial Public Class VendorCredits
                                 commandMySQL.ExecuteNonQuery()
                                 commandMySQL.Dispose()
                             Next
+                            ExecMySQLTxnText("COMMIT")
                         Catch ex As Exception
                             If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
-                            ' One Try covers the delete and the whole inner loop. A failing line
-                            ' stops the rest of this credit's lines. Lines inserted before it
-                            ' stay, and the rows already deleted are not restored. The next credit
-                            ' is still processed.
+                            Try
+                                ExecMySQLTxnText("ROLLBACK")
+                            Catch
+                            End Try
+                            ' One Try covers the delete and the whole inner loop, in one
+                            ' transaction. A failing line stops the rest of this credit's lines,
+                            ' and the delete and the lines inserted before it are rolled back. The
+                            ' next credit is still processed.
                             glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & vendorCredit.TxnID & ". " & lSQLInsert & " " & ex.Message, gMyName, False)
                             NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
                         End Try
@@ -568,6 +574,7 @@ Partial Public Class VendorCredits
 
                             ' Keyed by the credit's TxnID and run before the inserts, so the
                             ' expense lines are replaced, not added to.
+                            ExecMySQLTxnText("START TRANSACTION")
                             DeleteChildRecordFromDB("expenselineret", vendorCredit.TxnID)
 
                             RaiseEvent StatusEvent("Sending to database: ExpenseLineRet")
@@ -762,8 +769,13 @@ Partial Public Class VendorCredits
                                 commandMySQL.ExecuteNonQuery()
                                 commandMySQL.Dispose()
                             Next
+                            ExecMySQLTxnText("COMMIT")
                         Catch ex As Exception
                             If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
+                            Try
+                                ExecMySQLTxnText("ROLLBACK")
+                            Catch
+                            End Try
                             glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & vendorCredit.TxnID & ". " & lSQLInsert & " " & ex.Message, gMyName, False)
                             NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
                         End Try
@@ -789,6 +801,7 @@ Partial Public Class VendorCredits
                             ' group phase starts. The group phase then deletes and inserts further
                             ' itemlineret rows under group TxnLineIDs. Moving the group phase
                             ' ahead of this one changes which delete runs last against the table.
+                            ExecMySQLTxnText("START TRANSACTION")
                             DeleteChildRecordFromDB("itemlineret", vendorCredit.TxnID)
 
                             RaiseEvent StatusEvent("Sending to database: ItemLineRet")
@@ -1046,8 +1059,13 @@ Partial Public Class VendorCredits
                                 commandMySQL.ExecuteNonQuery()
                                 commandMySQL.Dispose()
                             Next
+                            ExecMySQLTxnText("COMMIT")
                         Catch ex As Exception
                             If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
+                            Try
+                                ExecMySQLTxnText("ROLLBACK")
+                            Catch
+                            End Try
                             glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & vendorCredit.TxnID & ". " & lSQLInsert & " " & ex.Message, gMyName, False)
                             NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
                         End Try
@@ -1072,6 +1090,7 @@ Partial Public Class VendorCredits
 
                             ' Runs once per credit, before any of its group rows are written, and
                             ' only when the credit has at least one group line.
+                            ExecMySQLTxnText("START TRANSACTION")
                             DeleteChildRecordFromDB("itemgrouplineret", vendorCredit.TxnID)
 
                             RaiseEvent StatusEvent("Sending to database: ItemGroupLine")
@@ -1498,8 +1517,13 @@ Partial Public Class VendorCredits
                                 Next
 
                             Next
+                            ExecMySQLTxnText("COMMIT")
                         Catch ex As Exception
                             If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
+                            Try
+                                ExecMySQLTxnText("ROLLBACK")
+                            Catch
+                            End Try
                             ' A failure in a group row or in one of its item lines stops the rest
                             ' of this credit's groups. The logged statement is whichever one was
                             ' built last.
@@ -1515,6 +1539,12 @@ Partial Public Class VendorCredits
         End If
     End Sub
 
+
+    Private Sub ExecMySQLTxnText(ByVal text As String)
+        Using cmd As New MySqlCommand(text, oConnMySQL)
+            cmd.ExecuteNonQuery()
+        End Using
+    End Sub
 
 #End Region
 
