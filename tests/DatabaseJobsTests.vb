@@ -283,6 +283,29 @@ Public Class DatabaseJobsTests
     End Sub
 
     <Fact>
+    Public Sub UpdateQB_InDelMode_RefreshesTheModifiedVehicleInItsOwnRow()
+        Dim database As String = "sdksync_vehicle_del"
+        Dim companyFile As String = NewCompanyFile("Sync", New XElement("VehicleRet", New XElement("ListID", "V1-1"),
+            New XElement("TimeCreated", "2024-01-02T10:00:00+00:00"), New XElement("TimeModified", "2024-01-02T10:00:00+00:00"),
+            New XElement("EditSequence", "1704189600"), New XElement("Name", "Van"), New XElement("IsActive", "true")))
+        Try
+            OpenDatabase(database)
+            gAppendData = "del"
+            QBSession.Open(companyFile)
+            Assert.True(New Vehicles().Populate())
+            Execute("UPDATE vehicle SET Name = 'Truck', Operation = 'update' WHERE ListID = 'V1-1'", database)
+            gRefreshDatabase = True
+            gCurrentTableNameDB = "vehicle"
+
+            Assert.True(New Vehicles().UpdateQB())
+
+            Assert.Equal({"V1-1 Truck"}, Column("SELECT CONCAT_WS(' ', ListID, Name) FROM vehicle", database))
+        Finally
+            Finish(companyFile, database)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Populate_StoresTheCompanysAccountantCopyFlagAsQuickBooksSendsIt()
         Dim database As String = "sdksync_company"
         Dim companyFile As String = NewCompanyFile("Sync")
