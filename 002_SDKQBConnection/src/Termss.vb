@@ -347,8 +347,9 @@ Public Class Termss
                 RaiseEvent StatusEvent("Sending to database: Terms")
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
                 ' The existence check runs only when user-data support is on, gAppendData is
-                ' empty or a refresh is writing. When none holds, the query is skipped and the branch below uses the
-                ' value recCount already has.
+                ' empty or a refresh is writing. When none holds, the query is skipped and recCount
+                ' stays 0, so the branch below inserts a new row.
+                recCount = 0
                 If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     'See of primary key exists
                     queryCount = "SELECT COUNT(*) FROM terms WHERE ListID = @ListID"
@@ -747,6 +748,7 @@ Public Class Termss
                 query = ""
                 RaiseEvent StatusEvent("Sending to database: Terms")
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
+                recCount = 0
                 If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     'See of primary key exists
                     queryCount = "SELECT COUNT(*) FROM terms WHERE ListID = @ListID"
@@ -1105,6 +1107,7 @@ Public Class Termss
                 query = ""
                 RaiseEvent StatusEvent("Sending to database: Terms")
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
+                recCount = 0
                 If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     'See of primary key exists
                     queryCount = "SELECT COUNT(*) FROM terms WHERE ListID = @ListID"
@@ -1466,6 +1469,7 @@ Public Class Termss
                 query = ""
                 RaiseEvent StatusEvent("Sending to database: Terms")
                 RaiseEvent RecordEvent(gRecordSent, gtotalRecord)
+                recCount = 0
                 If gSupportUserDataField Or gAppendData = "" Or mRefreshing Then
                     'See of primary key exists
                     queryCount = "SELECT COUNT(*) FROM terms WHERE ListID = :ListID"
