@@ -458,8 +458,9 @@ Public Class PriceLevels
 
                 If gRefreshDatabase Then
                     Dim bDelete As Boolean = False
-                    ' Only the pricelevel row is removed here. Unlike HandlesDeletedListFromQB, no
-                    ' pricelevelperitemret rows are deleted.
+                    ' As in HandlesDeletedListFromQB, the pricelevelperitemret rows are removed
+                    ' before the pricelevel row.
+                    DeleteChildRecordFromDB("pricelevelperitemret", _tempPriceLevel.ListID)
                     DeleteListRecordFromDB(TableNameDB, _tempPriceLevel.ListID, bDelete)
                     glog.LogEntry(gInfo, "Record deleted on the database: " & _tempPriceLevel.ListID, gMyName)
                     RaiseEvent StatusEvent("Record deleted on the database...")
