@@ -773,11 +773,8 @@ Public Class SalesTaxPaymentChecks
 
                 If gRefreshDatabase Then
                     DeleteTxnRecordFromDB(TableNameDB, _tempSalesTaxPaymentCheck.TxnID, False)
-                    For Each salesTaxPaymentCheckLineTmp In _tempSalesTaxPaymentCheck.salesTaxPaymentCheckLineRetList
-                        ' Lines are removed one at a time using the TxnLineID values loaded in
-                        ' UpdateQB.
-                        DeleteChildRecordFromDB("salestaxpaymentchecklineret", salesTaxPaymentCheckLineTmp.TxnLineID)
-                    Next
+                    ' Lines are stored with PARENT_IDKEY = the check's TxnID.
+                    DeleteChildRecordFromDB("salestaxpaymentchecklineret", _tempSalesTaxPaymentCheck.TxnID)
                     glog.LogEntry(gInfo, "Record deleted on the database: " & _tempSalesTaxPaymentCheck.TxnID, gMyName)
                     RaiseEvent StatusEvent("Record deleted on the database...")
                 Else
@@ -865,9 +862,7 @@ Public Class SalesTaxPaymentChecks
                         ' written in its place.
                         DeleteTxnRecordFromDB(TableNameDB, _tempSalesTaxPaymentCheck.TxnID, False)
 
-                        For Each salesTaxPaymentCheckLineTmp In _tempSalesTaxPaymentCheck.salesTaxPaymentCheckLineRetList
-                            DeleteChildRecordFromDB("salestaxpaymentchecklineret", salesTaxPaymentCheckLineTmp.TxnLineID)
-                        Next
+                        DeleteChildRecordFromDB("salestaxpaymentchecklineret", _tempSalesTaxPaymentCheck.TxnID)
 
                         RaiseEvent StatusEvent("Record deleted on the database...")
 
