@@ -146,6 +146,8 @@ Partial Public Class ItemSalesTaxes
                 glog.LogEntry(gInfo, "Record deleted on QuickBooks: " & _tempItemSalesTax.ListID, gMyName)
 
                 If gRefreshDatabase Then
+                    ' The writers also keep a row per item in the items table, keyed by ListID.
+                    DeleteListRecordFromDB("items", _tempItemSalesTax.ListID, False)
                     DeleteListRecordFromDB(TableNameDB, _tempItemSalesTax.ListID)
                     glog.LogEntry(gInfo, "Record deleted on the database: " & _tempItemSalesTax.ListID, gMyName)
                     RaiseEvent StatusEvent("Record deleted on the database...")
