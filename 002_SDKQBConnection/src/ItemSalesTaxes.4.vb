@@ -197,6 +197,9 @@ Partial Public Class ItemSalesTaxes
 
                     'Send all the records to the database
                     SendResponseToDatabase(itemSalesTaxList)
+                    If gCancel Then
+                        Return False
+                    End If
 
                     AppendEndQuery(TableNameDB)
 
@@ -593,6 +596,9 @@ Partial Public Class ItemSalesTaxes
                 mRefreshing = True
                 SendResponseToDatabase(itemSalesTaxList)
                 mRefreshing = False
+                If gCancel Then
+                    Return False
+                End If
 
                 ' A refresh writes only the changed records. There is no table clear and no
                 ' AppendStartQuery or AppendEndQuery pair.
