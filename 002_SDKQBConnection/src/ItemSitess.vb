@@ -292,6 +292,9 @@ Public Class ItemSitess
                 gtotalRecord = itemSitesList.Count
                 gRecordSent = 0
                 Call SendResponseToDatabase(itemSitesList)
+                If gCancel Then
+                    Return False
+                End If
                 Call AppendEndQuery(TableNameDB)
 
                 Return True
@@ -722,6 +725,9 @@ Public Class ItemSitess
                 mRefreshing = True
                 Call SendResponseToDatabase(itemSitesList)
                 mRefreshing = False
+                If gCancel Then
+                    Return False
+                End If
 
                 Return True
 
