@@ -139,6 +139,9 @@ Public Class JobTypes
                     End If
 
                     Call SendResponseToDatabase()
+                    If gCancel Then
+                        Return False
+                    End If
 
                     Call AppendEndQuery(TableNameDB)
 
@@ -232,6 +235,9 @@ Public Class JobTypes
                 mRefreshing = True
                 Call SendResponseToDatabase()
                 mRefreshing = False
+                If gCancel Then
+                    Return False
+                End If
                 Return True
             Else
             End If
