@@ -189,6 +189,9 @@ Public Class OtherNames
 
 
           SendResponseToDatabase()
+          If gCancel Then
+            Return False
+          End If
 
           ' Paired with AppendStartQuery above.
           AppendEndQuery(TableNameDB)
@@ -276,6 +279,9 @@ Public Class OtherNames
         mRefreshing = True
         SendResponseToDatabase()
         mRefreshing = False
+        If gCancel Then
+          Return False
+        End If
 
         Return True
       End If
