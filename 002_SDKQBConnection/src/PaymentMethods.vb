@@ -147,6 +147,9 @@ Public Class PaymentMethods
                         Return False
                     End If
                     SendResponseToDatabase()
+                    If gCancel Then
+                        Return False
+                    End If
                     ' AppendEndQuery pairs with AppendStartQuery above and is reached only on this
                     ' success path.
                     AppendEndQuery(TableNameDB)
@@ -243,6 +246,9 @@ Public Class PaymentMethods
                 mRefreshing = True
                 SendResponseToDatabase()
                 mRefreshing = False
+                If gCancel Then
+                    Return False
+                End If
                 Return True
             End If
 
