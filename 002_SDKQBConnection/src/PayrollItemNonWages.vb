@@ -121,6 +121,9 @@ Public Class PayrollItemNonWages
                     ' per-record loop only exits that loop. This path therefore still reaches
                     ' AppendEndQuery and Return True in both cases.
                     SendResponseToDatabase()
+                    If gCancel Then
+                        Return False
+                    End If
                     AppendEndQuery(TableNameDB)
                     Return True
                 End If
@@ -201,6 +204,9 @@ Public Class PayrollItemNonWages
                 mRefreshing = True
                 SendResponseToDatabase()
                 mRefreshing = False
+                If gCancel Then
+                    Return False
+                End If
 
                 Return True
             ElseIf gStatusMessage = "A query request did not find a matching object in QuickBooks" Then
