@@ -124,6 +124,9 @@ Public Class PayrollItemWages
                         RaiseEvent CancelEvent() : Return False
                     End If
                     SendResponseToDatabase()
+                    If gCancel Then
+                        Return False
+                    End If
                     AppendEndQuery(TableNameDB)
 
                     Return True
@@ -194,6 +197,9 @@ Public Class PayrollItemWages
                 mRefreshing = True
                 SendResponseToDatabase()
                 mRefreshing = False
+                If gCancel Then
+                    Return False
+                End If
                 Return True
             End If
 
