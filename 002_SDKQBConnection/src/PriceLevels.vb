@@ -125,6 +125,9 @@ Public Class PriceLevels
 
                     'Sending request to database
                     SendResponseToDatabase()
+                    If gCancel Then
+                        Return False
+                    End If
 
                     'Closing line insert    
                     AppendEndQuery(TableNameDB)
@@ -218,6 +221,9 @@ Public Class PriceLevels
                 mRefreshing = True
                 SendResponseToDatabase()
                 mRefreshing = False
+                If gCancel Then
+                    Return False
+                End If
 
                 Return True
             End If
