@@ -847,6 +847,9 @@ tryAnotherTime:
                     End If
 
                     SendResponseToDatabase()
+                    If gCancel Then
+                        Return False
+                    End If
 
                     AppendEndQuery(TableNameDB)
 
@@ -945,6 +948,9 @@ tryAnotherTime:
                 mRefreshing = True
                 SendResponseToDatabase()
                 mRefreshing = False
+                If gCancel Then
+                    Return False
+                End If
 
                 Return True
 
