@@ -827,6 +827,9 @@ Public Class SalesTaxCodes
                         Return False
                     End If
                     SendResponseToDatabase()
+                    If gCancel Then
+                        Return False
+                    End If
                     AppendEndQuery(TableNameDB)
                     Return True
                 End If
@@ -904,6 +907,9 @@ Public Class SalesTaxCodes
                     mRefreshing = True
                     SendResponseToDatabase()
                     mRefreshing = False
+                    If gCancel Then
+                        Return False
+                    End If
                     Return True
                 End If
             End If
