@@ -173,6 +173,9 @@ Public Class SalesTaxPaymentChecks
                     gRecordSent = 0
                     'Send records to database
                     SendResponseToDatabase(salesTaxPaymentCheckList)
+                    If gCancel Then
+                        Return False
+                    End If
                     AppendEndQuery(TableNameDB)
                     Return True
                 End If
@@ -563,6 +566,9 @@ Public Class SalesTaxPaymentChecks
                 mRefreshing = True
                 SendResponseToDatabase(salesTaxPaymentCheckList)
                 mRefreshing = False
+                If gCancel Then
+                    Return False
+                End If
                 Return True
             End If
             ' Two forms of the no-match message are accepted. Both mean nothing changed since
