@@ -126,6 +126,9 @@ Public Class ShipMethods
                     End If
 
                     SendResponseToDatabase()
+                    If gCancel Then
+                        Return False
+                    End If
 
                     AppendEndQuery(TableNameDB)
 
@@ -225,6 +228,9 @@ Public Class ShipMethods
                 mRefreshing = True
                 SendResponseToDatabase()
                 mRefreshing = False
+                If gCancel Then
+                    Return False
+                End If
 
                 Return True
 
