@@ -134,6 +134,9 @@ Public Class Termss
                     End If
 
                     SendResponseToDatabase()
+                    If gCancel Then
+                        Return False
+                    End If
                     AppendEndQuery(TableNameDB)
 
                     ' True means the send stage was reached, not that every row was written.
@@ -230,6 +233,9 @@ Public Class Termss
                     mRefreshing = True
                     SendResponseToDatabase()
                     mRefreshing = False
+                    If gCancel Then
+                        Return False
+                    End If
 
                     ' As in Populate, True only means the records were handed to the database
                     ' layer. Per-row failures and a mid-list cancel still return True.
