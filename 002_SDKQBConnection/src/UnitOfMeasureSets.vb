@@ -136,6 +136,9 @@ Public Class UnitOfMeasureSets
 
                     Else
                         SendResponseToDatabase()
+                        If gCancel Then
+                            Return False
+                        End If
 
                         AppendEndQuery(TableNameDB)
 
@@ -234,6 +237,9 @@ Public Class UnitOfMeasureSets
                     mRefreshing = True
                     SendResponseToDatabase()
                     mRefreshing = False
+                    If gCancel Then
+                        Return False
+                    End If
                     Return True
 
                 End If
