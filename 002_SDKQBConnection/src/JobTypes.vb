@@ -116,10 +116,18 @@ Public Class JobTypes
                     gtotalRecord = jobTypeList.Count
                     gRecordSent = 0
 
+                    ' Populate opens the provider connection itself. RefreshFromQB and AddRecords
+                    ' do not, and they write over whatever provider connection they find.
+                    If Not OpenDatabaseConnection() Then
+                        glog.LogEntry(gError, "Error Populating JobType Table. NO database connection.", gMyName, False)
+                        RaiseEvent CancelEvent()
+                        Return False
+                    End If
+
                     ' AppendStartQuery and AppendEndQuery bracket the whole write, including the
                     ' rebuild or clear below. gAppendData "del" either rebuilds the table or calls
                     ' DeleteRecordFromDB, chosen by gCreateTablesFromScratch, and any other value
-                    ' skips both calls. Both happen before the connection check.
+                    ' skips both calls. Both happen after the connection check.
                     Call AppendStartQuery(TableNameDB)
 
                     'create table
@@ -128,14 +136,6 @@ Public Class JobTypes
 
                     ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
                         DeleteRecordFromDB(TableNameDB, True)
-                    End If
-
-                    ' Populate opens the provider connection itself. RefreshFromQB and AddRecords
-                    ' do not, and they write over whatever provider connection they find.
-                    If Not OpenDatabaseConnection() Then
-                        glog.LogEntry(gError, "Error Populating JobType Table. NO database connection.", gMyName, False)
-                        RaiseEvent CancelEvent()
-                        Return False
                     End If
 
                     Call SendResponseToDatabase()
