@@ -171,6 +171,14 @@ Partial Public Class ItemSalesTaxes
                     End If
 
 
+                    ' The connection is checked before a "del" run recreates or empties the
+                    ' table, so a failure leaves the table as it was.
+                    If Not OpenDatabaseConnection() Then
+                        glog.LogEntry(gError, "Error Populating ItemSalesTax Table. NO database connection.", gMyName, False)
+                        RaiseEvent CancelEvent()
+                        Return False
+                    End If
+
                     AppendStartQuery(TableNameDB)
 
                     'Before inserting the records, check if the table has to be deleted first
@@ -180,14 +188,6 @@ Partial Public Class ItemSalesTaxes
                     ElseIf gAppendData = "del" And Not gCreateTablesFromScratch Then
                         'Only the option to delete is checked, So we will delete all the records
                         DeleteRecordFromDB(TableNameDB, True)
-                    End If
-
-                    ' In a "del" run the table has already been recreated or emptied at this
-                    ' point, even if the connection then fails.
-                    If Not OpenDatabaseConnection() Then
-                        glog.LogEntry(gError, "Error Populating ItemSalesTax Table. NO database connection.", gMyName, False)
-                        RaiseEvent CancelEvent()
-                        Return False
                     End If
 
                     ' gtotalRecord now holds the parsed count, replacing the count QuickBooks
@@ -255,6 +255,13 @@ Partial Public Class ItemSalesTaxes
             GetRecordsFromQbThread.Start()
 
 
+            If Not OpenDatabaseConnection() Then
+                glog.LogEntry(gError, "Error Populating ItemSalesTax Table. NO database connection.", gMyName, False)
+                GetRecordsFromQbThread.Abort()
+                RaiseEvent CancelEvent()
+                Return False
+            End If
+
             'Before inserting the records, check if the table has to be deleted first
             If gAppendData = "del" And gCreateTablesFromScratch Then
                 'When the option to delete and to create from scratch are both checked
@@ -262,13 +269,6 @@ Partial Public Class ItemSalesTaxes
             ElseIf gAppendData = "del" And Not gCreateTablesFromScratch Then
                 'Only the option to delete is checked, So we will delete all the records
                 DeleteRecordFromDB(TableNameDB, True)
-            End If
-
-            If Not OpenDatabaseConnection() Then
-                glog.LogEntry(gError, "Error Populating ItemSalesTax Table. NO database connection.", gMyName, False)
-                GetRecordsFromQbThread.Abort()
-                RaiseEvent CancelEvent()
-                Return False
             End If
 
             ' In this path AppendStartQuery comes after the table is prepared and the connection
@@ -444,6 +444,12 @@ Partial Public Class ItemSalesTaxes
                 Return False
             End If
 
+            If Not OpenDatabaseConnection() Then
+                glog.LogEntry(gError, "Error Populating ItemSalesTax Table. NO database connection.", gMyName, False)
+                RaiseEvent CancelEvent()
+                Return False
+            End If
+
             'Before inserting the records, check if the table has to be deleted first
             If gAppendData = "del" And gCreateTablesFromScratch Then
                 'When the option to delete and to create from scratch are both checked
@@ -451,12 +457,6 @@ Partial Public Class ItemSalesTaxes
             ElseIf gAppendData = "del" And Not gCreateTablesFromScratch Then
                 'Only the option to delete is checked, So we will delete all the records
                 DeleteRecordFromDB(TableNameDB, True)
-            End If
-
-            If Not OpenDatabaseConnection() Then
-                glog.LogEntry(gError, "Error Populating ItemSalesTax Table. NO database connection.", gMyName, False)
-                RaiseEvent CancelEvent()
-                Return False
             End If
 
             AppendStartQuery(TableNameDB)
