@@ -270,6 +270,13 @@ Public Class ItemSitess
                     Return False
                 End If
 
+                'Open database connection (Create new connection instance)
+                If Not OpenDatabaseConnection() Then
+                    glog.LogEntry(gError, "Error Populating ItemSites Table. NO database connection.", gMyName, False)
+                    RaiseEvent CancelEvent()
+                    Return False
+                End If
+
                 'Delete existing data.
                 Call AppendStartQuery(TableNameDB)
 
@@ -278,13 +285,6 @@ Public Class ItemSitess
                     gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
                 ElseIf gAppendData = "del" And Not gCreateTablesFromScratch Then
                     Call DeleteRecordFromDB(TableNameDB, True)
-                End If
-
-                'Open database connection (Create new connection instance)
-                If Not OpenDatabaseConnection() Then
-                    glog.LogEntry(gError, "Error Populating ItemSites Table. NO database connection.", gMyName, False)
-                    RaiseEvent CancelEvent()
-                    Return False
                 End If
 
                 ' The total is reset to the parsed count so RecordEvent reports progress against
@@ -357,19 +357,19 @@ Public Class ItemSitess
             ' blocks wait in mItemSitesParsedQueue until the loop below picks them up.
             t.Start()
 
-            'Create table
-            If gAppendData = "del" And gCreateTablesFromScratch Then
-                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
-            ElseIf gAppendData = "del" And Not gCreateTablesFromScratch Then
-                Call DeleteRecordFromDB(TableNameDB, True)
-            End If
-
             'Open database connection (Create new connection instance)
             If Not OpenDatabaseConnection() Then
                 t.Abort()
                 glog.LogEntry(gError, "Error Populating ItemSites Table. NO database connection.", gMyName, False)
                 RaiseEvent CancelEvent()
                 Return False
+            End If
+
+            'Create table
+            If gAppendData = "del" And gCreateTablesFromScratch Then
+                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
+            ElseIf gAppendData = "del" And Not gCreateTablesFromScratch Then
+                Call DeleteRecordFromDB(TableNameDB, True)
             End If
 
             'Delete existing data.
@@ -570,18 +570,18 @@ Public Class ItemSitess
                 Return False
             End If
 
-            'Delete existing data.
-            If gAppendData = "del" And gCreateTablesFromScratch Then
-                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
-            ElseIf gAppendData = "del" And Not gCreateTablesFromScratch Then
-                Call DeleteRecordFromDB(TableNameDB, True)
-            End If
-
             'Open database connection (Create new connection instance)
             If Not OpenDatabaseConnection() Then
                 glog.LogEntry(gError, "Error Populating ItemSites Table. NO database connection.", gMyName, False)
                 RaiseEvent CancelEvent()
                 Return False
+            End If
+
+            'Delete existing data.
+            If gAppendData = "del" And gCreateTablesFromScratch Then
+                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
+            ElseIf gAppendData = "del" And Not gCreateTablesFromScratch Then
+                Call DeleteRecordFromDB(TableNameDB, True)
             End If
 
             Call AppendStartQuery(TableNameDB)
