@@ -169,6 +169,14 @@ Public Class OtherNames
           gRecordSent = 0
 
 
+          ' The connection is opened before the table reset. A failure raises CancelEvent and
+          ' returns False with nothing cleared or written.
+          If Not OpenDatabaseConnection() Then
+            glog.LogEntry(gError, "Error Populating OtherName Table. NO database connection.", gMyName, False)
+            RaiseEvent CancelEvent()
+            Return False
+          End If
+
           AppendStartQuery(TableNameDB)
           ' "del" either recreates the table or deletes all its rows, depending on
           ' gCreateTablesFromScratch. Any other gAppendData value keeps the existing rows, and
@@ -177,14 +185,6 @@ Public Class OtherNames
             gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
           ElseIf gAppendData = "del" And Not gCreateTablesFromScratch Then
             DeleteRecordFromDB(TableNameDB, True)
-          End If
-
-          ' The connection is opened after the table reset. A failure raises CancelEvent and
-          ' returns False with nothing written.
-          If Not OpenDatabaseConnection() Then
-            glog.LogEntry(gError, "Error Populating OtherName Table. NO database connection.", gMyName, False)
-            RaiseEvent CancelEvent()
-            Return False
           End If
 
 
