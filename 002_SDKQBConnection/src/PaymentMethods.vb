@@ -125,6 +125,14 @@ Public Class PaymentMethods
                     ' records actually parsed; gRecordSent restarts for the database pass.
                     gtotalRecord = paymentMethodList.Count
                     gRecordSent = 0
+                    ' The connection is opened only here. RefreshFromQB and AddRecords call
+                    ' SendResponseToDatabase without opening one.
+                    If Not OpenDatabaseConnection() Then
+                        glog.LogEntry(gError, "Error Populating PaymentMethod Table. NO database connection.", gMyName)
+                        RaiseEvent CancelEvent()
+                        Return False
+                    End If
+
                     '5.//////////////////////////////////////////////////////////
                     '           Sending QB data to Database
                     '//////////////////////////////////////////////////////////
@@ -139,13 +147,6 @@ Public Class PaymentMethods
                         DeleteRecordFromDB(TableNameDB, True)
                     End If
 
-                    ' The connection is opened only here. RefreshFromQB and AddRecords call
-                    ' SendResponseToDatabase without opening one.
-                    If Not OpenDatabaseConnection() Then
-                        glog.LogEntry(gError, "Error Populating PaymentMethod Table. NO database connection.", gMyName)
-                        RaiseEvent CancelEvent()
-                        Return False
-                    End If
                     SendResponseToDatabase()
                     If gCancel Then
                         Return False
