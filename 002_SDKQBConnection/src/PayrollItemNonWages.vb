@@ -101,6 +101,13 @@ Public Class PayrollItemNonWages
                     ' sent.
                     gtotalRecord = payrollItemNonWageList.Count
                     gRecordSent = 0
+                    ' The connection is opened before the table is cleared or recreated.
+                    If Not OpenDatabaseConnection() Then
+                        gLog.LogEntry(gError, "Error Populating " & TableNameQB & " Table. NO database connection.", gMyName, False)
+                        RaiseEvent CancelEvent()
+                        Return False
+                    End If
+
                     ' AppendStartQuery is paired with AppendEndQuery below. The early Return on a
                     ' failed connection skips the closing call.
                     AppendStartQuery(TableNameDB)
@@ -110,12 +117,6 @@ Public Class PayrollItemNonWages
                         gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
                     ElseIf gAppendData = "del" And Not gCreateTablesFromScratch Then
                         DeleteRecordFromDB(TableNameDB, True)
-                    End If
-                    ' The connection is opened only after the table has been cleared or recreated.
-                    If Not OpenDatabaseConnection() Then
-                        gLog.LogEntry(gError, "Error Populating " & TableNameQB & " Table. NO database connection.", gMyName, False)
-                        RaiseEvent CancelEvent()
-                        Return False
                     End If
                     ' SendResponseToDatabase swallows its own errors, and a cancel inside the
                     ' per-record loop only exits that loop. This path therefore still reaches
