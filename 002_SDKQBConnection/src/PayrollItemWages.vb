@@ -105,6 +105,13 @@ Public Class PayrollItemWages
                     gtotalRecord = payrollItemWageList.Count
                     gRecordSent = 0
 
+                    ' The connection is opened before the delete or recreate step, so a failure
+                    ' leaves the table as it was.
+                    If Not OpenDatabaseConnection() Then
+                        glog.LogEntry(gError, "Error Populating " & TableNameQB & " Table. NO database connection.", gMyName, False)
+                        RaiseEvent CancelEvent() : Return False
+                    End If
+
                     ' AppendStartQuery runs before the table is cleared or recreated.
                     ' AppendEndQuery runs only after all records are sent.
                     AppendStartQuery(TableNameDB)
@@ -117,12 +124,6 @@ Public Class PayrollItemWages
                         DeleteRecordFromDB(TableNameDB, True)
                     End If
 
-                    ' The connection is opened only after the delete or recreate step, which
-                    ' works through gConnectionString on its own.
-                    If Not OpenDatabaseConnection() Then
-                        glog.LogEntry(gError, "Error Populating " & TableNameQB & " Table. NO database connection.", gMyName, False)
-                        RaiseEvent CancelEvent() : Return False
-                    End If
                     SendResponseToDatabase()
                     If gCancel Then
                         Return False
