@@ -103,6 +103,14 @@ Public Class PriceLevels
                     gtotalRecord = priceLevelList.Count
                     gRecordSent = 0
 
+                    ' The connection is opened before the table is cleared below. A failed
+                    ' connection is reported to listeners through CancelEvent as well as the log.
+                    If OpenDatabaseConnection() = False Then
+                        glog.LogEntry(gError, "Error Populating PriceLevel Table. NO database connection.", gMyName)
+                        RaiseEvent CancelEvent()
+                        Return False
+                    End If
+
                     'Creating line insert  
                     AppendStartQuery(TableNameDB)
 
@@ -113,14 +121,6 @@ Public Class PriceLevels
                         gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
                     ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
                         DeleteRecordFromDB(TableNameDB, True)
-                    End If
-
-                    ' The table clearing above runs before this connection is opened. A failed
-                    ' connection is reported to listeners through CancelEvent as well as the log.
-                    If OpenDatabaseConnection() = False Then
-                        glog.LogEntry(gError, "Error Populating PriceLevel Table. NO database connection.", gMyName)
-                        RaiseEvent CancelEvent()
-                        Return False
                     End If
 
                     'Sending request to database
