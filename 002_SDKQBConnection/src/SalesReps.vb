@@ -826,6 +826,14 @@ tryAnotherTime:
                     ' each RecordEvent in the populate methods.
                     gtotalRecord = salesRepList.Count
                     gRecordSent = 0
+                    ' This check comes before the table cleanup below, so a failed connection
+                    ' leaves the table as it was.
+                    If OpenDatabaseConnection() = False Then
+                        glog.LogEntry(gError, "Error Populating SalesRep Table. NO database connection.", gMyName, False)
+                        RaiseEvent CancelEvent()
+                        Return False
+                    End If
+
                     'Clean up the database table before start. Delete all or create the table if not exists
                     AppendStartQuery(TableNameDB)
 
@@ -836,14 +844,6 @@ tryAnotherTime:
                         gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
                     ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
                         DeleteRecordFromDB(TableNameDB, True)
-                    End If
-
-                    ' The table cleanup above happens before this check, so a failed connection
-                    ' here leaves the table already cleared or recreated, with nothing written.
-                    If OpenDatabaseConnection() = False Then
-                        glog.LogEntry(gError, "Error Populating SalesRep Table. NO database connection.", gMyName, False)
-                        RaiseEvent CancelEvent()
-                        Return False
                     End If
 
                     SendResponseToDatabase()
