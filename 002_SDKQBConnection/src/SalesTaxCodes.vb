@@ -810,6 +810,14 @@ Public Class SalesTaxCodes
                     ' SendResponseToDatabase writes rows.
                     gtotalRecord = salesTaxCodeList.Count
                     gRecordSent = 0
+                    ' The connection is opened before the table reset, so a failure leaves the
+                    ' table as it was.
+                    If OpenDatabaseConnection() = False Then
+                        glog.LogEntry(gError, "Error Populating SalesTaxCode Table. NO database connection.", gMyName)
+                        RaiseEvent CancelEvent()
+                        Return False
+                    End If
+
                     AppendStartQuery(TableNameDB)
                     ' In "del" mode the table is either recreated or emptied before any rows are
                     ' written. Any other gAppendData value keeps the existing rows, and
@@ -818,13 +826,6 @@ Public Class SalesTaxCodes
                         gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
                     ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
                         DeleteRecordFromDB(TableNameDB, True)
-                    End If
-                    ' The connection is opened after the table reset. CreateTable takes the
-                    ' connection string itself, so the reset does not depend on this connection.
-                    If OpenDatabaseConnection() = False Then
-                        glog.LogEntry(gError, "Error Populating SalesTaxCode Table. NO database connection.", gMyName)
-                        RaiseEvent CancelEvent()
-                        Return False
                     End If
                     SendResponseToDatabase()
                     If gCancel Then
