@@ -149,6 +149,13 @@ Public Class SalesTaxPaymentChecks
                         Return False
                     End If
 
+                    'Open database connection
+                    If OpenDatabaseConnection() = False Then
+                        glog.LogEntry(gError, "Error Populating SalesTaxPaymentCheck Table. NO database connection.", gMyName)
+                        RaiseEvent CancelEvent()
+                        Return False
+                    End If
+
                     AppendStartQuery(TableNameDB)
                     ' With gAppendData set to "del", the table is emptied before writing:
                     ' rebuilt when tables are created from scratch, otherwise cleared of rows.
@@ -158,12 +165,6 @@ Public Class SalesTaxPaymentChecks
                         gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
                     ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
                         DeleteRecordFromDB(TableNameDB, True)
-                    End If
-                    'Open database connection
-                    If OpenDatabaseConnection() = False Then
-                        glog.LogEntry(gError, "Error Populating SalesTaxPaymentCheck Table. NO database connection.", gMyName)
-                        RaiseEvent CancelEvent()
-                        Return False
                     End If
 
                     ' The total is reset to the number of records actually parsed, so
@@ -228,19 +229,19 @@ Public Class SalesTaxPaymentChecks
             workerThread.Start()
 
 
-            ' Same table preparation as the single-request path in Populate.
-            If gAppendData = "del" And gCreateTablesFromScratch Then
-                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
-            ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
-                DeleteRecordFromDB(TableNameDB, True)
-            End If
-
             'Open database connection
             If OpenDatabaseConnection() = False Then
                 workerThread.Abort()
                 glog.LogEntry(gError, "Error Populating SalesTaxPaymentCheck Table. NO database connection.", gMyName)
                 RaiseEvent CancelEvent()
                 Return False
+            End If
+
+            ' Same table preparation as the single-request path in Populate.
+            If gAppendData = "del" And gCreateTablesFromScratch Then
+                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
+            ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
+                DeleteRecordFromDB(TableNameDB, True)
             End If
 
             AppendStartQuery(TableNameDB)
@@ -425,18 +426,19 @@ Public Class SalesTaxPaymentChecks
                 Return False
             End If
 
+            'Open database connection
+            If OpenDatabaseConnection() = False Then
+                glog.LogEntry(gError, "Error Populating SalesTaxPaymentCheck Table. NO database connection.", gMyName)
+                RaiseEvent CancelEvent()
+                Return False
+            End If
+
             ' Here the table is cleared only after the first block has been fetched and
             ' parsed. Later blocks are written into it without clearing.
             If gAppendData = "del" And gCreateTablesFromScratch Then
                 gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
             ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
                 DeleteRecordFromDB(TableNameDB, True)
-            End If
-            'Open database connection
-            If OpenDatabaseConnection() = False Then
-                glog.LogEntry(gError, "Error Populating SalesTaxPaymentCheck Table. NO database connection.", gMyName)
-                RaiseEvent CancelEvent()
-                Return False
             End If
             AppendStartQuery(TableNameDB)
             SendResponseToDatabase(salesTaxPaymentCheckList)
