@@ -107,6 +107,13 @@ Public Class ShipMethods
                     gtotalRecord = shipMethodList.Count
                     gRecordSent = 0
 
+                    'open database connection
+                    If OpenDatabaseConnection() = False Then
+                        glog.LogEntry(gError, "Error Populating ShipMethod Table. NO database connection.", gMyName)
+                        RaiseEvent CancelEvent()
+                        Return False
+                    End If
+
                     ' AppendStartQuery and AppendEndQuery are called as a pair around the database
                     ' writes for this table.
                     AppendStartQuery(TableNameDB)
@@ -116,13 +123,6 @@ Public Class ShipMethods
                         gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
                     ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
                         DeleteRecordFromDB(TableNameDB, True)
-                    End If
-
-                    'open database connection
-                    If OpenDatabaseConnection() = False Then
-                        glog.LogEntry(gError, "Error Populating ShipMethod Table. NO database connection.", gMyName)
-                        RaiseEvent CancelEvent()
-                        Return False
                     End If
 
                     SendResponseToDatabase()
