@@ -110,27 +110,26 @@ Public Class Termss
                     gtotalRecord = termsList.Count
                     gRecordSent = 0
 
+                    ' The connection is opened before the table reset below. A failure here
+                    ' raises CancelEvent and returns False with the table untouched.
+                    If Not OpenDatabaseConnection() Then
+                        glog.LogEntry(gError, "Error Populating Terms Table. NO database connection.", gMyName, False)
+                        RaiseEvent CancelEvent()
+                        Return False
+                    End If
+
                     ' AppendStartQuery runs before the "del" reset and AppendEndQuery runs after
                     ' the send, so the two bracket all writes to the table.
                     AppendStartQuery(TableNameDB)
                     ' In "del" mode the terms table is cleared before any rows are sent. It is
                     ' either recreated from scratch or has its rows deleted, depending on
-                    ' gCreateTablesFromScratch. This happens after AppendStartQuery and before the
-                    ' connection is opened below. Any other gAppendData value keeps existing rows,
+                    ' gCreateTablesFromScratch. This happens after the connection is opened and
+                    ' AppendStartQuery. Any other gAppendData value keeps existing rows,
                     ' and the upsert logic then decides between UPDATE and INSERT.
                     If gAppendData = "del" And gCreateTablesFromScratch Then
                         gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
                     ElseIf gAppendData = "del" And Not gCreateTablesFromScratch Then
                         DeleteRecordFromDB(TableNameDB, True)
-                    End If
-
-                    ' The connection is opened only after the table reset above. A failure here
-                    ' raises CancelEvent and returns False, and any table reset already done is
-                    ' not undone.
-                    If Not OpenDatabaseConnection() Then
-                        glog.LogEntry(gError, "Error Populating Terms Table. NO database connection.", gMyName, False)
-                        RaiseEvent CancelEvent()
-                        Return False
                     End If
 
                     SendResponseToDatabase()
