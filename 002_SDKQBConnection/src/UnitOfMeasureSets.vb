@@ -114,19 +114,6 @@ Public Class UnitOfMeasureSets
                     gtotalRecord = unitOfMeasureSetList.Count
                     gRecordSent = 0
 
-                    ' AppendStartQuery and AppendEndQuery bracket the table reset and the writes
-                    ' for this table. AppendEndQuery is reached only on the success path.
-                    AppendStartQuery(TableNameDB)
-
-                    'Delete all the record from the database
-                    If gAppendData = "del" And gCreateTablesFromScratch Then
-
-                        gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
-                    ElseIf gAppendData = "del" And Not gCreateTablesFromScratch Then
-
-                        DeleteRecordFromDB(TableNameDB, True)
-                    End If
-
                     ' The populate routines use the shared oConn connections directly, so the
                     ' connection has to be open before SendResponseToDatabase runs.
                     If Not OpenDatabaseConnection() Then
@@ -135,6 +122,19 @@ Public Class UnitOfMeasureSets
                         Return False
 
                     Else
+                        ' AppendStartQuery and AppendEndQuery bracket the table reset and the writes
+                        ' for this table. AppendEndQuery is reached only on the success path.
+                        AppendStartQuery(TableNameDB)
+
+                        'Delete all the record from the database
+                        If gAppendData = "del" And gCreateTablesFromScratch Then
+
+                            gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
+                        ElseIf gAppendData = "del" And Not gCreateTablesFromScratch Then
+
+                            DeleteRecordFromDB(TableNameDB, True)
+                        End If
+
                         SendResponseToDatabase()
                         If gCancel Then
                             Return False
