@@ -116,6 +116,7 @@ Partial Public Class ItemSalesTaxes
 
             Return True
         Catch ex As Exception
+            If dataReaderObject IsNot Nothing Then dataReaderObject.Close()
             glog.LogEntry(gError, "Error Updating QuickBooks ItemSalesTax table. " & ex.Message, gMyName)
             ' The key is empty because this failure is not tied to a single record.
             NewError(TableNameQB, "UpdateQB", ex.Message, "")
