@@ -658,7 +658,10 @@ TOP:
               ' The read-back record lacks UserData, so the value read from the database row in
               ' UpdateQB is restored before writing.
               otherNameList.First.UserData = gUserData
+              ' The row exists already, so the writers must look it up and update it.
+              mRefreshing = True
               SendResponseToDatabase()
+              mRefreshing = False
               SetOperationFieldListID(TableNameDB, qbListID)
               RaiseEvent StatusEvent("Record refreshed on the database...")
             Else
