@@ -308,7 +308,10 @@ Partial Public Class ItemSalesTaxes
                         WalkItemSalesTaxQueryRs(itemSalesTaxList, gResponse, False, True)
                         'WE NEED TO PRESERVE THE USER DATA ON THE NEW TABLE
                         itemSalesTaxList.First.UserData = gUserData
+                        ' The row exists already, so the writers must look it up and update it.
+                        mRefreshing = True
                         SendResponseToDatabase(itemSalesTaxList)
+                        mRefreshing = False
                         ' The ListID from the QuickBooks reply is used so the flag is set on the
                         ' refreshed row.
                         SetOperationFieldListID(TableNameDB, itemSalesTaxList.First.ListID)
