@@ -651,7 +651,10 @@ ModError:
 
                         priceLevelList.First.UserData = gUserData
 
+                        ' The row exists already, so the writers must look it up and update it.
+                        mRefreshing = True
                         SendResponseToDatabase()
+                        mRefreshing = False
 
                         SetOperationFieldListID(TableNameDB, priceLevelList.First.ListID)
 
