@@ -1223,7 +1223,10 @@ Public Class SalesTaxCodes
                         ' UserData is restored from gUserData because the modify response does not
                         ' carry it.
                         salesTaxCodeList.First.UserData = gUserData
+                        ' The row exists already, so the writers must look it up and update it.
+                        mRefreshing = True
                         SendResponseToDatabase()
+                        mRefreshing = False
                         SetOperationFieldListID(TableNameDB, salesTaxCodeList.First.ListID)
                         RaiseEvent StatusEvent("Record refreshed on the database...")
                     Else
