@@ -1336,7 +1336,10 @@ tryAnotherTime:
                         ' element looked up.
                         WalkSalesRepQueryRs(salesRepList, gResponse, False, True)
                         salesRepList.First.UserData = gUserData
+                        ' The row exists already, so the writers must look it up and update it.
+                        mRefreshing = True
                         SendResponseToDatabase()
+                        mRefreshing = False
                         ' The operation field is set on the ListID returned by QuickBooks for the
                         ' modified record.
                         SetOperationFieldListID(TableNameDB, salesRepList.First.ListID)
