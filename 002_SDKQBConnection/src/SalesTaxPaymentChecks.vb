@@ -994,7 +994,10 @@ Public Class SalesTaxPaymentChecks
                         WalkSalesTaxPaymentCheckQueryRs(salesTaxPaymentCheckList, gResponse, , True)
                         salesTaxPaymentCheckList.First.UserData = gUserData
 
+                        ' The row exists already, so the writers must look it up and update it.
+                        mRefreshing = True
                         SendResponseToDatabase(salesTaxPaymentCheckList)
+                        mRefreshing = False
                         SetOperationFieldTxnID(TableNameDB, salesTaxPaymentCheckList.First.TxnID)
                         RaiseEvent StatusEvent("Record refreshed on the database...")
 
