@@ -509,13 +509,14 @@ Public Class SalesReps
             DeleteListRecordFromQB(ListID, TableNameQB)
 
             If gError <> "" Then
+                errorMsg = "Error: " & gError & ". StatusMessage: " & gStatusMessage
                 RaiseEvent ErrorEvent("SalesRep table: Error: " & gError & ". StatusMessage: " & gStatusMessage)
                 Return False
             End If
 
-            ' The message raised here carries gError, not gResponseQBError.
             If gResponseQBError <> "" Then
-                RaiseEvent ErrorEvent("SalesRep table: Error: " & gError & ". StatusMessage: " & gStatusMessage)
+                errorMsg = "Error: " & gResponseQBError & ". StatusMessage: " & gStatusMessage
+                RaiseEvent ErrorEvent("SalesRep table: Error: " & gResponseQBError & ". StatusMessage: " & gStatusMessage)
                 Return False
             End If
 
@@ -523,11 +524,14 @@ Public Class SalesReps
                 RaiseEvent StatusEvent("Record deleted.ListID: " & ListID)
                 Return True
             Else
+                errorMsg = "Error: " & gError & ". StatusMessage: " & gStatusMessage
                 RaiseEvent ErrorEvent("SalesRep table: Error: " & gError & ". StatusMessage: " & gStatusMessage)
                 Return False
             End If
 
         Catch ex As Exception
+            errorMsg = "SalesRep table. ErrorExceptionMessage: " & ex.Message
+            RaiseEvent ErrorEvent("SalesRep table. ErrorExceptionMessage: " & ex.Message)
             Return False
         End Try
     End Function
