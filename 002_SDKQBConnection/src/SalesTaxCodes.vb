@@ -736,22 +736,26 @@ Public Class SalesTaxCodes
             gError = ""
             DeleteListRecordFromQB(ListID, TableNameQB)
             If gError <> "" Then
+                errorMsg = "Error: " & gError & ". StatusMessage: " & gStatusMessage
                 RaiseEvent ErrorEvent("SalesTaxCode table: Error: " & gError & ". StatusMessage: " & gStatusMessage)
                 Return False
             End If
             If gResponseQBError <> "" Then
-                RaiseEvent ErrorEvent("SalesTaxCode table: Error: " & gError & ". StatusMessage: " & gStatusMessage)
+                errorMsg = "Error: " & gResponseQBError & ". StatusMessage: " & gStatusMessage
+                RaiseEvent ErrorEvent("SalesTaxCode table: Error: " & gResponseQBError & ". StatusMessage: " & gStatusMessage)
                 Return False
             End If
             If gStatusCode = "0" Then
                 RaiseEvent StatusEvent("Record deleted.ListID: " & ListID)
                 Return True
             Else
+                errorMsg = "Error: " & gError & ". StatusMessage: " & gStatusMessage
                 RaiseEvent ErrorEvent("SalesTaxCode table: Error: " & gError & ". StatusMessage: " & gStatusMessage)
                 Return False
             End If
         Catch ex As Exception
-            ' An exception returns False without raising ErrorEvent and without setting errorMsg.
+            errorMsg = "SalesTaxCode table. ErrorExceptionMessage: " & ex.Message
+            RaiseEvent ErrorEvent("SalesTaxCode table. ErrorExceptionMessage: " & ex.Message)
             Return False
         End Try
     End Function
