@@ -50,9 +50,9 @@ Partial Public Class ItemSalesTaxes
             With gXmlBuilder
 3:                  .NewClear()
 4:                  .OpenAggregateOnly("ItemSalesTaxQueryRq", "", "", "")
+7:                  If MaxReturned > 0 Then .CreateElement("MaxReturned", MaxReturned)
 5:                  .CreateElement("FromModifiedDate", .QBFormatDate(FromModifiedDate.ToString))
 6:                  .CreateElement("ToModifiedDate", .QBFormatDate(ToModifiedDate.ToString))
-7:                  If MaxReturned > 0 Then .CreateElement("MaxReturned", MaxReturned)
 8:                  .CreateElement("OwnerID", "0") 'Required
 9:                  .EndAggregate("ItemSalesTaxQueryRq")
 10:                 gResponse = .NewSendRequest()
@@ -136,11 +136,11 @@ Partial Public Class ItemSalesTaxes
             With gXmlBuilder
 3:                  .NewClear()
 4:                  .OpenAggregateOnly("ItemSalesTaxQueryRq", "", "", "")
+9:                  If MaxReturned > 0 Then .CreateElement("MaxReturned", MaxReturned)
 5:                  .OpenAggregateOnly("NameFilter", "", "", "")
 6:                  .CreateElement("MatchCriterion", gEnum.GetQBEnumByEnumType(EnumType.QBMatchCriterion).GetEnumXMLtagByCode(MatchCriterion))
 7:                  .CreateElement("Name", Name)
 8:                  .EndAggregate("NameFilter")
-9:                  If MaxReturned > 0 Then .CreateElement("MaxReturned", MaxReturned)
 10:                 .CreateElement("OwnerID", "0") 'Required
 11:                 .EndAggregate("ItemSalesTaxQueryRq")
 12:                 gResponse = .NewSendRequest()
@@ -215,11 +215,11 @@ Partial Public Class ItemSalesTaxes
             With gXmlBuilder
 3:                  .NewClear()
 4:                  .OpenAggregateOnly("ItemSalesTaxQueryRq", "", "", "")
+9:                  If MaxReturned > 0 Then .CreateElement("MaxReturned", MaxReturned)
 5:                  .OpenAggregateOnly("NameRangeFilter", "", "", "")
 6:                  .CreateElement("FromName", FromName)
 7:                  .CreateElement("ToName", ToName)
 8:                  .EndAggregate("NameRangeFilter")
-9:                  If MaxReturned > 0 Then .CreateElement("MaxReturned", MaxReturned)
 10:                 .CreateElement("OwnerID", "0") 'Required
 11:                 .EndAggregate("ItemSalesTaxQueryRq")
 12:                 gResponse = .NewSendRequest()
