@@ -210,13 +210,16 @@ Partial Public Class ItemSalesTaxes
                         'We need to Delete The record from the database
                         'We delete old record before inserting because of possible duplicate
                         'We add record to db only after it is confirmed to exists on QuickBooks.
-                        DeleteListRecordFromDB(TableNameDB, _tempItemSalesTax.ListID)
                         RaiseEvent StatusEvent("Record deleted on the database...")
                         'Then insert the record to database
                         itemSalesTaxList = New List(Of ItemSalesTax)
                         WalkItemSalesTaxQueryRs(itemSalesTaxList, gResponse, True, False)
                         'WE NEED TO PRESERVE THE USER DATA ON THE NEW TABLE
+                        ' The record is in QuickBooks now; when the reply held no record, the row kept
+                        ' under the local ID is marked so that it is not added again.
+                        If itemSalesTaxList.Count = 0 Then SetOperationFieldListID(TableNameDB, _tempItemSalesTax.ListID)
                         itemSalesTaxList.First.UserData = gUserData
+                        DeleteListRecordFromDB(TableNameDB, _tempItemSalesTax.ListID)
                         SendResponseToDatabase(itemSalesTaxList)
                         gOperationResult = "Added"
                         ' After an add, the reply's ListID is used, because the refreshed row
