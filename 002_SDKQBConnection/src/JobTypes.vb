@@ -542,7 +542,6 @@ Public Class JobTypes
                     ' Update the record in Database (delete/add)...
                     If gRefreshDatabase = True Then
                         'we need to delete the record from the database if it exits, and add the new record we just received
-                        Call DeleteListRecordFromDB(TableNameDB, _tempJobType.ListID, False)
 
                         'reset jobTypeList
                         jobTypeList = New List(Of JobType)
@@ -553,7 +552,11 @@ Public Class JobTypes
                         ' kept in gUserData, is put back before the write. jobTypeList was just
                         ' reset, so SendResponseToDatabase writes only this record. First throws
                         ' when the AddRs held no JobTypeRet, and the catch below logs it.
+                        ' The record is in QuickBooks now; when the reply held no record, the row kept
+                        ' under the local ID is marked so that it is not added again.
+                        If jobTypeList.Count = 0 Then SetOperationFieldListID(TableNameDB, _tempJobType.ListID)
                         jobTypeList.First.UserData = gUserData 'nedds to set userdata after a successful add 
+                        Call DeleteListRecordFromDB(TableNameDB, _tempJobType.ListID, False)
 
                         'now that we have the new record from QB, send an add command
                         Call SendResponseToDatabase()
