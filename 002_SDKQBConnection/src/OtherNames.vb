@@ -533,9 +533,8 @@ Public Class OtherNames
           If gRefreshDatabase Then 'Refresh the database record with what was sent to QuickBooks
 
             'Delete the record now that it's retrieve from QuickBooks
-            DeleteListRecordFromDB(TableNameDB, _tempOtherName.ListID, False)
 
-            ' The local row was removed just above under the ListID it was sent with. The record
+            ' The local row is removed below under the ListID it was sent with. The record
             ' QuickBooks returned is written as a fresh row, so the database now holds the ListID,
             ' EditSequence and times that QuickBooks assigned. Reversing the two steps would leave
             ' the old row in place beside the new one.
@@ -544,7 +543,11 @@ Public Class OtherNames
             ' UserData is not part of the QuickBooks response. gUserData, taken from the database
             ' row in UpdateQB, is copied onto the refreshed record so SendResponseToDatabase
             ' writes it back. First throws if the AddRs held no OtherNameRet.
+            ' The record is in QuickBooks now; when the reply held no record, the row kept
+            ' under the local ID is marked so that it is not added again.
+            If otherNameList.Count = 0 Then SetOperationFieldListID(TableNameDB, _tempOtherName.ListID)
             otherNameList.First.UserData = gUserData
+            DeleteListRecordFromDB(TableNameDB, _tempOtherName.ListID, False)
             SendResponseToDatabase()
 
             ' This overwrites the error text or severity stored above, so SetOperationFieldListID
