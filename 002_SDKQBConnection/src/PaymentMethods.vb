@@ -467,14 +467,17 @@ Public Class PaymentMethods
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
                     If gRefreshDatabase = True Then
                         Dim existsListID As Boolean = False
-                        DeleteListRecordFromDB(TableNameDB, _tempPaymentMethod.ListID, existsListID)   'Deletes the record in case the update fails, it will be lost. If not it will be insert with the same _tempPaymentMethod.ListID.
                         ' The list is replaced so that SendResponseToDatabase writes only the
                         ' record from the AddRs; any list loaded earlier is discarded.
                         paymentMethodList = New List(Of PaymentMethod)
                         WalkPaymentMethodQueryRs(paymentMethodList, gResponse, True)
                         ' First throws InvalidOperationException if the AddRs held no
                         ' PaymentMethodRet; the Catch at the end of this method logs it.
+                        ' The record is in QuickBooks now; when the reply held no record, the row kept
+                        ' under the local ID is marked so that it is not added again.
+                        If paymentMethodList.Count = 0 Then SetOperationFieldListID(TableNameDB, _tempPaymentMethod.ListID)
                         paymentMethodList.First.UserData = gUserData
+                        DeleteListRecordFromDB(TableNameDB, _tempPaymentMethod.ListID, existsListID)   'Deletes the record in case the update fails, it will be lost. If not it will be insert with the same _tempPaymentMethod.ListID.
                         SendResponseToDatabase()
                         ' This is set after the insert and before SetOperationFieldListID,
                         ' replacing the value chosen from the response above.
