@@ -536,15 +536,18 @@ Public Class PriceLevels
                         ' The local row is deleted by the ListID it was read with. The row parsed
                         ' from the add response is then written in its place, so the table ends up
                         ' with the ListID the package returned.
-                        DeleteListRecordFromDB(TableNameDB, _tempPriceLevel.ListID, bDelete)
 
                         priceLevelList = New List(Of PriceLevel)
 
                         WalkPriceLevelQueryRs(priceLevelList, gResponse, True)
 
                         ' First throws if the add response held no PriceLevelRet. The outer Catch
-                        ' logs it, and by then the local row deleted above is already gone.
+                        ' logs it, and the local row is kept, since it is deleted only below.
+                        ' The record is in QuickBooks now; when the reply held no record, the row kept
+                        ' under the local ID is marked so that it is not added again.
+                        If priceLevelList.Count = 0 Then SetOperationFieldListID(TableNameDB, _tempPriceLevel.ListID)
                         priceLevelList.First.UserData = gUserData
+                        DeleteListRecordFromDB(TableNameDB, _tempPriceLevel.ListID, bDelete)
 
                         SendResponseToDatabase()
 
