@@ -1233,7 +1233,6 @@ tryAnotherTime:
                         ' The row stored under the local ListID is removed first, then the row
                         ' from the SalesRepAddRs response is inserted, so the table ends up
                         ' holding the ListID that QuickBooks returned.
-                        DeleteListRecordFromDB(TableNameDB, _tempSalesRep.ListID, False)
                         ' SendResponseToDatabase writes whatever salesRepList holds, so the list
                         ' is replaced with just this record. Anything it held before is dropped.
                         salesRepList = New List(Of SalesRep)
@@ -1241,7 +1240,11 @@ tryAnotherTime:
                         ' First throws when the response held no SalesRepRet. The outer catch then
                         ' logs the add as failed even though QuickBooks may already have accepted
                         ' it.
+                        ' The record is in QuickBooks now; when the reply held no record, the row kept
+                        ' under the local ID is marked so that it is not added again.
+                        If salesRepList.Count = 0 Then SetOperationFieldListID(TableNameDB, _tempSalesRep.ListID)
                         salesRepList.First.UserData = gUserData
+                        DeleteListRecordFromDB(TableNameDB, _tempSalesRep.ListID, False)
                         SendResponseToDatabase()
 
                         gOperationResult = "Added"
