@@ -868,9 +868,6 @@ Public Class SalesTaxPaymentChecks
                         ' created the check. That row and its lines are removed, and the
                         ' record from the add response, with the TxnID QuickBooks assigned, is
                         ' written in its place.
-                        DeleteTxnRecordFromDB(TableNameDB, _tempSalesTaxPaymentCheck.TxnID, False)
-
-                        DeleteChildRecordFromDB("salestaxpaymentchecklineret", _tempSalesTaxPaymentCheck.TxnID)
 
                         RaiseEvent StatusEvent("Record deleted on the database...")
 
@@ -881,7 +878,12 @@ Public Class SalesTaxPaymentChecks
                         WalkSalesTaxPaymentCheckQueryRs(salesTaxPaymentCheckList, gResponse, True)
                         ' UserData is not part of the QuickBooks response, so it is taken from
                         ' the database row that was sent.
+                        ' The record is in QuickBooks now; when the reply held no record, the row kept
+                        ' under the local ID is marked so that it is not added again.
+                        If salesTaxPaymentCheckList.Count = 0 Then SetOperationFieldTxnID(TableNameDB, _tempSalesTaxPaymentCheck.TxnID)
                         salesTaxPaymentCheckList.First.UserData = gUserData
+                        DeleteTxnRecordFromDB(TableNameDB, _tempSalesTaxPaymentCheck.TxnID, False)
+                        DeleteChildRecordFromDB("salestaxpaymentchecklineret", _tempSalesTaxPaymentCheck.TxnID)
 
                         SendResponseToDatabase(salesTaxPaymentCheckList)
                         gOperationResult = "Added"
