@@ -502,7 +502,6 @@ Public Class ShipMethods
                         ' The row is found by the ListID read from the database and replaced below
                         ' by the record returned in the add response. SetOperationFieldListID then
                         ' marks the ListID of that returned record, not the one read.
-                        DeleteListRecordFromDB(TableNameDB, _tempShipMethod.ListID, ReturnValue)
 
                         'Parse Query Response and feed it to the database
                         shipMethodList = New List(Of ShipMethod)
@@ -512,7 +511,11 @@ Public Class ShipMethods
                         ' UserData is not in the response, so the value captured in UpdateQB is
                         ' carried over to the new row. First throws on an empty list, and the
                         ' outer catch logs it.
+                        ' The record is in QuickBooks now; when the reply held no record, the row kept
+                        ' under the local ID is marked so that it is not added again.
+                        If shipMethodList.Count = 0 Then SetOperationFieldListID(TableNameDB, _tempShipMethod.ListID)
                         shipMethodList.First.UserData = gUserData
+                        DeleteListRecordFromDB(TableNameDB, _tempShipMethod.ListID, ReturnValue)
                         SendResponseToDatabase()
                         gOperationResult = "Added"
                         SetOperationFieldListID(TableNameDB, shipMethodList.First.ListID)
