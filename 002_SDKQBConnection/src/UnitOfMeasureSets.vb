@@ -484,7 +484,6 @@ Public Class UnitOfMeasureSets
                     If gRefreshDatabase Then
                         ' The local row is removed by its pre-send ListID, and a new row is then
                         ' written from the add response under the ListID that QuickBooks assigned.
-                        DeleteListRecordFromDB(TableNameDB, _tempUnitOfMeasureSet.ListID, False)
 
                         'Refresh the record that we just added from QB.
                         unitOfMeasureSetList = New List(Of UnitOfMeasureSet)
@@ -494,7 +493,11 @@ Public Class UnitOfMeasureSets
                         ' The QuickBooks reply carries no UserData, so the value saved before the
                         ' send is put back. First throws if the reply held no set, and the outer
                         ' Catch then logs it.
+                        ' The record is in QuickBooks now; when the reply held no record, the row kept
+                        ' under the local ID is marked so that it is not added again.
+                        If unitOfMeasureSetList.Count = 0 Then SetOperationFieldListID(TableNameDB, _tempUnitOfMeasureSet.ListID)
                         unitOfMeasureSetList.First.UserData = gUserData
+                        DeleteListRecordFromDB(TableNameDB, _tempUnitOfMeasureSet.ListID, False)
 
                         SendResponseToDatabase()
 
