@@ -1553,7 +1553,7 @@ Partial Public Class PurchaseOrders
                                 End If
 
                                 If purchaseOrderLineGroupRet.IsPrintItemsInGroup <> "" Then
-                                    .Parameters.AddWithValue("@IsPrintItemsInGroup", Convert.ToDecimal(purchaseOrderLineGroupRet.IsPrintItemsInGroup))
+                                    .Parameters.AddWithValue("@IsPrintItemsInGroup", Convert.ToBoolean(purchaseOrderLineGroupRet.IsPrintItemsInGroup))
                                     sqlcmd2 = sqlcmd2 + ",IsPrintItemsInGroup"
                                     sqlcmd3 = sqlcmd3 + ",@IsPrintItemsInGroup"
                                 End If

@@ -1574,7 +1574,7 @@ Partial Public Class PurchaseOrders
                                 End If
 
                                 If pitem.IsPrintItemsInGroup <> "" Then
-                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("IsPrintItemsInGroup", Convert.ToDecimal(pitem.IsPrintItemsInGroup)))
+                                    .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("IsPrintItemsInGroup", Convert.ToDecimal(CBool(pitem.IsPrintItemsInGroup))))
                                     sp = sp & ",IsPrintItemsInGroup"
                                     vp = vp & ",:IsPrintItemsInGroup"
                                 End If
