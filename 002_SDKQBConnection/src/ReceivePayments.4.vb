@@ -727,8 +727,8 @@ Partial Public Class ReceivePayments
         'loop thru the array and insert each LinkedTxn and AppliedToTxnRet
         If gSupportSubTablesPopulate = True Then
             For Each oReceivePayment In _receivePaymentList
-                ' A payment with an empty applied-to list is skipped entirely, so nothing is
-                ' deleted or written for it in this pass.
+                ' A payment with an empty applied-to list only has its stored applied-to rows
+                ' deleted, in the Else branch below.
                 If oReceivePayment.appliedToTxnRetList.Count > 0 Then
                     Try
                         ' Checked once per payment only. Once a payment's child writing starts, it
@@ -938,6 +938,13 @@ Partial Public Class ReceivePayments
                         ' already run for it are not undone, and the loop goes on with the next
                         ' payment.
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" & oReceivePayment.TxnID & ". " & tSQL & " " & er.Message, gMyName, False)
+                        NewError(TableNameQB, "Populating Access", er.Message, "", Nothing)
+                    End Try
+                Else
+                    Try
+                        DeleteChildRecordFromDB("appliedtotxnret", oReceivePayment.TxnID)
+                    Catch er As Exception
+                        glog.LogEntry(gError, "Error Populating Access db. TxnID:" & oReceivePayment.TxnID & ". " & er.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Access", er.Message, "", Nothing)
                     End Try
                 End If

@@ -724,8 +724,8 @@ Partial Public Class ReceivePayments
         ' walks the same list again, including payments whose main row failed above.
         If gSupportSubTablesPopulate = True Then
             For Each oReceivePaymentSet As ReceivePayment In _receivePaymentList
-                ' Payments with no applied-to entries are skipped. No delete call is made for
-                ' them.
+                ' Payments with no applied-to entries only have their stored applied-to rows
+                ' deleted, in the Else branch below.
                 If oReceivePaymentSet.appliedToTxnRetList.Count > 0 Then
                     Try
                         ' Here cancellation is checked once per payment, not once per applied-to
@@ -931,6 +931,13 @@ Partial Public Class ReceivePayments
                         ' payment are skipped, but rows already inserted for it stay, and the pass
                         ' continues with the next payment.
                         Continue For
+                    End Try
+                Else
+                    Try
+                        DeleteChildRecordFromDB("appliedtotxnret", oReceivePaymentSet.TxnID)
+                    Catch ex As Exception
+                        glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & oReceivePaymentSet.TxnID & ". " & ex.Message, gMyName, False)
+                        NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
                     End Try
                 End If
             Next

@@ -879,8 +879,8 @@ Partial Public Class ReceivePayments
                     ' appliedToTxnRetList must not be Nothing. This test sits outside the
                     ' per-payment Try, and the enclosing Try has no Catch, so an exception here
                     ' ends the child pass for all remaining payments and reaches the caller. For a
-                    ' payment whose list is empty, the delete call below is skipped too, so any
-                    ' appliedtotxnret rows already stored under its TxnID stay as they were.
+                    ' payment whose list is empty, the Else branch below deletes the
+                    ' appliedtotxnret rows already stored under its TxnID.
                     If iReceivePayment.appliedToTxnRetList.Count > 0 Then
                         Try
                             ' Cancellation is checked once per payment that has applied rows, not
@@ -1094,6 +1094,13 @@ Partial Public Class ReceivePayments
                             ' to the next payment. The logged statement is whichever one was being
                             ' built or run when the failure occurred.
                             glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & iReceivePayment.TxnID & ". " & sqlCommand & " " & ex.Message, gMyName, False)
+                            NewError(TableNameQB, "Populating Oracle  db", ex.Message, "", Nothing)
+                        End Try
+                    Else
+                        Try
+                            DeleteChildRecordFromDB("appliedtotxnret", iReceivePayment.TxnID)
+                        Catch ex As Exception
+                            glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & iReceivePayment.TxnID & ". " & ex.Message, gMyName, False)
                             NewError(TableNameQB, "Populating Oracle  db", ex.Message, "", Nothing)
                         End Try
                     End If
