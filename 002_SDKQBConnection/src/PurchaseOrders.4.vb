@@ -181,14 +181,11 @@ Partial Public Class PurchaseOrders
             With gXmlBuilder
                 .NewClear()
                 .OpenAggregateOnly("PurchaseOrderQueryRq", "", "", "")
+                If MaxReturned > 0 Then .CreateElement("MaxReturned", CStr(MaxReturned))
                 .OpenAggregateOnly("RefNumberFilter", "", "", "")
-                ' Elements are written in call order. Here MaxReturned follows the filter, while
-                ' the account queries write it before the filter, so moving a line changes its
-                ' position in the request.
                 .CreateElement("MatchCriterion", gEnum.GetQBEnumByEnumType(EnumType.qbMatchCriterion).GetEnumXMLtagByCode(MatchCriterion))
                 .CreateElement("RefNumber", RefNumber)
                 .EndAggregate("RefNumberFilter")
-                If MaxReturned > 0 Then .CreateElement("MaxReturned", CStr(MaxReturned))
                 If IncludeLineItems = True Then .CreateElement("IncludeLineItems", "1")
                 If IncludeLinkedTxns = True Then .CreateElement("IncludeLinkedTxns", "1")
                 If PaidStatus <> qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
