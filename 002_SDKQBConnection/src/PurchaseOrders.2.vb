@@ -160,6 +160,7 @@ Partial Public Class PurchaseOrders
             If FromTxnDate >= ToTxnDate Then
                 errorMsg = "Error: FromModifiedDate cannot be bigger or equal than ToModifiedDate"
                 RaiseEvent ErrorEvent("PurchaseOrder table: Error: FromModifiedDate cannot be bigger or equal than ToModifiedDate")
+                Return New List(Of PurchaseOrder)
             End If
 
             purchaseOrderList = New List(Of PurchaseOrder)
