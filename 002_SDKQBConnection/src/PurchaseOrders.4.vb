@@ -293,8 +293,7 @@ Partial Public Class PurchaseOrders
     End Function
     ''' <summary>
     ''' Deletes one purchase order by TxnID and returns True only when the status code is "0".
-    ''' errorMsg is set only when there is no connection. Other failures are reported through
-    ''' ErrorEvent alone.
+    ''' Every failure sets errorMsg and raises ErrorEvent.
     ''' </summary>
     Public Function DeletePurchaseOrderFromQuickBooksByTxnID(TxnID As String, Optional ByRef errorMsg As String = "") As Boolean
         Try
@@ -308,13 +307,14 @@ Partial Public Class PurchaseOrders
             gError = ""
             Call DeleteTxnRecordFromQB(TxnID, TableNameQB)
             If gError <> "" Then
+                errorMsg = "Error: " & gError & ". StatusMessage: " & gStatusMessage
                 RaiseEvent ErrorEvent("PurchaseOrder table: Error: " & gError & ". StatusMessage: " & gStatusMessage)
                 Return False
             End If
-            ' A QuickBooks-side error counts as failure even when gError stayed empty. The message
-            ' still shows gError and gStatusMessage.
+            ' A QuickBooks-side error counts as failure even when gError stayed empty.
             If gResponseQBError <> "" Then
-                RaiseEvent ErrorEvent("PurchaseOrder table: Error: " & gError & ". StatusMessage: " & gStatusMessage)
+                errorMsg = "Error: " & gResponseQBError & ". StatusMessage: " & gStatusMessage
+                RaiseEvent ErrorEvent("PurchaseOrder table: Error: " & gResponseQBError & ". StatusMessage: " & gStatusMessage)
                 Return False
             End If
 
@@ -323,11 +323,13 @@ Partial Public Class PurchaseOrders
                 RaiseEvent StatusEvent("Record deleted.TxnID: " & TxnID)
                 Return True
             Else
+                errorMsg = "Error: " & gError & ". StatusMessage: " & gStatusMessage
                 RaiseEvent ErrorEvent("PurchaseOrder table: Error: " & gError & ". StatusMessage: " & gStatusMessage)
                 Return False
             End If
         Catch ex As Exception
-            ' An exception returns False without raising ErrorEvent and without setting errorMsg.
+            errorMsg = "PurchaseOrder table. ErrorExceptionMessage: " & ex.Message
+            RaiseEvent ErrorEvent("PurchaseOrder table. ErrorExceptionMessage: " & ex.Message)
             Return False
         End Try
     End Function
