@@ -263,8 +263,17 @@ Partial Public Class ReceivePayments
                     gRecordAdded = gRecordAdded + 1
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
                     If gRefreshDatabase Then
-                        ' Delete record just added to the database.
+                        ' The record is inserted back from the response obtained from QuickBooks 
+                        ' to the database.
+                        receivePaymentList = New List(Of ReceivePayment)
+                        WalkReceivePaymentQueryRs(receivePaymentList, gResponse, True)
+                        ' UserData is not part of the QuickBooks reply, so the value saved from
+                        ' the database row is put back before writing. First throws if the reply
+                        ' parsed to no payment, and the Catch below logs it; the local rows are
+                        ' deleted only after this, so they are kept then.
+                        receivePaymentList.First().UserData = gUserData
 
+                        ' Delete record just added to the database.
                         DeleteTxnRecordFromDB(TableNameDB, _tempReceivePayment.TxnID)
                         DeleteChildRecordFromDB("appliedtotxnret", _tempReceivePayment.TxnID)
 
@@ -275,15 +284,6 @@ Partial Public Class ReceivePayments
                         Next
 
                         RaiseEvent StatusEvent("Record deleted on the database...")
-
-                        ' The record is inserted back from the response obtained from QuickBooks 
-                        ' to the database.
-                        receivePaymentList = New List(Of ReceivePayment)
-                        WalkReceivePaymentQueryRs(receivePaymentList, gResponse, True)
-                        ' UserData is not part of the QuickBooks reply, so the value saved from
-                        ' the database row is put back before writing. First throws if the reply
-                        ' parsed to no payment, and the Catch below logs it.
-                        receivePaymentList.First().UserData = gUserData
                         Call SendResponseToDatabase(receivePaymentList)
                         gOperationResult = "Added"
                         ' The operation flag is cleared with the new TxnID, because the old one no
