@@ -255,19 +255,6 @@ Partial Public Class PurchaseOrders
                         gRecordAdded += 1
                         RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
 
-                        If gRefreshDatabase Then
-                            ' The local row under the TxnID used before the add is removed. The
-                            ' refreshed copy is stored later under the TxnID QuickBooks returned.
-                            DeleteTxnRecordFromDB(TableNameDB, _tempPurchaseOrder.TxnID, False)
-                            DeleteChildRecordFromDB("linkedtxnret", _tempPurchaseOrder.TxnID)
-                            DeleteChildRecordFromDB("purchaseorderlineret", _tempPurchaseOrder.TxnID)
-                            DeleteChildRecordFromDB("purchaseorderlinegroupret", _tempPurchaseOrder.TxnID)
-                            For Each _POLGRet As PurchaseOrderLineGroupRet In _tempPurchaseOrder.purchaseOrderLineGroupRetList
-                                DeleteChildRecordFromDB("purchaseorderlineret", _POLGRet.TxnLineID)
-                            Next
-                            RaiseEvent StatusEvent("Record deleted on the database...")
-                        End If
-
                         ' WalkPurchaseOrderQueryRs reads the add response to get the TxnID
                         ' QuickBooks assigned. First throws if the response holds no order, and
                         ' the outer handler catches that.
@@ -326,6 +313,17 @@ Partial Public Class PurchaseOrders
                                 ' UserData is kept only locally, so it is copied from the pending
                                 ' record before saving.
                                 purchaseOrderList.First.UserData = gUserData
+                                ' The local row under the TxnID used before the add is removed only
+                                ' once the refresh has returned the record to write back under the
+                                ' TxnID QuickBooks returned.
+                                DeleteTxnRecordFromDB(TableNameDB, _tempPurchaseOrder.TxnID, False)
+                                DeleteChildRecordFromDB("linkedtxnret", _tempPurchaseOrder.TxnID)
+                                DeleteChildRecordFromDB("purchaseorderlineret", _tempPurchaseOrder.TxnID)
+                                DeleteChildRecordFromDB("purchaseorderlinegroupret", _tempPurchaseOrder.TxnID)
+                                For Each _POLGRet As PurchaseOrderLineGroupRet In _tempPurchaseOrder.purchaseOrderLineGroupRetList
+                                    DeleteChildRecordFromDB("purchaseorderlineret", _POLGRet.TxnLineID)
+                                Next
+                                RaiseEvent StatusEvent("Record deleted on the database...")
                                 SendResponseToDatabase(purchaseOrderList)
                                 gOperationResult = "Added"
                                 SetOperationFieldTxnID(TableNameDB, purchaseOrderList.First.TxnID)
@@ -338,6 +336,9 @@ Partial Public Class PurchaseOrders
                                 End If
                                 glog.LogEntry(gError, "Error Populating  PurchaseOrder   Table. " & gStatusMessage, gMyName, False)
                                 NewError(TableNameQB, "Populating", gStatusMessage, gIDKEYUpdating, Nothing)
+                                ' The order is in QuickBooks now; the row kept under the local TxnID
+                                ' is marked so that it is not added again.
+                                SetOperationFieldTxnID(TableNameDB, _tempPurchaseOrder.TxnID)
                             End If
                         Else
                             glog.LogEntry(gWarning, "This task only updates to QuickBooks. Database won't be refreshed", gMyName, False)
