@@ -1135,19 +1135,19 @@ intuitTID:
                     gRecordAdded += 1
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
                     If gRefreshDatabase = True Then
-                        ' The local row is removed first because it is found by the ListID read
-                        ' from the database. The row written back carries the ListID from the Add
-                        ' response instead, and deleting first keeps the table from ending up with
-                        ' two rows for one currency.
-                        DeleteListRecordFromDB(TableNameDB, _tempCurrency.ListID, False)
                         ' This replaces the class-level list with the single record from the Add
                         ' response, so SendResponseToDatabase writes only that record. The
                         ' caller's For Each in UpdateQB still iterates the list it started with.
                         currencyList = New List(Of Currency)
                         WalkCurrencyQueryRs(currencyList, gResponse, True)
                         ' First throws when the Add response held no CurrencyRet. The outer Catch
-                        ' then logs it under the database ListID.
+                        ' then logs it under the database ListID, and the local row is kept.
                         currencyList.First.UserData = gUserData
+                        ' The local row is removed before the write because it is found by the
+                        ' ListID read from the database. The row written back carries the ListID
+                        ' from the Add response instead, and deleting first keeps the table from
+                        ' ending up with two rows for one currency.
+                        DeleteListRecordFromDB(TableNameDB, _tempCurrency.ListID, False)
                         SendResponseToDatabase()
                         gOperationResult = "Added"
                         ' The operation flag is cleared using the ListID from the QuickBooks
