@@ -395,15 +395,16 @@ Public Class CustomerMsgs
                     gRecordAdded += 1
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
                     If gRefreshDatabase Then
-                        ' delete the old record 
-                        DeleteListRecordFromDB(TableNameDB, _tempCustomerMsg.ListID, False)
                         ' query the record
                         customerMsgList = New List(Of CustomerMsg)
                         ' The new row comes from the add response just received, so the database
                         ' gets the ListID, EditSequence and times that QuickBooks assigned. The
-                        ' row stored under the database's own ListID was removed just before this.
+                        ' row stored under the database's own ListID is removed only once the
+                        ' response has given a record to write back.
                         WalkCustomerMsgQueryRs(customerMsgList, gResponse, True)
                         customerMsgList.First.UserData = gUserData ' QuickBooks 2015 does not support userdata, so we have to set it here.
+                        ' delete the old record 
+                        DeleteListRecordFromDB(TableNameDB, _tempCustomerMsg.ListID, False)
                         ' customerMsgList is reused here as a one-record buffer, replacing
                         ' whatever the last populate left in it. UpdateQB iterates
                         ' customerMsgListToUpd, so its loop is unaffected. Progress events during
