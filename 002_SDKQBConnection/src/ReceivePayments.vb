@@ -135,6 +135,14 @@ Partial Public Class ReceivePayments
                         RaiseEvent CancelEvent()
                         Return False
                     End If
+                    ' Open database connection
+                    If Not OpenDatabaseConnection() Then
+
+                        glog.LogEntry(gError, "Error Populating ReceivePayment Table. NO database connection.",
+                                  gMyName, False)
+                        RaiseEvent CancelEvent()
+                        Return False
+                    End If
                     'Check the Delete and Create table status
                     AppendStartQuery(TableNameDB)
                     ' In "del" mode the existing rows are removed before writing, either by
@@ -148,14 +156,6 @@ Partial Public Class ReceivePayments
                         'Just drop the records
                         DeleteRecordFromDB(ReceivePayments.TableNameDB, True)
                     End If
-                    ' Open database connection
-                    If Not OpenDatabaseConnection() Then
-
-                        glog.LogEntry(gError, "Error Populating ReceivePayment Table. NO database connection.",
-                                  gMyName, False)
-                        RaiseEvent CancelEvent()
-                        Return False
-                    End If
 
                     ' The progress total is reset to the parsed count, so record events are
                     ' measured against what will actually be written.
@@ -163,6 +163,9 @@ Partial Public Class ReceivePayments
                     gRecordSent = 0
                     ' Send parsed response to  the database
                     SendResponseToDatabase(receivePaymentList)
+                    If gCancel Then
+                        Return False
+                    End If
                     AppendEndQuery(TableNameDB)
                     Return True
 
@@ -216,20 +219,23 @@ Partial Public Class ReceivePayments
                 RaiseEvent CancelEvent()
                 Return False
             End If
-            ' The fetch starts before the table is dropped or recreated, so the first QuickBooks
-            ' request overlaps the database preparation. Writes still begin only after the table
-            ' is ready.
+            ' The fetch starts before the connection is opened, so the first QuickBooks request
+            ' overlaps the database preparation. The table is dropped or recreated only once the
+            ' first block has been parsed.
             QbQueryingThread = New System.Threading.Thread(AddressOf GetRecordsFromQb)
 
             QbQueryingThread.Start()
-
-            If gAppendData = "del" And gCreateTablesFromScratch = True Then
-                'Drop and then Create the ReceivePayment table.
-                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True,
-                                         TableNameDB, gConnectionString)
-            ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
-                'Just drop the records
-                DeleteRecordFromDB(TableNameDB, True)
+            Do While mReceivePaymentParsedQueue.Count = 0 AndAlso QbQueryingThread.IsAlive
+                If gCancel Then
+                    QbQueryingThread.Abort()
+                    RaiseEvent CancelEvent()
+                    Return False
+                End If
+                Thread.Sleep(10)
+            Loop
+            If mReceivePaymentParsedQueue.Count = 0 Then
+                glog.LogEntry(gError, "Populate Block MultiThreat ReceivePayment  Table. No records received from QuickBooks.", gMyName, False)
+                Return False
             End If
 
             ' Open database connection
@@ -239,6 +245,15 @@ Partial Public Class ReceivePayments
                 QbQueryingThread.Abort()
                 RaiseEvent CancelEvent()
                 Return False
+            End If
+
+            If gAppendData = "del" And gCreateTablesFromScratch = True Then
+                'Drop and then Create the ReceivePayment table.
+                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True,
+                                         TableNameDB, gConnectionString)
+            ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
+                'Just drop the records
+                DeleteRecordFromDB(TableNameDB, True)
             End If
 
             'not on the loop, add the line only once
@@ -287,6 +302,9 @@ Partial Public Class ReceivePayments
 
             Loop
 
+            If gCancel Then
+                Return False
+            End If
             AppendEndQuery(TableNameDB)
 
             Return True
@@ -317,6 +335,10 @@ Partial Public Class ReceivePayments
         Try
 
             GetRecordAndDataStart(TableNameQB, EnumTableName, True, "")
+            If gResponse = "" OrElse gStatusCode <> "0" Then
+                glog.LogEntry(gError, "ErrorGetRecordsFromQb ReceivePayment  Table. " & gStatusMessage, gMyName, False)
+                Exit Sub
+            End If
 
             'We did get a response from QB. But our application layer will decide whether we accept it.
             'Queue.Enqueue(response read from QB).
@@ -431,6 +453,16 @@ Partial Public Class ReceivePayments
                 Return False
             End If
 
+            If gResponse = "" Then
+                glog.LogEntry(gError, "ReceivePayment: " & gStatusMessage, gMyName, False)
+                Return False
+            End If
+            GetAttributes(TableNameQB)
+            If gStatusCode <> "0" Then
+                glog.LogEntry(gError, "Error Populating Block ReceivePayment  Table. " & gStatusMessage, gMyName, False)
+                Return False
+            End If
+
             ' Parse the response, filling in receivePaymentList 
             WalkReceivePaymentQueryRs(receivePaymentList, "", False, False)
             RaiseEvent StatusEvent("Sending records to database")
@@ -440,6 +472,14 @@ Partial Public Class ReceivePayments
                 Return False
             End If
 
+            ' Open database connection
+            If Not OpenDatabaseConnection() Then
+
+                glog.LogEntry(gError, "Error Populating ReceivePayment Table. NO database connection.",
+                          gMyName, False)
+                RaiseEvent CancelEvent()
+                Return False
+            End If
             'Check the Delete and Create table status
             If gAppendData = "del" And gCreateTablesFromScratch = True Then
                 'Drop and then Create the ReceivePayment table.
@@ -448,14 +488,6 @@ Partial Public Class ReceivePayments
             ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
                 'Just drop the records
                 DeleteRecordFromDB(ReceivePayments.TableNameDB, True)
-            End If
-            ' Open database connection
-            If Not OpenDatabaseConnection() Then
-
-                glog.LogEntry(gError, "Error Populating ReceivePayment Table. NO database connection.",
-                          gMyName, False)
-                RaiseEvent CancelEvent()
-                Return False
             End If
             ' Added once, after the connection opens; AppendEndQuery closes it after the last
             ' block.
@@ -521,6 +553,9 @@ Partial Public Class ReceivePayments
                 TracePopulateSave(TableNameQB, mRecordCount.ToString)
             Loop
 
+            If gCancel Then
+                Return False
+            End If
             AppendEndQuery(TableNameDB)
             Return True
 
@@ -606,6 +641,9 @@ Partial Public Class ReceivePayments
                 mRefreshing = True
                 SendResponseToDatabase(receivePaymentList)
                 mRefreshing = False
+                If gCancel Then
+                    Return False
+                End If
 
                 Return True
 
