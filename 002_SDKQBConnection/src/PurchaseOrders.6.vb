@@ -144,6 +144,11 @@ Partial Public Class PurchaseOrders
                         RaiseEvent CancelEvent()
                         Return False
                     End If
+                    If Not OpenDatabaseConnection() Then
+                        glog.LogEntry(gError, "Error Populating PurchaseOrder Table. NO database connection.", gMyName, False)
+                        RaiseEvent CancelEvent()
+                        Return False
+                    End If
                     AppendStartQuery(TableNameDB)
 
                     ' In "del" mode the table is either rebuilt or emptied before inserting,
@@ -154,17 +159,15 @@ Partial Public Class PurchaseOrders
                     ElseIf ((gAppendData = "del") And (gCreateTablesFromScratch = False)) Then
                         DeleteRecordFromDB(TableNameDB, True)
                     End If
-                    If Not OpenDatabaseConnection() Then
-                        glog.LogEntry(gError, "Error Populating PurchaseOrder Table. NO database connection.", gMyName, False)
-                        RaiseEvent CancelEvent()
-                        Return False
-                    End If
                     ' Progress is measured against the records actually parsed rather than the
                     ' count QuickBooks reported.
                     gtotalRecord = purchaseOrderList.Count
                     gRecordSent = 0
 
                     SendResponseToDatabase(purchaseOrderList)
+                    If gCancel Then
+                        Return False
+                    End If
 
                     AppendEndQuery(TableNameDB)
                     Return True
@@ -206,18 +209,31 @@ Partial Public Class PurchaseOrders
             End If
             t = New Threading.Thread(AddressOf GetRecordsFromQb)
             t.Start()
-            ' The table is recreated or emptied on this thread while the fetch thread is already
-            ' running. This always happens before the first batch is written.
-            If ((gAppendData = "del") And (gCreateTablesFromScratch = True)) Then
-                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
-            ElseIf ((gAppendData = "del") And (gCreateTablesFromScratch = False)) Then
-                DeleteRecordFromDB(TableNameDB, True)
+            Do While mPurchaseOrderParsedQueue.Count = 0 AndAlso t.IsAlive
+                If gCancel Then
+                    t.Abort()
+                    RaiseEvent CancelEvent()
+                    Return False
+                End If
+                Thread.Sleep(10)
+            Loop
+            If mPurchaseOrderParsedQueue.Count = 0 Then
+                glog.LogEntry(gError, "Populate Block MultiThreat PurchaseOrder  Table. No records received from QuickBooks.", gMyName, False)
+                Return False
             End If
             If Not OpenDatabaseConnection() Then
                 t.Abort()
                 glog.LogEntry(gError, "Error Populating PurchaseOrder Table. NO database connection.", gMyName, False)
                 RaiseEvent CancelEvent()
                 Return False
+            End If
+            ' The table is recreated or emptied on this thread once the fetch thread has parsed
+            ' its first batch and the connection is open. This always happens before the first
+            ' batch is written.
+            If ((gAppendData = "del") And (gCreateTablesFromScratch = True)) Then
+                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
+            ElseIf ((gAppendData = "del") And (gCreateTablesFromScratch = False)) Then
+                DeleteRecordFromDB(TableNameDB, True)
             End If
 
             AppendStartQuery(TableNameDB)
@@ -264,6 +280,9 @@ Partial Public Class PurchaseOrders
 
 
             Loop
+            If gCancel Then
+                Return False
+            End If
             AppendEndQuery(TableNameDB)
 
             Return True
@@ -289,6 +308,10 @@ Partial Public Class PurchaseOrders
         Try
 
             GetRecordAndDataStart(TableNameQB, qbTableName.PurchaseOrder, True, "")
+            If gResponse = "" OrElse gStatusCode <> "0" Then
+                glog.LogEntry(gError, "ErrorGetRecordsFromQb PurchaseOrder  Table. " & gStatusMessage, gMyName, False)
+                Exit Sub
+            End If
             mResponseQueue.Enqueue(gResponse)
             ' The total is the records in this first response plus what the iterator reports as
             ' remaining. For example, 1,000 returned plus 1,500 remaining gives 2,500.
@@ -361,10 +384,25 @@ Partial Public Class PurchaseOrders
                 RaiseEvent CancelEvent()
                 Return False
             End If
+            If gResponse = "" Then
+                glog.LogEntry(gError, TableNameQB & ": " & gStatusMessage, gMyName, False)
+                Return False
+            End If
+            GetAttributes(TableNameQB)
+            If gStatusCode <> "0" Then
+                glog.LogEntry(gError, "Error Populating Block PurchaseOrder  Table. " & gStatusMessage, gMyName, False)
+                Return False
+            End If
 
             WalkPurchaseOrderQueryRs(purchaseOrderList, "", False, False)
             RaiseEvent StatusEvent("Sending records to database")
             If gCancel Then
+                RaiseEvent CancelEvent()
+                Return False
+            End If
+
+            If Not OpenDatabaseConnection() Then
+                glog.LogEntry(gError, "Error Populating PurchaseOrder Table. NO database connection.", gMyName, False)
                 RaiseEvent CancelEvent()
                 Return False
             End If
@@ -374,13 +412,6 @@ Partial Public Class PurchaseOrders
                 gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
             ElseIf ((gAppendData = "del") And (gCreateTablesFromScratch = False)) Then
                 DeleteRecordFromDB(TableNameDB, True)
-            End If
-
-
-            If Not OpenDatabaseConnection() Then
-                glog.LogEntry(gError, "Error Populating PurchaseOrder Table. NO database connection.", gMyName, False)
-                RaiseEvent CancelEvent()
-                Return False
             End If
             ' AppendStartQuery and AppendEndQuery bracket every batch written in this load, and
             ' the first batch is sent inside them.
@@ -424,6 +455,9 @@ Partial Public Class PurchaseOrders
 
 
             Loop
+            If gCancel Then
+                Return False
+            End If
             AppendEndQuery(TableNameDB)
             Return True
         Catch ex As Exception
@@ -498,6 +532,9 @@ Partial Public Class PurchaseOrders
                 mRefreshing = True
                 SendResponseToDatabase(purchaseOrderList)
                 mRefreshing = False
+                If gCancel Then
+                    Return False
+                End If
                 Return True
             Else
                 ' With no changes since the last run, QuickBooks returns this message and nothing
