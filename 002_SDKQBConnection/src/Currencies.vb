@@ -828,15 +828,6 @@ intuitTID:
                         ' denominator reported through RecordEvent while writing.
                         gtotalRecord = currencyList.Count
                         gRecordSent = 0
-                        AppendStartQuery(TableNameDB)
-                        ' With the replace-all option, the table is either dropped and recreated
-                        ' or emptied before any record is written. Every row then comes from this
-                        ' QuickBooks response.
-                        If gAppendData = "del" And gCreateTablesFromScratch = True Then 'Add and Replace ALL DATA option
-                            gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
-                        ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then  'Add and Replace ALL DATA option
-                            DeleteRecordFromDB(TableNameDB, True)
-                        End If
 
                         ' Populate opens the database connection itself. The populate routines use
                         ' the shared connection objects as they are.
@@ -845,7 +836,19 @@ intuitTID:
                             RaiseEvent CancelEvent()
                             Return False
                         Else
+                            AppendStartQuery(TableNameDB)
+                            ' With the replace-all option, the table is either dropped and recreated
+                            ' or emptied before any record is written. Every row then comes from this
+                            ' QuickBooks response.
+                            If gAppendData = "del" And gCreateTablesFromScratch = True Then 'Add and Replace ALL DATA option
+                                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
+                            ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then  'Add and Replace ALL DATA option
+                                DeleteRecordFromDB(TableNameDB, True)
+                            End If
                             SendResponseToDatabase()
+                            If gCancel = True Then
+                                Return False
+                            End If
                             AppendEndQuery(TableNameDB)
                             Return True
                         End If
@@ -942,6 +945,9 @@ intuitTID:
                     mRefreshing = True
                     SendResponseToDatabase()
                     mRefreshing = False
+                    If gCancel = True Then
+                        Return False
+                    End If
                     Return True
                 End If
             End If
