@@ -84,6 +84,11 @@ Public Class CustomerMsgs
 
                     gtotalRecord = customerMsgList.Count
                     gRecordSent = 0
+                    If Not OpenDatabaseConnection() Then
+                        glog.LogEntry(gError, "Error Populating CustomerMsg Table. NO database connection.", gMyName)
+                        RaiseEvent CancelEvent()
+                        Return False
+                    End If
                     AppendStartQuery(TableNameDB)
                     ' With gAppendData = "del" the table is emptied first, either by recreating it
                     ' or by deleting its rows. Other values keep the existing rows.
@@ -94,12 +99,10 @@ Public Class CustomerMsgs
 
                     End If
 
-                    If Not OpenDatabaseConnection() Then
-                        glog.LogEntry(gError, "Error Populating CustomerMsg Table. NO database connection.", gMyName)
-                        RaiseEvent CancelEvent()
+                    SendResponseToDatabase()
+                    If gCancel Then
                         Return False
                     End If
-                    SendResponseToDatabase()
                     AppendEndQuery(TableNameDB)
                     Return True
                 End If
@@ -180,6 +183,9 @@ Public Class CustomerMsgs
                     mRefreshing = True
                     SendResponseToDatabase()
                     mRefreshing = False
+                    If gCancel Then
+                        Return False
+                    End If
                     Return True
                 End If
             End If
