@@ -86,6 +86,13 @@ Public Class ReceivePaymentToDeposits
                 ' The counter is reset again so progress counts only inserts, starting at 1 of
                 ' gtotalRecord.
                 gRecordSent = 0
+                ' The connection is opened before the table is cleared or rebuilt. If it fails,
+                ' the table is left as it was and the run is reported as cancelled.
+                If Not OpenDatabaseConnection() Then
+                    glog.LogEntry(gError, "Error Populating ReceivePaymentToDeposit Table. NO database connection.", gMyName)
+                    RaiseEvent CancelEvent()
+                    Return False
+                End If
                 AppendStartQuery(TableNameDB)
                 ' "del" with rebuild recreates the table, and "del" alone empties it. Any other
                 ' value keeps the existing rows and appends the new ones beside them.
@@ -95,14 +102,10 @@ Public Class ReceivePaymentToDeposits
                         gCreateTablesFromScratch = False Then
                     DeleteRecordFromDB(TableNameDB, True)
                 End If
-                ' The connection is opened only after the table has been cleared or rebuilt. If it
-                ' fails, the table is left in that state and the run is reported as cancelled.
-                If Not OpenDatabaseConnection() Then
-                    glog.LogEntry(gError, "Error Populating ReceivePaymentToDeposit Table. NO database connection.", gMyName)
-                    RaiseEvent CancelEvent()
+                SendResponseToDatabase()
+                If gCancel Then
                     Return False
                 End If
-                SendResponseToDatabase()
                 AppendEndQuery(TableNameDB)
                 Return True
             Else
@@ -171,6 +174,9 @@ Public Class ReceivePaymentToDeposits
                 gtotalRecord = receivePaymenttoDepositList.Count
                 gRecordSent = 0
                 SendResponseToDatabase()
+                If gCancel Then
+                    Return False
+                End If
                 Return True
             Else
                 ' Both message checks are exact string matches, so a change in the wording of
