@@ -197,12 +197,6 @@ Public Class Company
                     RaiseEvent CancelEvent()
                     Return False
                 End If
-                ' Paired with AppendEndQuery below. The early return on a failed connection leaves
-                ' this start without its matching end call.
-                AppendStartQuery(Company.TableNameDB)
-                ' Runs before the connection check and receives the connection string, not the
-                ' open connection, so it is called even when the open below fails.
-                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, Company.TableNameDB, gConnectionString)
                 If Not OpenDatabaseConnection() Then
                     glog.LogEntry(gError, "Error Populating Company Table. NO database connection.", gMyName, False)
                     ' A failed connection reaches listeners as CancelEvent, not as an error; only
@@ -210,6 +204,11 @@ Public Class Company
                     RaiseEvent CancelEvent()
                     Return False
                 End If
+                ' Paired with AppendEndQuery below.
+                AppendStartQuery(Company.TableNameDB)
+                ' Runs after the connection check and receives the connection string, not the
+                ' open connection, so the table is rebuilt only when the open succeeded.
+                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, Company.TableNameDB, gConnectionString)
                 SendResponseToDatabase()
 
 
