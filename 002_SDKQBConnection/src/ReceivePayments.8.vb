@@ -366,6 +366,17 @@ Partial Public Class ReceivePayments
                                     .DiscountAccountRef_FullName = xNode.SelectSingleNode("./DiscountAccountRef/FullName").InnerText
                                 End If
                             End If
+                            If xNode.SelectSingleNode("./DiscountClassRef") Is Nothing Then
+                            Else
+                                If xNode.SelectSingleNode("./DiscountClassRef/ListID") Is Nothing Then
+                                Else
+                                    .DiscountClassRef_ListID = xNode.SelectSingleNode("./DiscountClassRef/ListID").InnerText
+                                End If
+                                If xNode.SelectSingleNode("./DiscountClassRef/FullName") Is Nothing Then
+                                Else
+                                    .DiscountClassRef_FullName = xNode.SelectSingleNode("./DiscountClassRef/FullName").InnerText
+                                End If
+                            End If
                             'linkedTxnList ParentDesc= AppliedToTxnRet
                             Dim eList As XmlNodeList
                             ' LinkedTxn nodes are read relative to the current AppliedToTxnRet.
