@@ -176,7 +176,9 @@ Partial Public Class PurchaseOrders
 
                     ' Write the error to the list
                     If gResponse = "" Or gResponseQBError <> "" Or gStatusCode <> "0" Then
-                        NewError(TableNameQB, "UpdateQuickBooks", gResponseQBError, tempPurchaseOrder.TxnID, errorList)
+                        ' A failed check or an unknown operation sent nothing and left no
+                        ' QuickBooks error; the check already recorded its own message.
+                        If gResponse <> "" Or gResponseQBError <> "" Then NewError(TableNameQB, "UpdateQuickBooks", gResponseQBError, tempPurchaseOrder.TxnID, errorList)
                         requestID += 1
                         Continue For
                     End If
