@@ -636,12 +636,12 @@ Public Class Currencies
                         If LCase(_tempCurrency.Operation) = "update" Then UpdateRecords(_tempCurrency, requestID)
 
                         ' Only a non-empty response with no recorded QuickBooks error and status 0
-                        ' counts as success. An Operation other than "add" or "update" sends
-                        ' nothing, so gResponse stays empty and an error entry with an empty
-                        ' message is recorded.
+                        ' counts as success. A failed check or an Operation other than "add" or
+                        ' "update" sends nothing and leaves no QuickBooks error, so no second,
+                        ' empty error entry is recorded for it.
                         If gResponse = "" Or gResponseQBError <> "" Or gStatusCode <> "0" Then
                             'only continue if a valid response from QuickBooks was returned
-                            NewError(TableNameQB, "UpdateQuickBooks", gResponseQBError, _tempCurrency.ListID, errorList)
+                            If gResponse <> "" Or gResponseQBError <> "" Then NewError(TableNameQB, "UpdateQuickBooks", gResponseQBError, _tempCurrency.ListID, errorList)
                             ' requestID advances on every path, so each record in one call gets
                             ' its own request number.
                             requestID += 1
