@@ -595,4 +595,31 @@ Public Class DatabaseJobsTests
         End Try
     End Sub
 
+    ' A payment sent again with no applied transactions keeps none of its old applied rows, and an applied
+    ' transaction keeps its discount class.
+    <Fact>
+    Public Sub ReceivePaymentTable_PopulateWithSubTablesReplacesTheAppliedRows()
+        Dim database As String = "sdksync_receivepayment"
+        Dim payment As Func(Of String, XElement) = Function(txnID) New XElement("ReceivePaymentRet", New XElement("TxnID", txnID),
+            New XElement("TimeCreated", "2024-01-02T10:00:00+00:00"), New XElement("TimeModified", "2024-01-02T10:00:00+00:00"),
+            New XElement("EditSequence", "1704189600"), New XElement("CustomerRef", New XElement("ListID", "10-1")),
+            New XElement("TxnDate", "2024-01-02"), New XElement("TotalAmount", "5.00"))
+        Dim applied As XElement = payment("P1-1")
+        applied.Add(New XElement("AppliedToTxnRet", New XElement("TxnID", "I1-1"), New XElement("TxnType", "Invoice"),
+            New XElement("Amount", "5.00"), New XElement("DiscountClassRef", New XElement("FullName", "East"))))
+        Dim companyFile As String = NewCompanyFile("Sync", applied, payment("P2-1"))
+        Try
+            OpenDatabase(database)
+            Execute("INSERT INTO appliedtotxnret (TxnID, PARENT_IDKEY) VALUES ('I9-1', 'P2-1')", database)
+            gSupportSubTablesPopulate = True
+            QBSession.Open(companyFile)
+
+            Assert.True(New ReceivePayments().Populate())
+
+            Assert.Equal({"I1-1 P1-1 East"}, Column("SELECT CONCAT_WS(' ', TxnID, PARENT_IDKEY, DiscountClassRef_FullName) FROM appliedtotxnret", database))
+        Finally
+            Finish(companyFile, database)
+        End Try
+    End Sub
+
 End Class
