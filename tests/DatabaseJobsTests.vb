@@ -622,4 +622,27 @@ Public Class DatabaseJobsTests
         End Try
     End Sub
 
+    ' In "del" mode the table is emptied only once the database connection is open: a connection that cannot be
+    ' opened leaves the rows as they were.
+    <Fact>
+    Public Sub CustomerMsgTable_PopulateInDelModeKeepsTheRowsWhenTheConnectionFails()
+        Dim database As String = "sdksync_customermsg_del"
+        Dim companyFile As String = NewCompanyFile("Sync", New XElement("CustomerMsgRet", New XElement("ListID", "M1-1"),
+            New XElement("TimeCreated", "2024-01-02T10:00:00+00:00"), New XElement("TimeModified", "2024-01-02T10:00:00+00:00"),
+            New XElement("EditSequence", "1704189600"), New XElement("Name", "Thanks"), New XElement("IsActive", "true")))
+        Try
+            OpenDatabase(database)
+            Execute("INSERT INTO customermsg (ListID, Name) VALUES ('M9-1', 'Kept')", database)
+            gAppendData = "del"
+            gDatabaseSchema.DbPort = "1"
+            QBSession.Open(companyFile)
+
+            Assert.False(New CustomerMsgs().Populate())
+
+            Assert.Equal({"M9-1 Kept"}, Column("SELECT CONCAT_WS(' ', ListID, Name) FROM customermsg", database))
+        Finally
+            Finish(companyFile, database)
+        End Try
+    End Sub
+
 End Class
