@@ -39,6 +39,11 @@ Public Class PurchaseRecordTests
             Assert.Equal({10D, 20D}, readOrder.purchaseOrderLineRetList.Select(Function(l) Decimal.Parse(l.Quantity, Globalization.CultureInfo.InvariantCulture)))
             Assert.Equal({1.5D, 0.25D}, readOrder.purchaseOrderLineRetList.Select(Function(l) Decimal.Parse(l.Rate, Globalization.CultureInfo.InvariantCulture)))
             Assert.All(readOrder.purchaseOrderLineRetList, Sub(l) Assert.NotEqual("", l.TxnLineID))
+
+            ' A date range whose start is not before its end is refused, not sent.
+            Dim rangeError As String = ""
+            Assert.Empty(orders.GetPurchaseOrderTxnDateRange(#3/1/2024#, #3/1/2024#, errorMsg:=rangeError))
+            Assert.NotEqual("", rangeError)
         Finally
             QBSession.Close()
             File.Delete(companyFile)
