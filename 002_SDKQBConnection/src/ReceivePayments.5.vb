@@ -5,9 +5,10 @@ Partial Public Class ReceivePayments
     ''' <summary>
     ''' Writes one batch of payments in two passes. The first pass updates or inserts each payment
     ''' row in receivepayment. The second pass, run only when gSupportSubTablesPopulate is True,
-    ''' writes each payment's applied transactions and their linked transactions. Nothing is wrapped
-    ''' in a transaction: every statement commits on its own, so a failure or a cancel leaves
-    ''' earlier rows in place. oConnSQL must already be open, since the commands run on it directly.
+    ''' writes each payment's applied transactions and their linked transactions; one payment's
+    ''' child rows (the delete of the old ones and the new inserts) are wrapped in a transaction.
+    ''' Other statements commit on their own, so a failure or a cancel leaves earlier rows in place.
+    ''' oConnSQL must already be open, since the commands run on it directly.
     ''' </summary>
     Private Sub SQLServerPopulate(_receivePaymentList As List(Of ReceivePayment))
         Dim strSQL As String = ""
@@ -747,6 +748,7 @@ Partial Public Class ReceivePayments
                         ' and is keyed by the payment's TxnID. Payments with an empty applied list
                         ' have their existing appliedtotxnret rows cleared in the Else branch
                         ' below instead.
+                        ExecSQLServerTxnText("BEGIN TRANSACTION")
                         DeleteChildRecordFromDB("appliedtotxnret", oReceivePayment.TxnID)
 
                         RaiseEvent StatusEvent("Sending to database: AppliedToTxnRet")
@@ -937,14 +939,20 @@ Partial Public Class ReceivePayments
                             Next 'linkedTxn
 
                         Next 'app to txn
+                        ExecSQLServerTxnText("COMMIT TRANSACTION")
 
                     Catch ex As Exception
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
                         ' A failure anywhere in this payment's applied or linked rows stops the
-                        ' rest of that payment's child rows. Rows already inserted for it stay.
+                        ' rest of that payment's child rows, and the delete and the rows already
+                        ' inserted for it are rolled back, so its stored rows stay as they were.
                         ' The loop then moves on to the next payment. The logged statement is the
                         ' last one built, which may belong to a linked row rather than an applied
                         ' row.
+                        Try
+                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
+                        Catch
+                        End Try
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & oReceivePayment.TxnID & ". " & strSQL & " " & ex.Message, gMyName, False)
                         'Logger entry
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
@@ -963,6 +971,12 @@ Partial Public Class ReceivePayments
             Next  'rp
         End If
 
+    End Sub
+
+    Private Sub ExecSQLServerTxnText(ByVal text As String)
+        Using cmd As New System.Data.SqlClient.SqlCommand(text, oConnSQL)
+            cmd.ExecuteNonQuery()
+        End Using
     End Sub
 #End Region
 

@@ -736,7 +736,9 @@ Partial Public Class ReceivePayments
                         End If
                         ' This is called with the payment's TxnID before any applied-to rows for
                         ' it are inserted. The linked-transaction call further down uses the
-                        ' applied-to TxnID instead.
+                        ' applied-to TxnID instead. The delete and the inserts of this payment's
+                        ' child rows run in one transaction.
+                        ExecMySQLTxnText("START TRANSACTION")
                         DeleteChildRecordFromDB("appliedtotxnret", oReceivePaymentSet.TxnID)
                         RaiseEvent StatusEvent("Sending to database: AppliedToTxnRet")
                         ' Progress in this pass restarts at 1 for each payment and runs up to that
@@ -920,16 +922,21 @@ Partial Public Class ReceivePayments
                                 commandMySQL.Dispose()
                             Next
                         Next
+                        ExecMySQLTxnText("COMMIT")
                     Catch ex As Exception
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
+                        Try
+                            ExecMySQLTxnText("ROLLBACK")
+                        Catch
+                        End Try
                         ' The payment's TxnID is logged even when the failing statement was for
                         ' one of its applied-to or linked rows. sSQLcmdMySQL holds that child
                         ' statement.
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & oReceivePaymentSet.TxnID & ". " & sSQLcmdMySQL & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
                         ' After a failure, the remaining applied-to and linked rows of this
-                        ' payment are skipped, but rows already inserted for it stay, and the pass
-                        ' continues with the next payment.
+                        ' payment are skipped, the delete and the rows already inserted for it are
+                        ' rolled back, and the pass continues with the next payment.
                         Continue For
                     End Try
                 Else
@@ -942,5 +949,11 @@ Partial Public Class ReceivePayments
                 End If
             Next
         End If
+    End Sub
+
+    Private Sub ExecMySQLTxnText(ByVal text As String)
+        Using cmd As New MySqlCommand(text, oConnMySQL)
+            cmd.ExecuteNonQuery()
+        End Using
     End Sub
 End Class
