@@ -1033,8 +1033,8 @@ Partial Public Class PurchaseOrders
             For Each item In _purchaseOrderList
 
                 ' Each child table is written in its own pass, after every order row has been
-                ' processed. An order whose list is empty is passed over, so no delete runs for it
-                ' and any child rows it had before are left in place.
+                ' processed. An order whose list is empty only has the child rows it had before
+                ' deleted, in the Else branch below.
                 If item.linkedTxnList.Count > 0 Then
                     Try
                         ' Cancel is checked once per order in this pass, not once per linked
@@ -1147,6 +1147,13 @@ Partial Public Class PurchaseOrders
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" + item.TxnID + ". " + sqlcmd + " " + ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
                     End Try
+                Else
+                    Try
+                        DeleteChildRecordFromDB("linkedtxnret", item.TxnID)
+                    Catch ex As Exception
+                        glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & item.TxnID & ". " & ex.Message, gMyName, False)
+                        NewError(TableNameQB, "Populating Sql server db", ex.Message, "")
+                    End Try
                 End If
             Next
 
@@ -1154,8 +1161,8 @@ Partial Public Class PurchaseOrders
 
             For Each item In _purchaseOrderList
 
-                ' Lines follow the same rule as linked transactions. An empty list is skipped;
-                ' otherwise the order's old lines are deleted and the current ones reinserted.
+                ' Lines follow the same rule as linked transactions. An empty list only deletes
+                ' the order's old lines; otherwise they are deleted and the current ones reinserted.
                 If item.purchaseOrderLineRetList.Count > 0 Then
                     Try
                         ' A cancel here leaves the lines of this and later orders unwritten and
@@ -1483,6 +1490,13 @@ Partial Public Class PurchaseOrders
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" + item.TxnID + ". " + sqlcmd + " " + ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
                     End Try
+                Else
+                    Try
+                        DeleteChildRecordFromDB("purchaseorderlineret", item.TxnID)
+                    Catch ex As Exception
+                        glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & item.TxnID & ". " & ex.Message, gMyName, False)
+                        NewError(TableNameQB, "Populating Sql server db", ex.Message, "")
+                    End Try
                 End If
             Next
 
@@ -1490,7 +1504,7 @@ Partial Public Class PurchaseOrders
 
             For Each item In _purchaseOrderList
 
-                ' Groups use the same skip-when-empty and delete-then-insert rules. Since each
+                ' Groups use the same delete-when-empty and delete-then-insert rules. Since each
                 ' table is its own pass, the lines of every order are written before any group.
                 If item.purchaseOrderLineGroupRetList.Count > 0 Then
                     Try
@@ -1700,6 +1714,13 @@ Partial Public Class PurchaseOrders
                         ' the next order.
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" + item.TxnID + ". " + sqlcmd + " " + ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
+                    End Try
+                Else
+                    Try
+                        DeleteChildRecordFromDB("purchaseorderlinegroupret", item.TxnID)
+                    Catch ex As Exception
+                        glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & item.TxnID & ". " & ex.Message, gMyName, False)
+                        NewError(TableNameQB, "Populating Sql server db", ex.Message, "")
                     End Try
                 End If
             Next

@@ -908,9 +908,8 @@ Partial Public Class PurchaseOrders
             For Each purchaseOrderObject In _purchaseOrderList
                 ' Sub tables are written only after every parent row has been tried, in three
                 ' separate passes over the same list. An order whose parent write failed still
-                ' gets its child rows written here. An order with an empty linkedTxnList is
-                ' skipped entirely: no delete runs, so any rows stored for it earlier stay in
-                ' place.
+                ' gets its child rows written here. An order with an empty linkedTxnList only
+                ' has the rows stored for it earlier deleted, in the Else branch below.
                 If purchaseOrderObject.linkedTxnList.Count > 0 Then
                     ' Delete then insert replaces the whole child set for this order. If an insert
                     ' fails partway, the rows already inserted stay and the rest of this order's
@@ -1030,6 +1029,13 @@ Partial Public Class PurchaseOrders
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & purchaseOrderObject.TxnID & ". " & sSQLIns & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, "")
                     End Try
+                Else
+                    Try
+                        DeleteChildRecordFromDB("linkedtxnret", purchaseOrderObject.TxnID)
+                    Catch ex As Exception
+                        glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & purchaseOrderObject.TxnID & ". " & ex.Message, gMyName, False)
+                        NewError(TableNameQB, "Populating MySQL server db", ex.Message, "")
+                    End Try
                 End If
             Next
             '********************************************************************************************************************
@@ -1037,7 +1043,7 @@ Partial Public Class PurchaseOrders
             '********************************************************************************************************************
             For Each purchaseOrderObject In _purchaseOrderList
                 ' The lines pass follows the same rules as the linked transaction pass. An empty
-                ' list leaves any stored lines untouched, and a non-empty list replaces them all.
+                ' list deletes any stored lines, and a non-empty list replaces them all.
                 If purchaseOrderObject.purchaseOrderLineRetList.Count > 0 Then
                     Try
                         ' As in the pass before, cancellation is checked per order with lines,
@@ -1335,6 +1341,13 @@ Partial Public Class PurchaseOrders
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & purchaseOrderObject.TxnID & ". " & sSQLIns & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, "")
                     End Try
+                Else
+                    Try
+                        DeleteChildRecordFromDB("purchaseorderlineret", purchaseOrderObject.TxnID)
+                    Catch ex As Exception
+                        glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & purchaseOrderObject.TxnID & ". " & ex.Message, gMyName, False)
+                        NewError(TableNameQB, "Populating MySQL server db", ex.Message, "")
+                    End Try
                 End If
             Next
             '********************************************************************************************************************
@@ -1342,7 +1355,7 @@ Partial Public Class PurchaseOrders
             '********************************************************************************************************************
             For Each purchaseOrderObject In _purchaseOrderList
                 ' Line groups are written in their own pass after all lines. An order with no
-                ' groups keeps any group rows stored earlier, because the delete is not reached.
+                ' groups has any group rows stored earlier deleted, in the Else branch below.
                 If purchaseOrderObject.purchaseOrderLineGroupRetList.Count > 0 Then
                     Try
                         ' Cancellation is checked before each order's group delete, so groups are
@@ -1539,6 +1552,13 @@ Partial Public Class PurchaseOrders
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & purchaseOrderObject.TxnID & ". " & sSQLIns & " " & ex.Message, gMyName, False)
                         ' NewError reports the failure under TableNameQB, the same as the parent
                         ' and the other sub table passes.
+                        NewError(TableNameQB, "Populating MySQL server db", ex.Message, "")
+                    End Try
+                Else
+                    Try
+                        DeleteChildRecordFromDB("purchaseorderlinegroupret", purchaseOrderObject.TxnID)
+                    Catch ex As Exception
+                        glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & purchaseOrderObject.TxnID & ". " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, "")
                     End Try
                 End If

@@ -1059,9 +1059,8 @@ Partial Public Class PurchaseOrders
 
 
             For Each p In _purchaseOrderList
-                ' An order with no linked transactions is skipped entirely, including the delete
-                ' below. Rows stored for it by an earlier run stay in place when the source now
-                ' has none.
+                ' An order with no linked transactions only has the rows stored for it by an
+                ' earlier run deleted, in the Else branch below.
                 If p.linkedTxnList.Count > 0 Then
                     Try
                         ' In these passes cancellation is checked once per order, not per item.
@@ -1173,12 +1172,19 @@ Partial Public Class PurchaseOrders
                         glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & p.TxnID & ". " & sSQL & " " & ex.Message, gMyName)
                         NewError(TableNameQB, "Populating Oracle  db", ex.Message, "")
                     End Try
+                Else
+                    Try
+                        DeleteChildRecordFromDB("linkedtxnret", p.TxnID)
+                    Catch ex As Exception
+                        glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & p.TxnID & ". " & ex.Message, gMyName)
+                        NewError(TableNameQB, "Populating Oracle  db", ex.Message, "")
+                    End Try
                 End If
             Next
 
             For Each p In _purchaseOrderList
-                ' As with linked transactions, an order with no line items is skipped, and any
-                ' line rows stored for it earlier stay.
+                ' As with linked transactions, an order with no line items only has the line
+                ' rows stored for it earlier deleted.
                 If p.purchaseOrderLineRetList.Count > 0 Then
                     Try
                         ' Checked once per order. Cancelling here leaves earlier orders' lines
@@ -1505,12 +1511,19 @@ Partial Public Class PurchaseOrders
                         glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & p.TxnID & ". " & sSQL & " " & ex.Message, gMyName)
                         NewError(TableNameQB, "Populating Oracle  db", ex.Message, "")
                     End Try
+                Else
+                    Try
+                        DeleteChildRecordFromDB("purchaseorderlineret", p.TxnID)
+                    Catch ex As Exception
+                        glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & p.TxnID & ". " & ex.Message, gMyName)
+                        NewError(TableNameQB, "Populating Oracle  db", ex.Message, "")
+                    End Try
                 End If
             Next
 
             For Each p In _purchaseOrderList
-                ' An order with no line groups is skipped, so group rows stored by an earlier run
-                ' stay.
+                ' An order with no line groups only has the group rows stored by an earlier run
+                ' deleted.
                 If p.purchaseOrderLineGroupRetList.Count > 0 Then
                     Try
                         ' Checked once per order, before its group rows are cleared.
@@ -1720,6 +1733,13 @@ Partial Public Class PurchaseOrders
                         ' Logged and recorded like the other passes; the loop then moves to the
                         ' next order.
                         glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & p.TxnID & ". " & sSQL & " " & ex.Message, gMyName)
+                        NewError(TableNameQB, "Populating Oracle  db", ex.Message, "")
+                    End Try
+                Else
+                    Try
+                        DeleteChildRecordFromDB("purchaseorderlinegroupret", p.TxnID)
+                    Catch ex As Exception
+                        glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & p.TxnID & ". " & ex.Message, gMyName)
                         NewError(TableNameQB, "Populating Oracle  db", ex.Message, "")
                     End Try
                 End If

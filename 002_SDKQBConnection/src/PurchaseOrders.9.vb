@@ -1034,8 +1034,8 @@ Partial Public Class PurchaseOrders
             'SubTables 
             For Each a As PurchaseOrder In _purchaseOrderList
 
-                ' An order with an empty linked-transaction list is skipped completely, including
-                ' the delete. Any rows already stored for it in linkedtxnret stay as they were.
+                ' An order with an empty linked-transaction list only has the rows already stored
+                ' for it in linkedtxnret deleted, in the Else branch below.
                 If a.linkedTxnList.Count > 0 Then
 
                     Try
@@ -1142,6 +1142,13 @@ Partial Public Class PurchaseOrders
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" & a.TxnID & ". " & tSQL & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Access", ex.Message, "", Nothing)
                     End Try
+                Else
+                    Try
+                        DeleteChildRecordFromDB("linkedtxnret", a.TxnID)
+                    Catch ex As Exception
+                        glog.LogEntry(gError, "Error Populating Access db. TxnID:" & a.TxnID & ". " & ex.Message, gMyName, False)
+                        NewError(TableNameQB, "Populating Access", ex.Message, "")
+                    End Try
                 End If
 
             Next
@@ -1149,8 +1156,8 @@ Partial Public Class PurchaseOrders
             'SubTables 
             For Each a As PurchaseOrder In _purchaseOrderList
 
-                ' An empty line list skips both the delete and the inserts, so any line rows
-                ' already stored for this order are kept.
+                ' An empty line list skips the inserts; the Else branch below deletes any line
+                ' rows already stored for this order.
                 If a.purchaseOrderLineRetList.Count > 0 Then
 
                     Try
@@ -1433,6 +1440,13 @@ Partial Public Class PurchaseOrders
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" & a.TxnID & ". " & tSQL & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Access", ex.Message, "", Nothing)
                     End Try
+                Else
+                    Try
+                        DeleteChildRecordFromDB("purchaseorderlineret", a.TxnID)
+                    Catch ex As Exception
+                        glog.LogEntry(gError, "Error Populating Access db. TxnID:" & a.TxnID & ". " & ex.Message, gMyName, False)
+                        NewError(TableNameQB, "Populating Access", ex.Message, "")
+                    End Try
                 End If
 
             Next
@@ -1440,8 +1454,8 @@ Partial Public Class PurchaseOrders
             'SubTables 
             For Each a As PurchaseOrder In _purchaseOrderList
 
-                ' An empty group list skips the delete, so any group rows already stored for this
-                ' order stay.
+                ' An empty group list only has the group rows already stored for this order
+                ' deleted, in the Else branch below.
                 If a.purchaseOrderLineGroupRetList.Count > 0 Then
 
                     Try
@@ -1625,6 +1639,13 @@ Partial Public Class PurchaseOrders
                         ' with the next order.
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" & a.TxnID & ". " & tSQL & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Access", ex.Message, "", Nothing)
+                    End Try
+                Else
+                    Try
+                        DeleteChildRecordFromDB("purchaseorderlinegroupret", a.TxnID)
+                    Catch ex As Exception
+                        glog.LogEntry(gError, "Error Populating Access db. TxnID:" & a.TxnID & ". " & ex.Message, gMyName, False)
+                        NewError(TableNameQB, "Populating Access", ex.Message, "")
                     End Try
                 End If
 
