@@ -1046,10 +1046,10 @@ Partial Public Class PurchaseOrders
                         End If
 
                         ' This order's existing linked rows are deleted before the new ones go in,
-                        ' so a rerun replaces them rather than adding copies. The delete and each
-                        ' insert are separate statements. If an insert fails, the rows inserted
-                        ' before it stay, and the rest of this order's linked transactions wait
-                        ' for the next run.
+                        ' so a rerun replaces them rather than adding copies. The delete and the
+                        ' inserts run in one transaction. If an insert fails, they are rolled back
+                        ' and the order keeps the linked rows it had.
+                        ExecSQLServerTxnText("BEGIN TRANSACTION")
                         DeleteChildRecordFromDB("linkedtxnret", item.TxnID)
                         RaiseEvent StatusEvent("Sending to database: " + "LinkedTxn")
 
@@ -1140,8 +1140,13 @@ Partial Public Class PurchaseOrders
                             commandSQL.Dispose()
 
                         Next
+                        ExecSQLServerTxnText("COMMIT TRANSACTION")
                     Catch ex As Exception
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
+                        Try
+                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
+                        Catch
+                        End Try
                         ' One failure ends this order's linked transactions and is logged under
                         ' the order's TxnID; the pass continues with the next order.
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" + item.TxnID + ". " + sqlcmd + " " + ex.Message, gMyName, False)
@@ -1175,6 +1180,7 @@ Partial Public Class PurchaseOrders
 
                         ' Deleting first means a line no longer present on the order is gone after
                         ' the rewrite, and a rerun does not duplicate lines.
+                        ExecSQLServerTxnText("BEGIN TRANSACTION")
                         DeleteChildRecordFromDB("purchaseorderlineret", item.TxnID)
                         RaiseEvent StatusEvent("Sending to database: " + "PurchaseOrderLineRet")
 
@@ -1483,10 +1489,16 @@ Partial Public Class PurchaseOrders
                             commandSQL.Dispose()
 
                         Next
+                        ExecSQLServerTxnText("COMMIT TRANSACTION")
                     Catch ex As Exception
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
+                        Try
+                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
+                        Catch
+                        End Try
                         ' One failure ends this order's remaining lines and is logged under the
-                        ' order's TxnID. Lines inserted before the failure stay.
+                        ' order's TxnID. The delete and the lines inserted before the failure are
+                        ' rolled back.
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" + item.TxnID + ". " + sqlcmd + " " + ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
                     End Try
@@ -1517,6 +1529,7 @@ Partial Public Class PurchaseOrders
 
                         ' The order's old groups are removed before reinserting, so a rerun leaves
                         ' one copy of each current group.
+                        ExecSQLServerTxnText("BEGIN TRANSACTION")
                         DeleteChildRecordFromDB("purchaseorderlinegroupret", item.TxnID)
                         RaiseEvent StatusEvent("Sending to database: " + "PurchaseOrderLineGroupRet")
 
@@ -1708,8 +1721,13 @@ Partial Public Class PurchaseOrders
                             commandSQL.Dispose()
 
                         Next
+                        ExecSQLServerTxnText("COMMIT TRANSACTION")
                     Catch ex As Exception
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
+                        Try
+                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
+                        Catch
+                        End Try
                         ' One failure ends this order's remaining groups; the pass goes on with
                         ' the next order.
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" + item.TxnID + ". " + sqlcmd + " " + ex.Message, gMyName, False)
@@ -1727,6 +1745,12 @@ Partial Public Class PurchaseOrders
 
         End If
 
+    End Sub
+
+    Private Sub ExecSQLServerTxnText(ByVal text As String)
+        Using cmd As New SqlCommand(text, oConnSQL)
+            cmd.ExecuteNonQuery()
+        End Using
     End Sub
 
 End Class

@@ -911,9 +911,9 @@ Partial Public Class PurchaseOrders
                 ' gets its child rows written here. An order with an empty linkedTxnList only
                 ' has the rows stored for it earlier deleted, in the Else branch below.
                 If purchaseOrderObject.linkedTxnList.Count > 0 Then
-                    ' Delete then insert replaces the whole child set for this order. If an insert
-                    ' fails partway, the rows already inserted stay and the rest of this order's
-                    ' linked transactions are skipped. The next order is then processed as usual.
+                    ' Delete then insert replaces the whole child set for this order, in one
+                    ' transaction. If an insert fails partway, the delete and the rows already
+                    ' inserted are rolled back. The next order is then processed as usual.
                     Try
                         ' Cancellation is checked once per order that has linked transactions, not
                         ' once per row. An order's child rows are therefore either all attempted
@@ -924,6 +924,7 @@ Partial Public Class PurchaseOrders
                         End If
 
                         'First, remove all records from the LinkedTxn table where PARENT_IDKEY = purchaseOrderObject.TxnID.
+                        ExecMySQLTxnText("START TRANSACTION")
                         DeleteChildRecordFromDB("linkedtxnret", purchaseOrderObject.TxnID)
 
                         RaiseEvent StatusEvent("Sending to database: LinkedTxn")
@@ -1020,8 +1021,13 @@ Partial Public Class PurchaseOrders
                             ' Each row's command is disposed before the next row builds its own.
                             commandMySQL.Dispose()
                         Next
+                        ExecMySQLTxnText("COMMIT")
                     Catch ex As Exception
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
+                        Try
+                            ExecMySQLTxnText("ROLLBACK")
+                        Catch
+                        End Try
                         ' sSQLIns holds the last statement built, so when the delete itself fails,
                         ' the logged text comes from an earlier statement. A failure here stops
                         ' only this order's linked transactions; the pass goes on to the next
@@ -1054,6 +1060,7 @@ Partial Public Class PurchaseOrders
                         End If
 
                         'First, remove all records from the Line table where PARENT_IDKEY = purchaseOrderObject.TxnID.
+                        ExecMySQLTxnText("START TRANSACTION")
                         DeleteChildRecordFromDB("purchaseorderlineret", purchaseOrderObject.TxnID)
 
                         RaiseEvent StatusEvent("Sending to database: PurchaseOrderLineRet")
@@ -1334,8 +1341,13 @@ Partial Public Class PurchaseOrders
                             commandMySQL.ExecuteNonQuery()
                             commandMySQL.Dispose()
                         Next
+                        ExecMySQLTxnText("COMMIT")
                     Catch ex As Exception
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
+                        Try
+                            ExecMySQLTxnText("ROLLBACK")
+                        Catch
+                        End Try
                         ' A failure stops only this order's remaining lines. The line group pass
                         ' below still runs for every order.
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & purchaseOrderObject.TxnID & ". " & sSQLIns & " " & ex.Message, gMyName, False)
@@ -1366,6 +1378,7 @@ Partial Public Class PurchaseOrders
                         End If
 
                         'First, remove all records from the LineGroup table where PARENT_IDKEY = purchaseOrderObject.TxnID.
+                        ExecMySQLTxnText("START TRANSACTION")
                         DeleteChildRecordFromDB("purchaseorderlinegroupret", purchaseOrderObject.TxnID)
 
                         RaiseEvent StatusEvent("Sending to database: PurchaseOrderLineGroupRet")
@@ -1545,8 +1558,13 @@ Partial Public Class PurchaseOrders
                             ' Each group row's command is released before the next row is built.
                             commandMySQL.Dispose()
                         Next
+                        ExecMySQLTxnText("COMMIT")
                     Catch ex As Exception
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
+                        Try
+                            ExecMySQLTxnText("ROLLBACK")
+                        Catch
+                        End Try
                         ' A failure ends only this order's groups. The log shows the statement
                         ' built for the failing row, or an earlier one if the delete failed.
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & purchaseOrderObject.TxnID & ". " & sSQLIns & " " & ex.Message, gMyName, False)
@@ -1564,6 +1582,12 @@ Partial Public Class PurchaseOrders
                 End If
             Next
         End If
+    End Sub
+
+    Private Sub ExecMySQLTxnText(ByVal text As String)
+        Using cmd As New MySqlCommand(text, oConnMySQL)
+            cmd.ExecuteNonQuery()
+        End Using
     End Sub
 
 #End Region
