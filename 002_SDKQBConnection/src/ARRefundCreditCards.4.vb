@@ -99,13 +99,13 @@ Partial Public Class ARRefundCreditCards
             With gXmlBuilder
                 .NewClear()
                 .OpenAggregateOnly("ARRefundCreditCardQueryRq", "", "", "")
+                If MaxReturned > 0 Then .CreateElement("MaxReturned", CStr(MaxReturned))
                 .OpenAggregateOnly("RefNumberFilter", "", "", "")
                 ' The enum value is turned into its qbXML tag through the shared enum lookup
                 ' before it is written.
                 .CreateElement("MatchCriterion", gEnum.GetQBEnumByEnumType(enumType.qbMatchCriterion).GetEnumXMLtagByCode(MatchCriterion))
                 .CreateElement("RefNumber", RefNumber)
                 .EndAggregate("RefNumberFilter")
-                If MaxReturned > 0 Then .CreateElement("MaxReturned", CStr(MaxReturned))
                 If IncludeLineItems Then .CreateElement("IncludeLineItems", "1")
                 .EndAggregate("ARRefundCreditCardQueryRq")
                 gResponse = .NewSendRequest
@@ -162,11 +162,11 @@ Partial Public Class ARRefundCreditCards
             With gXmlBuilder
                 .NewClear()
                 .OpenAggregateOnly("ARRefundCreditCardQueryRq", "", "", "")
+                If MaxReturned > 0 Then .CreateElement("MaxReturned", CStr(MaxReturned))
                 .OpenAggregateOnly("RefNumberRangeFilter", "", "", "")
                 .CreateElement("FromRefNumber", FromRefNumber)
                 .CreateElement("ToRefNumber", ToRefNumber)
                 .EndAggregate("RefNumberRangeFilter")
-                If MaxReturned > 0 Then .CreateElement("MaxReturned", CStr(MaxReturned))
                 If IncludeLineItems Then .CreateElement("IncludeLineItems", "1")
                 .EndAggregate("ARRefundCreditCardQueryRq")
                 gResponse = .NewSendRequest
@@ -265,15 +265,15 @@ Partial Public Class ARRefundCreditCards
                         ' "del" replaces existing rows: it recreates the table when building from
                         ' scratch, otherwise deletes its rows. Any other value leaves rows in
                         ' place so new ones are added.
-                        If gAppendData = "del" And gCreateTablesFromScratch Then
-                            gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
-                        ElseIf gAppendData = "del" And Not gCreateTablesFromScratch Then
-                            DeleteRecordFromDB(TableNameDB, True)
-                        End If
                         If Not OpenDatabaseConnection() Then
                             glog.LogEntry(gError, "Error Populating " & TableNameQB & " Table. NO database connection.", gMyName, False)
                             RaiseEvent CancelEvent()
                             Return False
+                        End If
+                        If gAppendData = "del" And gCreateTablesFromScratch Then
+                            gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
+                        ElseIf gAppendData = "del" And Not gCreateTablesFromScratch Then
+                            DeleteRecordFromDB(TableNameDB, True)
                         End If
 
                         ' The count used while sending is reset to the parsed list size, not the
@@ -283,6 +283,9 @@ Partial Public Class ARRefundCreditCards
                         gRecordSent = 0
                         SendResponseToDatabase(aRRefundCreditCardList)
                         AppendEndQuery(TableNameDB)
+                        If gCancel Then
+                            Return False
+                        End If
                         Return True
                     End If
                 End If
@@ -327,16 +330,16 @@ Partial Public Class ARRefundCreditCards
             RecordsThread.Start()
 
             'When Append unchecked in settings, No delete should take place
-            If gAppendData = "del" And gCreateTablesFromScratch Then
-                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
-            ElseIf gAppendData = "del" And Not gCreateTablesFromScratch Then
-                DeleteRecordFromDB(TableNameDB, True)
-            End If
             If Not OpenDatabaseConnection() Then
                 glog.LogEntry(gError, "Error Populating " & TableNameQB & " Table. NO database connection.", gMyName, False)
                 RecordsThread.Abort()
                 RaiseEvent CancelEvent()
                 Return False
+            End If
+            If gAppendData = "del" And gCreateTablesFromScratch Then
+                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
+            ElseIf gAppendData = "del" And Not gCreateTablesFromScratch Then
+                DeleteRecordFromDB(TableNameDB, True)
             End If
             'When Append unchecked in settings, When popup showed immediately put that data away
             AppendStartQuery(TableNameDB)
@@ -378,6 +381,9 @@ Partial Public Class ARRefundCreditCards
 
             Loop While temp > 0
             AppendEndQuery(TableNameDB)
+            If gCancel Then
+                Return False
+            End If
             Return True
 
         Catch ex As Exception

@@ -46,6 +46,11 @@ Partial Public Class ARRefundCreditCards
 
             'In order to get the bests performance we need to load the first block in to the memrory and then, send the data to the database
 
+            If OpenDatabaseConnection() = False Then
+                glog.LogEntry(gError, "Error Populating ARRefundCreditCard Table. NO database connection.", gMyName, False)
+                RaiseEvent CancelEvent()
+                Return False
+            End If
             If gAppendData = "del" And gCreateTablesFromScratch = True Then
                 gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
             ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
@@ -54,11 +59,6 @@ Partial Public Class ARRefundCreditCards
 
             ' The connection is opened only after the table has been recreated or emptied, and
             ' before the first block is sent.
-            If OpenDatabaseConnection() = False Then
-                glog.LogEntry(gError, "Error Populating ARRefundCreditCard Table. NO database connection.", gMyName, False)
-                RaiseEvent CancelEvent()
-                Return False
-            End If
 
             ' AppendStartQuery runs once before the first block and AppendEndQuery once after the
             ' last, with every block sent between them.
@@ -111,6 +111,9 @@ Partial Public Class ARRefundCreditCards
 
             End While
             AppendEndQuery(TableNameDB)
+            If gCancel Then
+                Return False
+            End If
             Return True
 
         Catch ex As Exception
@@ -186,6 +189,9 @@ Partial Public Class ARRefundCreditCards
                 mRefreshing = True
                 SendResponseToDatabase(aRRefundCreditCardList)
                 mRefreshing = False
+                If gCancel Then
+                    Return False
+                End If
                 Return True
             ElseIf gStatusMessage = "A query request did not find a matching object in QuickBooks" Then
                 glog.LogEntry(gInfo, "ARRefundCreditCard table records haven't changed since the last populate or refresh ran to the database.", gMyName, False)
@@ -264,6 +270,7 @@ Partial Public Class ARRefundCreditCards
                 Next
             End If
         Catch ex As Exception
+            If dataReaderObject IsNot Nothing AndAlso Not dataReaderObject.IsClosed Then dataReaderObject.Close()
 
             glog.LogEntry(gError, "Error HandlesDeletedTxnFromQB ARRefundCreditCard table. " & ex.Message, gMyName, False)
             NewError(TableNameQB, "HandlesDeletedTxnFromQB", ex.Message, "", Nothing)
@@ -390,6 +397,7 @@ Partial Public Class ARRefundCreditCards
             TraceUpdateSave(TableNameQB)
             Return True
         Catch ex As Exception
+            If dataReaderObject IsNot Nothing AndAlso Not dataReaderObject.IsClosed Then dataReaderObject.Close()
             glog.LogEntry(gError, "Error Updating QuickBooks ARRefundCreditCard table. " & ex.Message, gMyName, False)
             NewError(TableNameQB, "UpdateQB", ex.Message, "", Nothing)
             Return False

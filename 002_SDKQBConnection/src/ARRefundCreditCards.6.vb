@@ -79,6 +79,16 @@ Partial Public Class ARRefundCreditCards
                         'if you dont refresh the database none of this will occur
                         If gRefreshDatabase Then
                             'delete record from database
+
+                            'Refresh Record in database
+                            'create a new object list to hold the updated database record
+                            aRRefundCreditCardList = New List(Of ARRefundCreditCard)
+                            'walk The XML response string and save it in aRRefundCreditCardList
+                            WalkARRefundCreditCardQueryRs(aRRefundCreditCardList, gResponse, True)
+
+                            ' First throws if the reply yields no refund record; the outer Catch
+                            ' then logs it, and the local rows are kept.
+                            aRRefundCreditCardList.First.UserData = gUserData
                             DeleteTxnRecordFromDB(TableNameDB, _tempARRefundCreditCard.TxnID, ZeroRecordsAffected)
 
                             'delete child records from appliedtotxnret
@@ -94,16 +104,6 @@ Partial Public Class ARRefundCreditCards
                             ' Parent and child rows are deleted before the reply is written back,
                             ' so the refresh does not leave duplicate rows.
                             RaiseEvent StatusEvent("Record deleted on the database...")
-
-                            'Refresh Record in database
-                            'create a new object list to hold the updated database record
-                            aRRefundCreditCardList = New List(Of ARRefundCreditCard)
-                            'walk The XML response string and save it in aRRefundCreditCardList
-                            WalkARRefundCreditCardQueryRs(aRRefundCreditCardList, gResponse, True)
-
-                            ' First throws if the reply yields no refund record; the outer Catch
-                            ' then logs it after the local rows are already deleted.
-                            aRRefundCreditCardList.First.UserData = gUserData
                             'Save newly added record in database
                             SendResponseToDatabase(aRRefundCreditCardList)
 
