@@ -825,9 +825,10 @@ Public Class Accounts
                     If LCase(_tempAccount.Operation) = "update" Then
                         UpdateRecords(_tempAccount, _requestID)
                     End If
-                    ' Any one of these means the record failed. It is logged to errorList under
-                    ' its ListID, and its reply is not parsed.
-                    If gResponse = "" Or gResponseQBError <> "" Or gStatusCode <> "0" Then
+                    ' A QuickBooks error or a failed status is logged to errorList under its
+                    ' ListID, and its reply is not parsed. An empty reply with no error means
+                    ' nothing was sent and the error is already recorded.
+                    If gResponseQBError <> "" Or (gResponse <> "" And gStatusCode <> "0") Then
                         NewError(TableNameQB, "UpdateQuickBooks", gResponseQBError, _tempAccount.ListID, errorList)
                         _requestID += 1
                         Continue For
@@ -881,8 +882,7 @@ Public Class Accounts
                 StatusSeverity = gStatusSeverity
                 StatusMessage = gStatusMessage
             Else
-                ' A validation failure leaves gResponse empty, so UpdateQuickBooks records a
-                ' second error for the same ListID.
+                ' A validation failure leaves gResponse empty, and this is its only error entry.
                 NewError(TableNameQB, "AddRecords", _errormsg, _tempAccount.ListID, errorList)
             End If
         Catch ex As Exception
@@ -943,8 +943,7 @@ Public Class Accounts
     ''' </summary>
     Public Function DeleteAccountFromQuickBooksByListID(ByVal ListID As String,
                                                      Optional ByRef errorMsg As String = "") As Boolean
-        ' Returns True only when the delete reply status is "0". errorMsg is set only when there
-        ' is no connection. An exception returns False without raising any event.
+        ' Returns True only when the delete reply status is "0". errorMsg is set on every failure.
         Try
             If Not gConnected Then
                 errorMsg = "No QuickBooks connection was found"
@@ -956,12 +955,13 @@ Public Class Accounts
             gError = ""
             DeleteListRecordFromQB(ListID, TableNameQB)
             If gError <> "" Then
+                errorMsg = "Error: " & gError & ". StatusMessage: " & gStatusMessage
                 RaiseEvent ErrorEvent("Account table: Error: " & gError & ". StatusMessage: " & gStatusMessage)
                 Return False
             End If
             If gResponseQBError <> "" Then
-                ' gError is empty by this point, so the message carries only gStatusMessage.
-                RaiseEvent ErrorEvent("Account table: Error: " & gError & ". StatusMessage: " & gStatusMessage)
+                errorMsg = "Error: " & gResponseQBError & ". StatusMessage: " & gStatusMessage
+                RaiseEvent ErrorEvent("Account table: Error: " & gResponseQBError & ". StatusMessage: " & gStatusMessage)
                 Return False
             End If
 
@@ -969,10 +969,13 @@ Public Class Accounts
                 RaiseEvent StatusEvent("Record deleted.ListID: " & ListID)
                 Return True
             Else
+                errorMsg = "Error: " & gError & ". StatusMessage: " & gStatusMessage
                 RaiseEvent ErrorEvent("Account table: Error: " & gError & ". StatusMessage: " & gStatusMessage)
                 Return False
             End If
         Catch ex As Exception
+            errorMsg = "Account table. ErrorExceptionMessage: " & ex.Message
+            RaiseEvent ErrorEvent("Account table. ErrorExceptionMessage: " & ex.Message)
             Return False
         End Try
     End Function
@@ -1040,24 +1043,25 @@ Public Class Accounts
                     AppendStartQuery(TableNameDB)
                     ' With gAppendData "del", the table is either recreated or emptied before any
                     ' row is written. With any other value, existing rows stay in the table.
+                    If Not OpenDatabaseConnection() Then
+                        glog.LogEntry(gError, "Error Populating Account Table. NO database connection.", gMyName)
+                        RaiseEvent CancelEvent()
+                        Return False
+                    End If
                     If gAppendData = "del" And gCreateTablesFromScratch Then
                         gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
                     ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
                         DeleteRecordFromDB(TableNameDB, True)
                     End If
 
-                    ' The table is recreated or emptied before this check, so a failed open leaves
-                    ' it in that state.
-                    If Not OpenDatabaseConnection() Then
-                        glog.LogEntry(gError, "Error Populating Account Table. NO database connection.", gMyName)
-                        RaiseEvent CancelEvent()
-                        Return False
-                    End If
                     SendResponseToDatabase()
                     AppendEndQuery(TableNameDB)
 
                     ' True means the rows were handed to the database. Failures on single rows are
                     ' logged and recorded through NewError but do not change this result.
+                    If gCancel Then
+                        Return False
+                    End If
                     Return True
                 End If
             End If
@@ -1142,6 +1146,9 @@ Public Class Accounts
                 SendResponseToDatabase()
                 mRefreshing = False
 
+                If gCancel Then
+                    Return False
+                End If
                 Return True
             Else
                 ' Two exact messages count as nothing changed and are logged only as information.
@@ -1303,6 +1310,7 @@ Public Class Accounts
             Return True
 
         Catch ex As Exception
+            If dataReaderObject IsNot Nothing AndAlso Not dataReaderObject.IsClosed Then dataReaderObject.Close()
             glog.LogEntry(gError, "Error Updating QuickBooks Account table. " & ex.Message, gMyName)
             NewError(TableNameQB, "UpdateQB", ex.Message)
             Return False
@@ -1398,12 +1406,12 @@ Public Class Accounts
                         ' from the AddRs reply, so the stored row carries the ListID that
                         ' QuickBooks assigned. accountList is replaced, so only this one account
                         ' is written.
-                        DeleteListRecordFromDB(TableNameDB, _tempAccount.ListID, _IsDeletedFromList)
                         accountList = New List(Of Account)
                         WalkAccountQueryRs(accountList, gResponse, True)
                         ' The parsed account has no UserData, so it is taken back from gUserData.
                         ' First throws if the reply held no AccountRet, and the catch records it.
                         accountList.First.UserData = gUserData
+                        DeleteListRecordFromDB(TableNameDB, _tempAccount.ListID, _IsDeletedFromList)
                         SendResponseToDatabase()
                         ' "Added" is set only when the database is refreshed. Otherwise
                         ' gOperationResult keeps the severity or error text set above.
