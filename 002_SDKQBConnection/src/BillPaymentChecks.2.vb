@@ -59,6 +59,7 @@ Partial Public Class BillPaymentChecks
                 Next
             End If
         Catch ex As Exception
+            If dataReaderObject IsNot Nothing AndAlso Not dataReaderObject.IsClosed Then dataReaderObject.Close()
             glog.LogEntry(gError, "Error HandlesDeletedTxnFromQB BillPaymentCheck table. " + ex.Message, gMyName, False)
             NewError(TableNameQB, "HandlesDeletedTxnFromQB", ex.Message, "", Nothing)
         End Try
@@ -176,6 +177,7 @@ Partial Public Class BillPaymentChecks
             Call TraceUpdateSave(TableNameQB)
             Return True
         Catch ex As Exception
+            If dataReaderObject IsNot Nothing AndAlso Not dataReaderObject.IsClosed Then dataReaderObject.Close()
             glog.LogEntry(gError, "Error Updating QuickBooks BillPaymentCheck table. " & ex.Message, gMyName, False)
             NewError(TableNameQB, "UpdateQB", ex.Message, "", Nothing)
             Return False
@@ -283,19 +285,19 @@ Partial Public Class BillPaymentChecks
                         ' The local row and its children are removed under the local TxnID before
                         ' the returned record is written, so the old row and the new one do not
                         ' both exist.
+                        billPaymentCheckList = New List(Of BillPaymentCheck)
+                        ' First throws if the response parses to no records. That exception is
+                        ' logged by the outer handler, and the local rows are kept.
+                        WalkBillPaymentCheckQueryRs(billPaymentCheckList, gResponse, True, False)
+                        ' The returned record is given the UserData captured from the local row in
+                        ' UpdateQB.
+                        billPaymentCheckList.First.UserData = gUserData
                         DeleteTxnRecordFromDB(TableNameDB, _tempBillPaymentCheck.TxnID, False)
                         DeleteChildRecordFromDB("appliedtotxnret", _tempBillPaymentCheck.TxnID)
                         For Each lAppliedToTxnRet As AppliedToTxnRet In _tempBillPaymentCheck.appliedToTxnRetList
                             DeleteChildRecordFromDB("linkedtxnret", lAppliedToTxnRet.TxnID)
                         Next
                         RaiseEvent StatusEvent("Record deleted on the database...")
-                        billPaymentCheckList = New List(Of BillPaymentCheck)
-                        ' First throws if the response parses to no records. That exception is
-                        ' logged by the outer handler, after the local rows are already gone.
-                        WalkBillPaymentCheckQueryRs(billPaymentCheckList, gResponse, True, False)
-                        ' The returned record is given the UserData captured from the local row in
-                        ' UpdateQB.
-                        billPaymentCheckList.First.UserData = gUserData
                         SendResponseToDatabase(billPaymentCheckList)
                         gOperationResult = "Added"
                         ' Uses the TxnID from the QuickBooks response, not the local one that was

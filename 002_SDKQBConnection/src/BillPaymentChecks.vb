@@ -84,15 +84,15 @@ Partial Public Class BillPaymentChecks
                     ' With "del", the table is recreated or emptied only after the records have
                     ' been fetched and parsed, so a failed query leaves the existing rows
                     ' untouched.
-                    If gAppendData = "del" And gCreateTablesFromScratch Then
-                        gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
-                    ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
-                        DeleteRecordFromDB(TableNameDB, True)
-                    End If
                     If Not OpenDatabaseConnection() Then
                         glog.LogEntry(gError, "Error Populating BillPaymentCheck Table. NO database connection.", gMyName, False)
                         RaiseEvent CancelEvent()
                         Return False
+                    End If
+                    If gAppendData = "del" And gCreateTablesFromScratch Then
+                        gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
+                    ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
+                        DeleteRecordFromDB(TableNameDB, True)
                     End If
                     ' The progress total is reset to the parsed count, replacing the count
                     ' reported by the record count query.
@@ -100,6 +100,9 @@ Partial Public Class BillPaymentChecks
                     gRecordSent = 0
                     SendResponseToDatabase(billPaymentCheckList)
                     AppendEndQuery(TableNameDB)
+                    If gCancel Then
+                        Return False
+                    End If
                     Return True
                 End If
             End If
@@ -142,16 +145,16 @@ Partial Public Class BillPaymentChecks
             t = New Threading.Thread(AddressOf GetRecordsFromQb)
             t.Start()
 
-            If gAppendData = "del" And gCreateTablesFromScratch Then
-                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
-            ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
-                DeleteRecordFromDB(TableNameDB, True)
-            End If
             If Not OpenDatabaseConnection() Then
                 t.Abort()
                 glog.LogEntry(gError, "Error Populating BillPaymentCheck Table. NO database connection.", gMyName, False)
                 RaiseEvent CancelEvent()
                 Return False
+            End If
+            If gAppendData = "del" And gCreateTablesFromScratch Then
+                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
+            ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
+                DeleteRecordFromDB(TableNameDB, True)
             End If
             AppendStartQuery(TableNameDB)
 
@@ -193,6 +196,9 @@ Partial Public Class BillPaymentChecks
                 End If
             End While
             AppendEndQuery(TableNameDB)
+            If gCancel Then
+                Return False
+            End If
             Return True
         Catch ex As Exception
             If t IsNot Nothing Then
@@ -275,15 +281,15 @@ Partial Public Class BillPaymentChecks
                 RaiseEvent CancelEvent()
                 Return False
             End If
-            If gAppendData = "del" And gCreateTablesFromScratch Then
-                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
-            ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
-                DeleteRecordFromDB(TableNameDB, True)
-            End If
             If Not OpenDatabaseConnection() Then
                 glog.LogEntry(gError, "Error Populating BillPaymentCheck Table. NO database connection.", gMyName, False)
                 RaiseEvent CancelEvent()
                 Return False
+            End If
+            If gAppendData = "del" And gCreateTablesFromScratch Then
+                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
+            ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
+                DeleteRecordFromDB(TableNameDB, True)
             End If
             AppendStartQuery(TableNameDB)
             SendResponseToDatabase(billPaymentCheckList)
@@ -319,6 +325,9 @@ Partial Public Class BillPaymentChecks
                 TracePopulateSave(TableNameQB, mRecordCount.ToString)
             End While
             AppendEndQuery(TableNameDB)
+            If gCancel Then
+                Return False
+            End If
             Return True
         Catch ex As Exception
             glog.LogEntry(gError, "Error Populating Block BillPaymentCheck  Table. " & ex.Message, gMyName, False)
@@ -379,6 +388,9 @@ Partial Public Class BillPaymentChecks
                 mRefreshing = True
                 SendResponseToDatabase(billPaymentCheckList)
                 mRefreshing = False
+                If gCancel Then
+                    Return False
+                End If
                 Return True
             End If
             ' Not-found here means nothing changed since the last populate or refresh. Both forms
