@@ -134,15 +134,15 @@ Public Class BillPaymentCreditCards
                     ' table, and "del" without it removes all rows. Any other gAppendData keeps
                     ' the rows and leaves the choice between UPDATE and INSERT to the populate
                     ' methods.
-                    If gAppendData = "del" And gCreateTablesFromScratch Then
-                        gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
-                    ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
-                        DeleteRecordFromDB(TableNameDB, True)
-                    End If
                     If OpenDatabaseConnection() = False Then
                         glog.LogEntry(gError, "Error Populating " & TableNameQB & " Table. NO database connection.", gMyName)
                         RaiseEvent CancelEvent()
                         Return False
+                    End If
+                    If gAppendData = "del" And gCreateTablesFromScratch Then
+                        gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
+                    ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
+                        DeleteRecordFromDB(TableNameDB, True)
                     End If
                     ' The progress total is reset to the number of parsed records, so RecordEvent
                     ' counts run from 1 to n against what is actually written.
@@ -150,6 +150,9 @@ Public Class BillPaymentCreditCards
                     gRecordSent = 0
                     SendResponseToDatabase(billPaymentCreditCardList)
                     AppendEndQuery(TableNameDB)
+                    If gCancel Then
+                        Return False
+                    End If
                     Return True
                 End If
             End If
@@ -204,18 +207,18 @@ Public Class BillPaymentCreditCards
             newThread.Start()
 
             'Drop the table structures if they exist and if requested
-            If gAppendData = "del" And gCreateTablesFromScratch Then
-                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
-            ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
-                DeleteRecordFromDB(TableNameDB, True)
-            End If
-
             If OpenDatabaseConnection() = False Then
                 newThread.Abort()
                 glog.LogEntry(gError, "Error Populating " & TableNameQB & " Table. NO database connection.", gMyName)
                 RaiseEvent CancelEvent()
                 Return False
             End If
+            If gAppendData = "del" And gCreateTablesFromScratch Then
+                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
+            ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
+                DeleteRecordFromDB(TableNameDB, True)
+            End If
+
             AppendStartQuery(TableNameDB)
             Do
                 If gCancel Then
@@ -257,6 +260,9 @@ Public Class BillPaymentCreditCards
                 End If
             Loop
             AppendEndQuery(TableNameDB)
+            If gCancel Then
+                Return False
+            End If
             Return True
         Catch ex As Exception
             If newThread IsNot Nothing Then
@@ -371,15 +377,15 @@ Public Class BillPaymentCreditCards
             End If
             'Cancel here
             'Drop the table structures if they exist and if requested
-            If gAppendData = "del" And gCreateTablesFromScratch Then
-                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
-            ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
-                DeleteRecordFromDB(TableNameDB, True)
-            End If
             If OpenDatabaseConnection() = False Then
                 glog.LogEntry(gError, "Error Populating " & TableNameQB & " Table. NO database connection.", gMyName)
                 RaiseEvent CancelEvent()
                 Return False
+            End If
+            If gAppendData = "del" And gCreateTablesFromScratch Then
+                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
+            ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
+                DeleteRecordFromDB(TableNameDB, True)
             End If
             AppendStartQuery(TableNameDB)
             SendResponseToDatabase(billPaymentCreditCardList)
@@ -419,6 +425,9 @@ Public Class BillPaymentCreditCards
                 TracePopulateSave(TableNameQB, mRecordCount.ToString)
             Loop
             AppendEndQuery(TableNameDB)
+            If gCancel Then
+                Return False
+            End If
             Return True
         Catch ex As Exception
             glog.LogEntry(gError, "Error Populating Block " & TableNameQB & "  Table. " & ex.Message, gMyName)
@@ -499,6 +508,9 @@ Public Class BillPaymentCreditCards
                 mRefreshing = True
                 SendResponseToDatabase(billPaymentCreditCardList)
                 mRefreshing = False
+                If gCancel Then
+                    Return False
+                End If
                 Return True
             End If
 
@@ -581,6 +593,7 @@ Public Class BillPaymentCreditCards
             End If
 
         Catch ex As Exception
+            If dataReaderObject IsNot Nothing AndAlso Not dataReaderObject.IsClosed Then dataReaderObject.Close()
             glog.LogEntry(gError, "Error HandlesDeletedTxnFromQB " & TableNameQB & " table. " & ex.Message, gMyName)
             NewError(TableNameQB, "HandlesDeletedTxnFromQB", ex.Message, "")
         End Try
@@ -712,6 +725,7 @@ Public Class BillPaymentCreditCards
             TraceUpdateSave(TableNameQB)
             Return True
         Catch ex As Exception
+            If dataReaderObject IsNot Nothing AndAlso Not dataReaderObject.IsClosed Then dataReaderObject.Close()
             glog.LogEntry(gError, "Error Updating QuickBooks " & TableNameQB & " table. " & ex.Message, gMyName)
             NewError(TableNameQB, "UpdateQB", ex.Message, "")
             Return False
@@ -827,12 +841,6 @@ Public Class BillPaymentCreditCards
                             ' The local row still holds the local TxnID. That row and its children
                             ' are removed and replaced by the record parsed from the add response,
                             ' which carries the TxnID and the fields QB assigned.
-                            DeleteTxnRecordFromDB(TableNameDB, _tempBillPaymentCreditCard.TxnID)
-                            DeleteChildRecordFromDB("appliedtotxnret", _tempBillPaymentCreditCard.TxnID)
-                            For Each vAppliedToTxnRet As AppliedToTxnRet In _tempBillPaymentCreditCard.appliedToTxnRetList
-                                DeleteChildRecordFromDB("linkedtxnret", vAppliedToTxnRet.TxnID)
-                            Next
-                            RaiseEvent StatusEvent("Record deleted on the database...")
 
                             'reload the record, at this time the record only have the ID information
                             '   because that is what we send to QuickBooks
@@ -845,6 +853,12 @@ Public Class BillPaymentCreditCards
                             ' WalkBillPaymentCreditCardRet never sets UserData, so the value read
                             ' from the database is put back before the row is written.
                             billPaymentCreditCardList.First.UserData = gUserData
+                            DeleteTxnRecordFromDB(TableNameDB, _tempBillPaymentCreditCard.TxnID)
+                            DeleteChildRecordFromDB("appliedtotxnret", _tempBillPaymentCreditCard.TxnID)
+                            For Each vAppliedToTxnRet As AppliedToTxnRet In _tempBillPaymentCreditCard.appliedToTxnRetList
+                                DeleteChildRecordFromDB("linkedtxnret", vAppliedToTxnRet.TxnID)
+                            Next
+                            RaiseEvent StatusEvent("Record deleted on the database...")
                             SendResponseToDatabase(billPaymentCreditCardList)
                             ' For records that were added and reloaded, "Added" replaces the
                             ' severity stored above.
