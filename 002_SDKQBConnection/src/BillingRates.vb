@@ -110,6 +110,11 @@ Public Class BillingRates
 
 
                     'Clean Table if needed.
+                    If OpenDatabaseConnection() = False Then
+                        glog.LogEntry(gError, "Error Populating BillingRate Table. NO database connection.", gMyName)
+                        RaiseEvent CancelEvent()
+                        Return False
+                    End If
                     If gAppendData = "del" And gCreateTablesFromScratch Then
                         ' In "del" mode both the rate table and its per-item table are recreated,
                         ' so the writes below start from empty tables.
@@ -125,15 +130,13 @@ Public Class BillingRates
                     End If
 
                     'We then try to open Connection
-                    If OpenDatabaseConnection() = False Then
-                        glog.LogEntry(gError, "Error Populating BillingRate Table. NO database connection.", gMyName)
-                        RaiseEvent CancelEvent()
-                        Return False
-                    End If
                     ' The connection is opened only after QuickBooks has returned data and the
                     ' tables have been cleared. SendResponseToDatabase writes through it.
                     SendResponseToDatabase()
                     AppendEndQuery(TableNameDB)
+                    If gCancel Then
+                        Return False
+                    End If
                     Return True
                 End If
             End If
@@ -219,6 +222,9 @@ Public Class BillingRates
                 mRefreshing = True
                 SendResponseToDatabase()
                 mRefreshing = False
+                If gCancel Then
+                    Return False
+                End If
                 Return True
             Else
                 ' A no-match reply means nothing changed since the last run. It is logged as
@@ -374,6 +380,7 @@ Public Class BillingRates
             Return True
 
         Catch ex As Exception
+            If dataReaderObject IsNot Nothing AndAlso Not dataReaderObject.IsClosed Then dataReaderObject.Close()
             glog.LogEntry(gError, "Error Updating QuickBooks BillingRate table. " & ex.Message, gMyName)
             NewError(TableNameQB, "UpdateQB", ex.Message, "")
             Return False
@@ -426,7 +433,6 @@ Public Class BillingRates
                     ' parsed into a fresh list and written back.
                     If gRefreshDatabase = True Then
                         'Need to delete ListID specified then import record again
-                        DeleteListRecordFromDB(TableNameDB, _tempBillingRate.ListID)
                         'First recreate the table
                         billingRateList = New List(Of BillingRate)
                         WalkBillingRateQueryRs(billingRateList, gResponse, True)
@@ -434,6 +440,7 @@ Public Class BillingRates
                         ' database row before the add is copied back. First throws on an empty
                         ' list, and the Catch below logs that.
                         billingRateList.First.UserData = gUserData
+                        DeleteListRecordFromDB(TableNameDB, _tempBillingRate.ListID)
                         'Insert record in the database 
                         SendResponseToDatabase()
                         gOperationResult = "Added"
