@@ -121,6 +121,7 @@ Partial Public Class Bills
                 '===========================================================================================================
                 .NewClear()
                 .OpenAggregateOnly("BillQueryRq", "", "", "")
+                If MaxReturned > 0 Then .CreateElement("MaxReturned", MaxReturned)
                 .OpenAggregateOnly("RefNumberFilter", "", "", "")
                 ' The enum code is converted to its qbXML tag text, because the request needs the
                 ' tag and not the number.
@@ -128,7 +129,6 @@ Partial Public Class Bills
                 .CreateElement("RefNumber", RefNumber)
 
                 .EndAggregate("RefNumberFilter")
-                If MaxReturned > 0 Then .CreateElement("MaxReturned", MaxReturned)
 
                 If IncludeLineItems Then .CreateElement("IncludeLineItems", "1")
                 If IncludeLinkedTxns Then .CreateElement("IncludeLinkedTxns", "1")
@@ -206,12 +206,12 @@ Partial Public Class Bills
                 '===========================================================================================================
                 .NewClear()
                 .OpenAggregateOnly("BillQueryRq", "", "", "")
+                If MaxReturned > 0 Then .CreateElement("MaxReturned", MaxReturned)
                 .OpenAggregateOnly("RefNumberRangeFilter", "", "", "")
                 .CreateElement("FromRefNumber", FromRefNumber)
                 .CreateElement("ToRefNumber", ToRefNumber)
 
                 .EndAggregate("RefNumberRangeFilter")
-                If MaxReturned > 0 Then .CreateElement("MaxReturned", MaxReturned)
 
                 If IncludeLineItems Then .CreateElement("IncludeLineItems", "1")
                 If IncludeLinkedTxns Then .CreateElement("IncludeLinkedTxns", "1")
@@ -327,7 +327,7 @@ Partial Public Class Bills
                     ' Verifications if item hadn't been sent because of miscontent
                     ' global error in gResponse. gResponseQBError set only if we have debug checked
                     '----------------------------------------------------
-                    If gResponse = "" Or gResponseQBError <> "" Or gStatusCode <> "0" Then
+                    If gResponseQBError <> "" Or (gResponse <> "" And gStatusCode <> "0") Then
                         NewError(TableNameQB, "UpdateQuickBooks", gResponseQBError, _tempBill.TxnID, errorList)
                         RequestID = RequestID + 1
                         Continue For

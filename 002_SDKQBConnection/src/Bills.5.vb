@@ -158,6 +158,13 @@ Partial Public Class Bills
                     AppendStartQuery(TableNameDB)
                     ' In "del" mode existing data is removed first, by recreating the table or
                     ' deleting its rows. Any other mode appends to what is there.
+                    If Not OpenDatabaseConnection() Then
+                        glog.LogEntry(gError, "Error Populating " & TableNameQB & " Table. NO database connection.", gMyName, False)
+
+                        RaiseEvent CancelEvent()
+                        Return False
+
+                    End If
                     If gAppendData = "del" And gCreateTablesFromScratch = True Then
 
                         gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
@@ -166,13 +173,6 @@ Partial Public Class Bills
                         DeleteRecordFromDB(TableNameDB, True)
                     End If
 
-                    If Not OpenDatabaseConnection() Then
-                        glog.LogEntry(gError, "Error Populating " & TableNameQB & " Table. NO database connection.", gMyName, False)
-
-                        RaiseEvent CancelEvent()
-                        Return False
-
-                    End If
                     ' From here gtotalRecord holds the number of parsed rows, not the QuickBooks
                     ' count.
                     gtotalRecord = billList.Count
@@ -181,6 +181,9 @@ Partial Public Class Bills
                     SendResponseToDatabase(billList)
 
                     AppendEndQuery(TableNameDB)
+                    If gCancel Then
+                        Return False
+                    End If
                     Return True
                 End If
             End If
@@ -231,13 +234,6 @@ Partial Public Class Bills
             GetRecordsThread = New Thread(AddressOf GetRecordsFromQb)
             GetRecordsThread.Start()
 
-            If gAppendData = "del" And gCreateTablesFromScratch = True Then
-
-                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
-            ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
-
-                DeleteRecordFromDB(TableNameDB, True)
-            End If
             If Not OpenDatabaseConnection() Then
                 glog.LogEntry(gError, "Error Populating " & TableNameQB & " Table. NO database connection.", gMyName, False)
                 GetRecordsThread.Abort()
@@ -245,6 +241,13 @@ Partial Public Class Bills
                 RaiseEvent CancelEvent()
                 Return False
 
+            End If
+            If gAppendData = "del" And gCreateTablesFromScratch = True Then
+
+                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
+            ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
+
+                DeleteRecordFromDB(TableNameDB, True)
             End If
 
             AppendStartQuery(TableNameDB)
@@ -296,6 +299,9 @@ Partial Public Class Bills
             Loop
 
             AppendEndQuery(TableNameDB)
+            If gCancel Then
+                Return False
+            End If
             Return True
 
         Catch ex As Exception
@@ -414,19 +420,19 @@ Partial Public Class Bills
                 RaiseEvent CancelEvent()
                 Return False
             End If
-            If gAppendData = "del" And gCreateTablesFromScratch = True Then
-
-                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
-            ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
-
-                DeleteRecordFromDB(TableNameDB, True)
-            End If
             If Not OpenDatabaseConnection() Then
                 glog.LogEntry(gError, "Error Populating " & TableNameQB & " Table. NO database connection.", gMyName, False)
 
                 RaiseEvent CancelEvent()
                 Return False
 
+            End If
+            If gAppendData = "del" And gCreateTablesFromScratch = True Then
+
+                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
+            ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
+
+                DeleteRecordFromDB(TableNameDB, True)
             End If
             AppendStartQuery(TableNameDB)
             SendResponseToDatabase(billList)
@@ -476,6 +482,9 @@ Partial Public Class Bills
 
             AppendEndQuery(TableNameDB)
 
+            If gCancel Then
+                Return False
+            End If
             Return True
 
         Catch ex As Exception
@@ -557,6 +566,9 @@ Partial Public Class Bills
                 SendResponseToDatabase(billList)
                 mRefreshing = False
 
+                If gCancel Then
+                    Return False
+                End If
                 Return True
             End If
 

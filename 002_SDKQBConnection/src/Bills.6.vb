@@ -309,6 +309,12 @@ Partial Public Class Bills
                         If gRefreshDatabase = True Then
                             ' The local row and its children are removed under the database TxnID,
                             ' then rebuilt from the reply.
+
+                            billList = New List(Of Bill)
+                            WalkBillQueryRs(billList, gResponse, True, False)
+                            ' First throws on an empty parsed reply. The Catch below then logs it,
+                            ' and the local rows are kept.
+                            billList.First.UserData = gUserData
                             DeleteTxnRecordFromDB(TableNameDB, _tempBill.TxnID, False)
                             DeleteChildRecordFromDB("linkedtxnret", _tempBill.TxnID)
                             DeleteChildRecordFromDB("expenselineret", _tempBill.TxnID)
@@ -320,12 +326,6 @@ Partial Public Class Bills
                             Next
 
                             RaiseEvent StatusEvent("Record deleted on the database...")
-
-                            billList = New List(Of Bill)
-                            WalkBillQueryRs(billList, gResponse, True, False)
-                            ' First throws on an empty parsed reply. The Catch below then logs it,
-                            ' after the local rows are already deleted.
-                            billList.First.UserData = gUserData
                             SendResponseToDatabase(billList)
 
                             gOperationResult = "Added"
