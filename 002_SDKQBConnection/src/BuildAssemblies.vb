@@ -115,17 +115,17 @@ Public Class BuildAssemblies
                     ' The "del" mode starts from an empty table: it is recreated when
                     ' gCreateTablesFromScratch is set, otherwise its rows are deleted. Any other
                     ' gAppendData value keeps the existing rows.
+                    If OpenDatabaseConnection() = False Then
+                        glog.LogEntry(gError, "Error Populating BuildAssembly Table. NO database connection.", gMyName, False)
+                        RaiseEvent CancelEvent()
+                        Return False
+                    End If
                     If gAppendData = "del" And gCreateTablesFromScratch Then
                         gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
                     ElseIf gAppendData = "del" And Not gCreateTablesFromScratch Then
                         DeleteRecordFromDB(TableNameDB, True)
                     End If
 
-                    If OpenDatabaseConnection() = False Then
-                        glog.LogEntry(gError, "Error Populating BuildAssembly Table. NO database connection.", gMyName, False)
-                        RaiseEvent CancelEvent()
-                        Return False
-                    End If
 
                     ' Progress is reported against the records actually parsed, not the count
                     ' QuickBooks reported earlier.
@@ -134,6 +134,9 @@ Public Class BuildAssemblies
                     SendResponseToDatabase(buildAssemblyList)
 
                     AppendEndQuery(TableNameDB)
+                    If gCancel Then
+                        Return False
+                    End If
                     Return True
                 End If
             End If
@@ -181,18 +184,18 @@ Public Class BuildAssemblies
             t = New Thread(AddressOf GetRecordsFromQb)
             t.Start()
 
-            If gAppendData = "del" And gCreateTablesFromScratch Then
-                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
-            ElseIf gAppendData = "del" And Not gCreateTablesFromScratch Then
-                DeleteRecordFromDB(TableNameDB, True)
-            End If
-
             If OpenDatabaseConnection() = False Then
                 t.Abort()
                 glog.LogEntry(gError, "Error Populating BuildAssembly Table. NO database connection.", gMyName, False)
                 RaiseEvent CancelEvent()
                 Return False
             End If
+            If gAppendData = "del" And gCreateTablesFromScratch Then
+                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
+            ElseIf gAppendData = "del" And Not gCreateTablesFromScratch Then
+                DeleteRecordFromDB(TableNameDB, True)
+            End If
+
 
             AppendStartQuery(TableNameDB)
 
@@ -248,6 +251,9 @@ Public Class BuildAssemblies
 
             AppendEndQuery(TableNameDB)
 
+            If gCancel Then
+                Return False
+            End If
             Return True
 
         Catch ex As Exception
@@ -382,17 +388,17 @@ Public Class BuildAssemblies
                 Return False
             End If
 
+            If OpenDatabaseConnection() = False Then
+                glog.LogEntry(gError, "Error Populating BuildAssembly Table. NO database connection.", gMyName, False)
+                RaiseEvent CancelEvent()
+                Return False
+            End If
             If gAppendData = "del" And gCreateTablesFromScratch Then
                 gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
             ElseIf gAppendData = "del" And Not gCreateTablesFromScratch Then
                 DeleteRecordFromDB(TableNameDB, True)
             End If
 
-            If OpenDatabaseConnection() = False Then
-                glog.LogEntry(gError, "Error Populating BuildAssembly Table. NO database connection.", gMyName, False)
-                RaiseEvent CancelEvent()
-                Return False
-            End If
 
             AppendStartQuery(TableNameDB)
             SendResponseToDatabase(buildAssemblyList)
@@ -439,6 +445,9 @@ Public Class BuildAssemblies
             Loop
 
             AppendEndQuery(TableNameDB)
+            If gCancel Then
+                Return False
+            End If
             Return True
         Catch ex As Exception
             glog.LogEntry(gError, "Error Populating Block BuildAssembly  Table. " & ex.Message, gMyName, False)
@@ -506,6 +515,9 @@ Public Class BuildAssemblies
                 mRefreshing = True
                 SendResponseToDatabase(buildAssemblyList)
                 mRefreshing = False
+                If gCancel Then
+                    Return False
+                End If
                 Return True
             End If
 
@@ -669,6 +681,7 @@ Public Class BuildAssemblies
             Return True
 
         Catch ex As Exception
+            If dataReaderObject IsNot Nothing AndAlso Not dataReaderObject.IsClosed Then dataReaderObject.Close()
             glog.LogEntry(gError, "Error Updating QuickBooks BuildAssembly table. " & ex.Message, gMyName, False)
             NewError(TableNameQB, "UpdateQB", ex.Message, "", Nothing)
             Return False
@@ -788,9 +801,6 @@ Public Class BuildAssemblies
                         ' The local row is removed and then rewritten from the AddRs, because
                         ' QuickBooks returns the stored transaction with its own TxnID, which can
                         ' differ from the local one.
-                        DeleteTxnRecordFromDB(TableNameDB, _tempBuildAssembly.TxnID, returnErrorMsg)
-                        DeleteChildRecordFromDB("componentitemlineret", _tempBuildAssembly.TxnID)
-                        RaiseEvent StatusEvent("Record deleted on the database...")
 
                         ' This replaces the class-level buildAssemblyList.
                         buildAssemblyList = New List(Of BuildAssembly)
@@ -801,6 +811,9 @@ Public Class BuildAssemblies
                         ' written. First throws when the AddRs held no BuildAssemblyRet. By then
                         ' the local row has already been deleted.
                         buildAssemblyList.First.UserData = gUserData
+                        DeleteTxnRecordFromDB(TableNameDB, _tempBuildAssembly.TxnID, returnErrorMsg)
+                        DeleteChildRecordFromDB("componentitemlineret", _tempBuildAssembly.TxnID)
+                        RaiseEvent StatusEvent("Record deleted on the database...")
                         SendResponseToDatabase(buildAssemblyList)
                         ' Set before SetOperationFieldTxnID, overriding the severity stored above.
                         gOperationResult = "Added"
