@@ -122,17 +122,17 @@ Public Class Charges
                     ' With gAppendData "del" the table is cleared before writing: recreated when
                     ' tables are built from scratch, otherwise emptied of rows. Any other value
                     ' keeps the existing rows.
+                    If OpenDatabaseConnection() = False Then
+                        glog.LogEntry(gError, "Error Populating Charge Table. NO database connection.", gMyName)
+                        RaiseEvent CancelEvent()
+                        Return False
+                    End If
                     If gAppendData = "del" And gCreateTablesFromScratch Then
                         gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
                     ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
                         DeleteRecordFromDB(TableNameDB, True)
                     End If
 
-                    If OpenDatabaseConnection() = False Then
-                        glog.LogEntry(gError, "Error Populating Charge Table. NO database connection.", gMyName)
-                        RaiseEvent CancelEvent()
-                        Return False
-                    End If
 
                     ' gtotalRecord is reset to the number of charges actually parsed, so progress
                     ' counts against rows received, not the figure from the count query.
@@ -142,6 +142,9 @@ Public Class Charges
                     AppendEndQuery(TableNameDB)
                     ' True means the list reached the writers. Charges that failed individually
                     ' are only logged.
+                    If gCancel Then
+                        Return False
+                    End If
                     Return True
                 End If
             End If
@@ -191,18 +194,18 @@ Public Class Charges
             iThread = New Threading.Thread(AddressOf GetRecordsFromQb)
             iThread.Start()
 
-            If gAppendData = "del" And gCreateTablesFromScratch Then
-                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
-            ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
-                DeleteRecordFromDB(TableNameDB, True)
-            End If
-
             If OpenDatabaseConnection() = False Then
                 iThread.Abort()
                 glog.LogEntry(gError, "Error Populating Charge Table. NO database connection.", gMyName)
                 RaiseEvent CancelEvent()
                 Return False
             End If
+            If gAppendData = "del" And gCreateTablesFromScratch Then
+                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
+            ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
+                DeleteRecordFromDB(TableNameDB, True)
+            End If
+
 
             AppendStartQuery(TableNameDB)
 
@@ -251,6 +254,9 @@ Public Class Charges
 
 
             AppendEndQuery(TableNameDB)
+            If gCancel Then
+                Return False
+            End If
             Return True
 
         Catch ex As Exception
@@ -371,17 +377,17 @@ Public Class Charges
                 Return False
             End If
 
+            If OpenDatabaseConnection() = False Then
+                glog.LogEntry(gError, "Error Populating Charge Table. NO database connection.", gMyName)
+                RaiseEvent CancelEvent()
+                Return False
+            End If
             If gAppendData = "del" And gCreateTablesFromScratch Then
                 gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
             ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
                 DeleteRecordFromDB(TableNameDB, True)
             End If
 
-            If OpenDatabaseConnection() = False Then
-                glog.LogEntry(gError, "Error Populating Charge Table. NO database connection.", gMyName)
-                RaiseEvent CancelEvent()
-                Return False
-            End If
 
             AppendStartQuery(TableNameDB)
 
@@ -435,6 +441,9 @@ Public Class Charges
 
             AppendEndQuery(TableNameDB)
 
+            If gCancel Then
+                Return False
+            End If
             Return True
 
         Catch ex As Exception
@@ -511,6 +520,9 @@ Public Class Charges
                 mRefreshing = True
                 SendResponseToDatabase(chargeList)
                 mRefreshing = False
+                If gCancel Then
+                    Return False
+                End If
                 Return True
             End If
 
@@ -677,6 +689,7 @@ Public Class Charges
             TraceUpdateSave(TableNameQB)
             Return True
         Catch ex As Exception
+            If dataReaderObject IsNot Nothing AndAlso Not dataReaderObject.IsClosed Then dataReaderObject.Close()
             glog.LogEntry(gError, "Error Updating QuickBooks Charge table. " & ex.Message, gMyName)
             NewError(TableNameQB, "UpdateQB", ex.Message, "")
             Return False
@@ -790,9 +803,6 @@ Public Class Charges
                         ' The row is deleted by the TxnID read from the database and then
                         ' re-inserted from the add response, whose TxnID may differ. The delete
                         ' must run first so the old key does not remain beside the new one.
-                        DeleteTxnRecordFromDB(TableNameDB, _tempCharge.TxnID, isRecordFound)
-                        DeleteChildRecordFromDB("linkedtxnret", _tempCharge.TxnID)
-                        RaiseEvent StatusEvent("Record deleted on the database...")
                         chargeList = New List(Of Charge)
                         ' The reply is parsed as ChargeAddRs. First below throws when it holds no
                         ' ChargeRet, and the Catch at the end of the method logs that.
@@ -801,6 +811,9 @@ Public Class Charges
                         ' The parsed response has no UserData, so the value read from the database
                         ' is restored before the row is written back.
                         chargeList.First.UserData = gUserData
+                        DeleteTxnRecordFromDB(TableNameDB, _tempCharge.TxnID, isRecordFound)
+                        DeleteChildRecordFromDB("linkedtxnret", _tempCharge.TxnID)
+                        RaiseEvent StatusEvent("Record deleted on the database...")
 
                         SendResponseToDatabase(chargeList)
                         gOperationResult = "Added"
