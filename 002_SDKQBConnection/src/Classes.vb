@@ -131,6 +131,11 @@ Public Class Classes
                     ' gAppendData "del" clears the table first, either by creating it again or by
                     ' deleting this company's records. Any other value keeps the existing rows and
                     ' writes over them.
+                    If OpenDatabaseConnection() = False Then
+                        glog.LogEntry(gError, "Error Populating Class Table. NO database connection.", gMyName, False)
+                        RaiseEvent CancelEvent()
+                        Return False
+                    End If
                     If gAppendData = "del" And gCreateTablesFromScratch = True Then
                         'create table
                         gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
@@ -139,15 +144,13 @@ Public Class Classes
                         DeleteRecordFromDB(TableNameDB, True)
                     End If
                     'check if database connection still open
-                    If OpenDatabaseConnection() = False Then
-                        glog.LogEntry(gError, "Error Populating Class Table. NO database connection.", gMyName, False)
-                        RaiseEvent CancelEvent()
-                        Return False
-                    End If
                     TableCleared = (gAppendData = "del")
                     SendResponseToDatabase()
                     TableCleared = False
                     AppendEndQuery(TableNameDB)
+                    If gCancel Then
+                        Return False
+                    End If
                     Return True
                 End If
             End If
@@ -217,6 +220,9 @@ Public Class Classes
                 gRecordSent = 0
                 'Refreshing from Quickbooks does not involve create tables from scratch or append
                 SendResponseToDatabase()
+                If gCancel Then
+                    Return False
+                End If
                 Return True
             Else
                 ' Both texts below mean that nothing matched. They are logged as info rather than
@@ -331,6 +337,7 @@ Public Class Classes
             TraceUpdateSave(TableNameQB)
             Return True
         Catch ex As Exception
+            If dataReaderObject IsNot Nothing AndAlso Not dataReaderObject.IsClosed Then dataReaderObject.Close()
             glog.LogEntry(gError, "Error Updating QuickBooks Class table. " + ex.Message, gMyName, False)
             NewError(TableNameQB, "UpdateQB", ex.Message, "", Nothing)
             Return False
@@ -379,7 +386,6 @@ Public Class Classes
                         'delete record from table
                         Dim UpdatedFlag As Boolean = False
                         'because there is one record to delete, we do not need to know if DeletedFlag is true or false
-                        DeleteListRecordFromDB(TableNameDB, _tempQBClass.ListID, UpdatedFlag)
                         ' rebuild object to save the updated EdiSequence and/or TxnNumber
                         qbclassList = New List(Of QBClass)
                         'set parameter Addrs to True or ModRs to True
@@ -387,6 +393,7 @@ Public Class Classes
                         ' First throws if the AddRs holds no ClassRet; the Catch logs that under
                         ' this record.
                         qbclassList.First.UserData = gUserData
+                        DeleteListRecordFromDB(TableNameDB, _tempQBClass.ListID, UpdatedFlag)
                         'send response to database table
                         SendResponseToDatabase()
                         gOperationResult = "Added"
