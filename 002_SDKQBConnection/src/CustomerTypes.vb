@@ -124,6 +124,11 @@ Public Class CustomerTypes
                     ' With append mode "del", the table is recreated or emptied before any row is
                     ' sent. Any other mode keeps existing rows and relies on the ListID lookup to
                     ' update or insert.
+                    If Not OpenDatabaseConnection() Then
+                        glog.LogEntry(gError, "Error Populating CustomerType Table. NO database connection.", gMyName)
+                        RaiseEvent CancelEvent()
+                        Return False
+                    End If
                     If gAppendData = "del" And gCreateTablesFromScratch = True Then
                         gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
                     ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
@@ -132,11 +137,6 @@ Public Class CustomerTypes
 
                     ' The connection is opened after the table has been cleared. CreateTable is
                     ' given gConnectionString directly.
-                    If Not OpenDatabaseConnection() Then
-                        glog.LogEntry(gError, "Error Populating CustomerType Table. NO database connection.", gMyName)
-                        RaiseEvent CancelEvent()
-                        Return False
-                    End If
 
                     SendResponseToDatabase()
 
@@ -144,6 +144,9 @@ Public Class CustomerTypes
 
                     ' True is returned even if individual rows failed to write. Those failures are
                     ' reported per row through NewError.
+                    If gCancel Then
+                        Return False
+                    End If
                     Return True
                 End If
             End If
@@ -231,6 +234,9 @@ Public Class CustomerTypes
                 SendResponseToDatabase()
                 mRefreshing = False
 
+                If gCancel Then
+                    Return False
+                End If
                 Return True
             End If
 
@@ -365,6 +371,7 @@ Public Class CustomerTypes
             Return True
 
         Catch ex As Exception
+            If dataReaderObject IsNot Nothing AndAlso Not dataReaderObject.IsClosed Then dataReaderObject.Close()
             glog.LogEntry(gError, "Error Updating QuickBooks CustomerType table. " & ex.Message, gMyName)
             NewError(TableNameQB, "UpdateQB", ex.Message)
             Return False
@@ -464,7 +471,6 @@ Public Class CustomerTypes
                         ' response is written. The response may carry different field values from
                         ' QuickBooks, and writing it without removing the old row first would
                         ' leave two rows.
-                        DeleteListRecordFromDB(TableNameDB, _tempCustomerType.ListID, SendEmail)
                         customerTypeList = New List(Of CustomerType)
                         ' customerTypeList is replaced here and afterwards holds only the record
                         ' parsed from the add response. First throws if the response had no
@@ -473,6 +479,7 @@ Public Class CustomerTypes
                         ' The QuickBooks response carries no UserData, so the value saved in
                         ' gUserData by UpdateQB is put back before writing.
                         customerTypeList.First.UserData = gUserData
+                        DeleteListRecordFromDB(TableNameDB, _tempCustomerType.ListID, SendEmail)
                         SendResponseToDatabase()
                         gOperationResult = "Added"
                         ' The ListID comes from the parsed response, not from the local record.
