@@ -61,6 +61,7 @@ Partial Public Class Checks
                 Next
             End If
         Catch ex As Exception
+            If dataReaderObject IsNot Nothing AndAlso Not dataReaderObject.IsClosed Then dataReaderObject.Close()
             glog.LogEntry(gError, "Error HandlesDeletedTxnFromQB Check table. " & ex.Message, gMyName)
             NewError(TableNameQB, "HandlesDeletedTxnFromQB", ex.Message, "")
         End Try
@@ -214,6 +215,7 @@ Partial Public Class Checks
             TraceUpdateSave(TableNameQB)
             Return True
         Catch ex As Exception
+            If dataReaderObject IsNot Nothing AndAlso Not dataReaderObject.IsClosed Then dataReaderObject.Close()
             glog.LogEntry(gError, "Error Updating QuickBooks Check table. " & ex.Message, gMyName)
             NewError(TableNameQB, "UpdateQB", ex.Message, "")
             Return False
@@ -335,6 +337,13 @@ Partial Public Class Checks
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
                     If gRefreshDatabase Then
                         'Refresh record on the database
+                        checkList = New List(Of Check)
+                        WalkCheckQueryRs(checkList, gResponse, True, False)
+
+                        ' First throws if the response holds no check, and the outer Catch then
+                        ' records the error. UserData is copied across so the local value survives
+                        ' the refresh.
+                        checkList.First.UserData = gUserData
                         DeleteTxnRecordFromDB(TableNameDB, _tempCheck.TxnID)
                         DeleteChildRecordFromDB("linkedtxnret", _tempCheck.TxnID)
                         DeleteChildRecordFromDB("expenselineret", _tempCheck.TxnID)
@@ -345,13 +354,6 @@ Partial Public Class Checks
                             DeleteChildRecordFromDB("itemlineret", itemGrp.TxnLineID)
                         Next
                         RaiseEvent StatusEvent("Record deleted on the database...")
-                        checkList = New List(Of Check)
-                        WalkCheckQueryRs(checkList, gResponse, True, False)
-
-                        ' First throws if the response holds no check, and the outer Catch then
-                        ' records the error. UserData is copied across so the local value survives
-                        ' the refresh.
-                        checkList.First.UserData = gUserData
 
                         SendResponseToDatabase(checkList)
                         gOperationResult = "Added"

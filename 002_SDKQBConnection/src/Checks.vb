@@ -103,17 +103,17 @@ Partial Public Class Checks
                     AppendStartQuery(TableNameDB)
                     ' With "del", the table is either rebuilt or emptied before writing. Any other
                     ' append mode keeps the existing rows.
-                    If gAppendData = "del" And gCreateTablesFromScratch Then
-                        gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
-                    ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
-                        DeleteRecordFromDB(TableNameDB, True)
-                    End If
                     'open database connection and keep the connection open.
                     If Not OpenDatabaseConnection() Then
                         glog.LogEntry(gError, "Error Populating Check Table. NO database connection.", gMyName, False)
                         RaiseEvent CancelEvent()
                         Return False
 
+                    End If
+                    If gAppendData = "del" And gCreateTablesFromScratch Then
+                        gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
+                    ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
+                        DeleteRecordFromDB(TableNameDB, True)
                     End If
                     ' The progress total is reset to the parsed count, so progress matches what is
                     ' actually sent.
@@ -122,6 +122,9 @@ Partial Public Class Checks
 
                     SendResponseToDatabase(checkList)
                     AppendEndQuery(TableNameDB)
+                    If gCancel Then
+                        Return False
+                    End If
                     Return True
                 End If
             End If
@@ -172,12 +175,6 @@ Partial Public Class Checks
             getRecords = New Threading.Thread(AddressOf GetRecordsFromQb)
             getRecords.Start()
 
-            If gAppendData = "del" And gCreateTablesFromScratch Then
-                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
-            ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
-                DeleteRecordFromDB(TableNameDB, True)
-            End If
-
             'open database connection and keep the connection open.
             If Not OpenDatabaseConnection() Then
                 glog.LogEntry(gError, "Error Populating Check Table. NO database connection.", gMyName, False)
@@ -186,6 +183,12 @@ Partial Public Class Checks
                 Return False
 
             End If
+            If gAppendData = "del" And gCreateTablesFromScratch Then
+                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
+            ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
+                DeleteRecordFromDB(TableNameDB, True)
+            End If
+
             AppendStartQuery(TableNameDB)
 
             ' Each dequeued block reduces the count by one block size. For example, 2500 records
@@ -229,6 +232,9 @@ Partial Public Class Checks
 
             AppendEndQuery(TableNameDB)
 
+            If gCancel Then
+                Return False
+            End If
             Return True
         Catch ex As Exception
             If getRecords IsNot Nothing Then getRecords.Abort()
@@ -338,17 +344,17 @@ Partial Public Class Checks
                 Return False
             End If
 
-            If gAppendData = "del" And gCreateTablesFromScratch Then
-                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
-            ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
-                DeleteRecordFromDB(TableNameDB, True)
-            End If
             'open database connection and keep the connection open.
             If Not OpenDatabaseConnection() Then
                 glog.LogEntry(gError, "Error Populating Check Table. NO database connection.", gMyName, False)
                 RaiseEvent CancelEvent()
                 Return False
 
+            End If
+            If gAppendData = "del" And gCreateTablesFromScratch Then
+                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
+            ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
+                DeleteRecordFromDB(TableNameDB, True)
             End If
             AppendStartQuery(TableNameDB)
             SendResponseToDatabase(checkList)
@@ -392,6 +398,9 @@ Partial Public Class Checks
 
             AppendEndQuery(TableNameDB)
 
+            If gCancel Then
+                Return False
+            End If
             Return True
         Catch ex As Exception
             glog.LogEntry(gError, "Error Populating Block Check  Table. " & ex.Message, gMyName, False)
@@ -465,6 +474,9 @@ Partial Public Class Checks
                 SendResponseToDatabase(checkList)
                 mRefreshing = False
 
+                If gCancel Then
+                    Return False
+                End If
                 Return True
             Else
                 ' Both "did not find" messages mean nothing changed since the last run. They are
