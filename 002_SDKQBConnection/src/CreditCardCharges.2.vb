@@ -185,6 +185,7 @@ Partial Public Class CreditCardCharges
             End If
 
         Catch ex As Exception
+            If dataReaderObject IsNot Nothing AndAlso Not dataReaderObject.IsClosed Then dataReaderObject.Close()
             glog.LogEntry(gError, "Error Updating QuickBooks CreditCardCharge table. " & ex.Message, gMyName)
             NewError(TableNameQB, "UpdateQB", ex.Message, "")
             Return False
@@ -292,6 +293,11 @@ Partial Public Class CreditCardCharges
                             ' With refresh on, the database rows under the old TxnID are removed
                             ' and replaced by the record QuickBooks returned. That record can
                             ' carry a different TxnID.
+                            creditCardChargeList = New List(Of CreditCardCharge)
+                            WalkCreditCardChargeQueryRs(creditCardChargeList, gResponse, True, False)
+                            ' First throws on an empty list. The Catch below then logs it and the
+                            ' record is not refreshed.
+                            creditCardChargeList.First.UserData = gUserData
                             DeleteTxnRecordFromDB(TableNameDB, _tempCreditCardCharge.TxnID, False)
                             DeleteChildRecordFromDB("expenselineret", _tempCreditCardCharge.TxnID)
                             DeleteChildRecordFromDB("itemlineret", _tempCreditCardCharge.TxnID)
@@ -300,11 +306,6 @@ Partial Public Class CreditCardCharges
                                 DeleteChildRecordFromDB("itemlineret", _itemGroupLineRet.TxnLineID)
                             Next
                             RaiseEvent StatusEvent("Record deleted on the database...")
-                            creditCardChargeList = New List(Of CreditCardCharge)
-                            WalkCreditCardChargeQueryRs(creditCardChargeList, gResponse, True, False)
-                            ' First throws on an empty list. The Catch below then logs it and the
-                            ' record is not refreshed.
-                            creditCardChargeList.First.UserData = gUserData
                             SendResponseToDatabase(creditCardChargeList)
                             ' This is set after the response is stored, and the operation field is
                             ' then marked using the TxnID that QuickBooks assigned.

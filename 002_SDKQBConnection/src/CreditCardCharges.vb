@@ -82,17 +82,17 @@ Partial Public Class CreditCardCharges
 
                     AppendStartQuery(TableNameDB)
 
-                    ' With "del", the table is recreated or emptied before the connection is
-                    ' opened and rows are sent. Otherwise the rows are appended to existing data.
-                    If gAppendData = "del" And gCreateTablesFromScratch Then
-                        gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
-                    ElseIf gAppendData = "del" And Not gCreateTablesFromScratch Then
-                        DeleteRecordFromDB(TableNameDB)
-                    End If
+                    ' With "del", the table is recreated or emptied once the connection is
+                    ' open and before rows are sent. Otherwise the rows are appended to existing data.
                     If Not OpenDatabaseConnection() Then
                         glog.LogEntry(gError, "Error Populating CreditCardCharge Table. NO database connection.", gMyName)
                         RaiseEvent CancelEvent()
                         Return (False)
+                    End If
+                    If gAppendData = "del" And gCreateTablesFromScratch Then
+                        gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
+                    ElseIf gAppendData = "del" And Not gCreateTablesFromScratch Then
+                        DeleteRecordFromDB(TableNameDB)
                     End If
                     ' Progress is measured against the records actually parsed, not against the
                     ' count QuickBooks reported.
@@ -101,6 +101,9 @@ Partial Public Class CreditCardCharges
                     SendResponseToDatabase(creditCardChargeList)
 
                     AppendEndQuery(TableNameDB)
+                    If gCancel Then
+                        Return (False)
+                    End If
                     Return (True)
                 End If
             End If
@@ -146,18 +149,18 @@ Partial Public Class CreditCardCharges
             getRecordsThread = New Threading.Thread(AddressOf GetRecordsFromQb)
             getRecordsThread.Start()
 
-            If gAppendData = "del" And gCreateTablesFromScratch Then
-                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
-            ElseIf gAppendData = "del" And Not gCreateTablesFromScratch Then
-                DeleteRecordFromDB(TableNameDB)
-            End If
-
             If Not OpenDatabaseConnection() Then
                 glog.LogEntry(gError, "Error Populating CreditCardCharge Table. NO database connection.", gMyName)
                 getRecordsThread.Abort()
                 RaiseEvent CancelEvent()
                 Return (False)
             End If
+            If gAppendData = "del" And gCreateTablesFromScratch Then
+                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
+            ElseIf gAppendData = "del" And Not gCreateTablesFromScratch Then
+                DeleteRecordFromDB(TableNameDB)
+            End If
+
             AppendStartQuery(TableNameDB)
 
             ' Polls, with a short wait, until the fetch thread has queued a parsed block. It stops
@@ -204,6 +207,9 @@ Partial Public Class CreditCardCharges
             End While
 
             AppendEndQuery(TableNameDB)
+            If gCancel Then
+                Return (False)
+            End If
             Return (True)
         Catch ex As Exception
             If getRecordsThread IsNot Nothing Then
@@ -302,15 +308,15 @@ Partial Public Class CreditCardCharges
                 Return (False)
             End If
 
-            If gAppendData = "del" And gCreateTablesFromScratch Then
-                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
-            ElseIf gAppendData = "del" And Not gCreateTablesFromScratch Then
-                DeleteRecordFromDB(TableNameDB)
-            End If
             If Not OpenDatabaseConnection() Then
                 glog.LogEntry(gError, "Error Populating CreditCardCharge Table. NO database connection.", gMyName)
                 RaiseEvent CancelEvent()
                 Return (False)
+            End If
+            If gAppendData = "del" And gCreateTablesFromScratch Then
+                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
+            ElseIf gAppendData = "del" And Not gCreateTablesFromScratch Then
+                DeleteRecordFromDB(TableNameDB)
             End If
             AppendStartQuery(TableNameDB)
 
@@ -351,6 +357,9 @@ Partial Public Class CreditCardCharges
             End While
 
             AppendEndQuery(TableNameDB)
+            If gCancel Then
+                Return (False)
+            End If
             Return (True)
         Catch ex As Exception
             glog.LogEntry(gError, "Error Populating Block CreditCardCharge  Table. " + ex.Message, gMyName)
@@ -413,6 +422,9 @@ Partial Public Class CreditCardCharges
                 SendResponseToDatabase(creditCardChargeList)
                 mRefreshing = False
 
+                If gCancel Then
+                    Return (False)
+                End If
                 Return (True)
             ElseIf gStatusMessage = "A query request did not find a matching object in QuickBooks" Then
                 glog.LogEntry(gInfo, "CreditCardCharge table records haven't changed since the last populate or refresh ran to the database.", gMyName)
