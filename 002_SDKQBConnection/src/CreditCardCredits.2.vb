@@ -278,6 +278,7 @@ Partial Public Class CreditCardCredits
             Return True
 
         Catch ex As Exception
+            If dataReaderObject IsNot Nothing AndAlso Not dataReaderObject.IsClosed Then dataReaderObject.Close()
 
             Call glog.LogEntry(gError, "Error Updating QuickBooks " + TableNameQB + " table. " + ex.Message, gMyName, False)
             Call NewError(TableNameQB, "UpdateQB", ex.Message, "", Nothing)
@@ -443,6 +444,14 @@ Partial Public Class CreditCardCredits
                     ' The local row and its children are removed before the response is written
                     ' back. The refreshed row is then marked using the TxnID from the response,
                     ' not the local one.
+
+                    creditCardCreditList = New List(Of CreditCardCredit)()
+
+                    Call WalkCreditCardCreditQueryRs(creditCardCreditList, gResponse, True, False)
+
+                    ' First() throws when the response yields no record. The outer Catch then logs
+                    ' it as an add error after QuickBooks has already accepted the add.
+                    creditCardCreditList.First().UserData = gUserData
                     Call DeleteTxnRecordFromDB(TableNameDB, _tempCreditCardCredit.TxnID, _recordFound)
 
                     Call DeleteChildRecordFromDB("expenselineret", _tempCreditCardCredit.TxnID)
@@ -454,14 +463,6 @@ Partial Public Class CreditCardCredits
                     Next
 
                     RaiseEvent StatusEvent("Record deleted on the database...")
-
-                    creditCardCreditList = New List(Of CreditCardCredit)()
-
-                    Call WalkCreditCardCreditQueryRs(creditCardCreditList, gResponse, True, False)
-
-                    ' First() throws when the response yields no record. The outer Catch then logs
-                    ' it as an add error after QuickBooks has already accepted the add.
-                    creditCardCreditList.First().UserData = gUserData
 
                     Call SendResponseToDatabase(creditCardCreditList)
 

@@ -89,16 +89,16 @@ Partial Public Class CreditCardCredits
                     AppendStartQuery(TableNameDB)
                     ' With "del", the table is either recreated from scratch or emptied before any
                     ' rows are sent. Other values of gAppendData keep the existing rows.
+                    If OpenDatabaseConnection() = False Then
+                        glog.LogEntry(gError, "Error Populating CreditCardCredit Table. NO database connection.", gMyName, False)
+                        RaiseEvent CancelEvent()
+                        Return False
+                    End If
                     If (gAppendData = "del" And gCreateTablesFromScratch) Then
                         gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
                         '""call delete first
                     ElseIf (gAppendData = "del" And gCreateTablesFromScratch = False) Then
                         DeleteRecordFromDB(TableNameDB, True)
-                    End If
-                    If OpenDatabaseConnection() = False Then
-                        glog.LogEntry(gError, "Error Populating CreditCardCredit Table. NO database connection.", gMyName, False)
-                        RaiseEvent CancelEvent()
-                        Return False
                     End If
                     ' The total is reset to the parsed count so progress reflects records actually
                     ' sent.
@@ -106,6 +106,9 @@ Partial Public Class CreditCardCredits
                     gRecordSent = 0
                     SendResponseToDatabase(creditCardCreditList)
                     AppendEndQuery(TableNameDB)
+                    If gCancel Then
+                        Return False
+                    End If
                     Return True
                 End If
             End If
@@ -162,17 +165,17 @@ Partial Public Class CreditCardCredits
             populateThread = New Thread(AddressOf GetRecordsFromQb)
             populateThread.Start()
 
-            If (gAppendData = "del" And gCreateTablesFromScratch) Then
-                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
-                ''call delete first
-            ElseIf (gAppendData = "del" And gCreateTablesFromScratch = False) Then
-                DeleteRecordFromDB(TableNameDB, True)
-            End If
             If OpenDatabaseConnection() = False Then
                 glog.LogEntry(gError, "Error Populating CreditCardCredit Table. NO database connection.", gMyName, False)
                 populateThread.Abort()
                 RaiseEvent CancelEvent()
                 Return False
+            End If
+            If (gAppendData = "del" And gCreateTablesFromScratch) Then
+                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
+                ''call delete first
+            ElseIf (gAppendData = "del" And gCreateTablesFromScratch = False) Then
+                DeleteRecordFromDB(TableNameDB, True)
             End If
             AppendStartQuery(TableNameDB)
 
@@ -215,6 +218,9 @@ Partial Public Class CreditCardCredits
 
             AppendEndQuery(TableNameDB)
 
+            If gCancel Then
+                Return False
+            End If
             Return True
         Catch ex As Exception
             If populateThread IsNot Nothing Then populateThread.Abort()
@@ -315,16 +321,16 @@ Partial Public Class CreditCardCredits
                 Return False
             End If
 
+            If OpenDatabaseConnection() = False Then
+                glog.LogEntry(gError, "Error Populating CreditCardCredit Table. NO database connection.", gMyName, False)
+                RaiseEvent CancelEvent()
+                Return False
+            End If
             If (gAppendData = "del" And gCreateTablesFromScratch) Then
                 gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
                 ''call delete first
             ElseIf (gAppendData = "del" And gCreateTablesFromScratch = False) Then
                 DeleteRecordFromDB(TableNameDB, True)
-            End If
-            If OpenDatabaseConnection() = False Then
-                glog.LogEntry(gError, "Error Populating CreditCardCredit Table. NO database connection.", gMyName, False)
-                RaiseEvent CancelEvent()
-                Return False
             End If
 
             AppendStartQuery(TableNameDB)
@@ -367,6 +373,9 @@ Partial Public Class CreditCardCredits
 
             AppendEndQuery(TableNameDB)
 
+            If gCancel Then
+                Return False
+            End If
             Return True
         Catch ex As Exception
             glog.LogEntry(gError, "Error Populating Block CreditCardCredit  Table. " + ex.Message, gMyName, False)
@@ -428,6 +437,9 @@ Partial Public Class CreditCardCredits
                 mRefreshing = True
                 SendResponseToDatabase(creditCardCreditList)
                 mRefreshing = False
+                If gCancel Then
+                    Return False
+                End If
                 Return True
 
             Else
