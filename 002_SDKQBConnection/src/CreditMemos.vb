@@ -92,15 +92,15 @@ Partial Public Class CreditMemos
           AppendStartQuery(TableNameDB)
           ' In "del" mode the table is either rebuilt or emptied before any insert. Other modes
           ' append to the existing rows.
-          If gAppendData = "del" And gCreateTablesFromScratch Then
-            gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
-          ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
-            DeleteRecordFromDB(TableNameDB, True)
-          End If
           If Not OpenDatabaseConnection() Then
             glog.LogEntry(gError, "Error Populating " & TableNameQB & " Table. NO database connection.", gMyName, False)
             RaiseEvent CancelEvent()
             Return False
+          End If
+          If gAppendData = "del" And gCreateTablesFromScratch Then
+            gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
+          ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
+            DeleteRecordFromDB(TableNameDB, True)
           End If
 
           ' Progress is measured against the parsed count, not the count QuickBooks reported.
@@ -108,6 +108,9 @@ Partial Public Class CreditMemos
           gRecordSent = 0
           SendResponseToDatabase(creditMemoList)
           AppendEndQuery(TableNameDB)
+          If gCancel Then
+              Return False
+          End If
           Return True
         End If
       End If
@@ -156,16 +159,16 @@ Partial Public Class CreditMemos
       ' overlaps the database preparation.
       qbThread = New System.Threading.Thread(AddressOf GetRecordsFromQb)
       qbThread.Start()
-      If gAppendData = "del" And gCreateTablesFromScratch Then
-        gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
-      ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
-        DeleteRecordFromDB(TableNameDB, True)
-      End If
       If Not OpenDatabaseConnection() Then
         qbThread.Abort()
         glog.LogEntry(gError, "Error Populating " & TableNameQB & " Table. NO database connection.", gMyName, False)
         RaiseEvent CancelEvent()
         Return False
+      End If
+      If gAppendData = "del" And gCreateTablesFromScratch Then
+        gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
+      ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
+        DeleteRecordFromDB(TableNameDB, True)
       End If
       AppendStartQuery(TableNameDB)
 
@@ -205,6 +208,9 @@ Partial Public Class CreditMemos
       End While
 
       AppendEndQuery(TableNameDB)
+      If gCancel Then
+          Return False
+      End If
       Return True
 
     Catch ex As Exception
@@ -288,15 +294,15 @@ Partial Public Class CreditMemos
       RaiseEvent StatusEvent("Sending records to database")
       If gCancel Then  RaiseEvent CancelEvent() : Return False
 
-      If gAppendData = "del" And gCreateTablesFromScratch Then
-        gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
-      ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
-        DeleteRecordFromDB(TableNameDB, True)
-      End If
       If Not OpenDatabaseConnection() Then
         glog.LogEntry(gError, "Error Populating " & TableNameQB & " Table. NO database connection.", gMyName, False)
         RaiseEvent CancelEvent()
         Return False
+      End If
+      If gAppendData = "del" And gCreateTablesFromScratch Then
+        gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
+      ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
+        DeleteRecordFromDB(TableNameDB, True)
       End If
       AppendStartQuery(TableNameDB)
       SendResponseToDatabase(creditMemoList)
@@ -329,6 +335,9 @@ Partial Public Class CreditMemos
       End While
 
       AppendEndQuery(TableNameDB)
+      If gCancel Then
+          Return False
+      End If
       Return True
     Catch ex As Exception
       glog.LogEntry(gError, "Error Populating Block " & TableNameQB & "  Table. " & ex.Message, gMyName, False)
@@ -377,6 +386,9 @@ Partial Public Class CreditMemos
         mRefreshing = True
         SendResponseToDatabase(creditMemoList)
         mRefreshing = False
+        If gCancel Then
+            Return False
+        End If
         Return True
       Else
         ' No changes since the last run. It is logged as information, and the refresh still
