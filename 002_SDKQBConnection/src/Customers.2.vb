@@ -47,13 +47,13 @@ Partial Public Class Customers
             With gXmlBuilder
                 .NewClear()
                 .OpenAggregateOnly("CustomerQueryRq", "", "", "")
+                ' Zero or a negative value omits MaxReturned, so no limit is sent from this
+                ' side.
+                If MaxReturned > 0 Then .CreateElement("MaxReturned", CStr(MaxReturned))
                 ' The date passes through its culture-dependent ToString text before
                 ' QBFormatDate turns it into request format.
                 .CreateElement("FromModifiedDate", .QBFormatDate(FromModifiedDate.ToString))
                 .CreateElement("ToModifiedDate", .QBFormatDate(ToModifiedDate.ToString))
-                ' Zero or a negative value omits MaxReturned, so no limit is sent from this
-                ' side.
-                If MaxReturned > 0 Then .CreateElement("MaxReturned", CStr(MaxReturned))
                 ' Nothing for an enum parameter is its zero value, so the balance filter is
                 ' sent only when BalanceFilter is non-zero and Balance is non-empty. And
                 ' evaluates both sides.
@@ -140,13 +140,13 @@ Partial Public Class Customers
             With gXmlBuilder
                 .NewClear()
                 .OpenAggregateOnly("CustomerQueryRq", "", "", "")
+                If MaxReturned > 0 Then .CreateElement("MaxReturned", CStr(MaxReturned))
                 .OpenAggregateOnly("NameFilter", "", "", "")
                 ' The enum code is mapped to its request tag text through gEnum, not written
                 ' as the raw number.
                 .CreateElement("MatchCriterion", gEnum.GetQBEnumByEnumType(EnumType.qbMatchCriterion).GetEnumXMLtagByCode(MatchCriterion))
                 .CreateElement("Name", Name)
                 .EndAggregate("NameFilter")
-                If MaxReturned > 0 Then .CreateElement("MaxReturned", CStr(MaxReturned))
                 If BalanceFilter <> Nothing And Balance <> "" Then
                     .OpenAggregateOnly("TotalBalanceFilter", "", "", "")
                     .CreateElement("Operator", gEnum.GetQBEnumByEnumType(EnumType.qbOperator).GetEnumXMLtagByCode(BalanceFilter))
@@ -218,11 +218,11 @@ Partial Public Class Customers
             With gXmlBuilder
                 .NewClear()
                 .OpenAggregateOnly("CustomerQueryRq", "", "", "")
+                If MaxReturned > 0 Then .CreateElement("MaxReturned", CStr(MaxReturned))
                 .OpenAggregateOnly("NameRangeFilter", "", "", "")
                 .CreateElement("FromName", FromName)
                 .CreateElement("ToName", ToName)
                 .EndAggregate("NameRangeFilter")
-                If MaxReturned > 0 Then .CreateElement("MaxReturned", CStr(MaxReturned))
                 If BalanceFilter <> Nothing And Balance <> "" Then
                     .OpenAggregateOnly("TotalBalanceFilter", "", "", "")
                     .CreateElement("Operator", gEnum.GetQBEnumByEnumType(EnumType.qbOperator).GetEnumXMLtagByCode(BalanceFilter))

@@ -162,8 +162,8 @@ Partial Public Class Customers
 
     End Function
     ''' <summary>
-    ''' Returns True only when the delete reports status code "0". Only the no-connection path and
-    ''' an exception set errorMsg, and the other failures raise ErrorEvent instead.
+    ''' Returns True only when the delete reports status code "0". Every failure sets errorMsg and
+    ''' raises ErrorEvent.
     ''' </summary>
     Public Function DeleteCustomerFromQuickBooksByListID(ByVal ListID As String, Optional ByRef errorMsg As String = "") As Boolean
         Try
@@ -178,13 +178,15 @@ Partial Public Class Customers
             gError = ""
             DeleteListRecordFromQB(ListID, TableNameQB)
             If gError <> "" Then
+                errorMsg = "Error: " & gError & ". StatusMessage: " & gStatusMessage
                 RaiseEvent ErrorEvent("Customer table: Error: " & gError & ". StatusMessage: " & gStatusMessage)
                 Return False
             End If
 
             ' A QuickBooks-side error fails the delete even when gError is empty.
             If gResponseQBError <> "" Then
-                RaiseEvent ErrorEvent("Customer table: Error: " & gError & ". StatusMessage: " & gStatusMessage)
+                errorMsg = "Error: " & gResponseQBError & ". StatusMessage: " & gStatusMessage
+                RaiseEvent ErrorEvent("Customer table: Error: " & gResponseQBError & ". StatusMessage: " & gStatusMessage)
                 Return False
             End If
 
@@ -192,6 +194,7 @@ Partial Public Class Customers
                 RaiseEvent StatusEvent("Record deleted." & "ListID: " & ListID)
                 Return True
             Else
+                errorMsg = "Error: " & gError & ". StatusMessage: " & gStatusMessage
                 RaiseEvent ErrorEvent("Customer table: Error: " & gError & ". StatusMessage: " & gStatusMessage)
                 Return False
             End If

@@ -195,9 +195,9 @@ Partial Public Class Customers
                     If LCase(aCustomer.Operation) = "update" Then
                         UpdateRecords(aCustomer, _requestID)
                     End If
-                    ' An empty response means nothing was sent, for example after a failed
-                    ' validation, and counts as failure.
-                    If gResponse = "" Or gResponseQBError <> "" Or gStatusCode <> "0" Then
+                    ' An empty response with no error means nothing was sent, for example after a
+                    ' failed validation, whose error is already recorded.
+                    If gResponseQBError <> "" Or (gResponse <> "" And gStatusCode <> "0") Then
                         NewError(TableNameQB, "UpdateQuickBooks", gResponseQBError, aCustomer.ListID, errorList)
                         _requestID += 1
                         Continue For

@@ -295,6 +295,11 @@ Partial Public Class Customers
                         AppendStartQuery(TableNameDB)
                         ' Both tables are reset together because ship-to addresses are stored in
                         ' their own table.
+                        If Not OpenDatabaseConnection() Then
+                            glog.LogEntry(gError, "Error Populating Customer Table. NO database connection.", gMyName)
+                            RaiseEvent CancelEvent()
+                            Return False
+                        End If
                         If gAppendData = "del" And gCreateTablesFromScratch Then
                             gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
                             gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, "shiptoaddressret", gConnectionString)
@@ -302,17 +307,15 @@ Partial Public Class Customers
                             DeleteRecordFromDB(TableNameDB, True)
                             DeleteRecordFromDB("shiptoaddressret", True)
                         End If
-                        If Not OpenDatabaseConnection() Then
-                            glog.LogEntry(gError, "Error Populating Customer Table. NO database connection.", gMyName)
-                            RaiseEvent CancelEvent()
-                            Return False
-                        End If
                         ' The total is reset to the records actually parsed, so progress is
                         ' measured against them rather than against the earlier count.
                         gtotalRecord = customerList.Count
                         gRecordSent = 0
                         SendResponseToDatabase(customerList)
                         AppendEndQuery(TableNameDB)
+                        If gCancel Then
+                            Return False
+                        End If
                         Return True
                     End If
                 End If
@@ -364,17 +367,17 @@ Partial Public Class Customers
                 RaiseEvent CancelEvent()
                 Return False
             End If
+            If Not OpenDatabaseConnection() Then
+                glog.LogEntry(gError, "Error Populating Customer Table. NO database connection.", gMyName)
+                RaiseEvent CancelEvent()
+                Return False
+            End If
             If gAppendData = "del" And gCreateTablesFromScratch Then
                 gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
                 gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, "shiptoaddressret", gConnectionString)
             ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
                 DeleteRecordFromDB(TableNameDB, True)
                 DeleteRecordFromDB("shiptoaddressret", True)
-            End If
-            If Not OpenDatabaseConnection() Then
-                glog.LogEntry(gError, "Error Populating Customer Table. NO database connection.", gMyName)
-                RaiseEvent CancelEvent()
-                Return False
             End If
             AppendStartQuery(TableNameDB)
             SendResponseToDatabase(customerList)
@@ -413,6 +416,9 @@ Partial Public Class Customers
                 TracePopulateSave(TableNameQB, mRecordCount.ToString)
             End While
             AppendEndQuery(TableNameDB)
+            If gCancel Then
+                Return False
+            End If
             Return True
         Catch ex As Exception
             glog.LogEntry(gError, "Error Populating Block Customer " + " Table. " + ex.Message, gMyName)

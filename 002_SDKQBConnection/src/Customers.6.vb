@@ -33,18 +33,18 @@ Partial Public Class Customers
             mThreadQuerier.Start()
             ' With "del", the customer and ship-to address tables are either recreated or emptied
             ' before any rows are written.
+            If OpenDatabaseConnection() = False Then
+                glog.LogEntry(gError, "Error Populating Customer Table. NO database connection.", gMyName, False)
+                mThreadQuerier.Abort()
+                RaiseEvent CancelEvent()
+                Return False
+            End If
             If gAppendData = "del" And gCreateTablesFromScratch Then
                 gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)     'creating table in db
                 gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, "shiptoaddressret", gConnectionString)
             ElseIf gAppendData = "del" And Not gCreateTablesFromScratch Then
                 DeleteRecordFromDB(TableNameDB, True)     'delete the database
                 DeleteRecordFromDB("shiptoaddressret", True)
-            End If
-            If OpenDatabaseConnection() = False Then
-                glog.LogEntry(gError, "Error Populating Customer Table. NO database connection.", gMyName, False)
-                mThreadQuerier.Abort()
-                RaiseEvent CancelEvent()
-                Return False
             End If
             AppendStartQuery(TableNameDB)
             ' Polls the parsed queue, waiting briefly while it is empty. Leaving the loop needs a
@@ -88,6 +88,9 @@ Partial Public Class Customers
             Loop
 
             AppendEndQuery(TableNameDB)
+            If gCancel Then
+                Return False
+            End If
             Return True
         Catch ex As Exception
             If mThreadQuerier IsNot Nothing Then mThreadQuerier.Abort()
@@ -201,6 +204,9 @@ Partial Public Class Customers
                 mRefreshing = True
                 SendResponseToDatabase(customerList)
                 mRefreshing = False
+                If gCancel Then
+                    Return False
+                End If
                 Return True
             End If
 
@@ -276,6 +282,7 @@ Partial Public Class Customers
                 Next
             End If
         Catch ex As Exception
+            If dataReaderObject IsNot Nothing AndAlso Not dataReaderObject.IsClosed Then dataReaderObject.Close()
             glog.LogEntry(gError, "Error HandlesDeletedListFromQB Customer table. " & ex.Message, gMyName, False)
             NewError(TableNameQB, "HandlesDeletedListFromQB", ex.Message, "", Nothing)
         End Try
@@ -435,6 +442,7 @@ Partial Public Class Customers
             TraceUpdateSave(TableNameQB)
             Return True
         Catch ex As Exception
+            If dataReaderObject IsNot Nothing AndAlso Not dataReaderObject.IsClosed Then dataReaderObject.Close()
             glog.LogEntry(gError, "Error Updating QuickBooks Customer table. " & ex.Message, gMyName, False)
             NewError(TableNameQB, "UpdateQB", ex.Message, "", Nothing)
             Return False

@@ -149,28 +149,6 @@ Partial Public Class Customers
                     ' warning severity counts as success.
                     GlobalVariable.gRecordAdded += 1
                     RaiseEvent RecordEvent(GlobalVariable.gRecordAdded, GlobalVariable.gRecordAddCount)
-                    'Check if higher functions checked the refresh checkbox
-                    If GlobalVariable.gRefreshDatabase = True Then
-                        'delete existing record from the database
-                        Call DeleteChildRecordFromDB("additionalcontactret", _tempCustomer.ListID)
-
-                        ' Same rule as in DeleteRecords: each contact's additional contacts are
-                        ' cleared under that contact's ListID.
-                        For Each item In _tempCustomer.contactsRetList
-                            Call DeleteChildRecordFromDB("additionalcontactret", item.ListID)
-                        Next
-
-                        Call DeleteChildRecordFromDB("contactsret", _tempCustomer.ListID)
-                        Call DeleteChildRecordFromDB("additionalnotesret", _tempCustomer.ListID)
-                        Call DeleteChildRecordFromDB("shiptoaddressret", _tempCustomer.ListID)
-
-                        ' The database rows are removed under the database ListID before the add
-                        ' response is read. The refresh further down inserts the customer again
-                        ' under the ListID QuickBooks returned, so with the refresh flag on, a
-                        ' failed refresh leaves no database row for this customer.
-                        Call DeleteListRecordFromDB(TableNameDB, _tempCustomer.ListID, False)
-                        RaiseEvent StatusEvent("Record deleted on the database...")
-                    End If
                     'Save the Response fields into the class record
                     customerList = New List(Of Customer)
                     Call WalkCustomerQueryRs(customerList, gResponse, True, False)
@@ -261,6 +239,24 @@ Partial Public Class Customers
                             Call WalkCustomerQueryRs(customerList, gResponse, False, False)
                             ' The refreshed record is written with gUserData as its UserData.
                             customerList.First.UserData = gUserData
+                            'delete existing record from the database
+                            Call DeleteChildRecordFromDB("additionalcontactret", _tempCustomer.ListID)
+
+                            ' Same rule as in DeleteRecords: each contact's additional contacts are
+                            ' cleared under that contact's ListID.
+                            For Each item In _tempCustomer.contactsRetList
+                                Call DeleteChildRecordFromDB("additionalcontactret", item.ListID)
+                            Next
+
+                            Call DeleteChildRecordFromDB("contactsret", _tempCustomer.ListID)
+                            Call DeleteChildRecordFromDB("additionalnotesret", _tempCustomer.ListID)
+                            Call DeleteChildRecordFromDB("shiptoaddressret", _tempCustomer.ListID)
+
+                            ' The database rows are removed under the database ListID only once the
+                            ' refresh has returned the customer, which is then inserted again under
+                            ' the ListID QuickBooks returned.
+                            Call DeleteListRecordFromDB(TableNameDB, _tempCustomer.ListID, False)
+                            RaiseEvent StatusEvent("Record deleted on the database...")
                             'send to database
                             Call SendResponseToDatabase(customerList)
                             ' gOperationResult becomes "Added" only after a successful refresh.
@@ -282,6 +278,9 @@ Partial Public Class Customers
                             glog.LogEntry(gError, "Error Populating  Customer   Table. " & gStatusMessage, gMyName, False)
                             'Add error
                             Call NewError(TableNameQB, "Populating", gStatusMessage, gIDKEYUpdating, Nothing)
+                            ' The customer is in QuickBooks now; the row kept under the local ListID is
+                            ' marked so that it is not added again.
+                            SetOperationFieldListID(TableNameDB, _tempCustomer.ListID)
                         End If
 
                     Else

@@ -170,8 +170,8 @@ Partial Public Class Customers
             With gXmlBuilder
                 .NewClear()
                 .OpenAggregateOnly("CustomerQueryRq")
-                .CreateElement("ActiveStatus", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbActiveStatus).GetEnumXMLtagByCode(ActiveStatus))
                 If MaxReturned > 0 Then .CreateElement("MaxReturned", MaxReturned)
+                .CreateElement("ActiveStatus", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbActiveStatus).GetEnumXMLtagByCode(ActiveStatus))
                 ' The filter is written only when the operator is not zero and Balance is
                 ' non-empty. Decimal.Parse uses the current culture and throws on text such as
                 ' "abc", which lands in the Catch and returns an empty list.
