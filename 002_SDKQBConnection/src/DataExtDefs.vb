@@ -217,6 +217,9 @@ Public Class DataExtDefs
 
                     SendResponseToDatabase()
 
+                    If gCancel Then
+                        Return False
+                    End If
                     Return True
                 End If
             End If
@@ -325,6 +328,7 @@ Public Class DataExtDefs
             Return True
 
         Catch ex As Exception
+            If dataReaderObject IsNot Nothing AndAlso Not dataReaderObject.IsClosed Then dataReaderObject.Close()
             glog.LogEntry(gError, "Error Updating QuickBooks DataExtDef table. " & ex.Message, gMyName)
             NewError(TableNameQB, "UpdateQB", ex.Message)
 
@@ -487,8 +491,8 @@ Public Class DataExtDefs
 
 #Region "Private Populate/Refresh Sub"
     ''' <summary>
-    ''' SQL Server and LocalDB share one path. Any other DbType writes nothing. Errors here are only
-    ''' logged, not passed to NewError.
+    ''' SQL Server and LocalDB share one path. Any other DbType writes nothing. Errors here are
+    ''' logged and passed to NewError.
     ''' </summary>
     Private Sub SendResponseToDatabase() 'Common routine that most QB tables will use.
         Try
@@ -506,6 +510,7 @@ Public Class DataExtDefs
             End Select
         Catch ex As Exception
             glog.LogEntry(gError, "Error Sending DataExtDef Response to database. " & ex.Message, gMyName)
+            NewError(TableNameQB, "SendResponseToDatabase", ex.Message, "")
         End Try
     End Sub
     ''' <summary>
