@@ -29,12 +29,14 @@ Partial Public Class Employees
             gError = "" 'Reset error first
             Call DeleteListRecordFromQB(ListID, TableNameQB)
             If gError <> "" Then
+                errorMsg = "Error: " & gError & ". StatusMessage: " & gStatusMessage
                 RaiseEvent ErrorEvent("Employee table: Error: " & gError & ". StatusMessage: " & gStatusMessage)
                 Return False
             End If
             ' An error carried in the response fails the delete even when gError is empty.
             If gResponseQBError <> "" Then
-                RaiseEvent ErrorEvent("Employee table: Error: " & gError & ". StatusMessage: " & gStatusMessage)
+                errorMsg = "Error: " & gResponseQBError & ". StatusMessage: " & gStatusMessage
+                RaiseEvent ErrorEvent("Employee table: Error: " & gResponseQBError & ". StatusMessage: " & gStatusMessage)
                 Return False
             End If
 
@@ -44,11 +46,13 @@ Partial Public Class Employees
                 RaiseEvent StatusEvent("Record deleted.ListID: " & ListID)
                 Return True
             Else
+                errorMsg = "Error: " & gError & ". StatusMessage: " & gStatusMessage
                 RaiseEvent ErrorEvent("Employee table: Error: " & gError & ". StatusMessage: " & gStatusMessage)
                 Return False
             End If
         Catch ex As Exception
-            ' An exception returns False without raising ErrorEvent and without setting errorMsg.
+            errorMsg = "Employee table. ErrorExceptionMessage: " & ex.Message
+            RaiseEvent ErrorEvent("Employee table. ErrorExceptionMessage: " & ex.Message)
             Return False
         End Try
     End Function
@@ -324,7 +328,7 @@ Partial Public Class Employees
                     ' Operation is compared case-insensitively. A delete is not checked for
                     ' success and its record is not added to the returned list. Any operation
                     ' other than add, update or delete sends nothing. gResponse then stays empty,
-                    ' and the check below records an error.
+                    ' and the check below skips the employee.
                     If LCase(employee.Operation) = "delete" Then
                         DeleteListRecordFromQB(employee.ListID, TableNameQB)
                         reference += 1
@@ -342,7 +346,7 @@ Partial Public Class Employees
                     If gResponse = "" _
                     Or gResponseQBError <> "" _
                     Or gStatusCode <> "0" Then
-                        NewError(TableNameQB, "UpdateQuickBooks", gResponseQBError, employee.ListID, errorList)
+                        If gResponse <> "" Or gResponseQBError <> "" Then NewError(TableNameQB, "UpdateQuickBooks", gResponseQBError, employee.ListID, errorList)
                         reference += 1
                         Continue For
                     End If

@@ -164,6 +164,11 @@ Partial Public Class Employees
                     End If
                     gtotalRecord = employeeList.Count
                     gRecordSent = 0
+                    If Not OpenDatabaseConnection() Then
+                        glog.LogEntry(gError, "Error Populating Employee Table. NO database connection.", gMyName, False)
+                        RaiseEvent CancelEvent()
+                        Return False
+                    End If
                     AppendStartQuery(TableNameDB)
                     ' With "del", the table is recreated when building from scratch, or else its
                     ' rows are deleted. Any other value appends to the existing rows.
@@ -172,19 +177,13 @@ Partial Public Class Employees
                     ElseIf gAppendData = "del" And Not gCreateTablesFromScratch Then
                         DeleteRecordFromDB(TableNameDB, True)
                     End If
-                    ' The table may already have been cleared at this point, so a failed
-                    ' connection leaves it empty until the next populate.
-                    If Not OpenDatabaseConnection() Then
-                        glog.LogEntry(gError, "Error Populating Employee Table. NO database connection.", gMyName, False)
-                        RaiseEvent CancelEvent()
-                        Return False
-                    End If
                     ' Counters are reset again after the table work above, just before the records
                     ' are sent.
                     gtotalRecord = employeeList.Count
                     gRecordSent = 0
                     SendResponseToDatabase(employeeList)
                     AppendEndQuery(TableNameDB)
+                    If gCancel Then Return False
                     Return True
                 End If
             End If
@@ -248,6 +247,7 @@ Partial Public Class Employees
                 mRefreshing = True
                 SendResponseToDatabase(employeeList)
                 mRefreshing = False
+                If gCancel Then Return False
                 Return True
             End If
             ' Both forms of the no-match message mean nothing changed, so they are logged as info
@@ -420,6 +420,7 @@ Partial Public Class Employees
             TraceUpdateSave(TableNameQB)
             Return True
         Catch ex As Exception
+            If dataReaderObject IsNot Nothing AndAlso Not dataReaderObject.IsClosed Then dataReaderObject.Close()
             glog.LogEntry(gError, "Error Updating QuickBooks Employee table. " & ex.Message, gMyName, False)
             NewError(TableNameQB, "UpdateQB", ex.Message, "", Nothing)
             Return False
