@@ -397,6 +397,7 @@ Partial Public Class Estimates
             DeleteTxnRecordFromQB(TxnID, TableNameQB)
 
             If gError <> "" Then
+                errorMsg = "Error: " & gError & ". StatusMessage: " & gStatusMessage
                 RaiseEvent ErrorEvent("Estimate table: Error: " & gError & ". StatusMessage: " & gStatusMessage)
                 Return False
             End If
@@ -404,7 +405,8 @@ Partial Public Class Estimates
             ' A QuickBooks error reported in the response fails the delete even when gError is
             ' empty.
             If gResponseQBError <> "" Then
-                RaiseEvent ErrorEvent("Estimate table: Error: " & gError & ". StatusMessage: " & gStatusMessage)
+                errorMsg = "Error: " & gResponseQBError & ". StatusMessage: " & gStatusMessage
+                RaiseEvent ErrorEvent("Estimate table: Error: " & gResponseQBError & ". StatusMessage: " & gStatusMessage)
                 Return False
             End If
 
@@ -415,10 +417,12 @@ Partial Public Class Estimates
                 Return True
             End If
 
+            errorMsg = "Error: " & gError & ". StatusMessage: " & gStatusMessage
             RaiseEvent ErrorEvent("Estimate table: Error: " & gError & ". StatusMessage: " & gStatusMessage)
             Return False
 
         Catch ex As Exception
+            errorMsg = "Estimate table. ErrorExceptionMessage: " & ex.Message
             RaiseEvent ErrorEvent("Estimate table. ErrorExceptionMessage: " & ex.Message)
             Return False
         End Try

@@ -257,7 +257,7 @@ Partial Public Class Estimates
                     ' (including an XML build error), or a nonzero status code. Each is recorded
                     ' against the input TxnID and processing moves to the next record.
                     If gResponse = "" Or gResponseQBError <> "" Or gStatusCode <> "0" Then
-                        NewError(TableNameQB, "UpdateQuickBooks", gResponseQBError, tempEstimate.TxnID, errorList)
+                        If gResponse <> "" Or gResponseQBError <> "" Then NewError(TableNameQB, "UpdateQuickBooks", gResponseQBError, tempEstimate.TxnID, errorList)
                         index = index + 1
                         Continue For
                     End If

@@ -124,6 +124,11 @@ Partial Public Class Estimates
                         RaiseEvent CancelEvent()
                         Return False
                     End If
+                    If Not (OpenDatabaseConnection()) Then
+                        glog.LogEntry(gError, "Error Populating Estimate Table. NO database connection.", gMyName, False)
+                        RaiseEvent CancelEvent()
+                        Return False
+                    End If
                     AppendStartQuery(TableNameDB)
                     ' Table clearing in "del" mode happens only after QuickBooks answered with
                     ' status 0, so a failed query leaves existing rows in place.
@@ -132,17 +137,13 @@ Partial Public Class Estimates
                     ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
                         DeleteRecordFromDB(TableNameDB, True)
                     End If
-                    If Not (OpenDatabaseConnection()) Then
-                        glog.LogEntry(gError, "Error Populating Estimate Table. NO database connection.", gMyName, False)
-                        RaiseEvent CancelEvent()
-                        Return False
-                    End If
                     ' The total is reset to the parsed count, so progress based on gRecordSent
                     ' matches what is actually sent.
                     gtotalRecord = estimateList.Count
                     gRecordSent = 0
                     SendResponseToDatabase(estimateList)
                     AppendEndQuery(TableNameDB)
+                    If gCancel Then Return False
                     Return True
                 End If
             End If
@@ -187,17 +188,21 @@ Partial Public Class Estimates
             End If
             recordsReaFromQbThread = New Thread(AddressOf GetRecordsFromQb)
             recordsReaFromQbThread.Start()
-            ' The table is cleared while the reader thread is already querying QuickBooks.
-            If gAppendData = "del" And gCreateTablesFromScratch = True Then
-                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
-            ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
-                DeleteRecordFromDB(TableNameDB, True)
-            End If
+            ' The table is cleared only once the reader has parsed its first block.
+            Do While mEstimateParsedQueue.Count = 0 AndAlso recordsReaFromQbThread.IsAlive
+                Thread.Sleep(10)
+            Loop
+            If mEstimateParsedQueue.Count = 0 Then Return False
             If Not (OpenDatabaseConnection()) Then
                 recordsReaFromQbThread.Abort()
                 glog.LogEntry(gError, "Error Populating Estimate Table. NO database connection.", gMyName, False)
                 RaiseEvent CancelEvent()
                 Return False
+            End If
+            If gAppendData = "del" And gCreateTablesFromScratch = True Then
+                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
+            ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
+                DeleteRecordFromDB(TableNameDB, True)
             End If
             AppendStartQuery(TableNameDB)
             Do
@@ -240,6 +245,7 @@ Partial Public Class Estimates
                 End If
             Loop
             AppendEndQuery(TableNameDB)
+            If gCancel Then Return False
             Return True
         Catch ex As Exception
             If recordsReaFromQbThread IsNot Nothing Then
@@ -343,17 +349,23 @@ Partial Public Class Estimates
                 Return False
             End If
 
+            ' The table is cleared only once the first reply is known good.
+            If gResponse <> "" Then GetAttributes(TableNameQB)
+            If gResponse = "" Or gStatusCode <> "0" Then
+                glog.LogEntry(gError, "Error Populating Block " & TableNameQB & " Table. " & gStatusMessage, gMyName, False)
+                Return False
+            End If
+            If Not (OpenDatabaseConnection()) Then
+                glog.LogEntry(gError, "Error Populating Estimate Table. NO database connection.", gMyName, False)
+                RaiseEvent CancelEvent()
+                Return False
+            End If
             If gAppendData = "del" And gCreateTablesFromScratch = True Then
                 gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
             ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
                 DeleteRecordFromDB(TableNameDB, True)
             End If
 
-            If Not (OpenDatabaseConnection()) Then
-                glog.LogEntry(gError, "Error Populating Estimate Table. NO database connection.", gMyName, False)
-                RaiseEvent CancelEvent()
-                Return False
-            End If
             AppendStartQuery(TableNameDB)
             SendResponseToDatabase(estimateList)
             ' The total is recomputed from the iterator counts of the first response, replacing
@@ -390,6 +402,7 @@ Partial Public Class Estimates
             End While
 
             AppendEndQuery(TableNameDB)
+            If gCancel Then Return False
             Return True
 
 
@@ -458,6 +471,7 @@ Partial Public Class Estimates
                 mRefreshing = True
                 SendResponseToDatabase(estimateList)
                 mRefreshing = False
+                If gCancel Then Return False
                 Return True
             End If
 
