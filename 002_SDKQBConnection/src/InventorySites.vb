@@ -102,6 +102,11 @@ Public Class InventorySites
                 ' gtotalRecord is the denominator for RecordEvent during the database write.
                 gtotalRecord = inventorySiteList.Count
                 gRecordSent = 0
+                If Not OpenDatabaseConnection() Then
+                    glog.LogEntry(gError, "Error Populating InventorySite Table. NO database connection.", gMyName, False)
+                    RaiseEvent CancelEvent()
+                    Return False
+                End If
                 'Add Query to gQuery String
                 AppendStartQuery(TableNameDB)
                 ' Clear all records before insert
@@ -113,18 +118,12 @@ Public Class InventorySites
                 ElseIf (gAppendData = "del") And Not gCreateTablesFromScratch Then
                     DeleteRecordFromDB(TableNameDB, True)
                 End If
-                ' The table has already been cleared or recreated when the connection opens. A
-                ' failed open leaves it that way, with nothing written.
-                If Not OpenDatabaseConnection() Then
-                    glog.LogEntry(gError, "Error Populating InventorySite Table. NO database connection.", gMyName, False)
-                    RaiseEvent CancelEvent()
-                    Return False
-                End If
                 ' SendResponseToDatabase logs its own failures and returns nothing, so True
                 ' follows even when rows failed.
                 SendResponseToDatabase()
                 ' Only this path reaches AppendEndQuery. The no-connection return above skips it.
                 AppendEndQuery(TableNameDB)
+                If gCancel Then Return False
                 Return True
             Else
                 ' This is an exact string comparison with QuickBooks' message, so any other
@@ -203,6 +202,7 @@ Public Class InventorySites
                 mRefreshing = True
                 SendResponseToDatabase()
                 mRefreshing = False
+                If gCancel Then Return False
                 Return True
             Else
                 ' Here this message means no site changed since the last populate or refresh, so
@@ -352,6 +352,7 @@ Public Class InventorySites
             TraceUpdateSave(TableNameQB)
             Return True
         Catch ex As Exception
+            If dataReaderObject IsNot Nothing AndAlso Not dataReaderObject.IsClosed Then dataReaderObject.Close()
             glog.LogEntry(gError, "Error Updating QuickBooks InventorySite table. " & ex.Message, gMyName, False)
             NewError(TableNameQB, "UpdateQB", ex.Message, "")
             Return False
