@@ -333,6 +333,7 @@ Partial Public Class Invoices
 
 
       If gError <> "" Then
+        errorMsg = "Error: " & gError & ". StatusMessage: " & gStatusMessage
         RaiseEvent ErrorEvent("Invoice table: Error: " & gError & ". StatusMessage: " & gStatusMessage)
         Return False
       End If
@@ -340,7 +341,8 @@ Partial Public Class Invoices
       ' A QuickBooks-side error reported in the response also fails the delete, even when gError
       ' stayed empty.
       If gResponseQBError <> "" Then
-        RaiseEvent ErrorEvent("Invoice table: Error: " & gError & ". StatusMessage: " & gStatusMessage)
+        errorMsg = "Error: " & gResponseQBError & ". StatusMessage: " & gStatusMessage
+        RaiseEvent ErrorEvent("Invoice table: Error: " & gResponseQBError & ". StatusMessage: " & gStatusMessage)
         Return False
       End If
 
@@ -351,11 +353,14 @@ Partial Public Class Invoices
         RaiseEvent StatusEvent("Record deleted.TxnID: " & TxnID)
         Return True
       Else
+        errorMsg = "Error: " & gError & ". StatusMessage: " & gStatusMessage
         RaiseEvent ErrorEvent("Invoice table: Error: " & gError & ". StatusMessage: " & gStatusMessage)
         Return False
       End If
 
     Catch ex As Exception
+      errorMsg = "Invoice table. ErrorExceptionMessage: " & ex.Message
+      RaiseEvent ErrorEvent("Invoice table. ErrorExceptionMessage: " & ex.Message)
       Return False
     End Try
 

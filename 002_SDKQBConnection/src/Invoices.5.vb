@@ -256,8 +256,7 @@ Partial Public Class Invoices
                         Return New List(Of Invoice)
                     End If
                     ' Operation is matched without regard to case. A value other than add, update
-                    ' or delete sends nothing and leaves gResponse empty, so the item is recorded
-                    ' as an error with an empty message.
+                    ' or delete sends nothing and leaves gResponse empty, so the item is skipped.
                     If LCase(item.Operation) = "delete" Then
                         'Deletes the record from qb
                         DeleteTxnRecordFromQB(item.TxnID, TableNameQB)
@@ -300,8 +299,8 @@ Partial Public Class Invoices
                         Continue For
                     End If
                     ' Reached when the add or update failed, when validation rejected the item, or
-                    ' when Operation was not recognised.
-                    NewError(TableNameQB, "UpdateQuickBooks", gResponseQBError, item.TxnID, errorList)
+                    ' when Operation was not recognised. A rejected item was already recorded.
+                    If gResponse <> "" Or gResponseQBError <> "" Then NewError(TableNameQB, "UpdateQuickBooks", gResponseQBError, item.TxnID, errorList)
                     requestID += 1
                 Catch ex As Exception
                     ' Catching per item keeps one bad invoice from stopping the rest of the list.

@@ -129,6 +129,11 @@ Partial Public Class Invoices
                         Return False
                     End If
 
+                    If Not OpenDatabaseConnection() Then
+                        glog.LogEntry(gError, "Error Populating Invoice Table. NO database connection.", gMyName, False)
+                        RaiseEvent CancelEvent()
+                        Return False
+                    End If
                     AppendStartQuery(TableNameDB)
                     If gAppendData = "del" And gCreateTablesFromScratch Then
                         gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
@@ -139,17 +144,13 @@ Partial Public Class Invoices
                         DeleteRecordFromDB("invoicelineret", True)
                         DeleteRecordFromDB("invoicelinegroupret", True)
                     End If
-                    If Not OpenDatabaseConnection() Then
-                        glog.LogEntry(gError, "Error Populating Invoice Table. NO database connection.", gMyName, False)
-                        RaiseEvent CancelEvent()
-                        Return False
-                    End If
                     ' Progress is measured against the records actually parsed, not the count
                     ' queried earlier.
                     gtotalRecord = invoiceList.Count
                     gRecordSent = 0
                     SendResponseToDatabase(invoiceList)
                     AppendEndQuery(TableNameDB)
+                    If gCancel Then Return False
                     Return True
                 End If
             End If
@@ -192,10 +193,23 @@ Partial Public Class Invoices
                 Return False
             End If
 
-            ' The producer starts before the tables are reset, so the first request to QuickBooks
-            ' overlaps the create or delete work.
             lQueuePopulator = New System.Threading.Thread(AddressOf GetRecordsFromQb)
             lQueuePopulator.Start()
+            ' The table is cleared only once the reader has parsed its first block.
+            Do While mInvoiceParsedQueue.Count = 0 AndAlso lQueuePopulator.IsAlive
+                System.Threading.Thread.Sleep(10)
+            Loop
+            If mInvoiceParsedQueue.Count = 0 Then Return False
+            If Not OpenDatabaseConnection() Then
+                glog.LogEntry(gError, "Error Populating Invoice Table. NO database connection.", gMyName, False)
+                Try
+                    lQueuePopulator.Abort()
+                Catch ex As Exception
+
+                End Try
+                RaiseEvent CancelEvent()
+                Return False
+            End If
             ' In "del" mode the invoice table and both line tables are rebuilt or emptied
             ' together, so no line rows are left without their invoice.
             If gAppendData = "del" And gCreateTablesFromScratch Then
@@ -208,16 +222,6 @@ Partial Public Class Invoices
                 DeleteRecordFromDB("invoicelinegroupret", True)
             End If
 
-            If Not OpenDatabaseConnection() Then
-                glog.LogEntry(gError, "Error Populating Invoice Table. NO database connection.", gMyName, False)
-                Try
-                    lQueuePopulator.Abort()
-                Catch ex As Exception
-
-                End Try
-                RaiseEvent CancelEvent()
-                Return False
-            End If
             AppendStartQuery(TableNameDB)
             Do
                 If gCancel Then
@@ -268,6 +272,7 @@ Partial Public Class Invoices
 
             AppendEndQuery(TableNameDB)
 
+            If gCancel Then Return False
             Return True
         Catch ex As Exception
             'errors caught here are true errors and require fixing
@@ -368,6 +373,17 @@ Partial Public Class Invoices
                 Return False
             End If
 
+            ' The table is cleared only once the first reply is known good.
+            If gResponse <> "" Then GetAttributes(TableNameQB)
+            If gResponse = "" Or gStatusCode <> "0" Then
+                glog.LogEntry(gError, "Error Populating Block " & TableNameQB & " Table. " & gStatusMessage, gMyName, False)
+                Return False
+            End If
+            If Not OpenDatabaseConnection() Then
+                glog.LogEntry(gError, "Error Populating Invoice Table. NO database connection.", gMyName, False)
+                RaiseEvent CancelEvent()
+                Return False
+            End If
             If gAppendData = "del" And gCreateTablesFromScratch Then
                 gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
                 gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, "invoicelineret", gConnectionString)
@@ -378,11 +394,6 @@ Partial Public Class Invoices
                 DeleteRecordFromDB("invoicelinegroupret", True)
             End If
 
-            If Not OpenDatabaseConnection() Then
-                glog.LogEntry(gError, "Error Populating Invoice Table. NO database connection.", gMyName, False)
-                RaiseEvent CancelEvent()
-                Return False
-            End If
             AppendStartQuery(TableNameDB)
             SendResponseToDatabase(invoiceList)
 
@@ -421,6 +432,7 @@ Partial Public Class Invoices
                 TracePopulateSave(TableNameQB, mRecordCount.ToString)
             End While
             AppendEndQuery(TableNameDB)
+            If gCancel Then Return False
             Return True
         Catch ex As Exception
             'errors caught here are true errors and require fixing
@@ -495,6 +507,7 @@ Partial Public Class Invoices
                 mRefreshing = True
                 SendResponseToDatabase(invoiceList)
                 mRefreshing = False
+                If gCancel Then Return False
                 Return True
             End If
 

@@ -194,6 +194,7 @@ Partial Public Class Invoices
             TraceUpdateSave(TableNameQB)
             Return True
         Catch ex As Exception
+            If dataReaderObject IsNot Nothing AndAlso Not dataReaderObject.IsClosed Then dataReaderObject.Close()
             glog.LogEntry(gError, "Error Updating QuickBooks Invoice table. " + ex.Message, gMyName)
             NewError(TableNameQB, "UpdateQB", ex.Message)
             Return False
