@@ -208,11 +208,13 @@ Partial Public Class ItemFixedAssets
             gError = ""  '20160212
             DeleteListRecordFromQB(ListID, TableNameQB)
             If gError <> "" Then
+                errorMsg = "Error: " & gError & ". StatusMessage: " & gStatusMessage
                 RaiseEvent ErrorEvent(TableNameQB & " table: Error: " & gError & ". StatusMessage: " & gStatusMessage)
                 Return False
             End If
             If gResponseQBError <> "" Then
-                RaiseEvent ErrorEvent(TableNameQB & " table: Error: " & gError & ". StatusMessage: " & gStatusMessage)
+                errorMsg = "Error: " & gResponseQBError & ". StatusMessage: " & gStatusMessage
+                RaiseEvent ErrorEvent(TableNameQB & " table: Error: " & gResponseQBError & ". StatusMessage: " & gStatusMessage)
                 Return False
             End If
 
@@ -221,11 +223,13 @@ Partial Public Class ItemFixedAssets
                 RaiseEvent StatusEvent("Record deleted.ListID: " & ListID)
                 Return True
             Else
+                errorMsg = "Error: " & gError & ". StatusMessage: " & gStatusMessage
                 RaiseEvent ErrorEvent(TableNameQB & " table: Error: " & gError & ". StatusMessage: " & gStatusMessage)
                 Return False
             End If
         Catch ex As Exception
-            ' Exceptions return False without an ErrorEvent and leave errorMsg unchanged.
+            errorMsg = TableNameQB & " table. ErrorExceptionMessage: " & ex.Message
+            RaiseEvent ErrorEvent(TableNameQB & " table. ErrorExceptionMessage: " & ex.Message)
             Return False
         End Try
     End Function
@@ -415,7 +419,7 @@ Partial Public Class ItemFixedAssets
                         ' An empty response, QuickBooks error text or a nonzero status code each
                         ' skip the record. The requestID still advances.
                         If gResponse = "" Or gResponseQBError <> "" Or gStatusCode <> "0" Then
-                            Call NewError(TableNameQB, "UpdateQuickBooks", gResponseQBError, tempItemFixedAsset.ListID, errorList)
+                            If gResponse <> "" Or gResponseQBError <> "" Then NewError(TableNameQB, "UpdateQuickBooks", gResponseQBError, tempItemFixedAsset.ListID, errorList)
                             requestID = requestID + 1
                             Continue For
                         End If

@@ -371,6 +371,11 @@ Partial Public Class ItemFixedAssets
                         RaiseEvent CancelEvent()
                         Return False
                     End If
+                    If Not OpenDatabaseConnection() Then
+                        glog.LogEntry(gError, "Error Populating ItemFixedAsset Table. NO database connection.", gMyName)
+                        RaiseEvent CancelEvent()
+                        Return False
+                    End If
                     ' The append-start step runs before the table is reset, while the threaded
                     ' path runs it after opening the connection.
                     AppendStartQuery(TableNameDB)
@@ -382,13 +387,6 @@ Partial Public Class ItemFixedAssets
                         DeleteRecordFromDB(TableNameDB)
                     End If
 
-                    ' The database connection is opened only after the table reset, so a failed
-                    ' connection leaves the table already cleared.
-                    If Not OpenDatabaseConnection() Then
-                        glog.LogEntry(gError, "Error Populating ItemFixedAsset Table. NO database connection.", gMyName)
-                        RaiseEvent CancelEvent()
-                        Return False
-                    End If
 
 
                     ' The total is reset to the parsed count so progress matches what is actually
@@ -399,6 +397,7 @@ Partial Public Class ItemFixedAssets
 
                     AppendEndQuery(TableNameDB)
 
+                    If gCancel Then Return False
                     Return True
                 End If
             End If
@@ -451,13 +450,12 @@ Partial Public Class ItemFixedAssets
             MultiThread = New Thread(AddressOf GetRecordsFromQb)
 
             MultiThread.Start()
+            ' The table is cleared only once the reader has parsed its first block.
+            Do While mItemFixedAssetParsedQueue.Count = 0 AndAlso MultiThread.IsAlive
+                Thread.Sleep(10)
+            Loop
+            If mItemFixedAssetParsedQueue.Count = 0 Then Return False
 
-
-            If gAppendData = "del" And gCreateTablesFromScratch Then
-                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
-            ElseIf gAppendData = "del" And Not gCreateTablesFromScratch Then
-                DeleteRecordFromDB(TableNameDB)
-            End If
 
             If Not OpenDatabaseConnection() Then
                 glog.LogEntry(gError, "Error Populating ItemFixedAsset Table. NO database connection.", gMyName)
@@ -465,6 +463,12 @@ Partial Public Class ItemFixedAssets
                 RaiseEvent CancelEvent()
                 Return False
             End If
+            If gAppendData = "del" And gCreateTablesFromScratch Then
+                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
+            ElseIf gAppendData = "del" And Not gCreateTablesFromScratch Then
+                DeleteRecordFromDB(TableNameDB)
+            End If
+
 
             AppendStartQuery(TableNameDB)
 
@@ -513,6 +517,7 @@ Partial Public Class ItemFixedAssets
 
             AppendEndQuery(TableNameDB)
 
+            If gCancel Then Return False
             Return True
 
         Catch ex As Exception

@@ -38,8 +38,19 @@ Partial Public Class ItemFixedAssets
                 Return False
             End If
 
+            ' The table is cleared only once the first reply is known good.
+            If gResponse <> "" Then GetAttributes(TableNameQB)
+            If gResponse = "" Or gStatusCode <> "0" Then
+                glog.LogEntry(gError, "Error Populating Block " & TableNameQB & " Table. " & gStatusMessage, gMyName, False)
+                Return False
+            End If
+            If OpenDatabaseConnection() = False Then
+                glog.LogEntry(gError, "Error Populating ItemFixedAsset Table. NO database connection.", gMyName, False)
+                RaiseEvent CancelEvent()
+                Return False
+            End If
             ' In "del" mode the table is cleared before any block is written, either by rebuilding
-            ' it or by deleting every row. This happens before the connection is opened.
+            ' it or by deleting every row.
             If gAppendData = "del" And gCreateTablesFromScratch = True Then
 
                 gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
@@ -47,11 +58,6 @@ Partial Public Class ItemFixedAssets
                 DeleteRecordFromDB(TableNameDB, True)
             End If
 
-            If OpenDatabaseConnection() = False Then
-                glog.LogEntry(gError, "Error Populating ItemFixedAsset Table. NO database connection.", gMyName, False)
-                RaiseEvent CancelEvent()
-                Return False
-            End If
 
             ' Every block is sent between AppendStartQuery and AppendEndQuery.
             AppendStartQuery(TableNameDB)
@@ -104,6 +110,7 @@ Partial Public Class ItemFixedAssets
             End While
 
             AppendEndQuery(TableNameDB)
+            If gCancel Then Return False
             Return True
 
         Catch ex As Exception
@@ -182,6 +189,7 @@ Partial Public Class ItemFixedAssets
                 SendResponseToDatabase(itemFixedAssetList)
                 mRefreshing = False
 
+                If gCancel Then Return False
                 Return True
 
             ElseIf gStatusMessage = "A query request did not find a matching object in QuickBooks" Then
@@ -349,6 +357,7 @@ Partial Public Class ItemFixedAssets
             Return True
 
         Catch ex As Exception
+            If dataReaderObject IsNot Nothing AndAlso Not dataReaderObject.IsClosed Then dataReaderObject.Close()
             glog.LogEntry(gError, "Error Updating QuickBooks ItemFixedAsset table. " & ex.Message, gMyName, False)
             NewError(TableNameQB, "UpdateQB", ex.Message, "", Nothing)
             Return False
