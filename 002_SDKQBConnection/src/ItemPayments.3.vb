@@ -86,8 +86,6 @@ Partial Public Class ItemPayments
 
     Public Function DeleteItemPaymentFromQuickBooksByListID(ByVal ListID As String,
                                                           Optional ByRef errorMsg As String = "") As Boolean
-        ' errorMsg is never set in this function. Failures are reported through ErrorEvent, except
-        ' an exception, which only returns False.
         Try
             'exit if not connected
             If gConnected = False Then
@@ -100,19 +98,24 @@ Partial Public Class ItemPayments
 
             DeleteListRecordFromQB(ListID, TableNameQB)
             If gError <> "" Then
+                errorMsg = "Error: " + gError + ". StatusMessage: " + gStatusMessage
                 RaiseEvent ErrorEvent("ItemPayment table: Error: " + gError + ". StatusMessage: " + gStatusMessage)
                 Return False
             ElseIf gResponseQBError <> "" Then
-                RaiseEvent ErrorEvent("ItemPayment table: Error: " + gError + ". StatusMessage: " + gStatusMessage)
+                errorMsg = "Error: " + gResponseQBError + ". StatusMessage: " + gStatusMessage
+                RaiseEvent ErrorEvent("ItemPayment table: Error: " + gResponseQBError + ". StatusMessage: " + gStatusMessage)
                 Return False
             ElseIf (gStatusCode = "0") Then
                 RaiseEvent StatusEvent("Record deleted.ListID: " + ListID)
                 Return True
             Else
+                errorMsg = "Error: " + gError + ". StatusMessage: " + gStatusMessage
                 RaiseEvent ErrorEvent("ItemPayment table: Error: " + gError + ". StatusMessage: " + gStatusMessage)
                 Return False
             End If
         Catch ex As Exception
+            errorMsg = "ItemPayment table. ErrorExceptionMessage: " + ex.Message
+            RaiseEvent ErrorEvent("ItemPayment table. ErrorExceptionMessage: " + ex.Message)
             Return False
         End Try
     End Function
@@ -269,7 +272,7 @@ Partial Public Class ItemPayments
                     If (gResponse = "") Or
                         (gResponseQBError <> "") Or
                         (gStatusCode <> "0") Then
-                        NewError(TableNameQB, "UpdateQuickBooks", gResponseQBError, item.ListID, errorList)
+                        If gResponse <> "" Or gResponseQBError <> "" Then NewError(TableNameQB, "UpdateQuickBooks", gResponseQBError, item.ListID, errorList)
                         requestID += 1
                         Continue For
                     End If

@@ -249,6 +249,11 @@ Partial Public Class ItemPayments
                         Return False
                     End If
 
+                    If Not OpenDatabaseConnection() Then
+                        glog.LogEntry(gError, "Error Populating ItemPayment Table. NO database connection.", gMyName, False)
+                        RaiseEvent CancelEvent()
+                        Return False
+                    End If
                     ' The target table is cleared or recreated only after the QuickBooks data
                     ' has been read and parsed. A failed query therefore leaves existing rows
                     ' untouched.
@@ -260,11 +265,6 @@ Partial Public Class ItemPayments
                         DeleteRecordFromDB(TableNameDB, True)
                     End If
 
-                    If Not OpenDatabaseConnection() Then
-                        glog.LogEntry(gError, "Error Populating ItemPayment Table. NO database connection.", gMyName, False)
-                        RaiseEvent CancelEvent()
-                        Return False
-                    End If
 
                     ' Resets the total to the parsed count so that progress during the send
                     ' matches the records actually sent.
@@ -275,6 +275,7 @@ Partial Public Class ItemPayments
 
                     AppendEndQuery(TableNameDB)
 
+                    If gCancel Then Return False
                     Return True
 
                 End If
@@ -324,14 +325,11 @@ Partial Public Class ItemPayments
             firstQueue = New Thread(AddressOf GetRecordsFromQb)
 
             firstQueue.Start()
-
-            ' This runs while the background thread is already fetching, so clearing the table
-            ' overlaps with the QuickBooks query.
-            If gAppendData = "del" And gCreateTablesFromScratch Then
-                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
-            ElseIf gAppendData = "del" And Not gCreateTablesFromScratch Then
-                DeleteRecordFromDB(TableNameDB, True)
-            End If
+            ' The table is cleared only once the reader has parsed its first block.
+            Do While mItemPaymentParsedQueue.Count = 0 AndAlso firstQueue.IsAlive
+                Thread.Sleep(10)
+            Loop
+            If mItemPaymentParsedQueue.Count = 0 Then Return False
 
             If Not OpenDatabaseConnection() Then
                 glog.LogEntry(gError, "Error Populating ItemPayment Table. NO database connection.", gMyName, False)
@@ -339,6 +337,12 @@ Partial Public Class ItemPayments
                 RaiseEvent CancelEvent()
                 Return False
             End If
+            If gAppendData = "del" And gCreateTablesFromScratch Then
+                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
+            ElseIf gAppendData = "del" And Not gCreateTablesFromScratch Then
+                DeleteRecordFromDB(TableNameDB, True)
+            End If
+
 
             AppendStartQuery(TableNameDB)
 
@@ -391,6 +395,7 @@ Partial Public Class ItemPayments
 
             AppendEndQuery(TableNameDB)
 
+            If gCancel Then Return False
             Return True
 
         Catch ex As Exception
@@ -512,6 +517,17 @@ Partial Public Class ItemPayments
                 Return False
             End If
 
+            ' The table is cleared only once the first reply is known good.
+            If gResponse <> "" Then GetAttributes(TableNameQB)
+            If gResponse = "" Or gStatusCode <> "0" Then
+                glog.LogEntry(gError, "Error Populating Block " & TableNameQB & " Table. " & gStatusMessage, gMyName, False)
+                Return False
+            End If
+            If Not OpenDatabaseConnection() Then
+                glog.LogEntry(gError, "Error Populating ItemPayment Table. NO database connection.", gMyName, False)
+                RaiseEvent CancelEvent()
+                Return False
+            End If
             ' The table is cleared after the first block has been fetched, so a failed first
             ' query leaves existing rows untouched.
             If gAppendData = "del" And gCreateTablesFromScratch Then
@@ -520,11 +536,6 @@ Partial Public Class ItemPayments
                 DeleteRecordFromDB(TableNameDB, True)
             End If
 
-            If Not OpenDatabaseConnection() Then
-                glog.LogEntry(gError, "Error Populating ItemPayment Table. NO database connection.", gMyName, False)
-                RaiseEvent CancelEvent()
-                Return False
-            End If
 
             AppendStartQuery(TableNameDB)
 
@@ -579,6 +590,7 @@ Partial Public Class ItemPayments
 
             AppendEndQuery(TableNameDB)
 
+            If gCancel Then Return False
             Return True
 
         Catch ex As Exception

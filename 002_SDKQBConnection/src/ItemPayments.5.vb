@@ -56,6 +56,7 @@ Partial Public Class ItemPayments
                 mRefreshing = True
                 SendResponseToDatabase(itemPaymentList)
                 mRefreshing = False
+                If gCancel Then Return False
                 Return True
             Else
                 ' No matching object means nothing changed since the last run; it is logged as
@@ -217,6 +218,7 @@ Partial Public Class ItemPayments
             Return True
 
         Catch ex As Exception
+            If dataReaderObject IsNot Nothing AndAlso Not dataReaderObject.IsClosed Then dataReaderObject.Close()
             glog.LogEntry(gError, "Error Updating QuickBooks ItemPayment table. " & ex.Message, gMyName, False)
             NewError(TableNameQB, "UpdateQB", ex.Message, "", Nothing)
             Return False
