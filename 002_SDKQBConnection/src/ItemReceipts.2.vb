@@ -101,13 +101,15 @@ Partial Public Class ItemReceipts
             DeleteTxnRecordFromQB(ListID, TableNameQB)
 
             If gError <> "" Then
+                errorMsg = "Error: " & gError & ". StatusMessage: " & gStatusMessage
                 RaiseEvent ErrorEvent("ItemReceipt table: Error: " & gError & ". StatusMessage: " & gStatusMessage)
                 Return False
             End If
 
             ' An error text in the response fails the delete even when gError is empty.
             If gResponseQBError <> "" Then
-                RaiseEvent ErrorEvent("ItemReceipt table: Error: " & gError & ". StatusMessage: " & gStatusMessage)
+                errorMsg = "Error: " & gResponseQBError & ". StatusMessage: " & gStatusMessage
+                RaiseEvent ErrorEvent("ItemReceipt table: Error: " & gResponseQBError & ". StatusMessage: " & gStatusMessage)
                 Return False
             End If
 
@@ -115,6 +117,7 @@ Partial Public Class ItemReceipts
                 RaiseEvent StatusEvent("Record deleted.ListID: " & ListID)
                 Return True
             Else
+                errorMsg = "Error: " & gError & ". StatusMessage: " & gStatusMessage
                 RaiseEvent ErrorEvent("ItemReceipt table: Error: " & gError & ". StatusMessage: " & gStatusMessage)
                 Return False
             End If
@@ -288,9 +291,9 @@ Partial Public Class ItemReceipts
                     End If
 
                     ' A validation failure inside AddSetRecords or UpdateRecords leaves gResponse
-                    ' empty, so this check records a second error for the same TxnID.
+                    ' empty and is already recorded there, so no second error is recorded here.
                     If gResponse = "" Or gResponseQBError <> "" Or gStatusCode <> "0" Then
-                        NewError(TableNameQB, "UpdateQuickBooks", gResponseQBError, tempItemReceipt.TxnID, errorList)
+                        If gResponse <> "" Or gResponseQBError <> "" Then NewError(TableNameQB, "UpdateQuickBooks", gResponseQBError, tempItemReceipt.TxnID, errorList)
                         requestID += 1
                         Continue For
                     End If

@@ -81,6 +81,11 @@ Partial Public Class ItemReceipts
                         Return False
                     End If
 
+                    If OpenDatabaseConnection() = False Then
+                        glog.LogEntry(gError, "Error Populating ItemReceipt Table. NO database connection.", gMyName, False)
+                        RaiseEvent CancelEvent()
+                        Return False
+                    End If
                     AppendStartQuery(TableNameDB)
 
                     'Create a table in the database if needed
@@ -90,11 +95,6 @@ Partial Public Class ItemReceipts
                         DeleteRecordFromDB(TableNameDB, True)
                     End If
 
-                    If OpenDatabaseConnection() = False Then
-                        glog.LogEntry(gError, "Error Populating ItemReceipt Table. NO database connection.", gMyName, False)
-                        RaiseEvent CancelEvent()
-                        Return False
-                    End If
 
                     'Send the response to the database
                     gtotalRecord = itemReceiptList.Count
@@ -102,6 +102,7 @@ Partial Public Class ItemReceipts
                     SendResponseToDatabase(itemReceiptList)
 
                     AppendEndQuery(TableNameDB)
+                    If gCancel Then Return False
                     Return True
                 End If
 
@@ -149,13 +150,11 @@ Partial Public Class ItemReceipts
             'Start thread to populate responses
             t = New Thread(AddressOf GetRecordsFromQb)
             t.Start()
-
-            ' Create a table in the database if needed
-            If (gAppendData = "del") And (gCreateTablesFromScratch = True) Then
-                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
-            ElseIf (gAppendData = "del") And (gCreateTablesFromScratch = False) Then
-                DeleteRecordFromDB(TableNameDB, True)
-            End If
+            ' The table is cleared only once the reader has parsed its first block.
+            Do While mItemReceiptParsedQueue.Count = 0 AndAlso t.IsAlive
+                Thread.Sleep(10)
+            Loop
+            If mItemReceiptParsedQueue.Count = 0 Then Return False
 
             If OpenDatabaseConnection() = False Then
                 glog.LogEntry(gError, "Error Populating ItemReceipt Table. NO database connection.", gMyName, False)
@@ -163,6 +162,13 @@ Partial Public Class ItemReceipts
                 RaiseEvent CancelEvent()
                 Return False
             End If
+            ' Create a table in the database if needed
+            If (gAppendData = "del") And (gCreateTablesFromScratch = True) Then
+                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
+            ElseIf (gAppendData = "del") And (gCreateTablesFromScratch = False) Then
+                DeleteRecordFromDB(TableNameDB, True)
+            End If
+
             AppendStartQuery(TableNameDB)
             ' while 1 - process what is in the queue, remove what was processed from the total's to go.
             ' If totalRecord reaches 0 then stop.
@@ -207,6 +213,7 @@ Partial Public Class ItemReceipts
                 End If
             End While
             AppendEndQuery(TableNameDB)
+            If gCancel Then Return False
             Return True
 
         Catch ex As Exception
@@ -302,6 +309,17 @@ Partial Public Class ItemReceipts
                 Return False
             End If
 
+            ' The table is cleared only once the first reply is known good.
+            If gResponse <> "" Then GetAttributes(TableNameQB)
+            If gResponse = "" Or gStatusCode <> "0" Then
+                glog.LogEntry(gError, "Error Populating Block " & TableNameQB & " Table. " & gStatusMessage, gMyName, False)
+                Return False
+            End If
+            If OpenDatabaseConnection() = False Then
+                glog.LogEntry(gError, "Error Populating ItemReceipt Table. NO database connection.", gMyName, False)
+                RaiseEvent CancelEvent()
+                Return False
+            End If
             ' Create a table in the database if needed
             If (gAppendData = "del") And (gCreateTablesFromScratch = True) Then
                 gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
@@ -309,11 +327,6 @@ Partial Public Class ItemReceipts
                 DeleteRecordFromDB(TableNameDB, True)
             End If
 
-            If OpenDatabaseConnection() = False Then
-                glog.LogEntry(gError, "Error Populating ItemReceipt Table. NO database connection.", gMyName, False)
-                RaiseEvent CancelEvent()
-                Return False
-            End If
 
             AppendStartQuery(TableNameDB)
 
@@ -355,6 +368,7 @@ Partial Public Class ItemReceipts
                 TracePopulateSave(TableNameQB, mRecordCount.ToString())
             End While
             AppendEndQuery(TableNameDB)
+            If gCancel Then Return False
             Return True
 
         Catch ex As Exception
@@ -441,6 +455,7 @@ Partial Public Class ItemReceipts
                 mRefreshing = True
                 SendResponseToDatabase(itemReceiptList)
                 mRefreshing = False
+                If gCancel Then Return False
                 Return True
 
             ElseIf gStatusMessage = "A query request did not find a matching object in QuickBooks" Then

@@ -160,6 +160,7 @@ Partial Public Class ItemReceipts
             Return True
 
         Catch ex As Exception
+If dataReaderObject IsNot Nothing AndAlso Not dataReaderObject.IsClosed Then dataReaderObject.Close()
 
             glog.LogEntry(gError, "Error Updating QuickBooks ItemReceipt table. " & ex.Message, gMyName, False)
             NewError(TableNameQB, "UpdateQB", ex.Message, "", Nothing)
