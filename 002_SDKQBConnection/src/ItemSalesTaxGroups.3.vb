@@ -207,12 +207,14 @@ Partial Public Class ItemSalesTaxGroups
             DeleteListRecordFromQB(ListID, TableNameQB)
 
             If gError <> "" Then
+                errorMsg = "Error: " & gError & ". StatusMessage: " & gStatusMessage
                 RaiseEvent ErrorEvent(TableNameQB & " table: Error: " & gError & ". StatusMessage: " & gStatusMessage)
                 Return False
             End If
 
             If gResponseQBError <> "" Then
-                RaiseEvent ErrorEvent(TableNameQB & " table: Error: " & gError & ". StatusMessage: " & gStatusMessage)
+                errorMsg = "Error: " & gResponseQBError & ". StatusMessage: " & gStatusMessage
+                RaiseEvent ErrorEvent(TableNameQB & " table: Error: " & gResponseQBError & ". StatusMessage: " & gStatusMessage)
                 Return False
             End If
 
@@ -221,11 +223,14 @@ Partial Public Class ItemSalesTaxGroups
                 RaiseEvent StatusEvent("Record deleted.ListID: " & ListID)
                 Return True
             Else
+                errorMsg = "Error: " & gError & ". StatusMessage: " & gStatusMessage
                 RaiseEvent ErrorEvent(TableNameQB & " table: Error: " & gError & ". StatusMessage: " & gStatusMessage)
                 Return False
             End If
 
         Catch ex As Exception
+            errorMsg = TableNameQB & " table. ErrorExceptionMessage: " & ex.Message
+            RaiseEvent ErrorEvent(TableNameQB & " table. ErrorExceptionMessage: " & ex.Message)
             Return False
 
         End Try
@@ -340,7 +345,7 @@ Partial Public Class ItemSalesTaxGroups
 
                     ' Response
                     If gResponse = "" Or gResponseQBError <> "" Or gStatusCode <> "0" Then
-                        NewError(TableNameQB, "UpdateQuickBooks", gResponseQBError, taxGroup.ListID, errorList)
+                        If gResponse <> "" Or gResponseQBError <> "" Then NewError(TableNameQB, "UpdateQuickBooks", gResponseQBError, taxGroup.ListID, errorList)
                         cdtr = cdtr + 1
                         Continue For
                     End If

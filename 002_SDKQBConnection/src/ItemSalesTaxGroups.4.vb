@@ -193,6 +193,11 @@ Partial Public Class ItemSalesTaxGroups
                   RaiseEvent CancelEvent()
                   Return False
                End If
+               If OpenDatabaseConnection() = False Then
+                  glog.LogEntry(gError, "Error Populating " & "ItemSalesTaxGroup" & " Table. NO database connection.", gMyName, False)
+                  RaiseEvent CancelEvent()
+                  Return False
+               End If
                AppendStartQuery(TableNameDB)
                ' In "del" mode the table is either rebuilt or emptied before writing. Any other
                ' mode appends to the existing rows.
@@ -201,11 +206,6 @@ Partial Public Class ItemSalesTaxGroups
                ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
                   DeleteRecordFromDB(TableNameDB, True)
                End If
-               If OpenDatabaseConnection() = False Then
-                  glog.LogEntry(gError, "Error Populating " & "ItemSalesTaxGroup" & " Table. NO database connection.", gMyName, False)
-                  RaiseEvent CancelEvent()
-                  Return False
-               End If
                ' The total is reset to the parsed count so progress is measured against the
                ' records actually sent.
                gtotalRecord = itemSalesTaxGroupList.Count
@@ -213,6 +213,7 @@ Partial Public Class ItemSalesTaxGroups
                SendResponseToDatabase(itemSalesTaxGroupList)
 
                AppendEndQuery(TableNameDB)
+               If gCancel Then Return False
                Return True
             End If
          End If
@@ -258,20 +259,23 @@ Partial Public Class ItemSalesTaxGroups
             Return False
          End If
          GetRecordsFromQbThread = New Thread(AddressOf GetRecordsFromQb)
-         ' The fetch thread starts before the table is recreated or cleared, so querying overlaps
-         ' the database preparation.
          GetRecordsFromQbThread.Start()
+         ' The table is cleared only once the reader has parsed its first block.
+         Do While mItemSalesTaxGroupParsedQueue.Count = 0 AndAlso GetRecordsFromQbThread.IsAlive
+            Thread.Sleep(10)
+         Loop
+         If mItemSalesTaxGroupParsedQueue.Count = 0 Then Return False
 
-         If gAppendData = "del" And gCreateTablesFromScratch Then
-            gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
-         ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
-            DeleteRecordFromDB(TableNameDB, True)
-         End If
          If OpenDatabaseConnection() = False Then
             glog.LogEntry(gError, "Error Populating " & "ItemSalesTaxGroup" & " Table. NO database connection.", gMyName, False)
             GetRecordsFromQbThread.Abort()
             RaiseEvent CancelEvent()
             Return False
+         End If
+         If gAppendData = "del" And gCreateTablesFromScratch Then
+            gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
+         ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
+            DeleteRecordFromDB(TableNameDB, True)
          End If
          AppendStartQuery(TableNameDB)
          Do While 1 > 0
@@ -312,6 +316,7 @@ Partial Public Class ItemSalesTaxGroups
 
          Loop
          AppendEndQuery(TableNameDB)
+         If gCancel Then Return False
          Return True
 
       Catch ex As Exception
@@ -408,15 +413,21 @@ Partial Public Class ItemSalesTaxGroups
             RaiseEvent CancelEvent()
             Return False
          End If
-         If gAppendData = "del" And gCreateTablesFromScratch Then
-            gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
-         ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
-            DeleteRecordFromDB(TableNameDB)
+         ' The table is cleared only once the first reply is known good.
+         If gResponse <> "" Then GetAttributes(TableNameQB)
+         If gResponse = "" Or gStatusCode <> "0" Then
+            glog.LogEntry(gError, "Error Populating Block " & TableNameQB & " Table. " & gStatusMessage, gMyName, False)
+            Return False
          End If
          If OpenDatabaseConnection() = False Then
             glog.LogEntry(gError, "Error Populating " & "ItemSalesTaxGroup" & " Table. NO database connection.", gMyName)
             RaiseEvent CancelEvent()
             Return False
+         End If
+         If gAppendData = "del" And gCreateTablesFromScratch Then
+            gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
+         ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
+            DeleteRecordFromDB(TableNameDB)
          End If
          AppendStartQuery(TableNameDB)
          SendResponseToDatabase(itemSalesTaxGroupList)
@@ -457,6 +468,7 @@ Partial Public Class ItemSalesTaxGroups
             TracePopulateSave(TableNameQB, mRecordCount.ToString)
          Loop
          AppendEndQuery(TableNameDB)
+         If gCancel Then Return False
          Return True
 
       Catch ex As Exception

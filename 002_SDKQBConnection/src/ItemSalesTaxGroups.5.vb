@@ -73,6 +73,7 @@ Partial Public Class ItemSalesTaxGroups
                 SendResponseToDatabase(itemSalesTaxGroupList)
                 mRefreshing = False
 
+                If gCancel Then Return False
                 Return True
             ElseIf gStatusMessage = "A query request did not find a matching object in QuickBooks" Then
                 glog.LogEntry(gInfo, TableNameQB & " table records haven't changed since the last populate or refresh ran to the database.", gMyName, False)
@@ -243,6 +244,7 @@ Partial Public Class ItemSalesTaxGroups
             Return True
 
         Catch ex As Exception
+            If dataReaderObject IsNot Nothing AndAlso Not dataReaderObject.IsClosed Then dataReaderObject.Close()
             glog.LogEntry(gError, "Error Updating QuickBooks " & TableNameQB & " table. " & ex.Message, gMyName, False)
             NewError(TableNameQB, "UpdateQB", ex.Message, "", Nothing)
             Return False
