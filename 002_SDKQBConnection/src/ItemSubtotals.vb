@@ -230,11 +230,11 @@ Public Class ItemSubtotals
                     If LCase(TempItemSubtotal.Operation) = "update" Then UpdateRecords(TempItemSubtotal, requestID)
                     ' An empty response, a package error or a non-zero status is recorded, and the
                     ' record is skipped. If CheckBeforeSend rejected the record, the helper has
-                    ' already recorded one error and gResponse is still empty, so a second entry
+                    ' already recorded one error and gResponse is still empty, so no second entry
                     ' is recorded here. An Operation other than add, update or delete also lands
                     ' here.
                     If gResponse = "" Or gResponseQBError <> "" Or gStatusCode <> "0" Then
-                        NewError(TableNameQB, "UpdateQuickBooks", gResponseQBError, TempItemSubtotal.ListID, errorList)
+                        If gResponse <> "" Or gResponseQBError <> "" Then NewError(TableNameQB, "UpdateQuickBooks", gResponseQBError, TempItemSubtotal.ListID, errorList)
                         requestID = requestID + 1
                         Continue For
                     End If
@@ -370,12 +370,14 @@ TryToSendAgain:
             gError = ""
             DeleteListRecordFromQB(ListID, TableNameQB)
             If gError <> "" Then
+                errorMsg = "Error: " & gError & ". StatusMessage: " & gStatusMessage
                 RaiseEvent ErrorEvent("ItemSubtotal table: Error: " & gError & ". StatusMessage: " & gStatusMessage)
                 Return False
             End If
 
             If gResponseQBError <> "" Then
-                RaiseEvent ErrorEvent("ItemSubtotal table: Error: " & gError & ". StatusMessage: " & gStatusMessage)
+                errorMsg = "Error: " & gResponseQBError & ". StatusMessage: " & gStatusMessage
+                RaiseEvent ErrorEvent("ItemSubtotal table: Error: " & gResponseQBError & ". StatusMessage: " & gStatusMessage)
                 Return False
             End If
 
@@ -383,13 +385,15 @@ TryToSendAgain:
                 RaiseEvent StatusEvent("Record deleted.ListID: " & ListID)
                 Return True
             Else
+                errorMsg = "Error: " & gError & ". StatusMessage: " & gStatusMessage
                 RaiseEvent ErrorEvent("ItemSubtotal table: Error: " & gError & ". StatusMessage: " & gStatusMessage)
                 Return False
             End If
 
 
         Catch ex As Exception
-            ' Exceptions return False with no event and errorMsg unchanged.
+            errorMsg = "ItemSubtotal table. ErrorExceptionMessage: " & ex.Message
+            RaiseEvent ErrorEvent("ItemSubtotal table. ErrorExceptionMessage: " & ex.Message)
             Return False
         End Try
 
@@ -657,6 +661,11 @@ TryToSendAgain:
                         Return False
                     End If
 
+                    If Not OpenDatabaseConnection() Then
+                        glog.LogEntry(gError, "Error Populating ItemSubtotal Table. NO database connection.", gMyName)
+                        RaiseEvent CancelEvent()
+                        Return False
+                    End If
                     AppendStartQuery(TableNameDB)
                     ' With gAppendData "del" the table is either recreated or emptied before
                     ' writing. Any other value keeps the existing rows.
@@ -666,11 +675,6 @@ TryToSendAgain:
                         DeleteRecordFromDB(TableNameDB, True)
                     End If
 
-                    If Not OpenDatabaseConnection() Then
-                        glog.LogEntry(gError, "Error Populating ItemSubtotal Table. NO database connection.", gMyName)
-                        RaiseEvent CancelEvent()
-                        Return False
-                    End If
 
                     ' Progress totals are reset to the rows actually parsed, which RecordEvent
                     ' reports against.
@@ -681,6 +685,7 @@ TryToSendAgain:
 
                     AppendEndQuery(TableNameDB)
 
+                    If gCancel Then Return False
                     Return True
                 End If
             End If
@@ -726,15 +731,11 @@ TryToSendAgain:
 
             getRecordsFromQbThread = New System.Threading.Thread(AddressOf GetRecordsFromQb)
             getRecordsFromQbThread.Start()
-
-            ' The table reset and the connection happen while the reader thread is already
-            ' fetching the first block. Parsed blocks wait in mItemSubtotalParsedQueue until the
-            ' loop below takes them.
-            If gAppendData = "del" And gCreateTablesFromScratch Then
-                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
-            ElseIf gAppendData = "del" And Not gCreateTablesFromScratch Then
-                DeleteRecordFromDB(TableNameDB, True)
-            End If
+            ' The table is cleared only once the reader has parsed its first block.
+            Do While mItemSubtotalParsedQueue.Count = 0 AndAlso getRecordsFromQbThread.IsAlive
+                Thread.Sleep(10)
+            Loop
+            If mItemSubtotalParsedQueue.Count = 0 Then Return False
 
             If Not OpenDatabaseConnection() Then
                 getRecordsFromQbThread.Abort()
@@ -742,6 +743,13 @@ TryToSendAgain:
                 RaiseEvent CancelEvent()
                 Return False
             End If
+            ' Parsed blocks wait in mItemSubtotalParsedQueue until the loop below takes them.
+            If gAppendData = "del" And gCreateTablesFromScratch Then
+                gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
+            ElseIf gAppendData = "del" And Not gCreateTablesFromScratch Then
+                DeleteRecordFromDB(TableNameDB, True)
+            End If
+
 
             AppendStartQuery(TableNameDB)
 
@@ -788,6 +796,7 @@ TryToSendAgain:
 
             AppendEndQuery(TableNameDB)
 
+            If gCancel Then Return False
             Return True
         Catch ex As Exception
             If getRecordsFromQbThread IsNot Nothing Then
@@ -889,6 +898,17 @@ TryToSendAgain:
                 Return False
             End If
 
+            ' The table is cleared only once the first reply is known good.
+            If gResponse <> "" Then GetAttributes(TableNameQB)
+            If gResponse = "" Or gStatusCode <> "0" Then
+                glog.LogEntry(gError, "Error Populating Block " & TableNameQB & " Table. " & gStatusMessage, gMyName, False)
+                Return False
+            End If
+            If Not OpenDatabaseConnection() Then
+                glog.LogEntry(gError, "Error Populating ItemSubtotal Table. NO database connection.", gMyName)
+                RaiseEvent CancelEvent()
+                Return False
+            End If
             If gAppendData = "del" And gCreateTablesFromScratch Then
                 gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
             ElseIf gAppendData = "del" And Not gCreateTablesFromScratch Then
@@ -896,11 +916,6 @@ TryToSendAgain:
             End If
 
 
-            If Not OpenDatabaseConnection() Then
-                glog.LogEntry(gError, "Error Populating ItemSubtotal Table. NO database connection.", gMyName)
-                RaiseEvent CancelEvent()
-                Return False
-            End If
 
             AppendStartQuery(TableNameDB)
 
@@ -951,6 +966,7 @@ TryToSendAgain:
             Loop
 
             AppendEndQuery(TableNameDB)
+            If gCancel Then Return False
             Return True
 
         Catch ex As Exception
@@ -1020,6 +1036,7 @@ TryToSendAgain:
                 mRefreshing = True
                 SendResponseToDatabase(itemSubtotalList)
                 mRefreshing = False
+                If gCancel Then Return False
                 Return True
             End If
 
@@ -1167,6 +1184,7 @@ TryToSendAgain:
             Return True
 
         Catch ex As Exception
+            If dataReaderObject IsNot Nothing AndAlso Not dataReaderObject.IsClosed Then dataReaderObject.Close()
             glog.LogEntry(gError, "Error Updating QuickBooks ItemSubtotal table. " & ex.Message, gMyName)
             NewError(TableNameQB, "UpdateQB", ex.Message)
             Return False
