@@ -84,20 +84,12 @@ Partial Public Class Employees
                     gRecordAdded += 1
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
 
-                    If gRefreshDatabase Then
-                        ' Child rows go before the employee row, in the same order as in
-                        ' DeleteRecords.
-                        DeleteChildRecordFromDB("additionalcontactret", _tempEmployee.ListID)
-                        DeleteChildRecordFromDB("additionalnotesret", _tempEmployee.ListID)
-                        DeleteChildRecordFromDB("earningsret", _tempEmployee.ListID)
-                        DeleteListRecordFromDB(TableNameDB, _tempEmployee.ListID, False)
-                    End If
                     employeeList = New List(Of Employee)
                     WalkEmployeeQueryRs(employeeList, gResponse, True, False)
                     ' The ListID assigned by QuickBooks is used for the custom fields and the
-                    ' refresh. The local rows were deleted under the old ListID above, and the row
-                    ' written below carries the new one. An empty response list makes First throw,
-                    ' which lands in the outer Catch.
+                    ' refresh. The local rows are deleted under the old ListID only once the
+                    ' refresh has returned the record, and the row written then carries the new
+                    ' one. An empty response list makes First throw, which lands in the outer Catch.
                     _createListId = employeeList.First.ListID
                     ' ---------------- MODIFY CUSTOM FIELDS
                     CustomFieldsListMaker(_tempEmployee.CustomField1, _tempEmployee.CustomField2, _tempEmployee.CustomField3, _tempEmployee.CustomField4, _tempEmployee.CustomField5, _tempEmployee.CustomField6, _tempEmployee.CustomField7, _tempEmployee.CustomField8, _tempEmployee.CustomField9, _tempEmployee.CustomField10, _tempEmployee.CustomField11, _tempEmployee.CustomField12, _tempEmployee.CustomField13, _tempEmployee.CustomField14, _tempEmployee.CustomField15)
@@ -136,6 +128,12 @@ Partial Public Class Employees
                             ' The refreshed record takes this run's gUserData before it is written
                             ' locally.
                             employeeList.First.UserData = gUserData
+                            ' Child rows go before the employee row, in the same order as in
+                            ' DeleteRecords.
+                            DeleteChildRecordFromDB("additionalcontactret", _tempEmployee.ListID)
+                            DeleteChildRecordFromDB("additionalnotesret", _tempEmployee.ListID)
+                            DeleteChildRecordFromDB("earningsret", _tempEmployee.ListID)
+                            DeleteListRecordFromDB(TableNameDB, _tempEmployee.ListID, False)
                             SendResponseToDatabase(employeeList)
                             gOperationResult = "Added"
                             SetOperationFieldListID(TableNameDB, employeeList.First.ListID)
@@ -146,6 +144,9 @@ Partial Public Class Employees
                             End If
                             glog.LogEntry(gError, "Error Populating  Employee   Table. " & gStatusMessage, gMyName, False)
                             NewError(TableNameQB, "Populating", gStatusMessage, gIDKEYUpdating, Nothing)
+                            ' The employee is in QuickBooks now; the row kept under the local ListID
+                            ' is marked so that it is not added again.
+                            SetOperationFieldListID(TableNameDB, _tempEmployee.ListID)
                         End If
                     Else
                         glog.LogEntry(gWarning, "This task only updates to QuickBooks. Database won't be refreshed", gMyName, False)
