@@ -271,21 +271,6 @@ Partial Public Class Estimates
                     gRecordAdded = gRecordAdded + 1
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
 
-                    'Record inserted On quickbooks. Refresh the record on the database
-                    If gRefreshDatabase = True Then
-                        'Delete
-                        DeleteTxnRecordFromDB(TableNameDB, _tempEstimate.TxnID, False)
-                        DeleteChildRecordFromDB("linkedtxnret", _tempEstimate.TxnID)
-                        DeleteChildRecordFromDB("estimatelineret", _tempEstimate.TxnID)
-                        DeleteChildRecordFromDB("estimatelinegroupret", _tempEstimate.TxnID)
-
-                        For Each item In _tempEstimate.estimateLineGroupRetList
-                            DeleteChildRecordFromDB("estimatelineret", item.TxnLineID)
-                        Next
-
-                        RaiseEvent StatusEvent("Record deleted on the database...")
-                    End If
-
                     estimateList = New List(Of Estimate)
                     WalkEstimateQueryRs(estimateList, gResponse, True, False)
                     ' The new TxnID is read from the add reply, not from the database row. First
@@ -367,6 +352,19 @@ Partial Public Class Estimates
                             ' Copies the source row's UserData onto the refreshed record before it
                             ' is saved.
                             estimateList.First.UserData = gUserData
+
+                            ' The local rows under the old TxnID are removed only once the refresh
+                            ' has returned the record to write back.
+                            DeleteTxnRecordFromDB(TableNameDB, _tempEstimate.TxnID, False)
+                            DeleteChildRecordFromDB("linkedtxnret", _tempEstimate.TxnID)
+                            DeleteChildRecordFromDB("estimatelineret", _tempEstimate.TxnID)
+                            DeleteChildRecordFromDB("estimatelinegroupret", _tempEstimate.TxnID)
+
+                            For Each item In _tempEstimate.estimateLineGroupRetList
+                                DeleteChildRecordFromDB("estimatelineret", item.TxnLineID)
+                            Next
+
+                            RaiseEvent StatusEvent("Record deleted on the database...")
                             SendResponseToDatabase(estimateList)
 
                             ' Set only after the refresh succeeds.
@@ -382,7 +380,9 @@ Partial Public Class Estimates
                             End If
                             glog.LogEntry(gError, "Error Populating  Estimate   Table. " & gStatusMessage, gMyName, False)
                             NewError(TableNameQB, "Populating", gStatusMessage, gIDKEYUpdating, Nothing)
-
+                            ' The estimate is in QuickBooks now; the row kept under the local TxnID
+                            ' is marked so that it is not added again.
+                            SetOperationFieldTxnID(TableNameDB, _tempEstimate.TxnID)
                         End If
                     Else
                         'Refresh not needed
