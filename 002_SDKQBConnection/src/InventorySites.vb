@@ -412,28 +412,27 @@ Public Class InventorySites
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
                     ' SO now we can add this record to our database 
                     If gRefreshDatabase Then
-                        ' First, delete the record from the Database 
-                        DeleteListRecordFromDB(TableNameDB, _tempInventorySite.ListID, False)
-
                         ' Now, pull this record again 
                         inventorySiteList = New List(Of InventorySite)
                         ' Use the gresponse information and populate objects in memory
                         WalkInventorySiteQueryRs(inventorySiteList, gResponse, True)
-                        ' By this point the row has already been deleted by the ListID read from
-                        ' the database. If the response held no InventorySiteRet, First throws,
-                        ' the Catch logs it, and the row stays deleted. UserData is never read
-                        ' from the XML, so the value saved from the database row is put back
-                        ' before the row is written again.
+                        ' If the response held no InventorySiteRet, First throws, the Catch logs
+                        ' it, and the database row is kept. UserData is never read from the XML,
+                        ' so the value saved from the database row is put back before the row is
+                        ' written again.
                         inventorySiteList.First().UserData = gUserData
+                        ' The row is deleted by the ListID read from the database only once the
+                        ' response has given the record to write back.
+                        DeleteListRecordFromDB(TableNameDB, _tempInventorySite.ListID, False)
                         ' We always have to send the answer to the DB 
                         SendResponseToDatabase()
                         ' "Added" is set only after the refreshed row has been handed to the
                         ' database.
                         gOperationResult = "Added"
                         ' The row written back carries the ListID from QuickBooks' response, and
-                        ' that is the ListID passed here. The delete before the parse used the
-                        ' database ListID, so the old row cannot remain beside the new one when
-                        ' the two differ.
+                        ' that is the ListID passed here. The delete above used the database
+                        ' ListID, so the old row cannot remain beside the new one when the two
+                        ' differ.
                         SetOperationFieldListID(TableNameDB, inventorySiteList.First.ListID)
                         RaiseEvent StatusEvent("Record refreshed on the database...")
                     Else
