@@ -264,21 +264,6 @@ Partial Public Class Invoices
 
                     gRecordAdded += 1
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
-                    ' With refresh on, the local row stored under the pre-add TxnID and its child
-                    ' rows are removed, because the refreshed copy comes back under the QuickBooks
-                    ' TxnID.
-                    If gRefreshDatabase = True Then
-                        DeleteTxnRecordFromDB(TableNameDB, _tempInvoice.TxnID, lResult)
-                        DeleteChildRecordFromDB("linkedtxnret", _tempInvoice.TxnID)
-                        DeleteChildRecordFromDB("invoicelineret", _tempInvoice.TxnID)
-                        DeleteChildRecordFromDB("invoicelinegroupret", _tempInvoice.TxnID)
-                        ' Lines belonging to a line group are keyed by the group's TxnLineID
-                        ' rather than by the invoice TxnID, so they need their own delete.
-                        For Each index As InvoiceLineGroupRet In _tempInvoice.invoiceLineGroupRetList
-                            DeleteChildRecordFromDB("invoicelineret", index.TxnLineID)
-                        Next
-                        RaiseEvent StatusEvent("Record deleted on the database...")
-                    End If
                     'If result went OK, now we add the object to database
 
                     invoiceList = New List(Of Invoice)
@@ -342,6 +327,19 @@ Partial Public Class Invoices
                             invoiceList = New List(Of Invoice)
                             WalkInvoiceQueryRs(invoiceList, gResponse, False, False) 'True to refresh all data
                             invoiceList.First.UserData = gUserData 'passing the value that comes from a column not refreshed.
+                            ' The local row stored under the pre-add TxnID and its child rows are
+                            ' removed only now that the refreshed copy, under the QuickBooks TxnID,
+                            ' is at hand.
+                            DeleteTxnRecordFromDB(TableNameDB, _tempInvoice.TxnID, lResult)
+                            DeleteChildRecordFromDB("linkedtxnret", _tempInvoice.TxnID)
+                            DeleteChildRecordFromDB("invoicelineret", _tempInvoice.TxnID)
+                            DeleteChildRecordFromDB("invoicelinegroupret", _tempInvoice.TxnID)
+                            ' Lines belonging to a line group are keyed by the group's TxnLineID
+                            ' rather than by the invoice TxnID, so they need their own delete.
+                            For Each index As InvoiceLineGroupRet In _tempInvoice.invoiceLineGroupRetList
+                                DeleteChildRecordFromDB("invoicelineret", index.TxnLineID)
+                            Next
+                            RaiseEvent StatusEvent("Record deleted on the database...")
                             SendResponseToDatabase(invoiceList)
 
                             gOperationResult = "Added"
@@ -357,6 +355,9 @@ Partial Public Class Invoices
                             End If
                             glog.LogEntry(gError, "Error Populating  Invoice   Table. " + gStatusMessage, gMyName)
                             NewError(TableNameQB, "Populating", gStatusMessage, gIDKEYUpdating)
+                            ' The invoice is in QuickBooks now; the row kept under the local TxnID
+                            ' is marked so that it is not added again.
+                            SetOperationFieldTxnID(TableNameDB, _tempInvoice.TxnID)
                         End If
                     Else
                         glog.LogEntry(gWarning, "This task only updates to QuickBooks. Database won't be refreshed", gMyName)
