@@ -106,6 +106,9 @@ Partial Public Class ItemFixedAssets
                             End If
                             glog.LogEntry(gError, "Error Populating  ItemFixedAsset   Table. " & gStatusMessage, gMyName)
                             NewError(TableNameQB, "Populating", gStatusMessage, gIDKEYUpdating)
+                            ' The item is in QuickBooks now; the row kept under the local ListID is
+                            ' marked so that it is not added again.
+                            SetOperationFieldListID(TableNameDB, _tempItemFixedAsset.ListID)
                         End If
                     Else
                         glog.LogEntry(gWarning, "This task only updates to QuickBooks. Database won't be refreshed", gMyName)
