@@ -368,6 +368,9 @@ Partial Public Class ItemPayments
 
 
                                 NewError(TableNameQB, "Populating", gStatusMessage, gIDKEYUpdating, Nothing)
+                                ' The item is in QuickBooks now; the row kept under the local ListID
+                                ' is marked so that it is not added again.
+                                SetOperationFieldListID(TableNameDB, _tempItemPayment.ListID)
                             End If
                         Else
                             glog.LogEntry(gWarning, "This task only updates to QuickBooks. Database won't be refreshed", gMyName, False)
