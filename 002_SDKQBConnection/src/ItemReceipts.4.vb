@@ -286,19 +286,6 @@ If dataReaderObject IsNot Nothing AndAlso Not dataReaderObject.IsClosed Then dat
                     gRecordAdded += 1
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
 
-                    ' The local rows are removed here and rebuilt from QuickBooks further down,
-                    ' under the TxnID that QuickBooks assigned.
-                    If gRefreshDatabase Then
-                        DeleteTxnRecordFromDB(TableNameDB, _tempItemReceipt.TxnID, False)
-                        DeleteChildRecordFromDB("linkedtxnret", _tempItemReceipt.TxnID)
-                        DeleteChildRecordFromDB("expenselineret", _tempItemReceipt.TxnID)
-                        DeleteChildRecordFromDB("itemlineret", _tempItemReceipt.TxnID)
-                        DeleteChildRecordFromDB("itemgrouplineret", _tempItemReceipt.TxnID)
-                        For Each Linegroup In _tempItemReceipt.itemGroupLineRetList
-                            DeleteChildRecordFromDB("itemlineret", Linegroup.TxnLineID)
-                        Next
-                        RaiseEvent StatusEvent("Record deleted on the database...")
-                    End If
                     itemReceiptList = New List(Of ItemReceipt)
                     WalkItemReceiptQueryRs(itemReceiptList, gResponse, True, False)
                     ' The new TxnID comes from the add response, not the local row. If the
@@ -352,6 +339,18 @@ If dataReaderObject IsNot Nothing AndAlso Not dataReaderObject.IsClosed Then dat
                             ' local row is carried over.
                             itemReceiptList.First.UserData = gUserData
 
+                            ' The local rows are removed only now that QuickBooks has returned the
+                            ' record, which is written back under the TxnID that QuickBooks assigned.
+                            DeleteTxnRecordFromDB(TableNameDB, _tempItemReceipt.TxnID, False)
+                            DeleteChildRecordFromDB("linkedtxnret", _tempItemReceipt.TxnID)
+                            DeleteChildRecordFromDB("expenselineret", _tempItemReceipt.TxnID)
+                            DeleteChildRecordFromDB("itemlineret", _tempItemReceipt.TxnID)
+                            DeleteChildRecordFromDB("itemgrouplineret", _tempItemReceipt.TxnID)
+                            For Each Linegroup In _tempItemReceipt.itemGroupLineRetList
+                                DeleteChildRecordFromDB("itemlineret", Linegroup.TxnLineID)
+                            Next
+                            RaiseEvent StatusEvent("Record deleted on the database...")
+
                             'Populating tables in database
                             SendResponseToDatabase(itemReceiptList)
                             gOperationResult = "Added"
@@ -367,6 +366,9 @@ If dataReaderObject IsNot Nothing AndAlso Not dataReaderObject.IsClosed Then dat
                             End If
                             glog.LogEntry(gError, "Error Populating " & " " & TableNameQB & "  " & " Table. " & gStatusMessage, gMyName, False)
                             NewError(TableNameQB, "Populating", gStatusMessage, gIDKEYUpdating, Nothing)
+                            ' The receipt is in QuickBooks now; the row kept under the local TxnID
+                            ' is marked so that it is not added again.
+                            SetOperationFieldTxnID(TableNameDB, _tempItemReceipt.TxnID)
                         End If
                     Else
                         glog.LogEntry(gWarning, "This task only updates to QuickBooks. Database won't be refreshed", gMyName, False)
