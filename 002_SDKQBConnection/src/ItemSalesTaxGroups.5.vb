@@ -355,14 +355,6 @@ Partial Public Class ItemSalesTaxGroups
 
                         If gRefreshDatabase Then
 
-                            'Finally Refresh the record from QB to have ListID and Fullname                  
-                            DeleteListRecordFromDB(TableNameDB, _tempItemSalesTaxGroup.ListID, False)
-
-                            'Delete Child Records
-                            DeleteChildRecordFromDB("itemsalestaxrefret", _tempItemSalesTaxGroup.ListID)
-
-                            RaiseEvent StatusEvent("Record deleted on the database...")
-
                             Me.itemSalesTaxGroupList = New List(Of ItemSalesTaxGroup)
 
                             ' The add response is walked into a fresh list, so only the newly
@@ -370,8 +362,16 @@ Partial Public Class ItemSalesTaxGroups
                             WalkItemSalesTaxGroupQueryRs(itemSalesTaxGroupList, gResponse, True, False)
 
                             ' First assumes the response held a record. If the list is empty it
-                            ' throws, and the outer Catch logs the error.
+                            ' throws, the outer Catch logs the error and the database rows are kept.
                             itemSalesTaxGroupList.First.UserData = gUserData
+
+                            'Finally Refresh the record from QB to have ListID and Fullname                  
+                            DeleteListRecordFromDB(TableNameDB, _tempItemSalesTaxGroup.ListID, False)
+
+                            'Delete Child Records
+                            DeleteChildRecordFromDB("itemsalestaxrefret", _tempItemSalesTaxGroup.ListID)
+
+                            RaiseEvent StatusEvent("Record deleted on the database...")
 
                             SendResponseToDatabase(itemSalesTaxGroupList)
 
