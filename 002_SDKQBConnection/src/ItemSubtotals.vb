@@ -1270,16 +1270,16 @@ TryToSendAgain:
                     gRecordAdded += 1
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
                     If gRefreshDatabase Then
-                        ' The local row is deleted by the ListID it had in the database. It is
-                        ' then replaced by the record as the package returned it, which carries
-                        ' the package's ListID.
-                        DeleteListRecordFromDB(TableNameDB, _tempItemSubtotal.ListID)
-                        RaiseEvent StatusEvent("Record deleted on the database...")
                         itemSubtotalList = New List(Of ItemSubtotal)
                         WalkItemSubtotalQueryRs(itemSubtotalList, gResponse, True)
                         ' UserData is restored from the database row, since the parsed record has
                         ' none.
                         itemSubtotalList.First.UserData = gUserData
+                        ' Only once the reply has given the record is the local row deleted by the
+                        ' ListID it had in the database. It is then replaced by the record as the
+                        ' package returned it, which carries the package's ListID.
+                        DeleteListRecordFromDB(TableNameDB, _tempItemSubtotal.ListID)
+                        RaiseEvent StatusEvent("Record deleted on the database...")
                         SendResponseToDatabase(itemSubtotalList)
                         ' "Added" is set only when the database is refreshed. Otherwise
                         ' gOperationResult keeps the severity set above.
