@@ -42,12 +42,12 @@ Partial Public Class ItemFixedAssets
             With gXmlBuilder
                 .NewClear()
                 .OpenAggregateOnly(QBRequest.ItemFixedAssetQueryRq)
-                'Filters
-                .CreateElement("FromModifiedDate", .QBFormatDate(FromModifiedDate.ToString))
-                .CreateElement("ToModifiedDate", .QBFormatDate(ToModifiedDate.ToString))
                 ' A zero or negative MaxReturned writes no element, so -5 behaves like 0 and
                 ' returns every match.
                 If MaxReturned > 0 Then .CreateElement("MaxReturned", MaxReturned)
+                'Filters
+                .CreateElement("FromModifiedDate", .QBFormatDate(FromModifiedDate.ToString))
+                .CreateElement("ToModifiedDate", .QBFormatDate(ToModifiedDate.ToString))
                 ' OwnerID 0 asks QuickBooks to return the public custom fields with each item.
                 .CreateElement("OwnerID", "0")
                 .EndAggregate(QBRequest.ItemFixedAssetQueryRq)
@@ -131,6 +131,7 @@ Partial Public Class ItemFixedAssets
             With gXmlBuilder
                 .NewClear()
                 .OpenAggregateOnly(QBRequest.ItemFixedAssetQueryRq)
+                If MaxReturned > 0 Then .CreateElement("MaxReturned", MaxReturned)
                 'Filters
                 .OpenAggregateOnly(QBFilterRequest.NameFilter)
                 ' The enum code is translated to its qbXML tag text through the shared enum table.
@@ -138,7 +139,6 @@ Partial Public Class ItemFixedAssets
                 .CreateElement("MatchCriterion", gEnum.GetQBEnumByEnumType(EnumType.qbMatchCriterion).GetEnumXMLtagByCode(MatchCriterion))
                 .CreateElement("Name", Name)
                 .EndAggregate(QBFilterRequest.NameFilter)
-                If MaxReturned > 0 Then .CreateElement("MaxReturned", MaxReturned)
                 .CreateElement("OwnerID", "0")
                 .EndAggregate(QBRequest.ItemFixedAssetQueryRq)
 
@@ -206,6 +206,7 @@ Partial Public Class ItemFixedAssets
             With gXmlBuilder
                 .NewClear()
                 .OpenAggregateOnly(QBRequest.ItemFixedAssetQueryRq)
+                If MaxReturned > 0 Then .CreateElement("MaxReturned", MaxReturned)
                 'Filters
                 .OpenAggregateOnly(QBFilterRequest.NameRangeFilter)
                 ' Both bounds are always written, including an empty one. No check orders FromName
@@ -213,7 +214,6 @@ Partial Public Class ItemFixedAssets
                 .CreateElement("FromName", FromName)
                 .CreateElement("ToName", ToName)
                 .EndAggregate(QBFilterRequest.NameRangeFilter)
-                If MaxReturned > 0 Then .CreateElement("MaxReturned", MaxReturned)
                 .CreateElement("OwnerID", "0")
                 .EndAggregate(QBRequest.ItemFixedAssetQueryRq)
 

@@ -153,12 +153,12 @@ Partial Public Class ItemFixedAssets
             With gXmlBuilder
                 .NewClear()
                 .OpenAggregateOnly("ItemFixedAssetQueryRq", "", "", "")
-                ' ActiveStatus goes for All too: left out, QuickBooks answers active records only.
-                .CreateElement("ActiveStatus", gEnum.GetQBEnumByEnumType(EnumType.qbActiveStatus).GetEnumXMLtagByCode(ActiveStatus))
                 ' A MaxReturned of zero or less sends no limit element.
                 If MaxReturned > 0 Then
                     .CreateElement("MaxReturned", MaxReturned)
                 End If
+                ' ActiveStatus goes for All too: left out, QuickBooks answers active records only.
+                .CreateElement("ActiveStatus", gEnum.GetQBEnumByEnumType(EnumType.qbActiveStatus).GetEnumXMLtagByCode(ActiveStatus))
                 .CreateElement("OwnerID", "0")
                 .EndAggregate("ItemFixedAssetQueryRq")
             End With
