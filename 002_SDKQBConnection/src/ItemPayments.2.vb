@@ -36,11 +36,11 @@ Partial Public Class ItemPayments
             With gXmlBuilder
                 .NewClear()
                 .OpenAggregateOnly("ItemPaymentQueryRq", "", "", "")
-                .CreateElement("FromModifiedDate", .QBFormatDate(FromModifiedDate.ToString))
-                .CreateElement("ToModifiedDate", .QBFormatDate(ToModifiedDate.ToString))
                 ' A MaxReturned of zero or less leaves the element out, so this side sets no limit
                 ' on the count.
                 If MaxReturned > 0 Then .CreateElement("MaxReturned", CStr(MaxReturned))
+                .CreateElement("FromModifiedDate", .QBFormatDate(FromModifiedDate.ToString))
+                .CreateElement("ToModifiedDate", .QBFormatDate(ToModifiedDate.ToString))
                 ' Every query in this class sends OwnerID with the value "0".
                 .CreateElement("OwnerID", "0")
                 .EndAggregate("ItemPaymentQueryRq")
@@ -114,13 +114,13 @@ Partial Public Class ItemPayments
             With gXmlBuilder
                 .NewClear()
                 .OpenAggregateOnly("ItemPaymentQueryRq", "", "", "")
+                If MaxReturned > 0 Then .CreateElement("MaxReturned", CStr(MaxReturned))
                 .OpenAggregateOnly("NameFilter", "", "", "")
                 ' The enum value is converted through the enumeration table into the XML tag that
                 ' qbXML expects for MatchCriterion.
                 .CreateElement("MatchCriterion", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbMatchCriterion).GetEnumXMLtagByCode(CInt(MatchCriterion)))
                 .CreateElement("Name", Name)
                 .EndAggregate("NameFilter")
-                If MaxReturned > 0 Then .CreateElement("MaxReturned", CStr(MaxReturned))
                 .CreateElement("OwnerID", "0")
                 .EndAggregate("ItemPaymentQueryRq")
                 gResponse = .NewSendRequest
@@ -183,11 +183,11 @@ Partial Public Class ItemPayments
             With gXmlBuilder
                 .NewClear()
                 .OpenAggregateOnly("ItemPaymentQueryRq", "", "", "")
+                If MaxReturned > 0 Then .CreateElement("MaxReturned", CStr(MaxReturned))
                 .OpenAggregateOnly("NameRangeFilter", "", "", "")
                 .CreateElement("FromName", FromName)
                 .CreateElement("ToName", ToName)
                 .EndAggregate("NameRangeFilter")
-                If MaxReturned > 0 Then .CreateElement("MaxReturned", CStr(MaxReturned))
                 .CreateElement("OwnerID", "0")
                 .EndAggregate("ItemPaymentQueryRq")
                 gResponse = .NewSendRequest

@@ -173,12 +173,12 @@ Partial Public Class ItemPayments
                 .NewClear()
 
                 .OpenAggregateOnly("ItemPaymentQueryRq", "", "", "")
+                ' A MaxReturned of zero or less writes no element, so the result is not capped.
+                If MaxReturned > 0 Then .CreateElement("MaxReturned", CStr(MaxReturned))
                 ' ActiveStatus goes for All too: left out, QuickBooks answers active records only.
                 .CreateElement("ActiveStatus", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbActiveStatus).GetEnumXMLtagByCode(ActiveStatus)) 'is more efficient.. more targeted
 
 
-                ' A MaxReturned of zero or less writes no element, so the result is not capped.
-                If MaxReturned > 0 Then .CreateElement("MaxReturned", CStr(MaxReturned))
                 .CreateElement("OwnerID", "0")
 
 
