@@ -186,17 +186,17 @@ Partial Public Class ItemReceipts
                 'Build the next request with .xxx method calls
                 .NewClear()
                 .OpenAggregateOnly(TableNameQB & "QueryRq", "", "", "")
+                ' A MaxReturned of 0 or less omits the element, so the result is not capped by
+                ' this method.
+                If MaxReturned > 0 Then
+                    .CreateElement("MaxReturned", MaxReturned)
+                End If
                 ' NotSet writes no ActiveStatus element. Any other value is sent as its qbXML tag
                 ' text.
                 If ActiveStatus <> qbActiveStatus.All Then
                     .CreateElement("ActiveStatus", gEnum.GetQBEnumByEnumType(EnumType.qbActiveStatus).GetEnumXMLtagByCode(ActiveStatus))
                 End If
 
-                ' A MaxReturned of 0 or less omits the element, so the result is not capped by
-                ' this method.
-                If MaxReturned > 0 Then
-                    .CreateElement("MaxReturned", MaxReturned)
-                End If
                 'Required for single QBwares connector if multiple company files are open
                 .CreateElement("OwnerID", "0")
                 'close ItemReceipt Query aggregate

@@ -45,13 +45,13 @@ Partial Public Class ItemReceipts
 
                 .NewClear()
                 .OpenAggregateOnly("ItemReceiptQueryRq", "", "", "")
+                ' Zero or a negative value leaves MaxReturned out of the request, so no limit is
+                ' sent.
+                If MaxReturned > 0 Then .CreateElement("MaxReturned", CStr(MaxReturned))
                 ' Date.ToString() with no format uses the current thread culture, and QBFormatDate
                 ' receives that string rather than the Date.
                 .CreateElement("FromModifiedDate", .QBFormatDate(FromModifiedDate.ToString))
                 .CreateElement("ToModifiedDate", .QBFormatDate(ToModifiedDate.ToString))
-                ' Zero or a negative value leaves MaxReturned out of the request, so no limit is
-                ' sent.
-                If MaxReturned > 0 Then .CreateElement("MaxReturned", CStr(MaxReturned))
                 .CreateElement("OwnerID", "0")
                 .EndAggregate("ItemReceiptQueryRq")
                 gResponse = .NewSendRequest
@@ -133,13 +133,13 @@ Partial Public Class ItemReceipts
 
                 .NewClear()
                 .OpenAggregateOnly("ItemReceiptQueryRq", "", "", "")
+                If MaxReturned > 0 Then .CreateElement("MaxReturned", CStr(MaxReturned))
                 .OpenAggregateOnly("NameFilter", "", "", "")
                 ' The enum value is turned into its XML tag through the MatchCriterion lookup
                 ' table, so a value missing from that table fails there and ends in the catch.
                 .CreateElement("MatchCriterion", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbMatchCriterion).GetEnumXMLtagByCode(MatchCriterion))
                 .CreateElement("Name", Name)
                 .EndAggregate("NameFilter")
-                If MaxReturned > 0 Then .CreateElement("MaxReturned", CStr(MaxReturned))
                 .CreateElement("OwnerID", "0")
                 .EndAggregate("ItemReceiptQueryRq")
                 gResponse = .NewSendRequest
@@ -209,11 +209,11 @@ Partial Public Class ItemReceipts
 
                 .NewClear()
                 .OpenAggregateOnly("ItemReceiptQueryRq", "", "", "")
+                If MaxReturned > 0 Then .CreateElement("MaxReturned", CStr(MaxReturned))
                 .OpenAggregateOnly("NameRangeFilter", "", "", "")
                 .CreateElement("FromName", FromName)
                 .CreateElement("ToName", ToName)
                 .EndAggregate("NameRangeFilter")
-                If MaxReturned > 0 Then .CreateElement("MaxReturned", CStr(MaxReturned))
                 .CreateElement("OwnerID", "0")
                 .EndAggregate("ItemReceiptQueryRq")
                 gResponse = .NewSendRequest
