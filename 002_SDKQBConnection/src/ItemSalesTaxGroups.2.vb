@@ -52,13 +52,13 @@ Partial Public Class ItemSalesTaxGroups
 
                 .NewClear()
                 .OpenAggregateOnly("ItemSalesTaxGroupQueryRq", "", "", "")
-                .CreateElement("FromModifiedDate", .QBFormatDate(FromModifiedDate.ToString))
-                .CreateElement("ToModifiedDate", .QBFormatDate(ToModifiedDate.ToString))
                 ' A zero or negative MaxReturned leaves the element out, so the request carries no
                 ' limit. The default of 0 therefore means no limit.
                 If MaxReturned > 0 Then
                     .CreateElement("MaxReturned", MaxReturned)
                 End If
+                .CreateElement("FromModifiedDate", .QBFormatDate(FromModifiedDate.ToString))
+                .CreateElement("ToModifiedDate", .QBFormatDate(ToModifiedDate.ToString))
                 ' In qbXML, OwnerID 0 asks for the public data extensions to be returned with each
                 ' item.
                 .CreateElement("OwnerID", 0)
@@ -152,15 +152,15 @@ Partial Public Class ItemSalesTaxGroups
 
                 .NewClear()
                 .OpenAggregateOnly("ItemSalesTaxGroupQueryRq", "", "", "")
+                If MaxReturned > 0 Then
+                    .CreateElement("MaxReturned", MaxReturned)
+                End If
                 .OpenAggregateOnly("NameFilter", "", "", "")
                 ' The MatchCriterion code is mapped to its XML tag through the shared enumeration
                 ' lookup, not written as a number.
                 .CreateElement("MatchCriterion", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbMatchCriterion).GetEnumXMLtagByCode(MatchCriterion))
                 .CreateElement("Name", Name)
                 .EndAggregate("NameFilter")
-                If MaxReturned > 0 Then
-                    .CreateElement("MaxReturned", MaxReturned)
-                End If
                 .CreateElement("OwnerID", 0)
                 .EndAggregate("ItemSalesTaxGroupQueryRq")
                 gResponse = .NewSendRequest()
@@ -233,15 +233,15 @@ Partial Public Class ItemSalesTaxGroups
 
                 .NewClear()
                 .OpenAggregateOnly("ItemSalesTaxGroupQueryRq", "", "", "")
+                If MaxReturned > 0 Then
+                    .CreateElement("MaxReturned", MaxReturned)
+                End If
                 .OpenAggregateOnly("NameRangeFilter", "", "", "")
                 ' Both ends of the range are sent exactly as given. Nothing here checks that
                 ' FromName sorts before ToName.
                 .CreateElement("FromName", FromName)
                 .CreateElement("ToName", ToName)
                 .EndAggregate("NameRangeFilter")
-                If MaxReturned > 0 Then
-                    .CreateElement("MaxReturned", MaxReturned)
-                End If
                 .CreateElement("OwnerID", 0)
                 .EndAggregate("ItemSalesTaxGroupQueryRq")
                 gResponse = .NewSendRequest()

@@ -185,10 +185,10 @@ Partial Public Class ItemSalesTaxGroups
             With gXmlBuilder
                 .NewClear()
                 .OpenAggregateOnly("ItemSalesTaxGroupQueryRq", "", "", "")
-                ' ActiveStatus goes for All too: left out, QuickBooks answers active records only.
-                .CreateElement("ActiveStatus", gEnum.GetQBEnumByEnumType(EnumType.qbActiveStatus).GetEnumXMLtagByCode(ActiveStatus))
                 ' Zero or a negative value sends no MaxReturned, so the result is not capped.
                 If MaxReturned > 0 Then .CreateElement("MaxReturned", MaxReturned)
+                ' ActiveStatus goes for All too: left out, QuickBooks answers active records only.
+                .CreateElement("ActiveStatus", gEnum.GetQBEnumByEnumType(EnumType.qbActiveStatus).GetEnumXMLtagByCode(ActiveStatus))
                 ' OwnerID 0 asks QuickBooks to return the public custom fields with each item.
                 .CreateElement("OwnerID", "0")
                 .EndAggregate("ItemSalesTaxGroupQueryRq")
