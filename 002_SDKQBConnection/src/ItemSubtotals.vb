@@ -119,10 +119,10 @@ Public Class ItemSubtotals
             With gXmlBuilder
                 .NewClear() 'clear
                 .OpenAggregateOnly("ItemSubtotalQueryRq") ' open the query aggregate
-                ' ActiveStatus goes for All too: left out, QuickBooks answers active records only.
-                .CreateElement("ActiveStatus", gEnum.GetQBEnumByEnumType(EnumType.qbActiveStatus).GetEnumXMLtagByCode(ActiveStatus))
                 ' MaxReturned of 0 or below sends no limit.
                 If MaxReturned > 0 Then .CreateElement("MaxReturned", CStr(MaxReturned))
+                ' ActiveStatus goes for All too: left out, QuickBooks answers active records only.
+                .CreateElement("ActiveStatus", gEnum.GetQBEnumByEnumType(EnumType.qbActiveStatus).GetEnumXMLtagByCode(ActiveStatus))
                 .CreateElement("OwnerID", "0")
                 .EndAggregate("ItemSubtotalQueryRq")
                 gResponse = .NewSendRequest
