@@ -282,10 +282,10 @@ Partial Public Class ARRefundCreditCards
 
                         gRecordSent = 0
                         SendResponseToDatabase(aRRefundCreditCardList)
-                        AppendEndQuery(TableNameDB)
                         If gCancel Then
                             Return False
                         End If
+                        AppendEndQuery(TableNameDB)
                         Return True
                     End If
                 End If
@@ -308,7 +308,8 @@ Partial Public Class ARRefundCreditCards
     ''' <summary>
     ''' Producer/consumer load: a background thread fetches and parses batches into
     ''' mARRefundCreditCardParsedQueue while this thread prepares the table and writes each parsed
-    ''' batch. The table preparation runs while the first request is already in flight.
+    ''' batch. The connection is opened while the first request is in flight; the table is cleared
+    ''' only once the first batch has been parsed.
     ''' </summary>
     Private Function PopulateBlockMultiThreat()
         Dim StrippedResponse As String = ""
@@ -334,6 +335,19 @@ Partial Public Class ARRefundCreditCards
                 glog.LogEntry(gError, "Error Populating " & TableNameQB & " Table. NO database connection.", gMyName, False)
                 RecordsThread.Abort()
                 RaiseEvent CancelEvent()
+                Return False
+            End If
+            ' The table is cleared only once the first block has been read from QuickBooks.
+            Do While mARRefundCreditCardParsedQueue.Count = 0 AndAlso RecordsThread.IsAlive
+                If gCancel Then
+                    RecordsThread.Abort()
+                    RaiseEvent CancelEvent()
+                    Return False
+                End If
+                Thread.Sleep(10)
+            Loop
+            If mARRefundCreditCardParsedQueue.Count = 0 Then
+                glog.LogEntry(gError, "Populate Block MultiThreat " & TableNameQB & "  Table. No records received from QuickBooks.", gMyName, False)
                 Return False
             End If
             If gAppendData = "del" And gCreateTablesFromScratch Then
@@ -380,10 +394,10 @@ Partial Public Class ARRefundCreditCards
                 aRRefundCreditCardList = New List(Of ARRefundCreditCard)
 
             Loop While temp > 0
-            AppendEndQuery(TableNameDB)
             If gCancel Then
                 Return False
             End If
+            AppendEndQuery(TableNameDB)
             Return True
 
         Catch ex As Exception
@@ -400,6 +414,10 @@ Partial Public Class ARRefundCreditCards
         Dim ParsedResponse As New List(Of ARRefundCreditCard)
         Try
             GetRecordAndDataStart(TableNameQB, qbTableName.ARRefundCreditCard, True, "")
+            If gResponse = "" Then
+                glog.LogEntry(gError, "ErrorGetRecordsFromQb " & TableNameQB & "  Table. " & gStatusMessage, gMyName, False)
+                Exit Sub
+            End If
             mResponseQueue.Enqueue(gResponse)
             ' The total is the records returned by the first call plus the iterator's remaining
             ' count, e.g. 1,000 + 1,500 = 2,500. This overwrites gtotalRecord while the writer

@@ -7,7 +7,7 @@ Partial Public Class ARRefundCreditCards
 
     ''' <summary>
     ''' Loads the whole QuickBooks table into the database block by block. Returns False on cancel,
-    ''' on a missing connection or on any exception.
+    ''' on a failed first reply, on a missing connection or on any exception.
     ''' </summary>
     Private Function PopulateBlock() As Boolean
         Try
@@ -34,6 +34,15 @@ Partial Public Class ARRefundCreditCards
                 Return False
             End If
 
+            If gResponse = "" Then
+                glog.LogEntry(gError, "ARRefundCreditCard: " & gStatusMessage, gMyName, False)
+                Return False
+            End If
+            GetAttributes(TableNameQB)
+            If gStatusCode <> "0" Then
+                glog.LogEntry(gError, "Error Populating Block ARRefundCreditCard  Table. " & gStatusMessage, gMyName, False)
+                Return False
+            End If
 
             WalkARRefundCreditCardQueryRs(aRRefundCreditCardList, "", False)
 
@@ -57,8 +66,8 @@ Partial Public Class ARRefundCreditCards
                 DeleteRecordFromDB(TableNameDB, True)
             End If
 
-            ' The connection is opened only after the table has been recreated or emptied, and
-            ' before the first block is sent.
+            ' The table is recreated or emptied only after the first reply was checked and the
+            ' connection opened, and before the first block is sent.
 
             ' AppendStartQuery runs once before the first block and AppendEndQuery once after the
             ' last, with every block sent between them.
@@ -110,10 +119,10 @@ Partial Public Class ARRefundCreditCards
                 TracePopulateSave(TableNameQB, mRecordCount.ToString)
 
             End While
-            AppendEndQuery(TableNameDB)
             If gCancel Then
                 Return False
             End If
+            AppendEndQuery(TableNameDB)
             Return True
 
         Catch ex As Exception
