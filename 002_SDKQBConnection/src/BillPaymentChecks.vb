@@ -99,10 +99,10 @@ Partial Public Class BillPaymentChecks
                     gtotalRecord = billPaymentCheckList.Count
                     gRecordSent = 0
                     SendResponseToDatabase(billPaymentCheckList)
-                    AppendEndQuery(TableNameDB)
                     If gCancel Then
                         Return False
                     End If
+                    AppendEndQuery(TableNameDB)
                     Return True
                 End If
             End If
@@ -140,8 +140,8 @@ Partial Public Class BillPaymentChecks
                 Return False
             End If
 
-            ' Starts fetching before the table is cleared or recreated and before the connection
-            ' opens, so that setup overlaps with the first request.
+            ' Starts fetching before the connection opens, so that setup overlaps with the first
+            ' request. The table is cleared or recreated only once the first batch is parsed.
             t = New Threading.Thread(AddressOf GetRecordsFromQb)
             t.Start()
 
@@ -149,6 +149,19 @@ Partial Public Class BillPaymentChecks
                 t.Abort()
                 glog.LogEntry(gError, "Error Populating BillPaymentCheck Table. NO database connection.", gMyName, False)
                 RaiseEvent CancelEvent()
+                Return False
+            End If
+            ' The table is cleared only once the first block has been read from QuickBooks.
+            Do While mBillPaymentCheckParsedQueue.Count = 0 AndAlso t.IsAlive
+                If gCancel Then
+                    t.Abort()
+                    RaiseEvent CancelEvent()
+                    Return False
+                End If
+                Threading.Thread.Sleep(10)
+            Loop
+            If mBillPaymentCheckParsedQueue.Count = 0 Then
+                glog.LogEntry(gError, "Populate Block MultiThreat BillPaymentCheck  Table. No records received from QuickBooks.", gMyName, False)
                 Return False
             End If
             If gAppendData = "del" And gCreateTablesFromScratch Then
@@ -195,10 +208,10 @@ Partial Public Class BillPaymentChecks
                     Exit While
                 End If
             End While
-            AppendEndQuery(TableNameDB)
             If gCancel Then
                 Return False
             End If
+            AppendEndQuery(TableNameDB)
             Return True
         Catch ex As Exception
             If t IsNot Nothing Then
@@ -218,6 +231,10 @@ Partial Public Class BillPaymentChecks
         Dim newBillPaymentCheckList As New List(Of BillPaymentCheck)
         Try
             GetRecordAndDataStart(TableNameQB, EnumTableName, True, "")
+            If gResponse = "" Then
+                glog.LogEntry(gError, "ErrorGetRecordsFromQb BillPaymentCheck  Table. " & gStatusMessage, gMyName, False)
+                Exit Sub
+            End If
             mResponseQueue.Enqueue(gResponse)
             ' The total comes from the first response: the records returned plus the iterator's
             ' remaining count. For example, 1000 returned and 1500 remaining gives 2500.
@@ -275,6 +292,15 @@ Partial Public Class BillPaymentChecks
                 RaiseEvent CancelEvent()
                 Return False
             End If
+            If gResponse = "" Then
+                glog.LogEntry(gError, "BillPaymentCheck: " & gStatusMessage, gMyName, False)
+                Return False
+            End If
+            GetAttributes(TableNameQB)
+            If gStatusCode <> "0" Then
+                glog.LogEntry(gError, "Error Populating Block BillPaymentCheck  Table. " & gStatusMessage, gMyName, False)
+                Return False
+            End If
             WalkBillPaymentCheckQueryRs(billPaymentCheckList, "", False, False)
             RaiseEvent StatusEvent("Sending records to database")
             If gCancel Then
@@ -324,10 +350,10 @@ Partial Public Class BillPaymentChecks
                 SendResponseToDatabase(billPaymentCheckList)
                 TracePopulateSave(TableNameQB, mRecordCount.ToString)
             End While
-            AppendEndQuery(TableNameDB)
             If gCancel Then
                 Return False
             End If
+            AppendEndQuery(TableNameDB)
             Return True
         Catch ex As Exception
             glog.LogEntry(gError, "Error Populating Block BillPaymentCheck  Table. " & ex.Message, gMyName, False)
