@@ -149,10 +149,10 @@ Public Class BillPaymentCreditCards
                     gtotalRecord = billPaymentCreditCardList.Count
                     gRecordSent = 0
                     SendResponseToDatabase(billPaymentCreditCardList)
-                    AppendEndQuery(TableNameDB)
                     If gCancel Then
                         Return False
                     End If
+                    AppendEndQuery(TableNameDB)
                     Return True
                 End If
             End If
@@ -201,9 +201,10 @@ Public Class BillPaymentCreditCards
             'Here we are having an iterator type based query with multi threading
             '    We are going get the data from the responses on its own thread
             newThread = New Thread(AddressOf GetRecordsFromQb)
-            ' The producer starts fetching before the table is dropped or emptied. Nothing it
-            ' parses is written until the loop below, so the old rows are always cleared before
-            ' the first new row goes in.
+            ' The producer starts fetching before the connection is opened. The table is dropped
+            ' or emptied only once the producer has parsed its first block, and nothing it parses
+            ' is written until the loop below, so the old rows are always cleared before the
+            ' first new row goes in.
             newThread.Start()
 
             'Drop the table structures if they exist and if requested
@@ -211,6 +212,19 @@ Public Class BillPaymentCreditCards
                 newThread.Abort()
                 glog.LogEntry(gError, "Error Populating " & TableNameQB & " Table. NO database connection.", gMyName)
                 RaiseEvent CancelEvent()
+                Return False
+            End If
+            ' The table is cleared only once the first block has been read from QuickBooks.
+            Do While mBillPaymentCreditCardParsedQueue.Count = 0 AndAlso newThread.IsAlive
+                If gCancel Then
+                    newThread.Abort()
+                    RaiseEvent CancelEvent()
+                    Return False
+                End If
+                Thread.Sleep(10)
+            Loop
+            If mBillPaymentCreditCardParsedQueue.Count = 0 Then
+                glog.LogEntry(gError, "Populate Block MultiThreat " & TableNameQB & "  Table. No records received from QuickBooks.", gMyName)
                 Return False
             End If
             If gAppendData = "del" And gCreateTablesFromScratch Then
@@ -259,10 +273,10 @@ Public Class BillPaymentCreditCards
                     Exit Do
                 End If
             Loop
-            AppendEndQuery(TableNameDB)
             If gCancel Then
                 Return False
             End If
+            AppendEndQuery(TableNameDB)
             Return True
         Catch ex As Exception
             If newThread IsNot Nothing Then
@@ -288,6 +302,10 @@ Public Class BillPaymentCreditCards
             '   We are going to save the response on a queue, so we can parse the data
             '   later on while we are going to request more information from QB.
             GetRecordAndDataStart(TableNameQB, qbTableName.BillPaymentCreditCard, True)
+            If gResponse = "" Then
+                glog.LogEntry(gError, "ErrorGetRecordsFromQb " & TableNameQB & "  Table. " & gStatusMessage, gMyName)
+                Return
+            End If
             mResponseQueue.Enqueue(gResponse)
             ' Total = records in the first response + records the iterator reports as remaining. A
             ' first response of 500 with 700 remaining gives 1200.
@@ -366,6 +384,16 @@ Public Class BillPaymentCreditCards
                 RaiseEvent CancelEvent()
                 Return False
             End If
+            If gResponse = "" Then
+                glog.LogEntry(gError, TableNameQB & ": " & gStatusMessage, gMyName)
+                Return False
+            End If
+            GetAttributes(TableNameQB)
+            If gStatusCode <> "0" Then
+                glog.LogEntry(gError, "Error Populating Block " & TableNameQB & "  Table. " & gStatusMessage, gMyName)
+                Return False
+            End If
+
             'Cancel here
             'Here we are having an iterator type based query
             WalkBillPaymentCreditCardQueryRs(billPaymentCreditCardList)
@@ -424,10 +452,10 @@ Public Class BillPaymentCreditCards
                 SendResponseToDatabase(billPaymentCreditCardList)
                 TracePopulateSave(TableNameQB, mRecordCount.ToString)
             Loop
-            AppendEndQuery(TableNameDB)
             If gCancel Then
                 Return False
             End If
+            AppendEndQuery(TableNameDB)
             Return True
         Catch ex As Exception
             glog.LogEntry(gError, "Error Populating Block " & TableNameQB & "  Table. " & ex.Message, gMyName)
