@@ -180,10 +180,10 @@ Partial Public Class Bills
 
                     SendResponseToDatabase(billList)
 
-                    AppendEndQuery(TableNameDB)
                     If gCancel Then
                         Return False
                     End If
+                    AppendEndQuery(TableNameDB)
                     Return True
                 End If
             End If
@@ -229,8 +229,9 @@ Partial Public Class Bills
                 Return False
             End If
 
-            ' Pages are fetched and parsed on this thread while the caller clears the table and
-            ' writes pages. The two sides share mBillParsedQueue, with one parsed list per page.
+            ' Pages are fetched and parsed on this thread while the caller writes pages; the table
+            ' is cleared only once the first page is parsed. The two sides share mBillParsedQueue,
+            ' with one parsed list per page.
             GetRecordsThread = New Thread(AddressOf GetRecordsFromQb)
             GetRecordsThread.Start()
 
@@ -241,6 +242,19 @@ Partial Public Class Bills
                 RaiseEvent CancelEvent()
                 Return False
 
+            End If
+            ' The table is cleared only once the first block has been read from QuickBooks.
+            Do While mBillParsedQueue.Count = 0 AndAlso GetRecordsThread.IsAlive
+                If gCancel Then
+                    GetRecordsThread.Abort()
+                    RaiseEvent CancelEvent()
+                    Return False
+                End If
+                Thread.Sleep(10)
+            Loop
+            If mBillParsedQueue.Count = 0 Then
+                glog.LogEntry(gError, "Populate Block MultiThreat " & TableNameQB & "  Table. No records received from QuickBooks.", gMyName, False)
+                Return False
             End If
             If gAppendData = "del" And gCreateTablesFromScratch = True Then
 
@@ -298,10 +312,10 @@ Partial Public Class Bills
                 End If
             Loop
 
-            AppendEndQuery(TableNameDB)
             If gCancel Then
                 Return False
             End If
+            AppendEndQuery(TableNameDB)
             Return True
 
         Catch ex As Exception
@@ -322,6 +336,10 @@ Partial Public Class Bills
 
         Try
             GetRecordAndDataStart(TableNameQB, qbTableName.Bill, True, "")
+            If gResponse = "" Then
+                glog.LogEntry(gError, "ErrorGetRecordsFromQb " & TableNameQB & "  Table. " & gStatusMessage, gMyName, False)
+                Exit Sub
+            End If
 
 
             mResponseQueue.Enqueue(gResponse)
@@ -413,6 +431,16 @@ Partial Public Class Bills
                 RaiseEvent CancelEvent()
                 Return False
             End If
+            If gResponse = "" Then
+                glog.LogEntry(gError, TableNameQB & ": " & gStatusMessage, gMyName, False)
+                Return False
+            End If
+            GetAttributes(TableNameQB)
+            If gStatusCode <> "0" Then
+                glog.LogEntry(gError, "Error Populating Block " & TableNameQB & "  Table. " & gStatusMessage, gMyName, False)
+                Return False
+            End If
+
             WalkBillQueryRs(billList, gResponse, False, False)
             RaiseEvent StatusEvent("Sending records to database")
 
@@ -480,11 +508,11 @@ Partial Public Class Bills
 
             Loop
 
-            AppendEndQuery(TableNameDB)
-
             If gCancel Then
                 Return False
             End If
+            AppendEndQuery(TableNameDB)
+
             Return True
 
         Catch ex As Exception
