@@ -133,10 +133,10 @@ Public Class BuildAssemblies
                     gRecordSent = 0
                     SendResponseToDatabase(buildAssemblyList)
 
-                    AppendEndQuery(TableNameDB)
                     If gCancel Then
                         Return False
                     End If
+                    AppendEndQuery(TableNameDB)
                     Return True
                 End If
             End If
@@ -178,9 +178,9 @@ Public Class BuildAssemblies
                 Return False
             End If
 
-            ' The QuickBooks query starts on its own thread before the table is reset and the
-            ' connection opened, so fetching overlaps that preparation. No block is written until
-            ' the connection is open.
+            ' The QuickBooks query starts on its own thread before the connection is opened, so
+            ' fetching overlaps that preparation. The table is reset only once the first block is
+            ' parsed, and no block is written until the connection is open.
             t = New Thread(AddressOf GetRecordsFromQb)
             t.Start()
 
@@ -188,6 +188,19 @@ Public Class BuildAssemblies
                 t.Abort()
                 glog.LogEntry(gError, "Error Populating BuildAssembly Table. NO database connection.", gMyName, False)
                 RaiseEvent CancelEvent()
+                Return False
+            End If
+            ' The table is cleared only once the first block has been read from QuickBooks.
+            Do While mBuildAssemblyParsedQueue.Count = 0 AndAlso t.IsAlive
+                If gCancel Then
+                    t.Abort()
+                    RaiseEvent CancelEvent()
+                    Return False
+                End If
+                Thread.Sleep(10)
+            Loop
+            If mBuildAssemblyParsedQueue.Count = 0 Then
+                glog.LogEntry(gError, "Populate Block MultiThreat BuildAssembly  Table. No records received from QuickBooks.", gMyName, False)
                 Return False
             End If
             If gAppendData = "del" And gCreateTablesFromScratch Then
@@ -249,11 +262,11 @@ Public Class BuildAssemblies
                 End If
             Loop
 
-            AppendEndQuery(TableNameDB)
-
             If gCancel Then
                 Return False
             End If
+            AppendEndQuery(TableNameDB)
+
             Return True
 
         Catch ex As Exception
@@ -281,6 +294,10 @@ Public Class BuildAssemblies
             'gets the first block of record from QB
             'iterator = Start, retrieves the records and saves the iterator ID
             GetRecordAndDataStart(TableNameQB, qbTableName.qb_BuildAssembly, True, "")
+            If gResponse = "" Then
+                glog.LogEntry(gError, "ErrorGetRecordsFromQb BuildAssembly  Table. " & gStatusMessage, gMyName, False)
+                Exit Sub
+            End If
 
             'add the response in the queue of responses
             mResponseQueue.Enqueue(gResponse)
@@ -380,6 +397,16 @@ Public Class BuildAssemblies
                 Return False
             End If
 
+            If gResponse = "" Then
+                glog.LogEntry(gError, "BuildAssembly: " & gStatusMessage, gMyName, False)
+                Return False
+            End If
+            GetAttributes(TableNameQB)
+            If gStatusCode <> "0" Then
+                glog.LogEntry(gError, "Error Populating Block BuildAssembly  Table. " & gStatusMessage, gMyName, False)
+                Return False
+            End If
+
             WalkBuildAssemblyQueryRs(buildAssemblyList)
 
             RaiseEvent StatusEvent("Sending records to database")
@@ -444,10 +471,10 @@ Public Class BuildAssemblies
 
             Loop
 
-            AppendEndQuery(TableNameDB)
             If gCancel Then
                 Return False
             End If
+            AppendEndQuery(TableNameDB)
             Return True
         Catch ex As Exception
             glog.LogEntry(gError, "Error Populating Block BuildAssembly  Table. " & ex.Message, gMyName, False)
