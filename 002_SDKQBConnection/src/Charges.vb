@@ -139,12 +139,12 @@ Public Class Charges
                     gtotalRecord = chargeList.Count
                     gRecordSent = 0
                     SendResponseToDatabase(chargeList)
-                    AppendEndQuery(TableNameDB)
-                    ' True means the list reached the writers. Charges that failed individually
-                    ' are only logged.
                     If gCancel Then
                         Return False
                     End If
+                    AppendEndQuery(TableNameDB)
+                    ' True means the list reached the writers. Charges that failed individually
+                    ' are only logged.
                     Return True
                 End If
             End If
@@ -189,8 +189,8 @@ Public Class Charges
                 Return False
             End If
 
-            ' The thread starts before the table is cleared and the connection is opened, so the
-            ' first page is being fetched while the database is prepared.
+            ' The thread starts before the connection is opened, so the first page is being fetched
+            ' while the database is prepared. The table is cleared only once that page is parsed.
             iThread = New Threading.Thread(AddressOf GetRecordsFromQb)
             iThread.Start()
 
@@ -198,6 +198,19 @@ Public Class Charges
                 iThread.Abort()
                 glog.LogEntry(gError, "Error Populating Charge Table. NO database connection.", gMyName)
                 RaiseEvent CancelEvent()
+                Return False
+            End If
+            ' The table is cleared only once the first block has been read from QuickBooks.
+            Do While mChargeParsedQueue.Count = 0 AndAlso iThread.IsAlive
+                If gCancel Then
+                    iThread.Abort()
+                    RaiseEvent CancelEvent()
+                    Return False
+                End If
+                Threading.Thread.Sleep(10)
+            Loop
+            If mChargeParsedQueue.Count = 0 Then
+                glog.LogEntry(gError, "Populate Block MultiThreat Charge  Table. No records received from QuickBooks.", gMyName)
                 Return False
             End If
             If gAppendData = "del" And gCreateTablesFromScratch Then
@@ -253,10 +266,10 @@ Public Class Charges
             Loop
 
 
-            AppendEndQuery(TableNameDB)
             If gCancel Then
                 Return False
             End If
+            AppendEndQuery(TableNameDB)
             Return True
 
         Catch ex As Exception
@@ -280,6 +293,10 @@ Public Class Charges
         Try
 
             GetRecordAndDataStart(TableNameQB, EnumTableName, True)
+            If gResponse = "" Then
+                glog.LogEntry(gError, "ErrorGetRecordsFromQb Charge  Table. " & gStatusMessage, gMyName)
+                Exit Try
+            End If
 
             mResponseQueue.Enqueue(gResponse)
 
@@ -368,6 +385,16 @@ Public Class Charges
                 Return False
             End If
 
+            If gResponse = "" Then
+                glog.LogEntry(gError, "Charge: " & gStatusMessage, gMyName)
+                Return False
+            End If
+            GetAttributes(TableNameQB)
+            If gStatusCode <> "0" Then
+                glog.LogEntry(gError, "Error Populating Block Charge  Table. " & gStatusMessage, gMyName)
+                Return False
+            End If
+
             WalkChargeQueryRs(chargeList)
 
             RaiseEvent StatusEvent("Sending records to database")
@@ -439,11 +466,11 @@ Public Class Charges
             Loop
 
 
-            AppendEndQuery(TableNameDB)
-
             If gCancel Then
                 Return False
             End If
+            AppendEndQuery(TableNameDB)
+
             Return True
 
         Catch ex As Exception
