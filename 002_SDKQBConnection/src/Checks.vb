@@ -121,10 +121,10 @@ Partial Public Class Checks
                     gRecordSent = 0
 
                     SendResponseToDatabase(checkList)
-                    AppendEndQuery(TableNameDB)
                     If gCancel Then
                         Return False
                     End If
+                    AppendEndQuery(TableNameDB)
                     Return True
                 End If
             End If
@@ -170,8 +170,8 @@ Partial Public Class Checks
                 Return False
             End If
 
-            ' The reader starts before the table is prepared and the connection is opened, so
-            ' fetching overlaps that setup.
+            ' The reader starts before the connection is opened, so fetching overlaps that setup.
+            ' The table is prepared only once the reader has parsed its first block.
             getRecords = New Threading.Thread(AddressOf GetRecordsFromQb)
             getRecords.Start()
 
@@ -182,6 +182,19 @@ Partial Public Class Checks
                 RaiseEvent CancelEvent()
                 Return False
 
+            End If
+            ' The table is cleared only once the first block has been read from QuickBooks.
+            Do While mCheckParsedQueue.Count = 0 AndAlso getRecords.IsAlive
+                If gCancel Then
+                    getRecords.Abort()
+                    RaiseEvent CancelEvent()
+                    Return False
+                End If
+                Threading.Thread.Sleep(10)
+            Loop
+            If mCheckParsedQueue.Count = 0 Then
+                glog.LogEntry(gError, "Populate Block MultiThreat Check  Table. No records received from QuickBooks.", gMyName, False)
+                Return False
             End If
             If gAppendData = "del" And gCreateTablesFromScratch Then
                 gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
@@ -230,11 +243,11 @@ Partial Public Class Checks
 
             End While
 
-            AppendEndQuery(TableNameDB)
-
             If gCancel Then
                 Return False
             End If
+            AppendEndQuery(TableNameDB)
+
             Return True
         Catch ex As Exception
             If getRecords IsNot Nothing Then getRecords.Abort()
@@ -258,6 +271,10 @@ Partial Public Class Checks
 
 
             GetRecordAndDataStart(TableNameQB, qbTableName.Check, True, "")
+            If gResponse = "" Then
+                glog.LogEntry(gError, "ErrorGetRecordsFromQb Check  Table. " & gStatusMessage, gMyName, False)
+                Exit Sub
+            End If
             mResponseQueue.Enqueue(gResponse)
             ' The total is the first block's count plus what the iterator reports as remaining.
             ' For example, 1000 returned and 1500 remaining gives 2500.
@@ -336,6 +353,15 @@ Partial Public Class Checks
                 RaiseEvent CancelEvent()
                 Return False
             End If
+            If gResponse = "" Then
+                glog.LogEntry(gError, "Check: " & gStatusMessage, gMyName, False)
+                Return False
+            End If
+            GetAttributes(TableNameQB)
+            If gStatusCode <> "0" Then
+                glog.LogEntry(gError, "Error Populating Block Check  Table. " & gStatusMessage, gMyName, False)
+                Return False
+            End If
             WalkCheckQueryRs(checkList, "", False, False)
 
             RaiseEvent StatusEvent("Sending records to database")
@@ -396,11 +422,11 @@ Partial Public Class Checks
                 TracePopulateSave(TableNameQB, mRecordCount.ToString())
             End While
 
-            AppendEndQuery(TableNameDB)
-
             If gCancel Then
                 Return False
             End If
+            AppendEndQuery(TableNameDB)
+
             Return True
         Catch ex As Exception
             glog.LogEntry(gError, "Error Populating Block Check  Table. " & ex.Message, gMyName, False)
