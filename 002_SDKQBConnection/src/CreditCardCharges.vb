@@ -100,10 +100,10 @@ Partial Public Class CreditCardCharges
                     gRecordSent = 0
                     SendResponseToDatabase(creditCardChargeList)
 
-                    AppendEndQuery(TableNameDB)
                     If gCancel Then
                         Return (False)
                     End If
+                    AppendEndQuery(TableNameDB)
                     Return (True)
                 End If
             End If
@@ -127,7 +127,8 @@ Partial Public Class CreditCardCharges
     ''' <summary>
     ''' Full load on two threads: a background thread fetches and parses blocks from QuickBooks
     ''' while this loop writes each parsed block to the database. The fetch thread starts before the
-    ''' table is dropped or emptied, so fetching overlaps the database preparation.
+    ''' connection is opened, so fetching overlaps the database preparation; the table is dropped or
+    ''' emptied only once the first block has been parsed.
     ''' </summary>
     Private Function PopulateBlockMultiThreat()
         Dim response As String = ""
@@ -153,6 +154,19 @@ Partial Public Class CreditCardCharges
                 glog.LogEntry(gError, "Error Populating CreditCardCharge Table. NO database connection.", gMyName)
                 getRecordsThread.Abort()
                 RaiseEvent CancelEvent()
+                Return (False)
+            End If
+            ' The table is cleared only once the first block has been read from QuickBooks.
+            Do While mCreditCardChargeParsedQueue.Count = 0 AndAlso getRecordsThread.IsAlive
+                If gCancel Then
+                    getRecordsThread.Abort()
+                    RaiseEvent CancelEvent()
+                    Return (False)
+                End If
+                Threading.Thread.Sleep(10)
+            Loop
+            If mCreditCardChargeParsedQueue.Count = 0 Then
+                glog.LogEntry(gError, "Populate Block MultiThreat CreditCardCharge  Table. No records received from QuickBooks.", gMyName)
                 Return (False)
             End If
             If gAppendData = "del" And gCreateTablesFromScratch Then
@@ -206,10 +220,10 @@ Partial Public Class CreditCardCharges
                 If totalRecord <= 0 Then Exit While
             End While
 
-            AppendEndQuery(TableNameDB)
             If gCancel Then
                 Return (False)
             End If
+            AppendEndQuery(TableNameDB)
             Return (True)
         Catch ex As Exception
             If getRecordsThread IsNot Nothing Then
@@ -232,6 +246,10 @@ Partial Public Class CreditCardCharges
         Dim creditCardChargeParsedList As New List(Of CreditCardCharge)
         Try
             GetRecordAndDataStart(TableNameQB, Enumerations.qbTableName.CreditCardCharge, True)
+            If gResponse = "" Then
+                glog.LogEntry(gError, "ErrorGetRecordsFromQb CreditCardCharge  Table. " & gStatusMessage, gMyName)
+                Exit Sub
+            End If
             mResponseQueue.Enqueue(gResponse)
             ' Total = records in this block + records still left in the iterator. For example,
             ' 1000 returned with 1500 remaining gives 2500.
@@ -301,6 +319,15 @@ Partial Public Class CreditCardCharges
                 RaiseEvent CancelEvent()
                 Return (False)
             End If
+            If gResponse = "" Then
+                glog.LogEntry(gError, "CreditCardCharge: " & gStatusMessage, gMyName)
+                Return (False)
+            End If
+            GetAttributes(TableNameQB)
+            If gStatusCode <> "0" Then
+                glog.LogEntry(gError, "Error Populating Block CreditCardCharge  Table. " & gStatusMessage, gMyName)
+                Return (False)
+            End If
             WalkCreditCardChargeQueryRs(creditCardChargeList, "")
             RaiseEvent StatusEvent("Sending records to database")
             If gCancel Then
@@ -356,10 +383,10 @@ Partial Public Class CreditCardCharges
                 TracePopulateSave(TableNameQB, mRecordCount.ToString)
             End While
 
-            AppendEndQuery(TableNameDB)
             If gCancel Then
                 Return (False)
             End If
+            AppendEndQuery(TableNameDB)
             Return (True)
         Catch ex As Exception
             glog.LogEntry(gError, "Error Populating Block CreditCardCharge  Table. " + ex.Message, gMyName)
