@@ -105,10 +105,10 @@ Partial Public Class CreditCardCredits
                     gtotalRecord = creditCardCreditList.Count
                     gRecordSent = 0
                     SendResponseToDatabase(creditCardCreditList)
-                    AppendEndQuery(TableNameDB)
                     If gCancel Then
                         Return False
                     End If
+                    AppendEndQuery(TableNameDB)
                     Return True
                 End If
             End If
@@ -160,8 +160,8 @@ Partial Public Class CreditCardCredits
                 Return False
             End If
 
-            ' The fetch thread starts before the table is recreated or cleared and the connection
-            ' opened, so querying overlaps the database setup.
+            ' The fetch thread starts before the connection is opened, so querying overlaps the
+            ' database setup. The table is recreated or cleared only once the first batch is parsed.
             populateThread = New Thread(AddressOf GetRecordsFromQb)
             populateThread.Start()
 
@@ -169,6 +169,19 @@ Partial Public Class CreditCardCredits
                 glog.LogEntry(gError, "Error Populating CreditCardCredit Table. NO database connection.", gMyName, False)
                 populateThread.Abort()
                 RaiseEvent CancelEvent()
+                Return False
+            End If
+            ' The table is cleared only once the first block has been read from QuickBooks.
+            Do While mCreditCardCreditParsedQueue.Count = 0 AndAlso populateThread.IsAlive
+                If gCancel Then
+                    populateThread.Abort()
+                    RaiseEvent CancelEvent()
+                    Return False
+                End If
+                Thread.Sleep(10)
+            Loop
+            If mCreditCardCreditParsedQueue.Count = 0 Then
+                glog.LogEntry(gError, "Populate Block MultiThreat CreditCardCredit  Table. No records received from QuickBooks.", gMyName, False)
                 Return False
             End If
             If (gAppendData = "del" And gCreateTablesFromScratch) Then
@@ -216,11 +229,11 @@ Partial Public Class CreditCardCredits
             End While
 
 
-            AppendEndQuery(TableNameDB)
-
             If gCancel Then
                 Return False
             End If
+            AppendEndQuery(TableNameDB)
+
             Return True
         Catch ex As Exception
             If populateThread IsNot Nothing Then populateThread.Abort()
@@ -237,6 +250,10 @@ Partial Public Class CreditCardCredits
 
 
             GetRecordAndDataStart(TableNameQB, Enumerations.qbTableName.CreditCardCredit, True, "")
+            If gResponse = "" Then
+                glog.LogEntry(gError, "ErrorGetRecordsFromQb CreditCardCredit  Table. " & gStatusMessage, gMyName, False)
+                Exit Sub
+            End If
             mResponseQueue.Enqueue(gResponse)
             ' The total is recomputed from the first iterator response and replaces the count from
             ' GetRecordCount. For example, 1,000 returned with 1,500 remaining gives 2,500.
@@ -313,6 +330,15 @@ Partial Public Class CreditCardCredits
                 RaiseEvent CancelEvent()
                 Return False
             End If
+            If gResponse = "" Then
+                glog.LogEntry(gError, "CreditCardCredit: " & gStatusMessage, gMyName, False)
+                Return False
+            End If
+            GetAttributes(TableNameQB)
+            If gStatusCode <> "0" Then
+                glog.LogEntry(gError, "Error Populating Block CreditCardCredit  Table. " & gStatusMessage, gMyName, False)
+                Return False
+            End If
             WalkCreditCardCreditQueryRs(creditCardCreditList, "", False, False)
             ' All records are accumulated in RecordList, so send bulk data to database
             RaiseEvent StatusEvent("Sending records to database")
@@ -371,11 +397,11 @@ Partial Public Class CreditCardCredits
                 TracePopulateSave(TableNameQB, mRecordCount.ToString)
             Loop
 
-            AppendEndQuery(TableNameDB)
-
             If gCancel Then
                 Return False
             End If
+            AppendEndQuery(TableNameDB)
+
             Return True
         Catch ex As Exception
             glog.LogEntry(gError, "Error Populating Block CreditCardCredit  Table. " + ex.Message, gMyName, False)
