@@ -107,10 +107,10 @@ Partial Public Class CreditMemos
           gtotalRecord = creditMemoList.Count
           gRecordSent = 0
           SendResponseToDatabase(creditMemoList)
-          AppendEndQuery(TableNameDB)
           If gCancel Then
-              Return False
+            Return False
           End If
+          AppendEndQuery(TableNameDB)
           Return True
         End If
       End If
@@ -155,14 +155,28 @@ Partial Public Class CreditMemos
         RaiseEvent CancelEvent()
         Return False
       End If
-      ' The QuickBooks reader starts before the table is recreated or cleared, so the query
-      ' overlaps the database preparation.
+      ' The QuickBooks reader starts before the connection is opened, so the query overlaps the
+      ' database preparation. The table is recreated or cleared only once the first block is
+      ' parsed.
       qbThread = New System.Threading.Thread(AddressOf GetRecordsFromQb)
       qbThread.Start()
       If Not OpenDatabaseConnection() Then
         qbThread.Abort()
         glog.LogEntry(gError, "Error Populating " & TableNameQB & " Table. NO database connection.", gMyName, False)
         RaiseEvent CancelEvent()
+        Return False
+      End If
+      ' The table is cleared only once the first block has been read from QuickBooks.
+      Do While mCreditMemoParsedQueue.Count = 0 AndAlso qbThread.IsAlive
+        If gCancel Then
+          qbThread.Abort()
+          RaiseEvent CancelEvent()
+          Return False
+        End If
+        Thread.Sleep(10)
+      Loop
+      If mCreditMemoParsedQueue.Count = 0 Then
+        glog.LogEntry(gError, "Populate Block MultiThreat " & TableNameQB & "  Table. No records received from QuickBooks.", gMyName, False)
         Return False
       End If
       If gAppendData = "del" And gCreateTablesFromScratch Then
@@ -207,10 +221,10 @@ Partial Public Class CreditMemos
         creditMemoList = New List(Of CreditMemo)
       End While
 
-      AppendEndQuery(TableNameDB)
       If gCancel Then
-          Return False
+        Return False
       End If
+      AppendEndQuery(TableNameDB)
       Return True
 
     Catch ex As Exception
@@ -232,6 +246,10 @@ Partial Public Class CreditMemos
     Dim tempList As New List(Of CreditMemo)
     Try
       GetRecordAndDataStart(TableNameQB, qbTableName.CreditMemo, True, "")
+      If gResponse = "" Then
+        glog.LogEntry(gError, "ErrorGetRecordsFromQb " & TableNameQB & "  Table. " & gStatusMessage, gMyName, False)
+        Exit Sub
+      End If
       mResponseQueue.Enqueue(gResponse)
       ' The total is this block's returned count plus what the iterator reports as remaining.
       ' Example: 1000 returned and 1500 remaining gives 2500.
@@ -290,6 +308,16 @@ Partial Public Class CreditMemos
       RaiseEvent StatusEvent("QuickBooks Queried")
       If gCancel Then RaiseEvent CancelEvent() : Return False
 
+      If gResponse = "" Then
+        glog.LogEntry(gError, TableNameQB & ": " & gStatusMessage, gMyName, False)
+        Return False
+      End If
+      GetAttributes(TableNameQB)
+      If gStatusCode <> "0" Then
+        glog.LogEntry(gError, "Error Populating Block " & TableNameQB & "  Table. " & gStatusMessage, gMyName, False)
+        Return False
+      End If
+
       WalkCreditMemoQueryRs(creditMemoList, "", False, False)
       RaiseEvent StatusEvent("Sending records to database")
       If gCancel Then  RaiseEvent CancelEvent() : Return False
@@ -334,10 +362,10 @@ Partial Public Class CreditMemos
         TracePopulateSave(TableNameQB, mRecordCount.ToString)
       End While
 
-      AppendEndQuery(TableNameDB)
       If gCancel Then
-          Return False
+        Return False
       End If
+      AppendEndQuery(TableNameDB)
       Return True
     Catch ex As Exception
       glog.LogEntry(gError, "Error Populating Block " & TableNameQB & "  Table. " & ex.Message, gMyName, False)
