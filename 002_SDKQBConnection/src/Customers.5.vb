@@ -312,10 +312,10 @@ Partial Public Class Customers
                         gtotalRecord = customerList.Count
                         gRecordSent = 0
                         SendResponseToDatabase(customerList)
-                        AppendEndQuery(TableNameDB)
                         If gCancel Then
                             Return False
                         End If
+                        AppendEndQuery(TableNameDB)
                         Return True
                     End If
                 End If
@@ -359,6 +359,15 @@ Partial Public Class Customers
             RaiseEvent StatusEvent("QuickBooks Queried")
             If gCancel Then
                 RaiseEvent CancelEvent()
+                Return False
+            End If
+            If gResponse = "" Then
+                glog.LogEntry(gError, "Customer: " & gStatusMessage, gMyName)
+                Return False
+            End If
+            GetAttributes(TableNameQB)
+            If gStatusCode <> "0" Then
+                glog.LogEntry(gError, "Error Populating Block Customer  Table. " & gStatusMessage, gMyName)
                 Return False
             End If
             WalkCustomerQueryRs(customerList, gResponse)
@@ -415,10 +424,10 @@ Partial Public Class Customers
                 SendResponseToDatabase(customerList)
                 TracePopulateSave(TableNameQB, mRecordCount.ToString)
             End While
-            AppendEndQuery(TableNameDB)
             If gCancel Then
                 Return False
             End If
+            AppendEndQuery(TableNameDB)
             Return True
         Catch ex As Exception
             glog.LogEntry(gError, "Error Populating Block Customer " + " Table. " + ex.Message, gMyName)

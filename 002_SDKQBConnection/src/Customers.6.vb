@@ -27,8 +27,8 @@ Partial Public Class Customers
                 RaiseEvent CancelEvent()
                 Return False
             End If
-            ' The querier starts before the tables are reset, so the QuickBooks query overlaps the
-            ' table work below.
+            ' The querier starts before the connection is opened, so the QuickBooks query overlaps
+            ' the table work below. The tables are reset only once its first block is parsed.
             mThreadQuerier = New Thread(AddressOf GetRecordsFromQb)
             mThreadQuerier.Start()
             ' With "del", the customer and ship-to address tables are either recreated or emptied
@@ -37,6 +37,19 @@ Partial Public Class Customers
                 glog.LogEntry(gError, "Error Populating Customer Table. NO database connection.", gMyName, False)
                 mThreadQuerier.Abort()
                 RaiseEvent CancelEvent()
+                Return False
+            End If
+            ' The table is cleared only once the first block has been read from QuickBooks.
+            Do While mCustomerParsedQueue.Count = 0 AndAlso mThreadQuerier.IsAlive
+                If gCancel Then
+                    mThreadQuerier.Abort()
+                    RaiseEvent CancelEvent()
+                    Return False
+                End If
+                Thread.Sleep(10)
+            Loop
+            If mCustomerParsedQueue.Count = 0 Then
+                glog.LogEntry(gError, "Populate Block MultiThreat Customer  Table. No records received from QuickBooks.", gMyName, False)
                 Return False
             End If
             If gAppendData = "del" And gCreateTablesFromScratch Then
@@ -87,10 +100,10 @@ Partial Public Class Customers
                 End If
             Loop
 
-            AppendEndQuery(TableNameDB)
             If gCancel Then
                 Return False
             End If
+            AppendEndQuery(TableNameDB)
             Return True
         Catch ex As Exception
             If mThreadQuerier IsNot Nothing Then mThreadQuerier.Abort()
@@ -108,6 +121,10 @@ Partial Public Class Customers
         Dim tCustomerList As List(Of Customer) = New List(Of Customer)
         Try
             GetRecordAndDataStart(TableNameQB, qbTableName.Customer, True, "")
+            If gResponse = "" Then
+                glog.LogEntry(gError, "ErrorGetRecordsFromQb Customer  Table. " & gStatusMessage, gMyName, False)
+                Return
+            End If
             mResponseQueue.Enqueue(gResponse)
             ' The total is the records returned so far plus those still left in the iterator. For
             ' example, 1000 returned and 1500 remaining gives 2500.
