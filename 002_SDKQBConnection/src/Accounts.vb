@@ -1055,13 +1055,13 @@ Public Class Accounts
                     End If
 
                     SendResponseToDatabase()
+                    If gCancel Then
+                        Return False
+                    End If
                     AppendEndQuery(TableNameDB)
 
                     ' True means the rows were handed to the database. Failures on single rows are
                     ' logged and recorded through NewError but do not change this result.
-                    If gCancel Then
-                        Return False
-                    End If
                     Return True
                 End If
             End If
