@@ -129,14 +129,13 @@ Public Class BillingRates
                         DeleteRecordFromDB("billingrateperitemret")
                     End If
 
-                    'We then try to open Connection
-                    ' The connection is opened only after QuickBooks has returned data and the
-                    ' tables have been cleared. SendResponseToDatabase writes through it.
+                    ' The connection was opened above, after QuickBooks had returned data and before
+                    ' the tables were cleared. SendResponseToDatabase writes through it.
                     SendResponseToDatabase()
-                    AppendEndQuery(TableNameDB)
                     If gCancel Then
                         Return False
                     End If
+                    AppendEndQuery(TableNameDB)
                     Return True
                 End If
             End If
