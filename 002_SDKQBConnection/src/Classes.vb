@@ -147,10 +147,10 @@ Public Class Classes
                     TableCleared = (gAppendData = "del")
                     SendResponseToDatabase()
                     TableCleared = False
-                    AppendEndQuery(TableNameDB)
                     If gCancel Then
                         Return False
                     End If
+                    AppendEndQuery(TableNameDB)
                     Return True
                 End If
             End If
