@@ -135,18 +135,18 @@ Public Class CustomerTypes
                         DeleteRecordFromDB(TableNameDB, True)
                     End If
 
-                    ' The connection is opened after the table has been cleared. CreateTable is
+                    ' The connection was opened above, before the table was cleared. CreateTable is
                     ' given gConnectionString directly.
 
                     SendResponseToDatabase()
 
+                    If gCancel Then
+                        Return False
+                    End If
                     AppendEndQuery(TableNameDB)
 
                     ' True is returned even if individual rows failed to write. Those failures are
                     ' reported per row through NewError.
-                    If gCancel Then
-                        Return False
-                    End If
                     Return True
                 End If
             End If
