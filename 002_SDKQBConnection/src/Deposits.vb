@@ -152,6 +152,12 @@ Public Class Deposits
                         Return False
                     End If
 
+                    If Not OpenDatabaseConnection Then
+                        glog.LogEntry(gError, "Error Populating Deposit Table. NO database connection.", gMyName)
+                        RaiseEvent CancelEvent()
+                        Return False
+                    End If
+
                     AppendStartQuery(TableNameDB)
 
                     ' In "del" mode the table is either recreated or emptied before writing. Other
@@ -163,18 +169,13 @@ Public Class Deposits
                         DeleteRecordFromDB(TableNameDB)
                     End If
 
-
-                    If Not OpenDatabaseConnection Then
-                        glog.LogEntry(gError, "Error Populating Deposit Table. NO database connection.", gMyName)
-                        RaiseEvent CancelEvent()
-                        Return False
-                    End If
                     ' gtotalRecord is reset to the number of records actually parsed, so progress
                     ' counts against them rather than the earlier count query.
                     gtotalRecord = depositList.Count
                     gRecordSent = 0
                     SendResponseToDatabase(depositList)
 
+                    If gCancel Then Return False
                     AppendEndQuery(TableNameDB)
 
                     Return True
@@ -232,9 +233,8 @@ Public Class Deposits
                 Return False
             End If
 
-            ' The worker starts before the table is cleared and the connection is opened. It may
-            ' queue pages early, but nothing reaches the database until the loop below dequeues
-            ' them.
+            ' The worker starts before the table is cleared. It may queue pages early, but
+            ' nothing reaches the database until the loop below dequeues them.
             XmlThread = New Threading.Thread(AddressOf GetRecordsFromQb)
             XmlThread.Start()
 
@@ -242,6 +242,20 @@ Public Class Deposits
                 XmlThread.Abort()
                 glog.LogEntry(gError, "Error Populating Deposit Table. NO database connection.", gMyName)
                 RaiseEvent CancelEvent()
+                Return False
+            End If
+
+            ' The table is cleared only once the worker has parsed its first page.
+            Do While mDepositParsedQueue.Count = 0 AndAlso XmlThread.IsAlive
+                If gCancel = True Then
+                    XmlThread.Abort()
+                    RaiseEvent CancelEvent()
+                    Return False
+                End If
+                Threading.Thread.Sleep(10)
+            Loop
+            If mDepositParsedQueue.Count = 0 Then
+                glog.LogEntry(gError, "Populate Block MultiThreat Deposit  Table. No records received from QuickBooks.", gMyName)
                 Return False
             End If
 
@@ -299,6 +313,7 @@ Public Class Deposits
 
             Loop Until tempTotalRecord <= 0
 
+            If gCancel Then Return False
             AppendEndQuery(TableNameDB)
             Return True
 
@@ -322,6 +337,10 @@ Public Class Deposits
 
 
             GetRecordAndDataStart(TableNameQB, qbTableName.Deposit, True)
+            If gResponse = "" Then
+                glog.LogEntry(gError, "ErrorGetRecordsFromQb Deposit  Table. " & gStatusMessage, gMyName)
+                Exit Sub
+            End If
 
             ' The raw response is queued, traced with Peek and parsed with Dequeue, so tracing and
             ' parsing see the same text.
@@ -425,6 +444,16 @@ Public Class Deposits
                 Return False
             End If
 
+            If gResponse = "" Then
+                glog.LogEntry(gError, "Deposit: " & gStatusMessage, gMyName)
+                Return False
+            End If
+            GetAttributes(TableNameQB)
+            If gStatusCode <> "0" Then
+                glog.LogEntry(gError, "Error Populating Block Deposit  Table. " & gStatusMessage, gMyName)
+                Return False
+            End If
+
             WalkDepositQueryRs(depositList)
 
             RaiseEvent StatusEvent("Sending records to database")
@@ -441,7 +470,8 @@ Public Class Deposits
             End If
 
             ' The table is cleared once, before the first page is written and only once the
-            ' connection is open. Later pages are added to what is already there.
+            ' first reply is known good and the connection is open. Later pages are added to
+            ' what is already there.
             If gAppendData = "del" And gCreateTablesFromScratch Then
                 gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
             ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
@@ -505,6 +535,7 @@ Public Class Deposits
 
             End While
 
+            If gCancel Then Return False
             AppendEndQuery(TableNameDB)
 
             Return True
@@ -585,6 +616,7 @@ Public Class Deposits
                 mRefreshing = True
                 SendResponseToDatabase(depositList)
                 mRefreshing = False
+                If gCancel Then Return False
 
                 Return True
             End If
