@@ -505,11 +505,11 @@ Start:          BuildXmlTableHeaderModRq(TableNameQB, _requestId)
                     gRecordSent = 0
 
                     SendResponseToDatabase(vendorList)
-                    AppendEndQuery(TableNameDB)
-
                     If gCancel Then
                         Return False
                     End If
+                    AppendEndQuery(TableNameDB)
+
                     Return True
                 End If
 

@@ -39,8 +39,20 @@ Partial Public Class Vendors
                 RaiseEvent CancelEvent()
                 Return False
             End If
+            ' The table is cleared only once the reader has parsed its first batch.
+            Do While mVendorParsedQueue.Count = 0 AndAlso thrQuery.IsAlive
+                If gCancel = True Then
+                    thrQuery.Abort()
+                    RaiseEvent CancelEvent()
+                    Return False
+                End If
+                Thread.Sleep(10)
+            Loop
+            If mVendorParsedQueue.Count = 0 Then
+                glog.LogEntry(gError, "Populate Block MultiThreat Vendor  Table. No records received from QuickBooks.", gMyName, False)
+                Return False
+            End If
             ' In "del" mode the table is either recreated or emptied before any batch is written.
-            ' The reader thread is already fetching at this point.
             If gAppendData = "del" And gCreateTablesFromScratch = True Then
                 gDatabaseDLL.CreateTable _
                 (gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
@@ -106,10 +118,10 @@ WaitForMoreRecords:
 FinishProcessingQueue:
 
 
-            AppendEndQuery(TableNameDB)
             If gCancel Then
                 Return False
             End If
+            AppendEndQuery(TableNameDB)
             Return True
 
 
@@ -133,6 +145,10 @@ FinishProcessingQueue:
         Dim lVendorList As New List(Of Vendor)
         Try
             GetRecordAndDataStart(TableNameQB, qbTableName.Vendor, True, "")
+            If gResponse = "" Then
+                glog.LogEntry(gError, "ErrorGetRecordsFromQb Vendor  Table. " & gStatusMessage, gMyName, False)
+                Exit Sub
+            End If
             mResponseQueue.Enqueue(gResponse)
             ' The total is this batch plus the count the iterator still holds. For example, 100
             ' returned with 150 remaining gives 250.
@@ -206,6 +222,16 @@ FinishProcessingQueue:
                 Return False
             End If
 
+            If gResponse = "" Then
+                glog.LogEntry(gError, "Vendor: " & gStatusMessage, gMyName, False)
+                Return False
+            End If
+            GetAttributes(TableNameQB)
+            If gStatusCode <> "0" Then
+                glog.LogEntry(gError, "Error Populating Block Vendor  Table. " & gStatusMessage, gMyName, False)
+                Return False
+            End If
+
             WalkVendorQueryRs(vendorList, "", False, False)
 
             RaiseEvent StatusEvent("Sending records to database")
@@ -274,11 +300,11 @@ FinishProcessingQueue:
 
             Loop
 
-            AppendEndQuery(TableNameDB)
-
             If gCancel Then
                 Return False
             End If
+            AppendEndQuery(TableNameDB)
+
             Return True
 
         Catch excep As Exception
