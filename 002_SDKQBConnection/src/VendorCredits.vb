@@ -118,10 +118,10 @@ Partial Public Class VendorCredits
                     gtotalRecord = vendorCreditList.Count
                     gRecordSent = 0
                     SendResponseToDatabase(vendorCreditList)
-                    Call AppendEndQuery(TableNameDB)
                     If gCancel Then
                         Return False
                     End If
+                    Call AppendEndQuery(TableNameDB)
                     Return True
                 End If
             End If
@@ -183,6 +183,19 @@ Partial Public Class VendorCredits
                 RaiseEvent CancelEvent()
                 Return False
             End If
+            ' The table is cleared only once the producer has parsed its first page.
+            Do While mVendorCreditParsedQueue.Count = 0 AndAlso gGetrecordAndDataStartThread.IsAlive
+                If gCancel Then
+                    gGetrecordAndDataStartThread.Abort()
+                    RaiseEvent CancelEvent()
+                    Return False
+                End If
+                Threading.Thread.Sleep(10)
+            Loop
+            If mVendorCreditParsedQueue.Count = 0 Then
+                Call glog.LogEntry(gError, "Populate Block MultiThreat VendorCredit  Table. No records received from QuickBooks.", gMyName, False)
+                Return False
+            End If
             'Delete the records in the database of this type, or clear table if full populate.
             If gAppendData = "del" And gCreateTablesFromScratch Then
                 gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
@@ -238,11 +251,11 @@ Partial Public Class VendorCredits
                 End If
             Loop
 
-            Call AppendEndQuery(TableNameDB)
-
             If gCancel Then
                 Return False
             End If
+            Call AppendEndQuery(TableNameDB)
+
             Return True
         Catch ex As Exception
             If gGetrecordAndDataStartThread IsNot Nothing Then
@@ -268,6 +281,10 @@ Partial Public Class VendorCredits
             ' True starts a new iterator, and later calls pass False with gIteratorID to continue
             ' it.
             Call GetRecordAndDataStart(TableNameQB, Enumerations.qbTableName.VendorCredit, True, "")
+            If gResponse = "" Then
+                Call glog.LogEntry(gError, "ErrorGetRecordsFromQb VendorCredit  Table. " & gStatusMessage, gMyName, False)
+                Exit Sub
+            End If
 
 
             'Populate the Respons Queue
@@ -365,6 +382,16 @@ Partial Public Class VendorCredits
                 Return False
             End If
 
+            If gResponse = "" Then
+                Call glog.LogEntry(gError, "VendorCredit: " & gStatusMessage, gMyName, False)
+                Return False
+            End If
+            Call GetAttributes(TableNameQB)
+            If gStatusCode <> "0" Then
+                Call glog.LogEntry(gError, "Error Populating Block VendorCredit  Table. " & gStatusMessage, gMyName, False)
+                Return False
+            End If
+
             Call WalkVendorCreditQueryRs(vendorCreditList, "", False, False)
 
             RaiseEvent StatusEvent("Sending records to database")
@@ -381,8 +408,8 @@ Partial Public Class VendorCredits
             End If
             'Delete the records in the database of this type, or clear table if full populate.
             If gAppendData = "del" And gCreateTablesFromScratch Then
-                ' In this path the table is cleared after the first page arrives, so a cancel
-                ' before this point leaves existing rows untouched.
+                ' In this path the table is cleared only after the first page arrived with status
+                ' 0, so a cancel or a failed first page leaves existing rows untouched.
                 gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
             ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
                 Call DeleteRecordFromDB(TableNameDB, True)
@@ -432,10 +459,10 @@ Partial Public Class VendorCredits
                 Call TracePopulateSave(TableNameQB, mRecordCount.ToString)
 
             End While
-            Call AppendEndQuery(TableNameDB)
             If gCancel Then
                 Return False
             End If
+            Call AppendEndQuery(TableNameDB)
             Return True
 
         Catch ex As Exception
