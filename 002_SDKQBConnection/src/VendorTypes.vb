@@ -141,10 +141,10 @@ Public Class VendorTypes
                         DeleteRecordFromDB(TableNameDB, True)
                     End If
                     SendResponseToDatabase()
-                    AppendEndQuery(TableNameDB)
                     If gCancel Then
                         Return False
                     End If
+                    AppendEndQuery(TableNameDB)
                     Return True
                 End If
             End If
