@@ -141,12 +141,12 @@ Public Class Vehicles
                     End If
                     'Update the database
                     SendResponseToDatabase()
-                    ' AppendEndQuery is reached only on this success path. The earlier returns
-                    ' after AppendStartQuery do not call it.
-                    AppendEndQuery(TableNameDB)
                     If gCancel Then
                         Return False
                     End If
+                    ' AppendEndQuery is reached only on this success path. The earlier returns
+                    ' after AppendStartQuery, and a cancel, do not call it.
+                    AppendEndQuery(TableNameDB)
                     Return True
                 End If
             End If
