@@ -200,11 +200,11 @@ Public Class VehicleMileages
                     ' the pass finished, not that every row was stored.
                     SendResponseToDatabase(vehicleMileageList)
 
-                    AppendEndQuery(TableNameDB)
-
                     If gCancel Then
                         Return False
                     End If
+                    AppendEndQuery(TableNameDB)
+
                     Return True
 
                 End If
@@ -269,11 +269,21 @@ Public Class VehicleMileages
                 RaiseEvent CancelEvent()
                 Return False
             End If
+            ' The table is cleared only once the worker has parsed its first block.
+            Do While mVehicleMileageParsedQueue.Count = 0 AndAlso myThread.IsAlive
+                If gCancel Then
+                    myThread.Abort()
+                    RaiseEvent CancelEvent()
+                    Return False
+                End If
+                Thread.Sleep(10)
+            Loop
+            If mVehicleMileageParsedQueue.Count = 0 Then
+                glog.LogEntry(gError, "Populate Block MultiThreat VehicleMileage  Table. No records received from QuickBooks.", gMyName)
+                Return False
+            End If
             ' make decision to create new table
             If (gAppendData = "del") And (gCreateTablesFromScratch) Then
-                ' In this path the table is dropped or emptied as soon as the worker starts,
-                ' before any record has been fetched. Populate and PopulateBlock do this only
-                ' after the first QuickBooks reply.
                 gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
             ElseIf (gAppendData = "del") And (Not gCreateTablesFromScratch) Then
                 DeleteRecordFromDB(TableNameDB, True)
@@ -330,10 +340,10 @@ Public Class VehicleMileages
 
             Loop While tRecordFetch > 0
 
-            AppendEndQuery(TableNameDB)
             If gCancel Then
                 Return False
             End If
+            AppendEndQuery(TableNameDB)
             Return True
         Catch ex As Exception
             If myThread IsNot Nothing Then
@@ -351,6 +361,10 @@ Public Class VehicleMileages
 
         Try
             GetRecordAndDataStart(TableNameQB, qbTableName.VehicleMileages, True)
+            If gResponse = "" Then
+                glog.LogEntry(gError, "ErrorGetRecordsFromQb VehicleMileage  Table. " & gStatusMessage, gMyName)
+                Return
+            End If
             mResponseQueue.Enqueue(gResponse)
             ' The total is the records returned in the first reply plus those the iterator still
             ' holds. For example, 500 returned with 700 remaining gives 1,200. The loop below
@@ -439,6 +453,16 @@ Public Class VehicleMileages
                 Return False
             End If
 
+            If gResponse = "" Then
+                glog.LogEntry(gError, "VehicleMileage: " & gStatusMessage, gMyName)
+                Return False
+            End If
+            GetAttributes(TableNameQB)
+            If gStatusCode <> "0" Then
+                glog.LogEntry(gError, "Error Populating Block VehicleMileage  Table. " & gStatusMessage, gMyName)
+                Return False
+            End If
+
             ' With no response argument, this parses the first block held in gResponse.
             WalkVehicleMileageQueryRs(vehicleMileageList)
 
@@ -458,7 +482,7 @@ Public Class VehicleMileages
             ' *** If this code gets executed, it deletes ALL records from the database!
             ' *** Only available if running as administrator!!
             If (gAppendData = "del") And (gCreateTablesFromScratch) Then
-                ' The table is cleared only after the first block has arrived.
+                ' The table is cleared only after the first block has arrived with status 0.
                 gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
 
             ElseIf (gAppendData = "del") And (Not gCreateTablesFromScratch) Then
@@ -519,12 +543,12 @@ Public Class VehicleMileages
                 TracePopulateSave(TableNameQB, mRecordCount.ToString)
             End While
 
-            ' *** Log that we are done
-            AppendEndQuery(TableNameDB)
-
             If gCancel Then
                 Return False
             End If
+            ' *** Log that we are done
+            AppendEndQuery(TableNameDB)
+
             Return True
 
         Catch ex As Exception
