@@ -250,8 +250,8 @@ Partial Public Class ItemSalesTaxes
 
             'Start The Thread
             GetRecordsFromQbThread = New Threading.Thread(AddressOf GetRecordsFromQb)
-            ' The reader starts before the table is cleared and the connection opened, so fetching
-            ' overlaps the database preparation.
+            ' The reader starts before the connection is opened, so fetching overlaps the database
+            ' preparation.
             GetRecordsFromQbThread.Start()
 
 
@@ -259,6 +259,20 @@ Partial Public Class ItemSalesTaxes
                 glog.LogEntry(gError, "Error Populating ItemSalesTax Table. NO database connection.", gMyName, False)
                 GetRecordsFromQbThread.Abort()
                 RaiseEvent CancelEvent()
+                Return False
+            End If
+
+            ' The table is cleared only once the reader has parsed its first batch.
+            Do While mItemSalesTaxParsedQueue.Count = 0 AndAlso GetRecordsFromQbThread.IsAlive
+                If gCancel Then
+                    GetRecordsFromQbThread.Abort()
+                    RaiseEvent CancelEvent()
+                    Return False
+                End If
+                Threading.Thread.Sleep(10)
+            Loop
+            If mItemSalesTaxParsedQueue.Count = 0 Then
+                glog.LogEntry(gError, "Populate Block MultiThreat ItemSalesTax  Table. No records received from QuickBooks.", gMyName, False)
                 Return False
             End If
 
@@ -317,6 +331,9 @@ Partial Public Class ItemSalesTaxes
 
             Loop While (recordCountFromQB > 0)
 
+            If gCancel Then
+                Return False
+            End If
             AppendEndQuery(TableNameDB)
 
             Return True
@@ -343,6 +360,10 @@ Partial Public Class ItemSalesTaxes
             'We will get the total amount of item sales taxes on QB into the database 
             'Starting from the last iteration
             GetRecordAndDataStart(TableNameQB, qbTableName.ItemSalesTax, True, "")
+            If gResponse = "" Then
+                glog.LogEntry(gError, "ErrorGetRecordsFromQb ItemSalesTax  Table. " & gStatusMessage, gMyName, False)
+                Exit Sub
+            End If
             ' Each response is queued and then peeked and dequeued at once for tracing and
             ' parsing.
             mResponseQueue.Enqueue(gResponse)
@@ -430,6 +451,16 @@ Partial Public Class ItemSalesTaxes
                 Return False
             End If
 
+            If gResponse = "" Then
+                glog.LogEntry(gError, "ItemSalesTax: " & gStatusMessage, gMyName, False)
+                Return False
+            End If
+            GetAttributes(TableNameQB)
+            If gStatusCode <> "0" Then
+                glog.LogEntry(gError, "Error Populating Block ItemSalesTax  Table. " & gStatusMessage, gMyName, False)
+                Return False
+            End If
+
             'Process each record in the response
             'We will be getting the bathes records until we finish with the records that QB has
             'We will create the data reader before the while loop in order to improve performance
@@ -512,6 +543,9 @@ Partial Public Class ItemSalesTaxes
 
             ' AppendEndQuery runs only after every batch is sent. Cancellation and errors return
             ' before it.
+            If gCancel Then
+                Return False
+            End If
             AppendEndQuery(TableNameDB)
 
             Return True
