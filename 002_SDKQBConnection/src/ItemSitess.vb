@@ -352,9 +352,9 @@ Public Class ItemSitess
 
             'Send a block multi-thread request
             t = New Thread(AddressOf GetRecordsFromQb)
-            ' The fetch thread starts before the table is recreated or emptied and before the
-            ' database connection opens, so QuickBooks work overlaps the database setup. Parsed
-            ' blocks wait in mItemSitesParsedQueue until the loop below picks them up.
+            ' The fetch thread starts before the database connection opens, so QuickBooks work
+            ' overlaps the database setup. Parsed blocks wait in mItemSitesParsedQueue until the
+            ' loop below picks them up.
             t.Start()
 
             'Open database connection (Create new connection instance)
@@ -362,6 +362,20 @@ Public Class ItemSitess
                 t.Abort()
                 glog.LogEntry(gError, "Error Populating ItemSites Table. NO database connection.", gMyName, False)
                 RaiseEvent CancelEvent()
+                Return False
+            End If
+
+            ' The table is cleared only once the fetch thread has parsed its first block.
+            Do While mItemSitesParsedQueue.Count = 0 AndAlso t.IsAlive
+                If gCancel Then
+                    t.Abort()
+                    RaiseEvent CancelEvent()
+                    Return False
+                End If
+                Thread.Sleep(10)
+            Loop
+            If mItemSitesParsedQueue.Count = 0 Then
+                glog.LogEntry(gError, "Populate Block MultiThreat ItemSites  Table. No records received from QuickBooks.", gMyName, False)
                 Return False
             End If
 
@@ -432,6 +446,9 @@ Public Class ItemSitess
 
             ' Reached after intSendCount drops to zero or below, or after the fetch thread has
             ' read every record; every cancel path returns before it.
+            If gCancel Then
+                Return False
+            End If
             Call AppendEndQuery(TableNameDB)
 
             Return True
@@ -467,6 +484,10 @@ Public Class ItemSitess
 
             'Get first sendrequest
             Call GetRecordAndDataStart(TableNameQB, EnumTableName, True, "")
+            If gResponse = "" Then
+                glog.LogEntry(gError, "ErrorGetRecordsFromQb ItemSites  Table. " & gStatusMessage, gMyName, False)
+                Exit Sub
+            End If
             ' Each response is queued, traced through Peek and dequeued for parsing straight away.
             ' Parsing therefore happens on this thread, and only the parsed list is handed to the
             ' writer through mItemSitesParsedQueue.
@@ -560,6 +581,16 @@ Public Class ItemSitess
                 Return False
             End If
 
+            If gResponse = "" Then
+                glog.LogEntry(gError, "ItemSites: " & gStatusMessage, gMyName, False)
+                Return False
+            End If
+            Call GetAttributes(TableNameQB)
+            If gStatusCode <> "0" Then
+                glog.LogEntry(gError, "Error Populating Block ItemSites  Table. " & gStatusMessage, gMyName, False)
+                Return False
+            End If
+
             'Parse the response from QuickBooks
             Call WalkItemSitesQueryRs(itemSitesList, gResponse)
 
@@ -636,6 +667,9 @@ Public Class ItemSitess
 
                 Call TracePopulateSave(TableNameQB, mRecordCount.ToString)
             Loop
+            If gCancel Then
+                Return False
+            End If
             Call AppendEndQuery(TableNameDB)
 
             Return True
