@@ -237,6 +237,20 @@ Public Class SalesTaxPaymentChecks
                 Return False
             End If
 
+            ' The table is cleared only once the worker has parsed its first block.
+            Do While mSalesTaxPaymentCheckParsedQueue.Count = 0 AndAlso workerThread.IsAlive
+                If gCancel Then
+                    workerThread.Abort()
+                    RaiseEvent CancelEvent()
+                    Return False
+                End If
+                System.Threading.Thread.Sleep(10)
+            Loop
+            If mSalesTaxPaymentCheckParsedQueue.Count = 0 Then
+                glog.LogEntry(gError, "Populate Block MultiThreat SalesTaxPaymentCheck  Table. No records received from QuickBooks.", gMyName)
+                Return False
+            End If
+
             ' Same table preparation as the single-request path in Populate.
             If gAppendData = "del" And gCreateTablesFromScratch Then
                 gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
@@ -285,6 +299,9 @@ Public Class SalesTaxPaymentChecks
                 SendResponseToDatabase(salesTaxPaymentCheckList)
                 salesTaxPaymentCheckList = New List(Of SalesTaxPaymentCheck)
             End While
+            If gCancel Then
+                Return False
+            End If
             AppendEndQuery(TableNameDB)
             Return True
 
@@ -316,6 +333,10 @@ Public Class SalesTaxPaymentChecks
             ' initial Query
 
             GetRecordAndDataStart(TableNameQB, EnumTableName, True, "")
+            If gResponse = "" Then
+                glog.LogEntry(gError, "ErrorGetRecordsFromQb SalesTaxPaymentCheck  Table. " & gStatusMessage, gMyName)
+                Exit Sub
+            End If
 
             'Update status
             mResponseQueue.Enqueue(gResponse)
@@ -417,6 +438,16 @@ Public Class SalesTaxPaymentChecks
                 Return False
             End If
 
+            If gResponse = "" Then
+                glog.LogEntry(gError, "SalesTaxPaymentCheck: " & gStatusMessage, gMyName)
+                Return False
+            End If
+            GetAttributes(TableNameQB)
+            If gStatusCode <> "0" Then
+                glog.LogEntry(gError, "Error Populating Block SalesTaxPaymentCheck  Table. " & gStatusMessage, gMyName)
+                Return False
+            End If
+
             WalkSalesTaxPaymentCheckQueryRs(salesTaxPaymentCheckList)
 
             'Update status
@@ -433,8 +464,8 @@ Public Class SalesTaxPaymentChecks
                 Return False
             End If
 
-            ' Here the table is cleared only after the first block has been fetched and
-            ' parsed. Later blocks are written into it without clearing.
+            ' Here the table is cleared only after the first block has come back with status 0
+            ' and been parsed. Later blocks are written into it without clearing.
             If gAppendData = "del" And gCreateTablesFromScratch Then
                 gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
             ElseIf gAppendData = "del" And gCreateTablesFromScratch = False Then
@@ -486,6 +517,9 @@ Public Class SalesTaxPaymentChecks
                 SendResponseToDatabase(salesTaxPaymentCheckList)
                 TracePopulateSave(TableNameQB, mRecordCount.ToString)
             Loop
+            If gCancel Then
+                Return False
+            End If
             AppendEndQuery(TableNameDB)
 
             Return True
