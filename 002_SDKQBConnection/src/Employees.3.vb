@@ -182,8 +182,8 @@ Partial Public Class Employees
                     gtotalRecord = employeeList.Count
                     gRecordSent = 0
                     SendResponseToDatabase(employeeList)
-                    AppendEndQuery(TableNameDB)
                     If gCancel Then Return False
+                    AppendEndQuery(TableNameDB)
                     Return True
                 End If
             End If
