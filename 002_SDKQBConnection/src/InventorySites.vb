@@ -121,9 +121,10 @@ Public Class InventorySites
                 ' SendResponseToDatabase logs its own failures and returns nothing, so True
                 ' follows even when rows failed.
                 SendResponseToDatabase()
-                ' Only this path reaches AppendEndQuery. The no-connection return above skips it.
-                AppendEndQuery(TableNameDB)
                 If gCancel Then Return False
+                ' Only this path reaches AppendEndQuery. The no-connection return above and a
+                ' cancel skip it.
+                AppendEndQuery(TableNameDB)
                 Return True
             Else
                 ' This is an exact string comparison with QuickBooks' message, so any other
