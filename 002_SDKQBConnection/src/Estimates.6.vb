@@ -142,8 +142,8 @@ Partial Public Class Estimates
                     gtotalRecord = estimateList.Count
                     gRecordSent = 0
                     SendResponseToDatabase(estimateList)
-                    AppendEndQuery(TableNameDB)
                     If gCancel Then Return False
+                    AppendEndQuery(TableNameDB)
                     Return True
                 End If
             End If
@@ -244,8 +244,8 @@ Partial Public Class Estimates
                     Exit Do
                 End If
             Loop
-            AppendEndQuery(TableNameDB)
             If gCancel Then Return False
+            AppendEndQuery(TableNameDB)
             Return True
         Catch ex As Exception
             If recordsReaFromQbThread IsNot Nothing Then
@@ -266,6 +266,10 @@ Partial Public Class Estimates
         Dim tmpList As New List(Of Estimate)
         Try
             GetRecordAndDataStart(TableNameQB, qbTableName.Estimate, True, "")
+            If gResponse = "" Then
+                glog.LogEntry(gError, "ErrorGetRecordsFromQb Estimate  Table. " & gStatusMessage, gMyName, False)
+                Return
+            End If
             ' Each response is dequeued right after it is enqueued, so this queue holds at most
             ' one entry here.
             mResponseQueue.Enqueue(gResponse)
@@ -401,8 +405,8 @@ Partial Public Class Estimates
                 TracePopulateSave(TableNameQB, mRecordCount.ToString)
             End While
 
-            AppendEndQuery(TableNameDB)
             If gCancel Then Return False
+            AppendEndQuery(TableNameDB)
             Return True
 
 
