@@ -149,8 +149,8 @@ Partial Public Class Invoices
                     gtotalRecord = invoiceList.Count
                     gRecordSent = 0
                     SendResponseToDatabase(invoiceList)
-                    AppendEndQuery(TableNameDB)
                     If gCancel Then Return False
+                    AppendEndQuery(TableNameDB)
                     Return True
                 End If
             End If
@@ -270,9 +270,9 @@ Partial Public Class Invoices
                 If lTotalRecordNumber <= 0 Then Exit Do
             Loop
 
+            If gCancel Then Return False
             AppendEndQuery(TableNameDB)
 
-            If gCancel Then Return False
             Return True
         Catch ex As Exception
             'errors caught here are true errors and require fixing
@@ -297,6 +297,10 @@ Partial Public Class Invoices
         Dim lPopulateInvoiceList As New List(Of Invoice)
         Try
             GetRecordAndDataStart(TableNameQB, qbTableName.Invoice, True, "")
+            If gResponse = "" Then
+                glog.LogEntry(gError, "ErrorGetRecordsFromQb Invoice  Table. " & gStatusMessage, gMyName, False)
+                Exit Sub
+            End If
             mResponseQueue.Enqueue(gResponse)
             ' The total is this batch plus what the iterator still holds. For example, 500
             ' returned with 1200 remaining gives 1700, and the loop below stops once mRecordCount
@@ -431,8 +435,8 @@ Partial Public Class Invoices
 
                 TracePopulateSave(TableNameQB, mRecordCount.ToString)
             End While
-            AppendEndQuery(TableNameDB)
             If gCancel Then Return False
+            AppendEndQuery(TableNameDB)
             Return True
         Catch ex As Exception
             'errors caught here are true errors and require fixing
