@@ -395,9 +395,9 @@ Partial Public Class ItemFixedAssets
                     gRecordSent = 0
                     SendResponseToDatabase(itemFixedAssetList)
 
+                    If gCancel Then Return False
                     AppendEndQuery(TableNameDB)
 
-                    If gCancel Then Return False
                     Return True
                 End If
             End If
@@ -515,9 +515,9 @@ Partial Public Class ItemFixedAssets
                 itemFixedAssetList = New List(Of ItemFixedAsset)
             Loop While unTotalRecord > 0
 
+            If gCancel Then Return False
             AppendEndQuery(TableNameDB)
 
-            If gCancel Then Return False
             Return True
 
         Catch ex As Exception
@@ -540,6 +540,10 @@ Partial Public Class ItemFixedAssets
 
         Try
             GetRecordAndDataStart(TableNameQB, qbTableName.ItemFixedAsset, True)
+            If gResponse = "" Then
+                glog.LogEntry(gError, "ErrorGetRecordsFromQb ItemFixedAsset  Table. " & gStatusMessage, gMyName)
+                Exit Sub
+            End If
 
             mResponseQueue.Enqueue(gResponse)
             gtotalRecord = Integer.Parse(gRetCount) + Integer.Parse(gIteratorRemainingCount)

@@ -109,8 +109,8 @@ Partial Public Class ItemFixedAssets
 
             End While
 
-            AppendEndQuery(TableNameDB)
             If gCancel Then Return False
+            AppendEndQuery(TableNameDB)
             Return True
 
         Catch ex As Exception
