@@ -273,9 +273,9 @@ Partial Public Class ItemPayments
 
                     SendResponseToDatabase(itemPaymentList)
 
+                    If gCancel Then Return False
                     AppendEndQuery(TableNameDB)
 
-                    If gCancel Then Return False
                     Return True
 
                 End If
@@ -393,9 +393,9 @@ Partial Public Class ItemPayments
                 End If
             End While
 
+            If gCancel Then Return False
             AppendEndQuery(TableNameDB)
 
-            If gCancel Then Return False
             Return True
 
         Catch ex As Exception
@@ -418,6 +418,10 @@ Partial Public Class ItemPayments
             ' The first call starts a new iterator, and later calls continue it through
             ' gIteratorID.
             GetRecordAndDataStart(TableNameQB, qbTableName.ItemPayment, True, "")
+            If gResponse = "" Then
+                glog.LogEntry(gError, "ErrorGetRecordsFromQb ItemPayment  Table. " & gStatusMessage, gMyName, False)
+                Exit Sub
+            End If
             mResponseQueue.Enqueue(gResponse)
 
             ' The total is taken from the first response as returned plus remaining. Example:
@@ -588,9 +592,9 @@ Partial Public Class ItemPayments
 
             End While
 
+            If gCancel Then Return False
             AppendEndQuery(TableNameDB)
 
-            If gCancel Then Return False
             Return True
 
         Catch ex As Exception
