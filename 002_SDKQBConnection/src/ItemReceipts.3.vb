@@ -101,8 +101,8 @@ Partial Public Class ItemReceipts
                     gRecordSent = 0
                     SendResponseToDatabase(itemReceiptList)
 
-                    AppendEndQuery(TableNameDB)
                     If gCancel Then Return False
+                    AppendEndQuery(TableNameDB)
                     Return True
                 End If
 
@@ -212,8 +212,8 @@ Partial Public Class ItemReceipts
                     Exit While
                 End If
             End While
-            AppendEndQuery(TableNameDB)
             If gCancel Then Return False
+            AppendEndQuery(TableNameDB)
             Return True
 
         Catch ex As Exception
@@ -234,6 +234,10 @@ Partial Public Class ItemReceipts
         Try
             'Bring back the first record
             GetRecordAndDataStart(TableNameQB, qbTableName.ItemReceipt, True, "")
+            If gResponse = "" Then
+                glog.LogEntry(gError, "ErrorGetRecordsFromQb ItemReceipt  Table. " & gStatusMessage, gMyName, False)
+                Exit Sub
+            End If
             mResponseQueue.Enqueue(gResponse)
             ' The total is the records in this response plus those the iterator reports as
             ' remaining. For example, 1000 returned and 1500 remaining gives 2500.
@@ -367,8 +371,8 @@ Partial Public Class ItemReceipts
                 SendResponseToDatabase(itemReceiptList)
                 TracePopulateSave(TableNameQB, mRecordCount.ToString())
             End While
-            AppendEndQuery(TableNameDB)
             If gCancel Then Return False
+            AppendEndQuery(TableNameDB)
             Return True
 
         Catch ex As Exception
