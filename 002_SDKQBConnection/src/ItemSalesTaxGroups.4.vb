@@ -212,8 +212,8 @@ Partial Public Class ItemSalesTaxGroups
                gRecordSent = 0
                SendResponseToDatabase(itemSalesTaxGroupList)
 
-               AppendEndQuery(TableNameDB)
                If gCancel Then Return False
+               AppendEndQuery(TableNameDB)
                Return True
             End If
          End If
@@ -315,8 +315,8 @@ Partial Public Class ItemSalesTaxGroups
             End If
 
          Loop
-         AppendEndQuery(TableNameDB)
          If gCancel Then Return False
+         AppendEndQuery(TableNameDB)
          Return True
 
       Catch ex As Exception
@@ -339,6 +339,10 @@ Partial Public Class ItemSalesTaxGroups
          ' True with an empty ID starts a new iterator. Later calls continue it through
          ' gIteratorID.
          GetRecordAndDataStart(TableNameQB, qbTableName.ItemSalesTaxGroup, True, "")
+         If gResponse = "" Then
+            glog.LogEntry(gError, "ErrorGetRecordsFromQb ItemSalesTaxGroup  Table. " & gStatusMessage, gMyName)
+            Exit Sub
+         End If
          mResponseQueue.Enqueue(gResponse)
          ' The total is taken from the first response as returned plus remaining. For example, 100
          ' returned with 150 remaining gives 250.
@@ -467,8 +471,8 @@ Partial Public Class ItemSalesTaxGroups
             SendResponseToDatabase(itemSalesTaxGroupList)
             TracePopulateSave(TableNameQB, mRecordCount.ToString)
          Loop
-         AppendEndQuery(TableNameDB)
          If gCancel Then Return False
+         AppendEndQuery(TableNameDB)
          Return True
 
       Catch ex As Exception
