@@ -683,9 +683,9 @@ TryToSendAgain:
 
                     SendResponseToDatabase(itemSubtotalList)
 
+                    If gCancel Then Return False
                     AppendEndQuery(TableNameDB)
 
-                    If gCancel Then Return False
                     Return True
                 End If
             End If
@@ -794,9 +794,9 @@ TryToSendAgain:
 
             Loop While counterTemp > 0
 
+            If gCancel Then Return False
             AppendEndQuery(TableNameDB)
 
-            If gCancel Then Return False
             Return True
         Catch ex As Exception
             If getRecordsFromQbThread IsNot Nothing Then
@@ -818,6 +818,10 @@ TryToSendAgain:
 
         Try
             GetRecordAndDataStart(TableNameQB, EnumTableName, True)
+            If gResponse = "" Then
+                glog.LogEntry(gError, "ErrorGetRecordsFromQb ItemSubtotal  Table. " & gStatusMessage, gMyName)
+                Exit Sub
+            End If
             mResponseQueue.Enqueue(gResponse)
             ' The total is recomputed from the first block as returned plus still remaining in the
             ' iterator. mRecordCount then counts upward until it reaches that total.
@@ -965,8 +969,8 @@ TryToSendAgain:
 
             Loop
 
-            AppendEndQuery(TableNameDB)
             If gCancel Then Return False
+            AppendEndQuery(TableNameDB)
             Return True
 
         Catch ex As Exception
