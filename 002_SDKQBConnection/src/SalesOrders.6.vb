@@ -186,10 +186,10 @@ Partial Public Class SalesOrders
                     gtotalRecord = salesOrderList.Count
                     gRecordSent = 0
                     SendResponseToDatabase(salesOrderList)
-                    AppendEndQuery(TableNameDB)
                     If gCancel Then
                         Return False
                     End If
+                    AppendEndQuery(TableNameDB)
                     Return True
 
                 End If
@@ -314,11 +314,11 @@ Partial Public Class SalesOrders
 
             Loop
 
-            AppendEndQuery(TableNameDB)
-
             If gCancel Then
                 Return False
             End If
+            AppendEndQuery(TableNameDB)
+
             Return True
 
         Catch ex As Exception
@@ -510,11 +510,11 @@ Partial Public Class SalesOrders
 
             Loop
 
-            AppendEndQuery(TableNameDB)
-
             If gCancel Then
                 Return False
             End If
+            AppendEndQuery(TableNameDB)
+
             Return True
 
         Catch ex As Exception

@@ -160,12 +160,12 @@ Partial Public Class SalesReceipts
                     gRecordSent = 0
                     ''Send data to storage on local database
                     SendResponseToDatabase(salesReceiptList)
-                    ' Pairs with AppendStartQuery. Both bracket the sends for this table.
-                    AppendEndQuery(TableNameDB)
-
                     If gCancel Then
                         Return False
                     End If
+                    ' Pairs with AppendStartQuery. Both bracket the sends for this table.
+                    AppendEndQuery(TableNameDB)
+
                     Return True
                 End If
             End If
@@ -291,11 +291,11 @@ Partial Public Class SalesReceipts
                 End If
             End While
 
-            Call AppendEndQuery(TableNameDB)
-
             If gCancel Then
                 Return False
             End If
+            Call AppendEndQuery(TableNameDB)
+
             Return True
 
         Catch ex As Exception
@@ -488,11 +488,11 @@ Partial Public Class SalesReceipts
                 TracePopulateSave(TableNameQB, mRecordCount.ToString)
 
             End While
-            Call AppendEndQuery(TableNameDB)
-
             If gCancel Then
                 Return False
             End If
+            Call AppendEndQuery(TableNameDB)
+
             Return True
         Catch ex As Exception
             glog.LogEntry(gError, $"Error Populating Block SalesReceipt  Table. " & ex.Message, gMyName)
