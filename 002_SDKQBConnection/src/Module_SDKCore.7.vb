@@ -213,6 +213,23 @@ Partial Public Module Module_SDKCore
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Runs a transaction statement (begin, commit or rollback) on the open SQL Server or MySQL
+    ''' connection, so a child pass's delete and inserts, DeleteChildRecordFromDB included, commit or
+    ''' roll back together.
+    ''' </summary>
+    Public Sub ExecSQLServerTxnText(ByVal text As String)
+        Using cmd As New System.Data.SqlClient.SqlCommand(text, oConnSQL)
+            cmd.ExecuteNonQuery()
+        End Using
+    End Sub
+
+    Public Sub ExecMySQLTxnText(ByVal text As String)
+        Using cmd As New MySql.Data.MySqlClient.MySqlCommand(text, oConnMySQL)
+            cmd.ExecuteNonQuery()
+        End Using
+    End Sub
+
     Private Sub DeleteChildRecordFromDBAccess(_tableNameDB As String, _PARENT_IDKEY As String)
         Try
 

@@ -1747,10 +1747,4 @@ Partial Public Class PurchaseOrders
 
     End Sub
 
-    Private Sub ExecSQLServerTxnText(ByVal text As String)
-        Using cmd As New SqlCommand(text, oConnSQL)
-            cmd.ExecuteNonQuery()
-        End Using
-    End Sub
-
 End Class

@@ -1584,12 +1584,6 @@ Partial Public Class PurchaseOrders
         End If
     End Sub
 
-    Private Sub ExecMySQLTxnText(ByVal text As String)
-        Using cmd As New MySqlCommand(text, oConnMySQL)
-            cmd.ExecuteNonQuery()
-        End Using
-    End Sub
-
 #End Region
 
 End Class

@@ -972,12 +972,6 @@ Partial Public Class ReceivePayments
         End If
 
     End Sub
-
-    Private Sub ExecSQLServerTxnText(ByVal text As String)
-        Using cmd As New System.Data.SqlClient.SqlCommand(text, oConnSQL)
-            cmd.ExecuteNonQuery()
-        End Using
-    End Sub
 #End Region
 
 End Class

@@ -950,10 +950,4 @@ Partial Public Class ReceivePayments
             Next
         End If
     End Sub
-
-    Private Sub ExecMySQLTxnText(ByVal text As String)
-        Using cmd As New MySqlCommand(text, oConnMySQL)
-            cmd.ExecuteNonQuery()
-        End Using
-    End Sub
 End Class

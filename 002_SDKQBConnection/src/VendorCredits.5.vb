@@ -1341,12 +1341,6 @@ Partial Public Class VendorCredits
 
   End Sub
 
-  Private Sub ExecSQLServerTxnText(ByVal text As String)
-    Using cmd As New SqlCommand(text, oConnSQL)
-      cmd.ExecuteNonQuery()
-    End Using
-  End Sub
-
 #End Region
 
 End Class

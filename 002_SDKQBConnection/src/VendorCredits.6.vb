@@ -1540,12 +1540,6 @@ Partial Public Class VendorCredits
     End Sub
 
 
-    Private Sub ExecMySQLTxnText(ByVal text As String)
-        Using cmd As New MySqlCommand(text, oConnMySQL)
-            cmd.ExecuteNonQuery()
-        End Using
-    End Sub
-
 #End Region
 
 End Class
