@@ -1148,8 +1148,9 @@ Partial Public Class Customers
                 If cust.shipToAddressRetList.Count > 0 Then
 
                     ' One Try covers a customer's whole list. A failed insert stops the remaining
-                    ' rows of that customer for this table. The delete and any rows already
-                    ' inserted are not undone, since there is no transaction.
+                    ' rows of that customer for this table. The delete and the inserts run in one
+                    ' transaction, so a failure rolls them back and the stored rows stay as they
+                    ' were. The other sub-table passes below do the same.
                     Try
 
                         ' In the sub-table passes cancellation is checked once per customer, and
@@ -1162,6 +1163,7 @@ Partial Public Class Customers
 
                         ' This call, with the customer's ListID, comes before any insert so that a
                         ' rerun replaces the customer's ship-to rows rather than adding to them.
+                        ExecSQLServerTxnText("BEGIN TRANSACTION")
                         DeleteChildRecordFromDB("shiptoaddressret", cust.ListID)
 
                         ' The status message is raised once for each customer that has ship-to
@@ -1285,10 +1287,15 @@ Partial Public Class Customers
                             commandSQL.ExecuteNonQuery()
 
                         Next
+                        ExecSQLServerTxnText("COMMIT TRANSACTION")
 
                     Catch ex As Exception
                         ' The logged SQL is the statement for the failing row, or the text left
                         ' from the last row built before the failure.
+                        Try
+                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
+                        Catch
+                        End Try
                         glog.LogEntry(gError, "Error Populating Sql Server db. ListID:" & cust.ListID & ". " & sSQLCmd & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql", ex.Message, "")
                     End Try
@@ -1315,6 +1322,7 @@ Partial Public Class Customers
                         ' These are the customer-level rows, keyed by the customer's ListID. Rows
                         ' in the same table that belong to individual contacts are keyed by the
                         ' contact's ListID and are handled in the contacts pass below.
+                        ExecSQLServerTxnText("BEGIN TRANSACTION")
                         DeleteChildRecordFromDB("additionalcontactret", cust.ListID)
 
 
@@ -1373,8 +1381,13 @@ Partial Public Class Customers
                             commandSQL.ExecuteNonQuery()
 
                         Next
+                        ExecSQLServerTxnText("COMMIT TRANSACTION")
 
                     Catch ex As Exception
+                        Try
+                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
+                        Catch
+                        End Try
                         glog.LogEntry(gError, "Error Populating Sql Server db. ListID:" & cust.ListID & ". " & sSQLCmd & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql", ex.Message, "")
                     End Try
@@ -1398,6 +1411,7 @@ Partial Public Class Customers
 
                         ' Contacts for this customer are replaced as a set, keyed by the
                         ' customer's ListID, before any contact is inserted.
+                        ExecSQLServerTxnText("BEGIN TRANSACTION")
                         DeleteChildRecordFromDB("contactsret", cust.ListID)
 
                         RaiseEvent StatusEvent("Sending to database: ContactsRet")
@@ -1502,8 +1516,9 @@ Partial Public Class Customers
                             DeleteChildRecordFromDB("additionalcontactret", contact.ListID)
 
                             ' These nested rows raise no progress event. A failure here jumps to
-                            ' the outer Catch, which skips the rest of this customer's contacts
-                            ' and logs the customer's ListID, not the contact's.
+                            ' the outer Catch, which skips the rest of this customer's contacts,
+                            ' rolls back this customer's contact rows and their additional-contact
+                            ' rows, and logs the customer's ListID, not the contact's.
                             For Each addContact As AdditionalContact In contact.additionalContactList
 
                                 sSQLfields = ""
@@ -1550,10 +1565,15 @@ Partial Public Class Customers
                             Next
 
                         Next
+                        ExecSQLServerTxnText("COMMIT TRANSACTION")
 
                     Catch ex As Exception
                         ' The ListID logged here is always the customer's, even when the failing
                         ' insert was for a contact's additional-contact row.
+                        Try
+                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
+                        Catch
+                        End Try
                         glog.LogEntry(gError, "Error Populating Sql Server db. ListID:" & cust.ListID & ". " & sSQLCmd & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql", ex.Message, "")
                     End Try
@@ -1578,6 +1598,7 @@ Partial Public Class Customers
 
                         ' The delete uses the customer's ListID, while each inserted note carries
                         ' the PARENT_IDKEY from the note object.
+                        ExecSQLServerTxnText("BEGIN TRANSACTION")
                         DeleteChildRecordFromDB("additionalnotesret", cust.ListID)
 
                         RaiseEvent StatusEvent("Sending to database: AdditionalNotesRet")
@@ -1643,10 +1664,15 @@ Partial Public Class Customers
                             commandSQL.ExecuteNonQuery()
 
                         Next
+                        ExecSQLServerTxnText("COMMIT TRANSACTION")
 
                     Catch ex As Exception
                         ' Same log format as the other passes: the customer's ListID, the last SQL
                         ' text and the exception message.
+                        Try
+                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
+                        Catch
+                        End Try
                         glog.LogEntry(gError, "Error Populating Sql Server db. ListID:" & cust.ListID & ". " & sSQLCmd & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql", ex.Message, "")
                     End Try

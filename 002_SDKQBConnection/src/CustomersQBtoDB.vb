@@ -1162,9 +1162,10 @@ Partial Public Class Customers
                     End If
 
                     ' The existing rows for this customer's ListID are removed first, so the
-                    ' inserts below replace them rather than add to them. No transaction wraps the
-                    ' delete and the inserts, so a failure partway leaves only the rows inserted
-                    ' before it.
+                    ' inserts below replace them rather than add to them. A transaction wraps the
+                    ' delete and the inserts, so a failure partway rolls them back and the stored
+                    ' rows stay as they were.
+                    ExecMySQLTxnText("START TRANSACTION")
                     DeleteChildRecordFromDB("shiptoaddressret", customerRet.ListID)
 
                     RaiseEvent StatusEvent("Sending to database: ShipToAddress")
@@ -1283,10 +1284,15 @@ Partial Public Class Customers
 
                         commandMySQL.ExecuteNonQuery()
                     Next
+                    ExecMySQLTxnText("COMMIT")
 
                 Catch ex As Exception
                     ' One Try covers all of this customer's addresses, so the first failing insert
                     ' skips the rest of them. The next customer is still processed.
+                    Try
+                        ExecMySQLTxnText("ROLLBACK")
+                    Catch
+                    End Try
                     glog.LogEntry(gError, "Error Populating MySQL Server db. ListID:" & customerRet.ListID & ". " & InsertSQL & " " & ex.Message, gMyName, False)
 
                     'insert in errorder table
@@ -1312,6 +1318,7 @@ Partial Public Class Customers
 
                     ' Runs only when the list has items, so a customer whose list is now empty
                     ' keeps its stored rows.
+                    ExecMySQLTxnText("START TRANSACTION")
                     DeleteChildRecordFromDB("additionalcontactret", customerRet.ListID)
 
                     RaiseEvent StatusEvent("Sending to database: AdditionalContactRef")
@@ -1375,10 +1382,15 @@ Partial Public Class Customers
                         commandMySQL.ExecuteNonQuery()
 
                     Next
+                    ExecMySQLTxnText("COMMIT")
 
                 Catch ex As Exception
                     ' A failure skips this customer's remaining extra contacts but not the later
                     ' passes.
+                    Try
+                        ExecMySQLTxnText("ROLLBACK")
+                    Catch
+                    End Try
                     glog.LogEntry(gError, "Error Populating MySQL Server db. ListID:" & customerRet.ListID & ". " & InsertSQL & " " & ex.Message, gMyName, False)
 
                     'insert in errorder table
@@ -1402,6 +1414,7 @@ Partial Public Class Customers
 
                     ' Clears the stored contacts for the customer's ListID. The extra contacts of
                     ' each contact are cleared one by one inside the loop below.
+                    ExecMySQLTxnText("START TRANSACTION")
                     DeleteChildRecordFromDB("contactsret", customerRet.ListID)
 
                     RaiseEvent StatusEvent("Sending to database: ContactsRet")
@@ -1552,17 +1565,22 @@ Partial Public Class Customers
 
                             End With
 
-                            ' Each extra contact is a separate statement, so rows already inserted
-                            ' stay if a later one fails.
+                            ' Each extra contact is a separate statement; if a later one fails,
+                            ' the customer's transaction rolls back the rows already inserted.
                             commandMySQL.ExecuteNonQuery()
 
                         Next
 
                     Next
+                    ExecMySQLTxnText("COMMIT")
 
                 Catch ex As Exception
                     ' One Try covers every contact and its extra contacts, so a failure anywhere
                     ' skips the rest of this customer's contacts.
+                    Try
+                        ExecMySQLTxnText("ROLLBACK")
+                    Catch
+                    End Try
                     glog.LogEntry(gError, "Error Populating MySQL Server db. ListID:" & customerRet.ListID & ". " & InsertSQL & " " & ex.Message, gMyName, False)
 
                     'insert in errorder table
@@ -1583,8 +1601,9 @@ Partial Public Class Customers
                         Exit Sub
                     End If
 
-                    ' Runs before the inserts with no transaction, so a failing note leaves only
-                    ' the notes inserted before it.
+                    ' Runs before the inserts in one transaction with them, so a failing note
+                    ' rolls back the delete and the notes inserted before it.
+                    ExecMySQLTxnText("START TRANSACTION")
                     DeleteChildRecordFromDB("additionalnotesret", customerRet.ListID)
 
                     RaiseEvent StatusEvent("Sending to database: AdditionalNotesRet")
@@ -1653,10 +1672,15 @@ Partial Public Class Customers
                         commandMySQL.ExecuteNonQuery()
 
                     Next
+                    ExecMySQLTxnText("COMMIT")
 
                 Catch ex As Exception
                     ' A failure skips this customer's remaining notes, and the loop continues with
                     ' the next customer.
+                    Try
+                        ExecMySQLTxnText("ROLLBACK")
+                    Catch
+                    End Try
                     glog.LogEntry(gError, "Error Populating MySQL Server db. ListID:" & customerRet.ListID & ". " & InsertSQL & " " & ex.Message, gMyName, False)
 
                     'insert in errorder table
