@@ -1881,6 +1881,7 @@ ModifyAgain:
                             Exit Sub
                         End If
                         'using direct update query strategy. Deleting all childrecord in database, inserting all new childrecord.
+                        ExecSQLServerTxnText("BEGIN TRANSACTION")
                         DeleteChildRecordFromDB("cashbackinforet", tablerecord.TxnID)
 
                         RaiseEvent StatusEvent("Sending to database: CashBackInfoRet")
@@ -1943,9 +1944,14 @@ ModifyAgain:
                             commandSQL.ExecuteNonQuery()
                             commandSQL.Dispose()
                         Next
+                        ExecSQLServerTxnText("COMMIT TRANSACTION")
 
                     Catch ex As Exception
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
+                        Try
+                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
+                        Catch
+                        End Try
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & tablerecord.TxnID & ". " & SQLRecord & " " & ex.Message, gMyName)
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, tablerecord.TxnID)
                     End Try
@@ -1963,6 +1969,7 @@ ModifyAgain:
                             Exit Sub
                         End If
                         'using direct update query strategy. Deleting all childrecord in database, inserting all new childrecord.
+                        ExecSQLServerTxnText("BEGIN TRANSACTION")
                         DeleteChildRecordFromDB("depositlineret", tablerecord.TxnID)
 
                         RaiseEvent StatusEvent("Sending to database: DepositLineRet")
@@ -2077,9 +2084,14 @@ ModifyAgain:
                             commandSQL.ExecuteNonQuery()
                             commandSQL.Dispose()
                         Next
+                        ExecSQLServerTxnText("COMMIT TRANSACTION")
 
                     Catch ex As Exception
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
+                        Try
+                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
+                        Catch
+                        End Try
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & tablerecord.TxnID & ". " & SQLRecord & " " & ex.Message, gMyName)
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, tablerecord.TxnID)
                     End Try
@@ -2329,6 +2341,7 @@ ModifyAgain:
                             Exit Sub
                         End If
                         'using direct update query strategy. Deleting all childrecord in database, inserting all new childrecord.
+                        ExecMySQLTxnText("START TRANSACTION")
                         DeleteChildRecordFromDB("cashbackinforet", tablerecord.TxnID)
 
                         RaiseEvent StatusEvent("Sending to database: CashBackInfoRet")
@@ -2391,9 +2404,14 @@ ModifyAgain:
                             commandMySQL.ExecuteNonQuery()
                             commandMySQL.Dispose()
                         Next
+                        ExecMySQLTxnText("COMMIT")
 
                     Catch ex As Exception
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
+                        Try
+                            ExecMySQLTxnText("ROLLBACK")
+                        Catch
+                        End Try
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & tablerecord.TxnID & ". " & SQLRecord & " " & ex.Message, gMyName)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, tablerecord.TxnID)
                     End Try
@@ -2411,6 +2429,7 @@ ModifyAgain:
                             Exit Sub
                         End If
                         'using direct update query strategy. Deleting all childrecord in database, inserting all new childrecord.
+                        ExecMySQLTxnText("START TRANSACTION")
                         DeleteChildRecordFromDB("depositlineret", tablerecord.TxnID)
 
                         RaiseEvent StatusEvent("Sending to database: DepositLineRet")
@@ -2525,9 +2544,14 @@ ModifyAgain:
                             commandMySQL.ExecuteNonQuery()
                             commandMySQL.Dispose()
                         Next
+                        ExecMySQLTxnText("COMMIT")
 
                     Catch ex As Exception
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
+                        Try
+                            ExecMySQLTxnText("ROLLBACK")
+                        Catch
+                        End Try
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & tablerecord.TxnID & ". " & SQLRecord & " " & ex.Message, gMyName)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, tablerecord.TxnID)
                     End Try
