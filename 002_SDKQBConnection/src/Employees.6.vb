@@ -1237,6 +1237,7 @@ Partial Public Class Employees
                         End If
 
                         'delete previous child transactions
+                        ExecSQLServerTxnText("BEGIN TRANSACTION")
                         DeleteChildRecordFromDB("additionalcontactret", _employee.ListID)
 
                         RaiseEvent StatusEvent("Sending to database: AdditionalContactRef")
@@ -1247,8 +1248,8 @@ Partial Public Class Employees
                         childCount = _employee.additionalContactList.Count
 
                         ' All inserts for one employee share the Try above. If one fails, the rest
-                        ' of that employee's contacts are skipped, and the ones already inserted
-                        ' after the delete remain, since no transaction wraps them.
+                        ' of that employee's contacts are skipped, and the delete and the ones
+                        ' already inserted are rolled back with the employee's transaction.
                         For Each _additionalContact As AdditionalContact In _employee.additionalContactList
 
                             cnt2 += 1
@@ -1305,11 +1306,16 @@ Partial Public Class Employees
                             commandSQL.Dispose()
 
                         Next
+                        ExecSQLServerTxnText("COMMIT TRANSACTION")
 
                     Catch ex As Exception
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
                         ' The statement logged is the child insert that failed. The pass then
                         ' moves on to the next employee.
+                        Try
+                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
+                        Catch
+                        End Try
                         glog.LogEntry(gError, "Error Populating Sql Server db. ListID:" & _employee.ListID & ". " & strSQL & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql Server db", ex.Message, "", Nothing)
                     End Try
@@ -1331,6 +1337,7 @@ Partial Public Class Employees
                         End If
 
                         'delete previous child transactions
+                        ExecSQLServerTxnText("BEGIN TRANSACTION")
                         DeleteChildRecordFromDB("additionalnotesret", _employee.ListID)
 
                         RaiseEvent StatusEvent("Sending to database: AdditionalNotesRet")
@@ -1341,7 +1348,7 @@ Partial Public Class Employees
                         childCount = _employee.AdditionalNotesRetList.Count
 
                         ' One failing note ends the inserts for this employee's remaining notes,
-                        ' and the notes inserted before it stay.
+                        ' and the delete and the notes inserted before it are rolled back.
                         For Each _additionalNotesRet As AdditionalNotesRet In _employee.AdditionalNotesRetList
 
                             cnt2 += 1
@@ -1406,9 +1413,14 @@ Partial Public Class Employees
                             commandSQL.Dispose()
 
                         Next
+                        ExecSQLServerTxnText("COMMIT TRANSACTION")
 
                     Catch ex As Exception
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
+                        Try
+                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
+                        Catch
+                        End Try
                         glog.LogEntry(gError, "Error Populating Sql Server db. ListID:" & _employee.ListID & ". " & strSQL & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql Server db", ex.Message, "", Nothing)
                     End Try
@@ -1430,6 +1442,7 @@ Partial Public Class Employees
                         End If
 
                         'delete previous child transactions
+                        ExecSQLServerTxnText("BEGIN TRANSACTION")
                         DeleteChildRecordFromDB("earningsret", _employee.ListID)
 
                         RaiseEvent StatusEvent("Sending to database: Earnings")
@@ -1440,7 +1453,7 @@ Partial Public Class Employees
                         childCount = _employee.earningsList.Count
 
                         ' One failing earnings line ends the inserts for this employee's remaining
-                        ' lines, and the lines inserted before it stay.
+                        ' lines, and the delete and the lines inserted before it are rolled back.
                         For Each _earnings As Earnings In _employee.earningsList
 
                             cnt2 += 1
@@ -1511,9 +1524,14 @@ Partial Public Class Employees
                             commandSQL.Dispose()
 
                         Next
+                        ExecSQLServerTxnText("COMMIT TRANSACTION")
 
                     Catch ex As Exception
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
+                        Try
+                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
+                        Catch
+                        End Try
                         glog.LogEntry(gError, "Error Populating Sql Server db. ListID:" & _employee.ListID & ". " & strSQL & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql Server db", ex.Message, "", Nothing)
                     End Try

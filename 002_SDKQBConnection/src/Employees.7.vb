@@ -1232,6 +1232,7 @@ Partial Public Class Employees
                         ' Stored contact rows for this ListID are deleted before the new ones are
                         ' inserted. The table then holds the current list for this employee rather
                         ' than a merge with older rows.
+                        ExecMySQLTxnText("START TRANSACTION")
                         Call DeleteChildRecordFromDB("additionalcontactret", _employee.ListID)
                         RaiseEvent StatusEvent("Sending to database: AdditionalContactRef")
                         ' recordSent and recordTotal restart for each employee. For an employee
@@ -1297,10 +1298,15 @@ Partial Public Class Employees
                             commandMySQL.ExecuteNonQuery()
                             commandMySQL.Dispose()
                         Next
+                        ExecMySQLTxnText("COMMIT")
                     Catch ex As Exception
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                         ' The log names the parent employee's ListID, not the child row, together
                         ' with the statement text as built when the error occurred.
+                        Try
+                            ExecMySQLTxnText("ROLLBACK")
+                        Catch
+                        End Try
                         glog.LogEntry(gError, "Error Populating MySQL Server db. ListID:" & _employee.ListID & ". " & MySQLQuery & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL Server db", ex.Message, "", Nothing)
                     End Try
@@ -1318,6 +1324,7 @@ Partial Public Class Employees
                         End If
                         ' Deleting before inserting makes the note rows for this ListID match the
                         ' current list instead of growing on each run.
+                        ExecMySQLTxnText("START TRANSACTION")
                         Call DeleteChildRecordFromDB("additionalnotesret", _employee.ListID)
                         RaiseEvent StatusEvent("Sending to database: AdditionalNotesRet")
                         Dim recordSent As Long = 0
@@ -1387,8 +1394,13 @@ Partial Public Class Employees
                             commandMySQL.ExecuteNonQuery()
                             commandMySQL.Dispose()
                         Next
+                        ExecMySQLTxnText("COMMIT")
                     Catch ex As Exception
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
+                        Try
+                            ExecMySQLTxnText("ROLLBACK")
+                        Catch
+                        End Try
                         glog.LogEntry(gError, "Error Populating MySQL Server db. ListID:" & _employee.ListID & ". " & MySQLQuery & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL Server db", ex.Message, "", Nothing)
                     End Try
@@ -1407,6 +1419,7 @@ Partial Public Class Employees
                         End If
                         ' Stored earnings rows for this ListID are removed first, so the new
                         ' inserts replace them rather than add to them.
+                        ExecMySQLTxnText("START TRANSACTION")
                         Call DeleteChildRecordFromDB("earningsret", _employee.ListID)
                         RaiseEvent StatusEvent("Sending to database: Earnings")
                         Dim recordSent As Long = 0
@@ -1483,10 +1496,15 @@ Partial Public Class Employees
                             commandMySQL.ExecuteNonQuery()
                             commandMySQL.Dispose()
                         Next
+                        ExecMySQLTxnText("COMMIT")
                     Catch ex As Exception
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                         ' The message carries the parent employee's ListID and the earnings
                         ' statement as far as it was built.
+                        Try
+                            ExecMySQLTxnText("ROLLBACK")
+                        Catch
+                        End Try
                         glog.LogEntry(gError, "Error Populating MySQL Server db. ListID:" & _employee.ListID & ". " & MySQLQuery & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL Server db", ex.Message, "", Nothing)
                     End Try
