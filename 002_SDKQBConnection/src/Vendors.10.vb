@@ -999,9 +999,10 @@ Partial Public Class Vendors
 
                         ' DeleteChildRecordFromDB runs before any insert for this vendor, keyed by
                         ' the vendor's ListID, and the rows below are only inserted, never matched
-                        ' or updated. If an insert fails after this call, the vendor keeps only
-                        ' the rows written before the failure, and the Catch moves on to the next
-                        ' vendor.
+                        ' or updated. The delete and the inserts run in one transaction: if an
+                        ' insert fails after this call, the Catch rolls them back, so the vendor
+                        ' keeps its stored rows, and moves on to the next vendor.
+                        ExecSQLServerTxnText("BEGIN TRANSACTION")
                         Call DeleteChildRecordFromDB("additionalcontactret", vendor1.ListID)
 
                         RaiseEvent StatusEvent("Sending to database: AdditionalContactRef")
@@ -1056,11 +1057,16 @@ Partial Public Class Vendors
                             commandSQL.Dispose()
 
                         Next
+                        ExecSQLServerTxnText("COMMIT TRANSACTION")
                     Catch ex As Exception
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
                         ' The logged statement is whatever commandSQLText held last. If the delete
                         ' call fails, that is the text from an earlier statement, possibly one for
                         ' another vendor.
+                        Try
+                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
+                        Catch
+                        End Try
                         glog.LogEntry(gError, "Error Populating Sql server db. ListID:" & vendor1.ListID & ". " & commandSQLText & " " & ex.Message, gMyName, False)
                         Call NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
                     End Try
@@ -1084,8 +1090,9 @@ Partial Public Class Vendors
                         End If
 
                         ' The contacts stored for this vendor are handled by ListID here, before
-                        ' any contact row is inserted. A failure partway through leaves only the
-                        ' contacts already written, and their extra details if those were reached.
+                        ' any contact row is inserted. A failure partway through rolls back the
+                        ' delete and the contacts already written, with their extra details.
+                        ExecSQLServerTxnText("BEGIN TRANSACTION")
                         Call DeleteChildRecordFromDB("contactsret", vendor1.ListID)
 
                         RaiseEvent StatusEvent("Sending to database: ContactsRet")
@@ -1237,10 +1244,15 @@ Partial Public Class Vendors
                             Next
 
                         Next
+                        ExecSQLServerTxnText("COMMIT TRANSACTION")
                     Catch ex As Exception
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
                         ' The logged ListID is always the vendor's, even when the failing row is
                         ' one of its contacts or a contact's detail.
+                        Try
+                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
+                        Catch
+                        End Try
                         glog.LogEntry(gError, "Error Populating Sql server db. ListID:" & vendor1.ListID & ". " & commandSQLText & " " & ex.Message, gMyName, False)
                         Call NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
                     End Try
@@ -1264,6 +1276,7 @@ Partial Public Class Vendors
 
                         ' Notes for this vendor are handled by the vendor's ListID before the
                         ' inserts, and each note is then inserted as a new row.
+                        ExecSQLServerTxnText("BEGIN TRANSACTION")
                         Call DeleteChildRecordFromDB("additionalnotesret", vendor1.ListID)
 
                         RaiseEvent StatusEvent("Sending to database: AdditionalNotesRet")
@@ -1290,7 +1303,7 @@ Partial Public Class Vendors
                                 If an.NoteID <> "" Then
                                     ' NoteID must be plain integer text: "12" gives 12, while
                                     ' "12.0" or "12a" throws. That ends this vendor's notes pass
-                                    ' at that note, with the notes before it already written.
+                                    ' at that note, and the notes before it are rolled back.
                                     .Parameters.AddWithValue("@NoteID", Integer.Parse(an.NoteID))
                                     fields = fields & "NoteID"
                                     values = values & "@NoteID"
@@ -1332,10 +1345,15 @@ Partial Public Class Vendors
                             commandSQL.Dispose()
 
                         Next
+                        ExecSQLServerTxnText("COMMIT TRANSACTION")
                     Catch ex As Exception
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
                         ' The logged text is the last statement built. A failure in the delete
                         ' call or in Integer.Parse can therefore log the text of an earlier note.
+                        Try
+                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
+                        Catch
+                        End Try
                         glog.LogEntry(gError, "Error Populating Sql server db. ListID:" & vendor1.ListID & ". " & commandSQLText & " " & ex.Message, gMyName, False)
                         Call NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
                     End Try
@@ -1359,6 +1377,7 @@ Partial Public Class Vendors
 
                         ' Prefill accounts for this vendor are handled by the vendor's ListID
                         ' before the inserts.
+                        ExecSQLServerTxnText("BEGIN TRANSACTION")
                         Call DeleteChildRecordFromDB("prefillaccountret", vendor1.ListID)
 
                         RaiseEvent StatusEvent("Sending to database: PrefillAccountRef")
@@ -1416,10 +1435,15 @@ Partial Public Class Vendors
                             commandSQL.Dispose()
 
                         Next
+                        ExecSQLServerTxnText("COMMIT TRANSACTION")
                     Catch ex As Exception
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
                         ' One failing prefill row stops the rest for this vendor, and the next
                         ' vendor continues.
+                        Try
+                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
+                        Catch
+                        End Try
                         glog.LogEntry(gError, "Error Populating Sql server db. ListID:" & vendor1.ListID & ". " & commandSQLText & " " & ex.Message, gMyName, False)
                         Call NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
                     End Try

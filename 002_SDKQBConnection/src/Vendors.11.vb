@@ -1457,7 +1457,8 @@ Partial Public Class Vendors
                         ' The delete runs before any insert so that the rows written below become
                         ' the vendor's full set for this table instead of being added to what was
                         ' there. If an insert later throws, the delete and the inserts made before
-                        ' the failure stay, and the vendor is left with only part of its list.
+                        ' the failure are rolled back, so the vendor keeps its stored list.
+                        ExecMySQLTxnText("START TRANSACTION")
                         DeleteChildRecordFromDB("additionalcontactret", objVendor.ListID)
                         RaiseEvent StatusEvent("Sending to database: AdditionalContactRef")
                         Dim addedRec As Long = 0
@@ -1526,8 +1527,13 @@ Partial Public Class Vendors
                             commandMySQL.Dispose()
 
                         Next
+                        ExecMySQLTxnText("COMMIT")
                     Catch excepError As Exception
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
+                        Try
+                            ExecMySQLTxnText("ROLLBACK")
+                        Catch
+                        End Try
                         glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & objVendor.ListID & ". " & ActionsString & " " & excepError.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL server db", excepError.Message, "",
                                  Nothing)
@@ -1546,6 +1552,7 @@ Partial Public Class Vendors
                         ' Contacts are rewritten like the vendor-level additional contacts. The
                         ' vendor's rows go first, then each contact is inserted along with its own
                         ' additional contacts.
+                        ExecMySQLTxnText("START TRANSACTION")
                         DeleteChildRecordFromDB("contactsret", objVendor.ListID)
                         RaiseEvent StatusEvent("Sending to database: ContactsRet")
                         Dim addedRec As Long = 0
@@ -1732,8 +1739,13 @@ Partial Public Class Vendors
                                 commandMySQL.Dispose()
                             Next
                         Next
+                        ExecMySQLTxnText("COMMIT")
                     Catch excepError As Exception
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
+                        Try
+                            ExecMySQLTxnText("ROLLBACK")
+                        Catch
+                        End Try
                         glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & objVendor.ListID & ". " & ActionsString & " " & excepError.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL server db", excepError.Message, "",
                                  Nothing)
@@ -1751,6 +1763,7 @@ Partial Public Class Vendors
                         End If
                         ' Notes follow the same delete-then-insert rule as the contact tables,
                         ' keyed by the vendor's ListID.
+                        ExecMySQLTxnText("START TRANSACTION")
                         DeleteChildRecordFromDB("additionalnotesret", objVendor.ListID)
                         RaiseEvent StatusEvent("Sending to database: AdditionalNotesRet")
                         Dim addedRec As Long = 0
@@ -1822,8 +1835,13 @@ Partial Public Class Vendors
                             commandMySQL.Dispose()
 
                         Next
+                        ExecMySQLTxnText("COMMIT")
                     Catch excepError As Exception
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
+                        Try
+                            ExecMySQLTxnText("ROLLBACK")
+                        Catch
+                        End Try
                         glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & objVendor.ListID & ". " & ActionsString & " " & excepError.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL server db", excepError.Message, "",
                                  Nothing)
@@ -1841,6 +1859,7 @@ Partial Public Class Vendors
                         End If
                         ' Prefill accounts are replaced the same way: the vendor's rows are
                         ' deleted first, then each account is inserted.
+                        ExecMySQLTxnText("START TRANSACTION")
                         DeleteChildRecordFromDB("prefillaccountret", objVendor.ListID)
                         RaiseEvent StatusEvent("Sending to database: PrefillAccountRef")
                         Dim addedRec As Long = 0
@@ -1895,10 +1914,15 @@ Partial Public Class Vendors
                             commandMySQL.Dispose()
 
                         Next
+                        ExecMySQLTxnText("COMMIT")
                     Catch excepError As Exception
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                         ' The logged ListID is always the vendor's, even when the failing row is a
                         ' nested item.
+                        Try
+                            ExecMySQLTxnText("ROLLBACK")
+                        Catch
+                        End Try
                         glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & objVendor.ListID & ". " & ActionsString & " " & excepError.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL server db", excepError.Message, "",
                                  Nothing)
