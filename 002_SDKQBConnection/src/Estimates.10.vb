@@ -957,10 +957,11 @@ Partial Public Class Estimates
                             RaiseEvent CancelEvent()
                             Exit Sub
                         End If
-                        ' No transaction spans the delete and the inserts that follow. If an
-                        ' insert fails, the Catch skips the rest of this estimate's list. Only the
-                        ' rows inserted before the failure remain, and the earlier rows for this
-                        ' TxnID are already gone.
+                        ' The delete and the inserts that follow run in one transaction. If an
+                        ' insert fails, the Catch skips the rest of this estimate's list and rolls
+                        ' back the delete and the rows inserted before the failure, so the stored
+                        ' rows for this TxnID stay as they were.
+                        ExecSQLServerTxnText("BEGIN TRANSACTION")
                         DeleteChildRecordFromDB("linkedtxnret", qbEstimate.TxnID)
 
                         RaiseEvent StatusEvent("Sending to database: LinkedTxn")
@@ -1042,12 +1043,17 @@ Partial Public Class Estimates
                             commandSQL.ExecuteNonQuery()
                             commandSQL.Dispose()
                         Next
+                        ExecSQLServerTxnText("COMMIT TRANSACTION")
                     Catch ex As Exception
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
+                        Try
+                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
+                        Catch
+                        End Try
                         'update error record
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & qbEstimate.TxnID & ". " & isql & " " & ex.Message, gMyName, False)
-                        ' The logged SQL is the insert that failed. Rows inserted before it for
-                        ' this estimate stay in the table.
+                        ' The logged SQL is the insert that failed. The delete and the rows
+                        ' inserted before it for this estimate were rolled back above.
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
                     End Try
 
@@ -1069,6 +1075,7 @@ Partial Public Class Estimates
                             RaiseEvent CancelEvent()
                             Exit Sub
                         End If
+                        ExecSQLServerTxnText("BEGIN TRANSACTION")
                         DeleteChildRecordFromDB("estimatelineret", qbEstimate.TxnID)
 
                         RaiseEvent StatusEvent("Sending to database: EstimateLineRet")
@@ -1348,8 +1355,13 @@ Partial Public Class Estimates
                             commandSQL.ExecuteNonQuery()
                             commandSQL.Dispose()
                         Next
+                        ExecSQLServerTxnText("COMMIT TRANSACTION")
                     Catch ex As Exception
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
+                        Try
+                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
+                        Catch
+                        End Try
                         'update error record
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & qbEstimate.TxnID & ". " & isql & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
@@ -1372,6 +1384,7 @@ Partial Public Class Estimates
 
                         ' Clears estimatelinegroupret for this TxnID. Lines inside the groups are
                         ' removed here only when the line pass skipped this estimate.
+                        ExecSQLServerTxnText("BEGIN TRANSACTION")
                         DeleteChildRecordFromDB("estimatelinegroupret", qbEstimate.TxnID)
                         If qbEstimate.estimateLineRetList.Count = 0 Then
                             DeleteChildRecordFromDB("estimatelineret", qbEstimate.TxnID)
@@ -1854,8 +1867,13 @@ Partial Public Class Estimates
                                 commandSQL.Dispose()
                             Next
                         Next
+                        ExecSQLServerTxnText("COMMIT TRANSACTION")
                     Catch ex As Exception
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
+                        Try
+                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
+                        Catch
+                        End Try
                         'update error record
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & qbEstimate.TxnID & ". " & isql & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)

@@ -1050,12 +1050,13 @@ Partial Public Class Estimates
                         End If
 
                         'Delete all records before save
+                        ExecMySQLTxnText("START TRANSACTION")
                         DeleteChildRecordFromDB("linkedtxnret", qp.TxnID)
 
-                        ' Child rows are replaced, not merged. The delete above runs first, and no
-                        ' transaction is set on these commands. If an insert fails partway, the
-                        ' rows inserted before it stay, and the rest of this estimate's linked
-                        ' list is not written.
+                        ' Child rows are replaced, not merged. The delete above and the inserts
+                        ' run in one transaction. If an insert fails partway, the delete and the
+                        ' rows inserted before it are rolled back, and the rest of this
+                        ' estimate's linked list is not written.
                         RaiseEvent StatusEvent("Sending to database: LinkedTxn")
 
                         ' rIndex restarts at 0 for each estimate, so RecordEvent reports progress
@@ -1145,17 +1146,22 @@ Partial Public Class Estimates
 
                             End With
 
-                            ' Each linked transaction is its own statement, so the rows already
-                            ' inserted stay if a later one fails.
+                            ' Each linked transaction is its own statement, inside this
+                            ' estimate's transaction.
                             commandMySQL.ExecuteNonQuery()
 
                             commandMySQL.Dispose()
                         Next
+                        ExecMySQLTxnText("COMMIT")
                     Catch ex As Exception
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
+                        Try
+                            ExecMySQLTxnText("ROLLBACK")
+                        Catch
+                        End Try
                         ' A failure ends only this estimate's linked-transaction list. The pass
-                        ' continues with the next estimate, and the rows already deleted for this
-                        ' one are not restored.
+                        ' continues with the next estimate, and the rows deleted for this one are
+                        ' restored by the rollback above.
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & qp.TxnID & ". " & sSQLCmd & " " & ex.Message, gMyName, False)
 
                         Dim tFields As List(Of ErrorClass) = Nothing
@@ -1182,6 +1188,7 @@ Partial Public Class Estimates
                         End If
 
                         'Delete all records before save
+                        ExecMySQLTxnText("START TRANSACTION")
                         DeleteChildRecordFromDB("estimatelineret", qp.TxnID)
 
                         ' Raised once per estimate that has lines, before its rows are sent.
@@ -1477,14 +1484,18 @@ Partial Public Class Estimates
 
                             End With
 
-                            ' One statement per line, so the lines already inserted stay if a
-                            ' later one fails.
+                            ' One statement per line, inside this estimate's transaction.
                             commandMySQL.ExecuteNonQuery()
 
                             commandMySQL.Dispose()
                         Next
+                        ExecMySQLTxnText("COMMIT")
                     Catch ex As Exception
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
+                        Try
+                            ExecMySQLTxnText("ROLLBACK")
+                        Catch
+                        End Try
                         ' A failure ends the remaining lines of this estimate only. The next
                         ' estimate's lines are still written.
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & qp.TxnID & ". " & sSQLCmd & " " & ex.Message, gMyName, False)
@@ -1514,6 +1525,7 @@ Partial Public Class Estimates
                         End If
 
                         'Delete all records before save
+                        ExecMySQLTxnText("START TRANSACTION")
                         DeleteChildRecordFromDB("estimatelinegroupret", qp.TxnID)
 
                         ' estimatelineret is cleared here only when the line pass skipped this
@@ -2029,8 +2041,13 @@ Partial Public Class Estimates
                                 commandMySQL.Dispose()
                             Next
                         Next
+                        ExecMySQLTxnText("COMMIT")
                     Catch ex As Exception
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
+                        Try
+                            ExecMySQLTxnText("ROLLBACK")
+                        Catch
+                        End Try
                         ' The group loop and its member-line loop share this one Try. A failure in
                         ' any member line also ends the remaining groups of this estimate; the
                         ' pass then moves on to the next estimate.
