@@ -956,10 +956,11 @@ Partial Public Class Invoices
                     If gCancel = True Then
                         RaiseEvent CancelEvent() : Exit Sub
                     End If
-                    ' Replacing is delete-then-insert with no transaction around it. If the third
-                    ' of five inserts fails, the old rows are already gone, the first two new rows
-                    ' stay, and the last three are never attempted. The Catch then logs the
-                    ' failure under the invoice's TxnID.
+                    ' Replacing is delete-then-insert in one transaction. If the third of five
+                    ' inserts fails, the last three are never attempted, the delete and the first
+                    ' two new rows are rolled back, and the invoice keeps its old rows. The Catch
+                    ' then logs the failure under the invoice's TxnID.
+                    ExecSQLServerTxnText("BEGIN TRANSACTION")
                     DeleteChildRecordFromDB("linkedtxnret", _rec.TxnID)
                     RaiseEvent StatusEvent(String.Format("Sending to database: LinkedTxn"))
                     ' recordNum and totalRecords restart for each invoice, so RecordEvent reports
@@ -1039,10 +1040,15 @@ Partial Public Class Invoices
                         commandSQL.ExecuteNonQuery()
                         commandSQL.Dispose()
                     Next
+                    ExecSQLServerTxnText("COMMIT TRANSACTION")
                 Catch ex As Exception
                     ' A failure ends this invoice's linked-transaction loop only. It is logged
                     ' under the invoice's TxnID, and the next invoice is processed.
                     If commandSQL IsNot Nothing Then commandSQL.Dispose()
+                    Try
+                        ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
+                    Catch
+                    End Try
                     glog.LogEntry(gError, $"Error Populating Sql Sever db. LinkedTxnRet TxnID:{_rec.TxnID}. {ex.Message}", gMyName, False)
                     NewError(TableNameQB, "Populating Sql Sever", ex.Message, "", Nothing)
                 End Try
@@ -1065,6 +1071,7 @@ Partial Public Class Invoices
                     End If
                     ' This pass raises no StatusEvent or RecordEvent. The last values listeners
                     ' received are therefore the ones raised by the linked-transaction pass.
+                    ExecSQLServerTxnText("BEGIN TRANSACTION")
                     DeleteChildRecordFromDB("invoicelineret", _rec.TxnID)
                     For Each _childrec As InvoiceLineRet In _rec.invoiceLineRetList
                         columnnamesSQL = ""
@@ -1326,11 +1333,16 @@ Partial Public Class Invoices
                         commandSQL.Dispose()
 
                     Next
+                    ExecSQLServerTxnText("COMMIT TRANSACTION")
                 Catch ex As Exception
                     ' An error on one line ends the line loop for this invoice, and the remaining
-                    ' lines are not inserted. The old lines were deleted before the loop, so this
-                    ' invoice keeps only the lines inserted before the failure.
+                    ' lines are not inserted. The delete and the lines inserted before the failure
+                    ' are rolled back, so this invoice keeps the lines it had.
                     If commandSQL IsNot Nothing Then commandSQL.Dispose()
+                    Try
+                        ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
+                    Catch
+                    End Try
                     glog.LogEntry(gError, $"Error Populating Sql Sever db. InvoiceLineRet TxnID:{_rec.TxnID}. {ex.Message}", gMyName, False)
                     NewError(TableNameQB, "Populating Sql Sever", ex.Message, "", Nothing)
                 End Try
@@ -1349,6 +1361,7 @@ Partial Public Class Invoices
                     End If
                     ' Group rows are cleared by the invoice TxnID before any group is inserted.
                     ' Each group's own sub-lines are cleared separately inside the loop.
+                    ExecSQLServerTxnText("BEGIN TRANSACTION")
                     DeleteChildRecordFromDB("invoicelinegroupret", _rec.TxnID)
                     ' Only this pass and the linked-transaction pass raise status and per-record
                     ' events. The record counts here run over the groups, not over their
@@ -1789,20 +1802,25 @@ Partial Public Class Invoices
                                 .CommandText = mySQL
                             End With
                             ' A failed sub-line insert ends this group and every later group for
-                            ' the invoice. The group row and the sub-lines inserted before it
-                            ' remain.
+                            ' the invoice, and the invoice's group rows and sub-lines are rolled
+                            ' back to what they were.
                             count = commandSQL.ExecuteNonQuery()
                             commandSQL.Dispose()
 
                         Next
                     Next
+                    ExecSQLServerTxnText("COMMIT TRANSACTION")
 
                 Catch ex As Exception
                     ' An error in any group or any of its sub-lines stops the remaining groups for
-                    ' this invoice. Groups and sub-lines already inserted stay, while the
-                    ' invoice's old group rows were already deleted up front. The failure is
+                    ' this invoice. The deletes and the groups and sub-lines already inserted are
+                    ' rolled back, so the invoice keeps its old group rows. The failure is
                     ' logged under the invoice's TxnID, and the next invoice continues.
                     If commandSQL IsNot Nothing Then commandSQL.Dispose()
+                    Try
+                        ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
+                    Catch
+                    End Try
                     glog.LogEntry(gError, $"Error Populating Sql Sever db. InvoiceLineGroupRet TxnID:{_rec.TxnID}. {ex.Message}", gMyName, False)
                     NewError(TableNameQB, "Populating Sql Sever", ex.Message, "", Nothing)
                 End Try

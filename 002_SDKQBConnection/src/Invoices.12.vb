@@ -970,11 +970,12 @@ Partial Public Class Invoices
 
                         '***NOTE: *** and in foreign key for parent of Line Items.  We delete the table children (Line items) of all matching table parent of this record that exist, 
                         '       and re-create them again they are re-retrieved from Quickbooks
+                        ExecMySQLTxnText("START TRANSACTION")
                         DeleteChildRecordFromDB("linkedtxnret", parentInvoice.TxnID)
 
-                        ' The delete above runs before any insert. If an insert then fails, the
-                        ' rows already deleted are not restored, and this parent's remaining
-                        ' linked transactions are not written.
+                        ' The delete above and the inserts run in one transaction. If an insert
+                        ' then fails, this parent's remaining linked transactions are not
+                        ' written, and the delete and the rows inserted are rolled back.
                         RaiseEvent StatusEvent("Sending to database: LinkedTxn")
 
                         ' iSubt and iSubTot start over for each parent. For example, RecordEvent
@@ -1057,16 +1058,21 @@ Partial Public Class Invoices
                                 .CommandType = CommandType.Text
                                 .CommandText = sql
                             End With
-                            ' Each child is its own statement, so the children inserted before a
-                            ' failure stay in the table.
+                            ' Each child is its own statement, inside this parent's
+                            ' transaction.
                             commandMySQL.ExecuteNonQuery()
                             commandMySQL.Dispose()
                         Next
+                        ExecMySQLTxnText("COMMIT")
 
                     Catch ex As Exception
                         ' The message names the parent invoice's TxnID, not the child row that
                         ' failed.
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
+                        Try
+                            ExecMySQLTxnText("ROLLBACK")
+                        Catch
+                        End Try
                         glog.LogEntry(gError, "Error Populating MySQL Sever db. TxnID:" & parentInvoice.TxnID & ". " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL Sever", ex.Message, "", Nothing)
                     End Try
@@ -1088,11 +1094,13 @@ Partial Public Class Invoices
 
                         '***NOTE: *** and in foreign key for parent of Line Items.  We delete the table children (Line items) of all matching table parent of this record that exist, 
                         '       and re-create them again they are re-retrieved from Quickbooks
+                        ExecMySQLTxnText("START TRANSACTION")
                         DeleteChildRecordFromDB("invoicelineret", parentInvoice.TxnID)
 
                         ' The delete above clears this invoice's stored lines before any are
-                        ' inserted. If an insert fails, the deleted lines are not restored and the
-                        ' rest of this invoice's lines are not written.
+                        ' inserted, in one transaction with the inserts. If an insert fails, the
+                        ' rest of this invoice's lines are not written and the delete and the
+                        ' lines inserted are rolled back.
                         RaiseEvent StatusEvent("Sending to database: InvoiceLineRet")
 
                         ' Counts restart for each invoice, so progress here is within one
@@ -1371,10 +1379,15 @@ Partial Public Class Invoices
                             commandMySQL.ExecuteNonQuery()
                             commandMySQL.Dispose()
                         Next
+                        ExecMySQLTxnText("COMMIT")
 
                     Catch ex As Exception
                         ' As in the other passes, the message carries only the invoice's TxnID.
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
+                        Try
+                            ExecMySQLTxnText("ROLLBACK")
+                        Catch
+                        End Try
                         glog.LogEntry(gError, "Error Populating MySQL Sever db. TxnID:" & parentInvoice.TxnID & ". " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL Sever", ex.Message, "", Nothing)
                     End Try
@@ -1396,10 +1409,11 @@ Partial Public Class Invoices
 
                         '***NOTE: *** and in foreign key for parent of Line Items.  We delete the table children (Line items) of all matching table parent of this record that exist, 
                         '       and re-create them again they are re-retrieved from Quickbooks
+                        ExecMySQLTxnText("START TRANSACTION")
                         DeleteChildRecordFromDB("invoicelinegroupret", parentInvoice.TxnID)
 
                         ' The delete above clears this invoice's stored groups. If a failure comes
-                        ' later, groups already deleted are not restored.
+                        ' later, the deletes and inserts of this invoice's groups are rolled back.
                         RaiseEvent StatusEvent("Sending to database: InvoiceLineGroupRet")
 
                         ' Progress here counts groups only. The lines inside each group raise no
@@ -1850,11 +1864,17 @@ Partial Public Class Invoices
                                 commandMySQL.Dispose()
                             Next
                         Next
+                        ExecMySQLTxnText("COMMIT")
 
                     Catch ex As Exception
                         ' A failure in any group or in any of its lines skips the rest of this
-                        ' invoice's groups. Rows deleted before the failure stay deleted.
+                        ' invoice's groups. Rows deleted before the failure are restored by the
+                        ' rollback.
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
+                        Try
+                            ExecMySQLTxnText("ROLLBACK")
+                        Catch
+                        End Try
                         glog.LogEntry(gError, "Error Populating MySQL Sever db. TxnID:" & parentInvoice.TxnID & ". " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL Sever", ex.Message, "", Nothing)
                     End Try
