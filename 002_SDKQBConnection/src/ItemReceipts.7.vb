@@ -647,10 +647,11 @@ Partial Public Class ItemReceipts
                             End If
 
                             ' Existing child rows are cleared before any new line is inserted, and
-                            ' the clearing and the inserts share one Try. If an insert fails
-                            ' partway through, the catch stops this receipt's remaining lines.
-                            ' Lines inserted before the failure stay, and the rest are not written
-                            ' until a later run.
+                            ' the clearing and the inserts share one Try and one transaction. If an
+                            ' insert fails partway through, the catch stops this receipt's
+                            ' remaining lines and rolls back the clearing and the lines inserted
+                            ' before the failure, so the stored rows stay until a later run.
+                            ExecSQLServerTxnText("BEGIN TRANSACTION")
                             DeleteChildRecordFromDB("linkedtxnret", parentRecord.TxnID)
 
                             RaiseEvent StatusEvent("Sending to database: LinkedTxn")
@@ -752,8 +753,13 @@ Partial Public Class ItemReceipts
                                 commandSQL.Dispose()
 
                             Next
+                            ExecSQLServerTxnText("COMMIT TRANSACTION")
 
                         Catch ex As Exception
+                            Try
+                                ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
+                            Catch
+                            End Try
                             ' commandUpdate holds whichever statement text was last assigned. It
                             ' shows the failing insert only when the error came after this
                             ' receipt's first line was started. If DeleteChildRecordFromDB throws,
@@ -778,7 +784,8 @@ Partial Public Class ItemReceipts
 
                             ' The same rule as the linked-transaction pass applies here: the
                             ' clearing runs only when the expense list is non-empty, and it shares
-                            ' one Try with the inserts.
+                            ' one Try and one transaction with the inserts.
+                            ExecSQLServerTxnText("BEGIN TRANSACTION")
                             DeleteChildRecordFromDB("expenselineret", parentRecord.TxnID)
 
                             RaiseEvent StatusEvent("Sending to database: ExpenseLineRet")
@@ -1004,8 +1011,13 @@ Partial Public Class ItemReceipts
                                 commandSQL.Dispose()
 
                             Next
+                            ExecSQLServerTxnText("COMMIT TRANSACTION")
 
                         Catch ex As Exception
+                            Try
+                                ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
+                            Catch
+                            End Try
                             glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & parentRecord.TxnID & ". " & commandUpdate & " " & ex.Message, gMyName, False)
                             NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
                         End Try
@@ -1026,6 +1038,7 @@ Partial Public Class ItemReceipts
 
                             ' Item lines are cleared by the receipt's TxnID. This runs before the
                             ' group pass, which later writes nested lines into this same table.
+                            ExecSQLServerTxnText("BEGIN TRANSACTION")
                             DeleteChildRecordFromDB("itemlineret", parentRecord.TxnID)
 
                             RaiseEvent StatusEvent("Sending to database: ItemLineRet")
@@ -1328,8 +1341,13 @@ Partial Public Class ItemReceipts
                                 commandSQL.Dispose()
 
                             Next
+                            ExecSQLServerTxnText("COMMIT TRANSACTION")
 
                         Catch ex As Exception
+                            Try
+                                ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
+                            Catch
+                            End Try
                             glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & parentRecord.TxnID & ". " & commandUpdate & " " & ex.Message, gMyName, False)
                             NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
                         End Try
@@ -1355,6 +1373,7 @@ Partial Public Class ItemReceipts
                             ' Group lines are cleared by the receipt's TxnID. The nested item
                             ' lines are cleared separately, one group line at a time, further
                             ' down.
+                            ExecSQLServerTxnText("BEGIN TRANSACTION")
                             DeleteChildRecordFromDB("itemgrouplineret", parentRecord.TxnID)
 
                             RaiseEvent StatusEvent("Sending to database: ItemGroupLine")
@@ -1545,8 +1564,8 @@ Partial Public Class ItemReceipts
                                     .CommandText = commandUpdate
 
                                 End With
-                                ' The group line is inserted before its nested lines, so a failure
-                                ' among the nested lines leaves the group line stored.
+                                ' The group line is inserted before its nested lines; a failure
+                                ' among the nested lines rolls it back with the rest.
                                 commandSQL.ExecuteNonQuery()
                                 commandSQL.Dispose()
 
@@ -1852,11 +1871,17 @@ Partial Public Class ItemReceipts
                                 Next
 
                             Next
+                            ExecSQLServerTxnText("COMMIT TRANSACTION")
 
                         Catch ex As Exception
+                            Try
+                                ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
+                            Catch
+                            End Try
                             ' This catch covers the group-line insert, the nested-line clearing
                             ' and the nested-line inserts. A failure in any of them stops the rest
-                            ' of this receipt's group lines.
+                            ' of this receipt's group lines and rolls back this receipt's group
+                            ' pass.
                             glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & parentRecord.TxnID & ". " & commandUpdate & " " & ex.Message, gMyName, False)
                             NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
                         End Try

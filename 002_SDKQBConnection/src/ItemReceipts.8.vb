@@ -620,6 +620,7 @@ Partial Public Class ItemReceipts
                         ' Deleting before inserting makes this a replacement rather than an
                         ' addition: running the same receipt twice still leaves one copy of each
                         ' line. The delete is keyed by the receipt's TxnID.
+                        ExecMySQLTxnText("START TRANSACTION")
                         DeleteChildRecordFromDB("linkedtxnret", itemReceip.TxnID)
                         RaiseEvent StatusEvent("Sending to database: LinkedTxn")
                         ' count and countAll restart for each receipt, so RecordEvent shows
@@ -704,16 +705,20 @@ Partial Public Class ItemReceipts
                             End With
 
                             ' The Try wraps the whole line loop, so a failure on one line abandons
-                            ' the remaining lines of this receipt. By then the receipt's old rows
-                            ' are already deleted and the lines before the failure are already
-                            ' inserted; nothing here rolls them back.
+                            ' the remaining lines of this receipt. The receipt's delete and the
+                            ' lines inserted before the failure are then rolled back in the Catch.
                             commandMySQL.ExecuteNonQuery()
 
                             commandMySQL.Dispose()
 
                         Next
+                        ExecMySQLTxnText("COMMIT")
 
                     Catch ex As Exception
+                        Try
+                            ExecMySQLTxnText("ROLLBACK")
+                        Catch
+                        End Try
                         ' The logged SQL belongs to the failing line, while the TxnID belongs to
                         ' the parent receipt.
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & itemReceip.TxnID & ". " & sSubSQLString & " " & ex.Message, gMyName, False)
@@ -733,6 +738,7 @@ Partial Public Class ItemReceipts
                         End If
 
                         ' Keyed by the receipt's TxnID, as for the linked transactions.
+                        ExecMySQLTxnText("START TRANSACTION")
                         DeleteChildRecordFromDB("expenselineret", itemReceip.TxnID)
                         RaiseEvent StatusEvent("Sending to database: ExpenseLineRet")
                         Dim count As Long = 0
@@ -947,15 +953,20 @@ Partial Public Class ItemReceipts
                                 .CommandText = sSubSQLString
                             End With
 
-                            ' A failing line ends this receipt's expense pass, leaving the same
-                            ' partly rewritten state as in the linked-transaction pass.
+                            ' A failing line ends this receipt's expense pass, and the pass is
+                            ' rolled back as in the linked-transaction pass.
                             commandMySQL.ExecuteNonQuery()
 
                             commandMySQL.Dispose()
 
                         Next
+                        ExecMySQLTxnText("COMMIT")
 
                     Catch ex As Exception
+                        Try
+                            ExecMySQLTxnText("ROLLBACK")
+                        Catch
+                        End Try
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & itemReceip.TxnID & ". " & sSubSQLString & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
                     End Try
@@ -975,6 +986,7 @@ Partial Public Class ItemReceipts
 
                         ' Keyed by the receipt's TxnID. Nested group lines are deleted separately,
                         ' by group TxnLineID, in the group pass.
+                        ExecMySQLTxnText("START TRANSACTION")
                         DeleteChildRecordFromDB("itemlineret", itemReceip.TxnID)
                         RaiseEvent StatusEvent("Sending to database: ItemLineRet")
                         Dim count As Long = 0
@@ -1269,8 +1281,13 @@ Partial Public Class ItemReceipts
                             commandMySQL.Dispose()
 
                         Next
+                        ExecMySQLTxnText("COMMIT")
 
                     Catch ex As Exception
+                        Try
+                            ExecMySQLTxnText("ROLLBACK")
+                        Catch
+                        End Try
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & itemReceip.TxnID & ". " & sSubSQLString & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
                     End Try
@@ -1289,6 +1306,7 @@ Partial Public Class ItemReceipts
 
                         ' Keyed by the receipt's TxnID. The nested lines of each group are cleared
                         ' one group at a time further down.
+                        ExecMySQLTxnText("START TRANSACTION")
                         DeleteChildRecordFromDB("itemgrouplineret", itemReceip.TxnID)
                         RaiseEvent StatusEvent("Sending to database: ItemGroupLine")
                         Dim count As Long = 0
@@ -1776,8 +1794,13 @@ Partial Public Class ItemReceipts
                             Next
 
                         Next
+                        ExecMySQLTxnText("COMMIT")
 
                     Catch ex As Exception
+                        Try
+                            ExecMySQLTxnText("ROLLBACK")
+                        Catch
+                        End Try
                         ' The logged SQL may belong to a group line or to one of its nested lines,
                         ' whichever statement was being built when the failure happened.
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & itemReceip.TxnID & ". " & sSubSQLString & " " & ex.Message, gMyName, False)
