@@ -8,8 +8,9 @@ Partial Public Class ItemSalesTaxGroups
 
     ''' <summary>
     ''' Writes the groups in three passes: group rows, then their tax code rows, then the shared
-    ''' items rows. Each pass finishes for every group before the next begins. There is no
-    ''' transaction, so a failed group is logged and skipped while the rest are still written.
+    ''' items rows. Each pass finishes for every group before the next begins. A failed group is
+    ''' logged and skipped while the rest are still written; only a group's tax code rows (their
+    ''' delete and inserts) run in a transaction.
     ''' </summary>
     Private Sub SQLServerPopulate(ByVal _itemSalesTaxGroupList As List(Of ItemSalesTaxGroup))
         Dim sqlcmd As String = ""
@@ -244,15 +245,16 @@ Partial Public Class ItemSalesTaxGroups
             For Each element As ItemSalesTaxGroup In _itemSalesTaxGroupList
                 'itemSalesTaxRefRetList
                 If element.itemSalesTaxRefRetList.Count > 0 Then
-                    ' One Try covers the delete and every insert for a group. A failing insert
-                    ' stops the remaining codes of that group, and the rows already removed by the
-                    ' delete stay removed.
+                    ' One Try and one transaction cover the delete and every insert for a group.
+                    ' A failing insert stops the remaining codes of that group, and the delete and
+                    ' the rows already inserted are rolled back.
                     Try
                         If gCancel = True Then
                             RaiseEvent CancelEvent()
                             Return
                         Else
                             'Delete record
+                            ExecSQLServerTxnText("BEGIN TRANSACTION")
                             DeleteChildRecordFromDB("itemsalestaxrefret", element.ListID)
 
                             'Add record
@@ -309,9 +311,14 @@ Partial Public Class ItemSalesTaxGroups
                                 commandSQL.Dispose()
 
                             Next
+                            ExecSQLServerTxnText("COMMIT TRANSACTION")
                         End If
                     Catch ex As Exception
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
+                        Try
+                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
+                        Catch
+                        End Try
                         ' sqlcmd here holds the last tax code statement built for this group.
                         glog.LogEntry(gError, "Error Populating Sql server db. ListID:" & element.ListID & ". " & sqlcmd & " " & ex.Message, gMyName, False)
                         'Save error to db

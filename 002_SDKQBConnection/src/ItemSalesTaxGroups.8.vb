@@ -208,9 +208,10 @@ Partial Public Class ItemSalesTaxGroups
                         End If
 
                         ' The group's child rows are deleted before its refs are inserted, so the
-                        ' table is rewritten rather than merged. If one insert fails, the catch
-                        ' ends this group's loop, leaving only the refs inserted before the
-                        ' failure.
+                        ' table is rewritten rather than merged, in one transaction. If one insert
+                        ' fails, the catch ends this group's loop and rolls back the delete and
+                        ' the refs inserted before the failure.
+                        ExecMySQLTxnText("START TRANSACTION")
                         DeleteChildRecordFromDB("itemsalestaxrefret", _itemSalesTaxGroup.ListID)
 
                         RaiseEvent StatusEvent("Sending to database: ItemSalesTaxRef")
@@ -261,8 +262,13 @@ Partial Public Class ItemSalesTaxGroups
                             commandMySQL.Dispose()
 
                         Next
+                        ExecMySQLTxnText("COMMIT")
                     Catch ex As Exception
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
+                        Try
+                            ExecMySQLTxnText("ROLLBACK")
+                        Catch
+                        End Try
                         glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & _itemSalesTaxGroup.ListID & ". " & updateMySQLCmdinsert & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
                     End Try
