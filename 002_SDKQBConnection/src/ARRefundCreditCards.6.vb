@@ -78,13 +78,14 @@ Partial Public Class ARRefundCreditCards
 
                         'if you dont refresh the database none of this will occur
                         If gRefreshDatabase Then
-                            'delete record from database
-
                             'Refresh Record in database
                             'create a new object list to hold the updated database record
                             aRRefundCreditCardList = New List(Of ARRefundCreditCard)
                             'walk The XML response string and save it in aRRefundCreditCardList
                             WalkARRefundCreditCardQueryRs(aRRefundCreditCardList, gResponse, True)
+                            ' The refund is in QuickBooks now; when the reply held no record, the row
+                            ' kept under the local TxnID is marked so that it is not added again.
+                            If aRRefundCreditCardList.Count = 0 Then SetOperationFieldTxnID(TableNameDB, _tempARRefundCreditCard.TxnID)
 
                             ' First throws if the reply yields no refund record; the outer Catch
                             ' then logs it, and the local rows are kept.
