@@ -1408,6 +1408,9 @@ Public Class Accounts
                         ' is written.
                         accountList = New List(Of Account)
                         WalkAccountQueryRs(accountList, gResponse, True)
+                        ' The account is in QuickBooks now; when the reply held no record, the row kept
+                        ' under the local ListID is marked so that it is not added again.
+                        If accountList.Count = 0 Then SetOperationFieldListID(TableNameDB, _tempAccount.ListID)
                         ' The parsed account has no UserData, so it is taken back from gUserData.
                         ' First throws if the reply held no AccountRet, and the catch records it.
                         accountList.First.UserData = gUserData
