@@ -289,6 +289,9 @@ Partial Public Class BillPaymentChecks
                         ' First throws if the response parses to no records. That exception is
                         ' logged by the outer handler, and the local rows are kept.
                         WalkBillPaymentCheckQueryRs(billPaymentCheckList, gResponse, True, False)
+                        ' The bill payment is in QuickBooks now; when the reply held no record, the row
+                        ' kept under the local TxnID is marked so that it is not added again.
+                        If billPaymentCheckList.Count = 0 Then SetOperationFieldTxnID(TableNameDB, _tempBillPaymentCheck.TxnID)
                         ' The returned record is given the UserData captured from the local row in
                         ' UpdateQB.
                         billPaymentCheckList.First.UserData = gUserData
