@@ -878,6 +878,9 @@ Public Class BillPaymentCreditCards
                             ' one. First expects at least one record in it; on an empty list it
                             ' throws and the outer Catch logs the error.
                             WalkBillPaymentCreditCardQueryRs(billPaymentCreditCardList, gResponse, True)
+                            ' The bill payment is in QuickBooks now; when the reply held no record, the
+                            ' row kept under the local TxnID is marked so that it is not added again.
+                            If billPaymentCreditCardList.Count = 0 Then SetOperationFieldTxnID(TableNameDB, _tempBillPaymentCreditCard.TxnID)
                             ' WalkBillPaymentCreditCardRet never sets UserData, so the value read
                             ' from the database is put back before the row is written.
                             billPaymentCreditCardList.First.UserData = gUserData
