@@ -428,13 +428,16 @@ Public Class BillingRates
                     gRecordAdded += 1
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
                     ' With gRefreshDatabase set, the database copy is replaced by what QuickBooks
-                    ' stored. The row with the database ListID is deleted, then the add reply is
-                    ' parsed into a fresh list and written back.
+                    ' stored. The add reply is parsed into a fresh list, then the row with the
+                    ' database ListID is deleted and the parsed record written back.
                     If gRefreshDatabase = True Then
                         'Need to delete ListID specified then import record again
                         'First recreate the table
                         billingRateList = New List(Of BillingRate)
                         WalkBillingRateQueryRs(billingRateList, gResponse, True)
+                        ' The billing rate is in QuickBooks now; when the reply held no record, the row
+                        ' kept under the local ListID is marked so that it is not added again.
+                        If billingRateList.Count = 0 Then SetOperationFieldListID(TableNameDB, _tempBillingRate.ListID)
                         ' WalkBillingRateRet never fills UserData, so the value read from the
                         ' database row before the add is copied back. First throws on an empty
                         ' list, and the Catch below logs that.
