@@ -312,6 +312,9 @@ Partial Public Class Bills
 
                             billList = New List(Of Bill)
                             WalkBillQueryRs(billList, gResponse, True, False)
+                            ' The bill is in QuickBooks now; when the reply held no record, the row kept
+                            ' under the local TxnID is marked so that it is not added again.
+                            If billList.Count = 0 Then SetOperationFieldTxnID(TableNameDB, _tempBill.TxnID)
                             ' First throws on an empty parsed reply. The Catch below then logs it,
                             ' and the local rows are kept.
                             billList.First.UserData = gUserData
