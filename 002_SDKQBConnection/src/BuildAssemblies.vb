@@ -833,10 +833,13 @@ Public Class BuildAssemblies
                         buildAssemblyList = New List(Of BuildAssembly)
 
                         WalkBuildAssemblyQueryRs(buildAssemblyList, gResponse, True)
+                        ' The build is in QuickBooks now; when the reply held no record, the row kept
+                        ' under the local TxnID is marked so that it is not added again.
+                        If buildAssemblyList.Count = 0 Then SetOperationFieldTxnID(TableNameDB, _tempBuildAssembly.TxnID)
                         ' QuickBooks does not return UserData, so the value captured from the
                         ' local row in UpdateQB is copied onto the refreshed record before it is
-                        ' written. First throws when the AddRs held no BuildAssemblyRet. By then
-                        ' the local row has already been deleted.
+                        ' written. First throws when the AddRs held no BuildAssemblyRet, before
+                        ' the local row is deleted.
                         buildAssemblyList.First.UserData = gUserData
                         DeleteTxnRecordFromDB(TableNameDB, _tempBuildAssembly.TxnID, returnErrorMsg)
                         DeleteChildRecordFromDB("componentitemlineret", _tempBuildAssembly.TxnID)
