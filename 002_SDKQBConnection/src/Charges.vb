@@ -834,6 +834,9 @@ Public Class Charges
                         ' The reply is parsed as ChargeAddRs. First below throws when it holds no
                         ' ChargeRet, and the Catch at the end of the method logs that.
                         WalkChargeQueryRs(chargeList, gResponse, True)
+                        ' The charge is in QuickBooks now; when the reply held no record, the row kept
+                        ' under the local TxnID is marked so that it is not added again.
+                        If chargeList.Count = 0 Then SetOperationFieldTxnID(TableNameDB, _tempCharge.TxnID)
 
                         ' The parsed response has no UserData, so the value read from the database
                         ' is restored before the row is written back.
