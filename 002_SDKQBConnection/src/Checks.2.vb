@@ -339,6 +339,9 @@ Partial Public Class Checks
                         'Refresh record on the database
                         checkList = New List(Of Check)
                         WalkCheckQueryRs(checkList, gResponse, True, False)
+                        ' The check is in QuickBooks now; when the reply held no record, the row kept
+                        ' under the local TxnID is marked so that it is not added again.
+                        If checkList.Count = 0 Then SetOperationFieldTxnID(TableNameDB, _tempCheck.TxnID)
 
                         ' First throws if the response holds no check, and the outer Catch then
                         ' records the error. UserData is copied across so the local value survives
