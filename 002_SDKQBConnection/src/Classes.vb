@@ -128,14 +128,14 @@ Public Class Classes
                     gRecordSent = 0
                     'append data to db
                     AppendStartQuery(TableNameDB)
-                    ' gAppendData "del" clears the table first, either by creating it again or by
-                    ' deleting this company's records. Any other value keeps the existing rows and
-                    ' writes over them.
                     If OpenDatabaseConnection() = False Then
                         glog.LogEntry(gError, "Error Populating Class Table. NO database connection.", gMyName, False)
                         RaiseEvent CancelEvent()
                         Return False
                     End If
+                    ' gAppendData "del" clears the table first, either by creating it again or by
+                    ' deleting this company's records. Any other value keeps the existing rows and
+                    ' writes over them.
                     If gAppendData = "del" And gCreateTablesFromScratch = True Then
                         'create table
                         gDatabaseDLL.CreateTable(gDatabaseSchema.DbType, True, True, TableNameDB, gConnectionString)
@@ -143,7 +143,6 @@ Public Class Classes
                         'delete record belongs to company
                         DeleteRecordFromDB(TableNameDB, True)
                     End If
-                    'check if database connection still open
                     TableCleared = (gAppendData = "del")
                     SendResponseToDatabase()
                     TableCleared = False
@@ -383,16 +382,19 @@ Public Class Classes
                     gRecordAdded = gRecordAdded + 1
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
                     If gRefreshDatabase Then
-                        'delete record from table
                         Dim UpdatedFlag As Boolean = False
-                        'because there is one record to delete, we do not need to know if DeletedFlag is true or false
                         ' rebuild object to save the updated EdiSequence and/or TxnNumber
                         qbclassList = New List(Of QBClass)
                         'set parameter Addrs to True or ModRs to True
                         WalkClassQueryRs(qbclassList, gResponse, True, False)
+                        ' The class is in QuickBooks now; when the reply held no record, the row kept
+                        ' under the local ListID is marked so that it is not added again.
+                        If qbclassList.Count = 0 Then SetOperationFieldListID(TableNameDB, _tempQBClass.ListID)
                         ' First throws if the AddRs holds no ClassRet; the Catch logs that under
                         ' this record.
                         qbclassList.First.UserData = gUserData
+                        'delete record from table
+                        'because there is one record to delete, we do not need to know if DeletedFlag is true or false
                         DeleteListRecordFromDB(TableNameDB, _tempQBClass.ListID, UpdatedFlag)
                         'send response to database table
                         SendResponseToDatabase()
