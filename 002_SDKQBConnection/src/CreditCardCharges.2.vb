@@ -295,6 +295,9 @@ Partial Public Class CreditCardCharges
                             ' carry a different TxnID.
                             creditCardChargeList = New List(Of CreditCardCharge)
                             WalkCreditCardChargeQueryRs(creditCardChargeList, gResponse, True, False)
+                            ' The charge is in QuickBooks now; when the reply held no record, the row
+                            ' kept under the local TxnID is marked so that it is not added again.
+                            If creditCardChargeList.Count = 0 Then SetOperationFieldTxnID(TableNameDB, _tempCreditCardCharge.TxnID)
                             ' First throws on an empty list. The Catch below then logs it and the
                             ' record is not refreshed.
                             creditCardChargeList.First.UserData = gUserData
