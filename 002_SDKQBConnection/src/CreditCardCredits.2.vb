@@ -438,7 +438,6 @@ Partial Public Class CreditCardCredits
 
                 If gRefreshDatabase Then
 
-                    'Delete child records on local database
                     Dim _recordFound As Boolean
 
                     ' The local row and its children are removed before the response is written
@@ -448,12 +447,16 @@ Partial Public Class CreditCardCredits
                     creditCardCreditList = New List(Of CreditCardCredit)()
 
                     Call WalkCreditCardCreditQueryRs(creditCardCreditList, gResponse, True, False)
+                    ' The credit is in QuickBooks now; when the reply held no record, the row kept under
+                    ' the local TxnID is marked so that it is not added again.
+                    If creditCardCreditList.Count = 0 Then Call SetOperationFieldTxnID(TableNameDB, _tempCreditCardCredit.TxnID)
 
                     ' First() throws when the response yields no record. The outer Catch then logs
                     ' it as an add error after QuickBooks has already accepted the add.
                     creditCardCreditList.First().UserData = gUserData
                     Call DeleteTxnRecordFromDB(TableNameDB, _tempCreditCardCredit.TxnID, _recordFound)
 
+                    'Delete child records on local database
                     Call DeleteChildRecordFromDB("expenselineret", _tempCreditCardCredit.TxnID)
                     Call DeleteChildRecordFromDB("itemlineret", _tempCreditCardCredit.TxnID)
                     Call DeleteChildRecordFromDB("itemgrouplineret", _tempCreditCardCredit.TxnID)
