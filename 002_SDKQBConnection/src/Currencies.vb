@@ -1146,6 +1146,9 @@ intuitTID:
                         ' caller's For Each in UpdateQB still iterates the list it started with.
                         currencyList = New List(Of Currency)
                         WalkCurrencyQueryRs(currencyList, gResponse, True)
+                        ' The currency is in QuickBooks now; when the reply held no record, the row kept
+                        ' under the local ListID is marked so that it is not added again.
+                        If currencyList.Count = 0 Then SetOperationFieldListID(TableNameDB, _tempCurrency.ListID)
                         ' First throws when the Add response held no CurrencyRet. The outer Catch
                         ' then logs it under the database ListID, and the local row is kept.
                         currencyList.First.UserData = gUserData
