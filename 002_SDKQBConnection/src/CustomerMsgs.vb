@@ -408,6 +408,9 @@ Public Class CustomerMsgs
                         ' row stored under the database's own ListID is removed only once the
                         ' response has given a record to write back.
                         WalkCustomerMsgQueryRs(customerMsgList, gResponse, True)
+                        ' The message is in QuickBooks now; when the reply held no record, the row kept
+                        ' under the local ListID is marked so that it is not added again.
+                        If customerMsgList.Count = 0 Then SetOperationFieldListID(TableNameDB, _tempCustomerMsg.ListID)
                         customerMsgList.First.UserData = gUserData ' QuickBooks 2015 does not support userdata, so we have to set it here.
                         ' delete the old record 
                         DeleteListRecordFromDB(TableNameDB, _tempCustomerMsg.ListID, False)
