@@ -476,6 +476,9 @@ Public Class CustomerTypes
                         ' parsed from the add response. First throws if the response had no
                         ' CustomerTypeRet, and the Catch below handles it.
                         WalkCustomerTypeQueryRs(customerTypeList, gResponse, True)
+                        ' The customer type is in QuickBooks now; when the reply held no record, the row
+                        ' kept under the local ListID is marked so that it is not added again.
+                        If customerTypeList.Count = 0 Then SetOperationFieldListID(TableNameDB, _tempCustomerType.ListID)
                         ' The QuickBooks response carries no UserData, so the value saved in
                         ' gUserData by UpdateQB is put back before writing.
                         customerTypeList.First.UserData = gUserData
