@@ -417,6 +417,9 @@ Public Class InventorySites
                         inventorySiteList = New List(Of InventorySite)
                         ' Use the gresponse information and populate objects in memory
                         WalkInventorySiteQueryRs(inventorySiteList, gResponse, True)
+                        ' The site is in QuickBooks now; when the reply held no record, the row kept
+                        ' under the local ListID is marked so that it is not added again.
+                        If inventorySiteList.Count = 0 Then SetOperationFieldListID(TableNameDB, _tempInventorySite.ListID)
                         ' If the response held no InventorySiteRet, First throws, the Catch logs
                         ' it, and the database row is kept. UserData is never read from the XML,
                         ' so the value saved from the database row is put back before the row is
