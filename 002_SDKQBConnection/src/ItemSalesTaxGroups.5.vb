@@ -360,6 +360,9 @@ Partial Public Class ItemSalesTaxGroups
                             ' The add response is walked into a fresh list, so only the newly
                             ' added record is written back.
                             WalkItemSalesTaxGroupQueryRs(itemSalesTaxGroupList, gResponse, True, False)
+                            ' The group is in QuickBooks now; when the reply held no record, the row
+                            ' kept under the local ListID is marked so that it is not added again.
+                            If itemSalesTaxGroupList.Count = 0 Then SetOperationFieldListID(TableNameDB, _tempItemSalesTaxGroup.ListID)
 
                             ' First assumes the response held a record. If the list is empty it
                             ' throws, the outer Catch logs the error and the database rows are kept.
