@@ -1276,6 +1276,9 @@ TryToSendAgain:
                     If gRefreshDatabase Then
                         itemSubtotalList = New List(Of ItemSubtotal)
                         WalkItemSubtotalQueryRs(itemSubtotalList, gResponse, True)
+                        ' The item is in QuickBooks now; when the reply held no record, the row kept
+                        ' under the local ListID is marked so that it is not added again.
+                        If itemSubtotalList.Count = 0 Then SetOperationFieldListID(TableNameDB, _tempItemSubtotal.ListID)
                         ' UserData is restored from the database row, since the parsed record has
                         ' none.
                         itemSubtotalList.First.UserData = gUserData
