@@ -267,6 +267,9 @@ Partial Public Class ReceivePayments
                         ' to the database.
                         receivePaymentList = New List(Of ReceivePayment)
                         WalkReceivePaymentQueryRs(receivePaymentList, gResponse, True)
+                        ' The payment is in QuickBooks now; when the reply held no record, the row kept
+                        ' under the local TxnID is marked so that it is not added again.
+                        If receivePaymentList.Count = 0 Then SetOperationFieldTxnID(TableNameDB, _tempReceivePayment.TxnID)
                         ' UserData is not part of the QuickBooks reply, so the value saved from
                         ' the database row is put back before writing. First throws if the reply
                         ' parsed to no payment, and the Catch below logs it; the local rows are
