@@ -922,6 +922,9 @@ Public Class VehicleMileages
                             ' _AddRs True makes the parser look for VehicleMileageAddRs instead of
                             ' VehicleMileageQueryRs.
                             WalkVehicleMileageQueryRs(vehicleMileageList, gResponse, True)
+                            ' The mileage entry is in QuickBooks now; when the reply held no record, the
+                            ' row kept under the local TxnID is marked so that it is not added again.
+                            If vehicleMileageList.Count = 0 Then SetOperationFieldTxnID(TableNameDB, _tempVehicleMileage.TxnID)
                             ' First needs at least one parsed VehicleMileageRet, and an empty
                             ' parse raises into the outer Catch. UserData is copied back because
                             ' the parser never reads it from QuickBooks.
