@@ -470,6 +470,9 @@ Public Class Vehicles
                             ' the call.
                             vehicleList = New List(Of Vehicle)
                             WalkVehicleQueryRs(vehicleList, gResponse, True)
+                            ' The vehicle is in QuickBooks now; when the reply held no record, the row
+                            ' kept under the local ListID is marked so that it is not added again.
+                            If vehicleList.Count = 0 Then SetOperationFieldListID(TableNameDB, _tempVehicle.ListID)
                             ' WalkVehicleRet never reads UserData from XML. The value loaded
                             ' from the database row is put back from gUserData so it survives
                             ' the rewrite.
