@@ -314,6 +314,9 @@ Partial Public Class VendorCredits
                         ' added. If parsing yields no record, First throws and the catch below
                         ' logs it, and the local rows below are kept.
                         WalkVendorCreditQueryRs(vendorCreditList, gResponse, True, False)
+                        ' The credit is in QuickBooks now; when the reply held no record, the row kept
+                        ' under the local TxnID is marked so that it is not added again.
+                        If vendorCreditList.Count = 0 Then SetOperationFieldTxnID(TableNameDB, _tempVendorCredit.TxnID)
 
                         'Added for exporting user data value from BC to QuickBooks.
                         vendorCreditList.First.UserData = gUserData
