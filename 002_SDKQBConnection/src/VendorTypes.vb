@@ -524,9 +524,12 @@ Public Class VendorTypes
                             vendorTypeList = New System.Collections.Generic.List(Of VendorType)
                             ' This parses the VendorTypeAddRs node, which gives the ListID and
                             ' EditSequence QuickBooks assigned. If the reply held no
-                            ' VendorTypeRet, First on the next line throws and the outer Catch
-                            ' logs it, before the database row is deleted below.
+                            ' VendorTypeRet, First below throws and the outer Catch logs it,
+                            ' before the database row is deleted.
                             WalkVendorTypeQueryRs(vendorTypeList, gResponse, True)
+                            ' The vendor type is in QuickBooks now; when the reply held no record, the
+                            ' row kept under the local ListID is marked so that it is not added again.
+                            If vendorTypeList.Count = 0 Then SetOperationFieldListID(TableNameDB, _tempVendorType.ListID)
                             'add these user data to the first record (should only be one record for add)
                             vendorTypeList.First.UserData = gUserData
                             'set delete flag to true because there are records here that will be replaced with add list or delete already
