@@ -116,20 +116,24 @@ Partial Public Class TimeTrackings
                     'Check if we need to refresh the database
                     If gRefreshDatabase Then
 
-                        'first delete the dummy record on the database
+                        timeTrackingList = New List(Of TimeTracking)
+                        WalkTimeTrackingQueryRs(timeTrackingList, gResponse, True)
+                        ' The entry is in QuickBooks now; when the reply held no record, the row
+                        ' kept under the local TxnID is marked so that it is not added again.
+                        If timeTrackingList.Count = 0 Then SetOperationFieldTxnID(TableNameDB, _tempTimeTracking.TxnID)
+
+                        ' The reply carries no UserData, so it is copied in to survive the
+                        ' refresh. Only the first entry gets it, because one record is sent per
+                        ' request. First throws when the reply held no record, and the Catch
+                        ' below logs it before the local row is touched.
+                        timeTrackingList.First.UserData = gUserData
+
+                        'now delete the dummy record on the database
                         DeleteTxnRecordFromDB(TableNameDB, _tempTimeTracking.TxnID, False)
 
                         RaiseEvent StatusEvent("Record deleted on the database...")
 
                         'Insert new record
-                        timeTrackingList = New List(Of TimeTracking)
-                        WalkTimeTrackingQueryRs(timeTrackingList, gResponse, True)
-
-                        ' The reply carries no UserData, so it is copied in to survive the
-                        ' refresh. Only the first entry gets it, because one record is sent per
-                        ' request.
-                        timeTrackingList.First.UserData = gUserData
-
                         SendResponseToDatabase(timeTrackingList)
 
                         ' Add only reports "Added" when the database is refreshed. Without a
