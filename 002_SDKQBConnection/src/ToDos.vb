@@ -469,14 +469,19 @@ Public Class ToDos
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
 
                     If (gRefreshDatabase) Then
-                        ' The local row is deleted by the ListID it had before the add. It is then
-                        ' replaced by the record parsed from the add reply, so the row ends up
-                        ' holding the values QuickBooks returned, including its ListID and
-                        ' EditSequence.
-                        DeleteListRecordFromDB(TableNameDB, _tempToDo.ListID, False)
+                        ' The add reply is parsed first. The local row is then deleted by the
+                        ' ListID it had before the add and replaced by the parsed record, so the
+                        ' row ends up holding the values QuickBooks returned, including its ListID
+                        ' and EditSequence.
                         toDoList = New List(Of ToDo)
                         WalkToDoQueryRs(toDoList, gResponse, True)
+                        ' The to-do is in QuickBooks now; when the reply held no record, the row
+                        ' kept under the local ListID is marked so that it is not added again.
+                        If toDoList.Count = 0 Then SetOperationFieldListID(TableNameDB, _tempToDo.ListID)
+                        ' First throws when the reply held no record, and the Catch below logs it
+                        ' before the local row is touched.
                         toDoList.First().UserData = gUserData
+                        DeleteListRecordFromDB(TableNameDB, _tempToDo.ListID, False)
                         SendResponseToDatabase()
                         gOperationResult = "Added"
                         ' The row is looked up by the ListID from the reply, because the old
