@@ -909,17 +909,22 @@ Public Class TransferInventories
                         ' The row that was sent is removed and rewritten from the AddRs. The
                         ' operation field is then set on the TxnID taken from the response, which
                         ' can differ from the key the database row had before.
-                        DeleteTxnRecordFromDB(TableNameDB, _tempTransferInventory.TxnID, False)
-                        DeleteChildRecordFromDB("transferinventorylineret", _tempTransferInventory.TxnID)
-
-                        RaiseEvent StatusEvent("Record deleted on the database...")
                         '*********************************************
                         'This population comes from the Response of the edit
                         '*********************************************
                         transferInventoryList = New List(Of TransferInventory)
                         WalkTransferInventoryQueryRs(transferInventoryList, gResponse, True)
+                        ' The transfer is in QuickBooks now; when the reply held no record, the row
+                        ' kept under the local TxnID is marked so that it is not added again.
+                        If transferInventoryList.Count = 0 Then SetOperationFieldTxnID(TableNameDB, _tempTransferInventory.TxnID)
                         'Change the userdata with this function, as default the Response has no UserData available.
+                        ' First throws when the reply held no record, and the Catch below logs it
+                        ' before the local rows are touched.
                         transferInventoryList.First.UserData = gUserData
+                        DeleteTxnRecordFromDB(TableNameDB, _tempTransferInventory.TxnID, False)
+                        DeleteChildRecordFromDB("transferinventorylineret", _tempTransferInventory.TxnID)
+
+                        RaiseEvent StatusEvent("Record deleted on the database...")
                         SendResponseToDatabase(transferInventoryList) 'This method is mandatory
                         ' The result becomes Added only on this refresh path; with
                         ' gRefreshDatabase off it keeps the severity or QuickBooks error text set
