@@ -184,15 +184,20 @@ Partial Public Class Transfers
                     gRecordAdded += 1
                     RaiseEvent RecordEvent(gRecordAdded, gRecordAddCount)
                     If gRefreshDatabase Then
-                        ' The row is deleted and written again from the add response, which
-                        ' carries the values QuickBooks assigned to the new transaction.
-                        DeleteTxnRecordFromDB(TableNameDB, _tempTransfer.TxnID, False)
-                        RaiseEvent StatusEvent("Record deleted on the database...")
+                        ' The row is written again from the add response, which carries the
+                        ' values QuickBooks assigned to the new transaction.
                         transferList = New List(Of Transfer)
                         WalkTransferQueryRs(transferList, gResponse, True)
+                        ' The transfer is in QuickBooks now; when the reply held no record, the row
+                        ' kept under the local TxnID is marked so that it is not added again.
+                        If transferList.Count = 0 Then SetOperationFieldTxnID(TableNameDB, _tempTransfer.TxnID)
                         ' WalkTransferRet never sets UserData, so the value read from the database
-                        ' is put back before writing.
+                        ' is put back before writing. First throws when the reply held no record,
+                        ' and the Catch below logs it before the local row is touched.
                         transferList.First.UserData = gUserData
+                        ' The local row is deleted only once the reply has given the record back.
+                        DeleteTxnRecordFromDB(TableNameDB, _tempTransfer.TxnID, False)
+                        RaiseEvent StatusEvent("Record deleted on the database...")
                         SendResponseToDatabase(transferList)
                         gOperationResult = "Added"
                         ' The row is marked by the TxnID returned from QuickBooks, not by the one
