@@ -12,8 +12,9 @@ Partial Public Class Checks
 	''' Writes each check in _checkList to the [check] table. It updates the row when one with the
 	''' same TxnID exists and inserts a new row otherwise. Then, when gSupportSubTablesPopulate is
 	''' set, it replaces each check's child rows in four passes. Every statement runs on oConnSQL,
-	''' which must already be open. Each statement is sent on its own, so a failure or cancellation
-	''' leaves earlier writes in place.
+	''' which must already be open. Each statement is sent on its own, except that a group line's
+	''' nested item lines (their delete and inserts) run in one transaction, so a failure or
+	''' cancellation leaves earlier writes in place.
 	''' </summary>
 	Private Sub SQLServerPopulate(ByVal _checkList As List(Of Check))
 		Dim setValueSELECT As String = ""
@@ -1386,11 +1387,12 @@ Partial Public Class Checks
 							commandSQL.Dispose()
 
 							' Nested item lines of a group are cleared and rewritten under the
-							' group line's TxnLineID, not the check's TxnID. They sit inside the
-							' group's Try, so if one nested line fails, the rest of that group's
-							' lines are not written. The error is logged under ItemGroupLine with
-							' the group's TxnLineID. No progress event or cancel check runs in
-							' this nested loop.
+							' group line's TxnLineID, not the check's TxnID, in one transaction.
+							' If one nested line fails, the delete and the lines inserted before
+							' it are rolled back, so the group keeps the nested lines it had. The
+							' error is logged under ItemGroupLine with the group's TxnLineID. No
+							' progress event or cancel check runs in this nested loop.
+							ExecSQLServerTxnText("BEGIN TRANSACTION")
 							DeleteChildRecordFromDB("itemlineret", objSub.TxnLineID)
 							' This loop is reached only after the group row itself was inserted.
 							' If that insert threw, control goes to the catch and none of these
@@ -1686,14 +1688,17 @@ Partial Public Class Checks
 
 								End With
 
-								' Each nested line is its own statement, so lines inserted before
-								' a failure stay in the table.
 								commandSQL.ExecuteNonQuery()
 								commandSQL.Dispose()
 							Next
+							ExecSQLServerTxnText("COMMIT TRANSACTION")
 
 						Catch ex As Exception
 							If commandSQL IsNot Nothing Then commandSQL.Dispose()
+							Try
+								ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
+							Catch
+							End Try
 							glog.LogEntry(gError, "Error Populating Sql server db. TxnLineID:" & objSub.TxnLineID & ". " & setValue & " " & ex.Message, gMyName, False)
 							NewError("ItemGroupLine", "Populating Sql server db", ex.Message, objSub.TxnLineID)
 						End Try

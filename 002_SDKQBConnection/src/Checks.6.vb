@@ -1256,13 +1256,14 @@ Partial Public Class Checks
                             commandMySQL.Dispose()
                             ' Nested item lines are cleared by the group line's TxnLineID rather
                             ' than the check's TxnID. This runs only after the group row itself
-                            ' was written.
+                            ' was written. The delete and the nested inserts run in one transaction.
+                            ExecMySQLTxnText("START TRANSACTION")
                             DeleteChildRecordFromDB("itemlineret", objItemGroupLineRet.TxnLineID)
                             ' Nested lines share the group's Try. The first nested line that fails
                             ' stops the rest of that group's lines, and the error is filed under
-                            ' the group's TxnLineID. The group row and any nested lines already
-                            ' inserted stay. No RecordEvent is raised for nested lines, and
-                            ' cancellation is not checked between them.
+                            ' the group's TxnLineID. The group row stays; the delete and any nested
+                            ' lines already inserted are rolled back. No RecordEvent is raised for
+                            ' nested lines, and cancellation is not checked between them.
                             For Each objItemLineRet In objItemGroupLineRet.itemLineRetList
                                 sqlQuery_column = ""
                                 sqlQuery_value = ""
@@ -1529,8 +1530,13 @@ Partial Public Class Checks
                                 commandMySQL.ExecuteNonQuery()
                                 commandMySQL.Dispose()
                             Next
+                            ExecMySQLTxnText("COMMIT")
                         Catch ex As Exception
                             If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
+                            Try
+                                ExecMySQLTxnText("ROLLBACK")
+                            Catch
+                            End Try
                             ' This entry uses the group's TxnLineID even when a nested item line
                             ' failed. Only the statement text in the log shows which table the
                             ' failure came from.
