@@ -1033,10 +1033,13 @@ Partial Public Class CreditCardCharges
                             ' This call is keyed on the group line's TxnLineID, whereas the item
                             ' line pass keys its call on the charge's TxnID. It runs only after
                             ' the group row's insert has returned without error, and it runs
-                            ' before any of that group's nested item lines are inserted.
+                            ' before any of that group's nested item lines are inserted. The
+                            ' delete and the nested inserts run in one transaction.
+                            ExecSQLServerTxnText("BEGIN TRANSACTION")
                             DeleteChildRecordFromDB("itemlineret", jItemGroupLineRet.TxnLineID)
                             ' This loop shares the group line's Try block. The first nested item
-                            ' line that throws stops the rest of that group's lines. The Catch
+                            ' line that throws stops the rest of that group's lines, and the
+                            ' delete and the lines inserted before it are rolled back. The Catch
                             ' then logs the failure under the group's TxnLineID and files it as
                             ' "ItemGroupLine", although sqlquery holds the failing itemlineret
                             ' statement. If the group insert itself throws, none of its nested
@@ -1287,8 +1290,13 @@ Partial Public Class CreditCardCharges
                                 commandSQL.ExecuteNonQuery()
                                 commandSQL.Dispose()
                             Next
+                            ExecSQLServerTxnText("COMMIT TRANSACTION")
                         Catch ex As Exception
                             If commandSQL IsNot Nothing Then commandSQL.Dispose()
+                            Try
+                                ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
+                            Catch
+                            End Try
                             ' Because the Try is shared, a failure in the group row or in any of
                             ' its nested lines lands here. The identifier logged is always the
                             ' group's TxnLineID.

@@ -1078,15 +1078,17 @@ Partial Public Class CreditCardCharges
                             commandMySQL.Dispose()
 
                             'Delete the child which is the itemlineret
+                            ExecMySQLTxnText("START TRANSACTION")
                             DeleteChildRecordFromDB("itemlineret", oMySQLItemGroupLineRet.TxnLineID)
 
                             'ItemLineRet under the ItemGroupLineRet
                             For Each oMySQLItemLineRet As ItemLineRet In oMySQLItemGroupLineRet.itemLineRetList
                                 ' Nested item lines share the Try of their group line. The first
                                 ' failing nested insert stops the rest of that group's nested
-                                ' lines, while the group row already inserted stays. These lines
-                                ' raise no RecordEvent and have no cancel check. The columns match
-                                ' the top-level ItemLineRet insert.
+                                ' lines, while the group row already inserted stays; the delete
+                                ' and the nested lines run in one transaction, rolled back then.
+                                ' These lines raise no RecordEvent and have no cancel check. The
+                                ' columns match the top-level ItemLineRet insert.
                                 strFields = ""
                                 strValues = ""
                                 strInsert = "INSERT INTO itemlineret ( "
@@ -1338,9 +1340,14 @@ Partial Public Class CreditCardCharges
                                 commandMySQL.ExecuteNonQuery()
                                 commandMySQL.Dispose()
                             Next
+                            ExecMySQLTxnText("COMMIT")
 
                         Catch ex As Exception
                             If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
+                            Try
+                                ExecMySQLTxnText("ROLLBACK")
+                            Catch
+                            End Try
                             ' The TxnLineID logged is the group line's, even when a nested item
                             ' line failed. In that case strInsert holds the nested itemlineret
                             ' statement, not the group's.
