@@ -545,9 +545,10 @@ Partial Public Class CreditCardCredits
 
                         ' Old lines for this transaction are removed before the new ones are
                         ' inserted, so sending the same transaction twice does not duplicate its
-                        ' lines. The delete runs inside the Try and is not undone. If an insert
-                        ' below fails, the transaction keeps only the lines inserted before the
-                        ' failure.
+                        ' lines. The delete and the inserts run in one database transaction. If an
+                        ' insert below fails, both are rolled back and the transaction keeps the
+                        ' lines it had.
+                        ExecSQLServerTxnText("BEGIN TRANSACTION")
                         DeleteChildRecordFromDB("expenselineret", RecordObj.TxnID)
                         RaiseEvent StatusEvent("Sending to database: " & "ExpenseLineRet")
 
@@ -874,14 +875,17 @@ Partial Public Class CreditCardCredits
                                 ' Load the SqlCommand object with the SQL string.
                                 .CommandText = querestring
                             End With
-                            ' Each line is its own statement on its own command, so lines inserted
-                            ' before a failure stay in the table.
                             commandSQL.ExecuteNonQuery()
                             commandSQL.Dispose()
 
                         Next
+                        ExecSQLServerTxnText("COMMIT TRANSACTION")
                     Catch ex As Exception
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
+                        Try
+                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
+                        Catch
+                        End Try
                         ' The error is logged with the parent transaction's TxnID. The failing
                         ' line is identified only by the SQL text in querestring. The loop then
                         ' moves on to the next transaction's expense lines.
@@ -904,7 +908,9 @@ Partial Public Class CreditCardCredits
 
 
                         ' This delete runs before any item group line is written. The group pass
-                        ' further down writes nested item lines into this same table.
+                        ' further down writes nested item lines into this same table. The delete
+                        ' and the inserts run in one database transaction.
+                        ExecSQLServerTxnText("BEGIN TRANSACTION")
                         DeleteChildRecordFromDB("itemlineret", RecordObj.TxnID)
 
                         RaiseEvent StatusEvent("Sending to database: " & "ItemLineRet")
@@ -1334,7 +1340,7 @@ Partial Public Class CreditCardCredits
 
                                 ' SeqNum follows the same parsing rule as for expense lines. A
                                 ' FormatException or OverflowException here ends this
-                                ' transaction's item lines; those inserted before it stay.
+                                ' transaction's item lines; those inserted before it are rolled back.
                                 If CStr(RecordObj2.SeqNum) <> "" Then
                                     ' Format field.
                                     .Parameters.AddWithValue("@SeqNum", Integer.Parse(RecordObj2.SeqNum))
@@ -1357,11 +1363,16 @@ Partial Public Class CreditCardCredits
                             commandSQL.Dispose()
 
                         Next
+                        ExecSQLServerTxnText("COMMIT TRANSACTION")
                     Catch ex As Exception
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
+                        Try
+                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
+                        Catch
+                        End Try
                         ' The error is logged with the parent transaction's TxnID. The loop then
-                        ' moves on to the next transaction's item lines, and the lines already
-                        ' inserted for this one stay.
+                        ' moves on to the next transaction's item lines; the delete and the lines
+                        ' already inserted for this one are rolled back.
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & RecordObj.TxnID & ". " & querestring & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
                     End Try
@@ -1382,7 +1393,9 @@ Partial Public Class CreditCardCredits
 
                         ' This removes the old group rows for this transaction. Their nested item
                         ' lines are cleared separately, once per group line, right after each
-                        ' group row is inserted.
+                        ' group row is inserted. All of these deletes and inserts run in one
+                        ' database transaction.
+                        ExecSQLServerTxnText("BEGIN TRANSACTION")
                         DeleteChildRecordFromDB("itemgrouplineret", RecordObj.TxnID)
 
                         RaiseEvent StatusEvent("Sending to database: " & "ItemGroupLine")
@@ -1497,7 +1510,7 @@ Partial Public Class CreditCardCredits
                                 End If
                                 ' TotalAmount is parsed like the other decimals. A failure ends
                                 ' this transaction's group lines, and the earlier groups and their
-                                ' nested lines stay written.
+                                ' nested lines are rolled back.
                                 If RecordObj2.TotalAmount <> "" Then
                                     ' Format field.
                                     .Parameters.AddWithValue("@TotalAmount", Convert.ToDecimal(RecordObj2.TotalAmount, System.Globalization.CultureInfo.InvariantCulture))
@@ -1677,7 +1690,7 @@ Partial Public Class CreditCardCredits
                                 .CommandText = querestring
                             End With
                             ' The group row is inserted before its nested lines. A failure in a
-                            ' nested line leaves this group row in place.
+                            ' nested line rolls this group row back as well.
                             commandSQL.ExecuteNonQuery()
                             commandSQL.Dispose()
 
@@ -2131,15 +2144,20 @@ Partial Public Class CreditCardCredits
                                 End With
                                 ' A failure here abandons the remaining nested lines and the
                                 ' remaining group lines of this transaction. Earlier group rows
-                                ' and nested lines stay written.
+                                ' and nested lines are rolled back with the deletes.
                                 commandSQL.ExecuteNonQuery()
                                 commandSQL.Dispose()
 
                             Next
 
                         Next
+                        ExecSQLServerTxnText("COMMIT TRANSACTION")
                     Catch ex As Exception
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
+                        Try
+                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
+                        Catch
+                        End Try
                         ' The logged SQL text may come from either a group line or a nested item
                         ' line. The TxnID logged is always the parent transaction's.
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & RecordObj.TxnID & ". " & querestring & " " & ex.Message, gMyName, False)

@@ -15,9 +15,9 @@ Partial Public Class CreditCardCredits
     ''' passes follow over the whole list, one table at a time: expense lines, then item lines, then
     ''' item-group lines with their nested item lines. Every record runs inside its own Try, so a
     ''' failing record is logged and the loop moves on. Cancellation ends the method at once, and
-    ''' nothing here runs in a database transaction, so rows already written stay. All commands use
-    ''' the shared oConnMySQL, which must already be open, because MySqlCommand cannot execute on a
-    ''' closed connection.
+    ''' rows already written stay; only one record's child rows of one pass (their delete and
+    ''' inserts) run in a database transaction. All commands use the shared oConnMySQL, which must
+    ''' already be open, because MySqlCommand cannot execute on a closed connection.
     ''' </summary>
     Private Sub MySQLServerPopulate(ByVal _CreditCardCreditList As List(Of CreditCardCredit))
         ' sql, subsql1 and subsql2 live for the whole method and are rebuilt for each statement.
@@ -374,7 +374,9 @@ Partial Public Class CreditCardCredits
                         ' The old lines for this TxnID are removed before any insert, so the
                         ' inserts below rewrite the set instead of adding to it. The delete sits
                         ' in the same Try, so if it fails, none of this transaction's lines are
-                        ' inserted and the pass moves on to the next transaction.
+                        ' inserted and the pass moves on to the next transaction. The delete and
+                        ' the inserts run in one database transaction.
+                        ExecMySQLTxnText("START TRANSACTION")
                         DeleteChildRecordFromDB("expenselineret", _CreditCardCredit.TxnID)
                         RaiseEvent StatusEvent("Sending to database: ExpenseLineRet")
                         ' RecID and TotalRec restart for each transaction. RecordEvent here
@@ -382,8 +384,9 @@ Partial Public Class CreditCardCredits
                         ' across the whole list.
                         Dim RecID As Long = 0
                         Dim TotalRec As Long = _CreditCardCredit.expenseLineRetList.Count
-                        ' A line that fails ends this transaction's remaining lines. Lines already
-                        ' inserted stay, and the pass goes on with the next transaction.
+                        ' A line that fails ends this transaction's remaining lines. The delete and
+                        ' the lines already inserted are rolled back, and the pass goes on with the
+                        ' next transaction.
                         For Each oObject In _CreditCardCredit.expenseLineRetList
                             RecID += 1
                             ' Raised before the line is written, so the count shown includes the
@@ -572,13 +575,16 @@ Partial Public Class CreditCardCredits
                                 .CommandType = CommandType.Text
                                 .CommandText = sql
                             End With
-                            ' Each line is its own statement. Nothing joins the lines of one
-                            ' transaction into a single unit.
                             commandMySQL.ExecuteNonQuery()
                             commandMySQL.Dispose()
                         Next
+                        ExecMySQLTxnText("COMMIT")
                     Catch ex As Exception
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
+                        Try
+                            ExecMySQLTxnText("ROLLBACK")
+                        Catch
+                        End Try
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & _CreditCardCredit.TxnID & ". " & sql & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
                     End Try
@@ -598,7 +604,9 @@ Partial Public Class CreditCardCredits
                         End If
                         ' This deletes by the transaction's TxnID. Item lines nested under item
                         ' groups are rewritten in the group pass below, keyed by the group line's
-                        ' TxnLineID instead.
+                        ' TxnLineID instead. The delete and the inserts run in one database
+                        ' transaction.
+                        ExecMySQLTxnText("START TRANSACTION")
                         DeleteChildRecordFromDB("itemlineret", _CreditCardCredit.TxnID)
                         RaiseEvent StatusEvent("Sending to database: ItemLineRet")
                         Dim RecID As Long = 0
@@ -872,8 +880,13 @@ Partial Public Class CreditCardCredits
                             commandMySQL.ExecuteNonQuery()
                             commandMySQL.Dispose()
                         Next
+                        ExecMySQLTxnText("COMMIT")
                     Catch ex As Exception
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
+                        Try
+                            ExecMySQLTxnText("ROLLBACK")
+                        Catch
+                        End Try
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & _CreditCardCredit.TxnID & ". " & sql & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
                     End Try
@@ -895,6 +908,9 @@ Partial Public Class CreditCardCredits
                             Exit Sub
                         End If
                         'Delete child record first 
+                        ' The group rows' and their nested lines' deletes and inserts run in one
+                        ' database transaction.
+                        ExecMySQLTxnText("START TRANSACTION")
                         DeleteChildRecordFromDB("itemgrouplineret", _CreditCardCredit.TxnID)
                         RaiseEvent StatusEvent("Sending to database: ItemGroupLine")
 
@@ -1332,11 +1348,16 @@ Partial Public Class CreditCardCredits
                             Next
 
                         Next
+                        ExecMySQLTxnText("COMMIT")
                     Catch ex As Exception
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
+                        Try
+                            ExecMySQLTxnText("ROLLBACK")
+                        Catch
+                        End Try
                         ' A failure in a group line or in any of its nested lines ends the rest of
-                        ' this transaction's groups. Rows written before the failure stay, and the
-                        ' pass moves on to the next transaction.
+                        ' this transaction's groups. The deletes and the rows written before the
+                        ' failure are rolled back, and the pass moves on to the next transaction.
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & _CreditCardCredit.TxnID & ". " & sql & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
                     End Try
