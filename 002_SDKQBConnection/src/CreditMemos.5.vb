@@ -1137,7 +1137,9 @@ Partial Public Class CreditMemos
                         ' first insert for that parent. Keep it ahead of the loop below, so this
                         ' parent's rows are not written and then passed to that call. If the same
                         ' TxnID appears twice in _creditMemoList, the call runs again for the
-                        ' second occurrence before its rows are inserted.
+                        ' second occurrence before its rows are inserted. The call and the
+                        ' inserts of one credit memo run in one database transaction.
+                        ExecSQLServerTxnText("BEGIN TRANSACTION")
                         DeleteChildRecordFromDB("linkedtxnret", oMain.TxnID)
                         RaiseEvent StatusEvent("Sending to database: LinkedTxn")
 
@@ -1233,13 +1235,18 @@ Partial Public Class CreditMemos
                             commandSQL.Dispose()
 
                         Next
+                        ExecSQLServerTxnText("COMMIT TRANSACTION")
 
                     Catch ex As Exception
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
+                        Try
+                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
+                        Catch
+                        End Try
                         ' There is one Catch per credit memo, and it wraps the call above and all
                         ' of that parent's inserts. A failure on one child row skips the rest of
-                        ' that parent's children, leaving only the rows inserted before it. The
-                        ' loop then continues with the next credit memo.
+                        ' that parent's children, and the call and the rows inserted before it are
+                        ' rolled back. The loop then continues with the next credit memo.
                         glog.LogEntry(gError, "Error Populating Sql Server db. TxnID:" & oMain.TxnID & ". " & sSQLCmd & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql Server db", ex.Message, "", Nothing)
                     End Try
@@ -1265,7 +1272,9 @@ Partial Public Class CreditMemos
 
                         ' Called with the credit memo's TxnID, before any line insert for that
                         ' credit memo, and before the group section below adds its nested lines to
-                        ' the same table.
+                        ' the same table. The call and the inserts run in one database
+                        ' transaction.
+                        ExecSQLServerTxnText("BEGIN TRANSACTION")
                         DeleteChildRecordFromDB("creditmemolineret", oMain.TxnID)
                         RaiseEvent StatusEvent("Sending to database: CreditMemoLineRet")
 
@@ -1715,9 +1724,14 @@ Partial Public Class CreditMemos
                             commandSQL.Dispose()
 
                         Next
+                        ExecSQLServerTxnText("COMMIT TRANSACTION")
 
                     Catch ex As Exception
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
+                        Try
+                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
+                        Catch
+                        End Try
                         glog.LogEntry(gError, "Error Populating Sql Server db. TxnID:" & oMain.TxnID & ". " & sSQLCmd & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql Server db", ex.Message, "", Nothing)
                     End Try
@@ -1730,7 +1744,7 @@ Partial Public Class CreditMemos
             For Each oMain In _creditMemoList
 
                 ' Group rows are written the same way. Each group is followed at once by its own
-                ' nested lines, so a failure partway leaves groups later in the list unwritten.
+                ' nested lines; a failure partway rolls back this credit memo's groups and lines.
                 If oMain.creditMemoLineGroupRetList.Count > 0 Then
 
                     Try
@@ -1741,7 +1755,10 @@ Partial Public Class CreditMemos
                         End If
 
                         ' Called with the credit memo's TxnID for the group table. The nested
-                        ' lines below have their own call keyed by each group's TxnLineID.
+                        ' lines below have their own call keyed by each group's TxnLineID. All of
+                        ' this credit memo's group calls and inserts run in one database
+                        ' transaction.
+                        ExecSQLServerTxnText("BEGIN TRANSACTION")
                         DeleteChildRecordFromDB("creditmemolinegroupret", oMain.TxnID)
                         RaiseEvent StatusEvent("Sending to database: CreditMemoLineGroupRet")
 
@@ -2391,9 +2408,14 @@ Partial Public Class CreditMemos
                             Next
 
                         Next
+                        ExecSQLServerTxnText("COMMIT TRANSACTION")
 
                     Catch ex As Exception
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
+                        Try
+                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
+                        Catch
+                        End Try
                         ' The log names the credit memo's TxnID even when the failure came from a
                         ' group or one of its nested lines. The group's TxnLineID appears only if
                         ' the failing statement text happens to include it.

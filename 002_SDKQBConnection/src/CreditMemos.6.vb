@@ -16,7 +16,8 @@ Partial Public Class CreditMemos
 	''' line items and line groups per memo. All headers are written before any child row. Every
 	''' statement runs on oConnMySQL, which must already be open, or each execute throws and every
 	''' memo is logged as a failure. A cancel request ends the whole method at the next check,
-	''' leaving the later passes unrun and everything written so far in place.
+	''' leaving the later passes unrun and everything written so far in place. One memo's child
+	''' rows of one pass (the delete and the inserts) run in one database transaction.
 	''' </summary>
 	Private Sub MySQLServerPopulate(_creditMemoList As List(Of CreditMemo))
 		Dim sSQL As String = ""
@@ -922,6 +923,7 @@ Partial Public Class CreditMemos
 						End If
 
 						'Delete all child records before sending to DB
+						ExecMySQLTxnText("START TRANSACTION")
 						DeleteChildRecordFromDB("linkedtxnret", creditMemo.TxnID)
 						' The delete runs once per memo, before its first insert, so rows inserted
 						' by the loop below are not removed by it.
@@ -998,15 +1000,20 @@ Partial Public Class CreditMemos
 								.CommandType = CommandType.Text
 								.CommandText = sSQLBuild
 							End With
-							' Each row is inserted by its own command with no enclosing
+							' Each row is inserted by its own command inside this memo's
 							' transaction. If one insert fails, the delete above and the rows
-							' already inserted for this memo stand. The remaining rows of this
-							' memo are skipped, and the loop moves on to the next memo.
+							' already inserted for this memo are rolled back. The remaining rows
+							' of this memo are skipped, and the loop moves on to the next memo.
 							commandMySQL.ExecuteNonQuery()
 							commandMySQL.Dispose()
 						Next
+						ExecMySQLTxnText("COMMIT")
 					Catch ex As Exception
 						If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
+						Try
+							ExecMySQLTxnText("ROLLBACK")
+						Catch
+						End Try
 						' The TxnID logged here is the memo's, not the linked transaction's, and
 						' the statement text is the one that failed.
 						glog.LogEntry(gError, "Error Populating MySQL Server db. TxnID:" & creditMemo.TxnID & ". " & sSQLBuild & " " & ex.Message, gMyName, False)
@@ -1030,6 +1037,7 @@ Partial Public Class CreditMemos
 						End If
 
 						'Delete all child records before sending to DB
+						ExecMySQLTxnText("START TRANSACTION")
 						DeleteChildRecordFromDB("creditmemolineret", CreditMemo.TxnID)
 						RaiseEvent StatusEvent("Sending to database: CreditMemoLineRet")
 						Dim x As Long = 0
@@ -1407,10 +1415,15 @@ Partial Public Class CreditMemos
 							commandMySQL.ExecuteNonQuery()
 							commandMySQL.Dispose()
 						Next
+						ExecMySQLTxnText("COMMIT")
 					Catch ex As Exception
 						If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
+						Try
+							ExecMySQLTxnText("ROLLBACK")
+						Catch
+						End Try
 						' A failure on any line stops this memo's remaining lines. Lines already
-						' inserted, and the delete before them, stand.
+						' inserted, and the delete before them, are rolled back.
 						glog.LogEntry(gError, "Error Populating MySQL Server db. TxnID:" & CreditMemo.TxnID & ". " & sSQLBuild & " " & ex.Message, gMyName, False)
 						NewError(TableNameQB, "Populating MySQL Server db", ex.Message, "", Nothing)
 					End Try
@@ -1432,6 +1445,7 @@ Partial Public Class CreditMemos
 						End If
 
 						'Delete all child records before sending to DB
+						ExecMySQLTxnText("START TRANSACTION")
 						DeleteChildRecordFromDB("creditmemolinegroupret", CreditMemo.TxnID)
 						RaiseEvent StatusEvent("Sending to database: CreditMemoLineGroupRet")
 						' x and y count groups only; the nested lines below raise no progress
@@ -1976,11 +1990,16 @@ Partial Public Class CreditMemos
 								commandMySQL.Dispose()
 							Next
 						Next
+						ExecMySQLTxnText("COMMIT")
 					Catch ex As Exception
 						If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
+						Try
+							ExecMySQLTxnText("ROLLBACK")
+						Catch
+						End Try
 						' One Try covers all groups of this memo and their nested lines, so a
 						' failure in any of them skips every later group and nested line of this
-						' memo. Groups and lines already written stay in place.
+						' memo. The deletes and the groups and lines already written are rolled back.
 						glog.LogEntry(gError, "Error Populating MySQL Server db. TxnID:" & CreditMemo.TxnID & ". " & sSQLBuild & " " & ex.Message, gMyName, False)
 						NewError(TableNameQB, "Populating MySQL Server db", ex.Message, "", Nothing)
 					End Try
