@@ -1338,6 +1338,9 @@ ModError:
 
                         ' The per-item rows are replaced only for price levels whose response
                         ' carried lines.
+                        ' The delete and the inserts run in one transaction, so a failed insert
+                        ' leaves the price level's stored rows as they were.
+                        ExecSQLServerTxnText("BEGIN TRANSACTION")
                         DeleteChildRecordFromDB("pricelevelperitemret", li.ListID)
 
                         RaiseEvent StatusEvent("Sending to database: PriceLevelPerItemRet")
@@ -1417,9 +1420,14 @@ ModError:
                             commandSQL.Dispose()
 
                         Next
+                        ExecSQLServerTxnText("COMMIT TRANSACTION")
 
                     Catch ex As Exception
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
+                        Try
+                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
+                        Catch
+                        End Try
                         glog.LogEntry(gError, "Error Populating Sql server db. " & "ListID:" & li.ListID & ". " & _comando & " " & ex.Message, gMyName)
                         NewError(TableNameQB, "Populating Sql server db", ex.Message)
                         Continue For
@@ -1679,6 +1687,9 @@ ModError:
 
                         ' The per-item rows are replaced only for price levels whose response
                         ' carried lines.
+                        ' The delete and the inserts run in one transaction, so a failed insert
+                        ' leaves the price level's stored rows as they were.
+                        ExecMySQLTxnText("START TRANSACTION")
                         DeleteChildRecordFromDB("pricelevelperitemret", li.ListID)
 
                         RaiseEvent StatusEvent("Sending to database: PriceLevelPerItemRet")
@@ -1758,9 +1769,14 @@ ModError:
                             commandMySQL.Dispose()
 
                         Next
+                        ExecMySQLTxnText("COMMIT")
 
                     Catch ex As Exception
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
+                        Try
+                            ExecMySQLTxnText("ROLLBACK")
+                        Catch
+                        End Try
                         glog.LogEntry(gError, "Error Populating MySQL server db. " & "ListID:" & li.ListID & ". " & _comando & " " & ex.Message, gMyName)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message)
                         Continue For
