@@ -922,8 +922,9 @@ Partial Public Class SalesOrders
                         End If
 
                         ' The delete runs once per order, keyed on the order's TxnID, before the
-                        ' first insert. If an insert below fails, the rows removed here are not
-                        ' restored, because no transaction wraps these statements.
+                        ' first insert. The delete and the inserts run in one transaction, so if an
+                        ' insert below fails, the rows removed here are restored.
+                        ExecSQLServerTxnText("BEGIN TRANSACTION")
                         DeleteChildRecordFromDB("linkedtxnret", vSalesOrder.TxnID)
                         RaiseEvent StatusEvent("Sending to database: LinkedTxn")
                         ' This SeqNum is a local counter used only for RecordEvent progress. The
@@ -1008,11 +1009,16 @@ Partial Public Class SalesOrders
                             commandSQL.ExecuteNonQuery()
                             commandSQL.Dispose()
                         Next
+                        ExecSQLServerTxnText("COMMIT TRANSACTION")
                     Catch ex As Exception
-                        ' A failure abandons the rest of this order's linked transactions. Rows
-                        ' inserted before it stay, and rows removed by the delete stay removed.
-                        ' The pass then continues with the next order.
+                        ' A failure abandons the rest of this order's linked transactions. The
+                        ' delete and the rows inserted before it are rolled back, so the stored
+                        ' rows stay as they were. The pass then continues with the next order.
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
+                        Try
+                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
+                        Catch
+                        End Try
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & vSalesOrder.TxnID & ". " & update_sql & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
                     End Try
@@ -1030,7 +1036,8 @@ Partial Public Class SalesOrders
                         End If
                         ' Clears this order's direct lines by the order's TxnID before reinserting
                         ' them. Lines belonging to a group are cleared separately in the group
-                        ' pass.
+                        ' pass. The delete and the inserts run in one transaction.
+                        ExecSQLServerTxnText("BEGIN TRANSACTION")
                         DeleteChildRecordFromDB("salesorderlineret", vSalesOrder.TxnID)
                         RaiseEvent StatusEvent("Sending to database: SalesOrderLineRet")
                         ' A local progress count only. The row's SeqNum column comes from
@@ -1289,10 +1296,15 @@ Partial Public Class SalesOrders
                             commandSQL.ExecuteNonQuery()
                             commandSQL.Dispose()
                         Next
+                        ExecSQLServerTxnText("COMMIT TRANSACTION")
                     Catch ex As Exception
                         ' A failure stops the remaining lines of this order only. Earlier inserts
-                        ' and the delete stand, and the next order is processed.
+                        ' and the delete are rolled back, and the next order is processed.
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
+                        Try
+                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
+                        Catch
+                        End Try
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & vSalesOrder.TxnID & ". " & update_sql & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
                     End Try
@@ -1309,7 +1321,9 @@ Partial Public Class SalesOrders
                             Exit Sub
                         End If
                         ' Group rows are cleared by the order's TxnID. Their nested lines are
-                        ' cleared per group further down, after each group row is inserted.
+                        ' cleared per group further down, after each group row is inserted. All
+                        ' of this order's group deletes and inserts run in one transaction.
+                        ExecSQLServerTxnText("BEGIN TRANSACTION")
                         DeleteChildRecordFromDB("salesorderlinegroupret", vSalesOrder.TxnID)
                         RaiseEvent StatusEvent("Sending to database: SalesOrderLineGroupRet")
                         ' Progress counts groups only. Nested lines raise no RecordEvent.
@@ -1465,9 +1479,9 @@ Partial Public Class SalesOrders
                             End With
                             commandSQL.ExecuteNonQuery()
                             ' The group row is written before its nested lines are touched. A
-                            ' failure among the nested lines therefore leaves the group row in
-                            ' place. If the group insert itself fails, none of that group's lines
-                            ' are cleared or written.
+                            ' failure among the nested lines rolls back the group row with the
+                            ' rest of this order's group pass. If the group insert itself fails,
+                            ' none of that group's lines are cleared or written.
                             commandSQL.Dispose()
 
                             ' Lines inside a group go into salesorderlineret, the same table as
@@ -1718,11 +1732,17 @@ Partial Public Class SalesOrders
                             Next
 
                         Next
+                        ExecSQLServerTxnText("COMMIT TRANSACTION")
                     Catch ex As Exception
                         ' Any failure in a group or in its nested lines abandons the remaining
-                        ' groups of this order. The log names the order's TxnID, not the group's
+                        ' groups of this order, and this order's group deletes and inserts are
+                        ' rolled back. The log names the order's TxnID, not the group's
                         ' TxnLineID. The pass then continues with the next order.
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
+                        Try
+                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
+                        Catch
+                        End Try
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & vSalesOrder.TxnID & ". " & update_sql & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
                     End Try

@@ -1155,6 +1155,7 @@ Partial Public Class SalesOrders
                         '
                         'delete
                         '
+                        ExecMySQLTxnText("START TRANSACTION")
                         DeleteChildRecordFromDB("linkedtxnret", _repo.TxnID)
                         '
                         'update the form
@@ -1166,10 +1167,10 @@ Partial Public Class SalesOrders
                         ' (1,3), (2,3), (3,3).
                         Dim lineCount As Long = 0
                         Dim lineTotal As Long = _repo.linkedTxnList.Count
-                        ' The old rows have already been deleted before this loop, and each insert
-                        ' runs as its own statement. If one fails, the rows inserted before it
-                        ' remain and the rest of this order's list is not written until a later
-                        ' run.
+                        ' The old rows have already been deleted before this loop, in the same
+                        ' transaction as the inserts. If one fails, the delete and the rows
+                        ' inserted before it are rolled back, and this order's list is not
+                        ' rewritten until a later run.
                         For Each _linkedTxn As LinkedTxn In _repo.linkedTxnList
 
                             '
@@ -1266,19 +1267,24 @@ Partial Public Class SalesOrders
                             commandMySQL.ExecuteNonQuery()
                             commandMySQL.Dispose()
                         Next
+                        ExecMySQLTxnText("COMMIT")
 
                     Catch er As Exception
                         '
                         'log it
                         '
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
+                        Try
+                            ExecMySQLTxnText("ROLLBACK")
+                        Catch
+                        End Try
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & _repo.TxnID & ". " & sql & " " & er.Message, gMyName, False)
                         '
                         'log it to the table
                         '
                         NewError(TableNameQB, "Populating MySQL server db", er.Message, "")
-                        ' When an insert fails, this order's linked list stays partly written; the
-                        ' pass goes on with the next order.
+                        ' When an insert fails, this order's linked rows are rolled back to what
+                        ' was stored; the pass goes on with the next order.
                         Continue For
 
                     End Try
@@ -1312,6 +1318,7 @@ Partial Public Class SalesOrders
                         '
                         'delete
                         '
+                        ExecMySQLTxnText("START TRANSACTION")
                         DeleteChildRecordFromDB("salesorderlineret", _repo.TxnID)
                         '
                         'update the form
@@ -1631,19 +1638,25 @@ Partial Public Class SalesOrders
                             commandMySQL.ExecuteNonQuery()
                             commandMySQL.Dispose()
                         Next
+                        ExecMySQLTxnText("COMMIT")
 
                     Catch er As Exception
                         '
                         'log it
                         '
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
+                        Try
+                            ExecMySQLTxnText("ROLLBACK")
+                        Catch
+                        End Try
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & _repo.TxnID & ". " & sql & " " & er.Message, gMyName, False)
                         '
                         'log it to the table
                         '
                         NewError(TableNameQB, "Populating MySQL server db", er.Message, "")
-                        ' Same partial-write behaviour as the linked pass: lines inserted before
-                        ' the failure stay, the rest of this order's lines do not.
+                        ' Same as the linked pass: the delete and the lines inserted before the
+                        ' failure are rolled back, and the rest of this order's lines are not
+                        ' written.
                         Continue For
 
                     End Try
@@ -1676,6 +1689,7 @@ Partial Public Class SalesOrders
                         '
                         'delete
                         '
+                        ExecMySQLTxnText("START TRANSACTION")
                         DeleteChildRecordFromDB("salesorderlinegroupret", _repo.TxnID)
                         '
                         'update the form
@@ -1887,8 +1901,8 @@ Partial Public Class SalesOrders
                             ' test the outer passes use, and is keyed by this group's TxnLineID
                             ' rather than the order's TxnID. There is no cancel check and no
                             ' progress event inside this nested loop. A failure here is caught by
-                            ' the order's Try and ends that order's group pass, leaving earlier
-                            ' groups and their lines already written.
+                            ' the order's Try and ends that order's group pass, rolling back that
+                            ' order's group deletes and the groups and lines already written.
                             For Each _salesOrderRet As SalesOrderLineRet In _salesOrderLineGroupRet.salesOrderLineRetList
 
                                 ' Reset for every nested line; field1 and field2 still hold the
@@ -2180,20 +2194,25 @@ Partial Public Class SalesOrders
                                 commandMySQL.Dispose()
                             Next
                         Next
+                        ExecMySQLTxnText("COMMIT")
 
                     Catch er As Exception
                         '
                         'log it
                         '
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
+                        Try
+                            ExecMySQLTxnText("ROLLBACK")
+                        Catch
+                        End Try
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & _repo.TxnID & ". " & sql & " " & er.Message, gMyName, False)
                         '
                         'log it to the table
                         '
                         NewError(TableNameQB, "Populating MySQL server db", er.Message, "")
                         ' A failure anywhere in a group or its nested lines ends this order's
-                        ' group pass. Groups and lines already inserted stay, the rest are not
-                        ' written, and the pass goes on with the next order.
+                        ' group pass. Its deletes and the groups and lines already inserted are
+                        ' rolled back, and the pass goes on with the next order.
                         Continue For
 
 
