@@ -1436,9 +1436,10 @@ Partial Public Class SalesReceipts
                         End If
 
                         ' Stored lines are removed first and then reinserted one INSERT per line,
-                        ' with no transaction around them. If a line fails to convert or insert,
-                        ' the Catch ends this receipt's pass. Only the lines inserted before the
-                        ' failure remain, and the deleted rows are not restored.
+                        ' in one transaction. If a line fails to convert or insert, the Catch ends
+                        ' this receipt's pass and rolls back the delete and the lines inserted
+                        ' before the failure, so the stored lines stay as they were.
+                        ExecSQLServerTxnText("BEGIN TRANSACTION")
                         DeleteChildRecordFromDB("salesreceiptlineret", oSalesReceipt.TxnID)
 
                         ' The status text switches to the line table for each receipt that has
@@ -1948,8 +1949,13 @@ Partial Public Class SalesReceipts
                             ' statements.
                             commandSQL.Dispose()
                         Next
+                        ExecSQLServerTxnText("COMMIT TRANSACTION")
                     Catch ex As Exception
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
+                        Try
+                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
+                        Catch
+                        End Try
                         ' sqlString here holds the line INSERT that was being built or run when
                         ' the failure occurred. The TxnID logged is the receipt's, not the line's
                         ' TxnLineID.
@@ -1975,8 +1981,10 @@ Partial Public Class SalesReceipts
                             Exit Sub
                         End If
 
-                        ' Group rows for the receipt are cleared before any group is inserted. A
-                        ' failure partway through leaves only the groups inserted before it.
+                        ' Group rows for the receipt are cleared before any group is inserted, in
+                        ' one transaction with the group and nested-line writes. A failure partway
+                        ' through rolls them all back, so the stored rows stay as they were.
+                        ExecSQLServerTxnText("BEGIN TRANSACTION")
                         DeleteChildRecordFromDB("salesreceiptlinegroupret", oSalesReceipt.TxnID)
 
                         ' The status switches to the group table for each receipt that has groups.
@@ -2218,8 +2226,8 @@ Partial Public Class SalesReceipts
                                 .CommandText = sqlString
                             End With
 
-                            ' The group row is committed on its own, before its nested lines, with
-                            ' no transaction linking the two.
+                            ' The group row is written before its nested lines, in the receipt's
+                            ' group-pass transaction.
                             commandSQL.ExecuteNonQuery()
 
                             ' The group command is disposed before the nested lines begin.
@@ -2664,16 +2672,15 @@ Partial Public Class SalesReceipts
                                     ' in the other.
                                     sqlString = sqlString & sqlSubString.TrimStart(","c) & " ) VALUES ( " & sqlSubParams.TrimStart(","c) & " )"
 
-                                    ' Nested line commands share oConnSQL. Because each statement
-                                    ' runs on its own, a failure leaves earlier rows in place.
+                                    ' Nested line commands share oConnSQL and the receipt's
+                                    ' group-pass transaction, so a failure rolls earlier rows back.
                                     .Connection = oConnSQL
                                     .CommandType = CommandType.Text
                                     .CommandText = sqlString
                                 End With
 
                                 ' A failure here ends the nested loop and the remaining groups of
-                                ' this receipt. The group row just inserted stays, with only the
-                                ' nested lines written before the failure.
+                                ' this receipt, and the receipt's group pass is rolled back.
                                 commandSQL.ExecuteNonQuery()
 
                                 ' Each nested line command is disposed before the next line is
@@ -2681,8 +2688,13 @@ Partial Public Class SalesReceipts
                                 commandSQL.Dispose()
                             Next
                         Next
+                        ExecSQLServerTxnText("COMMIT TRANSACTION")
                     Catch ex As Exception
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
+                        Try
+                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
+                        Catch
+                        End Try
                         ' sqlString may hold either a group INSERT or a nested line INSERT,
                         ' depending on where the failure happened. The TxnID logged is always the
                         ' receipt's.

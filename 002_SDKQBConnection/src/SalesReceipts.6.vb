@@ -1108,8 +1108,9 @@ Partial Public Class SalesReceipts
 
                         ' Clears this receipt's existing line rows before inserting, so a rerun
                         ' replaces the lines rather than adding a second copy. It runs before any
-                        ' insert. If an insert below fails, the receipt keeps only the lines
-                        ' written before the failure.
+                        ' insert, in one transaction with the inserts. If an insert below fails,
+                        ' the delete and the lines written before the failure are rolled back.
+                        ExecMySQLTxnText("START TRANSACTION")
                         DeleteChildRecordFromDB("salesreceiptlineret", pSalesReceipt.TxnID)
 
                         RaiseEvent StatusEvent("Sending to database: SalesReceiptLineRet")
@@ -1484,12 +1485,17 @@ Partial Public Class SalesReceipts
                             commandMySQL.ExecuteNonQuery()
                             commandMySQL.Dispose()
                         Next
+                        ExecMySQLTxnText("COMMIT")
 
                     Catch ex As Exception
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
+                        Try
+                            ExecMySQLTxnText("ROLLBACK")
+                        Catch
+                        End Try
                         ' One failure ends this receipt's remaining lines, because the Try wraps
                         ' the whole inner loop. Lines inserted before the failure and the earlier
-                        ' delete both stand, and the outer loop moves on to the next receipt.
+                        ' delete are rolled back, and the outer loop moves on to the next receipt.
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & pSalesReceipt.TxnID & ". " & liSql & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
                     End Try
@@ -1508,7 +1514,9 @@ Partial Public Class SalesReceipts
                         End If
 
                         ' Replaces all group rows for this receipt. Each group's nested lines are
-                        ' replaced separately below, inside the group loop.
+                        ' replaced separately below, inside the group loop. All of it runs in one
+                        ' transaction.
+                        ExecMySQLTxnText("START TRANSACTION")
                         DeleteChildRecordFromDB("salesreceiptlinegroupret", pSalesReceipt.TxnID)
 
                         RaiseEvent StatusEvent("Sending to database: SalesReceiptLineGroupRet")
@@ -2056,11 +2064,17 @@ Partial Public Class SalesReceipts
                                 commandMySQL.Dispose()
                             Next
                         Next
+                        ExecMySQLTxnText("COMMIT")
 
                     Catch ex As Exception
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
+                        Try
+                            ExecMySQLTxnText("ROLLBACK")
+                        Catch
+                        End Try
                         ' A failure in a group or in one of its nested lines ends all remaining
-                        ' groups for this receipt. Rows already written stay.
+                        ' groups for this receipt. The deletes and the rows already written for
+                        ' them are rolled back.
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & pSalesReceipt.TxnID & ". " & liSql & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
                     End Try
