@@ -1924,6 +1924,9 @@ Public Class SalesTaxPaymentChecks
                             Return
                         End If
                         'Delete subtable records
+                        ' Unlike the Access writer, the delete and the inserts of one check run in
+                        ' one transaction, so a failing line leaves the stored lines as they were.
+                        ExecSQLServerTxnText("BEGIN TRANSACTION")
                         DeleteChildRecordFromDB("salestaxpaymentchecklineret", salesTaxPaymentCheck.TxnID)
                         RaiseEvent StatusEvent("Sending to database: SalesTaxPaymentCheckLineRet")
                         Dim mCount As Long = 0
@@ -1986,8 +1989,13 @@ Public Class SalesTaxPaymentChecks
                             commandSQL.ExecuteNonQuery()
                             commandSQL.Dispose()
                         Next
+                        ExecSQLServerTxnText("COMMIT TRANSACTION")
                     Catch ex As Exception
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
+                        Try
+                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
+                        Catch
+                        End Try
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & salesTaxPaymentCheck.TxnID & ". " & strSql2 & " " & ex.Message, gMyName)
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, salesTaxPaymentCheck.TxnID)
                     End Try
@@ -2355,6 +2363,9 @@ Public Class SalesTaxPaymentChecks
                             Return
                         End If
                         'Delete subtable records
+                        ' Unlike the Access writer, the delete and the inserts of one check run in
+                        ' one transaction, so a failing line leaves the stored lines as they were.
+                        ExecMySQLTxnText("START TRANSACTION")
                         DeleteChildRecordFromDB("salestaxpaymentchecklineret", salesTaxPaymentCheck.TxnID)
                         RaiseEvent StatusEvent("Sending to database: SalesTaxPaymentCheckLineRet")
                         Dim mCount As Long = 0
@@ -2417,8 +2428,13 @@ Public Class SalesTaxPaymentChecks
                             commandMySQL.ExecuteNonQuery()
                             commandMySQL.Dispose()
                         Next
+                        ExecMySQLTxnText("COMMIT")
                     Catch ex As Exception
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
+                        Try
+                            ExecMySQLTxnText("ROLLBACK")
+                        Catch
+                        End Try
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & salesTaxPaymentCheck.TxnID & ". " & strSql2 & " " & ex.Message, gMyName)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, salesTaxPaymentCheck.TxnID)
                     End Try
