@@ -1833,6 +1833,9 @@ Public Class TransferInventories
                             RaiseEvent CancelEvent() 'This Event Raising is mandatory
                             Exit Sub 'This is mandatory
                         End If
+                        ' The delete and the inserts of one transfer run in one transaction, so a
+                        ' failing line leaves the stored lines as they were.
+                        ExecSQLServerTxnText("BEGIN TRANSACTION")
                         DeleteChildRecordFromDB("transferinventorylineret", Item.TxnID)
                         RaiseEvent StatusEvent("Sending to database: TransferInventoryLineRet")
                         Dim rowcount As Int64 = 0
@@ -1928,10 +1931,15 @@ Public Class TransferInventories
                             commandSQL.Dispose()
 
                         Next
+                        ExecSQLServerTxnText("COMMIT TRANSACTION")
 
                     Catch ex As Exception
 
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
+                        Try
+                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
+                        Catch
+                        End Try
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & Item.TxnID & ". " & strSqlStatement & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, Item.TxnID, Nothing)
                     End Try
@@ -2230,6 +2238,9 @@ Public Class TransferInventories
                             RaiseEvent CancelEvent() 'This Event Raising is mandatory
                             Exit Sub 'This is mandatory
                         End If
+                        ' The delete and the inserts of one transfer run in one transaction, so a
+                        ' failing line leaves the stored lines as they were.
+                        ExecMySQLTxnText("START TRANSACTION")
                         DeleteChildRecordFromDB("transferinventorylineret", Item.TxnID)
                         RaiseEvent StatusEvent("Sending to database: TransferInventoryLineRet")
                         Dim rowcount As Int64 = 0
@@ -2325,10 +2336,15 @@ Public Class TransferInventories
                             commandMySQL.Dispose()
 
                         Next
+                        ExecMySQLTxnText("COMMIT")
 
                     Catch ex As Exception
 
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
+                        Try
+                            ExecMySQLTxnText("ROLLBACK")
+                        Catch
+                        End Try
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & Item.TxnID & ". " & strSqlStatement & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, Item.TxnID, Nothing)
                     End Try
