@@ -1221,6 +1221,9 @@ Public Class UnitOfMeasureSets
                             Return
                         End If
 
+                        ' The delete and the inserts run in one transaction, so a failed insert
+                        ' leaves the stored rows as they were.
+                        ExecSQLServerTxnText("BEGIN TRANSACTION")
                         DeleteChildRecordFromDB("defaultunitret", tempUnitOfMeasureSet.ListID)
 
                         RaiseEvent StatusEvent("Sending to database: " & "DefaultUnit")
@@ -1283,9 +1286,14 @@ Public Class UnitOfMeasureSets
                             commandSQL.Dispose()
 
                         Next
+                        ExecSQLServerTxnText("COMMIT TRANSACTION")
 
                     Catch ex As Exception
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
+                        Try
+                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
+                        Catch
+                        End Try
                         glog.LogEntry(gError, "Error Populating Sql server db. " & "ListID:" & tempUnitOfMeasureSet.ListID & ". " & sqlStringInsert & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
                     End Try
@@ -1304,6 +1312,9 @@ Public Class UnitOfMeasureSets
                             Return
                         End If
 
+                        ' The delete and the inserts run in one transaction, so a failed insert
+                        ' leaves the stored rows as they were.
+                        ExecSQLServerTxnText("BEGIN TRANSACTION")
                         DeleteChildRecordFromDB("relatedunitret", tempUnitOfMeasureSet.ListID)
 
                         RaiseEvent StatusEvent("Sending to database: " & "RelatedUnit")
@@ -1373,9 +1384,14 @@ Public Class UnitOfMeasureSets
                             commandSQL.Dispose()
 
                         Next
+                        ExecSQLServerTxnText("COMMIT TRANSACTION")
 
                     Catch ex As Exception
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
+                        Try
+                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
+                        Catch
+                        End Try
                         glog.LogEntry(gError, "Error Populating Sql server db. " & "ListID:" & tempUnitOfMeasureSet.ListID & ". " & sqlStringInsert & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
                     End Try
@@ -1598,6 +1614,9 @@ Public Class UnitOfMeasureSets
                             Return
                         End If
 
+                        ' The delete and the inserts run in one transaction, so a failed insert
+                        ' leaves the stored rows as they were.
+                        ExecMySQLTxnText("START TRANSACTION")
                         DeleteChildRecordFromDB("defaultunitret", tempUnitOfMeasureSet.ListID)
 
                         RaiseEvent StatusEvent("Sending to database: " & "DefaultUnit")
@@ -1660,9 +1679,14 @@ Public Class UnitOfMeasureSets
                             commandMySQL.Dispose()
 
                         Next
+                        ExecMySQLTxnText("COMMIT")
 
                     Catch ex As Exception
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
+                        Try
+                            ExecMySQLTxnText("ROLLBACK")
+                        Catch
+                        End Try
                         glog.LogEntry(gError, "Error Populating MySQL server db. " & "ListID:" & tempUnitOfMeasureSet.ListID & ". " & sqlStringInsert & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
                     End Try
@@ -1681,6 +1705,9 @@ Public Class UnitOfMeasureSets
                             Return
                         End If
 
+                        ' The delete and the inserts run in one transaction, so a failed insert
+                        ' leaves the stored rows as they were.
+                        ExecMySQLTxnText("START TRANSACTION")
                         DeleteChildRecordFromDB("relatedunitret", tempUnitOfMeasureSet.ListID)
 
                         RaiseEvent StatusEvent("Sending to database: " & "RelatedUnit")
@@ -1750,9 +1777,14 @@ Public Class UnitOfMeasureSets
                             commandMySQL.Dispose()
 
                         Next
+                        ExecMySQLTxnText("COMMIT")
 
                     Catch ex As Exception
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
+                        Try
+                            ExecMySQLTxnText("ROLLBACK")
+                        Catch
+                        End Try
                         glog.LogEntry(gError, "Error Populating MySQL server db. " & "ListID:" & tempUnitOfMeasureSet.ListID & ". " & sqlStringInsert & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
                     End Try
