@@ -11,10 +11,11 @@ Partial Public Class Bills
     ''' Writes every bill in _billList to the bill table, updating rows whose TxnID already exists
     ''' and inserting the rest. When sub-table population is on, it then rebuilds each bill's linked
     ''' transactions, expense lines, item lines and item group lines, including the item lines
-    ''' nested in each group. Every statement runs on oConnSQL, which must already be open. No
-    ''' transaction is set on any command, so each statement stands on its own, and work done before
-    ''' a cancel or a failure stays in the database. A failing row is logged and reported through
-    ''' NewError, and the loop moves on to the next row. Only cancellation ends the method early.
+    ''' nested in each group. Every statement runs on oConnSQL, which must already be open. Only the
+    ''' delete and the inserts of one group's nested item lines run in a transaction; every other
+    ''' statement stands on its own, and work done before a cancel or a failure stays in the
+    ''' database. A failing row is logged and reported through NewError, and the loop moves on to
+    ''' the next row. Only cancellation ends the method early.
     ''' </summary>
     Private Sub SQLServerPopulate(ByVal _billList As List(Of Bill))
 
@@ -1589,17 +1590,20 @@ Partial Public Class Bills
                                 .CommandText = query
                             End With
                             ' The group row is written before any of its nested item lines. If a
-                            ' nested insert fails afterwards, this row stays in itemgrouplineret
-                            ' with only the nested lines that were inserted before the failure.
+                            ' nested insert fails afterwards, this row stays in itemgrouplineret,
+                            ' and the nested delete and the nested lines inserted before the
+                            ' failure are rolled back.
                             commandSQL.ExecuteNonQuery()
 
                             'for the itemgrouplineret list, we have to go trough the itemlineRet list
 
+                            ExecSQLServerTxnText("BEGIN TRANSACTION")
                             DeleteChildRecordFromDB("itemlineret", ItemGroupLineRet.TxnLineID)
                             ' Just before this loop, the nested item lines are cleared using the
                             ' group line's TxnLineID as the key, not the bill's TxnID. Each nested
                             ' insert runs inside the group's Try block, so the first failure skips
-                            ' the remaining nested lines of this group. That failure is logged and
+                            ' the remaining nested lines of this group, and the transaction begun
+                            ' before the delete is rolled back. That failure is logged and
                             ' reported under the group's TxnLineID and the name ItemGroupLine, not
                             ' ItemLineRet. No RecordEvent is raised in this loop, so progress only
                             ' ever counts group lines.
@@ -1918,9 +1922,14 @@ Partial Public Class Bills
                                 ' this group's nested loop.
                                 commandSQL.ExecuteNonQuery()
                             Next
+                            ExecSQLServerTxnText("COMMIT TRANSACTION")
 
                         Catch ex As Exception
                             If commandSQL IsNot Nothing Then commandSQL.Dispose()
+                            Try
+                                ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
+                            Catch
+                            End Try
                             ' The log carries the group's TxnLineID even when a nested item line
                             ' failed, and query then holds the nested statement.
                             glog.LogEntry(gError, "Error Populating Sql Server db. TxnLineID:" & ItemGroupLineRet.TxnLineID & ". " & query & " " & ex.Message, gMyName, False)

@@ -1164,7 +1164,8 @@ Partial Public Class Bills
                     For Each lObj As ItemGroupLineRet In oBill.itemGroupLineRetList
                         ' This Try covers the group row, the delete and every child line. If, say,
                         ' the third child fails, the remaining children of that group are not
-                        ' written. The error is logged under the group's TxnLineID, with sqlString
+                        ' written, and the delete and the children inserted before it are rolled
+                        ' back. The error is logged under the group's TxnLineID, with sqlString
                         ' holding the failing child statement.
                         Try
                             iCnt2 = iCnt2 + 1
@@ -1340,6 +1341,7 @@ Partial Public Class Bills
 
 
                             'now delete all data from itemlineret if child
+                            ExecMySQLTxnText("START TRANSACTION")
                             DeleteChildRecordFromDB("itemlineret", lObj.TxnLineID)
 
                             ' A group's child lines go into itemlineret, the same table the
@@ -1603,9 +1605,14 @@ Partial Public Class Bills
                                 commandMySQL.ExecuteNonQuery()
 
                             Next
+                            ExecMySQLTxnText("COMMIT")
 
                         Catch ex As Exception
                             If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
+                            Try
+                                ExecMySQLTxnText("ROLLBACK")
+                            Catch
+                            End Try
                             ' The failing statement could be the group row or any one of its child
                             ' lines. The log always shows the group's TxnLineID, while sqlString
                             ' shows whichever statement was being built or run.
