@@ -594,7 +594,7 @@ Partial Public Class Bills
                                     sqlValuesC = sqlValuesC & ",@PARENT_IDKEY"
                                 End If
                                 'add seqnum
-                                If lObj.SeqNum <> "" Then
+                                If CStr(lObj.SeqNum) <> "" Then
                                     ' Int32.Parse accepts whole numbers only. "3" binds as 3,
                                     ' "3.0" throws FormatException and "3000000000" throws
                                     ' OverflowException. Either exception drops this row through
@@ -818,7 +818,7 @@ Partial Public Class Bills
                                     sqlValuesC = sqlValuesC & ",@PARENT_IDKEY"
                                 End If
                                 'add seqnum
-                                If lObj.SeqNum <> "" Then
+                                If CStr(lObj.SeqNum) <> "" Then
                                     ' SeqNum must parse as a whole number within Int32 range;
                                     ' anything else throws and the line is skipped.
                                     .Parameters.AddWithValue("@SeqNum", Int32.Parse(lObj.SeqNum))
@@ -1111,7 +1111,7 @@ Partial Public Class Bills
                                     sqlValuesC = sqlValuesC & ",@GroupPARENT_IDKEY"
                                 End If
                                 'add seqnum
-                                If lObj.SeqNum <> "" Then
+                                If CStr(lObj.SeqNum) <> "" Then
                                     .Parameters.AddWithValue("@SeqNum", Int32.Parse(lObj.SeqNum))
                                     sqlStringC = sqlStringC & ",SeqNum"
                                     sqlValuesC = sqlValuesC & ",@SeqNum"
@@ -1322,7 +1322,7 @@ Partial Public Class Bills
                                     sqlValuesC = sqlValuesC & ",@PARENT_IDKEY"
                                 End If
                                 'add seqnum
-                                If lObj.SeqNum <> "" Then
+                                If CStr(lObj.SeqNum) <> "" Then
                                     .Parameters.AddWithValue("@SeqNum", Int32.Parse(lObj.SeqNum))
                                     sqlStringC = sqlStringC & ",SeqNum"
                                     sqlValuesC = sqlValuesC & ",@SeqNum"
@@ -1585,7 +1585,7 @@ Partial Public Class Bills
                                         sqlValuesC = sqlValuesC & ",@GroupPARENT_IDKEY"
                                     End If
                                     'add seqnum
-                                    If lObjC.SeqNum <> "" Then
+                                    If CStr(lObjC.SeqNum) <> "" Then
                                         ' A child SeqNum that is not a whole number throws here,
                                         ' which ends the Try for the whole group and skips this
                                         ' group's remaining child lines.

@@ -567,7 +567,7 @@ Partial Public Class Checks
                                 End If
                                 ' SeqNum is bound as text with no conversion. Any numeric
                                 ' conversion is left to the database column.
-                                If iCheckLinkedTxn.SeqNum <> "" Then
+                                If CStr(iCheckLinkedTxn.SeqNum) <> "" Then
                                     .Parameters.Add(New OracleParameter("SeqNum", iCheckLinkedTxn.SeqNum))
                                     ColCmd = ColCmd & ",SeqNum"
                                     ValCmd = ValCmd & ",:SeqNum"
@@ -782,7 +782,7 @@ Partial Public Class Checks
                                     ColCmd = ColCmd & ",PARENT_IDKEY"
                                     ValCmd = ValCmd & ",:PARENT_IDKEY"
                                 End If
-                                If iexpenseLineRet.SeqNum <> "" Then
+                                If CStr(iexpenseLineRet.SeqNum) <> "" Then
                                     .Parameters.Add(New OracleParameter("SeqNum", iexpenseLineRet.SeqNum))
                                     ColCmd = ColCmd & ",SeqNum"
                                     ValCmd = ValCmd & ",:SeqNum"
@@ -1074,7 +1074,7 @@ Partial Public Class Checks
                                     ColCmd = ColCmd & ",GroupPARENT_IDKEY"
                                     ValCmd = ValCmd & ",:GroupPARENT_IDKEY"
                                 End If
-                                If itemLineRet.SeqNum <> "" Then
+                                If CStr(itemLineRet.SeqNum) <> "" Then
                                     .Parameters.Add(New OracleParameter("SeqNum", itemLineRet.SeqNum))
                                     ColCmd = ColCmd & ",SeqNum"
                                     ValCmd = ValCmd & ",:SeqNum"
@@ -1279,7 +1279,7 @@ Partial Public Class Checks
                                     ValCmd = ValCmd & ",:PARENT_IDKEY"
                                 End If
 
-                                If itemGroupLineRet.SeqNum <> "" Then
+                                If CStr(itemGroupLineRet.SeqNum) <> "" Then
                                     .Parameters.Add(New OracleParameter("SeqNum", itemGroupLineRet.SeqNum))
                                     ColCmd = ColCmd & ",SeqNum"
                                     ValCmd = ValCmd & ",:SeqNum"
@@ -1541,7 +1541,7 @@ Partial Public Class Checks
                                         ColCmd = ColCmd & ",GroupPARENT_IDKEY"
                                         ValCmd = ValCmd & ",:GroupPARENT_IDKEY"
                                     End If
-                                    If iItemlinereti.SeqNum <> "" Then
+                                    If CStr(iItemlinereti.SeqNum) <> "" Then
                                         .Parameters.Add(New OracleParameter("SeqNum", iItemlinereti.SeqNum))
                                         ColCmd = ColCmd & ",SeqNum"
                                         ValCmd = ValCmd & ",:SeqNum"
