@@ -408,6 +408,27 @@ Public Class DatabaseJobsTests
         End Try
     End Sub
 
+    ' A bill's item lines reach their table: each line's SeqNum is a number, not text.
+    <Fact>
+    Public Sub BillTable_PopulateWithSubTablesStoresTheItemLines()
+        Dim database As String = "sdksync_bill_lines"
+        Dim companyFile As String = NewCompanyFile("Sync", New XElement("BillRet", New XElement("TxnID", "B1-1"),
+            New XElement("TimeCreated", "2024-01-02T10:00:00+00:00"), New XElement("TimeModified", "2024-01-02T10:00:00+00:00"),
+            New XElement("EditSequence", "1704189600"), New XElement("VendorRef", New XElement("FullName", "Acme")), New XElement("TxnDate", "2024-01-02"),
+            New XElement("ItemLineRet", New XElement("TxnLineID", "L1-1"), New XElement("ItemRef", New XElement("FullName", "Bolt")), New XElement("Quantity", "2"))))
+        Try
+            OpenDatabase(database)
+            gSupportSubTablesPopulate = True
+            QBSession.Open(companyFile)
+
+            Assert.True(New Bills().Populate())
+
+            Assert.Equal({"L1-1 B1-1"}, Column("SELECT CONCAT_WS(' ', TxnLineID, PARENT_IDKEY) FROM itemlineret", database))
+        Finally
+            Finish(companyFile, database)
+        End Try
+    End Sub
+
     ' QuickBooks sends amounts with a point, whatever the regional settings of the machine.
     <Fact>
     Public Sub CreditMemoTable_PopulateStoresTheAmountsUnderACommaDecimalCulture()
