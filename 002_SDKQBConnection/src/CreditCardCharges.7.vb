@@ -568,7 +568,7 @@ Partial Public Class CreditCardCharges
                             End If
                             ' SeqNum is bound as the string the line holds, with no numeric
                             ' conversion, unlike Amount.
-                            If Not expenseLine.SeqNum = "" Then
+                            If Not CStr(expenseLine.SeqNum) = "" Then
                                 .Parameters.Add(New OracleParameter("SeqNum", expenseLine.SeqNum))
                                 sqlFieldList = sqlFieldList & ",SeqNum"
                                 sqlValueList = sqlValueList & ",:SeqNum"
@@ -857,7 +857,7 @@ Partial Public Class CreditCardCharges
                                 sqlFieldList = sqlFieldList & ",GroupPARENT_IDKEY"
                                 sqlValueList = sqlValueList & ",:GroupPARENT_IDKEY"
                             End If
-                            If Not itemLine.SeqNum = "" Then
+                            If Not CStr(itemLine.SeqNum) = "" Then
                                 .Parameters.Add(New OracleParameter("SeqNum", itemLine.SeqNum))
                                 sqlFieldList = sqlFieldList & ",SeqNum"
                                 sqlValueList = sqlValueList & ",:SeqNum"
@@ -1051,7 +1051,7 @@ Partial Public Class CreditCardCharges
                                 sqlFieldList = sqlFieldList & ",PARENT_IDKEY"
                                 sqlValueList = sqlValueList & ",:PARENT_IDKEY"
                             End If
-                            If Not itemGroupLine.SeqNum = "" Then
+                            If Not CStr(itemGroupLine.SeqNum) = "" Then
                                 .Parameters.Add(New OracleParameter("SeqNum", itemGroupLine.SeqNum))
                                 sqlFieldList = sqlFieldList & ",SeqNum"
                                 sqlValueList = sqlValueList & ",:SeqNum"
@@ -1307,7 +1307,7 @@ Partial Public Class CreditCardCharges
                                     sqlFieldList = sqlFieldList & ",GroupPARENT_IDKEY"
                                     sqlValueList = sqlValueList & ",:GroupPARENT_IDKEY"
                                 End If
-                                If Not itemLine.SeqNum = "" Then
+                                If Not CStr(itemLine.SeqNum) = "" Then
                                     .Parameters.Add(New OracleParameter("SeqNum", itemLine.SeqNum))
                                     sqlFieldList = sqlFieldList & ",SeqNum"
                                     sqlValueList = sqlValueList & ",:SeqNum"
