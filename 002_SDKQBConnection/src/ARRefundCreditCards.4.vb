@@ -338,16 +338,8 @@ Partial Public Class ARRefundCreditCards
                 Return False
             End If
             ' The table is cleared only once the first block has been read from QuickBooks.
-            Do While mARRefundCreditCardParsedQueue.Count = 0 AndAlso RecordsThread.IsAlive
-                If gCancel Then
-                    RecordsThread.Abort()
-                    RaiseEvent CancelEvent()
-                    Return False
-                End If
-                Thread.Sleep(10)
-            Loop
-            If mARRefundCreditCardParsedQueue.Count = 0 Then
-                glog.LogEntry(gError, "Populate Block MultiThreat " & TableNameQB & "  Table. No records received from QuickBooks.", gMyName, False)
+            If Not FirstBlockParsed(RecordsThread, Function() mARRefundCreditCardParsedQueue.Count, TableNameQB) Then
+                If gCancel Then RaiseEvent CancelEvent()
                 Return False
             End If
             If gAppendData = "del" And gCreateTablesFromScratch Then

@@ -152,16 +152,8 @@ Partial Public Class BillPaymentChecks
                 Return False
             End If
             ' The table is cleared only once the first block has been read from QuickBooks.
-            Do While mBillPaymentCheckParsedQueue.Count = 0 AndAlso t.IsAlive
-                If gCancel Then
-                    t.Abort()
-                    RaiseEvent CancelEvent()
-                    Return False
-                End If
-                Threading.Thread.Sleep(10)
-            Loop
-            If mBillPaymentCheckParsedQueue.Count = 0 Then
-                glog.LogEntry(gError, "Populate Block MultiThreat BillPaymentCheck  Table. No records received from QuickBooks.", gMyName, False)
+            If Not FirstBlockParsed(t, Function() mBillPaymentCheckParsedQueue.Count, TableNameQB) Then
+                If gCancel Then RaiseEvent CancelEvent()
                 Return False
             End If
             If gAppendData = "del" And gCreateTablesFromScratch Then

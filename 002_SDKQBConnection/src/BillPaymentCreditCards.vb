@@ -215,16 +215,8 @@ Public Class BillPaymentCreditCards
                 Return False
             End If
             ' The table is cleared only once the first block has been read from QuickBooks.
-            Do While mBillPaymentCreditCardParsedQueue.Count = 0 AndAlso newThread.IsAlive
-                If gCancel Then
-                    newThread.Abort()
-                    RaiseEvent CancelEvent()
-                    Return False
-                End If
-                Thread.Sleep(10)
-            Loop
-            If mBillPaymentCreditCardParsedQueue.Count = 0 Then
-                glog.LogEntry(gError, "Populate Block MultiThreat " & TableNameQB & "  Table. No records received from QuickBooks.", gMyName)
+            If Not FirstBlockParsed(newThread, Function() mBillPaymentCreditCardParsedQueue.Count, TableNameQB) Then
+                If gCancel Then RaiseEvent CancelEvent()
                 Return False
             End If
             If gAppendData = "del" And gCreateTablesFromScratch Then

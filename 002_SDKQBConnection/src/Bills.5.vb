@@ -244,16 +244,8 @@ Partial Public Class Bills
 
             End If
             ' The table is cleared only once the first block has been read from QuickBooks.
-            Do While mBillParsedQueue.Count = 0 AndAlso GetRecordsThread.IsAlive
-                If gCancel Then
-                    GetRecordsThread.Abort()
-                    RaiseEvent CancelEvent()
-                    Return False
-                End If
-                Thread.Sleep(10)
-            Loop
-            If mBillParsedQueue.Count = 0 Then
-                glog.LogEntry(gError, "Populate Block MultiThreat " & TableNameQB & "  Table. No records received from QuickBooks.", gMyName, False)
+            If Not FirstBlockParsed(GetRecordsThread, Function() mBillParsedQueue.Count, TableNameQB) Then
+                If gCancel Then RaiseEvent CancelEvent()
                 Return False
             End If
             If gAppendData = "del" And gCreateTablesFromScratch = True Then

@@ -191,16 +191,8 @@ Public Class BuildAssemblies
                 Return False
             End If
             ' The table is cleared only once the first block has been read from QuickBooks.
-            Do While mBuildAssemblyParsedQueue.Count = 0 AndAlso t.IsAlive
-                If gCancel Then
-                    t.Abort()
-                    RaiseEvent CancelEvent()
-                    Return False
-                End If
-                Thread.Sleep(10)
-            Loop
-            If mBuildAssemblyParsedQueue.Count = 0 Then
-                glog.LogEntry(gError, "Populate Block MultiThreat BuildAssembly  Table. No records received from QuickBooks.", gMyName, False)
+            If Not FirstBlockParsed(t, Function() mBuildAssemblyParsedQueue.Count, TableNameQB) Then
+                If gCancel Then RaiseEvent CancelEvent()
                 Return False
             End If
             If gAppendData = "del" And gCreateTablesFromScratch Then

@@ -201,16 +201,8 @@ Public Class Charges
                 Return False
             End If
             ' The table is cleared only once the first block has been read from QuickBooks.
-            Do While mChargeParsedQueue.Count = 0 AndAlso iThread.IsAlive
-                If gCancel Then
-                    iThread.Abort()
-                    RaiseEvent CancelEvent()
-                    Return False
-                End If
-                Threading.Thread.Sleep(10)
-            Loop
-            If mChargeParsedQueue.Count = 0 Then
-                glog.LogEntry(gError, "Populate Block MultiThreat Charge  Table. No records received from QuickBooks.", gMyName)
+            If Not FirstBlockParsed(iThread, Function() mChargeParsedQueue.Count, TableNameQB) Then
+                If gCancel Then RaiseEvent CancelEvent()
                 Return False
             End If
             If gAppendData = "del" And gCreateTablesFromScratch Then

@@ -184,16 +184,8 @@ Partial Public Class Checks
 
             End If
             ' The table is cleared only once the first block has been read from QuickBooks.
-            Do While mCheckParsedQueue.Count = 0 AndAlso getRecords.IsAlive
-                If gCancel Then
-                    getRecords.Abort()
-                    RaiseEvent CancelEvent()
-                    Return False
-                End If
-                Threading.Thread.Sleep(10)
-            Loop
-            If mCheckParsedQueue.Count = 0 Then
-                glog.LogEntry(gError, "Populate Block MultiThreat Check  Table. No records received from QuickBooks.", gMyName, False)
+            If Not FirstBlockParsed(getRecords, Function() mCheckParsedQueue.Count, TableNameQB) Then
+                If gCancel Then RaiseEvent CancelEvent()
                 Return False
             End If
             If gAppendData = "del" And gCreateTablesFromScratch Then

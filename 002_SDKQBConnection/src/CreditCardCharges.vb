@@ -157,16 +157,8 @@ Partial Public Class CreditCardCharges
                 Return (False)
             End If
             ' The table is cleared only once the first block has been read from QuickBooks.
-            Do While mCreditCardChargeParsedQueue.Count = 0 AndAlso getRecordsThread.IsAlive
-                If gCancel Then
-                    getRecordsThread.Abort()
-                    RaiseEvent CancelEvent()
-                    Return (False)
-                End If
-                Threading.Thread.Sleep(10)
-            Loop
-            If mCreditCardChargeParsedQueue.Count = 0 Then
-                glog.LogEntry(gError, "Populate Block MultiThreat CreditCardCharge  Table. No records received from QuickBooks.", gMyName)
+            If Not FirstBlockParsed(getRecordsThread, Function() mCreditCardChargeParsedQueue.Count, TableNameQB) Then
+                If gCancel Then RaiseEvent CancelEvent()
                 Return (False)
             End If
             If gAppendData = "del" And gCreateTablesFromScratch Then

@@ -172,16 +172,8 @@ Partial Public Class CreditCardCredits
                 Return False
             End If
             ' The table is cleared only once the first block has been read from QuickBooks.
-            Do While mCreditCardCreditParsedQueue.Count = 0 AndAlso populateThread.IsAlive
-                If gCancel Then
-                    populateThread.Abort()
-                    RaiseEvent CancelEvent()
-                    Return False
-                End If
-                Thread.Sleep(10)
-            Loop
-            If mCreditCardCreditParsedQueue.Count = 0 Then
-                glog.LogEntry(gError, "Populate Block MultiThreat CreditCardCredit  Table. No records received from QuickBooks.", gMyName, False)
+            If Not FirstBlockParsed(populateThread, Function() mCreditCardCreditParsedQueue.Count, TableNameQB) Then
+                If gCancel Then RaiseEvent CancelEvent()
                 Return False
             End If
             If (gAppendData = "del" And gCreateTablesFromScratch) Then

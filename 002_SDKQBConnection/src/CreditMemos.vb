@@ -167,16 +167,8 @@ Partial Public Class CreditMemos
         Return False
       End If
       ' The table is cleared only once the first block has been read from QuickBooks.
-      Do While mCreditMemoParsedQueue.Count = 0 AndAlso qbThread.IsAlive
-        If gCancel Then
-          qbThread.Abort()
-          RaiseEvent CancelEvent()
-          Return False
-        End If
-        Thread.Sleep(10)
-      Loop
-      If mCreditMemoParsedQueue.Count = 0 Then
-        glog.LogEntry(gError, "Populate Block MultiThreat " & TableNameQB & "  Table. No records received from QuickBooks.", gMyName, False)
+      If Not FirstBlockParsed(qbThread, Function() mCreditMemoParsedQueue.Count, TableNameQB) Then
+        If gCancel Then RaiseEvent CancelEvent()
         Return False
       End If
       If gAppendData = "del" And gCreateTablesFromScratch Then

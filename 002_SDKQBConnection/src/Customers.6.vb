@@ -40,16 +40,8 @@ Partial Public Class Customers
                 Return False
             End If
             ' The table is cleared only once the first block has been read from QuickBooks.
-            Do While mCustomerParsedQueue.Count = 0 AndAlso mThreadQuerier.IsAlive
-                If gCancel Then
-                    mThreadQuerier.Abort()
-                    RaiseEvent CancelEvent()
-                    Return False
-                End If
-                Thread.Sleep(10)
-            Loop
-            If mCustomerParsedQueue.Count = 0 Then
-                glog.LogEntry(gError, "Populate Block MultiThreat Customer  Table. No records received from QuickBooks.", gMyName, False)
+            If Not FirstBlockParsed(mThreadQuerier, Function() mCustomerParsedQueue.Count, TableNameQB) Then
+                If gCancel Then RaiseEvent CancelEvent()
                 Return False
             End If
             If gAppendData = "del" And gCreateTablesFromScratch Then

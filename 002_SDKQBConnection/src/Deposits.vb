@@ -246,16 +246,8 @@ Public Class Deposits
             End If
 
             ' The table is cleared only once the worker has parsed its first page.
-            Do While mDepositParsedQueue.Count = 0 AndAlso XmlThread.IsAlive
-                If gCancel = True Then
-                    XmlThread.Abort()
-                    RaiseEvent CancelEvent()
-                    Return False
-                End If
-                Threading.Thread.Sleep(10)
-            Loop
-            If mDepositParsedQueue.Count = 0 Then
-                glog.LogEntry(gError, "Populate Block MultiThreat Deposit  Table. No records received from QuickBooks.", gMyName)
+            If Not FirstBlockParsed(XmlThread, Function() mDepositParsedQueue.Count, TableNameQB) Then
+                If gCancel Then RaiseEvent CancelEvent()
                 Return False
             End If
 

@@ -189,10 +189,10 @@ Partial Public Class Estimates
             recordsReaFromQbThread = New Thread(AddressOf GetRecordsFromQb)
             recordsReaFromQbThread.Start()
             ' The table is cleared only once the reader has parsed its first block.
-            Do While mEstimateParsedQueue.Count = 0 AndAlso recordsReaFromQbThread.IsAlive
-                Thread.Sleep(10)
-            Loop
-            If mEstimateParsedQueue.Count = 0 Then Return False
+            If Not FirstBlockParsed(recordsReaFromQbThread, Function() mEstimateParsedQueue.Count, TableNameQB) Then
+                If gCancel Then RaiseEvent CancelEvent()
+                Return False
+            End If
             If Not (OpenDatabaseConnection()) Then
                 recordsReaFromQbThread.Abort()
                 glog.LogEntry(gError, "Error Populating Estimate Table. NO database connection.", gMyName, False)

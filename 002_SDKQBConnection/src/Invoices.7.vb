@@ -196,10 +196,10 @@ Partial Public Class Invoices
             lQueuePopulator = New System.Threading.Thread(AddressOf GetRecordsFromQb)
             lQueuePopulator.Start()
             ' The table is cleared only once the reader has parsed its first block.
-            Do While mInvoiceParsedQueue.Count = 0 AndAlso lQueuePopulator.IsAlive
-                System.Threading.Thread.Sleep(10)
-            Loop
-            If mInvoiceParsedQueue.Count = 0 Then Return False
+            If Not FirstBlockParsed(lQueuePopulator, Function() mInvoiceParsedQueue.Count, TableNameQB) Then
+                If gCancel Then RaiseEvent CancelEvent()
+                Return False
+            End If
             If Not OpenDatabaseConnection() Then
                 glog.LogEntry(gError, "Error Populating Invoice Table. NO database connection.", gMyName, False)
                 Try

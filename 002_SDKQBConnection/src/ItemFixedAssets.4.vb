@@ -451,10 +451,10 @@ Partial Public Class ItemFixedAssets
 
             MultiThread.Start()
             ' The table is cleared only once the reader has parsed its first block.
-            Do While mItemFixedAssetParsedQueue.Count = 0 AndAlso MultiThread.IsAlive
-                Thread.Sleep(10)
-            Loop
-            If mItemFixedAssetParsedQueue.Count = 0 Then Return False
+            If Not FirstBlockParsed(MultiThread, Function() mItemFixedAssetParsedQueue.Count, TableNameQB) Then
+                If gCancel Then RaiseEvent CancelEvent()
+                Return False
+            End If
 
 
             If Not OpenDatabaseConnection() Then

@@ -326,10 +326,10 @@ Partial Public Class ItemPayments
 
             firstQueue.Start()
             ' The table is cleared only once the reader has parsed its first block.
-            Do While mItemPaymentParsedQueue.Count = 0 AndAlso firstQueue.IsAlive
-                Thread.Sleep(10)
-            Loop
-            If mItemPaymentParsedQueue.Count = 0 Then Return False
+            If Not FirstBlockParsed(firstQueue, Function() mItemPaymentParsedQueue.Count, TableNameQB) Then
+                If gCancel Then RaiseEvent CancelEvent()
+                Return False
+            End If
 
             If Not OpenDatabaseConnection() Then
                 glog.LogEntry(gError, "Error Populating ItemPayment Table. NO database connection.", gMyName, False)

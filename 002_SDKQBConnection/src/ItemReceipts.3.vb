@@ -151,10 +151,10 @@ Partial Public Class ItemReceipts
             t = New Thread(AddressOf GetRecordsFromQb)
             t.Start()
             ' The table is cleared only once the reader has parsed its first block.
-            Do While mItemReceiptParsedQueue.Count = 0 AndAlso t.IsAlive
-                Thread.Sleep(10)
-            Loop
-            If mItemReceiptParsedQueue.Count = 0 Then Return False
+            If Not FirstBlockParsed(t, Function() mItemReceiptParsedQueue.Count, TableNameQB) Then
+                If gCancel Then RaiseEvent CancelEvent()
+                Return False
+            End If
 
             If OpenDatabaseConnection() = False Then
                 glog.LogEntry(gError, "Error Populating ItemReceipt Table. NO database connection.", gMyName, False)

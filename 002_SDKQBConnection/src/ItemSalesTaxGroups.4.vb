@@ -261,10 +261,10 @@ Partial Public Class ItemSalesTaxGroups
          GetRecordsFromQbThread = New Thread(AddressOf GetRecordsFromQb)
          GetRecordsFromQbThread.Start()
          ' The table is cleared only once the reader has parsed its first block.
-         Do While mItemSalesTaxGroupParsedQueue.Count = 0 AndAlso GetRecordsFromQbThread.IsAlive
-            Thread.Sleep(10)
-         Loop
-         If mItemSalesTaxGroupParsedQueue.Count = 0 Then Return False
+         If Not FirstBlockParsed(GetRecordsFromQbThread, Function() mItemSalesTaxGroupParsedQueue.Count, TableNameQB) Then
+             If gCancel Then RaiseEvent CancelEvent()
+             Return False
+         End If
 
          If OpenDatabaseConnection() = False Then
             glog.LogEntry(gError, "Error Populating " & "ItemSalesTaxGroup" & " Table. NO database connection.", gMyName, False)

@@ -263,16 +263,8 @@ Partial Public Class ItemSalesTaxes
             End If
 
             ' The table is cleared only once the reader has parsed its first batch.
-            Do While mItemSalesTaxParsedQueue.Count = 0 AndAlso GetRecordsFromQbThread.IsAlive
-                If gCancel Then
-                    GetRecordsFromQbThread.Abort()
-                    RaiseEvent CancelEvent()
-                    Return False
-                End If
-                Threading.Thread.Sleep(10)
-            Loop
-            If mItemSalesTaxParsedQueue.Count = 0 Then
-                glog.LogEntry(gError, "Populate Block MultiThreat ItemSalesTax  Table. No records received from QuickBooks.", gMyName, False)
+            If Not FirstBlockParsed(GetRecordsFromQbThread, Function() mItemSalesTaxParsedQueue.Count, TableNameQB) Then
+                If gCancel Then RaiseEvent CancelEvent()
                 Return False
             End If
 

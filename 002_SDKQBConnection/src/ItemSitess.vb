@@ -366,16 +366,8 @@ Public Class ItemSitess
             End If
 
             ' The table is cleared only once the fetch thread has parsed its first block.
-            Do While mItemSitesParsedQueue.Count = 0 AndAlso t.IsAlive
-                If gCancel Then
-                    t.Abort()
-                    RaiseEvent CancelEvent()
-                    Return False
-                End If
-                Thread.Sleep(10)
-            Loop
-            If mItemSitesParsedQueue.Count = 0 Then
-                glog.LogEntry(gError, "Populate Block MultiThreat ItemSites  Table. No records received from QuickBooks.", gMyName, False)
+            If Not FirstBlockParsed(t, Function() mItemSitesParsedQueue.Count, TableNameQB) Then
+                If gCancel Then RaiseEvent CancelEvent()
                 Return False
             End If
 

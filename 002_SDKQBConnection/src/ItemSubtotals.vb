@@ -732,10 +732,10 @@ TryToSendAgain:
             getRecordsFromQbThread = New System.Threading.Thread(AddressOf GetRecordsFromQb)
             getRecordsFromQbThread.Start()
             ' The table is cleared only once the reader has parsed its first block.
-            Do While mItemSubtotalParsedQueue.Count = 0 AndAlso getRecordsFromQbThread.IsAlive
-                Thread.Sleep(10)
-            Loop
-            If mItemSubtotalParsedQueue.Count = 0 Then Return False
+            If Not FirstBlockParsed(getRecordsFromQbThread, Function() mItemSubtotalParsedQueue.Count, TableNameQB) Then
+                If gCancel Then RaiseEvent CancelEvent()
+                Return False
+            End If
 
             If Not OpenDatabaseConnection() Then
                 getRecordsFromQbThread.Abort()

@@ -359,6 +359,26 @@ Partial Public Module Module_SDKCore
 
 
     ''' <summary>
+    ''' Waits, before a threaded load clears its table, until the reader has parsed its first block.
+    ''' A cancel stops the reader. False when the load was cancelled or the reader ended with
+    ''' nothing parsed; the caller then leaves the table as it was.
+    ''' </summary>
+    Public Function FirstBlockParsed(reader As Threading.Thread, parsedCount As Func(Of Integer), tableNameQB As String) As Boolean
+        Do While parsedCount() = 0 AndAlso reader.IsAlive
+            If gCancel Then
+                reader.Abort()
+                Return False
+            End If
+            Threading.Thread.Sleep(10)
+        Loop
+        If parsedCount() = 0 Then
+            glog.LogEntry(gError, "Populate Block MultiThreat " & tableNameQB & "  Table. No records received from QuickBooks.", gMyName, False)
+            Return False
+        End If
+        Return True
+    End Function
+
+    ''' <summary>
     ''' Writes gAppendData into the LSData column of the synced table for the configured database.
     ''' "del" skips every database type, and an empty value is skipped inside each handler.
     ''' </summary>

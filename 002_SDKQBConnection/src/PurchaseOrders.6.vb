@@ -209,16 +209,8 @@ Partial Public Class PurchaseOrders
             End If
             t = New Threading.Thread(AddressOf GetRecordsFromQb)
             t.Start()
-            Do While mPurchaseOrderParsedQueue.Count = 0 AndAlso t.IsAlive
-                If gCancel Then
-                    t.Abort()
-                    RaiseEvent CancelEvent()
-                    Return False
-                End If
-                Thread.Sleep(10)
-            Loop
-            If mPurchaseOrderParsedQueue.Count = 0 Then
-                glog.LogEntry(gError, "Populate Block MultiThreat PurchaseOrder  Table. No records received from QuickBooks.", gMyName, False)
+            If Not FirstBlockParsed(t, Function() mPurchaseOrderParsedQueue.Count, TableNameQB) Then
+                If gCancel Then RaiseEvent CancelEvent()
                 Return False
             End If
             If Not OpenDatabaseConnection() Then

@@ -225,16 +225,8 @@ Partial Public Class ReceivePayments
             QbQueryingThread = New System.Threading.Thread(AddressOf GetRecordsFromQb)
 
             QbQueryingThread.Start()
-            Do While mReceivePaymentParsedQueue.Count = 0 AndAlso QbQueryingThread.IsAlive
-                If gCancel Then
-                    QbQueryingThread.Abort()
-                    RaiseEvent CancelEvent()
-                    Return False
-                End If
-                Thread.Sleep(10)
-            Loop
-            If mReceivePaymentParsedQueue.Count = 0 Then
-                glog.LogEntry(gError, "Populate Block MultiThreat ReceivePayment  Table. No records received from QuickBooks.", gMyName, False)
+            If Not FirstBlockParsed(QbQueryingThread, Function() mReceivePaymentParsedQueue.Count, TableNameQB) Then
+                If gCancel Then RaiseEvent CancelEvent()
                 Return False
             End If
 

@@ -247,16 +247,8 @@ Partial Public Class SalesOrders
             End If
 
             ' The tables are cleared only once the first block has been read from QuickBooks.
-            Do While mSalesOrderParsedQueue.Count = 0 AndAlso NewThread.IsAlive
-                If gCancel Then
-                    NewThread.Abort()
-                    RaiseEvent CancelEvent()
-                    Return False
-                End If
-                Thread.Sleep(10)
-            Loop
-            If mSalesOrderParsedQueue.Count = 0 Then
-                glog.LogEntry(gError, "Populate Block MultiThreat SalesOrder  Table. No records received from QuickBooks.", gMyName, False)
+            If Not FirstBlockParsed(NewThread, Function() mSalesOrderParsedQueue.Count, TableNameQB) Then
+                If gCancel Then RaiseEvent CancelEvent()
                 Return False
             End If
 

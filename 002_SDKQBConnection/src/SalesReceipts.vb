@@ -228,16 +228,8 @@ Partial Public Class SalesReceipts
                 Return False
             End If
             ' The tables are cleared only once the first batch has been read from QuickBooks.
-            While mSalesReceiptParsedQueue.Count = 0 AndAlso thrdGetRec.IsAlive
-                If gCancel Then
-                    thrdGetRec.Abort()
-                    RaiseEvent CancelEvent()
-                    Return False
-                End If
-                Thread.Sleep(10)
-            End While
-            If mSalesReceiptParsedQueue.Count = 0 Then
-                glog.LogEntry(gError, $"Populate Block MultiThreat SalesReceipt  Table. No records received from QuickBooks.", gMyName)
+            If Not FirstBlockParsed(thrdGetRec, Function() mSalesReceiptParsedQueue.Count, TableNameQB) Then
+                If gCancel Then RaiseEvent CancelEvent()
                 Return False
             End If
             If gAppendData = "del" And gCreateTablesFromScratch Then

@@ -238,16 +238,8 @@ Public Class SalesTaxPaymentChecks
             End If
 
             ' The table is cleared only once the worker has parsed its first block.
-            Do While mSalesTaxPaymentCheckParsedQueue.Count = 0 AndAlso workerThread.IsAlive
-                If gCancel Then
-                    workerThread.Abort()
-                    RaiseEvent CancelEvent()
-                    Return False
-                End If
-                System.Threading.Thread.Sleep(10)
-            Loop
-            If mSalesTaxPaymentCheckParsedQueue.Count = 0 Then
-                glog.LogEntry(gError, "Populate Block MultiThreat SalesTaxPaymentCheck  Table. No records received from QuickBooks.", gMyName)
+            If Not FirstBlockParsed(workerThread, Function() mSalesTaxPaymentCheckParsedQueue.Count, TableNameQB) Then
+                If gCancel Then RaiseEvent CancelEvent()
                 Return False
             End If
 

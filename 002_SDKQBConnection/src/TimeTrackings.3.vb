@@ -412,16 +412,8 @@ Partial Public Class TimeTrackings
             TaskQbAccess.Start()
             ' The table is cleared only once the first page has been parsed and the connection is
             ' open, so a failed query or connection leaves the existing rows in place.
-            Do While mTimeTrackingParsedQueue.Count = 0 AndAlso TaskQbAccess.IsAlive
-                If gCancel Then
-                    TaskQbAccess.Abort()
-                    RaiseEvent CancelEvent()
-                    Return False
-                End If
-                Threading.Thread.Sleep(10)
-            Loop
-            If mTimeTrackingParsedQueue.Count = 0 Then
-                glog.LogEntry(gError, "Populate Block MultiThreat TimeTracking  Table. No records received from QuickBooks.", gMyName, False)
+            If Not FirstBlockParsed(TaskQbAccess, Function() mTimeTrackingParsedQueue.Count, TableNameQB) Then
+                If gCancel Then RaiseEvent CancelEvent()
                 Return False
             End If
 

@@ -36,16 +36,8 @@ Partial Public Class Transactions
             t = New Thread(AddressOf GetRecordsFromQb)
             'start the thread which get the data from quickbook.
             t.Start()
-            Do While mTransactionParsedQueue.Count = 0 AndAlso t.IsAlive
-                If gCancel Then
-                    t.Abort()
-                    RaiseEvent CancelEvent()
-                    Return False
-                End If
-                Thread.Sleep(10)
-            Loop
-            If mTransactionParsedQueue.Count = 0 Then
-                glog.LogEntry(gError, "Populate Block MultiThreat Transaction  Table. No records received from QuickBooks.", gMyName, False)
+            If Not FirstBlockParsed(t, Function() mTransactionParsedQueue.Count, TableNameQB) Then
+                If gCancel Then RaiseEvent CancelEvent()
                 Return False
             End If
 

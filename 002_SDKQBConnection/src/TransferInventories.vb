@@ -229,16 +229,8 @@ Public Class TransferInventories
             ' connection is open, so a failed query or connection leaves the existing rows in
             ' place. Nothing from the queue is written until AppendStartQuery has run.
             getRecordsFromQbThread.Start()
-            Do While mTransferInventoryParsedQueue.Count = 0 AndAlso getRecordsFromQbThread.IsAlive
-                If gCancel = True Then
-                    getRecordsFromQbThread.Abort()
-                    RaiseEvent CancelEvent()
-                    Return False
-                End If
-                Thread.Sleep(10)
-            Loop
-            If mTransferInventoryParsedQueue.Count = 0 Then
-                glog.LogEntry(gError, "Populate Block MultiThreat TransferInventory  Table. No records received from QuickBooks.", gMyName, False)
+            If Not FirstBlockParsed(getRecordsFromQbThread, Function() mTransferInventoryParsedQueue.Count, TableNameQB) Then
+                If gCancel Then RaiseEvent CancelEvent()
                 Return False
             End If
 

@@ -144,16 +144,8 @@ Partial Public Class Transfers
             ' connection is open, so a failed query or connection leaves existing rows in place.
             _thread = New System.Threading.Thread(AddressOf GetRecordsFromQb)
             _thread.Start()
-            Do While mTransferParsedQueue.Count = 0 AndAlso _thread.IsAlive
-                If gCancel Then
-                    _thread.Abort()
-                    RaiseEvent CancelEvent()
-                    Return False
-                End If
-                System.Threading.Thread.Sleep(10)
-            Loop
-            If mTransferParsedQueue.Count = 0 Then
-                glog.LogEntry(gError, "Populate Block MultiThreat Transfer  Table. No records received from QuickBooks.", gMyName, False)
+            If Not FirstBlockParsed(_thread, Function() mTransferParsedQueue.Count, TableNameQB) Then
+                If gCancel Then RaiseEvent CancelEvent()
                 Return False
             End If
 

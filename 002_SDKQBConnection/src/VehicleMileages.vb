@@ -270,16 +270,8 @@ Public Class VehicleMileages
                 Return False
             End If
             ' The table is cleared only once the worker has parsed its first block.
-            Do While mVehicleMileageParsedQueue.Count = 0 AndAlso myThread.IsAlive
-                If gCancel Then
-                    myThread.Abort()
-                    RaiseEvent CancelEvent()
-                    Return False
-                End If
-                Thread.Sleep(10)
-            Loop
-            If mVehicleMileageParsedQueue.Count = 0 Then
-                glog.LogEntry(gError, "Populate Block MultiThreat VehicleMileage  Table. No records received from QuickBooks.", gMyName)
+            If Not FirstBlockParsed(myThread, Function() mVehicleMileageParsedQueue.Count, TableNameQB) Then
+                If gCancel Then RaiseEvent CancelEvent()
                 Return False
             End If
             ' make decision to create new table

@@ -184,16 +184,8 @@ Partial Public Class VendorCredits
                 Return False
             End If
             ' The table is cleared only once the producer has parsed its first page.
-            Do While mVendorCreditParsedQueue.Count = 0 AndAlso gGetrecordAndDataStartThread.IsAlive
-                If gCancel Then
-                    gGetrecordAndDataStartThread.Abort()
-                    RaiseEvent CancelEvent()
-                    Return False
-                End If
-                Threading.Thread.Sleep(10)
-            Loop
-            If mVendorCreditParsedQueue.Count = 0 Then
-                Call glog.LogEntry(gError, "Populate Block MultiThreat VendorCredit  Table. No records received from QuickBooks.", gMyName, False)
+            If Not FirstBlockParsed(gGetrecordAndDataStartThread, Function() mVendorCreditParsedQueue.Count, TableNameQB) Then
+                If gCancel Then RaiseEvent CancelEvent()
                 Return False
             End If
             'Delete the records in the database of this type, or clear table if full populate.

@@ -40,16 +40,8 @@ Partial Public Class Vendors
                 Return False
             End If
             ' The table is cleared only once the reader has parsed its first batch.
-            Do While mVendorParsedQueue.Count = 0 AndAlso thrQuery.IsAlive
-                If gCancel = True Then
-                    thrQuery.Abort()
-                    RaiseEvent CancelEvent()
-                    Return False
-                End If
-                Thread.Sleep(10)
-            Loop
-            If mVendorParsedQueue.Count = 0 Then
-                glog.LogEntry(gError, "Populate Block MultiThreat Vendor  Table. No records received from QuickBooks.", gMyName, False)
+            If Not FirstBlockParsed(thrQuery, Function() mVendorParsedQueue.Count, TableNameQB) Then
+                If gCancel Then RaiseEvent CancelEvent()
                 Return False
             End If
             ' In "del" mode the table is either recreated or emptied before any batch is written.
