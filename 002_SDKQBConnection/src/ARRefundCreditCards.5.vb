@@ -34,15 +34,7 @@ Partial Public Class ARRefundCreditCards
                 Return False
             End If
 
-            If gResponse = "" Then
-                glog.LogEntry(gError, "ARRefundCreditCard: " & gStatusMessage, gMyName, False)
-                Return False
-            End If
-            GetAttributes(TableNameQB)
-            If gStatusCode <> "0" Then
-                glog.LogEntry(gError, "Error Populating Block ARRefundCreditCard  Table. " & gStatusMessage, gMyName, False)
-                Return False
-            End If
+            If Not FirstReplyIsGood(TableNameQB) Then Return False
 
             WalkARRefundCreditCardQueryRs(aRRefundCreditCardList, "", False)
 

@@ -284,15 +284,7 @@ Partial Public Class BillPaymentChecks
                 RaiseEvent CancelEvent()
                 Return False
             End If
-            If gResponse = "" Then
-                glog.LogEntry(gError, "BillPaymentCheck: " & gStatusMessage, gMyName, False)
-                Return False
-            End If
-            GetAttributes(TableNameQB)
-            If gStatusCode <> "0" Then
-                glog.LogEntry(gError, "Error Populating Block BillPaymentCheck  Table. " & gStatusMessage, gMyName, False)
-                Return False
-            End If
+            If Not FirstReplyIsGood(TableNameQB) Then Return False
             WalkBillPaymentCheckQueryRs(billPaymentCheckList, "", False, False)
             RaiseEvent StatusEvent("Sending records to database")
             If gCancel Then

@@ -376,15 +376,7 @@ Public Class BillPaymentCreditCards
                 RaiseEvent CancelEvent()
                 Return False
             End If
-            If gResponse = "" Then
-                glog.LogEntry(gError, TableNameQB & ": " & gStatusMessage, gMyName)
-                Return False
-            End If
-            GetAttributes(TableNameQB)
-            If gStatusCode <> "0" Then
-                glog.LogEntry(gError, "Error Populating Block " & TableNameQB & "  Table. " & gStatusMessage, gMyName)
-                Return False
-            End If
+            If Not FirstReplyIsGood(TableNameQB) Then Return False
 
             'Cancel here
             'Here we are having an iterator type based query

@@ -423,15 +423,7 @@ Partial Public Class Bills
                 RaiseEvent CancelEvent()
                 Return False
             End If
-            If gResponse = "" Then
-                glog.LogEntry(gError, TableNameQB & ": " & gStatusMessage, gMyName, False)
-                Return False
-            End If
-            GetAttributes(TableNameQB)
-            If gStatusCode <> "0" Then
-                glog.LogEntry(gError, "Error Populating Block " & TableNameQB & "  Table. " & gStatusMessage, gMyName, False)
-                Return False
-            End If
+            If Not FirstReplyIsGood(TableNameQB) Then Return False
 
             WalkBillQueryRs(billList, gResponse, False, False)
             RaiseEvent StatusEvent("Sending records to database")

@@ -389,15 +389,7 @@ Public Class BuildAssemblies
                 Return False
             End If
 
-            If gResponse = "" Then
-                glog.LogEntry(gError, "BuildAssembly: " & gStatusMessage, gMyName, False)
-                Return False
-            End If
-            GetAttributes(TableNameQB)
-            If gStatusCode <> "0" Then
-                glog.LogEntry(gError, "Error Populating Block BuildAssembly  Table. " & gStatusMessage, gMyName, False)
-                Return False
-            End If
+            If Not FirstReplyIsGood(TableNameQB) Then Return False
 
             WalkBuildAssemblyQueryRs(buildAssemblyList)
 

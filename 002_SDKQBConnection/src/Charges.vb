@@ -377,15 +377,7 @@ Public Class Charges
                 Return False
             End If
 
-            If gResponse = "" Then
-                glog.LogEntry(gError, "Charge: " & gStatusMessage, gMyName)
-                Return False
-            End If
-            GetAttributes(TableNameQB)
-            If gStatusCode <> "0" Then
-                glog.LogEntry(gError, "Error Populating Block Charge  Table. " & gStatusMessage, gMyName)
-                Return False
-            End If
+            If Not FirstReplyIsGood(TableNameQB) Then Return False
 
             WalkChargeQueryRs(chargeList)
 

@@ -345,15 +345,7 @@ Partial Public Class Checks
                 RaiseEvent CancelEvent()
                 Return False
             End If
-            If gResponse = "" Then
-                glog.LogEntry(gError, "Check: " & gStatusMessage, gMyName, False)
-                Return False
-            End If
-            GetAttributes(TableNameQB)
-            If gStatusCode <> "0" Then
-                glog.LogEntry(gError, "Error Populating Block Check  Table. " & gStatusMessage, gMyName, False)
-                Return False
-            End If
+            If Not FirstReplyIsGood(TableNameQB) Then Return False
             WalkCheckQueryRs(checkList, "", False, False)
 
             RaiseEvent StatusEvent("Sending records to database")

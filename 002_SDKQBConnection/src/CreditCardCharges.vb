@@ -311,15 +311,7 @@ Partial Public Class CreditCardCharges
                 RaiseEvent CancelEvent()
                 Return (False)
             End If
-            If gResponse = "" Then
-                glog.LogEntry(gError, "CreditCardCharge: " & gStatusMessage, gMyName)
-                Return (False)
-            End If
-            GetAttributes(TableNameQB)
-            If gStatusCode <> "0" Then
-                glog.LogEntry(gError, "Error Populating Block CreditCardCharge  Table. " & gStatusMessage, gMyName)
-                Return (False)
-            End If
+            If Not FirstReplyIsGood(TableNameQB) Then Return (False)
             WalkCreditCardChargeQueryRs(creditCardChargeList, "")
             RaiseEvent StatusEvent("Sending records to database")
             If gCancel Then

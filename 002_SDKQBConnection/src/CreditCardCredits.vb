@@ -322,15 +322,7 @@ Partial Public Class CreditCardCredits
                 RaiseEvent CancelEvent()
                 Return False
             End If
-            If gResponse = "" Then
-                glog.LogEntry(gError, "CreditCardCredit: " & gStatusMessage, gMyName, False)
-                Return False
-            End If
-            GetAttributes(TableNameQB)
-            If gStatusCode <> "0" Then
-                glog.LogEntry(gError, "Error Populating Block CreditCardCredit  Table. " & gStatusMessage, gMyName, False)
-                Return False
-            End If
+            If Not FirstReplyIsGood(TableNameQB) Then Return False
             WalkCreditCardCreditQueryRs(creditCardCreditList, "", False, False)
             ' All records are accumulated in RecordList, so send bulk data to database
             RaiseEvent StatusEvent("Sending records to database")

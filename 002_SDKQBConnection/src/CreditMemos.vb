@@ -300,15 +300,7 @@ Partial Public Class CreditMemos
       RaiseEvent StatusEvent("QuickBooks Queried")
       If gCancel Then RaiseEvent CancelEvent() : Return False
 
-      If gResponse = "" Then
-        glog.LogEntry(gError, TableNameQB & ": " & gStatusMessage, gMyName, False)
-        Return False
-      End If
-      GetAttributes(TableNameQB)
-      If gStatusCode <> "0" Then
-        glog.LogEntry(gError, "Error Populating Block " & TableNameQB & "  Table. " & gStatusMessage, gMyName, False)
-        Return False
-      End If
+      If Not FirstReplyIsGood(TableNameQB) Then Return False
 
       WalkCreditMemoQueryRs(creditMemoList, "", False, False)
       RaiseEvent StatusEvent("Sending records to database")

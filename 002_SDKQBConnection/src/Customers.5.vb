@@ -361,15 +361,7 @@ Partial Public Class Customers
                 RaiseEvent CancelEvent()
                 Return False
             End If
-            If gResponse = "" Then
-                glog.LogEntry(gError, "Customer: " & gStatusMessage, gMyName)
-                Return False
-            End If
-            GetAttributes(TableNameQB)
-            If gStatusCode <> "0" Then
-                glog.LogEntry(gError, "Error Populating Block Customer  Table. " & gStatusMessage, gMyName)
-                Return False
-            End If
+            If Not FirstReplyIsGood(TableNameQB) Then Return False
             WalkCustomerQueryRs(customerList, gResponse)
             RaiseEvent StatusEvent("Sending records to database")
             If gCancel Then

@@ -436,15 +436,7 @@ Public Class Deposits
                 Return False
             End If
 
-            If gResponse = "" Then
-                glog.LogEntry(gError, "Deposit: " & gStatusMessage, gMyName)
-                Return False
-            End If
-            GetAttributes(TableNameQB)
-            If gStatusCode <> "0" Then
-                glog.LogEntry(gError, "Error Populating Block Deposit  Table. " & gStatusMessage, gMyName)
-                Return False
-            End If
+            If Not FirstReplyIsGood(TableNameQB) Then Return False
 
             WalkDepositQueryRs(depositList)
 

@@ -443,15 +443,7 @@ Partial Public Class ItemSalesTaxes
                 Return False
             End If
 
-            If gResponse = "" Then
-                glog.LogEntry(gError, "ItemSalesTax: " & gStatusMessage, gMyName, False)
-                Return False
-            End If
-            GetAttributes(TableNameQB)
-            If gStatusCode <> "0" Then
-                glog.LogEntry(gError, "Error Populating Block ItemSalesTax  Table. " & gStatusMessage, gMyName, False)
-                Return False
-            End If
+            If Not FirstReplyIsGood(TableNameQB) Then Return False
 
             'Process each record in the response
             'We will be getting the bathes records until we finish with the records that QB has

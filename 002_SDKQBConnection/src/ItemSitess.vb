@@ -573,15 +573,7 @@ Public Class ItemSitess
                 Return False
             End If
 
-            If gResponse = "" Then
-                glog.LogEntry(gError, "ItemSites: " & gStatusMessage, gMyName, False)
-                Return False
-            End If
-            Call GetAttributes(TableNameQB)
-            If gStatusCode <> "0" Then
-                glog.LogEntry(gError, "Error Populating Block ItemSites  Table. " & gStatusMessage, gMyName, False)
-                Return False
-            End If
+            If Not FirstReplyIsGood(TableNameQB) Then Return False
 
             'Parse the response from QuickBooks
             Call WalkItemSitesQueryRs(itemSitesList, gResponse)

@@ -903,11 +903,7 @@ TryToSendAgain:
             End If
 
             ' The table is cleared only once the first reply is known good.
-            If gResponse <> "" Then GetAttributes(TableNameQB)
-            If gResponse = "" Or gStatusCode <> "0" Then
-                glog.LogEntry(gError, "Error Populating Block " & TableNameQB & " Table. " & gStatusMessage, gMyName, False)
-                Return False
-            End If
+            If Not FirstReplyIsGood(TableNameQB) Then Return False
             If Not OpenDatabaseConnection() Then
                 glog.LogEntry(gError, "Error Populating ItemSubtotal Table. NO database connection.", gMyName)
                 RaiseEvent CancelEvent()

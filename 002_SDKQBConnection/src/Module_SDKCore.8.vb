@@ -359,6 +359,23 @@ Partial Public Module Module_SDKCore
 
 
     ''' <summary>
+    ''' Checks the first reply of a block load before its table is cleared. False, with a log entry,
+    ''' when the reply is empty or its status is not 0, so the table is left as it was.
+    ''' </summary>
+    Public Function FirstReplyIsGood(tableNameQB As String) As Boolean
+        If gResponse = "" Then
+            glog.LogEntry(gError, tableNameQB & ": " & gStatusMessage, gMyName, False)
+            Return False
+        End If
+        GetAttributes(tableNameQB)
+        If gStatusCode <> "0" Then
+            glog.LogEntry(gError, "Error Populating Block " & tableNameQB & "  Table. " & gStatusMessage, gMyName, False)
+            Return False
+        End If
+        Return True
+    End Function
+
+    ''' <summary>
     ''' Waits, before a threaded load clears its table, until the reader has parsed its first block.
     ''' A cancel stops the reader. False when the load was cancelled or the reader ended with
     ''' nothing parsed; the caller then leaves the table as it was.

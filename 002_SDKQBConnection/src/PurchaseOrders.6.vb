@@ -376,15 +376,7 @@ Partial Public Class PurchaseOrders
                 RaiseEvent CancelEvent()
                 Return False
             End If
-            If gResponse = "" Then
-                glog.LogEntry(gError, TableNameQB & ": " & gStatusMessage, gMyName, False)
-                Return False
-            End If
-            GetAttributes(TableNameQB)
-            If gStatusCode <> "0" Then
-                glog.LogEntry(gError, "Error Populating Block PurchaseOrder  Table. " & gStatusMessage, gMyName, False)
-                Return False
-            End If
+            If Not FirstReplyIsGood(TableNameQB) Then Return False
 
             WalkPurchaseOrderQueryRs(purchaseOrderList, "", False, False)
             RaiseEvent StatusEvent("Sending records to database")

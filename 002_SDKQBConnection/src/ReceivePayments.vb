@@ -445,15 +445,7 @@ Partial Public Class ReceivePayments
                 Return False
             End If
 
-            If gResponse = "" Then
-                glog.LogEntry(gError, "ReceivePayment: " & gStatusMessage, gMyName, False)
-                Return False
-            End If
-            GetAttributes(TableNameQB)
-            If gStatusCode <> "0" Then
-                glog.LogEntry(gError, "Error Populating Block ReceivePayment  Table. " & gStatusMessage, gMyName, False)
-                Return False
-            End If
+            If Not FirstReplyIsGood(TableNameQB) Then Return False
 
             ' Parse the response, filling in receivePaymentList 
             WalkReceivePaymentQueryRs(receivePaymentList, "", False, False)

@@ -417,15 +417,7 @@ Partial Public Class SalesOrders
             End If
 
 
-            If gResponse = "" Then
-                glog.LogEntry(gError, "SalesOrder: " & gStatusMessage, gMyName)
-                Return False
-            End If
-            GetAttributes(TableNameQB)
-            If gStatusCode <> "0" Then
-                glog.LogEntry(gError, "Error Populating Block SalesOrder  Table. " & gStatusMessage, gMyName)
-                Return False
-            End If
+            If Not FirstReplyIsGood(TableNameQB) Then Return False
 
             WalkSalesOrderQueryRs(salesOrderList)
 

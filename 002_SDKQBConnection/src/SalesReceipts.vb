@@ -383,15 +383,7 @@ Partial Public Class SalesReceipts
                 Return False
             End If
 
-            If gResponse = "" Then
-                glog.LogEntry(gError, $"SalesReceipt: " & gStatusMessage, gMyName)
-                Return False
-            End If
-            GetAttributes(TableNameQB)
-            If gStatusCode <> "0" Then
-                glog.LogEntry(gError, $"Error Populating Block SalesReceipt  Table. " & gStatusMessage, gMyName)
-                Return False
-            End If
+            If Not FirstReplyIsGood(TableNameQB) Then Return False
             '*******************************************************************
             '                   Parse data from response
             '

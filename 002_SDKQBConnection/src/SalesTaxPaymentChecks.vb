@@ -430,15 +430,7 @@ Public Class SalesTaxPaymentChecks
                 Return False
             End If
 
-            If gResponse = "" Then
-                glog.LogEntry(gError, "SalesTaxPaymentCheck: " & gStatusMessage, gMyName)
-                Return False
-            End If
-            GetAttributes(TableNameQB)
-            If gStatusCode <> "0" Then
-                glog.LogEntry(gError, "Error Populating Block SalesTaxPaymentCheck  Table. " & gStatusMessage, gMyName)
-                Return False
-            End If
+            If Not FirstReplyIsGood(TableNameQB) Then Return False
 
             WalkSalesTaxPaymentCheckQueryRs(salesTaxPaymentCheckList)
 

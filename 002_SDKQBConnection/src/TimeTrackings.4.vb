@@ -25,11 +25,7 @@ Partial Public Class TimeTrackings
                 Return False
             End If
             ' The first reply is checked before the table is cleared.
-            If gResponse <> "" Then GetAttributes(TableNameQB)
-            If gResponse = "" OrElse gStatusCode <> "0" Then
-                glog.LogEntry(gError, "Error Populating Block TimeTracking  Table. " & gStatusMessage, gMyName)
-                Return False
-            End If
+            If Not FirstReplyIsGood(TableNameQB) Then Return False
             WalkTimeTrackingQueryRs(timeTrackingList)
             RaiseEvent StatusEvent("Sending records to database")
             If gCancel = True Then

@@ -193,11 +193,7 @@ Partial Public Class Transactions
                 Return False
             End If
             ' The first reply is checked, and the connection opened, before the table is cleared.
-            If gResponse <> "" Then Call GetAttributes(TableNameQB)
-            If gResponse = "" OrElse gStatusCode <> "0" Then
-                glog.LogEntry(gError, "Error Populating Block Transaction  Table. " & gStatusMessage, gMyName, False)
-                Return False
-            End If
+            If Not FirstReplyIsGood(TableNameQB) Then Return False
 
             Call WalkTransactionQueryRs(transactionList, gResponse)  ' Store response in object list
             RaiseEvent StatusEvent("Sending records to database")

@@ -419,11 +419,7 @@ Public Class TransferInventories
                 Exit Function 'This is mandatory
             End If 'This if statement is mandatory
             ' The first reply is checked, and the connection opened, before the table is cleared.
-            If gResponse <> "" Then GetAttributes(TableNameQB)
-            If gResponse = "" OrElse gStatusCode <> "0" Then
-                glog.LogEntry(gError, "Error Populating Block TransferInventory  Table. " & gStatusMessage, gMyName, False)
-                Return False
-            End If
+            If Not FirstReplyIsGood(TableNameQB) Then Return False
 
             WalkTransferInventoryQueryRs(transferInventoryList)
 

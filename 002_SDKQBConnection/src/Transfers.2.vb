@@ -291,11 +291,7 @@ Partial Public Class Transfers
             End If
 
             ' The first reply is checked, and the connection opened, before the table is cleared.
-            If gResponse <> "" Then GetAttributes(TableNameQB)
-            If gResponse = "" OrElse gStatusCode <> "0" Then
-                glog.LogEntry(gError, "Error Populating Block Transfer  Table. " & gStatusMessage, gMyName, False)
-                Return False
-            End If
+            If Not FirstReplyIsGood(TableNameQB) Then Return False
 
             ' The first page is parsed before the table is cleared or the connection opened.
             WalkTransferQueryRs(transferList)

@@ -445,15 +445,7 @@ Public Class VehicleMileages
                 Return False
             End If
 
-            If gResponse = "" Then
-                glog.LogEntry(gError, "VehicleMileage: " & gStatusMessage, gMyName)
-                Return False
-            End If
-            GetAttributes(TableNameQB)
-            If gStatusCode <> "0" Then
-                glog.LogEntry(gError, "Error Populating Block VehicleMileage  Table. " & gStatusMessage, gMyName)
-                Return False
-            End If
+            If Not FirstReplyIsGood(TableNameQB) Then Return False
 
             ' With no response argument, this parses the first block held in gResponse.
             WalkVehicleMileageQueryRs(vehicleMileageList)

@@ -374,15 +374,7 @@ Partial Public Class VendorCredits
                 Return False
             End If
 
-            If gResponse = "" Then
-                Call glog.LogEntry(gError, "VendorCredit: " & gStatusMessage, gMyName, False)
-                Return False
-            End If
-            Call GetAttributes(TableNameQB)
-            If gStatusCode <> "0" Then
-                Call glog.LogEntry(gError, "Error Populating Block VendorCredit  Table. " & gStatusMessage, gMyName, False)
-                Return False
-            End If
+            If Not FirstReplyIsGood(TableNameQB) Then Return False
 
             Call WalkVendorCreditQueryRs(vendorCreditList, "", False, False)
 

@@ -214,15 +214,7 @@ FinishProcessingQueue:
                 Return False
             End If
 
-            If gResponse = "" Then
-                glog.LogEntry(gError, "Vendor: " & gStatusMessage, gMyName, False)
-                Return False
-            End If
-            GetAttributes(TableNameQB)
-            If gStatusCode <> "0" Then
-                glog.LogEntry(gError, "Error Populating Block Vendor  Table. " & gStatusMessage, gMyName, False)
-                Return False
-            End If
+            If Not FirstReplyIsGood(TableNameQB) Then Return False
 
             WalkVendorQueryRs(vendorList, "", False, False)
 
