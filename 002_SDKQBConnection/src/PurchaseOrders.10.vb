@@ -1153,12 +1153,7 @@ Partial Public Class PurchaseOrders
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
                     End Try
                 Else
-                    Try
-                        DeleteChildRecordFromDB("linkedtxnret", item.TxnID)
-                    Catch ex As Exception
-                        glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & item.TxnID & ". " & ex.Message, gMyName, False)
-                        NewError(TableNameQB, "Populating Sql server db", ex.Message, "")
-                    End Try
+                    DeleteChildRecordFromDB("linkedtxnret", item.TxnID)
                 End If
             Next
 
@@ -1503,12 +1498,7 @@ Partial Public Class PurchaseOrders
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
                     End Try
                 Else
-                    Try
-                        DeleteChildRecordFromDB("purchaseorderlineret", item.TxnID)
-                    Catch ex As Exception
-                        glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & item.TxnID & ". " & ex.Message, gMyName, False)
-                        NewError(TableNameQB, "Populating Sql server db", ex.Message, "")
-                    End Try
+                    DeleteChildRecordFromDB("purchaseorderlineret", item.TxnID)
                 End If
             Next
 
@@ -1734,12 +1724,7 @@ Partial Public Class PurchaseOrders
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
                     End Try
                 Else
-                    Try
-                        DeleteChildRecordFromDB("purchaseorderlinegroupret", item.TxnID)
-                    Catch ex As Exception
-                        glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & item.TxnID & ". " & ex.Message, gMyName, False)
-                        NewError(TableNameQB, "Populating Sql server db", ex.Message, "")
-                    End Try
+                    DeleteChildRecordFromDB("purchaseorderlinegroupret", item.TxnID)
                 End If
             Next
 

@@ -1036,12 +1036,7 @@ Partial Public Class PurchaseOrders
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, "")
                     End Try
                 Else
-                    Try
-                        DeleteChildRecordFromDB("linkedtxnret", purchaseOrderObject.TxnID)
-                    Catch ex As Exception
-                        glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & purchaseOrderObject.TxnID & ". " & ex.Message, gMyName, False)
-                        NewError(TableNameQB, "Populating MySQL server db", ex.Message, "")
-                    End Try
+                    DeleteChildRecordFromDB("linkedtxnret", purchaseOrderObject.TxnID)
                 End If
             Next
             '********************************************************************************************************************
@@ -1354,12 +1349,7 @@ Partial Public Class PurchaseOrders
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, "")
                     End Try
                 Else
-                    Try
-                        DeleteChildRecordFromDB("purchaseorderlineret", purchaseOrderObject.TxnID)
-                    Catch ex As Exception
-                        glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & purchaseOrderObject.TxnID & ". " & ex.Message, gMyName, False)
-                        NewError(TableNameQB, "Populating MySQL server db", ex.Message, "")
-                    End Try
+                    DeleteChildRecordFromDB("purchaseorderlineret", purchaseOrderObject.TxnID)
                 End If
             Next
             '********************************************************************************************************************
@@ -1573,12 +1563,7 @@ Partial Public Class PurchaseOrders
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, "")
                     End Try
                 Else
-                    Try
-                        DeleteChildRecordFromDB("purchaseorderlinegroupret", purchaseOrderObject.TxnID)
-                    Catch ex As Exception
-                        glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & purchaseOrderObject.TxnID & ". " & ex.Message, gMyName, False)
-                        NewError(TableNameQB, "Populating MySQL server db", ex.Message, "")
-                    End Try
+                    DeleteChildRecordFromDB("purchaseorderlinegroupret", purchaseOrderObject.TxnID)
                 End If
             Next
         End If

@@ -1173,12 +1173,7 @@ Partial Public Class PurchaseOrders
                         NewError(TableNameQB, "Populating Oracle  db", ex.Message, "")
                     End Try
                 Else
-                    Try
-                        DeleteChildRecordFromDB("linkedtxnret", p.TxnID)
-                    Catch ex As Exception
-                        glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & p.TxnID & ". " & ex.Message, gMyName)
-                        NewError(TableNameQB, "Populating Oracle  db", ex.Message, "")
-                    End Try
+                    DeleteChildRecordFromDB("linkedtxnret", p.TxnID)
                 End If
             Next
 
@@ -1512,12 +1507,7 @@ Partial Public Class PurchaseOrders
                         NewError(TableNameQB, "Populating Oracle  db", ex.Message, "")
                     End Try
                 Else
-                    Try
-                        DeleteChildRecordFromDB("purchaseorderlineret", p.TxnID)
-                    Catch ex As Exception
-                        glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & p.TxnID & ". " & ex.Message, gMyName)
-                        NewError(TableNameQB, "Populating Oracle  db", ex.Message, "")
-                    End Try
+                    DeleteChildRecordFromDB("purchaseorderlineret", p.TxnID)
                 End If
             Next
 
@@ -1736,12 +1726,7 @@ Partial Public Class PurchaseOrders
                         NewError(TableNameQB, "Populating Oracle  db", ex.Message, "")
                     End Try
                 Else
-                    Try
-                        DeleteChildRecordFromDB("purchaseorderlinegroupret", p.TxnID)
-                    Catch ex As Exception
-                        glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & p.TxnID & ". " & ex.Message, gMyName)
-                        NewError(TableNameQB, "Populating Oracle  db", ex.Message, "")
-                    End Try
+                    DeleteChildRecordFromDB("purchaseorderlinegroupret", p.TxnID)
                 End If
             Next
 

@@ -1143,12 +1143,7 @@ Partial Public Class PurchaseOrders
                         NewError(TableNameQB, "Populating Access", ex.Message, "", Nothing)
                     End Try
                 Else
-                    Try
-                        DeleteChildRecordFromDB("linkedtxnret", a.TxnID)
-                    Catch ex As Exception
-                        glog.LogEntry(gError, "Error Populating Access db. TxnID:" & a.TxnID & ". " & ex.Message, gMyName, False)
-                        NewError(TableNameQB, "Populating Access", ex.Message, "")
-                    End Try
+                    DeleteChildRecordFromDB("linkedtxnret", a.TxnID)
                 End If
 
             Next
@@ -1441,12 +1436,7 @@ Partial Public Class PurchaseOrders
                         NewError(TableNameQB, "Populating Access", ex.Message, "", Nothing)
                     End Try
                 Else
-                    Try
-                        DeleteChildRecordFromDB("purchaseorderlineret", a.TxnID)
-                    Catch ex As Exception
-                        glog.LogEntry(gError, "Error Populating Access db. TxnID:" & a.TxnID & ". " & ex.Message, gMyName, False)
-                        NewError(TableNameQB, "Populating Access", ex.Message, "")
-                    End Try
+                    DeleteChildRecordFromDB("purchaseorderlineret", a.TxnID)
                 End If
 
             Next
@@ -1641,12 +1631,7 @@ Partial Public Class PurchaseOrders
                         NewError(TableNameQB, "Populating Access", ex.Message, "", Nothing)
                     End Try
                 Else
-                    Try
-                        DeleteChildRecordFromDB("purchaseorderlinegroupret", a.TxnID)
-                    Catch ex As Exception
-                        glog.LogEntry(gError, "Error Populating Access db. TxnID:" & a.TxnID & ". " & ex.Message, gMyName, False)
-                        NewError(TableNameQB, "Populating Access", ex.Message, "")
-                    End Try
+                    DeleteChildRecordFromDB("purchaseorderlinegroupret", a.TxnID)
                 End If
 
             Next

@@ -941,12 +941,7 @@ Partial Public Class ReceivePayments
                         NewError(TableNameQB, "Populating Access", er.Message, "", Nothing)
                     End Try
                 Else
-                    Try
-                        DeleteChildRecordFromDB("appliedtotxnret", oReceivePayment.TxnID)
-                    Catch er As Exception
-                        glog.LogEntry(gError, "Error Populating Access db. TxnID:" & oReceivePayment.TxnID & ". " & er.Message, gMyName, False)
-                        NewError(TableNameQB, "Populating Access", er.Message, "", Nothing)
-                    End Try
+                    DeleteChildRecordFromDB("appliedtotxnret", oReceivePayment.TxnID)
                 End If
             Next
         End If

@@ -959,14 +959,7 @@ Partial Public Class ReceivePayments
                         'Error logging
                     End Try
                 Else
-                    Try
-                        DeleteChildRecordFromDB("appliedtotxnret", oReceivePayment.TxnID)
-                    Catch ex As Exception
-                        glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & oReceivePayment.TxnID & ". " & ex.Message, gMyName, False)
-                        'Logger entry
-                        NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
-                        'Error logging
-                    End Try
+                    DeleteChildRecordFromDB("appliedtotxnret", oReceivePayment.TxnID)
                 End If 'app to txn
             Next  'rp
         End If

@@ -940,12 +940,7 @@ Partial Public Class ReceivePayments
                         Continue For
                     End Try
                 Else
-                    Try
-                        DeleteChildRecordFromDB("appliedtotxnret", oReceivePaymentSet.TxnID)
-                    Catch ex As Exception
-                        glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & oReceivePaymentSet.TxnID & ". " & ex.Message, gMyName, False)
-                        NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
-                    End Try
+                    DeleteChildRecordFromDB("appliedtotxnret", oReceivePaymentSet.TxnID)
                 End If
             Next
         End If

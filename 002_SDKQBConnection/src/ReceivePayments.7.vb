@@ -1097,12 +1097,7 @@ Partial Public Class ReceivePayments
                             NewError(TableNameQB, "Populating Oracle  db", ex.Message, "", Nothing)
                         End Try
                     Else
-                        Try
-                            DeleteChildRecordFromDB("appliedtotxnret", iReceivePayment.TxnID)
-                        Catch ex As Exception
-                            glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & iReceivePayment.TxnID & ". " & ex.Message, gMyName, False)
-                            NewError(TableNameQB, "Populating Oracle  db", ex.Message, "", Nothing)
-                        End Try
+                        DeleteChildRecordFromDB("appliedtotxnret", iReceivePayment.TxnID)
                     End If
                 Next 'iReceivePayment As ReceivePayment In _receivePaymentList
             End If 'gSupportSubTablesPopulate
