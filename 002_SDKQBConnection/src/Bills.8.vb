@@ -1926,10 +1926,7 @@ Partial Public Class Bills
 
                         Catch ex As Exception
                             If commandSQL IsNot Nothing Then commandSQL.Dispose()
-                            Try
-                                ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
-                            Catch
-                            End Try
+                            RollbackSQLServerTxn()
                             ' The log carries the group's TxnLineID even when a nested item line
                             ' failed, and query then holds the nested statement.
                             glog.LogEntry(gError, "Error Populating Sql Server db. TxnLineID:" & ItemGroupLineRet.TxnLineID & ". " & query & " " & ex.Message, gMyName, False)

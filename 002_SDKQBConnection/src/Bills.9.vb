@@ -1609,10 +1609,7 @@ Partial Public Class Bills
 
                         Catch ex As Exception
                             If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
-                            Try
-                                ExecMySQLTxnText("ROLLBACK")
-                            Catch
-                            End Try
+                            RollbackMySQLTxn()
                             ' The failing statement could be the group row or any one of its child
                             ' lines. The log always shows the group's TxnLineID, while sqlString
                             ' shows whichever statement was being built or run.

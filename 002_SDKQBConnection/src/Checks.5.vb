@@ -1695,10 +1695,7 @@ Partial Public Class Checks
 
 						Catch ex As Exception
 							If commandSQL IsNot Nothing Then commandSQL.Dispose()
-							Try
-								ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
-							Catch
-							End Try
+							RollbackSQLServerTxn()
 							glog.LogEntry(gError, "Error Populating Sql server db. TxnLineID:" & objSub.TxnLineID & ". " & setValue & " " & ex.Message, gMyName, False)
 							NewError("ItemGroupLine", "Populating Sql server db", ex.Message, objSub.TxnLineID)
 						End Try

@@ -1533,10 +1533,7 @@ Partial Public Class Checks
                             ExecMySQLTxnText("COMMIT")
                         Catch ex As Exception
                             If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
-                            Try
-                                ExecMySQLTxnText("ROLLBACK")
-                            Catch
-                            End Try
+                            RollbackMySQLTxn()
                             ' This entry uses the group's TxnLineID even when a nested item line
                             ' failed. Only the statement text in the log shows which table the
                             ' failure came from.

@@ -1293,10 +1293,7 @@ Partial Public Class CreditCardCharges
                             ExecSQLServerTxnText("COMMIT TRANSACTION")
                         Catch ex As Exception
                             If commandSQL IsNot Nothing Then commandSQL.Dispose()
-                            Try
-                                ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
-                            Catch
-                            End Try
+                            RollbackSQLServerTxn()
                             ' Because the Try is shared, a failure in the group row or in any of
                             ' its nested lines lands here. The identifier logged is always the
                             ' group's TxnLineID.

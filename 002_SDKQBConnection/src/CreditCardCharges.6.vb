@@ -1344,10 +1344,7 @@ Partial Public Class CreditCardCharges
 
                         Catch ex As Exception
                             If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
-                            Try
-                                ExecMySQLTxnText("ROLLBACK")
-                            Catch
-                            End Try
+                            RollbackMySQLTxn()
                             ' The TxnLineID logged is the group line's, even when a nested item
                             ' line failed. In that case strInsert holds the nested itemlineret
                             ' statement, not the group's.

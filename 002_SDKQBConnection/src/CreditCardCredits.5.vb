@@ -882,10 +882,7 @@ Partial Public Class CreditCardCredits
                         ExecSQLServerTxnText("COMMIT TRANSACTION")
                     Catch ex As Exception
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
-                        Try
-                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
-                        Catch
-                        End Try
+                        RollbackSQLServerTxn()
                         ' The error is logged with the parent transaction's TxnID. The failing
                         ' line is identified only by the SQL text in querestring. The loop then
                         ' moves on to the next transaction's expense lines.
@@ -1366,10 +1363,7 @@ Partial Public Class CreditCardCredits
                         ExecSQLServerTxnText("COMMIT TRANSACTION")
                     Catch ex As Exception
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
-                        Try
-                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
-                        Catch
-                        End Try
+                        RollbackSQLServerTxn()
                         ' The error is logged with the parent transaction's TxnID. The loop then
                         ' moves on to the next transaction's item lines; the delete and the lines
                         ' already inserted for this one are rolled back.
@@ -2154,10 +2148,7 @@ Partial Public Class CreditCardCredits
                         ExecSQLServerTxnText("COMMIT TRANSACTION")
                     Catch ex As Exception
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
-                        Try
-                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
-                        Catch
-                        End Try
+                        RollbackSQLServerTxn()
                         ' The logged SQL text may come from either a group line or a nested item
                         ' line. The TxnID logged is always the parent transaction's.
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & RecordObj.TxnID & ". " & querestring & " " & ex.Message, gMyName, False)

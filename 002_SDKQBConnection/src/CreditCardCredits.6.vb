@@ -581,10 +581,7 @@ Partial Public Class CreditCardCredits
                         ExecMySQLTxnText("COMMIT")
                     Catch ex As Exception
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
-                        Try
-                            ExecMySQLTxnText("ROLLBACK")
-                        Catch
-                        End Try
+                        RollbackMySQLTxn()
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & _CreditCardCredit.TxnID & ". " & sql & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
                     End Try
@@ -883,10 +880,7 @@ Partial Public Class CreditCardCredits
                         ExecMySQLTxnText("COMMIT")
                     Catch ex As Exception
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
-                        Try
-                            ExecMySQLTxnText("ROLLBACK")
-                        Catch
-                        End Try
+                        RollbackMySQLTxn()
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & _CreditCardCredit.TxnID & ". " & sql & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
                     End Try
@@ -1351,10 +1345,7 @@ Partial Public Class CreditCardCredits
                         ExecMySQLTxnText("COMMIT")
                     Catch ex As Exception
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
-                        Try
-                            ExecMySQLTxnText("ROLLBACK")
-                        Catch
-                        End Try
+                        RollbackMySQLTxn()
                         ' A failure in a group line or in any of its nested lines ends the rest of
                         ' this transaction's groups. The deletes and the rows written before the
                         ' failure are rolled back, and the pass moves on to the next transaction.

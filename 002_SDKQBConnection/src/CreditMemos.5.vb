@@ -1239,10 +1239,7 @@ Partial Public Class CreditMemos
 
                     Catch ex As Exception
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
-                        Try
-                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
-                        Catch
-                        End Try
+                        RollbackSQLServerTxn()
                         ' There is one Catch per credit memo, and it wraps the call above and all
                         ' of that parent's inserts. A failure on one child row skips the rest of
                         ' that parent's children, and the call and the rows inserted before it are
@@ -1728,10 +1725,7 @@ Partial Public Class CreditMemos
 
                     Catch ex As Exception
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
-                        Try
-                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
-                        Catch
-                        End Try
+                        RollbackSQLServerTxn()
                         glog.LogEntry(gError, "Error Populating Sql Server db. TxnID:" & oMain.TxnID & ". " & sSQLCmd & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql Server db", ex.Message, "", Nothing)
                     End Try
@@ -2412,10 +2406,7 @@ Partial Public Class CreditMemos
 
                     Catch ex As Exception
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
-                        Try
-                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
-                        Catch
-                        End Try
+                        RollbackSQLServerTxn()
                         ' The log names the credit memo's TxnID even when the failure came from a
                         ' group or one of its nested lines. The group's TxnLineID appears only if
                         ' the failing statement text happens to include it.

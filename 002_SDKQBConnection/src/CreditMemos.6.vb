@@ -1010,10 +1010,7 @@ Partial Public Class CreditMemos
 						ExecMySQLTxnText("COMMIT")
 					Catch ex As Exception
 						If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
-						Try
-							ExecMySQLTxnText("ROLLBACK")
-						Catch
-						End Try
+						RollbackMySQLTxn()
 						' The TxnID logged here is the memo's, not the linked transaction's, and
 						' the statement text is the one that failed.
 						glog.LogEntry(gError, "Error Populating MySQL Server db. TxnID:" & creditMemo.TxnID & ". " & sSQLBuild & " " & ex.Message, gMyName, False)
@@ -1418,10 +1415,7 @@ Partial Public Class CreditMemos
 						ExecMySQLTxnText("COMMIT")
 					Catch ex As Exception
 						If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
-						Try
-							ExecMySQLTxnText("ROLLBACK")
-						Catch
-						End Try
+						RollbackMySQLTxn()
 						' A failure on any line stops this memo's remaining lines. Lines already
 						' inserted, and the delete before them, are rolled back.
 						glog.LogEntry(gError, "Error Populating MySQL Server db. TxnID:" & CreditMemo.TxnID & ". " & sSQLBuild & " " & ex.Message, gMyName, False)
@@ -1993,10 +1987,7 @@ Partial Public Class CreditMemos
 						ExecMySQLTxnText("COMMIT")
 					Catch ex As Exception
 						If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
-						Try
-							ExecMySQLTxnText("ROLLBACK")
-						Catch
-						End Try
+						RollbackMySQLTxn()
 						' One Try covers all groups of this memo and their nested lines, so a
 						' failure in any of them skips every later group and nested line of this
 						' memo. The deletes and the groups and lines already written are rolled back.

@@ -1292,10 +1292,7 @@ Partial Public Class Customers
                     Catch ex As Exception
                         ' The logged SQL is the statement for the failing row, or the text left
                         ' from the last row built before the failure.
-                        Try
-                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
-                        Catch
-                        End Try
+                        RollbackSQLServerTxn()
                         glog.LogEntry(gError, "Error Populating Sql Server db. ListID:" & cust.ListID & ". " & sSQLCmd & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql", ex.Message, "")
                     End Try
@@ -1384,10 +1381,7 @@ Partial Public Class Customers
                         ExecSQLServerTxnText("COMMIT TRANSACTION")
 
                     Catch ex As Exception
-                        Try
-                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
-                        Catch
-                        End Try
+                        RollbackSQLServerTxn()
                         glog.LogEntry(gError, "Error Populating Sql Server db. ListID:" & cust.ListID & ". " & sSQLCmd & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql", ex.Message, "")
                     End Try
@@ -1570,10 +1564,7 @@ Partial Public Class Customers
                     Catch ex As Exception
                         ' The ListID logged here is always the customer's, even when the failing
                         ' insert was for a contact's additional-contact row.
-                        Try
-                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
-                        Catch
-                        End Try
+                        RollbackSQLServerTxn()
                         glog.LogEntry(gError, "Error Populating Sql Server db. ListID:" & cust.ListID & ". " & sSQLCmd & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql", ex.Message, "")
                     End Try
@@ -1669,10 +1660,7 @@ Partial Public Class Customers
                     Catch ex As Exception
                         ' Same log format as the other passes: the customer's ListID, the last SQL
                         ' text and the exception message.
-                        Try
-                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
-                        Catch
-                        End Try
+                        RollbackSQLServerTxn()
                         glog.LogEntry(gError, "Error Populating Sql Server db. ListID:" & cust.ListID & ". " & sSQLCmd & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql", ex.Message, "")
                     End Try

@@ -1289,10 +1289,7 @@ Partial Public Class Customers
                 Catch ex As Exception
                     ' One Try covers all of this customer's addresses, so the first failing insert
                     ' skips the rest of them. The next customer is still processed.
-                    Try
-                        ExecMySQLTxnText("ROLLBACK")
-                    Catch
-                    End Try
+                    RollbackMySQLTxn()
                     glog.LogEntry(gError, "Error Populating MySQL Server db. ListID:" & customerRet.ListID & ". " & InsertSQL & " " & ex.Message, gMyName, False)
 
                     'insert in errorder table
@@ -1387,10 +1384,7 @@ Partial Public Class Customers
                 Catch ex As Exception
                     ' A failure skips this customer's remaining extra contacts but not the later
                     ' passes.
-                    Try
-                        ExecMySQLTxnText("ROLLBACK")
-                    Catch
-                    End Try
+                    RollbackMySQLTxn()
                     glog.LogEntry(gError, "Error Populating MySQL Server db. ListID:" & customerRet.ListID & ". " & InsertSQL & " " & ex.Message, gMyName, False)
 
                     'insert in errorder table
@@ -1577,10 +1571,7 @@ Partial Public Class Customers
                 Catch ex As Exception
                     ' One Try covers every contact and its extra contacts, so a failure anywhere
                     ' skips the rest of this customer's contacts.
-                    Try
-                        ExecMySQLTxnText("ROLLBACK")
-                    Catch
-                    End Try
+                    RollbackMySQLTxn()
                     glog.LogEntry(gError, "Error Populating MySQL Server db. ListID:" & customerRet.ListID & ". " & InsertSQL & " " & ex.Message, gMyName, False)
 
                     'insert in errorder table
@@ -1677,10 +1668,7 @@ Partial Public Class Customers
                 Catch ex As Exception
                     ' A failure skips this customer's remaining notes, and the loop continues with
                     ' the next customer.
-                    Try
-                        ExecMySQLTxnText("ROLLBACK")
-                    Catch
-                    End Try
+                    RollbackMySQLTxn()
                     glog.LogEntry(gError, "Error Populating MySQL Server db. ListID:" & customerRet.ListID & ". " & InsertSQL & " " & ex.Message, gMyName, False)
 
                     'insert in errorder table

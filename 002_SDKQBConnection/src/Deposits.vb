@@ -1932,10 +1932,7 @@ ModifyAgain:
 
                     Catch ex As Exception
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
-                        Try
-                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
-                        Catch
-                        End Try
+                        RollbackSQLServerTxn()
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & tablerecord.TxnID & ". " & SQLRecord & " " & ex.Message, gMyName)
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, tablerecord.TxnID)
                     End Try
@@ -2072,10 +2069,7 @@ ModifyAgain:
 
                     Catch ex As Exception
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
-                        Try
-                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
-                        Catch
-                        End Try
+                        RollbackSQLServerTxn()
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & tablerecord.TxnID & ". " & SQLRecord & " " & ex.Message, gMyName)
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, tablerecord.TxnID)
                     End Try
@@ -2392,10 +2386,7 @@ ModifyAgain:
 
                     Catch ex As Exception
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
-                        Try
-                            ExecMySQLTxnText("ROLLBACK")
-                        Catch
-                        End Try
+                        RollbackMySQLTxn()
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & tablerecord.TxnID & ". " & SQLRecord & " " & ex.Message, gMyName)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, tablerecord.TxnID)
                     End Try
@@ -2532,10 +2523,7 @@ ModifyAgain:
 
                     Catch ex As Exception
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
-                        Try
-                            ExecMySQLTxnText("ROLLBACK")
-                        Catch
-                        End Try
+                        RollbackMySQLTxn()
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & tablerecord.TxnID & ". " & SQLRecord & " " & ex.Message, gMyName)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, tablerecord.TxnID)
                     End Try

@@ -1312,10 +1312,7 @@ Partial Public Class Employees
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
                         ' The statement logged is the child insert that failed. The pass then
                         ' moves on to the next employee.
-                        Try
-                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
-                        Catch
-                        End Try
+                        RollbackSQLServerTxn()
                         glog.LogEntry(gError, "Error Populating Sql Server db. ListID:" & _employee.ListID & ". " & strSQL & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql Server db", ex.Message, "", Nothing)
                     End Try
@@ -1417,10 +1414,7 @@ Partial Public Class Employees
 
                     Catch ex As Exception
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
-                        Try
-                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
-                        Catch
-                        End Try
+                        RollbackSQLServerTxn()
                         glog.LogEntry(gError, "Error Populating Sql Server db. ListID:" & _employee.ListID & ". " & strSQL & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql Server db", ex.Message, "", Nothing)
                     End Try
@@ -1528,10 +1522,7 @@ Partial Public Class Employees
 
                     Catch ex As Exception
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
-                        Try
-                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
-                        Catch
-                        End Try
+                        RollbackSQLServerTxn()
                         glog.LogEntry(gError, "Error Populating Sql Server db. ListID:" & _employee.ListID & ". " & strSQL & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql Server db", ex.Message, "", Nothing)
                     End Try

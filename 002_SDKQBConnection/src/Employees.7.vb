@@ -1303,10 +1303,7 @@ Partial Public Class Employees
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                         ' The log names the parent employee's ListID, not the child row, together
                         ' with the statement text as built when the error occurred.
-                        Try
-                            ExecMySQLTxnText("ROLLBACK")
-                        Catch
-                        End Try
+                        RollbackMySQLTxn()
                         glog.LogEntry(gError, "Error Populating MySQL Server db. ListID:" & _employee.ListID & ". " & MySQLQuery & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL Server db", ex.Message, "", Nothing)
                     End Try
@@ -1397,10 +1394,7 @@ Partial Public Class Employees
                         ExecMySQLTxnText("COMMIT")
                     Catch ex As Exception
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
-                        Try
-                            ExecMySQLTxnText("ROLLBACK")
-                        Catch
-                        End Try
+                        RollbackMySQLTxn()
                         glog.LogEntry(gError, "Error Populating MySQL Server db. ListID:" & _employee.ListID & ". " & MySQLQuery & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL Server db", ex.Message, "", Nothing)
                     End Try
@@ -1501,10 +1495,7 @@ Partial Public Class Employees
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                         ' The message carries the parent employee's ListID and the earnings
                         ' statement as far as it was built.
-                        Try
-                            ExecMySQLTxnText("ROLLBACK")
-                        Catch
-                        End Try
+                        RollbackMySQLTxn()
                         glog.LogEntry(gError, "Error Populating MySQL Server db. ListID:" & _employee.ListID & ". " & MySQLQuery & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL Server db", ex.Message, "", Nothing)
                     End Try

@@ -1046,10 +1046,7 @@ Partial Public Class Estimates
                         ExecSQLServerTxnText("COMMIT TRANSACTION")
                     Catch ex As Exception
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
-                        Try
-                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
-                        Catch
-                        End Try
+                        RollbackSQLServerTxn()
                         'update error record
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & qbEstimate.TxnID & ". " & isql & " " & ex.Message, gMyName, False)
                         ' The logged SQL is the insert that failed. The delete and the rows
@@ -1358,10 +1355,7 @@ Partial Public Class Estimates
                         ExecSQLServerTxnText("COMMIT TRANSACTION")
                     Catch ex As Exception
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
-                        Try
-                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
-                        Catch
-                        End Try
+                        RollbackSQLServerTxn()
                         'update error record
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & qbEstimate.TxnID & ". " & isql & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
@@ -1870,10 +1864,7 @@ Partial Public Class Estimates
                         ExecSQLServerTxnText("COMMIT TRANSACTION")
                     Catch ex As Exception
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
-                        Try
-                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
-                        Catch
-                        End Try
+                        RollbackSQLServerTxn()
                         'update error record
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & qbEstimate.TxnID & ". " & isql & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)

@@ -1155,10 +1155,7 @@ Partial Public Class Estimates
                         ExecMySQLTxnText("COMMIT")
                     Catch ex As Exception
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
-                        Try
-                            ExecMySQLTxnText("ROLLBACK")
-                        Catch
-                        End Try
+                        RollbackMySQLTxn()
                         ' A failure ends only this estimate's linked-transaction list. The pass
                         ' continues with the next estimate, and the rows deleted for this one are
                         ' restored by the rollback above.
@@ -1492,10 +1489,7 @@ Partial Public Class Estimates
                         ExecMySQLTxnText("COMMIT")
                     Catch ex As Exception
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
-                        Try
-                            ExecMySQLTxnText("ROLLBACK")
-                        Catch
-                        End Try
+                        RollbackMySQLTxn()
                         ' A failure ends the remaining lines of this estimate only. The next
                         ' estimate's lines are still written.
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & qp.TxnID & ". " & sSQLCmd & " " & ex.Message, gMyName, False)
@@ -2044,10 +2038,7 @@ Partial Public Class Estimates
                         ExecMySQLTxnText("COMMIT")
                     Catch ex As Exception
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
-                        Try
-                            ExecMySQLTxnText("ROLLBACK")
-                        Catch
-                        End Try
+                        RollbackMySQLTxn()
                         ' The group loop and its member-line loop share this one Try. A failure in
                         ' any member line also ends the remaining groups of this estimate; the
                         ' pass then moves on to the next estimate.

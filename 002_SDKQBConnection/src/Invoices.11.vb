@@ -1045,10 +1045,7 @@ Partial Public Class Invoices
                     ' A failure ends this invoice's linked-transaction loop only. It is logged
                     ' under the invoice's TxnID, and the next invoice is processed.
                     If commandSQL IsNot Nothing Then commandSQL.Dispose()
-                    Try
-                        ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
-                    Catch
-                    End Try
+                    RollbackSQLServerTxn()
                     glog.LogEntry(gError, $"Error Populating Sql Sever db. LinkedTxnRet TxnID:{_rec.TxnID}. {ex.Message}", gMyName, False)
                     NewError(TableNameQB, "Populating Sql Sever", ex.Message, "", Nothing)
                 End Try
@@ -1339,10 +1336,7 @@ Partial Public Class Invoices
                     ' lines are not inserted. The delete and the lines inserted before the failure
                     ' are rolled back, so this invoice keeps the lines it had.
                     If commandSQL IsNot Nothing Then commandSQL.Dispose()
-                    Try
-                        ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
-                    Catch
-                    End Try
+                    RollbackSQLServerTxn()
                     glog.LogEntry(gError, $"Error Populating Sql Sever db. InvoiceLineRet TxnID:{_rec.TxnID}. {ex.Message}", gMyName, False)
                     NewError(TableNameQB, "Populating Sql Sever", ex.Message, "", Nothing)
                 End Try
@@ -1817,10 +1811,7 @@ Partial Public Class Invoices
                     ' rolled back, so the invoice keeps its old group rows. The failure is
                     ' logged under the invoice's TxnID, and the next invoice continues.
                     If commandSQL IsNot Nothing Then commandSQL.Dispose()
-                    Try
-                        ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
-                    Catch
-                    End Try
+                    RollbackSQLServerTxn()
                     glog.LogEntry(gError, $"Error Populating Sql Sever db. InvoiceLineGroupRet TxnID:{_rec.TxnID}. {ex.Message}", gMyName, False)
                     NewError(TableNameQB, "Populating Sql Sever", ex.Message, "", Nothing)
                 End Try

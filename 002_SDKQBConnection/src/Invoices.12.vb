@@ -1069,10 +1069,7 @@ Partial Public Class Invoices
                         ' The message names the parent invoice's TxnID, not the child row that
                         ' failed.
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
-                        Try
-                            ExecMySQLTxnText("ROLLBACK")
-                        Catch
-                        End Try
+                        RollbackMySQLTxn()
                         glog.LogEntry(gError, "Error Populating MySQL Sever db. TxnID:" & parentInvoice.TxnID & ". " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL Sever", ex.Message, "", Nothing)
                     End Try
@@ -1384,10 +1381,7 @@ Partial Public Class Invoices
                     Catch ex As Exception
                         ' As in the other passes, the message carries only the invoice's TxnID.
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
-                        Try
-                            ExecMySQLTxnText("ROLLBACK")
-                        Catch
-                        End Try
+                        RollbackMySQLTxn()
                         glog.LogEntry(gError, "Error Populating MySQL Sever db. TxnID:" & parentInvoice.TxnID & ". " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL Sever", ex.Message, "", Nothing)
                     End Try
@@ -1871,10 +1865,7 @@ Partial Public Class Invoices
                         ' invoice's groups. Rows deleted before the failure are restored by the
                         ' rollback.
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
-                        Try
-                            ExecMySQLTxnText("ROLLBACK")
-                        Catch
-                        End Try
+                        RollbackMySQLTxn()
                         glog.LogEntry(gError, "Error Populating MySQL Sever db. TxnID:" & parentInvoice.TxnID & ". " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL Sever", ex.Message, "", Nothing)
                     End Try

@@ -756,10 +756,7 @@ Partial Public Class ItemReceipts
                             ExecSQLServerTxnText("COMMIT TRANSACTION")
 
                         Catch ex As Exception
-                            Try
-                                ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
-                            Catch
-                            End Try
+                            RollbackSQLServerTxn()
                             ' commandUpdate holds whichever statement text was last assigned. It
                             ' shows the failing insert only when the error came after this
                             ' receipt's first line was started. If DeleteChildRecordFromDB throws,
@@ -1014,10 +1011,7 @@ Partial Public Class ItemReceipts
                             ExecSQLServerTxnText("COMMIT TRANSACTION")
 
                         Catch ex As Exception
-                            Try
-                                ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
-                            Catch
-                            End Try
+                            RollbackSQLServerTxn()
                             glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & parentRecord.TxnID & ". " & commandUpdate & " " & ex.Message, gMyName, False)
                             NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
                         End Try
@@ -1344,10 +1338,7 @@ Partial Public Class ItemReceipts
                             ExecSQLServerTxnText("COMMIT TRANSACTION")
 
                         Catch ex As Exception
-                            Try
-                                ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
-                            Catch
-                            End Try
+                            RollbackSQLServerTxn()
                             glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & parentRecord.TxnID & ". " & commandUpdate & " " & ex.Message, gMyName, False)
                             NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
                         End Try
@@ -1874,10 +1865,7 @@ Partial Public Class ItemReceipts
                             ExecSQLServerTxnText("COMMIT TRANSACTION")
 
                         Catch ex As Exception
-                            Try
-                                ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
-                            Catch
-                            End Try
+                            RollbackSQLServerTxn()
                             ' This catch covers the group-line insert, the nested-line clearing
                             ' and the nested-line inserts. A failure in any of them stops the rest
                             ' of this receipt's group lines and rolls back this receipt's group

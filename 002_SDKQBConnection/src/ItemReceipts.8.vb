@@ -715,10 +715,7 @@ Partial Public Class ItemReceipts
                         ExecMySQLTxnText("COMMIT")
 
                     Catch ex As Exception
-                        Try
-                            ExecMySQLTxnText("ROLLBACK")
-                        Catch
-                        End Try
+                        RollbackMySQLTxn()
                         ' The logged SQL belongs to the failing line, while the TxnID belongs to
                         ' the parent receipt.
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & itemReceip.TxnID & ". " & sSubSQLString & " " & ex.Message, gMyName, False)
@@ -963,10 +960,7 @@ Partial Public Class ItemReceipts
                         ExecMySQLTxnText("COMMIT")
 
                     Catch ex As Exception
-                        Try
-                            ExecMySQLTxnText("ROLLBACK")
-                        Catch
-                        End Try
+                        RollbackMySQLTxn()
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & itemReceip.TxnID & ". " & sSubSQLString & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
                     End Try
@@ -1284,10 +1278,7 @@ Partial Public Class ItemReceipts
                         ExecMySQLTxnText("COMMIT")
 
                     Catch ex As Exception
-                        Try
-                            ExecMySQLTxnText("ROLLBACK")
-                        Catch
-                        End Try
+                        RollbackMySQLTxn()
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & itemReceip.TxnID & ". " & sSubSQLString & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
                     End Try
@@ -1797,10 +1788,7 @@ Partial Public Class ItemReceipts
                         ExecMySQLTxnText("COMMIT")
 
                     Catch ex As Exception
-                        Try
-                            ExecMySQLTxnText("ROLLBACK")
-                        Catch
-                        End Try
+                        RollbackMySQLTxn()
                         ' The logged SQL may belong to a group line or to one of its nested lines,
                         ' whichever statement was being built when the failure happened.
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & itemReceip.TxnID & ". " & sSubSQLString & " " & ex.Message, gMyName, False)

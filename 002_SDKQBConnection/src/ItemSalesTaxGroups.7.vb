@@ -315,10 +315,7 @@ Partial Public Class ItemSalesTaxGroups
                         End If
                     Catch ex As Exception
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
-                        Try
-                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
-                        Catch
-                        End Try
+                        RollbackSQLServerTxn()
                         ' sqlcmd here holds the last tax code statement built for this group.
                         glog.LogEntry(gError, "Error Populating Sql server db. ListID:" & element.ListID & ". " & sqlcmd & " " & ex.Message, gMyName, False)
                         'Save error to db

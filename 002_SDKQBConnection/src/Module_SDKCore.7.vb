@@ -230,6 +230,24 @@ Partial Public Module Module_SDKCore
         End Using
     End Sub
 
+    ''' <summary>
+    ''' Rolls back a child pass's transaction after a failure. A rollback that fails itself is
+    ''' ignored: the failure that caused it is logged by the caller.
+    ''' </summary>
+    Public Sub RollbackSQLServerTxn()
+        Try
+            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
+        Catch
+        End Try
+    End Sub
+
+    Public Sub RollbackMySQLTxn()
+        Try
+            ExecMySQLTxnText("ROLLBACK")
+        Catch
+        End Try
+    End Sub
+
     Private Sub DeleteChildRecordFromDBAccess(_tableNameDB As String, _PARENT_IDKEY As String)
         Try
 

@@ -1424,10 +1424,7 @@ ModError:
 
                     Catch ex As Exception
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
-                        Try
-                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
-                        Catch
-                        End Try
+                        RollbackSQLServerTxn()
                         glog.LogEntry(gError, "Error Populating Sql server db. " & "ListID:" & li.ListID & ". " & _comando & " " & ex.Message, gMyName)
                         NewError(TableNameQB, "Populating Sql server db", ex.Message)
                         Continue For
@@ -1773,10 +1770,7 @@ ModError:
 
                     Catch ex As Exception
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
-                        Try
-                            ExecMySQLTxnText("ROLLBACK")
-                        Catch
-                        End Try
+                        RollbackMySQLTxn()
                         glog.LogEntry(gError, "Error Populating MySQL server db. " & "ListID:" & li.ListID & ". " & _comando & " " & ex.Message, gMyName)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message)
                         Continue For

@@ -1143,10 +1143,7 @@ Partial Public Class PurchaseOrders
                         ExecSQLServerTxnText("COMMIT TRANSACTION")
                     Catch ex As Exception
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
-                        Try
-                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
-                        Catch
-                        End Try
+                        RollbackSQLServerTxn()
                         ' One failure ends this order's linked transactions and is logged under
                         ' the order's TxnID; the pass continues with the next order.
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" + item.TxnID + ". " + sqlcmd + " " + ex.Message, gMyName, False)
@@ -1487,10 +1484,7 @@ Partial Public Class PurchaseOrders
                         ExecSQLServerTxnText("COMMIT TRANSACTION")
                     Catch ex As Exception
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
-                        Try
-                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
-                        Catch
-                        End Try
+                        RollbackSQLServerTxn()
                         ' One failure ends this order's remaining lines and is logged under the
                         ' order's TxnID. The delete and the lines inserted before the failure are
                         ' rolled back.
@@ -1714,10 +1708,7 @@ Partial Public Class PurchaseOrders
                         ExecSQLServerTxnText("COMMIT TRANSACTION")
                     Catch ex As Exception
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
-                        Try
-                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
-                        Catch
-                        End Try
+                        RollbackSQLServerTxn()
                         ' One failure ends this order's remaining groups; the pass goes on with
                         ' the next order.
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" + item.TxnID + ". " + sqlcmd + " " + ex.Message, gMyName, False)

@@ -1024,10 +1024,7 @@ Partial Public Class PurchaseOrders
                         ExecMySQLTxnText("COMMIT")
                     Catch ex As Exception
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
-                        Try
-                            ExecMySQLTxnText("ROLLBACK")
-                        Catch
-                        End Try
+                        RollbackMySQLTxn()
                         ' sSQLIns holds the last statement built, so when the delete itself fails,
                         ' the logged text comes from an earlier statement. A failure here stops
                         ' only this order's linked transactions; the pass goes on to the next
@@ -1339,10 +1336,7 @@ Partial Public Class PurchaseOrders
                         ExecMySQLTxnText("COMMIT")
                     Catch ex As Exception
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
-                        Try
-                            ExecMySQLTxnText("ROLLBACK")
-                        Catch
-                        End Try
+                        RollbackMySQLTxn()
                         ' A failure stops only this order's remaining lines. The line group pass
                         ' below still runs for every order.
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & purchaseOrderObject.TxnID & ". " & sSQLIns & " " & ex.Message, gMyName, False)
@@ -1551,10 +1545,7 @@ Partial Public Class PurchaseOrders
                         ExecMySQLTxnText("COMMIT")
                     Catch ex As Exception
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
-                        Try
-                            ExecMySQLTxnText("ROLLBACK")
-                        Catch
-                        End Try
+                        RollbackMySQLTxn()
                         ' A failure ends only this order's groups. The log shows the statement
                         ' built for the failing row, or an earlier one if the delete failed.
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & purchaseOrderObject.TxnID & ". " & sSQLIns & " " & ex.Message, gMyName, False)

@@ -949,10 +949,7 @@ Partial Public Class ReceivePayments
                         ' The loop then moves on to the next payment. The logged statement is the
                         ' last one built, which may belong to a linked row rather than an applied
                         ' row.
-                        Try
-                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
-                        Catch
-                        End Try
+                        RollbackSQLServerTxn()
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & oReceivePayment.TxnID & ". " & strSQL & " " & ex.Message, gMyName, False)
                         'Logger entry
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)

@@ -925,10 +925,7 @@ Partial Public Class ReceivePayments
                         ExecMySQLTxnText("COMMIT")
                     Catch ex As Exception
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
-                        Try
-                            ExecMySQLTxnText("ROLLBACK")
-                        Catch
-                        End Try
+                        RollbackMySQLTxn()
                         ' The payment's TxnID is logged even when the failing statement was for
                         ' one of its applied-to or linked rows. sSQLcmdMySQL holds that child
                         ' statement.

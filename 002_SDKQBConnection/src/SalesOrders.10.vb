@@ -1015,10 +1015,7 @@ Partial Public Class SalesOrders
                         ' delete and the rows inserted before it are rolled back, so the stored
                         ' rows stay as they were. The pass then continues with the next order.
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
-                        Try
-                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
-                        Catch
-                        End Try
+                        RollbackSQLServerTxn()
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & vSalesOrder.TxnID & ". " & update_sql & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
                     End Try
@@ -1301,10 +1298,7 @@ Partial Public Class SalesOrders
                         ' A failure stops the remaining lines of this order only. Earlier inserts
                         ' and the delete are rolled back, and the next order is processed.
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
-                        Try
-                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
-                        Catch
-                        End Try
+                        RollbackSQLServerTxn()
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & vSalesOrder.TxnID & ". " & update_sql & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
                     End Try
@@ -1739,10 +1733,7 @@ Partial Public Class SalesOrders
                         ' rolled back. The log names the order's TxnID, not the group's
                         ' TxnLineID. The pass then continues with the next order.
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
-                        Try
-                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
-                        Catch
-                        End Try
+                        RollbackSQLServerTxn()
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & vSalesOrder.TxnID & ". " & update_sql & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
                     End Try

@@ -1274,10 +1274,7 @@ Partial Public Class SalesOrders
                         'log it
                         '
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
-                        Try
-                            ExecMySQLTxnText("ROLLBACK")
-                        Catch
-                        End Try
+                        RollbackMySQLTxn()
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & _repo.TxnID & ". " & sql & " " & er.Message, gMyName, False)
                         '
                         'log it to the table
@@ -1645,10 +1642,7 @@ Partial Public Class SalesOrders
                         'log it
                         '
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
-                        Try
-                            ExecMySQLTxnText("ROLLBACK")
-                        Catch
-                        End Try
+                        RollbackMySQLTxn()
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & _repo.TxnID & ". " & sql & " " & er.Message, gMyName, False)
                         '
                         'log it to the table
@@ -2201,10 +2195,7 @@ Partial Public Class SalesOrders
                         'log it
                         '
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
-                        Try
-                            ExecMySQLTxnText("ROLLBACK")
-                        Catch
-                        End Try
+                        RollbackMySQLTxn()
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & _repo.TxnID & ". " & sql & " " & er.Message, gMyName, False)
                         '
                         'log it to the table

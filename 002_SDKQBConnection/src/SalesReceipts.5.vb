@@ -1952,10 +1952,7 @@ Partial Public Class SalesReceipts
                         ExecSQLServerTxnText("COMMIT TRANSACTION")
                     Catch ex As Exception
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
-                        Try
-                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
-                        Catch
-                        End Try
+                        RollbackSQLServerTxn()
                         ' sqlString here holds the line INSERT that was being built or run when
                         ' the failure occurred. The TxnID logged is the receipt's, not the line's
                         ' TxnLineID.
@@ -2691,10 +2688,7 @@ Partial Public Class SalesReceipts
                         ExecSQLServerTxnText("COMMIT TRANSACTION")
                     Catch ex As Exception
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
-                        Try
-                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
-                        Catch
-                        End Try
+                        RollbackSQLServerTxn()
                         ' sqlString may hold either a group INSERT or a nested line INSERT,
                         ' depending on where the failure happened. The TxnID logged is always the
                         ' receipt's.

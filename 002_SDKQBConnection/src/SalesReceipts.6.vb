@@ -1489,10 +1489,7 @@ Partial Public Class SalesReceipts
 
                     Catch ex As Exception
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
-                        Try
-                            ExecMySQLTxnText("ROLLBACK")
-                        Catch
-                        End Try
+                        RollbackMySQLTxn()
                         ' One failure ends this receipt's remaining lines, because the Try wraps
                         ' the whole inner loop. Lines inserted before the failure and the earlier
                         ' delete are rolled back, and the outer loop moves on to the next receipt.
@@ -2068,10 +2065,7 @@ Partial Public Class SalesReceipts
 
                     Catch ex As Exception
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
-                        Try
-                            ExecMySQLTxnText("ROLLBACK")
-                        Catch
-                        End Try
+                        RollbackMySQLTxn()
                         ' A failure in a group or in one of its nested lines ends all remaining
                         ' groups for this receipt. The deletes and the rows already written for
                         ' them are rolled back.

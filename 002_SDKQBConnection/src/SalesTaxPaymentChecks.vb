@@ -1976,10 +1976,7 @@ Public Class SalesTaxPaymentChecks
                         ExecSQLServerTxnText("COMMIT TRANSACTION")
                     Catch ex As Exception
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
-                        Try
-                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
-                        Catch
-                        End Try
+                        RollbackSQLServerTxn()
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & salesTaxPaymentCheck.TxnID & ". " & strSql2 & " " & ex.Message, gMyName)
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, salesTaxPaymentCheck.TxnID)
                     End Try
@@ -2415,10 +2412,7 @@ Public Class SalesTaxPaymentChecks
                         ExecMySQLTxnText("COMMIT")
                     Catch ex As Exception
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
-                        Try
-                            ExecMySQLTxnText("ROLLBACK")
-                        Catch
-                        End Try
+                        RollbackMySQLTxn()
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & salesTaxPaymentCheck.TxnID & ". " & strSql2 & " " & ex.Message, gMyName)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, salesTaxPaymentCheck.TxnID)
                     End Try

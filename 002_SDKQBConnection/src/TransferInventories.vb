@@ -1924,10 +1924,7 @@ Public Class TransferInventories
                     Catch ex As Exception
 
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
-                        Try
-                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
-                        Catch
-                        End Try
+                        RollbackSQLServerTxn()
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & Item.TxnID & ". " & strSqlStatement & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, Item.TxnID, Nothing)
                     End Try
@@ -2329,10 +2326,7 @@ Public Class TransferInventories
                     Catch ex As Exception
 
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
-                        Try
-                            ExecMySQLTxnText("ROLLBACK")
-                        Catch
-                        End Try
+                        RollbackMySQLTxn()
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & Item.TxnID & ". " & strSqlStatement & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, Item.TxnID, Nothing)
                     End Try

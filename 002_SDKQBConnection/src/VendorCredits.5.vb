@@ -428,10 +428,7 @@ Partial Public Class VendorCredits
 
           Catch ex As Exception
               If commandSQL IsNot Nothing Then commandSQL.Dispose()
-            Try
-              ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
-            Catch
-            End Try
+            RollbackSQLServerTxn()
             ' A failure stops the remaining children of this credit only. The next credit's
             ' children are still processed.
             glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & apVC.TxnID & ". " & SQLText & " " & ex.Message, gMyName, False)
@@ -634,10 +631,7 @@ Partial Public Class VendorCredits
 
           Catch ex As Exception
               If commandSQL IsNot Nothing Then commandSQL.Dispose()
-            Try
-              ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
-            Catch
-            End Try
+            RollbackSQLServerTxn()
             ' As with linked transactions, the expense lines deleted for this credit are
             ' restored when a later insert fails.
             glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & apVC.TxnID & ". " & SQLText & " " & ex.Message, gMyName, False)
@@ -900,10 +894,7 @@ Partial Public Class VendorCredits
 
           Catch ex As Exception
               If commandSQL IsNot Nothing Then commandSQL.Dispose()
-            Try
-              ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
-            Catch
-            End Try
+            RollbackSQLServerTxn()
             glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & apVC.TxnID & ". " & SQLText & " " & ex.Message, gMyName, False)
             NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
           End Try
@@ -1324,10 +1315,7 @@ Partial Public Class VendorCredits
 
           Catch ex As Exception
               If commandSQL IsNot Nothing Then commandSQL.Dispose()
-            Try
-              ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
-            Catch
-            End Try
+            RollbackSQLServerTxn()
             ' Errors from a group line or any of its nested item lines end up here. The message
             ' carries the credit's TxnID and the last statement built.
             glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & apVC.TxnID & ". " & SQLText & " " & ex.Message, gMyName, False)

@@ -542,10 +542,7 @@ Partial Public Class VendorCredits
                             ExecMySQLTxnText("COMMIT")
                         Catch ex As Exception
                             If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
-                            Try
-                                ExecMySQLTxnText("ROLLBACK")
-                            Catch
-                            End Try
+                            RollbackMySQLTxn()
                             ' One Try covers the delete and the whole inner loop, in one
                             ' transaction. A failing line stops the rest of this credit's lines,
                             ' and the delete and the lines inserted before it are rolled back. The
@@ -772,10 +769,7 @@ Partial Public Class VendorCredits
                             ExecMySQLTxnText("COMMIT")
                         Catch ex As Exception
                             If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
-                            Try
-                                ExecMySQLTxnText("ROLLBACK")
-                            Catch
-                            End Try
+                            RollbackMySQLTxn()
                             glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & vendorCredit.TxnID & ". " & lSQLInsert & " " & ex.Message, gMyName, False)
                             NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
                         End Try
@@ -1062,10 +1056,7 @@ Partial Public Class VendorCredits
                             ExecMySQLTxnText("COMMIT")
                         Catch ex As Exception
                             If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
-                            Try
-                                ExecMySQLTxnText("ROLLBACK")
-                            Catch
-                            End Try
+                            RollbackMySQLTxn()
                             glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & vendorCredit.TxnID & ". " & lSQLInsert & " " & ex.Message, gMyName, False)
                             NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
                         End Try
@@ -1520,10 +1511,7 @@ Partial Public Class VendorCredits
                             ExecMySQLTxnText("COMMIT")
                         Catch ex As Exception
                             If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
-                            Try
-                                ExecMySQLTxnText("ROLLBACK")
-                            Catch
-                            End Try
+                            RollbackMySQLTxn()
                             ' A failure in a group row or in one of its item lines stops the rest
                             ' of this credit's groups. The logged statement is whichever one was
                             ' built last.

@@ -1063,10 +1063,7 @@ Partial Public Class Vendors
                         ' The logged statement is whatever commandSQLText held last. If the delete
                         ' call fails, that is the text from an earlier statement, possibly one for
                         ' another vendor.
-                        Try
-                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
-                        Catch
-                        End Try
+                        RollbackSQLServerTxn()
                         glog.LogEntry(gError, "Error Populating Sql server db. ListID:" & vendor1.ListID & ". " & commandSQLText & " " & ex.Message, gMyName, False)
                         Call NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
                     End Try
@@ -1249,10 +1246,7 @@ Partial Public Class Vendors
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
                         ' The logged ListID is always the vendor's, even when the failing row is
                         ' one of its contacts or a contact's detail.
-                        Try
-                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
-                        Catch
-                        End Try
+                        RollbackSQLServerTxn()
                         glog.LogEntry(gError, "Error Populating Sql server db. ListID:" & vendor1.ListID & ". " & commandSQLText & " " & ex.Message, gMyName, False)
                         Call NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
                     End Try
@@ -1350,10 +1344,7 @@ Partial Public Class Vendors
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
                         ' The logged text is the last statement built. A failure in the delete
                         ' call or in Integer.Parse can therefore log the text of an earlier note.
-                        Try
-                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
-                        Catch
-                        End Try
+                        RollbackSQLServerTxn()
                         glog.LogEntry(gError, "Error Populating Sql server db. ListID:" & vendor1.ListID & ". " & commandSQLText & " " & ex.Message, gMyName, False)
                         Call NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
                     End Try
@@ -1440,10 +1431,7 @@ Partial Public Class Vendors
                         If commandSQL IsNot Nothing Then commandSQL.Dispose()
                         ' One failing prefill row stops the rest for this vendor, and the next
                         ' vendor continues.
-                        Try
-                            ExecSQLServerTxnText("IF @@TRANCOUNT > 0 ROLLBACK TRANSACTION")
-                        Catch
-                        End Try
+                        RollbackSQLServerTxn()
                         glog.LogEntry(gError, "Error Populating Sql server db. ListID:" & vendor1.ListID & ". " & commandSQLText & " " & ex.Message, gMyName, False)
                         Call NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
                     End Try

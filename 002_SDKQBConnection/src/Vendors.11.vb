@@ -1530,10 +1530,7 @@ Partial Public Class Vendors
                         ExecMySQLTxnText("COMMIT")
                     Catch excepError As Exception
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
-                        Try
-                            ExecMySQLTxnText("ROLLBACK")
-                        Catch
-                        End Try
+                        RollbackMySQLTxn()
                         glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & objVendor.ListID & ". " & ActionsString & " " & excepError.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL server db", excepError.Message, "",
                                  Nothing)
@@ -1742,10 +1739,7 @@ Partial Public Class Vendors
                         ExecMySQLTxnText("COMMIT")
                     Catch excepError As Exception
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
-                        Try
-                            ExecMySQLTxnText("ROLLBACK")
-                        Catch
-                        End Try
+                        RollbackMySQLTxn()
                         glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & objVendor.ListID & ". " & ActionsString & " " & excepError.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL server db", excepError.Message, "",
                                  Nothing)
@@ -1838,10 +1832,7 @@ Partial Public Class Vendors
                         ExecMySQLTxnText("COMMIT")
                     Catch excepError As Exception
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
-                        Try
-                            ExecMySQLTxnText("ROLLBACK")
-                        Catch
-                        End Try
+                        RollbackMySQLTxn()
                         glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & objVendor.ListID & ". " & ActionsString & " " & excepError.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL server db", excepError.Message, "",
                                  Nothing)
@@ -1919,10 +1910,7 @@ Partial Public Class Vendors
                         If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                         ' The logged ListID is always the vendor's, even when the failing row is a
                         ' nested item.
-                        Try
-                            ExecMySQLTxnText("ROLLBACK")
-                        Catch
-                        End Try
+                        RollbackMySQLTxn()
                         glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & objVendor.ListID & ". " & ActionsString & " " & excepError.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL server db", excepError.Message, "",
                                  Nothing)
