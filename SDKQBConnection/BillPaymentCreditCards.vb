@@ -405,7 +405,7 @@ Public Class BillPaymentCreditCards
             ' block still uses the gtotalRecord set by the count query in Populate. Total =
             ' records in the first response + remaining. For example, 500 and 700 give 1200,
             ' reached after blocks of 500, 500 and 200.
-            gtotalRecord = CType(Int32.Parse(gRetCount) + Int32.Parse(gIteratorRemainingCount), Integer)
+            gtotalRecord = Int32.Parse(gRetCount) + Int32.Parse(gIteratorRemainingCount)
             mRecordCount += Int32.Parse(gRetCount)
             ' The trace gets the running record count here, not the response text as in the
             ' multi-threaded path.

@@ -726,10 +726,9 @@ Public Class BuildAssemblies
                 RaiseEvent RecordEvent(gRecordDeleted, gRecordDeleteCount)
                 glog.LogEntry(gInfo, "Record deleted on QuickBooks: " & _tempBuildAssembly.TxnID, gMyName, False)
                 If gRefreshDatabase Then
-                    Dim returnErrorMsg As Boolean = False
                     ' On success the local copy is removed as well: the parent row first, then its
                     ' component lines.
-                    DeleteTxnRecordFromDB(TableNameDB, _tempBuildAssembly.TxnID, returnErrorMsg)
+                    DeleteTxnRecordFromDB(TableNameDB, _tempBuildAssembly.TxnID)
                     DeleteChildRecordFromDB("componentitemlineret", _tempBuildAssembly.TxnID)
                     glog.LogEntry(gInfo, "Record deleted on the database: " & _tempBuildAssembly.TxnID, gMyName, False)
                     RaiseEvent StatusEvent("Record deleted on the database...")
@@ -2709,7 +2708,7 @@ Retry:
                     ' A cancel partway through leaves the list holding only the records parsed so
                     ' far.
                     If gCancel Then Exit Sub
-                    xNode = DirectCast(xList.Item(i), XmlNode)
+                    xNode = xList.Item(i)
                     WalkBuildAssemblyRet(xNode, _buildAssemblyList)
                 Next
             End If
@@ -2771,7 +2770,7 @@ Retry:
                     Dim xNode As XmlNode
                     For i = 0 To xList.Count - 1
                         lineRet = New ComponentItemLineRet
-                        xNode = DirectCast(xList.Item(i), XmlNode)
+                        xNode = xList.Item(i)
                         With lineRet
                             If xNode.SelectSingleNode("./ItemRef") IsNot Nothing Then
                                 If xNode.SelectSingleNode("./ItemRef/ListID") IsNot Nothing Then .ItemRef_ListID = xNode.SelectSingleNode("./ItemRef/ListID").InnerText

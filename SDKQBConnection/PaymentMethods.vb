@@ -412,8 +412,7 @@ Public Class PaymentMethods
                 RaiseEvent RecordEvent(gRecordDeleted, gRecordDeleteCount)
                 glog.LogEntry(gInfo, "Record deleted on QuickBooks: " & _tempPaymentMethod.ListID, gMyName)
                 If gRefreshDatabase = True Then
-                    Dim existsListID As Boolean = False
-                    DeleteListRecordFromDB(TableNameDB, _tempPaymentMethod.ListID, existsListID)
+                    DeleteListRecordFromDB(TableNameDB, _tempPaymentMethod.ListID)
                     glog.LogEntry(gInfo, "Record deleted on the database: " & _tempPaymentMethod.ListID, gMyName)
                     RaiseEvent StatusEvent("Record deleted on the database...")
                 Else
@@ -580,11 +579,11 @@ Public Class PaymentMethods
                     commandAccess = New OleDb.OleDbCommand
                     With commandAccess
                         .Parameters.Clear()
-                        If CStr(paymentMethod.TimeCreated) <> "" Then
+                        If paymentMethod.TimeCreated <> "" Then
                             .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(paymentMethod.TimeCreated))
                             updfields = updfields & "TimeCreated=@TimeCreated"
                         End If
-                        If CStr(paymentMethod.TimeModified) <> "" Then
+                        If paymentMethod.TimeModified <> "" Then
                             .Parameters.AddWithValue("@TimeModified", Convert.ToDateTime(paymentMethod.TimeModified))
                             updfields = updfields & ",TimeModified=@TimeModified"
                         End If
@@ -741,11 +740,11 @@ Public Class PaymentMethods
                     commandSQL = New SqlClient.SqlCommand
                     With commandSQL
                         .Parameters.Clear()
-                        If CStr(paymentMethod.TimeCreated) <> "" Then
+                        If paymentMethod.TimeCreated <> "" Then
                             .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(paymentMethod.TimeCreated))
                             updfields = updfields & "TimeCreated=@TimeCreated"
                         End If
-                        If CStr(paymentMethod.TimeModified) <> "" Then
+                        If paymentMethod.TimeModified <> "" Then
                             .Parameters.AddWithValue("@TimeModified", Convert.ToDateTime(paymentMethod.TimeModified))
                             updfields = updfields & ",TimeModified=@TimeModified"
                         End If
@@ -885,11 +884,11 @@ Public Class PaymentMethods
                     commandMySQL = New MySql.Data.MySqlClient.MySqlCommand
                     With commandMySQL
                         .Parameters.Clear()
-                        If CStr(paymentMethod.TimeCreated) <> "" Then
+                        If paymentMethod.TimeCreated <> "" Then
                             .Parameters.AddWithValue("@TimeCreated", Convert.ToDateTime(paymentMethod.TimeCreated))
                             updfields = updfields & "TimeCreated=@TimeCreated"
                         End If
-                        If CStr(paymentMethod.TimeModified) <> "" Then
+                        If paymentMethod.TimeModified <> "" Then
                             .Parameters.AddWithValue("@TimeModified", Convert.ToDateTime(paymentMethod.TimeModified))
                             updfields = updfields & ",TimeModified=@TimeModified"
                         End If
@@ -1032,11 +1031,11 @@ Public Class PaymentMethods
                     commandOracle = New Oracle.ManagedDataAccess.Client.OracleCommand
                     With commandOracle
                         .Parameters.Clear()
-                        If CStr(paymentMethod.TimeCreated) <> "" Then
+                        If paymentMethod.TimeCreated <> "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TimeCreated", Convert.ToDateTime(paymentMethod.TimeCreated)))
                             updfields = updfields & "TimeCreated=:TimeCreated"
                         End If
-                        If CStr(paymentMethod.TimeModified) <> "" Then
+                        If paymentMethod.TimeModified <> "" Then
                             .Parameters.Add(New Oracle.ManagedDataAccess.Client.OracleParameter("TimeModified", Convert.ToDateTime(paymentMethod.TimeModified)))
                             updfields = updfields & ",TimeModified=:TimeModified"
                         End If

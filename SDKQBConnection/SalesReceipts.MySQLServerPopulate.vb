@@ -44,8 +44,8 @@ Partial Public Class SalesReceipts
                 End If
 
                 ' The existence check runs only when user data is supported, gAppendData is
-                ' blank as text or a refresh is writing. Or evaluates both operands.
-                If gSupportUserDataField = True Or CStr(gAppendData) = "" Or mRefreshing Then
+                ' blank or a refresh is writing. Or evaluates both operands.
+                If gSupportUserDataField = True Or gAppendData = "" Or mRefreshing Then
                     'Insert or update only.
                     sSql = "SELECT COUNT(*) FROM salesreceipt WHERE TxnID = @TxnID"
                     'check for existing ID

@@ -161,17 +161,17 @@ Public Class TaskStatuses
                 taskStatus = New List(Of TaskStatus)
                 For Each node As XmlNode In nodeList
                     Dim item As New TaskStatus
-                    If Not node.SelectSingleNode("TaskName") Is Nothing Then item.TaskName = CType(node.SelectSingleNode("TaskName"), XmlNode).InnerText
+                    If Not node.SelectSingleNode("TaskName") Is Nothing Then item.TaskName = node.SelectSingleNode("TaskName").InnerText
                     ' A status with a missing or empty TaskName is skipped.
                     If item.TaskName = "" Then Continue For
-                    If Not node.SelectSingleNode("LastRun") Is Nothing Then item.LastRun = CType(node.SelectSingleNode("LastRun"), XmlNode).InnerText
-                    If Not node.SelectSingleNode("LastRunStatus") Is Nothing Then item.LastRunStatus = CType(node.SelectSingleNode("LastRunStatus"), XmlNode).InnerText
-                    If Not node.SelectSingleNode("NextRun") Is Nothing Then item.NextRun = CType(node.SelectSingleNode("NextRun"), XmlNode).InnerText
+                    If Not node.SelectSingleNode("LastRun") Is Nothing Then item.LastRun = node.SelectSingleNode("LastRun").InnerText
+                    If Not node.SelectSingleNode("LastRunStatus") Is Nothing Then item.LastRunStatus = node.SelectSingleNode("LastRunStatus").InnerText
+                    If Not node.SelectSingleNode("NextRun") Is Nothing Then item.NextRun = node.SelectSingleNode("NextRun").InnerText
                     ' The text must convert to Boolean. Otherwise the exception ends the load,
                     ' leaving only the statuses read so far.
-                    If Not node.SelectSingleNode("RunCompleted") Is Nothing Then item.RunCompleted = CType(node.SelectSingleNode("RunCompleted"), XmlNode).InnerText
+                    If Not node.SelectSingleNode("RunCompleted") Is Nothing Then item.RunCompleted = node.SelectSingleNode("RunCompleted").InnerText
                     If Not node.SelectSingleNode("TablesNotRun") Is Nothing Then
-                        Dim strTablesNotRun As String = CType(node.SelectSingleNode("TablesNotRun"), XmlNode).InnerText
+                        Dim strTablesNotRun As String = node.SelectSingleNode("TablesNotRun").InnerText
                         Dim tempTablesNotRun() As String = Split(strTablesNotRun, ".")
                         Dim tables As New List(Of String)
                         For Each table In tempTablesNotRun

@@ -301,35 +301,35 @@ Public Class Tasks
                 For Each node As XmlNode In nodeList
                     Dim item As New Task
                     ' A Task element with no Name, or an empty one, is skipped entirely.
-                    If Not node.SelectSingleNode("Name") Is Nothing Then item.Name = CType(node.SelectSingleNode("Name"), XmlNode).InnerText Else Continue For
+                    If Not node.SelectSingleNode("Name") Is Nothing Then item.Name = node.SelectSingleNode("Name").InnerText Else Continue For
                     If item.Name = "" Then Continue For
                     If Not IsNothing(ItemExists(item.Name)) Then _DuplicateRecords = True : Continue For
-                    If Not node.SelectSingleNode("CompanyFile") Is Nothing Then item.CompanyFilePath = CType(node.SelectSingleNode("CompanyFile"), XmlNode).InnerText
-                    If Not node.SelectSingleNode("DatabaseName") Is Nothing Then item.DatabaseName = CType(node.SelectSingleNode("DatabaseName"), XmlNode).InnerText
-                    If Not node.SelectSingleNode("Operation") Is Nothing Then item.Operation = CType(node.SelectSingleNode("Operation"), XmlNode).InnerText
+                    If Not node.SelectSingleNode("CompanyFile") Is Nothing Then item.CompanyFilePath = node.SelectSingleNode("CompanyFile").InnerText
+                    If Not node.SelectSingleNode("DatabaseName") Is Nothing Then item.DatabaseName = node.SelectSingleNode("DatabaseName").InnerText
+                    If Not node.SelectSingleNode("Operation") Is Nothing Then item.Operation = node.SelectSingleNode("Operation").InnerText
                     ' InnerText is converted to the property's type. Text that does not convert
                     ' throws, and the remaining tasks are not loaded.
-                    If Not node.SelectSingleNode("AmountRecordsPerQuery") Is Nothing Then item.AmountRecordsPerQuery = CType(node.SelectSingleNode("AmountRecordsPerQuery"), XmlNode).InnerText
-                    If Not node.SelectSingleNode("DateMacro") Is Nothing Then item.DateMacro = CType(node.SelectSingleNode("DateMacro"), XmlNode).InnerText
-                    If Not node.SelectSingleNode("FromDate") Is Nothing Then item.FromDate = CType(node.SelectSingleNode("FromDate"), XmlNode).InnerText
-                    If Not node.SelectSingleNode("ToDate") Is Nothing Then item.ToDate = CType(node.SelectSingleNode("ToDate"), XmlNode).InnerText
-                    If Not node.SelectSingleNode("AppendData") Is Nothing Then item.AppendData = CType(node.SelectSingleNode("AppendData"), XmlNode).InnerText
-                    If Not node.SelectSingleNode("SupportSubTablesPopulate") Is Nothing Then item.SupportSubTablesPopulate = CType(node.SelectSingleNode("SupportSubTablesPopulate"), XmlNode).InnerText
-                    If Not node.SelectSingleNode("FilterSet") Is Nothing Then item.FilterSet = CType(node.SelectSingleNode("FilterSet"), XmlNode).InnerText
+                    If Not node.SelectSingleNode("AmountRecordsPerQuery") Is Nothing Then item.AmountRecordsPerQuery = node.SelectSingleNode("AmountRecordsPerQuery").InnerText
+                    If Not node.SelectSingleNode("DateMacro") Is Nothing Then item.DateMacro = node.SelectSingleNode("DateMacro").InnerText
+                    If Not node.SelectSingleNode("FromDate") Is Nothing Then item.FromDate = node.SelectSingleNode("FromDate").InnerText
+                    If Not node.SelectSingleNode("ToDate") Is Nothing Then item.ToDate = node.SelectSingleNode("ToDate").InnerText
+                    If Not node.SelectSingleNode("AppendData") Is Nothing Then item.AppendData = node.SelectSingleNode("AppendData").InnerText
+                    If Not node.SelectSingleNode("SupportSubTablesPopulate") Is Nothing Then item.SupportSubTablesPopulate = node.SelectSingleNode("SupportSubTablesPopulate").InnerText
+                    If Not node.SelectSingleNode("FilterSet") Is Nothing Then item.FilterSet = node.SelectSingleNode("FilterSet").InnerText
 
-                    If Not node.SelectSingleNode("StartDate") Is Nothing Then item.StartDate = CType(node.SelectSingleNode("StartDate"), XmlNode).InnerText
-                    If Not node.SelectSingleNode("NextRunDateTime") Is Nothing Then item.NextRunDateTime = CType(node.SelectSingleNode("NextRunDateTime"), XmlNode).InnerText
-                    If Not node.SelectSingleNode("StartRunDateTime") Is Nothing Then item.StartRunDateTime = CType(node.SelectSingleNode("StartRunDateTime"), XmlNode).InnerText
-                    If Not node.SelectSingleNode("StartTime") Is Nothing Then item.StartTime = CType(node.SelectSingleNode("StartTime"), XmlNode).InnerText
-                    If Not node.SelectSingleNode("StopTime") Is Nothing Then item.StopTime = CType(node.SelectSingleNode("StopTime"), XmlNode).InnerText
-                    If Not node.SelectSingleNode("RunTaskEvery") Is Nothing Then item.RunTaskEvery = CType(node.SelectSingleNode("RunTaskEvery"), XmlNode).InnerText
-                    If Not node.SelectSingleNode("RepeatRecur") Is Nothing Then item.RepeatRecur = CType(node.SelectSingleNode("RepeatRecur"), XmlNode).InnerText
-                    If Not node.SelectSingleNode("BeginTheTaskOn") Is Nothing Then item.BeginTheTaskOn = CType(node.SelectSingleNode("BeginTheTaskOn"), XmlNode).InnerText
+                    If Not node.SelectSingleNode("StartDate") Is Nothing Then item.StartDate = node.SelectSingleNode("StartDate").InnerText
+                    If Not node.SelectSingleNode("NextRunDateTime") Is Nothing Then item.NextRunDateTime = node.SelectSingleNode("NextRunDateTime").InnerText
+                    If Not node.SelectSingleNode("StartRunDateTime") Is Nothing Then item.StartRunDateTime = node.SelectSingleNode("StartRunDateTime").InnerText
+                    If Not node.SelectSingleNode("StartTime") Is Nothing Then item.StartTime = node.SelectSingleNode("StartTime").InnerText
+                    If Not node.SelectSingleNode("StopTime") Is Nothing Then item.StopTime = node.SelectSingleNode("StopTime").InnerText
+                    If Not node.SelectSingleNode("RunTaskEvery") Is Nothing Then item.RunTaskEvery = node.SelectSingleNode("RunTaskEvery").InnerText
+                    If Not node.SelectSingleNode("RepeatRecur") Is Nothing Then item.RepeatRecur = node.SelectSingleNode("RepeatRecur").InnerText
+                    If Not node.SelectSingleNode("BeginTheTaskOn") Is Nothing Then item.BeginTheTaskOn = node.SelectSingleNode("BeginTheTaskOn").InnerText
 
-                    If Not node.SelectSingleNode("WeeklyRun") Is Nothing Then item.WeeklyRun = CType(node.SelectSingleNode("WeeklyRun"), XmlNode).InnerText
+                    If Not node.SelectSingleNode("WeeklyRun") Is Nothing Then item.WeeklyRun = node.SelectSingleNode("WeeklyRun").InnerText
 
                     If Not node.SelectSingleNode("DaysOfTheWeek") Is Nothing Then
-                        Dim strDays As String = CType(node.SelectSingleNode("DaysOfTheWeek"), XmlNode).InnerText
+                        Dim strDays As String = node.SelectSingleNode("DaysOfTheWeek").InnerText
                         ' The trailing dot written by Save yields an empty last piece, which is
                         ' skipped.
                         Dim tmpDays() As String = Split(strDays, ".")
@@ -339,11 +339,11 @@ Public Class Tasks
                         Next
                         item.DaysOfTheWeek = days
                     End If
-                    If Not node.SelectSingleNode("RunCompleted") Is Nothing Then item.RunCompleted = CType(node.SelectSingleNode("RunCompleted"), XmlNode).InnerText
-                    If Not node.SelectSingleNode("LastRunDateTime") Is Nothing Then item.LastRunDateTime = CType(node.SelectSingleNode("LastRunDateTime"), XmlNode).InnerText
-                    If Not node.SelectSingleNode("LastRunStatus") Is Nothing Then item.LastRunStatus = CType(node.SelectSingleNode("LastRunStatus"), XmlNode).InnerText
+                    If Not node.SelectSingleNode("RunCompleted") Is Nothing Then item.RunCompleted = node.SelectSingleNode("RunCompleted").InnerText
+                    If Not node.SelectSingleNode("LastRunDateTime") Is Nothing Then item.LastRunDateTime = node.SelectSingleNode("LastRunDateTime").InnerText
+                    If Not node.SelectSingleNode("LastRunStatus") Is Nothing Then item.LastRunStatus = node.SelectSingleNode("LastRunStatus").InnerText
                     If Not node.SelectSingleNode("Tables") Is Nothing Then
-                        Dim strTables As String = CType(node.SelectSingleNode("Tables"), XmlNode).InnerText
+                        Dim strTables As String = node.SelectSingleNode("Tables").InnerText
                         Dim tempTables() As String = Split(strTables, ".")
                         Dim tables As New List(Of String)
                         For Each table In tempTables
@@ -357,7 +357,7 @@ Public Class Tasks
                         item.Tables = tables
                     End If
                     If Not node.SelectSingleNode("TablesNotRun") Is Nothing Then
-                        Dim strTablesNotRun As String = CType(node.SelectSingleNode("TablesNotRun"), XmlNode).InnerText
+                        Dim strTablesNotRun As String = node.SelectSingleNode("TablesNotRun").InnerText
                         Dim tempTablesNotRun() As String = Split(strTablesNotRun, ".")
                         Dim tables As New List(Of String)
                         For Each table In tempTablesNotRun
