@@ -1342,8 +1342,7 @@ Public Class Accounts
                 ' With gRefreshDatabase off, QuickBooks is changed but the database row stays
                 ' where it is.
                 If GlobalVariable.gRefreshDatabase Then
-                    Dim _IsDeletedFromList As Boolean = False
-                    DeleteListRecordFromDB(TableNameDB, _tempAccount.ListID, _IsDeletedFromList)
+                    DeleteListRecordFromDB(TableNameDB, _tempAccount.ListID)
                     glog.LogEntry(gInfo, "Record deleted on the database: " & _tempAccount.ListID, gMyName)
                     RaiseEvent StatusEvent("Record deleted on the database...")
                 Else

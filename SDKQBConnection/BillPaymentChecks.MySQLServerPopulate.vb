@@ -485,11 +485,10 @@ Partial Public Class BillPaymentChecks
                 If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                 glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & paymentCheck.TxnID & ". " & sqlstmt & " " & ex.Message, gMyName, False)
 
-                Dim oEr As List(Of ErrorClass) = Nothing
 
                 ' The error is recorded under the QuickBooks table name, keyed by the payment's
                 ' TxnID.
-                NewError(TableNameQB, "Populating MySQL server db", ex.Message, paymentCheck.TxnID, oEr)
+                NewError(TableNameQB, "Populating MySQL server db", ex.Message, paymentCheck.TxnID, Nothing)
             End Try
         Next
 
@@ -659,11 +658,10 @@ Partial Public Class BillPaymentChecks
                             If commandMySQL IsNot Nothing Then commandMySQL.Dispose()
                             glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & appliedTxn.TxnID & ". " & sqlstmt & " " & ex.Message, gMyName, False)
 
-                            Dim oEr As List(Of ErrorClass) = Nothing
 
                             ' Child errors are recorded under "AppliedToTxnRet" rather than
                             ' TableNameQB, so they can be told apart from parent-row errors.
-                            NewError("AppliedToTxnRet", "Populating MySQL server db", ex.Message, appliedTxn.TxnID, oEr)
+                            NewError("AppliedToTxnRet", "Populating MySQL server db", ex.Message, appliedTxn.TxnID, Nothing)
                         End Try
                     Next
                 End If

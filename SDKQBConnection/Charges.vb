@@ -735,8 +735,7 @@ Public Class Charges
                 ' once the package confirms the delete. Without it, the database row stays as it
                 ' was.
                 If gRefreshDatabase Then
-                    Dim isRecordFound As Boolean = False
-                    DeleteTxnRecordFromDB(TableNameDB, _tempCharge.TxnID, isRecordFound)
+                    DeleteTxnRecordFromDB(TableNameDB, _tempCharge.TxnID)
                     DeleteChildRecordFromDB("linkedtxnret", _tempCharge.TxnID)
 
                     glog.LogEntry(gInfo, "Record deleted on the database: " & _tempCharge.TxnID, gMyName)

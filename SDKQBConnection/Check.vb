@@ -278,10 +278,8 @@ Public Class Check
     ''' </summary>
     Public Function CheckBeforeSend_ModRq() As String
         Try
-            Dim errMsg As String = ""
-
             'Business Rules for the Check's Mod Request
-            Return errMsg
+            Return ""
         Catch ex As Exception
             glog.LogEntry(gError, ex.Message & ".Method : CheckBeforeSend_ModRq. Check: " & gIDKEYUpdating, gMyName)
             NewError("Check", "CheckBeforeSend_ModRq", ex.Message, gIDKEYUpdating)

@@ -338,8 +338,7 @@ Public Class CustomerMsgs
                 ' With gRefreshDatabase off, the row stays in the database after QuickBooks has
                 ' deleted it.
                 If gRefreshDatabase Then
-                    Dim found As Boolean = False
-                    DeleteListRecordFromDB(TableNameDB, _tempCustomerMsg.ListID, found)
+                    DeleteListRecordFromDB(TableNameDB, _tempCustomerMsg.ListID)
                     glog.LogEntry(gInfo, "Record deleted on the database: " & _tempCustomerMsg.ListID, gMyName)
                     RaiseEvent StatusEvent("Record deleted on the database...")
                 Else

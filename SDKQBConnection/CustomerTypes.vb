@@ -399,8 +399,7 @@ Public Class CustomerTypes
                 ' When gRefreshDatabase is off, the entry is deleted in QuickBooks but the local
                 ' row is left in place.
                 If gRefreshDatabase Then
-                    Dim SendEmail As Boolean = False
-                    DeleteListRecordFromDB(TableNameDB, _tempCustomerType.ListID, SendEmail)
+                    DeleteListRecordFromDB(TableNameDB, _tempCustomerType.ListID)
                     glog.LogEntry(gInfo, "Record deleted on the database: " & _tempCustomerType.ListID, gMyName)
                     RaiseEvent StatusEvent("Record deleted on the database...")
                 Else

@@ -1136,10 +1136,9 @@ Partial Public Class Customers
                 glog.LogEntry(gError, "Error Populating MySQL Server db. ListID:" & customerRet.ListID & ". " & InsertSQL & " " & ex.Message, gMyName, False)
 
                 'insert in errorder table
-                Dim Err As List(Of ErrorClass) = Nothing
                 ' The error is passed with TableNameQB, the step name and the exception message,
                 ' and the loop then continues with the next customer.
-                NewError(TableNameQB, "Populating MySQL", ex.Message, "", Err)
+                NewError(TableNameQB, "Populating MySQL", ex.Message, "", Nothing)
 
             End Try
         Next
@@ -1293,10 +1292,9 @@ Partial Public Class Customers
                     glog.LogEntry(gError, "Error Populating MySQL Server db. ListID:" & customerRet.ListID & ". " & InsertSQL & " " & ex.Message, gMyName, False)
 
                     'insert in errorder table
-                    Dim Err As List(Of ErrorClass) = Nothing
                     ' Child-table failures are passed with TableNameQB too, so they are recorded
                     ' under the same name as customer-row failures.
-                    NewError(TableNameQB, "Populating MySQL", ex.Message, "", Err)
+                    NewError(TableNameQB, "Populating MySQL", ex.Message, "", Nothing)
 
                 End Try
             End If
@@ -1388,8 +1386,7 @@ Partial Public Class Customers
                     glog.LogEntry(gError, "Error Populating MySQL Server db. ListID:" & customerRet.ListID & ". " & InsertSQL & " " & ex.Message, gMyName, False)
 
                     'insert in errorder table
-                    Dim Err As List(Of ErrorClass) = Nothing
-                    NewError(TableNameQB, "Populating MySQL", ex.Message, "", Err)
+                    NewError(TableNameQB, "Populating MySQL", ex.Message, "", Nothing)
 
                 End Try
             End If
@@ -1575,8 +1572,7 @@ Partial Public Class Customers
                     glog.LogEntry(gError, "Error Populating MySQL Server db. ListID:" & customerRet.ListID & ". " & InsertSQL & " " & ex.Message, gMyName, False)
 
                     'insert in errorder table
-                    Dim Err As List(Of ErrorClass) = Nothing
-                    NewError(TableNameQB, "Populating MySQL", ex.Message, "", Err)
+                    NewError(TableNameQB, "Populating MySQL", ex.Message, "", Nothing)
 
                 End Try
             End If
@@ -1672,8 +1668,7 @@ Partial Public Class Customers
                     glog.LogEntry(gError, "Error Populating MySQL Server db. ListID:" & customerRet.ListID & ". " & InsertSQL & " " & ex.Message, gMyName, False)
 
                     'insert in errorder table
-                    Dim Err As List(Of ErrorClass) = Nothing
-                    NewError(TableNameQB, "Populating MySQL", ex.Message, "", Err)
+                    NewError(TableNameQB, "Populating MySQL", ex.Message, "", Nothing)
 
                 End Try
             End If

@@ -113,9 +113,7 @@ Public Class Database
             Return "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & DbName
 
         ElseIf DbType = Enumerations.DatabaseType.MySQL Then
-            Dim result = "Data Source=" & DbServer & "; Database=" & DbName & "; UID=" & DbUser & ";Password=*********; Port=" & DbPort & "; OPTION=3;"
-
-            Return result
+            Return "Data Source=" & DbServer & "; Database=" & DbName & "; UID=" & DbUser & ";Password=*********; Port=" & DbPort & "; OPTION=3;"
 
         ElseIf DbType = Enumerations.DatabaseType.SQLServer Then
             Dim result As String
@@ -130,11 +128,9 @@ Public Class Database
 
         ElseIf DbType = Enumerations.DatabaseType.Azure Then
 
-            Dim result = "Server=tcp:" & DbServer & "," & DbPort & ";Initial Catalog=" & DbName & ";Persist Security Info=False;" &
+            Return "Server=tcp:" & DbServer & "," & DbPort & ";Initial Catalog=" & DbName & ";Persist Security Info=False;" &
                     "User ID=" & DbUser & ";Password=*********;" &
                     "MultipleActiveResultSets=False;Encrypt=True;TrustServerCertificate=False;Connection Timeout=" & DBTimeout.ToString & ";"
-
-            Return result
 
         Else
             'Oracle

@@ -843,10 +843,9 @@ Public Class Deposits
                 'Update the Database
                 'In case we want to refresh the database related to the updated data
                 If gRefreshDatabase Then
-                    Dim canDelete As Boolean = False
-                    ' canDelete receives whether the parent row was removed, but it is not checked
-                    ' here, so the child rows are deleted either way.
-                    DeleteTxnRecordFromDB(TableNameDB, _tempDeposit.TxnID, canDelete)
+                    ' Whether the parent row was removed is not checked here, so the child rows
+                    ' are deleted either way.
+                    DeleteTxnRecordFromDB(TableNameDB, _tempDeposit.TxnID)
                     DeleteChildRecordFromDB("cashbackinforet", _tempDeposit.TxnID)
                     DeleteChildRecordFromDB("depositlineret", _tempDeposit.TxnID)
                     glog.LogEntry(gInfo, "Record deleted on the database: " & _tempDeposit.TxnID, gMyName)

@@ -1019,9 +1019,8 @@ Partial Public Class Estimates
                 glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & qp.TxnID & ". " & sSQLCmd & " " & ex.Message, gMyName, False)
 
                 ' No per-field detail is passed on; the list stays Nothing.
-                Dim tFields As List(Of ErrorClass) = Nothing
 
-                NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", tFields)
+                NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
             End Try
 
         Next
@@ -1161,9 +1160,8 @@ Partial Public Class Estimates
                         ' restored by the rollback above.
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & qp.TxnID & ". " & sSQLCmd & " " & ex.Message, gMyName, False)
 
-                        Dim tFields As List(Of ErrorClass) = Nothing
 
-                        NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", tFields)
+                        NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
                     End Try
 
                 End If
@@ -1494,9 +1492,8 @@ Partial Public Class Estimates
                         ' estimate's lines are still written.
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & qp.TxnID & ". " & sSQLCmd & " " & ex.Message, gMyName, False)
 
-                        Dim tFields As List(Of ErrorClass) = Nothing
 
-                        NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", tFields)
+                        NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
                     End Try
                 End If
             Next
@@ -2044,9 +2041,8 @@ Partial Public Class Estimates
                         ' pass then moves on to the next estimate.
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & qp.TxnID & ". " & sSQLCmd & " " & ex.Message, gMyName, False)
 
-                        Dim tFields As List(Of ErrorClass) = Nothing
 
-                        NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", tFields)
+                        NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
                     End Try
                 End If
             Next

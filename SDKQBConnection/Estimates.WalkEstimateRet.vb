@@ -554,8 +554,7 @@ Partial Public Class Estimates
             ' The same message goes both to the log and to the error record. The record is tagged
             ' with TableNameQB and the method name, so failures can be traced back to this reader.
             glog.LogEntry(gError, ex.Message, gAppName, False)
-            Dim ErrClassList As List(Of ErrorClass) = Nothing
-            NewError(TableNameQB, "WalkEstimateRet", ex.Message, "", ErrClassList)
+            NewError(TableNameQB, "WalkEstimateRet", ex.Message, "", Nothing)
         End Try
 
     End Sub

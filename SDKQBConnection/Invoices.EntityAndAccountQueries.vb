@@ -35,10 +35,9 @@ Partial Public Class Invoices
             'Check if connection with QuickBooks exists
             '****************************************************
             If (gConnected = False) Then
-                Dim errorMessage As String = "No QuickBooks connection was found"
                 ' errorMsg gets the text without the "Invoice table" prefix that the ErrorEvent
                 ' text carries, so the two messages differ for the same failure.
-                errorMsg = errorMessage
+                errorMsg = "No QuickBooks connection was found"
                 RaiseEvent ErrorEvent("Invoice table: Error: No QuickBooks connection was found")
                 ' A missing connection returns before invoiceList is reset, so the field still
                 ' holds the previous call's rows.
@@ -137,8 +136,7 @@ Partial Public Class Invoices
             ' An empty response means the send failed; the message is then built from gError and
             ' gStatusMessage.
             If gResponse = "" Then
-                Dim errorMessage As String = "Error: " + gError + ". StatusMessage: " + gStatusMessage
-                errorMsg = errorMessage
+                errorMsg = "Error: " + gError + ". StatusMessage: " + gStatusMessage
                 RaiseEvent ErrorEvent("Invoice table: Error: " + gError + ". StatusMessage: " + gStatusMessage)
                 Return New List(Of Invoice)
             End If
@@ -169,8 +167,7 @@ Partial Public Class Invoices
             Else
                 ' Any status code other than "0" is reported as an error here, whatever
                 ' gStatusSeverity holds, and no parsed rows are returned.
-                Dim errorMessage As String = "Error: " + gError + ". StatusMessage: " + gStatusMessage
-                errorMsg = errorMessage
+                errorMsg = "Error: " + gError + ". StatusMessage: " + gStatusMessage
                 RaiseEvent ErrorEvent("Invoice table: Error: " + gError + ". StatusMessage: " + gStatusMessage)
                 Return New List(Of Invoice)
             End If
@@ -209,8 +206,7 @@ Partial Public Class Invoices
             'Check if connection with QuickBooks exists
             '****************************************************
             If (gConnected = False) Then
-                Dim errorMessage As String = "No QuickBooks connection was found"
-                errorMsg = errorMessage
+                errorMsg = "No QuickBooks connection was found"
                 RaiseEvent ErrorEvent("Invoice table: Error: No QuickBooks connection was found")
                 Return New List(Of Invoice)
             End If
@@ -285,8 +281,7 @@ Partial Public Class Invoices
             End If
 
             If gResponse = "" Then
-                Dim errorMessage As String = "Error: " + gError + ". StatusMessage: " + gStatusMessage
-                errorMsg = errorMessage
+                errorMsg = "Error: " + gError + ". StatusMessage: " + gStatusMessage
                 RaiseEvent ErrorEvent("Invoice table: Error: " + gError + ". StatusMessage: " + gStatusMessage)
                 Return New List(Of Invoice)
             End If
@@ -310,8 +305,7 @@ Partial Public Class Invoices
                 WalkInvoiceQueryRs(invoiceList, "", False, False)
                 Return invoiceList
             Else
-                Dim errorMessage As String = "Error: " + gError + ". StatusMessage: " + gStatusMessage
-                errorMsg = errorMessage
+                errorMsg = "Error: " + gError + ". StatusMessage: " + gStatusMessage
                 RaiseEvent ErrorEvent("Invoice table: Error: " + gError + ". StatusMessage: " + gStatusMessage)
                 Return New List(Of Invoice)
             End If
@@ -352,8 +346,7 @@ Partial Public Class Invoices
             'Check if connection with QuickBooks exists
             '****************************************************
             If (gConnected = False) Then
-                Dim errorMessage As String = "No QuickBooks connection was found"
-                errorMsg = errorMessage
+                errorMsg = "No QuickBooks connection was found"
                 RaiseEvent ErrorEvent("Invoice table: Error: No QuickBooks connection was found")
                 Return New List(Of Invoice)
             End If
@@ -442,8 +435,7 @@ Partial Public Class Invoices
             End If
 
             If gResponse = "" Then
-                Dim errorMessage As String = "Error: " + gError + ". StatusMessage: " + gStatusMessage
-                errorMsg = errorMessage
+                errorMsg = "Error: " + gError + ". StatusMessage: " + gStatusMessage
                 RaiseEvent ErrorEvent("Invoice table: Error: " + gError + ". StatusMessage: " + gStatusMessage)
                 Return New List(Of Invoice)
             End If
@@ -467,8 +459,7 @@ Partial Public Class Invoices
                 WalkInvoiceQueryRs(invoiceList, "", False, False)
                 Return invoiceList
             Else
-                Dim errorMessage As String = "Error: " + gError + ". StatusMessage: " + gStatusMessage
-                errorMsg = errorMessage
+                errorMsg = "Error: " + gError + ". StatusMessage: " + gStatusMessage
                 RaiseEvent ErrorEvent("Invoice table: Error: " + gError + ". StatusMessage: " + gStatusMessage)
                 Return New List(Of Invoice)
             End If
@@ -505,8 +496,7 @@ Partial Public Class Invoices
             'Check if connection with QuickBooks exists
             '****************************************************
             If (gConnected = False) Then
-                Dim errorMessage As String = "No QuickBooks connection was found"
-                errorMsg = errorMessage
+                errorMsg = "No QuickBooks connection was found"
                 RaiseEvent ErrorEvent("Invoice table: Error: No QuickBooks connection was found")
                 Return New List(Of Invoice)
             End If
@@ -594,8 +584,7 @@ Partial Public Class Invoices
             End If
 
             If gResponse = "" Then
-                Dim errorMessage As String = "Error: " + gError + ". StatusMessage: " + gStatusMessage
-                errorMsg = errorMessage
+                errorMsg = "Error: " + gError + ". StatusMessage: " + gStatusMessage
                 RaiseEvent ErrorEvent("Invoice table: Error: " + gError + ". StatusMessage: " + gStatusMessage)
                 Return New List(Of Invoice)
             End If
@@ -619,8 +608,7 @@ Partial Public Class Invoices
                 WalkInvoiceQueryRs(invoiceList, "", False, False)
                 Return invoiceList
             Else
-                Dim errorMessage As String = "Error: " + gError + ". StatusMessage: " + gStatusMessage
-                errorMsg = errorMessage
+                errorMsg = "Error: " + gError + ". StatusMessage: " + gStatusMessage
                 RaiseEvent ErrorEvent("Invoice table: Error: " + gError + ". StatusMessage: " + gStatusMessage)
                 Return New List(Of Invoice)
             End If
@@ -656,8 +644,7 @@ Partial Public Class Invoices
             'Check if connection with QuickBooks exists
             '****************************************************
             If (gConnected = False) Then
-                Dim errorMessage As String = "No QuickBooks connection was found"
-                errorMsg = errorMessage
+                errorMsg = "No QuickBooks connection was found"
                 RaiseEvent ErrorEvent("Invoice table: Error: No QuickBooks connection was found")
                 Return New List(Of Invoice)
             End If
@@ -734,8 +721,7 @@ Partial Public Class Invoices
             End If
 
             If gResponse = "" Then
-                Dim errorMessage As String = "Error: " + gError + ". StatusMessage: " + gStatusMessage
-                errorMsg = errorMessage
+                errorMsg = "Error: " + gError + ". StatusMessage: " + gStatusMessage
                 RaiseEvent ErrorEvent("Invoice table: Error: " + gError + ". StatusMessage: " + gStatusMessage)
                 Return New List(Of Invoice)
             End If
@@ -759,8 +745,7 @@ Partial Public Class Invoices
                 WalkInvoiceQueryRs(invoiceList, "", False, False)
                 Return invoiceList
             Else
-                Dim errorMessage As String = "Error: " + gError + ". StatusMessage: " + gStatusMessage
-                errorMsg = errorMessage
+                errorMsg = "Error: " + gError + ". StatusMessage: " + gStatusMessage
                 RaiseEvent ErrorEvent("Invoice table: Error: " + gError + ". StatusMessage: " + gStatusMessage)
                 Return New List(Of Invoice)
             End If

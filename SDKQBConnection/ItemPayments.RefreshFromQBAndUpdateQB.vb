@@ -242,9 +242,8 @@ Partial Public Class ItemPayments
                 glog.LogEntry(gInfo, "Record deleted on QuickBooks: " & _tempItemPayment.ListID, gMyName, False)
                 ' When false, the run only pushes to QuickBooks and the database row stays.
                 If gRefreshDatabase = True Then
-                    Dim inUse As Boolean = False
 
-                    DeleteListRecordFromDB(TableNameDB, _tempItemPayment.ListID, inUse)
+                    DeleteListRecordFromDB(TableNameDB, _tempItemPayment.ListID)
                     glog.LogEntry(gInfo, "Record deleted on the database: " & _tempItemPayment.ListID, gMyName, False)
                     RaiseEvent StatusEvent("Record deleted on the database...")
                 Else
@@ -347,12 +346,11 @@ Partial Public Class ItemPayments
                                 ' UserData is copied from gUserData, set from the queued row in
                                 ' UpdateQB, so the refreshed row keeps it.
                                 itemPaymentList.First.UserData = gUserData
-                                Dim inUse As Boolean = False
                                 ' The database row is removed once the re-query has succeeded, just
                                 ' before the QuickBooks copy is written back, so the database ends with
                                 ' the row under the ListID that QuickBooks assigned rather than the
                                 ' row it came from.
-                                DeleteListRecordFromDB(TableNameDB, _tempItemPayment.ListID, inUse)
+                                DeleteListRecordFromDB(TableNameDB, _tempItemPayment.ListID)
                                 RaiseEvent StatusEvent("Record deleted on the database...")
                                 SendResponseToDatabase(itemPaymentList)
                                 gOperationResult = "Added"

@@ -399,11 +399,10 @@ Partial Public Class ItemPayments
                 glog.LogEntry(gError, "Error Populating Sql server db. ListID:" & itemPayment.ListID & ". " & sqlscript & " " & ex.Message, gMyName, False)
 
                 'record error
-                Dim ex1 As List(Of ErrorClass) = Nothing
                 ' The recorded error names TableNameQB but not the ListID. The log line above
                 ' carries the ListID and the SQL text. If the failure happens in the existence
                 ' check, that text is empty because sqlscript was reset when this item started.
-                NewError(TableNameQB, "Populating Sql server db", ex.Message, "", ex1)
+                NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
             End Try
         Next
 
@@ -475,8 +474,7 @@ Partial Public Class ItemPayments
                 glog.LogEntry(gError, "Error Populating Sql server db. ListID:" & itemPayment.ListID & ". " & sqlscript & " " & ex.Message, gMyName, False)
 
                 'record error
-                Dim ex1 As List(Of ErrorClass) = Nothing
-                NewError(TableNameQB, "Populating Sql server db", ex.Message, "", ex1)
+                NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
             End Try
         Next
 

@@ -587,8 +587,7 @@ Partial Public Class ItemReceipts
             ' method's name. The exception is not rethrown, so the caller sees a normal return,
             ' and the receipt built so far is discarded.
             glog.LogEntry(gError, ex.Message, gAppName, False)
-            Dim errList As List(Of ErrorClass) = Nothing
-            NewError(TableNameQB, "WalkItemReceiptRet", ex.Message, "", errList)
+            NewError(TableNameQB, "WalkItemReceiptRet", ex.Message, "", Nothing)
             Exit Sub
         End Try
     End Sub

@@ -82,8 +82,7 @@ Public Class JobType
             Return myError
         Catch ex As Exception
             glog.LogEntry(gError, ex.Message + ". Method: CheckBeforeSend_AddRq. JobType: " + gIDKEYUpdating, gMyName)
-            Dim data As List(Of ErrorClass) = Nothing
-            NewError("JobType", "CheckBeforeSend_AddRq", ex.Message, gIDKEYUpdating, data)
+            NewError("JobType", "CheckBeforeSend_AddRq", ex.Message, gIDKEYUpdating, Nothing)
             Return ex.Message
         End Try
 
@@ -121,8 +120,7 @@ Public Class JobType
             Return ""
         Catch ex As Exception
             glog.LogEntry(gError, ex.Message + ". Method: BuildXmlAddRq. JobType: " + gIDKEYUpdating, gMyName)
-            Dim data As List(Of ErrorClass) = Nothing
-            NewError("JobType", "BuildXmlAddRq", ex.Message, gIDKEYUpdating, data)
+            NewError("JobType", "BuildXmlAddRq", ex.Message, gIDKEYUpdating, Nothing)
             Return ex.Message
         End Try
 

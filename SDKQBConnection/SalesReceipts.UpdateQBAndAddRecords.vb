@@ -180,8 +180,7 @@ Partial Public Class SalesReceipts
                 RaiseEvent RecordEvent(gRecordDeleted, gRecordDeleteCount)
                 glog.LogEntry(gInfo, $"Record deleted on QuickBooks: " & _tempSalesReceipt.TxnID, gMyName, False)
                 If gRefreshDatabase Then
-                    Dim _fromTxnRecordConverted As Boolean = False
-                    DeleteTxnRecordFromDB(TableNameDB, _tempSalesReceipt.TxnID, _fromTxnRecordConverted)
+                    DeleteTxnRecordFromDB(TableNameDB, _tempSalesReceipt.TxnID)
                     DeleteChildRecordFromDB("salesreceiptlineret", _tempSalesReceipt.TxnID)
                     DeleteChildRecordFromDB("salesreceiptlinegroupret", _tempSalesReceipt.TxnID)
                     ' Lines inside a group are stored with the group's TxnLineID as their parent
@@ -310,12 +309,11 @@ Partial Public Class SalesReceipts
                                 ' The source row's UserData is copied onto the refreshed record
                                 ' before it is written.
                                 salesReceiptList.First.UserData = gUserData
-                                Dim _fromTxnRecordConverted As Boolean = False
                                 ' QuickBooks assigns the TxnID on add, so the local header, line
                                 ' and group rows still sit under the local TxnID. They are removed
                                 ' only once the refresh has returned QuickBooks' copy, which is
                                 ' written under the new TxnID.
-                                DeleteTxnRecordFromDB(TableNameDB, _tempSalesReceipt.TxnID, _fromTxnRecordConverted)
+                                DeleteTxnRecordFromDB(TableNameDB, _tempSalesReceipt.TxnID)
                                 DeleteChildRecordFromDB("salesreceiptlineret", _tempSalesReceipt.TxnID)
                                 DeleteChildRecordFromDB("salesreceiptlinegroupret", _tempSalesReceipt.TxnID)
                                 For Each _tempSalesReceiptLineGroupRet As SalesReceiptLineGroupRet In _tempSalesReceipt.salesReceiptLineGroupRetList

@@ -423,8 +423,7 @@ Public Class ShipMethods
                 glog.LogEntry(gInfo, "Record deleted on QuickBooks: " & _tempShipMethod.ListID, gMyName)
 
                 If gRefreshDatabase Then
-                    Dim ReturnValue As Boolean = False
-                    DeleteListRecordFromDB(TableNameDB, _tempShipMethod.ListID, ReturnValue)
+                    DeleteListRecordFromDB(TableNameDB, _tempShipMethod.ListID)
                     glog.LogEntry(gInfo, "Record deleted on the database: " & _tempShipMethod.ListID, gMyName)
                     RaiseEvent StatusEvent("Record deleted on the database...")
                 Else

@@ -155,9 +155,7 @@ Public Class Transfer
     Public Function CheckBeforeSend_AddRq() As String
         Try
             'Check Data to send
-            Dim tempCheck As String = ""
-
-            Return tempCheck
+            Return ""
 
         Catch ex As Exception
             glog.LogEntry(gError, ex.Message & ". Method: CheckBeforeSend_AddRq. Transfer: " & gIDKEYUpdating, gMyName, False)

@@ -223,8 +223,7 @@ Partial Public Class VendorCredits
                 ' QuickBooks has deleted the transaction.
                 If gRefreshDatabase Then
                     'Delete record in the MySQL database.
-                    Dim result As Boolean = False
-                    DeleteTxnRecordFromDB(TableNameDB, _tempVendorCredit.TxnID, result)
+                    DeleteTxnRecordFromDB(TableNameDB, _tempVendorCredit.TxnID)
 
                     DeleteChildRecordFromDB("linkedtxnret", _tempVendorCredit.TxnID)
                     DeleteChildRecordFromDB("expenselineret", _tempVendorCredit.TxnID)
@@ -321,12 +320,11 @@ Partial Public Class VendorCredits
                         'Added for exporting user data value from BC to QuickBooks.
                         vendorCreditList.First.UserData = gUserData
 
-                        Dim result As Boolean = False
                         ' After an add, QuickBooks assigns its own TxnID. The local row and
                         ' its child rows, still keyed by the old TxnID, are removed before the
                         ' response is written back, otherwise the credit would be stored
                         ' twice.
-                        DeleteTxnRecordFromDB(TableNameDB, _tempVendorCredit.TxnID, result)
+                        DeleteTxnRecordFromDB(TableNameDB, _tempVendorCredit.TxnID)
 
                         'Delete child records if parent is deleted.
                         DeleteChildRecordFromDB("linkedtxnret", _tempVendorCredit.TxnID)
