@@ -125,31 +125,31 @@ Public Class Account
             ' The description column name depends on DbType. Values 0, 2 and 4 read "Desc", while
             ' 1 and 3 read "Description". Any other value leaves Desc unchanged.
             Select Case gDatabaseSchema.DbType
-                Case 0
+                Case DatabaseType.Access
                     If IsDBNull(dr("Desc")) Then
                         Me.Desc = ""
                     Else
                         Me.Desc = dr("Desc")
                     End If
-                Case 2
+                Case DatabaseType.SQLServer
                     If IsDBNull(dr("Desc")) Then
                         Me.Desc = ""
                     Else
                         Me.Desc = dr("Desc")
                     End If
-                Case 4
+                Case DatabaseType.Azure
                     If IsDBNull(dr("Desc")) Then
                         Me.Desc = ""
                     Else
                         Me.Desc = dr("Desc")
                     End If
-                Case 1
+                Case DatabaseType.MySQL
                     If IsDBNull(dr("Description")) Then
                         Me.Desc = ""
                     Else
                         Me.Desc = dr("Description")
                     End If
-                Case 3
+                Case DatabaseType.Oracle
                     If IsDBNull(dr("Description")) Then
                         Me.Desc = ""
                     Else

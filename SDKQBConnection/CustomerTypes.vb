@@ -27,7 +27,7 @@ Public Class CustomerTypes
     Private mRefreshing As Boolean = False
     Public Const TableNameQB As String = "CustomerType"
     Public Const TableNameDB As String = "customertype"
-    Public Const EnumTableName As Enumerations.qbTableName = 16
+    Public Const EnumTableName As Enumerations.qbTableName = Enumerations.qbTableName.CustomerType
     Public Const InsertAllows = True
     Public Const UpdateAllows = False
     Public Const DeleteAllows = True

@@ -76,7 +76,7 @@ Partial Public Class Estimates
                 ' All writes no PaidStatus element. Any other value is turned into its XML tag
                 ' through the gEnum lookup.
                 If PaidStatus <> qbPaidStatus.All Then
-                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(39).GetEnumXMLtagByCode(PaidStatus))
+                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 End If
 
                 .EndAggregate("EstimateQueryRq")
@@ -189,7 +189,7 @@ Partial Public Class Estimates
                 End If
 
                 If PaidStatus <> qbPaidStatus.All Then
-                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(39).GetEnumXMLtagByCode(PaidStatus))
+                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 End If
 
                 .EndAggregate("EstimateQueryRq")
@@ -279,7 +279,7 @@ Partial Public Class Estimates
                 .OpenAggregateOnly("TxnDateRangeFilter", "", "", "")
                 ' The macro code is turned into its XML tag through gEnum, and it fills
                 ' TxnDateRangeFilter in place of From and To dates.
-                .CreateElement("DateMacro", gEnum.GetQBEnumByEnumType(0).GetEnumXMLtagByCode(DateMacro))
+                .CreateElement("DateMacro", gEnum.GetQBEnumByEnumType(EnumType.qbDateMacro).GetEnumXMLtagByCode(DateMacro))
                 .EndAggregate("TxnDateRangeFilter")
 
                 If IncludeLineItems = True Then
@@ -291,7 +291,7 @@ Partial Public Class Estimates
                 End If
 
                 If PaidStatus <> qbPaidStatus.All Then
-                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(39).GetEnumXMLtagByCode(PaidStatus))
+                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 End If
 
                 .EndAggregate("EstimateQueryRq")
@@ -402,7 +402,7 @@ Partial Public Class Estimates
                 End If
 
                 If PaidStatus <> qbPaidStatus.All Then
-                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(39).GetEnumXMLtagByCode(PaidStatus))
+                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 End If
 
                 .EndAggregate("EstimateQueryRq")
@@ -510,7 +510,7 @@ Partial Public Class Estimates
                 End If
 
                 If PaidStatus <> qbPaidStatus.All Then
-                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(39).GetEnumXMLtagByCode(PaidStatus))
+                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 End If
 
                 .EndAggregate("EstimateQueryRq")

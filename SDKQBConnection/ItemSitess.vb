@@ -30,7 +30,7 @@ Public Class ItemSitess
     ''' </summary>
     Public Const TableNameDB As String = "itemsites"
     ' ReSharper disable once InconsistentNaming
-    Public Const EnumTableName As Enumerations.qbTableName = 71
+    Public Const EnumTableName As Enumerations.qbTableName = Enumerations.qbTableName.ItemSites
 
     ''' <summary>
     ''' Filled only by GetAllItemSites when the response has status code "0"; other operations leave

@@ -619,15 +619,15 @@ Public Class JobTypes
     Private Sub SendResponseToDatabase()
         Try
             Select Case gDatabaseSchema.DbType
-                Case 0
+                Case DatabaseType.Access
                     Call AccessPopulate()
-                Case 2
+                Case DatabaseType.SQLServer
                     Call SQLServerPopulate()
-                Case 4
+                Case DatabaseType.Azure
                     Call SQLServerPopulate()
-                Case 1
+                Case DatabaseType.MySQL
                     Call MySQLServerPopulate()
-                Case 3
+                Case DatabaseType.Oracle
                     Call OraclePopulate()
 
             End Select

@@ -82,15 +82,15 @@ Partial Public Module Module_SDKCore
             If gTable.IsTxn Then
                 ' DateMacro 1 adds no date filter, and 0 sends FromDate and ToDate. Any other
                 ' value is passed to AddDateFilter as the macro, with empty dates.
-                If gTask.DateMacro <> 1 Then
+                If gTask.DateMacro <> qbDateMacro.qbDateMacroAll Then
                     ' Table enum value 69 filters with the "Transaction" prefix; every other
                     ' transaction table uses "Txn".
-                    If gTable.TableNameEnumValue = 69 Then
+                    If gTable.TableNameEnumValue = qbTableName.Transaction Then
                         txnType = "Transaction"
                     Else
                         txnType = "Txn"
                     End If
-                    If gTask.DateMacro = 0 Then
+                    If gTask.DateMacro = qbDateMacro.NoDateFilter Then
                         gXmlBuilder.AddDateFilter(txnType, gTask.FromDate, gTask.ToDate, 0)
                     Else
                         gXmlBuilder.AddDateFilter(txnType, "", "", gTask.DateMacro)
@@ -108,7 +108,7 @@ Partial Public Module Module_SDKCore
 
                     'Entity/ListDel Do Not Have FromModifiedDate or ToModifiedDate
                     If gTable.TableNameEnumValue <> qbTableName.qbListDel Then
-                        If gTask.DateMacro = 0 Then
+                        If gTask.DateMacro = qbDateMacro.NoDateFilter Then
                             ' An empty string or "0001-01-01T00:00:00" (DateTime.MinValue in this
                             ' format) counts as no bound, so the element is left out.
                             If gTask.FromDate <> "" And gTask.FromDate <> "0001-01-01T00:00:00" Then gXmlBuilder.CreateElement("FromModifiedDate", gTask.FromDate)
@@ -196,13 +196,13 @@ Partial Public Module Module_SDKCore
             gXmlBuilder.CreateElement("MaxReturned", gTask.AmountRecordsPerQuery)
 
             If gTable.IsTxn Then
-                If gTask.DateMacro <> 1 Then
-                    If gTable.TableNameEnumValue = 69 Then
+                If gTask.DateMacro <> qbDateMacro.qbDateMacroAll Then
+                    If gTable.TableNameEnumValue = qbTableName.Transaction Then
                         txnType = "Transaction"
                     Else
                         txnType = "Txn"
                     End If
-                    If gTask.DateMacro = 0 Then
+                    If gTask.DateMacro = qbDateMacro.NoDateFilter Then
                         gXmlBuilder.AddDateFilter(txnType, gTask.FromDate, gTask.ToDate, 0)
                     Else
                         gXmlBuilder.AddDateFilter(txnType, "", "", gTask.DateMacro)
@@ -222,7 +222,7 @@ Partial Public Module Module_SDKCore
 
                     'Entity/ListDel Do Not Have FromModifiedDate or ToModifiedDate
                     If gTable.TableNameEnumValue <> qbTableName.qbListDel Then
-                        If gTask.DateMacro = 0 Then
+                        If gTask.DateMacro = qbDateMacro.NoDateFilter Then
                             If gTask.FromDate <> "" And gTask.FromDate <> "0001-01-01T00:00:00" Then gXmlBuilder.CreateElement("FromModifiedDate", gTask.FromDate)
                             If gTask.ToDate <> "" And gTask.ToDate <> "0001-01-01T00:00:00" Then gXmlBuilder.CreateElement("ToModifiedDate", gTask.ToDate)
                         End If
@@ -511,13 +511,13 @@ Partial Public Module Module_SDKCore
             gXmlBuilder.OpenAggregateOnly(_tableName & "QueryRq", "", "", "")
 
             If gTable.IsTxn Then
-                If gTask.DateMacro <> 1 Then
-                    If gTable.TableNameEnumValue = 69 Then
+                If gTask.DateMacro <> qbDateMacro.qbDateMacroAll Then
+                    If gTable.TableNameEnumValue = qbTableName.Transaction Then
                         txnType = "Transaction"
                     Else
                         txnType = "Txn"
                     End If
-                    If gTask.DateMacro = 0 Then
+                    If gTask.DateMacro = qbDateMacro.NoDateFilter Then
                         gXmlBuilder.AddDateFilter(txnType, gTask.FromDate, gTask.ToDate, 0)
                     Else
                         gXmlBuilder.AddDateFilter(txnType, "", "", gTask.DateMacro)
@@ -543,7 +543,7 @@ Partial Public Module Module_SDKCore
                     ' no modified-date bounds for ListDel.
                     gXmlBuilder.CreateElement("ActiveStatus", "All")
 
-                    If gTask.DateMacro = 0 And gTable.TableNameEnumValue <> qbTableName.qbListDel Then
+                    If gTask.DateMacro = qbDateMacro.NoDateFilter And gTable.TableNameEnumValue <> qbTableName.qbListDel Then
                         If gTask.FromDate <> "" And gTask.FromDate <> "0001-01-01T00:00:00" Then gXmlBuilder.CreateElement("FromModifiedDate", gTask.FromDate)
                         If gTask.ToDate <> "" And gTask.ToDate <> "0001-01-01T00:00:00" Then gXmlBuilder.CreateElement("ToModifiedDate", gTask.ToDate)
                     End If

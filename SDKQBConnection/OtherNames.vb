@@ -24,7 +24,7 @@ Public Class OtherNames
   Private mRefreshing As Boolean = False
   Public Const TableNameDB As String = "othername"
 
-  Public Const EnumTableName As qbTableName = 21
+  Public Const EnumTableName As qbTableName = qbTableName.OtherName
   Public Const InsertAllows As Boolean = True
   Public Const UpdateAllows As Boolean = True
   Public Const DeleteAllows As Boolean = True

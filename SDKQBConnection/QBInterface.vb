@@ -1800,7 +1800,7 @@ Public Class QBInterface
 
             ' A RunTaskEvery of 0 means the task does not repeat, and NextRun keeps its previous
             ' value.
-            If gTask.RunTaskEvery <> 0 Then
+            If gTask.RunTaskEvery <> RunTaskEvery.NoRecurringSchedule Then
                 ' we are setting this here to refresh the next run time for the Run Next Run Time control
                 gTask.CalculateNextTimeRun()
                 gTaskStatus.NextRun = gTask.NextRunDateTime

@@ -654,7 +654,7 @@ Partial Public Class Report
                 If AllowsReportAccountFilter = True Then
                     ' A type filter takes precedence: when AccountTypeFilter is set, the FullName
                     ' list is ignored. Only one form of the filter is ever sent.
-                    If ReportFilters.AccountTypeFilter <> 0 Then
+                    If ReportFilters.AccountTypeFilter <> qbAccountTypeFilter.qbNone Then
                         .OpenAggregateOnly("ReportAccountFilter")
                         .CreateElement("AccountTypeFilter", gEnum.GetQBEnumByEnumType(EnumType.qbAccountTypeFilter).GetEnumXMLtagByCode(ReportFilters.AccountTypeFilter))
                         .EndAggregate("ReportAccountFilter")
@@ -672,7 +672,7 @@ Partial Public Class Report
                 If AllowsReportEntityFilter = True Then
                     ' Same precedence as the account filter: the type filter wins over the
                     ' FullName list.
-                    If ReportFilters.EntityTypeFilter <> 0 Then
+                    If ReportFilters.EntityTypeFilter <> qbEntityTypeFilter.qbNone Then
                         .OpenAggregateOnly("ReportEntityFilter")
                         .CreateElement("EntityTypeFilter", gEnum.GetQBEnumByEnumType(EnumType.qbEntityTypeFilter).GetEnumXMLtagByCode(ReportFilters.EntityTypeFilter))
                         .EndAggregate("ReportEntityFilter")
@@ -728,7 +728,7 @@ Partial Public Class Report
                     .CreateElement("ReportDetailLevelFilter", gEnum.GetQBEnumByEnumType(EnumType.qbReportDetailLevelFilter).GetEnumXMLtagByCode(ReportFilters.ReportDetailLevelFilter))
                 End If
                 If AllowsReportPostingStatusFilter = True Then
-                    If ReportFilters.ReportPostingStatusFilter <> 0 Then
+                    If ReportFilters.ReportPostingStatusFilter <> qbReportPostingStatusFilter.qbNoPostingCriterion Then
                         .CreateElement("ReportPostingStatusFilter", gEnum.GetQBEnumByEnumType(EnumType.qbReportPostingStatusFilter).GetEnumXMLtagByCode(ReportFilters.ReportPostingStatusFilter))
                     End If
                 End If
@@ -739,7 +739,7 @@ Partial Public Class Report
                     Next
                 End If
                 If AllowsIncludeAccounts = True Then
-                    If ReportFilters.IncludeAccounts <> 0 Then
+                    If ReportFilters.IncludeAccounts <> qbIncludeAccounts.qbNone Then
                         .CreateElement("IncludeAccounts", gEnum.GetQBEnumByEnumType(EnumType.qbIncludeAccounts).GetEnumXMLtagByCode(ReportFilters.IncludeAccounts))
                     End If
                 End If
@@ -776,27 +776,27 @@ Partial Public Class Report
                     .CreateElement("FiscalYear", ReportFilters.FiscalYear)
                 End If
                 If AllowsBudgetCriterion = True Then
-                    If ReportFilters.BudgetCriterion <> 0 Then
+                    If ReportFilters.BudgetCriterion <> qbBudgetCriterion.qbNone Then
                         .CreateElement("BudgetCriterion", gEnum.GetQBEnumByEnumType(EnumType.qbBudgetCriterion).GetEnumXMLtagByCode(ReportFilters.BudgetCriterion))
                     End If
                 End If
                 If AllowsSummarizeBudgetColumnsBy = True Then
-                    If ReportFilters.SummarizeBudgetColumnsBy <> 0 Then
+                    If ReportFilters.SummarizeBudgetColumnsBy <> qbSummarizeBudgetColumnsBy.qbNone Then
                         .CreateElement("SummarizeBudgetColumnsBy", gEnum.GetQBEnumByEnumType(EnumType.qbSummarizeBudgetColumnsBy).GetEnumXMLtagByCode(ReportFilters.SummarizeBudgetColumnsBy))
                     End If
                 End If
                 If AllowsSummarizeBudgetRowsBy = True Then
-                    If ReportFilters.SummarizeBudgetRowsBy <> 0 Then
+                    If ReportFilters.SummarizeBudgetRowsBy <> qbSummarizeBudgetRowsBy.qbNone Then
                         .CreateElement("SummarizeBudgetRowsBy", gEnum.GetQBEnumByEnumType(EnumType.qbSummarizeBudgetRowsBy).GetEnumXMLtagByCode(ReportFilters.SummarizeBudgetRowsBy))
                     End If
                 End If
                 If AllowsSummarizeRowsBy = True Then
-                    If ReportFilters.SummarizeRowsBy <> 0 Then
+                    If ReportFilters.SummarizeRowsBy <> qbSummarizeColumnsRowsBy.qbNone Then
                         .CreateElement("SummarizeRowsBy", gEnum.GetQBEnumByEnumType(EnumType.qbSummarizeColumnsRowsBy).GetEnumXMLtagByCode(ReportFilters.SummarizeRowsBy))
                     End If
                 End If
                 If AllowsSummarizeColumnsBy = True Then
-                    If ReportFilters.SummarizeColumnsBy <> 0 Then
+                    If ReportFilters.SummarizeColumnsBy <> qbSummarizeColumnsRowsBy.qbNone Then
                         .CreateElement("SummarizeColumnsBy", gEnum.GetQBEnumByEnumType(EnumType.qbSummarizeColumnsRowsBy).GetEnumXMLtagByCode(ReportFilters.SummarizeColumnsBy))
                     End If
                 End If
@@ -806,17 +806,17 @@ Partial Public Class Report
                     End If
                 End If
                 If AllowsReportCalendar = True Then
-                    If ReportFilters.ReportCalendar <> 0 Then
+                    If ReportFilters.ReportCalendar <> qbReportCalendar.qbUndefined Then
                         .CreateElement("ReportCalendar", gEnum.GetQBEnumByEnumType(EnumType.qbReportCalendar).GetEnumXMLtagByCode(ReportFilters.ReportCalendar))
                     End If
                 End If
                 If AllowsReturnRows = True Then
-                    If ReportFilters.ReturnRows <> 0 Then
+                    If ReportFilters.ReturnRows <> qbReturnColumnsRows.qbAll Then
                         .CreateElement("ReturnRows", gEnum.GetQBEnumByEnumType(EnumType.qbReturnColumnsRows).GetEnumXMLtagByCode(ReportFilters.ReturnRows))
                     End If
                 End If
                 If AllowsReturnColumns = True Then
-                    If ReportFilters.ReturnColumns <> 0 Then
+                    If ReportFilters.ReturnColumns <> qbReturnColumnsRows.qbAll Then
                         .CreateElement("ReturnColumns", gEnum.GetQBEnumByEnumType(EnumType.qbReturnColumnsRows).GetEnumXMLtagByCode(ReportFilters.ReturnColumns))
                     End If
                 End If

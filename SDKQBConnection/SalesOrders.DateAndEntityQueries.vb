@@ -60,7 +60,7 @@ Partial Public Class SalesOrders
                 If IncludeLineItems = True Then .CreateElement("IncludeLineItems", "1")
                 If IncludeLinkedTxns = True Then .CreateElement("IncludeLinkedTxns", "1")
 
-                If PaidStatus <> 1 Then
+                If PaidStatus <> qbPaidStatus.All Then
                     .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 End If
                 .EndAggregate(TableNameQB & "QueryRq")
@@ -156,7 +156,7 @@ Partial Public Class SalesOrders
                 If IncludeLineItems = True Then .CreateElement("IncludeLineItems", "1")
                 If IncludeLinkedTxns = True Then .CreateElement("IncludeLinkedTxns", "1")
 
-                If PaidStatus <> 1 Then
+                If PaidStatus <> qbPaidStatus.All Then
                     .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 End If
                 .EndAggregate(TableNameQB & "QueryRq")
@@ -235,7 +235,7 @@ Partial Public Class SalesOrders
                 If IncludeLineItems = True Then .CreateElement("IncludeLineItems", "1")
                 If IncludeLinkedTxns = True Then .CreateElement("IncludeLinkedTxns", "1")
 
-                If PaidStatus <> 1 Then
+                If PaidStatus <> qbPaidStatus.All Then
                     .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 End If
                 .EndAggregate(TableNameQB & "QueryRq")
@@ -328,7 +328,7 @@ Partial Public Class SalesOrders
                 If IncludeLineItems = True Then .CreateElement("IncludeLineItems", "1")
                 If IncludeLinkedTxns = True Then .CreateElement("IncludeLinkedTxns", "1")
 
-                If PaidStatus <> 1 Then
+                If PaidStatus <> qbPaidStatus.All Then
                     .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 End If
 
@@ -420,7 +420,7 @@ Partial Public Class SalesOrders
                 If IncludeLineItems = True Then .CreateElement("IncludeLineItems", "1")
                 If IncludeLinkedTxns = True Then .CreateElement("IncludeLinkedTxns", "1")
 
-                If PaidStatus <> 1 Then
+                If PaidStatus <> qbPaidStatus.All Then
                     .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 End If
 

@@ -183,7 +183,7 @@ Public Class Tasks
                     weeklyRun, daysOfTheWeek, nextRunDateTime, startRunDateTime As XmlElement
                     ' Schedule fields are written only for tasks with a nonzero RunTaskEvery. On
                     ' load they keep the Task defaults when absent.
-                    If item.RunTaskEvery <> 0 Then
+                    If item.RunTaskEvery <> Enumerations.RunTaskEvery.NoRecurringSchedule Then
                         startDate = configDoc.CreateElement("StartDate")
                         startDate.InnerText = item.StartDate
                         startTime = configDoc.CreateElement("StartTime")
@@ -257,7 +257,7 @@ Public Class Tasks
                     newNode.AppendChild(filterSet)
                     ' These elements exist only when RunTaskEvery is nonzero, which is the same
                     ' test as above. Appending them otherwise would pass Nothing.
-                    If item.RunTaskEvery <> 0 Then
+                    If item.RunTaskEvery <> Enumerations.RunTaskEvery.NoRecurringSchedule Then
                         newNode.AppendChild(startDate)
                         newNode.AppendChild(startRunDateTime)
                         newNode.AppendChild(nextRunDateTime)

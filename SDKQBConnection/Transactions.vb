@@ -134,7 +134,7 @@ Partial Public Class Transactions
     ''' </summary>
     '''Optional TransactionPaidStatus filter
     ''' <param name="errorMsg"></param>
-    Function GetAllTransaction(Optional ByVal TransactionPaidStatus As qbTransactionPaidStatus = 1,
+    Function GetAllTransaction(Optional ByVal TransactionPaidStatus As qbTransactionPaidStatus = qbTransactionPaidStatus.All,
                                 Optional ByVal MaxReturned As Integer = 0,
                              Optional ByRef errorMsg As String = "") As List(Of Transaction)
 
@@ -330,7 +330,7 @@ Partial Public Class Transactions
     ''' <param name="errorMsg"></param>
     Function GetTransactionByRefNumbers(ByVal RefNumber As String, Optional ByVal RefNumbers As List(Of String) = Nothing,
                                          Optional ByVal RefNumberCaseSensitive As Boolean = False,
-                                         Optional ByVal TransactionPaidStatus As qbTransactionPaidStatus = 1,
+                                         Optional ByVal TransactionPaidStatus As qbTransactionPaidStatus = qbTransactionPaidStatus.All,
                                          Optional ByVal MaxReturned As Integer = 0,
                                          Optional ByRef errorMsg As String = "") As List(Of Transaction)
 

@@ -9,7 +9,7 @@ Partial Public Class Vendors
     ''' </summary>
     Public Function GetVendorByClassListIDWithChildren(ByVal ListIDWithChildren As String,
                               Optional MaxReturned As Integer = 0,
-                              Optional ByVal BalanceFilter As qbOperator = 0,
+                              Optional ByVal BalanceFilter As qbOperator = qbOperator.None,
                               Optional ByVal Balance As String = "",
                               Optional ByRef errorMsg As String = "") As List(Of Vendor)
         Try
@@ -42,7 +42,7 @@ Partial Public Class Vendors
                 .EndAggregate("ClassFilter")
                 ' The balance filter is sent only when both an operator and an amount are given.
                 ' Either one alone is silently ignored.
-                If BalanceFilter <> 0 And Balance <> "" Then
+                If BalanceFilter <> qbOperator.None And Balance <> "" Then
                     .OpenAggregateOnly("TotalBalanceFilter", "", "", "")
                     .CreateElement("Operator", gEnum.GetQBEnumByEnumType(EnumType.qbOperator).GetEnumXMLtagByCode(BalanceFilter))
                     ' Decimal.Parse uses the current culture. Text that doesn't parse throws, is
@@ -101,7 +101,7 @@ Partial Public Class Vendors
     ''' </summary>
     Public Function GetVendorByClassFullNameWithChildren(ByVal FullNameWithChildren As String,
                                   Optional MaxReturned As Integer = 0,
-                                  Optional ByVal BalanceFilter As qbOperator = 0,
+                                  Optional ByVal BalanceFilter As qbOperator = qbOperator.None,
                                   Optional ByVal Balance As String = "",
                                   Optional ByRef errorMsg As String = "") As List(Of Vendor)
         Try
@@ -126,7 +126,7 @@ Partial Public Class Vendors
                 .OpenAggregateOnly("ClassFilter", "", "", "")
                 .CreateElement("FullNameWithChildren", FullNameWithChildren)
                 .EndAggregate("ClassFilter")
-                If BalanceFilter <> 0 And Balance <> "" Then
+                If BalanceFilter <> qbOperator.None And Balance <> "" Then
                     .OpenAggregateOnly("TotalBalanceFilter", "", "", "")
                     .CreateElement("Operator", gEnum.GetQBEnumByEnumType(EnumType.qbOperator).GetEnumXMLtagByCode(BalanceFilter))
                     .CreateElement("Amount", .QBFormatDecimal(Decimal.Parse(Balance)))

@@ -76,7 +76,7 @@ Partial Public Class Vendors
     ''' Every failure path returns a new empty list, so only errorMsg or ErrorEvent tells a failure
     ''' apart from no matches. On success the returned list is the vendorList field itself.
     ''' </summary>
-    Public Function GetAllVendor(Optional ByVal ActiveStatus As Enumerations.qbActiveStatus = Enumerations.qbActiveStatus.All, Optional ByVal MaxReturned As Integer = 0, Optional ByVal BalanceFilter As Enumerations.qbOperator = 0, Optional ByVal Balance As String = "", Optional ByRef errorMsg As String = "") As List(Of Vendor)
+    Public Function GetAllVendor(Optional ByVal ActiveStatus As Enumerations.qbActiveStatus = Enumerations.qbActiveStatus.All, Optional ByVal MaxReturned As Integer = 0, Optional ByVal BalanceFilter As Enumerations.qbOperator = Enumerations.qbOperator.None, Optional ByVal Balance As String = "", Optional ByRef errorMsg As String = "") As List(Of Vendor)
         Try
             If gConnected = False Then
                 errorMsg = "No QuickBooks connection was found"

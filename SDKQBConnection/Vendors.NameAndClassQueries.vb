@@ -311,7 +311,7 @@ Partial Public Class Vendors
                 ' The balance filter is written only when both an operator and an amount are
                 ' given. BalanceFilter defaults to Nothing, which is 0 for the enum, so by default
                 ' no TotalBalanceFilter is sent.
-                If BalanceFilter <> 0 And Balance <> "" Then
+                If BalanceFilter <> qbOperator.None And Balance <> "" Then
                     .OpenAggregateOnly("TotalBalanceFilter", "", "", "")
                     .CreateElement("Operator", gEnum.GetQBEnumByEnumType(EnumType.qbOperator).GetEnumXMLtagByCode(CInt(BalanceFilter)))
                     ' Balance goes through Decimal.Parse, so text that does not parse throws here;
@@ -409,7 +409,7 @@ Partial Public Class Vendors
                     .CreateElement("FullName", Account)
                 Next Account
                 .EndAggregate("ClassFilter")
-                If BalanceFilter <> 0 And Balance <> "" Then
+                If BalanceFilter <> qbOperator.None And Balance <> "" Then
                     .OpenAggregateOnly("TotalBalanceFilter", "", "", "")
                     .CreateElement("Operator", gEnum.GetQBEnumByEnumType(EnumType.qbOperator).GetEnumXMLtagByCode(CInt(BalanceFilter)))
                     .CreateElement("Amount", .QBFormatDecimal(Decimal.Parse(Balance)))
