@@ -4,7 +4,7 @@ Partial Public Class SalesOrders
 #Region "Constants"
 
 #End Region
-#Region "8.Modifying records"
+#Region "Modifying records"
     Private Sub ModRecords(_tempSalesOrder As SalesOrder, _requestID As Integer)
         Try
 
@@ -184,7 +184,7 @@ Partial Public Class SalesOrders
         End Try
     End Sub
 #End Region
-#Region "9.Populate SalesOrder to database"
+#Region "Populate SalesOrder to database"
     Private Sub SendResponseToDatabase(_salesOrderList As List(Of SalesOrder))
         Try
             ' Any database type not listed here is skipped without a log entry.
