@@ -106,26 +106,16 @@ Partial Public Module Module_SDKCore
         Try
             Select Case gDatabaseSchema.DbType
                 Case DatabaseType.Access
-                    Dim rows As OleDb.OleDbDataReader
-                    rows = GetDataRecordsDataExtRetTableAccess(_tableNameDB, _PARENT_IDKEY)
-                    Return rows
+                    Return GetDataRecordsDataExtRetTableAccess(_tableNameDB, _PARENT_IDKEY)
                 ' SQL Server and Azure take the same SqlClient path.
                 Case DatabaseType.SQLServer
-                    Dim rows As SqlClient.SqlDataReader
-                    rows = GetDataRecordsDataExtRetTableSql(_tableNameDB, _PARENT_IDKEY)
-                    Return rows
+                    Return GetDataRecordsDataExtRetTableSql(_tableNameDB, _PARENT_IDKEY)
                 Case DatabaseType.Azure
-                    Dim rows As SqlClient.SqlDataReader
-                    rows = GetDataRecordsDataExtRetTableSql(_tableNameDB, _PARENT_IDKEY)
-                    Return rows
+                    Return GetDataRecordsDataExtRetTableSql(_tableNameDB, _PARENT_IDKEY)
                 Case DatabaseType.MySQL
-                    Dim rows As MySql.Data.MySqlClient.MySqlDataReader
-                    rows = GetDataRecordsDataExtRetTableMySql(_tableNameDB, _PARENT_IDKEY)
-                    Return rows
+                    Return GetDataRecordsDataExtRetTableMySql(_tableNameDB, _PARENT_IDKEY)
                 Case DatabaseType.Oracle
-                    Dim rows As Oracle.ManagedDataAccess.Client.OracleDataReader
-                    rows = GetDataRecordsDataExtRetTableOracle(_tableNameDB, _PARENT_IDKEY)
-                    Return rows
+                    Return GetDataRecordsDataExtRetTableOracle(_tableNameDB, _PARENT_IDKEY)
             End Select
             ' A DbType not listed above gives Nothing, the same as a failure.
             Return Nothing
@@ -248,25 +238,15 @@ Partial Public Module Module_SDKCore
         Try
             Select Case gDatabaseSchema.DbType
                 Case DatabaseType.Access
-                    Dim rows As OleDb.OleDbDataReader
-                    rows = GetDataRecordsByTableGroupPARENTNameAccess(_tableNameDB, _GroupPARENT_IDKEY)
-                    Return rows
+                    Return GetDataRecordsByTableGroupPARENTNameAccess(_tableNameDB, _GroupPARENT_IDKEY)
                 Case DatabaseType.SQLServer
-                    Dim rows As SqlClient.SqlDataReader
-                    rows = GetDataRecordsByTableGroupPARENTNameSql(_tableNameDB, _GroupPARENT_IDKEY)
-                    Return rows
+                    Return GetDataRecordsByTableGroupPARENTNameSql(_tableNameDB, _GroupPARENT_IDKEY)
                 Case DatabaseType.Azure
-                    Dim rows As SqlClient.SqlDataReader
-                    rows = GetDataRecordsByTableGroupPARENTNameSql(_tableNameDB, _GroupPARENT_IDKEY)
-                    Return rows
+                    Return GetDataRecordsByTableGroupPARENTNameSql(_tableNameDB, _GroupPARENT_IDKEY)
                 Case DatabaseType.MySQL
-                    Dim rows As MySql.Data.MySqlClient.MySqlDataReader
-                    rows = GetDataRecordsByTableGroupPARENTNameMySql(_tableNameDB, _GroupPARENT_IDKEY)
-                    Return rows
+                    Return GetDataRecordsByTableGroupPARENTNameMySql(_tableNameDB, _GroupPARENT_IDKEY)
                 Case DatabaseType.Oracle
-                    Dim rows As Oracle.ManagedDataAccess.Client.OracleDataReader
-                    rows = GetDataRecordsByTableGroupPARENTNameOracle(_tableNameDB, _GroupPARENT_IDKEY)
-                    Return rows
+                    Return GetDataRecordsByTableGroupPARENTNameOracle(_tableNameDB, _GroupPARENT_IDKEY)
             End Select
             Return Nothing
         Catch ex As Exception
