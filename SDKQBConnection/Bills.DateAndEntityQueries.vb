@@ -64,18 +64,18 @@ Partial Public Class Bills
                 .CreateElement("ToModifiedDate", .QBFormatDate(ToModifiedDate.ToString))
                 .EndAggregate("ModifiedDateRangeFilter")
 
+                ' All is expressed by leaving PaidStatus out. Any other value is sent as its qbXML
+                ' tag, looked up through the shared enum table.
+                If PaidStatus <> qbPaidStatus.All Then
+                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
+                End If
+
                 If IncludeLineItems Then
                     .CreateElement("IncludeLineItems", "1")
                 End If
 
                 If IncludeLinkedTxns Then
                     .CreateElement("IncludeLinkedTxns", "1")
-                End If
-
-                ' All is expressed by leaving PaidStatus out. Any other value is sent as its qbXML
-                ' tag, looked up through the shared enum table.
-                If PaidStatus <> qbPaidStatus.All Then
-                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 End If
 
                 ' The query aggregate is closed before sending, so every element above ends up
@@ -185,16 +185,16 @@ Partial Public Class Bills
                 .CreateElement("ToTxnDate", .QBFormatDate(ToTxnDate.ToString))
                 .EndAggregate("TxnDateRangeFilter")
 
+                If PaidStatus <> qbPaidStatus.All Then
+                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
+                End If
+
                 If IncludeLineItems Then
                     .CreateElement("IncludeLineItems", "1")
                 End If
 
                 If IncludeLinkedTxns Then
                     .CreateElement("IncludeLinkedTxns", "1")
-                End If
-
-                If PaidStatus <> qbPaidStatus.All Then
-                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 End If
 
                 .EndAggregate("BillQueryRq")
@@ -279,16 +279,16 @@ Partial Public Class Bills
                 .EndAggregate("TxnDateRangeFilter")
 
 
+                If PaidStatus <> qbPaidStatus.All Then
+                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
+                End If
+
                 If IncludeLineItems Then
                     .CreateElement("IncludeLineItems", "1")
                 End If
 
                 If IncludeLinkedTxns Then
                     .CreateElement("IncludeLinkedTxns", "1")
-                End If
-
-                If PaidStatus <> qbPaidStatus.All Then
-                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 End If
 
                 .EndAggregate("BillQueryRq")
@@ -377,16 +377,16 @@ Partial Public Class Bills
                 Next
                 .EndAggregate("EntityFilter")
 
+                If PaidStatus <> qbPaidStatus.All Then
+                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
+                End If
+
                 If IncludeLineItems Then
                     .CreateElement("IncludeLineItems", "1")
                 End If
 
                 If IncludeLinkedTxns Then
                     .CreateElement("IncludeLinkedTxns", "1")
-                End If
-
-                If PaidStatus <> qbPaidStatus.All Then
-                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 End If
 
                 .EndAggregate("BillQueryRq")
@@ -483,16 +483,16 @@ Partial Public Class Bills
                 Next
                 .EndAggregate("EntityFilter")
 
+                If PaidStatus <> qbPaidStatus.All Then
+                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
+                End If
+
                 If IncludeLineItems Then
                     .CreateElement("IncludeLineItems", "1")
                 End If
 
                 If IncludeLinkedTxns Then
                     .CreateElement("IncludeLinkedTxns", "1")
-                End If
-
-                If PaidStatus <> qbPaidStatus.All Then
-                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 End If
 
                 .EndAggregate("BillQueryRq")

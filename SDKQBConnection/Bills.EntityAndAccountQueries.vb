@@ -45,7 +45,7 @@ Partial Public Class Bills
             With gXmlBuilder
                 .NewClear()
                 ' Elements must be added in the order qbXML defines for BillQueryRq: MaxReturned,
-                ' then the filter, then the include flags, then PaidStatus. Moving one of them
+                ' then the filter, then PaidStatus, then the include flags. Moving one of them
                 ' makes QuickBooks reject the request.
                 .OpenAggregateOnly("BillQueryRq", "", "", "")
                 ' Zero or a negative value leaves MaxReturned out, so the number of bills is not
@@ -54,11 +54,11 @@ Partial Public Class Bills
                 .OpenAggregateOnly("EntityFilter", "", "", "")
                 .CreateElement("ListIDWithChildren", ListIDWithChildren)
                 .EndAggregate("EntityFilter")
-                If IncludeLineItems Then .CreateElement("IncludeLineItems", "1")
-                If IncludeLinkedTxns Then .CreateElement("IncludeLinkedTxns", "1")
                 ' All leaves the element out, which returns paid and unpaid bills alike.
                 ' Any other value is sent as the XML tag looked up for its code.
                 If PaidStatus <> qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
+                If IncludeLineItems Then .CreateElement("IncludeLineItems", "1")
+                If IncludeLinkedTxns Then .CreateElement("IncludeLinkedTxns", "1")
                 .EndAggregate("BillQueryRq")
                 gResponse = .NewSendRequest()
             End With
@@ -149,9 +149,9 @@ Partial Public Class Bills
                 .OpenAggregateOnly("EntityFilter", "", "", "")
                 .CreateElement("FullNameWithChildren", FullNameWithChildren)
                 .EndAggregate("EntityFilter")
+                If PaidStatus <> qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 If IncludeLineItems Then .CreateElement("IncludeLineItems", "1")
                 If IncludeLinkedTxns Then .CreateElement("IncludeLinkedTxns", "1")
-                If PaidStatus <> qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 .EndAggregate("BillQueryRq")
                 gResponse = .NewSendRequest()
             End With
@@ -242,9 +242,9 @@ Partial Public Class Bills
                     .CreateElement("ListID", ID)
                 Next
                 .EndAggregate("AccountFilter")
+                If PaidStatus <> qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 If IncludeLineItems Then .CreateElement("IncludeLineItems", "1")
                 If IncludeLinkedTxns Then .CreateElement("IncludeLinkedTxns", "1")
-                If PaidStatus <> qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 .EndAggregate("BillQueryRq")
                 gResponse = .NewSendRequest()
             End With
@@ -333,9 +333,9 @@ Partial Public Class Bills
                     .CreateElement("FullName", fName)
                 Next
                 .EndAggregate("AccountFilter")
+                If PaidStatus <> qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 If IncludeLineItems Then .CreateElement("IncludeLineItems", "1")
                 If IncludeLinkedTxns Then .CreateElement("IncludeLinkedTxns", "1")
-                If PaidStatus <> qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 .EndAggregate("BillQueryRq")
                 gResponse = .NewSendRequest()
             End With
@@ -414,9 +414,9 @@ Partial Public Class Bills
                 .OpenAggregateOnly("AccountFilter", "", "", "")
                 .CreateElement("ListIDWithChildren", ListIDWithChildren)
                 .EndAggregate("AccountFilter")
+                If PaidStatus <> qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 If IncludeLineItems Then .CreateElement("IncludeLineItems", "1")
                 If IncludeLinkedTxns Then .CreateElement("IncludeLinkedTxns", "1")
-                If PaidStatus <> qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 .EndAggregate("BillQueryRq")
                 gResponse = .NewSendRequest()
             End With

@@ -42,12 +42,12 @@ Partial Public Class Bills
                 .CreateElement("FullNameWithChildren", FullNameWithChildren)
 
                 .EndAggregate("AccountFilter")
-                If IncludeLineItems Then .CreateElement("IncludeLineItems", "1")
-                If IncludeLinkedTxns Then .CreateElement("IncludeLinkedTxns", "1")
-
                 ' All sends no element, which leaves paid and unpaid bills both in the
                 ' result.
                 If Not PaidStatus = qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
+                If IncludeLineItems Then .CreateElement("IncludeLineItems", "1")
+                If IncludeLinkedTxns Then .CreateElement("IncludeLinkedTxns", "1")
+
 
                 .EndAggregate("BillQueryRq")
                 gResponse = .NewSendRequest
@@ -130,9 +130,9 @@ Partial Public Class Bills
 
                 .EndAggregate("RefNumberFilter")
 
+                If Not PaidStatus = qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 If IncludeLineItems Then .CreateElement("IncludeLineItems", "1")
                 If IncludeLinkedTxns Then .CreateElement("IncludeLinkedTxns", "1")
-                If Not PaidStatus = qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
 
                 .EndAggregate("BillQueryRq")
                 gResponse = .NewSendRequest
@@ -213,9 +213,9 @@ Partial Public Class Bills
 
                 .EndAggregate("RefNumberRangeFilter")
 
+                If Not PaidStatus = qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 If IncludeLineItems Then .CreateElement("IncludeLineItems", "1")
                 If IncludeLinkedTxns Then .CreateElement("IncludeLinkedTxns", "1")
-                If Not PaidStatus = qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
 
                 .EndAggregate("BillQueryRq")
                 gResponse = .NewSendRequest

@@ -157,18 +157,18 @@ Partial Public Class Bills
             With gXmlBuilder
                 .NewClear()
 
-                ' qbXML validates child elements in schema order, so filters come first, then
-                ' MaxReturned, then the Include flags and PaidStatus.
+                ' qbXML validates child elements in schema order, so MaxReturned comes first, then
+                ' PaidStatus, then the Include flags.
                 .OpenAggregateOnly("BillQueryRq", "", "", "")
                 ' Zero or a negative value writes no MaxReturned element, leaving the result
                 ' unlimited.
                 If MaxReturned > 0 Then .CreateElement("MaxReturned", MaxReturned)
 
-                If IncludeLineItems Then .CreateElement("IncludeLineItems", "1")
-                If IncludeLinkedTxns Then .CreateElement("IncludeLinkedTxns", "1")
                 ' qbPaidStatus.All writes no element. Any other value is translated to its qbXML
                 ' tag through the shared enum table.
                 If PaidStatus <> qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
+                If IncludeLineItems Then .CreateElement("IncludeLineItems", "1")
+                If IncludeLinkedTxns Then .CreateElement("IncludeLinkedTxns", "1")
 
                 .EndAggregate("BillQueryRq")
 
@@ -355,11 +355,11 @@ Partial Public Class Bills
                 Next
                 If MaxReturned > 0 Then .CreateElement("MaxReturned", MaxReturned)
 
-                If IncludeLineItems Then .CreateElement("IncludeLineItems", "1")
-                If IncludeLinkedTxns Then .CreateElement("IncludeLinkedTxns", "1")
-                ' PaidStatus is written after the Include flags, matching the order used in
+                ' PaidStatus is written before the Include flags, matching the order used in
                 ' GetAllBill.
                 If PaidStatus <> qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
+                If IncludeLineItems Then .CreateElement("IncludeLineItems", "1")
+                If IncludeLinkedTxns Then .CreateElement("IncludeLinkedTxns", "1")
 
                 .EndAggregate("BillQueryRq")
 

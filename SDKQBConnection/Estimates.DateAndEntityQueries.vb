@@ -65,18 +65,18 @@ Partial Public Class Estimates
                 .CreateElement("ToModifiedDate", .QBFormatDate(ToModifiedDate.ToString))
                 .EndAggregate("ModifiedDateRangeFilter")
 
+                ' All writes no PaidStatus element. Any other value is turned into its XML tag
+                ' through the gEnum lookup.
+                If PaidStatus <> qbPaidStatus.All Then
+                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
+                End If
+
                 If IncludeLineItems = True Then
                     .CreateElement("IncludeLineItems", "1")
                 End If
 
                 If IncludeLinkedTxns = True Then
                     .CreateElement("IncludeLinkedTxns", "1")
-                End If
-
-                ' All writes no PaidStatus element. Any other value is turned into its XML tag
-                ' through the gEnum lookup.
-                If PaidStatus <> qbPaidStatus.All Then
-                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 End If
 
                 .EndAggregate("EstimateQueryRq")
@@ -180,16 +180,16 @@ Partial Public Class Estimates
                 .CreateElement("ToTxnDate", .QBFormatDate(ToTxnDate.ToString))
                 .EndAggregate("TxnDateRangeFilter")
 
+                If PaidStatus <> qbPaidStatus.All Then
+                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
+                End If
+
                 If IncludeLineItems = True Then
                     .CreateElement("IncludeLineItems", "1")
                 End If
 
                 If IncludeLinkedTxns = True Then
                     .CreateElement("IncludeLinkedTxns", "1")
-                End If
-
-                If PaidStatus <> qbPaidStatus.All Then
-                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 End If
 
                 .EndAggregate("EstimateQueryRq")
@@ -282,16 +282,16 @@ Partial Public Class Estimates
                 .CreateElement("DateMacro", gEnum.GetQBEnumByEnumType(EnumType.qbDateMacro).GetEnumXMLtagByCode(DateMacro))
                 .EndAggregate("TxnDateRangeFilter")
 
+                If PaidStatus <> qbPaidStatus.All Then
+                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
+                End If
+
                 If IncludeLineItems = True Then
                     .CreateElement("IncludeLineItems", "1")
                 End If
 
                 If IncludeLinkedTxns = True Then
                     .CreateElement("IncludeLinkedTxns", "1")
-                End If
-
-                If PaidStatus <> qbPaidStatus.All Then
-                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 End If
 
                 .EndAggregate("EstimateQueryRq")
@@ -393,16 +393,16 @@ Partial Public Class Estimates
                 Next
                 .EndAggregate("EntityFilter")
 
+                If PaidStatus <> qbPaidStatus.All Then
+                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
+                End If
+
                 If IncludeLineItems = True Then
                     .CreateElement("IncludeLineItems", "1")
                 End If
 
                 If IncludeLinkedTxns = True Then
                     .CreateElement("IncludeLinkedTxns", "1")
-                End If
-
-                If PaidStatus <> qbPaidStatus.All Then
-                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 End If
 
                 .EndAggregate("EstimateQueryRq")
@@ -501,16 +501,16 @@ Partial Public Class Estimates
                 Next
                 .EndAggregate("EntityFilter")
 
+                If PaidStatus <> qbPaidStatus.All Then
+                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
+                End If
+
                 If IncludeLineItems = True Then
                     .CreateElement("IncludeLineItems", "1")
                 End If
 
                 If IncludeLinkedTxns = True Then
                     .CreateElement("IncludeLinkedTxns", "1")
-                End If
-
-                If PaidStatus <> qbPaidStatus.All Then
-                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 End If
 
                 .EndAggregate("EstimateQueryRq")

@@ -32,7 +32,7 @@ Partial Public Class Estimates
             With gXmlBuilder
                 .NewClear()
                 ' qbXML validates child element order against its schema, so MaxReturned, the
-                ' filter, IncludeLineItems, IncludeLinkedTxns and PaidStatus must stay in this
+                ' filter, PaidStatus, IncludeLineItems and IncludeLinkedTxns must stay in this
                 ' sequence.
                 .OpenAggregateOnly("EstimateQueryRq", "", "", "")
                 ' Zero or a negative value omits the element, so no limit is sent.
@@ -42,16 +42,16 @@ Partial Public Class Estimates
                 .OpenAggregateOnly("EntityFilter", "", "", "")
                 .CreateElement("ListIDWithChildren", ListIDWithChildren)
                 .EndAggregate("EntityFilter")
+                ' All is expressed by leaving PaidStatus out. Other values are sent as their qbXML
+                ' tag text.
+                If Not PaidStatus = qbPaidStatus.All Then
+                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
+                End If
                 If IncludeLineItems = True Then
                     .CreateElement("IncludeLineItems", "1")
                 End If
                 If IncludeLinkedTxns = True Then
                     .CreateElement("IncludeLinkedTxns", "1")
-                End If
-                ' All is expressed by leaving PaidStatus out. Other values are sent as their qbXML
-                ' tag text.
-                If Not PaidStatus = qbPaidStatus.All Then
-                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 End If
                 .EndAggregate("EstimateQueryRq")
                 gResponse = .NewSendRequest()
@@ -136,14 +136,14 @@ Partial Public Class Estimates
                 .OpenAggregateOnly("EntityFilter", "", "", "")
                 .CreateElement("FullNameWithChildren", FullNameWithChildren)
                 .EndAggregate("EntityFilter")
+                If Not PaidStatus = qbPaidStatus.All Then
+                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
+                End If
                 If IncludeLineItems = True Then
                     .CreateElement("IncludeLineItems", "1")
                 End If
                 If IncludeLinkedTxns = True Then
                     .CreateElement("IncludeLinkedTxns", "1")
-                End If
-                If Not PaidStatus = qbPaidStatus.All Then
-                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 End If
                 .EndAggregate("EstimateQueryRq")
                 gResponse = .NewSendRequest()
@@ -223,14 +223,14 @@ Partial Public Class Estimates
                     .CreateElement("ListID", id)
                 Next
                 .EndAggregate("AccountFilter")
+                If Not PaidStatus = qbPaidStatus.All Then
+                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
+                End If
                 If IncludeLineItems = True Then
                     .CreateElement("IncludeLineItems", "1")
                 End If
                 If IncludeLinkedTxns = True Then
                     .CreateElement("IncludeLinkedTxns", "1")
-                End If
-                If Not PaidStatus = qbPaidStatus.All Then
-                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 End If
                 .EndAggregate("EstimateQueryRq")
                 gResponse = .NewSendRequest()
@@ -306,14 +306,14 @@ Partial Public Class Estimates
                     .CreateElement("FullName", name)
                 Next
                 .EndAggregate("AccountFilter")
+                If Not PaidStatus = qbPaidStatus.All Then
+                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
+                End If
                 If IncludeLineItems = True Then
                     .CreateElement("IncludeLineItems", "1")
                 End If
                 If IncludeLinkedTxns = True Then
                     .CreateElement("IncludeLinkedTxns", "1")
-                End If
-                If Not PaidStatus = qbPaidStatus.All Then
-                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 End If
                 .EndAggregate("EstimateQueryRq")
                 gResponse = .NewSendRequest()
@@ -380,14 +380,14 @@ Partial Public Class Estimates
                 .OpenAggregateOnly("AccountFilter", "", "", "")
                 .CreateElement("ListIDWithChildren", ListIDWithChildren)
                 .EndAggregate("AccountFilter")
+                If Not PaidStatus = qbPaidStatus.All Then
+                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
+                End If
                 If IncludeLineItems = True Then
                     .CreateElement("IncludeLineItems", "1")
                 End If
                 If IncludeLinkedTxns = True Then
                     .CreateElement("IncludeLinkedTxns", "1")
-                End If
-                If Not PaidStatus = qbPaidStatus.All Then
-                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 End If
                 .EndAggregate("EstimateQueryRq")
                 gResponse = .NewSendRequest()

@@ -58,15 +58,6 @@ Partial Public Class Estimates
 
                 'group: AccountFilter
 
-                'Get line items
-                If IncludeLineItems = True Then
-                    .CreateElement("IncludeLineItems", "1")
-                End If
-
-                If IncludeLinkedTxns = True Then
-                    .CreateElement("IncludeLinkedTxns", "1")
-                End If
-
                 ' All sends no PaidStatus element; only the other values are mapped to their XML
                 ' tag and sent.
                 If PaidStatus <> qbPaidStatus.All Then
@@ -75,6 +66,15 @@ Partial Public Class Estimates
                     '?  "PaidOnly"
                     '?  "NotPaidOnly"
 
+                End If
+
+                'Get line items
+                If IncludeLineItems = True Then
+                    .CreateElement("IncludeLineItems", "1")
+                End If
+
+                If IncludeLinkedTxns = True Then
+                    .CreateElement("IncludeLinkedTxns", "1")
                 End If
 
                 .EndAggregate("EstimateQueryRq")
@@ -191,6 +191,14 @@ Partial Public Class Estimates
 
                 'group: RefNumberFilter
 
+                If PaidStatus <> qbPaidStatus.All Then
+                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
+                    '?  "All"
+                    '?  "PaidOnly"
+                    '?  "NotPaidOnly"
+
+                End If
+
                 'Get line items
                 If IncludeLineItems = True Then
                     .CreateElement("IncludeLineItems", "1")
@@ -198,14 +206,6 @@ Partial Public Class Estimates
 
                 If IncludeLinkedTxns = True Then
                     .CreateElement("IncludeLinkedTxns", "1")
-                End If
-
-                If PaidStatus <> qbPaidStatus.All Then
-                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
-                    '?  "All"
-                    '?  "PaidOnly"
-                    '?  "NotPaidOnly"
-
                 End If
 
                 .EndAggregate("EstimateQueryRq")
@@ -307,6 +307,14 @@ Partial Public Class Estimates
                 'group: RefNumberRangeFilter
 
 
+                If PaidStatus <> qbPaidStatus.All Then
+                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
+                    '?  "All"
+                    '?  "PaidOnly"
+                    '?  "NotPaidOnly"
+
+                End If
+
                 'Get line items
                 If IncludeLineItems = True Then
                     .CreateElement("IncludeLineItems", "1")
@@ -314,14 +322,6 @@ Partial Public Class Estimates
 
                 If IncludeLinkedTxns = True Then
                     .CreateElement("IncludeLinkedTxns", "1")
-                End If
-
-                If PaidStatus <> qbPaidStatus.All Then
-                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
-                    '?  "All"
-                    '?  "PaidOnly"
-                    '?  "NotPaidOnly"
-
                 End If
 
                 .EndAggregate("EstimateQueryRq")

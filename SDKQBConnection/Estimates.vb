@@ -192,11 +192,11 @@ Partial Public Class Estimates
                 ' limit.
                 If MaxReturned > 0 Then .CreateElement("MaxReturned", CStr(MaxReturned))
 
-                If IncludeLineItems = True Then .CreateElement("IncludeLineItems", "1")
-                If IncludeLinkedTxns = True Then .CreateElement("IncludeLinkedTxns", "1")
                 ' qbPaidStatus.All writes no PaidStatus element. Any other value is turned into
                 ' its qbXML tag through the enum table.
                 If PaidStatus <> qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(CInt(PaidStatus)))
+                If IncludeLineItems = True Then .CreateElement("IncludeLineItems", "1")
+                If IncludeLinkedTxns = True Then .CreateElement("IncludeLinkedTxns", "1")
 
                 .EndAggregate("EstimateQueryRq")
             End With
@@ -401,10 +401,10 @@ Partial Public Class Estimates
 
                 If MaxReturned > 0 Then .CreateElement("MaxReturned", CStr(MaxReturned))
 
-                If IncludeLineItems = True Then .CreateElement("IncludeLineItems", "1")
-                If IncludeLinkedTxns = True Then .CreateElement("IncludeLinkedTxns", "1")
                 ' PaidStatus works as in GetAllEstimate: All sends no filter.
                 If PaidStatus <> qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(CInt(PaidStatus)))
+                If IncludeLineItems = True Then .CreateElement("IncludeLineItems", "1")
+                If IncludeLinkedTxns = True Then .CreateElement("IncludeLinkedTxns", "1")
 
                 .EndAggregate("EstimateQueryRq")
             End With

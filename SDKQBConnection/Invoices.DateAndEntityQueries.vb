@@ -81,17 +81,17 @@ Partial Public Class Invoices
                 .CreateElement("FromModifiedDate", .QBFormatDate(FromModifiedDate.ToString()))
                 .CreateElement("ToModifiedDate", .QBFormatDate(ToModifiedDate.ToString()))
                 .EndAggregate("ModifiedDateRangeFilter")
-                If IncludeLineItems Then
-                    .CreateElement("IncludeLineItems", "1")
-                End If
-                If IncludeLinkedTxns Then
-                    .CreateElement("IncludeLinkedTxns", "1")
-                End If
                 ' All sends no PaidStatus element; any other value is mapped to its XML tag
                 ' through the PaidStatus enum table.
                 If PaidStatus <> qbPaidStatus.All Then
                     Dim QBEnum As Global.Enumerations.QBEnum = gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbPaidStatus)
                     .CreateElement("PaidStatus", QBEnum.GetEnumXMLtagByCode(PaidStatus))
+                End If
+                If IncludeLineItems Then
+                    .CreateElement("IncludeLineItems", "1")
+                End If
+                If IncludeLinkedTxns Then
+                    .CreateElement("IncludeLinkedTxns", "1")
                 End If
                 .EndAggregate("InvoiceQueryRq")
                 ' send the request and get the response from QuickBooks
@@ -203,15 +203,15 @@ Partial Public Class Invoices
                 .CreateElement("FromTxnDate", .QBFormatDate(FromTxnDate.ToString()))
                 .CreateElement("ToTxnDate", .QBFormatDate(ToTxnDate.ToString()))
                 .EndAggregate("TxnDateRangeFilter")
+                If PaidStatus <> qbPaidStatus.All Then
+                    Dim QBEnum As Global.Enumerations.QBEnum = gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbPaidStatus)
+                    .CreateElement("PaidStatus", QBEnum.GetEnumXMLtagByCode(PaidStatus))
+                End If
                 If IncludeLineItems Then
                     .CreateElement("IncludeLineItems", "1")
                 End If
                 If IncludeLinkedTxns Then
                     .CreateElement("IncludeLinkedTxns", "1")
-                End If
-                If PaidStatus <> qbPaidStatus.All Then
-                    Dim QBEnum As Global.Enumerations.QBEnum = gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbPaidStatus)
-                    .CreateElement("PaidStatus", QBEnum.GetEnumXMLtagByCode(PaidStatus))
                 End If
                 .EndAggregate("InvoiceQueryRq")
                 ' send the request and get the response from QuickBooks
@@ -305,17 +305,17 @@ Partial Public Class Invoices
                 .CreateElement("DateMacro", QBEnum.GetEnumXMLtagByCode(DateMacro))
 
                 .EndAggregate("TxnDateRangeFilter")
-                If IncludeLineItems Then
-                    .CreateElement("IncludeLineItems", "1")
-                End If
-                If IncludeLinkedTxns Then
-                    .CreateElement("IncludeLinkedTxns", "1")
-                End If
                 If PaidStatus <> qbPaidStatus.All Then
                     ' The QBEnum variable from the DateMacro lookup is reused here for the
                     ' PaidStatus table.
                     QBEnum = gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbPaidStatus)
                     .CreateElement("PaidStatus", QBEnum.GetEnumXMLtagByCode(PaidStatus))
+                End If
+                If IncludeLineItems Then
+                    .CreateElement("IncludeLineItems", "1")
+                End If
+                If IncludeLinkedTxns Then
+                    .CreateElement("IncludeLinkedTxns", "1")
                 End If
                 .EndAggregate("InvoiceQueryRq")
                 ' send the request and get the response from QuickBooks
@@ -416,15 +416,15 @@ Partial Public Class Invoices
                     .CreateElement("ListID", ListIDmember)
                 Next
                 .EndAggregate("EntityFilter")
+                If PaidStatus <> qbPaidStatus.All Then
+                    Dim QBEnum As Global.Enumerations.QBEnum = gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbPaidStatus)
+                    .CreateElement("PaidStatus", QBEnum.GetEnumXMLtagByCode(PaidStatus))
+                End If
                 If IncludeLineItems Then
                     .CreateElement("IncludeLineItems", "1")
                 End If
                 If IncludeLinkedTxns Then
                     .CreateElement("IncludeLinkedTxns", "1")
-                End If
-                If PaidStatus <> qbPaidStatus.All Then
-                    Dim QBEnum As Global.Enumerations.QBEnum = gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbPaidStatus)
-                    .CreateElement("PaidStatus", QBEnum.GetEnumXMLtagByCode(PaidStatus))
                 End If
                 .EndAggregate("InvoiceQueryRq")
                 ' send the request and get the response from QuickBooks
@@ -525,15 +525,15 @@ Partial Public Class Invoices
                     .CreateElement("FullName", FullNamemember)
                 Next
                 .EndAggregate("EntityFilter")
+                If PaidStatus <> qbPaidStatus.All Then
+                    Dim QBEnum As Global.Enumerations.QBEnum = gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbPaidStatus)
+                    .CreateElement("PaidStatus", QBEnum.GetEnumXMLtagByCode(PaidStatus))
+                End If
                 If IncludeLineItems Then
                     .CreateElement("IncludeLineItems", "1")
                 End If
                 If IncludeLinkedTxns Then
                     .CreateElement("IncludeLinkedTxns", "1")
-                End If
-                If PaidStatus <> qbPaidStatus.All Then
-                    Dim QBEnum As Global.Enumerations.QBEnum = gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbPaidStatus)
-                    .CreateElement("PaidStatus", QBEnum.GetEnumXMLtagByCode(PaidStatus))
                 End If
                 .EndAggregate("InvoiceQueryRq")
                 ' send the request and get the response from QuickBooks

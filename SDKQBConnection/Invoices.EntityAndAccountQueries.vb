@@ -90,6 +90,13 @@ Partial Public Class Invoices
                 .EndAggregate("EntityFilter") 'EntityFilter
 
 
+                'Build PaidStatus
+                If Not (PaidStatus = qbPaidStatus.All) Then
+                    ' qbPaidStatus.All sends no PaidStatus element; any other value is mapped to
+                    ' its qbXML tag through gEnum.
+                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
+                End If
+
                 'Build IncludeLineItems
                 If IncludeLineItems = True Then
                     ' The flag is sent as "1" only when True; when False the element is omitted
@@ -100,13 +107,6 @@ Partial Public Class Invoices
                 'Build IncludeLinkedTxns
                 If IncludeLinkedTxns = True Then
                     .CreateElement("IncludeLinkedTxns", "1")
-                End If
-
-                'Build PaidStatus
-                If Not (PaidStatus = qbPaidStatus.All) Then
-                    ' qbPaidStatus.All sends no PaidStatus element; any other value is mapped to
-                    ' its qbXML tag through gEnum.
-                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 End If
 
                 .EndAggregate("InvoiceQueryRq")
@@ -249,6 +249,11 @@ Partial Public Class Invoices
                 .EndAggregate("EntityFilter") 'EntityFilter
 
 
+                'Build PaidStatus
+                If Not (PaidStatus = qbPaidStatus.All) Then
+                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
+                End If
+
                 'Build IncludeLineItems
                 If IncludeLineItems = True Then
                     .CreateElement("IncludeLineItems", "1")
@@ -257,11 +262,6 @@ Partial Public Class Invoices
                 'Build IncludeLinkedTxns
                 If IncludeLinkedTxns = True Then
                     .CreateElement("IncludeLinkedTxns", "1")
-                End If
-
-                'Build PaidStatus
-                If Not (PaidStatus = qbPaidStatus.All) Then
-                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 End If
 
                 .EndAggregate("InvoiceQueryRq")
@@ -403,6 +403,11 @@ Partial Public Class Invoices
                 .EndAggregate("AccountFilter") 'AccountFilter
 
 
+                'Build PaidStatus
+                If Not (PaidStatus = qbPaidStatus.All) Then
+                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
+                End If
+
                 'Build IncludeLineItems
                 If IncludeLineItems = True Then
                     .CreateElement("IncludeLineItems", "1")
@@ -411,11 +416,6 @@ Partial Public Class Invoices
                 'Build IncludeLinkedTxns
                 If IncludeLinkedTxns = True Then
                     .CreateElement("IncludeLinkedTxns", "1")
-                End If
-
-                'Build PaidStatus
-                If Not (PaidStatus = qbPaidStatus.All) Then
-                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 End If
 
                 .EndAggregate("InvoiceQueryRq")
@@ -552,6 +552,11 @@ Partial Public Class Invoices
                 .EndAggregate("AccountFilter") 'AccountFilter
 
 
+                'Build PaidStatus
+                If Not (PaidStatus = qbPaidStatus.All) Then
+                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
+                End If
+
                 'Build IncludeLineItems
                 If IncludeLineItems = True Then
                     .CreateElement("IncludeLineItems", "1")
@@ -560,11 +565,6 @@ Partial Public Class Invoices
                 'Build IncludeLinkedTxns
                 If IncludeLinkedTxns = True Then
                     .CreateElement("IncludeLinkedTxns", "1")
-                End If
-
-                'Build PaidStatus
-                If Not (PaidStatus = qbPaidStatus.All) Then
-                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 End If
 
                 .EndAggregate("InvoiceQueryRq")
@@ -689,6 +689,11 @@ Partial Public Class Invoices
                 .EndAggregate("AccountFilter")
 
 
+                'Build PaidStatus
+                If Not (PaidStatus = qbPaidStatus.All) Then
+                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
+                End If
+
                 'Build IncludeLineItems
                 If IncludeLineItems = True Then
                     .CreateElement("IncludeLineItems", "1")
@@ -697,11 +702,6 @@ Partial Public Class Invoices
                 'Build IncludeLinkedTxns
                 If IncludeLinkedTxns = True Then
                     .CreateElement("IncludeLinkedTxns", "1")
-                End If
-
-                'Build PaidStatus
-                If Not (PaidStatus = qbPaidStatus.All) Then
-                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 End If
 
                 .EndAggregate("InvoiceQueryRq")

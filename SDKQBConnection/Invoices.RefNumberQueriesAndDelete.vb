@@ -63,11 +63,11 @@ Partial Public Class Invoices
         .EndAggregate("AccountFilter")
 
 
-        If IncludeLineItems = True Then .CreateElement("IncludeLineItems", "1")  'Optional Boolean
-        If IncludeLinkedTxns = True Then .CreateElement("IncludeLinkedTxns", "1")  'Optional Boolean
         ' The default value sends no PaidStatus element. Any other value is turned into its qbXML
         ' tag through the enum lookup by its integer code.
         If PaidStatus <> Enumerations.qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbPaidStatus).GetEnumXMLtagByCode(CInt(PaidStatus)))
+        If IncludeLineItems = True Then .CreateElement("IncludeLineItems", "1")  'Optional Boolean
+        If IncludeLinkedTxns = True Then .CreateElement("IncludeLinkedTxns", "1")  'Optional Boolean
 
 
         .EndAggregate("InvoiceQueryRq")
@@ -167,9 +167,9 @@ Partial Public Class Invoices
         .EndAggregate("RefNumberFilter")
 
 
+        If PaidStatus <> Enumerations.qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbPaidStatus).GetEnumXMLtagByCode(CInt(PaidStatus)))
         If IncludeLineItems = True Then .CreateElement("IncludeLineItems", "1")  'Optional Boolean
         If IncludeLinkedTxns = True Then .CreateElement("IncludeLinkedTxns", "1")  'Optional Boolean
-        If PaidStatus <> Enumerations.qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbPaidStatus).GetEnumXMLtagByCode(CInt(PaidStatus)))
 
 
         .EndAggregate("InvoiceQueryRq")
@@ -257,9 +257,9 @@ Partial Public Class Invoices
         .EndAggregate("RefNumberRangeFilter")
 
 
+        If PaidStatus <> Enumerations.qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbPaidStatus).GetEnumXMLtagByCode(CInt(PaidStatus)))
         If IncludeLineItems = True Then .CreateElement("IncludeLineItems", "1")  'Optional Boolean
         If IncludeLinkedTxns = True Then .CreateElement("IncludeLinkedTxns", "1")  'Optional Boolean
-        If PaidStatus <> Enumerations.qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbPaidStatus).GetEnumXMLtagByCode(CInt(PaidStatus)))
 
 
         .EndAggregate("InvoiceQueryRq")

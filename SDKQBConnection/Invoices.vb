@@ -218,13 +218,13 @@ Partial Public Class Invoices
                 If MaxReturned > 0 Then
                     .CreateElement("MaxReturned", MaxReturned)
                 End If
-                If IncludeLineItems Then .CreateElement("IncludeLineItems", "1")
-                If IncludeLinkedTxns Then .CreateElement("IncludeLinkedTxns", "1")
                 ' qbPaidStatus.All writes no PaidStatus element, so paid and unpaid invoices are
                 ' both included. Any other value is sent as its XML tag.
                 If Not PaidStatus = qbPaidStatus.All Then
                     .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 End If
+                If IncludeLineItems Then .CreateElement("IncludeLineItems", "1")
+                If IncludeLinkedTxns Then .CreateElement("IncludeLinkedTxns", "1")
                 .EndAggregate("InvoiceQueryRq")
                 gResponse = .NewSendRequest
             End With
@@ -444,11 +444,11 @@ Partial Public Class Invoices
                 If MaxReturned > 0 Then
                     .CreateElement("MaxReturned", MaxReturned)
                 End If
-                If IncludeLineItems Then .CreateElement("IncludeLineItems", "1")
-                If IncludeLinkedTxns Then .CreateElement("IncludeLinkedTxns", "1")
                 If Not PaidStatus = qbPaidStatus.All Then
                     .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 End If
+                If IncludeLineItems Then .CreateElement("IncludeLineItems", "1")
+                If IncludeLinkedTxns Then .CreateElement("IncludeLinkedTxns", "1")
                 .EndAggregate("InvoiceQueryRq")
                 gResponse = .NewSendRequest
             End With

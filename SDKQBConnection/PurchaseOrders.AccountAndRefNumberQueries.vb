@@ -40,11 +40,11 @@ Partial Public Class PurchaseOrders
                 .OpenAggregateOnly("AccountFilter", "", "", "")
                 .CreateElement("ListIDWithChildren", ListIDWithChildren)
                 .EndAggregate("AccountFilter")
-                If IncludeLineItems = True Then .CreateElement("IncludeLineItems", "1")
-                If IncludeLinkedTxns = True Then .CreateElement("IncludeLinkedTxns", "1")
                 ' qbAll is never sent. Any other value is turned into its XML tag through the enum
                 ' table.
                 If PaidStatus <> qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
+                If IncludeLineItems = True Then .CreateElement("IncludeLineItems", "1")
+                If IncludeLinkedTxns = True Then .CreateElement("IncludeLinkedTxns", "1")
                 .EndAggregate("PurchaseOrderQueryRq")
                 gResponse = .NewSendRequest()
             End With
@@ -120,9 +120,9 @@ Partial Public Class PurchaseOrders
                 .OpenAggregateOnly("AccountFilter", "", "", "")
                 .CreateElement("FullNameWithChildren", FullNameWithChildren)
                 .EndAggregate("AccountFilter")
+                If PaidStatus <> qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 If IncludeLineItems = True Then .CreateElement("IncludeLineItems", "1")
                 If IncludeLinkedTxns = True Then .CreateElement("IncludeLinkedTxns", "1")
-                If PaidStatus <> qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 .EndAggregate("PurchaseOrderQueryRq")
                 gResponse = .NewSendRequest()
             End With
@@ -186,9 +186,9 @@ Partial Public Class PurchaseOrders
                 .CreateElement("MatchCriterion", gEnum.GetQBEnumByEnumType(EnumType.qbMatchCriterion).GetEnumXMLtagByCode(MatchCriterion))
                 .CreateElement("RefNumber", RefNumber)
                 .EndAggregate("RefNumberFilter")
+                If PaidStatus <> qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 If IncludeLineItems = True Then .CreateElement("IncludeLineItems", "1")
                 If IncludeLinkedTxns = True Then .CreateElement("IncludeLinkedTxns", "1")
-                If PaidStatus <> qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 .EndAggregate("PurchaseOrderQueryRq")
                 gResponse = .NewSendRequest()
             End With
@@ -252,9 +252,9 @@ Partial Public Class PurchaseOrders
                 .CreateElement("FromRefNumber", FromRefNumber)
                 .CreateElement("ToRefNumber", ToRefNumber)
                 .EndAggregate("RefNumberRangeFilter")
+                If PaidStatus <> qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 If IncludeLineItems = True Then .CreateElement("IncludeLineItems", "1")
                 If IncludeLinkedTxns = True Then .CreateElement("IncludeLinkedTxns", "1")
-                If PaidStatus <> qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 .EndAggregate("PurchaseOrderQueryRq")
                 gResponse = .NewSendRequest()
             End With

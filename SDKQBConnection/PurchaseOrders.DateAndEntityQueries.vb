@@ -75,13 +75,13 @@ Partial Public Class PurchaseOrders
                 .CreateElement("ToModifiedDate", .QBFormatDate(ToModifiedDate.ToString))
                 .EndAggregate("ModifiedDateRangeFilter")
 
+                ' All leaves PaidStatus out of the request entirely. Any other value is translated
+                ' to its qbXML tag through the shared enum lookup.
+                If Not (PaidStatus = qbPaidStatus.All) Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 ' The flags are written only when True; when they are absent QuickBooks uses its
                 ' own default.
                 If IncludeLineItems Then .CreateElement("IncludeLineItems", "1")
                 If IncludeLinkedTxns Then .CreateElement("IncludeLinkedTxns", "1")
-                ' All leaves PaidStatus out of the request entirely. Any other value is translated
-                ' to its qbXML tag through the shared enum lookup.
-                If Not (PaidStatus = qbPaidStatus.All) Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
 
                 .EndAggregate("PurchaseOrderQueryRq")
 
@@ -191,9 +191,9 @@ Partial Public Class PurchaseOrders
                 .CreateElement("ToTxnDate", .QBFormatDate(ToTxnDate.ToString))
                 .EndAggregate("TxnDateRangeFilter")
 
+                If Not (PaidStatus = qbPaidStatus.All) Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 If IncludeLineItems Then .CreateElement("IncludeLineItems", "1")
                 If IncludeLinkedTxns Then .CreateElement("IncludeLinkedTxns", "1")
-                If Not (PaidStatus = qbPaidStatus.All) Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
 
                 .EndAggregate("PurchaseOrderQueryRq")
 
@@ -286,9 +286,9 @@ Partial Public Class PurchaseOrders
                 .CreateElement("DateMacro", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbDateMacro).GetEnumXMLtagByCode(DateMacro))
                 .EndAggregate("TxnDateRangeFilter")
 
+                If Not (PaidStatus = qbPaidStatus.All) Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 If IncludeLineItems Then .CreateElement("IncludeLineItems", "1")
                 If IncludeLinkedTxns Then .CreateElement("IncludeLinkedTxns", "1")
-                If Not (PaidStatus = qbPaidStatus.All) Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
 
                 .EndAggregate("PurchaseOrderQueryRq")
 
@@ -394,11 +394,11 @@ Partial Public Class PurchaseOrders
                 .EndAggregate("EntityFilter")
 
 
-                ' The flags follow the EntityFilter, keeping the same element order as the other
+                If Not (PaidStatus = qbPaidStatus.All) Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
+                ' PaidStatus and the flags follow the EntityFilter, keeping the same element order as the other
                 ' queries.
                 If IncludeLineItems Then .CreateElement("IncludeLineItems", "1")
                 If IncludeLinkedTxns Then .CreateElement("IncludeLinkedTxns", "1")
-                If Not (PaidStatus = qbPaidStatus.All) Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
 
                 .EndAggregate("PurchaseOrderQueryRq")
 

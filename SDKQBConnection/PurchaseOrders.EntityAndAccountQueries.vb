@@ -53,17 +53,17 @@ Partial Public Class PurchaseOrders
                 Next
                 .EndAggregate("EntityFilter")
 
+                ' All is expressed by leaving PaidStatus out. Any other value is translated to its
+                ' qbXML tag through the enum table.
+                If PaidStatus <> qbPaidStatus.All Then
+                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
+                End If
                 If IncludeLineItems = True Then
                     .CreateElement("IncludeLineItems", "1")
                 End If
 
                 If IncludeLinkedTxns = True Then
                     .CreateElement("IncludeLinkedTxns", "1")
-                End If
-                ' All is expressed by leaving PaidStatus out. Any other value is translated to its
-                ' qbXML tag through the enum table.
-                If PaidStatus <> qbPaidStatus.All Then
-                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 End If
 
                 .EndAggregate("PurchaseOrderQueryRq")
@@ -140,15 +140,15 @@ Partial Public Class PurchaseOrders
                 .CreateElement("ListIDWithChildren", ListIDWithChildren)
                 .EndAggregate("EntityFilter")
 
+                If PaidStatus <> qbPaidStatus.All Then
+                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
+                End If
                 If IncludeLineItems = True Then
                     .CreateElement("IncludeLineItems", "1")
                 End If
 
                 If IncludeLinkedTxns = True Then
                     .CreateElement("IncludeLinkedTxns", "1")
-                End If
-                If PaidStatus <> qbPaidStatus.All Then
-                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 End If
                 .EndAggregate("PurchaseOrderQueryRq")
                 gResponse = .NewSendRequest()
@@ -217,15 +217,15 @@ Partial Public Class PurchaseOrders
                 .CreateElement("FullNameWithChildren", FullNameWithChildren)
                 .EndAggregate("EntityFilter")
 
+                If PaidStatus <> qbPaidStatus.All Then
+                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
+                End If
                 If IncludeLineItems = True Then
                     .CreateElement("IncludeLineItems", "1")
                 End If
 
                 If IncludeLinkedTxns = True Then
                     .CreateElement("IncludeLinkedTxns", "1")
-                End If
-                If PaidStatus <> qbPaidStatus.All Then
-                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 End If
                 .EndAggregate("PurchaseOrderQueryRq")
                 gResponse = .NewSendRequest()
@@ -300,15 +300,15 @@ Partial Public Class PurchaseOrders
                 Next
                 .EndAggregate("AccountFilter")
 
+                If PaidStatus <> qbPaidStatus.All Then
+                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
+                End If
                 If IncludeLineItems = True Then
                     .CreateElement("IncludeLineItems", "1")
                 End If
 
                 If IncludeLinkedTxns = True Then
                     .CreateElement("IncludeLinkedTxns", "1")
-                End If
-                If PaidStatus <> qbPaidStatus.All Then
-                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 End If
                 .EndAggregate("PurchaseOrderQueryRq")
                 gResponse = .NewSendRequest()
@@ -381,15 +381,15 @@ Partial Public Class PurchaseOrders
                 Next
                 .EndAggregate("AccountFilter")
 
+                If PaidStatus <> qbPaidStatus.All Then
+                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
+                End If
                 If IncludeLineItems = True Then
                     .CreateElement("IncludeLineItems", "1")
                 End If
 
                 If IncludeLinkedTxns = True Then
                     .CreateElement("IncludeLinkedTxns", "1")
-                End If
-                If PaidStatus <> qbPaidStatus.All Then
-                    .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 End If
                 .EndAggregate("PurchaseOrderQueryRq")
                 gResponse = .NewSendRequest()

@@ -43,8 +43,8 @@ Partial Public Class SalesOrders
             gXmlBuilder = New XMLBLDR()
             With gXmlBuilder
                 .NewClear()
-                ' Elements are written in a fixed sequence: MaxReturned, the filter, the Include
-                ' flags, then PaidStatus. qbXML checks request element order against its schema,
+                ' Elements are written in a fixed sequence: MaxReturned, the filter, PaidStatus, then
+                ' the Include flags. qbXML checks request element order against its schema,
                 ' so keep this order when adding elements.
                 .OpenAggregateOnly(TableNameQB & "QueryRq", "", "", "")
                 ' Nothing for an Integer is 0, so MaxReturned is written only when it is above 0;
@@ -57,12 +57,12 @@ Partial Public Class SalesOrders
                 .CreateElement("ToModifiedDate", .QBFormatDate(ToModifiedDate.ToString))
                 .EndAggregate("ModifiedDateRangeFilter")
 
-                If IncludeLineItems = True Then .CreateElement("IncludeLineItems", "1")
-                If IncludeLinkedTxns = True Then .CreateElement("IncludeLinkedTxns", "1")
-
                 If PaidStatus <> qbPaidStatus.All Then
                     .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 End If
+
+                If IncludeLineItems = True Then .CreateElement("IncludeLineItems", "1")
+                If IncludeLinkedTxns = True Then .CreateElement("IncludeLinkedTxns", "1")
                 .EndAggregate(TableNameQB & "QueryRq")
                 gResponse = .NewSendRequest()
             End With
@@ -153,12 +153,12 @@ Partial Public Class SalesOrders
                 .CreateElement("ToTxnDate", .QBFormatDate(ToTxnDate.ToString))
                 .EndAggregate("TxnDateRangeFilter")
 
-                If IncludeLineItems = True Then .CreateElement("IncludeLineItems", "1")
-                If IncludeLinkedTxns = True Then .CreateElement("IncludeLinkedTxns", "1")
-
                 If PaidStatus <> qbPaidStatus.All Then
                     .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 End If
+
+                If IncludeLineItems = True Then .CreateElement("IncludeLineItems", "1")
+                If IncludeLinkedTxns = True Then .CreateElement("IncludeLinkedTxns", "1")
                 .EndAggregate(TableNameQB & "QueryRq")
                 gResponse = .NewSendRequest()
             End With
@@ -232,12 +232,12 @@ Partial Public Class SalesOrders
                 .CreateElement("DateMacro", gEnum.GetQBEnumByEnumType(EnumType.qbDateMacro).GetEnumXMLtagByCode(DateMacro))
                 .EndAggregate("TxnDateRangeFilter")
 
-                If IncludeLineItems = True Then .CreateElement("IncludeLineItems", "1")
-                If IncludeLinkedTxns = True Then .CreateElement("IncludeLinkedTxns", "1")
-
                 If PaidStatus <> qbPaidStatus.All Then
                     .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 End If
+
+                If IncludeLineItems = True Then .CreateElement("IncludeLineItems", "1")
+                If IncludeLinkedTxns = True Then .CreateElement("IncludeLinkedTxns", "1")
                 .EndAggregate(TableNameQB & "QueryRq")
                 gResponse = .NewSendRequest()
             End With
@@ -325,12 +325,12 @@ Partial Public Class SalesOrders
                 Next
                 .EndAggregate("EntityFilter")
 
-                If IncludeLineItems = True Then .CreateElement("IncludeLineItems", "1")
-                If IncludeLinkedTxns = True Then .CreateElement("IncludeLinkedTxns", "1")
-
                 If PaidStatus <> qbPaidStatus.All Then
                     .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 End If
+
+                If IncludeLineItems = True Then .CreateElement("IncludeLineItems", "1")
+                If IncludeLinkedTxns = True Then .CreateElement("IncludeLinkedTxns", "1")
 
                 .EndAggregate(TableNameQB & "QueryRq")
                 gResponse = .NewSendRequest()
@@ -417,12 +417,12 @@ Partial Public Class SalesOrders
                 Next
                 .EndAggregate("EntityFilter")
 
-                If IncludeLineItems = True Then .CreateElement("IncludeLineItems", "1")
-                If IncludeLinkedTxns = True Then .CreateElement("IncludeLinkedTxns", "1")
-
                 If PaidStatus <> qbPaidStatus.All Then
                     .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 End If
+
+                If IncludeLineItems = True Then .CreateElement("IncludeLineItems", "1")
+                If IncludeLinkedTxns = True Then .CreateElement("IncludeLinkedTxns", "1")
 
                 .EndAggregate(TableNameQB & "QueryRq")
                 gResponse = .NewSendRequest()

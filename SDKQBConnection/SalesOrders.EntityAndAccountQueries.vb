@@ -59,17 +59,17 @@ Partial Public Class SalesOrders
                 'data
                 If MaxReturned > 0 Then .CreateElement("MaxReturned", CStr(MaxReturned))
 
-                ' Keep the child order as shown: MaxReturned, then the filter, then the include
-                ' flags and PaidStatus. qbXML checks the order of elements in a request.
+                ' Keep the child order as shown: MaxReturned, then the filter, then PaidStatus and the
+                ' include flags. qbXML checks the order of elements in a request.
                 .OpenAggregateOnly("EntityFilter", "", "", "")
                 .CreateElement("ListIDWithChildren", ListIDWithChildren)
                 .EndAggregate("EntityFilter")
 
-                If IncludeLineItems Then .CreateElement("IncludeLineItems", "1")
-                If IncludeLinkedTxns Then .CreateElement("IncludeLinkedTxns", "1")
                 ' All is the default, so it sends nothing. Other values are turned into
                 ' their qbXML tag through the enum lookup.
                 If PaidStatus <> qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
+                If IncludeLineItems Then .CreateElement("IncludeLineItems", "1")
+                If IncludeLinkedTxns Then .CreateElement("IncludeLinkedTxns", "1")
 
                 .EndAggregate("SalesOrderQueryRq")
 
@@ -181,9 +181,9 @@ Partial Public Class SalesOrders
                 .CreateElement("FullNameWithChildren", FullNameWithChildren)
                 .EndAggregate("EntityFilter")
 
+                If PaidStatus <> qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 If IncludeLineItems Then .CreateElement("IncludeLineItems", "1")
                 If IncludeLinkedTxns Then .CreateElement("IncludeLinkedTxns", "1")
-                If PaidStatus <> qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
 
                 .EndAggregate("SalesOrderQueryRq")
 
@@ -294,9 +294,9 @@ Partial Public Class SalesOrders
                 Next
                 .EndAggregate("AccountFilter")
 
+                If PaidStatus <> qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 If IncludeLineItems Then .CreateElement("IncludeLineItems", "1")
                 If IncludeLinkedTxns Then .CreateElement("IncludeLinkedTxns", "1")
-                If PaidStatus <> qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
 
                 .EndAggregate("SalesOrderQueryRq")
 
@@ -406,9 +406,9 @@ Partial Public Class SalesOrders
                 Next
                 .EndAggregate("AccountFilter")
 
+                If PaidStatus <> qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 If IncludeLineItems Then .CreateElement("IncludeLineItems", "1")
                 If IncludeLinkedTxns Then .CreateElement("IncludeLinkedTxns", "1")
-                If PaidStatus <> qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
 
                 .EndAggregate("SalesOrderQueryRq")
 
@@ -510,9 +510,9 @@ Partial Public Class SalesOrders
                 .CreateElement("ListIDWithChildren", ListIDWithChildren)
                 .EndAggregate("AccountFilter")
 
+                If PaidStatus <> qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 If IncludeLineItems Then .CreateElement("IncludeLineItems", "1")
                 If IncludeLinkedTxns Then .CreateElement("IncludeLinkedTxns", "1")
-                If PaidStatus <> qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
 
                 .EndAggregate("SalesOrderQueryRq")
 

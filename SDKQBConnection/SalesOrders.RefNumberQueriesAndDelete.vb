@@ -46,13 +46,13 @@ Partial Public Class SalesOrders
 
                 .CreateElement("FullNameWithChildren", FullNameWithChildren)
                 .EndAggregate("AccountFilter")
-                If IncludeLineItems = True Then .CreateElement("IncludeLineItems", "1")
-                If IncludeLinkedTxns = True Then .CreateElement("IncludeLinkedTxns", "1")
                 ' All is expressed by leaving the element out. Any other value is
                 ' sent as the XML tag that gEnum maps it to.
                 If PaidStatus <> qbPaidStatus.All Then
                     .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 End If
+                If IncludeLineItems = True Then .CreateElement("IncludeLineItems", "1")
+                If IncludeLinkedTxns = True Then .CreateElement("IncludeLinkedTxns", "1")
                 .EndAggregate("SalesOrderQueryRq")
                 gResponse = .NewSendRequest()
             End With
@@ -140,11 +140,11 @@ Partial Public Class SalesOrders
                 .CreateElement("MatchCriterion", gEnum.GetQBEnumByEnumType(EnumType.qbMatchCriterion).GetEnumXMLtagByCode(MatchCriterion))
                 .CreateElement("RefNumber", RefNumber)
                 .EndAggregate("RefNumberFilter")
-                If IncludeLineItems = True Then .CreateElement("IncludeLineItems", "1")
-                If IncludeLinkedTxns = True Then .CreateElement("IncludeLinkedTxns", "1")
                 If PaidStatus <> qbPaidStatus.All Then
                     .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 End If
+                If IncludeLineItems = True Then .CreateElement("IncludeLineItems", "1")
+                If IncludeLinkedTxns = True Then .CreateElement("IncludeLinkedTxns", "1")
                 .EndAggregate("SalesOrderQueryRq")
                 gResponse = .NewSendRequest()
             End With
@@ -225,11 +225,11 @@ Partial Public Class SalesOrders
                 .CreateElement("FromRefNumber", FromRefNumber)
                 .CreateElement("ToRefNumber", ToRefNumber)
                 .EndAggregate("RefNumberRangeFilter")
-                If IncludeLineItems = True Then .CreateElement("IncludeLineItems", "1")
-                If IncludeLinkedTxns = True Then .CreateElement("IncludeLinkedTxns", "1")
                 If PaidStatus <> qbPaidStatus.All Then
                     .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
                 End If
+                If IncludeLineItems = True Then .CreateElement("IncludeLineItems", "1")
+                If IncludeLinkedTxns = True Then .CreateElement("IncludeLinkedTxns", "1")
                 .EndAggregate("SalesOrderQueryRq")
                 gResponse = .NewSendRequest()
             End With

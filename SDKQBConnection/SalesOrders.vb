@@ -144,12 +144,12 @@ Partial Public Class SalesOrders
 
         'Element - 'MaxReturned
         If MaxReturned > 0 Then .CreateElement("MaxReturned", MaxReturned)
+        'Element - 'PaidStatus
+        If PaidStatus <> Enumerations.qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
         'Element - 'IncludeLineItems
         If IncludeLineItems Then .CreateElement("IncludeLineItems", "1")
         'Element - 'IncludeLinkedTxns
         If IncludeLinkedTxns Then .CreateElement("IncludeLinkedTxns", "1")
-        'Element - 'PaidStatus
-        If PaidStatus <> Enumerations.qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
 
         'Aggregate - end 'SalesOrderQueryRq
         .EndAggregate(TableNameQB + "QueryRq")
@@ -337,12 +337,12 @@ Partial Public Class SalesOrders
 
         'Element - 'MaxReturned
         If MaxReturned > 0 Then .CreateElement("MaxReturned", MaxReturned)
+        'Element - 'PaidStatus
+        If PaidStatus <> Enumerations.qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
         'Element - 'IncludeLineItems
         If IncludeLineItems Then .CreateElement("IncludeLineItems", "1")
         'Element - 'IncludeLinkedTxns
         If IncludeLinkedTxns Then .CreateElement("IncludeLinkedTxns", "1")
-        'Element - 'PaidStatus
-        If PaidStatus <> Enumerations.qbPaidStatus.All Then .CreateElement("PaidStatus", gEnum.GetQBEnumByEnumType(Enumerations.EnumType.qbPaidStatus).GetEnumXMLtagByCode(PaidStatus))
 
         'Aggregate - end ''SalesOrderQueryRq''
         .EndAggregate(TableNameQB + "QueryRq")

@@ -236,6 +236,9 @@ Namespace QBXMLRP2Lib
         End Sub
 
         Private Shared Function Query(rq As XElement, table As String) As XElement
+            ' As in the qbXML schema, the Include elements and OwnerID follow every filter of a query.
+            Dim isTail As Func(Of XElement, Boolean) = Function(e) e.Name.LocalName.StartsWith("Include") OrElse e.Name.LocalName = "OwnerID"
+            If rq.Elements().SkipWhile(Function(e) Not isTail(e)).Any(Function(e) Not isTail(e)) Then Throw New COMException("QuickBooks found an error when parsing the provided XML text stream.")
             Dim iterator As String = CStr(rq.Attribute("iterator"))
             Dim found As List(Of XElement) = Nothing
             If iterator = "Continue" Then

@@ -125,6 +125,21 @@ Public Class ReadWriteTests
     End Sub
 
     <Fact>
+    Public Sub BillsAndSalesOrdersAreReadWithTheirLinesByPaidStatus()
+        Dim companyFile As String = NewCompanyFile("Rock Castle Construction",
+            New XElement("BillRet", New XElement("TxnID", "B-1"), Ref("VendorRef", "V-1", "Timberloft"), New XElement("RefNumber", "B1")),
+            New XElement("SalesOrderRet", New XElement("TxnID", "S-1"), Ref("ARAccountRef", "A-1", "Accounts Receivable"), New XElement("RefNumber", "S1")))
+        QBSession.Open(companyFile)
+        Try
+            Assert.Equal({"B1"}, New Bills().GetAllBill(True, True, qbPaidStatus.NotPaidOnly).Select(Function(b) b.RefNumber))
+            Assert.Equal({"B1"}, New Bills().GetBillByEntityFullNameWithChildren("Timberloft", True, PaidStatus:=qbPaidStatus.NotPaidOnly).Select(Function(b) b.RefNumber))
+            Assert.Equal({"S1"}, New SalesOrders().GetSalesOrderByAccountFullNameWithChildren("Accounts Receivable", True, PaidStatus:=qbPaidStatus.NotPaidOnly).Select(Function(s) s.RefNumber))
+        Finally
+            Finish(companyFile)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub EstimatesAreReadByDateMacroAndPaidStatus()
         Dim companyFile As String = NewCompanyFile("Rock Castle Construction",
             New XElement("EstimateRet", New XElement("TxnID", "E-1"), New XElement("TxnDate", Date.Today.ToString("yyyy-MM-dd")), New XElement("RefNumber", "E1")),
