@@ -381,7 +381,9 @@ Partial Public Class ARRefundCreditCards
                 ' one batch size per dequeued batch. With 2,500 records and 1,000 per query it
                 ' goes 1,500, 500, -500, so three batches are written and the loop ends.
                 temp = temp - gTask.AmountRecordsPerQuery
-                aRRefundCreditCardList = mARRefundCreditCardParsedQueue.Dequeue()
+                SyncLock mARRefundCreditCardParsedQueue
+                    aRRefundCreditCardList = mARRefundCreditCardParsedQueue.Dequeue()
+                End SyncLock
                 SendResponseToDatabase(aRRefundCreditCardList)
                 aRRefundCreditCardList = New List(Of ARRefundCreditCard)
 
@@ -421,7 +423,9 @@ Partial Public Class ARRefundCreditCards
             TracePopulateSave(TableNameQB, mResponseQueue.Peek)
             'Fills et list when thread was not aborted
             WalkARRefundCreditCardQueryRs(ParsedResponse, mResponseQueue.Dequeue, False)
-            mARRefundCreditCardParsedQueue.Enqueue(ParsedResponse)
+            SyncLock mARRefundCreditCardParsedQueue
+                mARRefundCreditCardParsedQueue.Enqueue(ParsedResponse)
+            End SyncLock
             ParsedResponse = New List(Of ARRefundCreditCard)
             RaiseEvent StatusEvent("QuickBooks Queried")
             If gCancel Then
@@ -447,7 +451,9 @@ Partial Public Class ARRefundCreditCards
                 ParsedResponse = New List(Of ARRefundCreditCard)
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek)
                 WalkARRefundCreditCardQueryRs(ParsedResponse, mResponseQueue.Dequeue, False)
-                mARRefundCreditCardParsedQueue.Enqueue(ParsedResponse)
+                SyncLock mARRefundCreditCardParsedQueue
+                    mARRefundCreditCardParsedQueue.Enqueue(ParsedResponse)
+                End SyncLock
 
                 mRecordCount += Integer.Parse(gRetCount)
             Loop

@@ -193,7 +193,9 @@ Partial Public Class BillPaymentChecks
                 ' every batch except the last is full. For example, 2500 records at 1000 per query
                 ' leave 1500, then 500, then -500, and the loop ends after the third batch.
                 intTotalRecordCount = intTotalRecordCount - gTask.AmountRecordsPerQuery
-                billPaymentCheckList = mBillPaymentCheckParsedQueue.Dequeue
+                SyncLock mBillPaymentCheckParsedQueue
+                    billPaymentCheckList = mBillPaymentCheckParsedQueue.Dequeue
+                End SyncLock
                 SendResponseToDatabase(billPaymentCheckList)
                 billPaymentCheckList = New List(Of BillPaymentCheck)
                 If intTotalRecordCount <= 0 Then
@@ -236,7 +238,9 @@ Partial Public Class BillPaymentChecks
             ' removed.
             TracePopulateSave(TableNameQB, mResponseQueue.Peek)
             WalkBillPaymentCheckQueryRs(newBillPaymentCheckList, mResponseQueue.Dequeue, False, False)
-            mBillPaymentCheckParsedQueue.Enqueue(newBillPaymentCheckList)
+            SyncLock mBillPaymentCheckParsedQueue
+                mBillPaymentCheckParsedQueue.Enqueue(newBillPaymentCheckList)
+            End SyncLock
             newBillPaymentCheckList = New List(Of BillPaymentCheck)
             RaiseEvent StatusEvent("QuickBooks Queried")
             If gCancel Then Exit Sub
@@ -250,7 +254,9 @@ Partial Public Class BillPaymentChecks
                 newBillPaymentCheckList = New List(Of BillPaymentCheck)
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek)
                 WalkBillPaymentCheckQueryRs(newBillPaymentCheckList, mResponseQueue.Dequeue, False, False)
-                mBillPaymentCheckParsedQueue.Enqueue(newBillPaymentCheckList)
+                SyncLock mBillPaymentCheckParsedQueue
+                    mBillPaymentCheckParsedQueue.Enqueue(newBillPaymentCheckList)
+                End SyncLock
                 mRecordCount += Integer.Parse(gRetCount)
             End While
         Catch ex As Exception

@@ -258,7 +258,9 @@ Public Class BillPaymentCreditCards
                 ' really holds. With 1200 counted and 500 per query, lastTotalRecord goes 700,
                 ' 200, -300, so the loop ends after the third block.
                 lastTotalRecord -= gTask.AmountRecordsPerQuery
-                billPaymentCreditCardList = mBillPaymentCreditCardParsedQueue.Dequeue
+                SyncLock mBillPaymentCreditCardParsedQueue
+                    billPaymentCreditCardList = mBillPaymentCreditCardParsedQueue.Dequeue
+                End SyncLock
                 SendResponseToDatabase(billPaymentCreditCardList)
                 billPaymentCreditCardList = New List(Of BillPaymentCreditCard)
                 If lastTotalRecord <= 0 Then
@@ -307,7 +309,9 @@ Public Class BillPaymentCreditCards
             ' next.
             TracePopulateSave(TableNameQB, mResponseQueue.Peek)
             WalkBillPaymentCreditCardQueryRs(localBillPaymentCreditCardList, mResponseQueue.Dequeue)
-            mBillPaymentCreditCardParsedQueue.Enqueue(localBillPaymentCreditCardList)
+            SyncLock mBillPaymentCreditCardParsedQueue
+                mBillPaymentCreditCardParsedQueue.Enqueue(localBillPaymentCreditCardList)
+            End SyncLock
             ' The queue holds a reference to the list just enqueued, so a new list is needed
             ' before the next parse. Reusing the old one would add the next block's records to a
             ' block the consumer may not have written yet.
@@ -332,7 +336,9 @@ Public Class BillPaymentCreditCards
                 localBillPaymentCreditCardList = New List(Of BillPaymentCreditCard)
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek)
                 WalkBillPaymentCreditCardQueryRs(localBillPaymentCreditCardList, mResponseQueue.Dequeue)
-                mBillPaymentCreditCardParsedQueue.Enqueue(localBillPaymentCreditCardList)
+                SyncLock mBillPaymentCreditCardParsedQueue
+                    mBillPaymentCreditCardParsedQueue.Enqueue(localBillPaymentCreditCardList)
+                End SyncLock
                 ' mRecordCount grows only by the record count of the latest response. With blocks
                 ' of 500, 500 and 200 it reaches 1200 and the loop ends.
                 mRecordCount += Int32.Parse(gRetCount)

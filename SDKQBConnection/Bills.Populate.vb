@@ -294,7 +294,9 @@ Partial Public Class Bills
                 ' after the fourth list.
                 TotalRecordExpected -= gTask.AmountRecordsPerQuery
 
-                billList = mBillParsedQueue.Dequeue()
+                SyncLock mBillParsedQueue
+                    billList = mBillParsedQueue.Dequeue()
+                End SyncLock
                 SendResponseToDatabase(billList)
 
                 billList = New List(Of Bill)
@@ -343,7 +345,9 @@ Partial Public Class Bills
             ' Peek records the raw response before Dequeue hands it to the parser.
             TracePopulateSave(TableNameQB, mResponseQueue.Peek())
             WalkBillQueryRs(billListL, mResponseQueue.Dequeue(), False, False)
-            mBillParsedQueue.Enqueue(billListL)
+            SyncLock mBillParsedQueue
+                mBillParsedQueue.Enqueue(billListL)
+            End SyncLock
             ' A fresh list is needed after each enqueue, because the queued list now belongs to
             ' the writing loop.
             billListL = New List(Of Bill)
@@ -374,7 +378,9 @@ Partial Public Class Bills
 
                 WalkBillQueryRs(billListL, mResponseQueue.Dequeue(), False, False)
 
-                mBillParsedQueue.Enqueue(billListL)
+                SyncLock mBillParsedQueue
+                    mBillParsedQueue.Enqueue(billListL)
+                End SyncLock
 
                 mRecordCount += Integer.Parse(gRetCount)
 

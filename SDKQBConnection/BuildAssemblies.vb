@@ -243,7 +243,9 @@ Public Class BuildAssemblies
                 ' the loop ends after the third block.
                 remainingRecord = remainingRecord - gTask.AmountRecordsPerQuery
 
-                buildAssemblyList = mBuildAssemblyParsedQueue.Dequeue()
+                SyncLock mBuildAssemblyParsedQueue
+                    buildAssemblyList = mBuildAssemblyParsedQueue.Dequeue()
+                End SyncLock
                 SendResponseToDatabase(buildAssemblyList)
                 buildAssemblyList = New List(Of BuildAssembly)
 
@@ -308,7 +310,9 @@ Public Class BuildAssemblies
             WalkBuildAssemblyQueryRs(buildAssemblyList, mResponseQueue.Dequeue)
             ' The list now belongs to the consumer, so a new one is created rather than reusing
             ' this one.
-            mBuildAssemblyParsedQueue.Enqueue(buildAssemblyList)
+            SyncLock mBuildAssemblyParsedQueue
+                mBuildAssemblyParsedQueue.Enqueue(buildAssemblyList)
+            End SyncLock
             buildAssemblyList = New List(Of BuildAssembly)
 
             RaiseEvent StatusEvent("QuickBooks Queried")
@@ -343,7 +347,9 @@ Public Class BuildAssemblies
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek)
 
                 WalkBuildAssemblyQueryRs(buildAssemblyList, mResponseQueue.Dequeue)
-                mBuildAssemblyParsedQueue.Enqueue(buildAssemblyList)
+                SyncLock mBuildAssemblyParsedQueue
+                    mBuildAssemblyParsedQueue.Enqueue(buildAssemblyList)
+                End SyncLock
 
                 'increment the number of record retrieved
                 mRecordCount += Integer.Parse(gRetCount)

@@ -250,7 +250,9 @@ Public Class Charges
                 ' example, 2500 records at 1000 per query leave 1500, then 500, then -500, so the
                 ' loop stops after the third page.
                 RecordCount = RecordCount - gTask.AmountRecordsPerQuery
-                chargeList = mChargeParsedQueue.Dequeue
+                SyncLock mChargeParsedQueue
+                    chargeList = mChargeParsedQueue.Dequeue
+                End SyncLock
                 SendResponseToDatabase(chargeList)
                 chargeList = New List(Of Charge)
                 If RecordCount <= 0 Then Exit Do
@@ -302,7 +304,9 @@ Public Class Charges
             ' The reply is traced with Peek before Dequeue removes it for parsing.
             TracePopulateSave(TableNameQB, mResponseQueue.Peek)
             WalkChargeQueryRs(mChargeList, mResponseQueue.Dequeue(), False, False)
-            mChargeParsedQueue.Enqueue(mChargeList)
+            SyncLock mChargeParsedQueue
+                mChargeParsedQueue.Enqueue(mChargeList)
+            End SyncLock
             ' Each page needs a new list, because the queued list is handed to the writer by
             ' reference. Refilling the same list would change a page that is already waiting in
             ' the queue.
@@ -330,7 +334,9 @@ Public Class Charges
                 mChargeList = New List(Of Charge)
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek)
                 WalkChargeQueryRs(mChargeList, mResponseQueue.Dequeue(), False, False)
-                mChargeParsedQueue.Enqueue(mChargeList)
+                SyncLock mChargeParsedQueue
+                    mChargeParsedQueue.Enqueue(mChargeList)
+                End SyncLock
                 ' mRecordCount grows by the count each page reports, and the loop ends once it
                 ' reaches gtotalRecord.
                 mRecordCount += Integer.Parse(gRetCount)

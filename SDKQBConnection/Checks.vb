@@ -227,7 +227,9 @@ Partial Public Class Checks
                 End If
 
                 tmpTotalRecord -= gTask.AmountRecordsPerQuery
-                checkList = mCheckParsedQueue.Dequeue()
+                SyncLock mCheckParsedQueue
+                    checkList = mCheckParsedQueue.Dequeue()
+                End SyncLock
 
                 SendResponseToDatabase(checkList)
 
@@ -277,7 +279,9 @@ Partial Public Class Checks
             TracePopulateSave(TableNameQB, mResponseQueue.Peek)
 
             WalkCheckQueryRs(listAccts, mResponseQueue.Dequeue(), False, False)
-            mCheckParsedQueue.Enqueue(listAccts)
+            SyncLock mCheckParsedQueue
+                mCheckParsedQueue.Enqueue(listAccts)
+            End SyncLock
             listAccts = New List(Of Check)
 
             RaiseEvent StatusEvent("QuickBooks Queried")
@@ -303,7 +307,9 @@ Partial Public Class Checks
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek)
 
                 WalkCheckQueryRs(listAccts, mResponseQueue.Dequeue, False, False)
-                mCheckParsedQueue.Enqueue(listAccts)
+                SyncLock mCheckParsedQueue
+                    mCheckParsedQueue.Enqueue(listAccts)
+                End SyncLock
 
                 ' The loop ends once the records received reach the total taken from the first
                 ' block.

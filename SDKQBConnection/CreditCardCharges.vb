@@ -205,7 +205,9 @@ Partial Public Class CreditCardCharges
                 ' loop ends after three blocks.
                 totalRecord -= gTask.AmountRecordsPerQuery
                 ' Pop Delta from queue
-                creditCardChargeList = mCreditCardChargeParsedQueue.Dequeue
+                SyncLock mCreditCardChargeParsedQueue
+                    creditCardChargeList = mCreditCardChargeParsedQueue.Dequeue
+                End SyncLock
                 SendResponseToDatabase(creditCardChargeList)
                 creditCardChargeList = New List(Of CreditCardCharge)()
 
@@ -251,7 +253,9 @@ Partial Public Class CreditCardCharges
             TracePopulateSave(TableNameQB, mResponseQueue.Peek)
             WalkCreditCardChargeQueryRs(creditCardChargeParsedList, mResponseQueue.Dequeue)
             ' Push delta on queue
-            mCreditCardChargeParsedQueue.Enqueue(creditCardChargeParsedList)
+            SyncLock mCreditCardChargeParsedQueue
+                mCreditCardChargeParsedQueue.Enqueue(creditCardChargeParsedList)
+            End SyncLock
             ' Reset delta object
             creditCardChargeParsedList = New List(Of CreditCardCharge)
 
@@ -277,7 +281,9 @@ Partial Public Class CreditCardCharges
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek)
                 WalkCreditCardChargeQueryRs(creditCardChargeParsedList, mResponseQueue.Dequeue)
                 ' Push delta on queue
-                mCreditCardChargeParsedQueue.Enqueue(creditCardChargeParsedList)
+                SyncLock mCreditCardChargeParsedQueue
+                    mCreditCardChargeParsedQueue.Enqueue(creditCardChargeParsedList)
+                End SyncLock
 
                 mRecordCount += Integer.Parse(gRetCount)
             End While

@@ -205,7 +205,9 @@ Partial Public Class CreditCardCredits
                     ' The countdown is applied before the dequeue. The check just above means the
                     ' queue has at least one list.
                     recordCountDecreasing = recordCountDecreasing - gTask.AmountRecordsPerQuery
-                    creditCardCreditList = mCreditCardCreditParsedQueue.Dequeue()
+                    SyncLock mCreditCardCreditParsedQueue
+                        creditCardCreditList = mCreditCardCreditParsedQueue.Dequeue()
+                    End SyncLock
                     SendResponseToDatabase(creditCardCreditList)
                     ' A fresh list is made so the batch just sent is not reused.
                     creditCardCreditList = New Generic.List(Of CreditCardCredit)
@@ -255,7 +257,9 @@ Partial Public Class CreditCardCredits
             ' Peek before Dequeue, so the trace saves the same response that is parsed next.
             TracePopulateSave(TableNameQB, mResponseQueue.Peek)
             WalkCreditCardCreditQueryRs(list, mResponseQueue.Dequeue, False, False)
-            mCreditCardCreditParsedQueue.Enqueue(list)
+            SyncLock mCreditCardCreditParsedQueue
+                mCreditCardCreditParsedQueue.Enqueue(list)
+            End SyncLock
             list = New Generic.List(Of CreditCardCredit)
             RaiseEvent StatusEvent("QuickBooks Queried")
 
@@ -280,7 +284,9 @@ Partial Public Class CreditCardCredits
 
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek)
                 WalkCreditCardCreditQueryRs(list, mResponseQueue.Dequeue, False, False)
-                mCreditCardCreditParsedQueue.Enqueue(list)
+                SyncLock mCreditCardCreditParsedQueue
+                    mCreditCardCreditParsedQueue.Enqueue(list)
+                End SyncLock
                 mRecordCount += Integer.Parse(gRetCount)
             Loop
 

@@ -208,7 +208,9 @@ Partial Public Class CreditMemos
 
         recordRemainsCount -= gTask.AmountRecordsPerQuery
         ' Each dequeued block replaces the working list, so only that block is sent.
-        creditMemoList = mCreditMemoParsedQueue.Dequeue()
+        SyncLock mCreditMemoParsedQueue
+          creditMemoList = mCreditMemoParsedQueue.Dequeue()
+        End SyncLock
         SendResponseToDatabase(creditMemoList)
         creditMemoList = New List(Of CreditMemo)
       End While
@@ -250,7 +252,9 @@ Partial Public Class CreditMemos
 
       TracePopulateSave(TableNameQB, mResponseQueue.Peek)
       WalkCreditMemoQueryRs(tempList, mResponseQueue.Dequeue, False, False)
-      mCreditMemoParsedQueue.Enqueue(tempList)
+      SyncLock mCreditMemoParsedQueue
+        mCreditMemoParsedQueue.Enqueue(tempList)
+      End SyncLock
       tempList = New List(Of CreditMemo)
 
       RaiseEvent StatusEvent("QuickBooks Queried")
@@ -271,7 +275,9 @@ Partial Public Class CreditMemos
         tempList = New List(Of CreditMemo)
         TracePopulateSave(TableNameQB, mResponseQueue.Peek)
         WalkCreditMemoQueryRs(tempList, mResponseQueue.Dequeue, False, False)
-        mCreditMemoParsedQueue.Enqueue(tempList)
+        SyncLock mCreditMemoParsedQueue
+          mCreditMemoParsedQueue.Enqueue(tempList)
+        End SyncLock
         mRecordCount += Integer.Parse(gRetCount)
       End While
 

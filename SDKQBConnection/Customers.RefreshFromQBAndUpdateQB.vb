@@ -80,7 +80,9 @@ Partial Public Class Customers
                     ' query is 2500, 1500, 500, -500, so the loop stops after the third block.
                     maxReturned = maxReturned - gTask.AmountRecordsPerQuery
 
-                    customerList = mCustomerParsedQueue.Dequeue()
+                    SyncLock mCustomerParsedQueue
+                        customerList = mCustomerParsedQueue.Dequeue()
+                    End SyncLock
                     SendResponseToDatabase(customerList)
                     ' A fresh list, so the block just sent is not reused for the next one.
                     customerList = New List(Of Customer)
@@ -125,7 +127,9 @@ Partial Public Class Customers
             ' Peek before Dequeue, so the trace saves the same response that is then parsed.
             TracePopulateSave(TableNameQB, mResponseQueue.Peek)
             WalkCustomerQueryRs(tCustomerList, mResponseQueue.Dequeue, False, False)
-            mCustomerParsedQueue.Enqueue(tCustomerList)
+            SyncLock mCustomerParsedQueue
+                mCustomerParsedQueue.Enqueue(tCustomerList)
+            End SyncLock
             tCustomerList = New List(Of Customer)
 
             RaiseEvent StatusEvent("QuickBooks Queried")
@@ -143,7 +147,9 @@ Partial Public Class Customers
                 tCustomerList = New List(Of Customer)
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek)
                 WalkCustomerQueryRs(tCustomerList, mResponseQueue.Dequeue, False, False)
-                mCustomerParsedQueue.Enqueue(tCustomerList)
+                SyncLock mCustomerParsedQueue
+                    mCustomerParsedQueue.Enqueue(tCustomerList)
+                End SyncLock
                 mRecordCount += Integer.Parse(gRetCount)
             Loop
         Catch ex As Exception

@@ -299,7 +299,9 @@ Public Class Deposits
                 tempTotalRecord = tempTotalRecord - gTask.AmountRecordsPerQuery
                 ' Each dequeued list is one whole page as parsed by the worker. Pages are written
                 ' in the order they were fetched.
-                depositList = mDepositParsedQueue.Dequeue
+                SyncLock mDepositParsedQueue
+                    depositList = mDepositParsedQueue.Dequeue
+                End SyncLock
                 SendResponseToDatabase(depositList)
                 depositList = New List(Of Deposit)
 
@@ -348,7 +350,9 @@ Public Class Deposits
 
             WalkDepositQueryRs(depositListMultiThread, mResponseQueue.Dequeue)
 
-            mDepositParsedQueue.Enqueue(depositListMultiThread)
+            SyncLock mDepositParsedQueue
+                mDepositParsedQueue.Enqueue(depositListMultiThread)
+            End SyncLock
 
             ' A new list is used for each page because the queued list now belongs to the saving
             ' thread.
@@ -386,7 +390,9 @@ Public Class Deposits
 
                 WalkDepositQueryRs(depositListMultiThread, mResponseQueue.Dequeue)
 
-                mDepositParsedQueue.Enqueue(depositListMultiThread)
+                SyncLock mDepositParsedQueue
+                    mDepositParsedQueue.Enqueue(depositListMultiThread)
+                End SyncLock
 
                 ' Integer.Parse throws on a non-numeric gRetCount. That ends the worker through
                 ' the Catch below.

@@ -236,7 +236,9 @@ Partial Public Class Estimates
                 ' Each dequeued block counts as one full block. With 250 records and 100 per
                 ' query, the counter goes 150, 50, -50, so the loop exits after three blocks.
                 totalRecordsReadFromQB -= gTask.AmountRecordsPerQuery
-                estimateList = mEstimateParsedQueue.Dequeue
+                SyncLock mEstimateParsedQueue
+                    estimateList = mEstimateParsedQueue.Dequeue
+                End SyncLock
                 SendResponseToDatabase(estimateList)
 
                 estimateList = New List(Of Estimate)
@@ -279,7 +281,9 @@ Partial Public Class Estimates
             mRecordCount = Integer.Parse(gRetCount)
             TracePopulateSave(TableNameQB, mResponseQueue.Peek)
             WalkEstimateQueryRs(tmpList, mResponseQueue.Dequeue, False, False)
-            mEstimateParsedQueue.Enqueue(tmpList)
+            SyncLock mEstimateParsedQueue
+                mEstimateParsedQueue.Enqueue(tmpList)
+            End SyncLock
             tmpList = New List(Of Estimate)
             RaiseEvent StatusEvent("QuickBooks Queried")
             If gCancel Then
@@ -300,7 +304,9 @@ Partial Public Class Estimates
                 tmpList = New List(Of Estimate)
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek)
                 WalkEstimateQueryRs(tmpList, mResponseQueue.Dequeue, False, False)
-                mEstimateParsedQueue.Enqueue(tmpList)
+                SyncLock mEstimateParsedQueue
+                    mEstimateParsedQueue.Enqueue(tmpList)
+                End SyncLock
                 mRecordCount += Integer.Parse(gRetCount)
             End While
         Catch ex As Exception

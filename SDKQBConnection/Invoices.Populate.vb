@@ -263,7 +263,9 @@ Partial Public Class Invoices
                 ' query it runs four times (1200, 700, 200, -300). It counts down from the count
                 ' taken before the thread started, not the total the producer recomputes.
                 lTotalRecordNumber -= gTask.AmountRecordsPerQuery
-                invoiceList = mInvoiceParsedQueue.Dequeue
+                SyncLock mInvoiceParsedQueue
+                    invoiceList = mInvoiceParsedQueue.Dequeue
+                End SyncLock
                 SendResponseToDatabase(invoiceList)
                 ' A fresh list per batch keeps the next write from reusing the one just sent.
                 invoiceList = New List(Of Invoice)
@@ -309,7 +311,9 @@ Partial Public Class Invoices
             mRecordCount = Integer.Parse(gRetCount)
             TracePopulateSave(TableNameQB, mResponseQueue.Peek)
             WalkInvoiceQueryRs(lPopulateInvoiceList, mResponseQueue.Dequeue, False, False)
-            mInvoiceParsedQueue.Enqueue(lPopulateInvoiceList)
+            SyncLock mInvoiceParsedQueue
+                mInvoiceParsedQueue.Enqueue(lPopulateInvoiceList)
+            End SyncLock
             lPopulateInvoiceList = New List(Of Invoice)
             RaiseEvent StatusEvent("QuickBooks Queried")
 
@@ -329,7 +333,9 @@ Partial Public Class Invoices
                 lPopulateInvoiceList = New List(Of Invoice)
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek)
                 WalkInvoiceQueryRs(lPopulateInvoiceList, mResponseQueue.Dequeue, False, False)
-                mInvoiceParsedQueue.Enqueue(lPopulateInvoiceList)
+                SyncLock mInvoiceParsedQueue
+                    mInvoiceParsedQueue.Enqueue(lPopulateInvoiceList)
+                End SyncLock
 
                 mRecordCount += Integer.Parse(gRetCount)
             Loop

@@ -509,7 +509,9 @@ Partial Public Class ItemFixedAssets
                 ' three blocks.
                 unTotalRecord -= gTask.AmountRecordsPerQuery
 
-                itemFixedAssetList = mItemFixedAssetParsedQueue.Dequeue()
+                SyncLock mItemFixedAssetParsedQueue
+                    itemFixedAssetList = mItemFixedAssetParsedQueue.Dequeue()
+                End SyncLock
                 SendResponseToDatabase(itemFixedAssetList)
 
                 itemFixedAssetList = New List(Of ItemFixedAsset)
@@ -553,7 +555,9 @@ Partial Public Class ItemFixedAssets
             ' that gets parsed.
             TracePopulateSave(TableNameQB, mResponseQueue.Peek)
             WalkItemFixedAssetQueryRs(tempItemFixedAsset, mResponseQueue.Dequeue, False, False)
-            mItemFixedAssetParsedQueue.Enqueue(tempItemFixedAsset)
+            SyncLock mItemFixedAssetParsedQueue
+                mItemFixedAssetParsedQueue.Enqueue(tempItemFixedAsset)
+            End SyncLock
             tempItemFixedAsset = New List(Of ItemFixedAsset)
 
             RaiseEvent StatusEvent("QuickBooks Queried")
@@ -578,7 +582,9 @@ Partial Public Class ItemFixedAssets
                 tempItemFixedAsset = New List(Of ItemFixedAsset)
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek)
                 WalkItemFixedAssetQueryRs(tempItemFixedAsset, mResponseQueue.Dequeue, False, False)
-                mItemFixedAssetParsedQueue.Enqueue(tempItemFixedAsset)
+                SyncLock mItemFixedAssetParsedQueue
+                    mItemFixedAssetParsedQueue.Enqueue(tempItemFixedAsset)
+                End SyncLock
 
                 mRecordCount += Integer.Parse(gRetCount)
             End While

@@ -382,7 +382,9 @@ Partial Public Class ItemPayments
                 ' blocks, the last of which is short.
                 originalTotalRecord -= gTask.AmountRecordsPerQuery
 
-                itemPaymentList = mItemPaymentParsedQueue.Dequeue
+                SyncLock mItemPaymentParsedQueue
+                    itemPaymentList = mItemPaymentParsedQueue.Dequeue
+                End SyncLock
 
                 SendResponseToDatabase(itemPaymentList)
 
@@ -435,7 +437,9 @@ Partial Public Class ItemPayments
 
             WalkItemPaymentQueryRs(myList, mResponseQueue.Dequeue, False, False)
 
-            mItemPaymentParsedQueue.Enqueue(myList)
+            SyncLock mItemPaymentParsedQueue
+                mItemPaymentParsedQueue.Enqueue(myList)
+            End SyncLock
             myList = New List(Of ItemPayment)
 
             RaiseEvent StatusEvent("QuickBooks Queried")
@@ -463,7 +467,9 @@ Partial Public Class ItemPayments
 
                 WalkItemPaymentQueryRs(myList, mResponseQueue.Dequeue, False, False)
 
-                mItemPaymentParsedQueue.Enqueue(myList)
+                SyncLock mItemPaymentParsedQueue
+                    mItemPaymentParsedQueue.Enqueue(myList)
+                End SyncLock
 
                 ' The loop ends once the returned counts add up to the total from the first
                 ' response.

@@ -205,7 +205,9 @@ Partial Public Class ItemReceipts
 
                 ' Subtract the total record that we gct 
                 totalRecord -= gTask.AmountRecordsPerQuery
-                itemReceiptList = mItemReceiptParsedQueue.Dequeue()
+                SyncLock mItemReceiptParsedQueue
+                    itemReceiptList = mItemReceiptParsedQueue.Dequeue()
+                End SyncLock
                 SendResponseToDatabase(itemReceiptList)
                 itemReceiptList = New List(Of ItemReceipt)
                 If totalRecord <= 0 Then
@@ -247,7 +249,9 @@ Partial Public Class ItemReceipts
             ' dequeues it.
             TracePopulateSave(TableNameQB, mResponseQueue.Peek())
             WalkItemReceiptQueryRs(itemReceiptResponseList, mResponseQueue.Dequeue(), False, False)
-            mItemReceiptParsedQueue.Enqueue(itemReceiptResponseList)
+            SyncLock mItemReceiptParsedQueue
+                mItemReceiptParsedQueue.Enqueue(itemReceiptResponseList)
+            End SyncLock
             itemReceiptResponseList = New List(Of ItemReceipt)
             RaiseEvent StatusEvent("QuickBooks Queried")
 
@@ -265,7 +269,9 @@ Partial Public Class ItemReceipts
                 itemReceiptResponseList = New List(Of ItemReceipt)
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek())
                 WalkItemReceiptQueryRs(itemReceiptResponseList, mResponseQueue.Dequeue(), False, False)
-                mItemReceiptParsedQueue.Enqueue(itemReceiptResponseList)
+                SyncLock mItemReceiptParsedQueue
+                    mItemReceiptParsedQueue.Enqueue(itemReceiptResponseList)
+                End SyncLock
                 mRecordCount += Integer.Parse(gRetCount)
             End While
 

@@ -306,7 +306,9 @@ Partial Public Class ItemSalesTaxGroups
             ' zero or below. For example, 250 records in blocks of 100 give 150, then 50, then
             ' -50, so three blocks are written.
             _gtotalRecord = _gtotalRecord - gTask.AmountRecordsPerQuery
-            itemSalesTaxGroupList = mItemSalesTaxGroupParsedQueue.Dequeue
+            SyncLock mItemSalesTaxGroupParsedQueue
+                itemSalesTaxGroupList = mItemSalesTaxGroupParsedQueue.Dequeue
+            End SyncLock
             SendResponseToDatabase(itemSalesTaxGroupList)
             itemSalesTaxGroupList = New List(Of ItemSalesTaxGroup)
 
@@ -351,7 +353,9 @@ Partial Public Class ItemSalesTaxGroups
          ' Peek comes before Dequeue so the trace records the same response that is then parsed.
          TracePopulateSave(TableNameQB, mResponseQueue.Peek)
          WalkItemSalesTaxGroupQueryRs(ParsedList, mResponseQueue.Dequeue)
-         mItemSalesTaxGroupParsedQueue.Enqueue(ParsedList)
+         SyncLock mItemSalesTaxGroupParsedQueue
+             mItemSalesTaxGroupParsedQueue.Enqueue(ParsedList)
+         End SyncLock
          ParsedList = New List(Of ItemSalesTaxGroup)
          RaiseEvent StatusEvent("QuickBooks Queried")
          If gCancel Then
@@ -373,7 +377,9 @@ Partial Public Class ItemSalesTaxGroups
             ParsedList = New List(Of ItemSalesTaxGroup)
             TracePopulateSave(TableNameQB, mResponseQueue.Peek)
             WalkItemSalesTaxGroupQueryRs(ParsedList, mResponseQueue.Dequeue)
-            mItemSalesTaxGroupParsedQueue.Enqueue(ParsedList)
+            SyncLock mItemSalesTaxGroupParsedQueue
+                mItemSalesTaxGroupParsedQueue.Enqueue(ParsedList)
+            End SyncLock
             mRecordCount += CInt(gRetCount)
          Loop
       Catch ex As Exception

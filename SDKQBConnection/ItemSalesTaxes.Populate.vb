@@ -306,7 +306,9 @@ Partial Public Class ItemSalesTaxes
                     End If
 
                     recordCountFromQB = recordCountFromQB - gTask.AmountRecordsPerQuery
-                    itemSalesTaxList = mItemSalesTaxParsedQueue.Dequeue
+                    SyncLock mItemSalesTaxParsedQueue
+                        itemSalesTaxList = mItemSalesTaxParsedQueue.Dequeue
+                    End SyncLock
 
                     SendResponseToDatabase(itemSalesTaxList)
 
@@ -370,7 +372,9 @@ Partial Public Class ItemSalesTaxes
             'This way we wont go at RAM crazy 
             TracePopulateSave(TableNameQB, mResponseQueue.Peek())
             WalkItemSalesTaxQueryRs(listDs, mResponseQueue.Dequeue(), False, False)
-            mItemSalesTaxParsedQueue.Enqueue(listDs)
+            SyncLock mItemSalesTaxParsedQueue
+                mItemSalesTaxParsedQueue.Enqueue(listDs)
+            End SyncLock
             ' A new list is used so the batch already queued for the consumer is not changed.
             listDs = New List(Of ItemSalesTax)
 
@@ -401,7 +405,9 @@ Partial Public Class ItemSalesTaxes
 
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek())
                 WalkItemSalesTaxQueryRs(listDs, mResponseQueue.Dequeue(), False, False)
-                mItemSalesTaxParsedQueue.Enqueue(listDs)
+                SyncLock mItemSalesTaxParsedQueue
+                    mItemSalesTaxParsedQueue.Enqueue(listDs)
+                End SyncLock
                 mRecordCount += Int32.Parse(gRetCount)
 
             End While

@@ -422,7 +422,9 @@ Public Class ItemSitess
                     ' The count drops before the block is written, so a block whose write fails
                     ' still counts as sent.
                     intSendCount -= gTask.AmountRecordsPerQuery
-                    itemSitesList = mItemSitesParsedQueue.Dequeue()
+                    SyncLock mItemSitesParsedQueue
+                        itemSitesList = mItemSitesParsedQueue.Dequeue()
+                    End SyncLock
 
                     ' SendResponseToDatabase catches and logs its own errors, so a failed block
                     ' does not stop this loop.
@@ -494,7 +496,9 @@ Public Class ItemSitess
             'Check for database handler queue 
             Call TracePopulateSave(TableNameQB, mResponseQueue.Peek)
             Call WalkItemSitesQueryRs(itemSitesList1, mResponseQueue.Dequeue)
-            mItemSitesParsedQueue.Enqueue(itemSitesList1)
+            SyncLock mItemSitesParsedQueue
+                mItemSitesParsedQueue.Enqueue(itemSitesList1)
+            End SyncLock
             'Reset list
             itemSitesList1 = New List(Of ItemSites)
 
@@ -524,7 +528,9 @@ Public Class ItemSitess
                 'Parse the response from QuickBooks and enqueque the list
                 Call TracePopulateSave(TableNameQB, mResponseQueue.Peek)
                 Call WalkItemSitesQueryRs(itemSitesList1, mResponseQueue.Dequeue)
-                mItemSitesParsedQueue.Enqueue(itemSitesList1)
+                SyncLock mItemSitesParsedQueue
+                    mItemSitesParsedQueue.Enqueue(itemSitesList1)
+                End SyncLock
 
                 mRecordCount += Integer.Parse(gRetCount)
             Loop

@@ -788,7 +788,9 @@ TryToSendAgain:
                 ' loop ends on block count alone.
                 counterTemp -= gTask.AmountRecordsPerQuery
 
-                itemSubtotalList = mItemSubtotalParsedQueue.Dequeue
+                SyncLock mItemSubtotalParsedQueue
+                    itemSubtotalList = mItemSubtotalParsedQueue.Dequeue
+                End SyncLock
                 SendResponseToDatabase(itemSubtotalList)
                 itemSubtotalList = New List(Of ItemSubtotal)
 
@@ -831,7 +833,9 @@ TryToSendAgain:
             TracePopulateSave(TableNameQB)
 
             WalkItemSubtotalQueryRs(tempItemSubtotalList, mResponseQueue.Dequeue)
-            mItemSubtotalParsedQueue.Enqueue(tempItemSubtotalList)
+            SyncLock mItemSubtotalParsedQueue
+                mItemSubtotalParsedQueue.Enqueue(tempItemSubtotalList)
+            End SyncLock
             tempItemSubtotalList = New List(Of ItemSubtotal)
 
             RaiseEvent StatusEvent("QuickBooks Queried")
@@ -854,7 +858,9 @@ TryToSendAgain:
                 TracePopulateSave(TableNameQB)
 
                 WalkItemSubtotalQueryRs(tempItemSubtotalList, mResponseQueue.Dequeue)
-                mItemSubtotalParsedQueue.Enqueue(tempItemSubtotalList)
+                SyncLock mItemSubtotalParsedQueue
+                    mItemSubtotalParsedQueue.Enqueue(tempItemSubtotalList)
+                End SyncLock
                 mRecordCount += CInt(gRetCount)
             Loop
         Catch ex As Exception

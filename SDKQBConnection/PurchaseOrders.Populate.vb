@@ -263,7 +263,9 @@ Partial Public Class PurchaseOrders
                 ' per query leaves 1,500, then 500, then -500, so the loop ends after the third
                 ' batch.
                 localTotalRecord -= gTask.AmountRecordsPerQuery
-                purchaseOrderList = mPurchaseOrderParsedQueue.Dequeue
+                SyncLock mPurchaseOrderParsedQueue
+                    purchaseOrderList = mPurchaseOrderParsedQueue.Dequeue
+                End SyncLock
                 SendResponseToDatabase(purchaseOrderList)
                 purchaseOrderList = New List(Of PurchaseOrder)
                 If localTotalRecord <= 0 Then
@@ -312,7 +314,9 @@ Partial Public Class PurchaseOrders
             'Collect Record from QB
             TracePopulateSave(TableNameQB, mResponseQueue.Peek)
             WalkPurchaseOrderQueryRs(tmppurchaseOrderList, mResponseQueue.Dequeue, False, False)
-            mPurchaseOrderParsedQueue.Enqueue(tmppurchaseOrderList)
+            SyncLock mPurchaseOrderParsedQueue
+                mPurchaseOrderParsedQueue.Enqueue(tmppurchaseOrderList)
+            End SyncLock
             tmppurchaseOrderList = New List(Of PurchaseOrder)
             RaiseEvent StatusEvent("QuickBooks Queried")
 
@@ -334,7 +338,9 @@ Partial Public Class PurchaseOrders
                 tmppurchaseOrderList = New List(Of PurchaseOrder)
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek)
                 WalkPurchaseOrderQueryRs(tmppurchaseOrderList, mResponseQueue.Dequeue, False, False)
-                mPurchaseOrderParsedQueue.Enqueue(tmppurchaseOrderList)
+                SyncLock mPurchaseOrderParsedQueue
+                    mPurchaseOrderParsedQueue.Enqueue(tmppurchaseOrderList)
+                End SyncLock
                 mRecordCount += Integer.Parse(gRetCount)
             Loop
         Catch ex As Exception

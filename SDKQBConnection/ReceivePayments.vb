@@ -285,7 +285,9 @@ Partial Public Class ReceivePayments
                 'Don't use gtotal record because it has a running total.
                 totalCount = totalCount - gTask.AmountRecordsPerQuery
 
-                receivePaymentList = mReceivePaymentParsedQueue.Dequeue
+                SyncLock mReceivePaymentParsedQueue
+                    receivePaymentList = mReceivePaymentParsedQueue.Dequeue
+                End SyncLock
                 ' Send parsed response to  the database
                 SendResponseToDatabase(receivePaymentList)
                 receivePaymentList = New List(Of ReceivePayment)
@@ -349,7 +351,9 @@ Partial Public Class ReceivePayments
             WalkReceivePaymentQueryRs(listRequest, mResponseQueue.Dequeue, False, False)
 
             'Track how many objects we got only so far.
-            mReceivePaymentParsedQueue.Enqueue(listRequest)
+            SyncLock mReceivePaymentParsedQueue
+                mReceivePaymentParsedQueue.Enqueue(listRequest)
+            End SyncLock
 
             ' Each block gets a fresh list because the previous one now belongs to the parsed
             ' queue and is written by the other thread.
@@ -390,7 +394,9 @@ Partial Public Class ReceivePayments
                 WalkReceivePaymentQueryRs(listRequest, mResponseQueue.Dequeue, False, False)
 
                 'Track the records got so far.
-                mReceivePaymentParsedQueue.Enqueue(listRequest)
+                SyncLock mReceivePaymentParsedQueue
+                    mReceivePaymentParsedQueue.Enqueue(listRequest)
+                End SyncLock
 
                 'Prepare the counter to validate we read every block of records.
                 mRecordCount += Integer.Parse(gRetCount)

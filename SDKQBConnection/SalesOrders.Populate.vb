@@ -298,7 +298,9 @@ Partial Public Class SalesOrders
 
                 grecordSentServer -= gTask.AmountRecordsPerQuery
 
-                salesOrderList = mSalesOrderParsedQueue.Dequeue
+                SyncLock mSalesOrderParsedQueue
+                    salesOrderList = mSalesOrderParsedQueue.Dequeue
+                End SyncLock
                 SendResponseToDatabase(salesOrderList)
                 salesOrderList = New List(Of SalesOrder)
 
@@ -348,7 +350,9 @@ Partial Public Class SalesOrders
 
             TracePopulateSave(TableNameQB, mResponseQueue.Peek())
             WalkSalesOrderQueryRs(salesOrderBlockToSend, mResponseQueue.Dequeue())
-            mSalesOrderParsedQueue.Enqueue(salesOrderBlockToSend)
+            SyncLock mSalesOrderParsedQueue
+                mSalesOrderParsedQueue.Enqueue(salesOrderBlockToSend)
+            End SyncLock
 
             salesOrderBlockToSend = New List(Of SalesOrder)
             RaiseEvent StatusEvent("QuickBooks Queried")
@@ -377,7 +381,9 @@ Partial Public Class SalesOrders
                 ' gets parsed.
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek())
                 WalkSalesOrderQueryRs(salesOrderBlockToSend, mResponseQueue.Dequeue())
-                mSalesOrderParsedQueue.Enqueue(salesOrderBlockToSend)
+                SyncLock mSalesOrderParsedQueue
+                    mSalesOrderParsedQueue.Enqueue(salesOrderBlockToSend)
+                End SyncLock
                 mRecordCount += CInt(gRetCount)
 
 

@@ -274,7 +274,9 @@ Partial Public Class SalesReceipts
                 ' in the batch. For example, 2500 records at 1000 per query gives 1500, then
                 ' 500, then -500, so three batches are written.
                 recordsLeft -= gTask.AmountRecordsPerQuery
-                salesReceiptList = mSalesReceiptParsedQueue.Dequeue()
+                SyncLock mSalesReceiptParsedQueue
+                    salesReceiptList = mSalesReceiptParsedQueue.Dequeue()
+                End SyncLock
                 SendResponseToDatabase(salesReceiptList)
                 ' A fresh list is assigned so the dequeued batch is not appended to later.
                 salesReceiptList = New List(Of SalesReceipt)
@@ -321,7 +323,9 @@ Partial Public Class SalesReceipts
             ' Peek before Dequeue, so the trace records the same response that is parsed next.
             TracePopulateSave(TableNameQB, mResponseQueue.Peek)
             WalkSalesReceiptQueryRs(salesReceiptListTemp, mResponseQueue.Dequeue, False)
-            mSalesReceiptParsedQueue.Enqueue(salesReceiptListTemp)
+            SyncLock mSalesReceiptParsedQueue
+                mSalesReceiptParsedQueue.Enqueue(salesReceiptListTemp)
+            End SyncLock
             salesReceiptListTemp = New List(Of SalesReceipt)
 
             RaiseEvent StatusEvent("QuickBooks Queried")
@@ -338,7 +342,9 @@ Partial Public Class SalesReceipts
                 salesReceiptListTemp = New List(Of SalesReceipt)
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek)
                 WalkSalesReceiptQueryRs(salesReceiptListTemp, mResponseQueue.Dequeue, False)
-                mSalesReceiptParsedQueue.Enqueue(salesReceiptListTemp)
+                SyncLock mSalesReceiptParsedQueue
+                    mSalesReceiptParsedQueue.Enqueue(salesReceiptListTemp)
+                End SyncLock
                 ' The count advances by the size reported for this batch. The loop ends once
                 ' it reaches the total from the first call.
                 mRecordCount += Integer.Parse(gRetCount)

@@ -286,7 +286,9 @@ Public Class SalesTaxPaymentChecks
                 ' written.
                 mRemainningCount = mRemainningCount - gTask.AmountRecordsPerQuery
                 ' Blocks are written in the order the worker queued them.
-                salesTaxPaymentCheckList = mSalesTaxPaymentCheckParsedQueue.Dequeue
+                SyncLock mSalesTaxPaymentCheckParsedQueue
+                    salesTaxPaymentCheckList = mSalesTaxPaymentCheckParsedQueue.Dequeue
+                End SyncLock
                 'Send records to database
                 SendResponseToDatabase(salesTaxPaymentCheckList)
                 salesTaxPaymentCheckList = New List(Of SalesTaxPaymentCheck)
@@ -345,7 +347,9 @@ Public Class SalesTaxPaymentChecks
             ' response that was traced.
             WalkSalesTaxPaymentCheckQueryRs(salesTaxPaymentCheckListTmp, mResponseQueue.Dequeue)
 
-            mSalesTaxPaymentCheckParsedQueue.Enqueue(salesTaxPaymentCheckListTmp)
+            SyncLock mSalesTaxPaymentCheckParsedQueue
+                mSalesTaxPaymentCheckParsedQueue.Enqueue(salesTaxPaymentCheckListTmp)
+            End SyncLock
             ' A new list is needed for each block because the queued list now belongs to the
             ' writing thread.
             salesTaxPaymentCheckListTmp = New List(Of SalesTaxPaymentCheck)
@@ -375,7 +379,9 @@ Public Class SalesTaxPaymentChecks
                 'Load XML to file
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek)
                 WalkSalesTaxPaymentCheckQueryRs(salesTaxPaymentCheckListTmp, mResponseQueue.Dequeue)
-                mSalesTaxPaymentCheckParsedQueue.Enqueue(salesTaxPaymentCheckListTmp)
+                SyncLock mSalesTaxPaymentCheckParsedQueue
+                    mSalesTaxPaymentCheckParsedQueue.Enqueue(salesTaxPaymentCheckListTmp)
+                End SyncLock
                 ' Counted after parsing. The loop condition compares this against the total
                 ' set from the first response.
                 mRecordCount += Integer.Parse(gRetCount)

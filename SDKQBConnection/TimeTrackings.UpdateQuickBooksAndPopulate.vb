@@ -464,7 +464,9 @@ Partial Public Class TimeTrackings
                 ' below. For example, 2,500 records at 1,000 per page leave 1,500, then 500, then
                 ' -500, so three batches are written.
                 TotalRecord = TotalRecord - gTask.AmountRecordsPerQuery
-                timeTrackingList = mTimeTrackingParsedQueue.Dequeue
+                SyncLock mTimeTrackingParsedQueue
+                    timeTrackingList = mTimeTrackingParsedQueue.Dequeue
+                End SyncLock
                 SendResponseToDatabase(timeTrackingList)
                 timeTrackingList = New List(Of TimeTracking)
                 If TotalRecord <= 0 Then
@@ -508,7 +510,9 @@ Partial Public Class TimeTrackings
             mRecordCount = Integer.Parse(gRetCount)
             TracePopulateSave(TableNameQB, mResponseQueue.Peek)
             WalkTimeTrackingQueryRs(parsedList, mResponseQueue.Dequeue, False, False)
-            mTimeTrackingParsedQueue.Enqueue(parsedList)
+            SyncLock mTimeTrackingParsedQueue
+                mTimeTrackingParsedQueue.Enqueue(parsedList)
+            End SyncLock
             parsedList = New List(Of TimeTracking)
 
             RaiseEvent StatusEvent("QuickBooks Queried")
@@ -530,7 +534,9 @@ Partial Public Class TimeTrackings
                 parsedList = New List(Of TimeTracking)
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek)
                 WalkTimeTrackingQueryRs(parsedList, mResponseQueue.Dequeue, False, False)
-                mTimeTrackingParsedQueue.Enqueue(parsedList)
+                SyncLock mTimeTrackingParsedQueue
+                    mTimeTrackingParsedQueue.Enqueue(parsedList)
+                End SyncLock
                 mRecordCount += Integer.Parse(gRetCount)
             End While
         Catch ex As Exception

@@ -90,7 +90,9 @@ Partial Public Class Transactions
                 '  increment the record process
                 loopValue -= gTask.AmountRecordsPerQuery
 
-                transactionList = mTransactionParsedQueue.Dequeue()
+                SyncLock mTransactionParsedQueue
+                    transactionList = mTransactionParsedQueue.Dequeue()
+                End SyncLock
 
                 'send the message to send to db.
                 Call SendResponseToDatabase(transactionList)
@@ -134,7 +136,9 @@ Partial Public Class Transactions
             TracePopulateSave(TableNameQB, mResponseQueue.Peek)
             Call WalkTransactionQueryRs(transactionList, mResponseQueue.Dequeue)  ' Store response in object list
 
-            mTransactionParsedQueue.Enqueue(transactionList)
+            SyncLock mTransactionParsedQueue
+                mTransactionParsedQueue.Enqueue(transactionList)
+            End SyncLock
             transactionList = New List(Of Transaction)
 
             RaiseEvent StatusEvent("QuickBooks Queried")
@@ -157,7 +161,9 @@ Partial Public Class Transactions
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek)
                 Call WalkTransactionQueryRs(transactionList, mResponseQueue.Dequeue)  ' Store response in object list
                 'add to the parse queue
-                mTransactionParsedQueue.Enqueue(transactionList)
+                SyncLock mTransactionParsedQueue
+                    mTransactionParsedQueue.Enqueue(transactionList)
+                End SyncLock
                 mRecordCount += Integer.Parse(gRetCount)
             End While
 

@@ -289,7 +289,9 @@ Public Class TransferInventories
                 ' Dequeue hands the worker's list to this thread. The worker always switches to a
                 ' new list before parsing the next response, so both threads never fill the same
                 ' list.
-                transferInventoryList = mTransferInventoryParsedQueue.Dequeue
+                SyncLock mTransferInventoryParsedQueue
+                    transferInventoryList = mTransferInventoryParsedQueue.Dequeue
+                End SyncLock
                 SendResponseToDatabase(transferInventoryList)
                 transferInventoryList = New List(Of TransferInventory)
             End While
@@ -335,7 +337,9 @@ Public Class TransferInventories
             ' to the parser.
             TracePopulateSave(TableNameQB, mResponseQueue.Peek) 'This Trace method is mandatory and adjust your gResponse data
             WalkTransferInventoryQueryRs(parsedList, mResponseQueue.Dequeue)
-            mTransferInventoryParsedQueue.Enqueue(parsedList)
+            SyncLock mTransferInventoryParsedQueue
+                mTransferInventoryParsedQueue.Enqueue(parsedList)
+            End SyncLock
             ' A fresh list is taken after enqueuing so the consumer owns the one just queued.
             parsedList = New List(Of TransferInventory)
             RaiseEvent StatusEvent("QuickBooks Queried") 'This Event Raising is mandatory
@@ -371,7 +375,9 @@ Public Class TransferInventories
                 parsedList = New List(Of TransferInventory)
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek) 'This Trace method is mandatory and adjust your gResponse data
                 WalkTransferInventoryQueryRs(parsedList, mResponseQueue.Dequeue)
-                mTransferInventoryParsedQueue.Enqueue(parsedList)
+                SyncLock mTransferInventoryParsedQueue
+                    mTransferInventoryParsedQueue.Enqueue(parsedList)
+                End SyncLock
                 ' The count is added after the block is queued, so the loop test includes records
                 ' already handed to the consumer.
                 mRecordCount += Integer.Parse(gRetCount) 'hold the current count of records in this iteration

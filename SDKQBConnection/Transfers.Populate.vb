@@ -193,7 +193,9 @@ Partial Public Class Transfers
                 ' Counts down by the page size, not by the records in the batch, so the last,
                 ' shorter page still ends the loop.
                 _totRecord = _totRecord - gTask.AmountRecordsPerQuery
-                transferList = mTransferParsedQueue.Dequeue
+                SyncLock mTransferParsedQueue
+                    transferList = mTransferParsedQueue.Dequeue
+                End SyncLock
                 SendResponseToDatabase(transferList)
                 transferList = New List(Of Transfer)
             Loop
@@ -234,7 +236,9 @@ Partial Public Class Transfers
             TracePopulateSave(TableNameQB, mResponseQueue.Peek)
 
             WalkTransferQueryRs(_transferListTmp, mResponseQueue.Dequeue)
-            mTransferParsedQueue.Enqueue(_transferListTmp)
+            SyncLock mTransferParsedQueue
+                mTransferParsedQueue.Enqueue(_transferListTmp)
+            End SyncLock
 
             _transferListTmp = New List(Of Transfer)
             RaiseEvent StatusEvent("QuickBooks Queried")
@@ -255,7 +259,9 @@ Partial Public Class Transfers
                 _transferListTmp = New List(Of Transfer)
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek)
                 Call WalkTransferQueryRs(_transferListTmp, mResponseQueue.Dequeue)
-                mTransferParsedQueue.Enqueue(_transferListTmp)
+                SyncLock mTransferParsedQueue
+                    mTransferParsedQueue.Enqueue(_transferListTmp)
+                End SyncLock
                 mRecordCount += Integer.Parse(gRetCount)
             Loop
         Catch f As System.Exception

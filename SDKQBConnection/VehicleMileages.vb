@@ -323,7 +323,9 @@ Public Class VehicleMileages
                 ' example, 1,200 records with 500 per query gives 1,200, then 700, then 200, then
                 ' -300, so exactly three blocks are written.
                 tRecordFetch = tRecordFetch - gTask.AmountRecordsPerQuery
-                vehicleMileageList = mVehicleMileageParsedQueue.Dequeue()
+                SyncLock mVehicleMileageParsedQueue
+                    vehicleMileageList = mVehicleMileageParsedQueue.Dequeue()
+                End SyncLock
                 ' send to database
                 SendResponseToDatabase(vehicleMileageList)
                 ' A fresh list is assigned after each block so the dequeued block is not reused as
@@ -368,7 +370,9 @@ Public Class VehicleMileages
             ' text.
             TracePopulateSave(TableNameQB, mResponseQueue.Peek())
             WalkVehicleMileageQueryRs(mVehicleMileagelist, mResponseQueue.Dequeue())
-            mVehicleMileageParsedQueue.Enqueue(mVehicleMileagelist)
+            SyncLock mVehicleMileageParsedQueue
+                mVehicleMileageParsedQueue.Enqueue(mVehicleMileagelist)
+            End SyncLock
 
             mVehicleMileagelist = New List(Of VehicleMileage)
             ' raise event that we have finished querying qb
@@ -401,7 +405,9 @@ Public Class VehicleMileages
                 '' save response to file if check bos is check
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek())
                 WalkVehicleMileageQueryRs(mVehicleMileagelist, mResponseQueue.Dequeue())
-                mVehicleMileageParsedQueue.Enqueue(mVehicleMileagelist)
+                SyncLock mVehicleMileageParsedQueue
+                    mVehicleMileageParsedQueue.Enqueue(mVehicleMileagelist)
+                End SyncLock
                 ' The count advances by the size the reply reports, not by the number of records
                 ' parsed from it.
                 mRecordCount += Integer.Parse(gRetCount)

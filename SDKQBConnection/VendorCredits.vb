@@ -230,7 +230,9 @@ Partial Public Class VendorCredits
                 End If
 
                 tempRecordCount -= gTask.AmountRecordsPerQuery
-                vendorCreditList = mVendorCreditParsedQueue.Dequeue
+                SyncLock mVendorCreditParsedQueue
+                    vendorCreditList = mVendorCreditParsedQueue.Dequeue
+                End SyncLock
 
                 SendResponseToDatabase(vendorCreditList)
 
@@ -295,7 +297,9 @@ Partial Public Class VendorCredits
             Call WalkVendorCreditQueryRs(tvendorCreditList, mResponseQueue.Dequeue, False, False)
 
             'Enqueue the record set
-            mVendorCreditParsedQueue.Enqueue(tvendorCreditList)
+            SyncLock mVendorCreditParsedQueue
+                mVendorCreditParsedQueue.Enqueue(tvendorCreditList)
+            End SyncLock
             tvendorCreditList = New List(Of VendorCredit)
 
             RaiseEvent StatusEvent("QuickBooks Queried")
@@ -326,7 +330,9 @@ Partial Public Class VendorCredits
                 Call WalkVendorCreditQueryRs(tvendorCreditList, mResponseQueue.Dequeue, False, False)
 
                 'Enqueue the record set
-                mVendorCreditParsedQueue.Enqueue(tvendorCreditList)
+                SyncLock mVendorCreditParsedQueue
+                    mVendorCreditParsedQueue.Enqueue(tvendorCreditList)
+                End SyncLock
 
                 ' If a page returns zero records, mRecordCount stops growing and the loop does not
                 ' end by count.

@@ -90,7 +90,9 @@ Partial Public Class Vendors
                 ' total at 100 per query leaves 150, then 50, then -50, and the loop ends after
                 ' the third batch.
                 lintRecordRemaining = lintRecordRemaining - gTask.AmountRecordsPerQuery
-                vendorList = mVendorParsedQueue.Dequeue()
+                SyncLock mVendorParsedQueue
+                    vendorList = mVendorParsedQueue.Dequeue()
+                End SyncLock
 
                 SendResponseToDatabase(vendorList)
 
@@ -148,7 +150,9 @@ FinishProcessingQueue:
             mRecordCount = Integer.Parse(gRetCount)
             TracePopulateSave(TableNameQB, mResponseQueue.Peek)
             WalkVendorQueryRs(lVendorList, mResponseQueue.Dequeue, False, False)
-            mVendorParsedQueue.Enqueue(lVendorList)
+            SyncLock mVendorParsedQueue
+                mVendorParsedQueue.Enqueue(lVendorList)
+            End SyncLock
             lVendorList = New List(Of Vendor)
             RaiseEvent StatusEvent("QuickBooks Queried")
             If gCancel = True Then
@@ -169,7 +173,9 @@ FinishProcessingQueue:
                 lVendorList = New List(Of Vendor)
                 TracePopulateSave(TableNameQB, mResponseQueue.Peek)
                 WalkVendorQueryRs(lVendorList, mResponseQueue.Dequeue, False, False)
-                mVendorParsedQueue.Enqueue(lVendorList)
+                SyncLock mVendorParsedQueue
+                    mVendorParsedQueue.Enqueue(lVendorList)
+                End SyncLock
                 mRecordCount += Integer.Parse(gRetCount)
 
             Loop
