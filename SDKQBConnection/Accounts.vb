@@ -502,11 +502,11 @@ Public Class Accounts
             With gXmlBuilder
                 .NewClear()
                 .OpenAggregateOnly("AccountQueryRq", "", "", "")
-                ' No order check is made between FromName and ToName, unlike the date range. Both
-                ' are sent exactly as given, empty text included.
+                ' No order check is made between FromName and ToName, unlike the date range. An
+                ' empty bound is left out, so that end of the range stays open.
                 .OpenAggregateOnly("NameRangeFilter", "", "", "")
-                .CreateElement("FromName", FromName)
-                .CreateElement("ToName", ToName)
+                If FromName <> "" Then .CreateElement("FromName", FromName)
+                If ToName <> "" Then .CreateElement("ToName", ToName)
                 .EndAggregate("NameRangeFilter")
                 .EndAggregate("AccountQueryRq")
                 gResponse = .NewSendRequest

@@ -220,8 +220,8 @@ Partial Public Class Customers
                 .OpenAggregateOnly("CustomerQueryRq", "", "", "")
                 If MaxReturned > 0 Then .CreateElement("MaxReturned", CStr(MaxReturned))
                 .OpenAggregateOnly("NameRangeFilter", "", "", "")
-                .CreateElement("FromName", FromName)
-                .CreateElement("ToName", ToName)
+                If FromName <> "" Then .CreateElement("FromName", FromName)
+                If ToName <> "" Then .CreateElement("ToName", ToName)
                 .EndAggregate("NameRangeFilter")
                 If BalanceFilter <> Nothing And Balance <> "" Then
                     .OpenAggregateOnly("TotalBalanceFilter", "", "", "")

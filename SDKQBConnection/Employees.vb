@@ -330,8 +330,8 @@ Partial Public Class Employees
                 .NewClear()
                 .OpenAggregateOnly("EmployeeQueryRq", "", "", "")
                 .OpenAggregateOnly("NameRangeFilter", "", "", "")
-                .CreateElement("FromName", FromName)
-                .CreateElement("ToName", ToName)
+                If FromName <> "" Then .CreateElement("FromName", FromName)
+                If ToName <> "" Then .CreateElement("ToName", ToName)
                 .EndAggregate("NameRangeFilter")
                 .EndAggregate("EmployeeQueryRq")
                 gResponse = .NewSendRequest

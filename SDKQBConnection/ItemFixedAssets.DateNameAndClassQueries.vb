@@ -209,10 +209,10 @@ Partial Public Class ItemFixedAssets
                 If MaxReturned > 0 Then .CreateElement("MaxReturned", MaxReturned)
                 'Filters
                 .OpenAggregateOnly(QBFilterRequest.NameRangeFilter)
-                ' Both bounds are always written, including an empty one. No check orders FromName
-                ' against ToName.
-                .CreateElement("FromName", FromName)
-                .CreateElement("ToName", ToName)
+                ' An empty bound is left out, so that end of the range stays open. No check orders
+                ' FromName against ToName.
+                If FromName <> "" Then .CreateElement("FromName", FromName)
+                If ToName <> "" Then .CreateElement("ToName", ToName)
                 .EndAggregate(QBFilterRequest.NameRangeFilter)
                 .CreateElement("OwnerID", "0")
                 .EndAggregate(QBRequest.ItemFixedAssetQueryRq)

@@ -182,7 +182,7 @@ Partial Public Class ItemReceipts
     End Function
 
     ''' <summary>
-    ''' FromName and ToName are sent as given. No order check is made on them, unlike the dates in
+    ''' FromName and ToName are sent as given, an empty one left out. No order check is made on them, unlike the dates in
     ''' GetItemReceiptsByDateRange.
     ''' </summary>
     Public Function GetItemReceiptByNameRange(       FromName As String, _
@@ -211,8 +211,8 @@ Partial Public Class ItemReceipts
                 .OpenAggregateOnly("ItemReceiptQueryRq", "", "", "")
                 If MaxReturned > 0 Then .CreateElement("MaxReturned", CStr(MaxReturned))
                 .OpenAggregateOnly("NameRangeFilter", "", "", "")
-                .CreateElement("FromName", FromName)
-                .CreateElement("ToName", ToName)
+                If FromName <> "" Then .CreateElement("FromName", FromName)
+                If ToName <> "" Then .CreateElement("ToName", ToName)
                 .EndAggregate("NameRangeFilter")
                 .CreateElement("OwnerID", "0")
                 .EndAggregate("ItemReceiptQueryRq")

@@ -237,10 +237,10 @@ Partial Public Class ItemSalesTaxGroups
                     .CreateElement("MaxReturned", MaxReturned)
                 End If
                 .OpenAggregateOnly("NameRangeFilter", "", "", "")
-                ' Both ends of the range are sent exactly as given. Nothing here checks that
-                ' FromName sorts before ToName.
-                .CreateElement("FromName", FromName)
-                .CreateElement("ToName", ToName)
+                ' An empty end of the range is left out, so that end stays open. Nothing here
+                ' checks that FromName sorts before ToName.
+                If FromName <> "" Then .CreateElement("FromName", FromName)
+                If ToName <> "" Then .CreateElement("ToName", ToName)
                 .EndAggregate("NameRangeFilter")
                 .CreateElement("OwnerID", 0)
                 .EndAggregate("ItemSalesTaxGroupQueryRq")

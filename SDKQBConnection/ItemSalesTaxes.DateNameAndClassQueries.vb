@@ -210,15 +210,15 @@ Partial Public Class ItemSalesTaxes
                 Return New List(Of ItemSalesTax)
             End If
 2:              gXmlBuilder = New XMLBLDR
-            ' The two names are sent as given and are not compared here, unlike the date
-            ' range. QuickBooks alone decides what a reversed or empty range returns.
+            ' The two names are not compared here, unlike the date range, and an empty one is
+            ' left out. QuickBooks alone decides what a reversed range returns.
             With gXmlBuilder
 3:                  .NewClear()
 4:                  .OpenAggregateOnly("ItemSalesTaxQueryRq", "", "", "")
 9:                  If MaxReturned > 0 Then .CreateElement("MaxReturned", MaxReturned)
 5:                  .OpenAggregateOnly("NameRangeFilter", "", "", "")
-6:                  .CreateElement("FromName", FromName)
-7:                  .CreateElement("ToName", ToName)
+6:                  If FromName <> "" Then .CreateElement("FromName", FromName)
+7:                  If ToName <> "" Then .CreateElement("ToName", ToName)
 8:                  .EndAggregate("NameRangeFilter")
 10:                 .CreateElement("OwnerID", "0") 'Required
 11:                 .EndAggregate("ItemSalesTaxQueryRq")

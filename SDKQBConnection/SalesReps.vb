@@ -446,10 +446,10 @@ Public Class SalesReps
                 .NewClear()
                 .OpenAggregateOnly("SalesRepQueryRq", "", "", "")
                 .OpenAggregateOnly("NameRangeFilter", "", "", "")
-                ' FromName and ToName are sent as given, with no check that FromName sorts before
-                ' ToName.
-                .CreateElement("FromName", FromName)
-                .CreateElement("ToName", ToName)
+                ' FromName and ToName are sent as given, an empty one left out, with no check that
+                ' FromName sorts before ToName.
+                If FromName <> "" Then .CreateElement("FromName", FromName)
+                If ToName <> "" Then .CreateElement("ToName", ToName)
                 .EndAggregate("NameRangeFilter")
                 .EndAggregate("SalesRepQueryRq")
                 gResponse = .NewSendRequest

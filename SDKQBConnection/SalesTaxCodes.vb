@@ -531,8 +531,8 @@ Public Class SalesTaxCodes
                 .OpenAggregateOnly("NameRangeFilter", "", "", "")
                 ' FromName must come before ToName inside NameRangeFilter for the request to match
                 ' the qbXML order.
-                .CreateElement("FromName", FromName)
-                .CreateElement("ToName", ToName)
+                If FromName <> "" Then .CreateElement("FromName", FromName)
+                If ToName <> "" Then .CreateElement("ToName", ToName)
                 .EndAggregate("NameRangeFilter")
                 .EndAggregate("SalesTaxCodeQueryRq")
             End With

@@ -214,8 +214,8 @@ Partial Public Class Vendors
                 .OpenAggregateOnly("VendorQueryRq", "", "", "")
                 If MaxReturned > 0 Then .CreateElement("MaxReturned", MaxReturned)
                 .OpenAggregateOnly("NameRangeFilter", "", "", "")
-                .CreateElement("FromName", FromName)
-                .CreateElement("ToName", ToName)
+                If FromName <> "" Then .CreateElement("FromName", FromName)
+                If ToName <> "" Then .CreateElement("ToName", ToName)
                 .EndAggregate("NameRangeFilter")
                 .EndAggregate("VendorQueryRq")
 

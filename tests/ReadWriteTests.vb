@@ -125,6 +125,20 @@ Public Class ReadWriteTests
     End Sub
 
     <Fact>
+    Public Sub NameRangesLeaveAnEmptyBoundOpen()
+        Dim companyFile As String = NewCompanyFile("Rock Castle Construction", Named("Customer", "C-1", "Baker, Chris", "2024-02-10T10:00:00+00:00"),
+            Named("Customer", "C-2", "Cook, Brian", "2024-02-10T10:00:00+00:00"), Named("ItemFixedAsset", "F-1", "Forklift", "2024-02-10T10:00:00+00:00"),
+            Named("ItemFixedAsset", "F-2", "Truck", "2024-02-10T10:00:00+00:00"))
+        QBSession.Open(companyFile)
+        Try
+            Assert.Equal({"Cook, Brian"}, Names(New Customers().GetCustomerByNameRange("C", "")))
+            Assert.Equal({"Forklift"}, New ItemFixedAssets().GetItemFixedAssetByNameRange("", "G").Select(Function(a) a.Name))
+        Finally
+            Finish(companyFile)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub BillsAndSalesOrdersAreReadWithTheirLinesByPaidStatus()
         Dim companyFile As String = NewCompanyFile("Rock Castle Construction",
             New XElement("BillRet", New XElement("TxnID", "B-1"), Ref("VendorRef", "V-1", "Timberloft"), New XElement("RefNumber", "B1")),
