@@ -273,7 +273,7 @@ Partial Public Module Module_SDKCore
 
     ''' <summary>
     ''' The check depends on gDatabaseSchema being set, since the word list is chosen by its DbType.
-    ''' Names are upper-cased before the lookup.
+    ''' Names are upper-cased and matched against whole words of the list.
     ''' </summary>
     Public Function WordReserved(ByRef _nameCorrected As String) As String
 
@@ -430,16 +430,16 @@ Partial Public Module Module_SDKCore
 
         Select Case gDatabaseSchema.DbType
             Case Enumerations.DatabaseType.ACCESS
-                Return ReservedWord_Access.Contains(UCase(_nameCorrected))
+                Return ReservedWord_Access.ToUpper().Split({" "c, ","c}, StringSplitOptions.RemoveEmptyEntries).Contains(UCase(_nameCorrected))
             Case Enumerations.DatabaseType.SQLSERVER
-                Return ReservedWord.Contains(UCase(_nameCorrected))
+                Return ReservedWord.ToUpper().Split({" "c, ","c}, StringSplitOptions.RemoveEmptyEntries).Contains(UCase(_nameCorrected))
             ' Azure shares the general list with SQL Server.
             Case Enumerations.DatabaseType.Azure
-                Return ReservedWord.Contains(UCase(_nameCorrected))
+                Return ReservedWord.ToUpper().Split({" "c, ","c}, StringSplitOptions.RemoveEmptyEntries).Contains(UCase(_nameCorrected))
             Case Enumerations.DatabaseType.MYSQL
-                Return ReservedWord_MySQL.Contains(UCase(_nameCorrected))
+                Return ReservedWord_MySQL.ToUpper().Split({" "c, ","c}, StringSplitOptions.RemoveEmptyEntries).Contains(UCase(_nameCorrected))
             Case Enumerations.DatabaseType.ORACLE
-                Return ReservedWord_Oracle.Contains(UCase(_nameCorrected))
+                Return ReservedWord_Oracle.ToUpper().Split({" "c, ","c}, StringSplitOptions.RemoveEmptyEntries).Contains(UCase(_nameCorrected))
             ' For any other database type no name is treated as reserved, so no Col_ prefix is
             ' added.
             Case Else

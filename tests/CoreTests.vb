@@ -53,6 +53,18 @@ Public Class CoreTests
     End Sub
 
     <Fact>
+    Public Sub ColumnNamesGetThePrefixOnlyForAWholeReservedWord()
+        Dim schema As Database = gDatabaseSchema
+        gDatabaseSchema = New Database With {.DbType = Enumerations.DatabaseType.MySQL}
+        Try
+            Assert.Equal("Date", CorrectFieldName("Date", False))
+            Assert.Equal("Col_Select", CorrectFieldName("Select", False))
+        Finally
+            gDatabaseSchema = schema
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub NewSendRequestWithoutASessionReturnsEmptyAndSetsTheError()
         gmyRqPro = New QBXMLRP2Lib.RequestProcessor2
         gTicket = ""
