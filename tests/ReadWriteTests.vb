@@ -125,6 +125,28 @@ Public Class ReadWriteTests
     End Sub
 
     <Fact>
+    Public Sub UpdateQuickBooksDeletesTheListRecordsMarkedDelete()
+        Dim stamp As String = "2024-02-10T10:00:00+00:00"
+        Dim companyFile As String = NewCompanyFile("Rock Castle Construction", Named("Employee", "E-1", "Ann", stamp), Named("ItemFixedAsset", "F-1", "Truck", stamp),
+            Named("ItemPayment", "P-1", "Cash", stamp), Named("ItemSalesTaxGroup", "G-1", "County", stamp), Named("ItemSalesTax", "T-1", "State", stamp),
+            Named("ItemSubtotal", "S-1", "Subtotal", stamp), Named("SalesTaxCode", "X-1", "Tax", stamp))
+        QBSession.Open(companyFile)
+        Try
+            Call New Employees().UpdateQuickBooks(New Employee With {.ListID = "E-1", .Operation = "delete"})
+            Call New ItemFixedAssets().UpdateQuickBooks(New ItemFixedAsset With {.ListID = "F-1", .Operation = "delete"})
+            Call New ItemPayments().UpdateQuickBooks(New ItemPayment With {.ListID = "P-1", .Operation = "delete"})
+            Call New ItemSalesTaxGroups().UpdateQuickBooks(New ItemSalesTaxGroup With {.ListID = "G-1", .Operation = "delete"})
+            Call New ItemSalesTaxes().UpdateQuickBooks(New ItemSalesTax With {.ListID = "T-1", .Operation = "delete"})
+            Call New ItemSubtotals().UpdateQuickBooks(New ItemSubtotal With {.ListID = "S-1", .Operation = "delete"})
+            Call New SalesTaxCodes().UpdateQuickBooks(New SalesTaxCode With {.ListID = "X-1", .Operation = "delete"})
+            QBSession.Close()
+            Assert.Equal(7, XElement.Load(companyFile).Elements("ListDeletedRet").Count())
+        Finally
+            Finish(companyFile)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub NameRangesLeaveAnEmptyBoundOpen()
         Dim companyFile As String = NewCompanyFile("Rock Castle Construction", Named("Customer", "C-1", "Baker, Chris", "2024-02-10T10:00:00+00:00"),
             Named("Customer", "C-2", "Cook, Brian", "2024-02-10T10:00:00+00:00"), Named("ItemFixedAsset", "F-1", "Forklift", "2024-02-10T10:00:00+00:00"),
