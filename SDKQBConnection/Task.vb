@@ -127,12 +127,12 @@ Public Class Task
 
                     Else
 
-                        ' Counter starts at 1, so today is never picked; the loop ends only once a
-                        ' day matches, so DaysOfTheWeek must hold at least one day.
+                        ' Counter starts at 1, so today is never picked. Seven days hold every
+                        ' weekday, so with no day chosen the search ends and there is no next run.
                         Dim Counter As Integer = 1
                         Dim founded As Boolean = False
 
-                        While founded = False
+                        While founded = False AndAlso Counter <= 7
                             Dim _date_ As DateTime = Now.AddDays(Counter)
                             founded = KnowIfRunThisDayOftheWeek(_date_.DayOfWeek.ToString)
 
@@ -154,6 +154,7 @@ Public Class Task
 
                             Counter += 1
                         End While
+                        NextRunDateTime = "No Scheduled"
 
                     End If
 
@@ -179,7 +180,7 @@ Public Class Task
                             Dim founded As Boolean = False
                             _nowdate = CDate(_nowdate.AddHours(RepeatRecur).ToString)
 
-                            While founded = False
+                            While founded = False AndAlso Counter <= 7
                                 ' The search starts one day after the shifted time: Friday 22:00
                                 ' plus 3 hours is Saturday 01:00, so Sunday is the first day
                                 ' tried.
@@ -204,6 +205,7 @@ Public Class Task
 
                                 Counter += 1
                             End While
+                            NextRunDateTime = "No Scheduled"
 
 
                         End If
@@ -232,7 +234,7 @@ Public Class Task
                             Dim founded As Boolean = False
                             _nowdate = CDate(_nowdate.AddMinutes(RepeatRecur).ToString)
 
-                            While founded = False
+                            While founded = False AndAlso Counter <= 7
                                 Dim _date_ As DateTime = _nowdate.AddDays(Counter)
                                 founded = KnowIfRunThisDayOftheWeek(_date_.DayOfWeek.ToString)
 
@@ -254,6 +256,7 @@ Public Class Task
 
                                 Counter += 1
                             End While
+                            NextRunDateTime = "No Scheduled"
 
                         End If
 

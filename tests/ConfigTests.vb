@@ -165,6 +165,9 @@ Public Class ConfigTests
         chosenDay.DaysOfTheWeek.Add(CType(Date.Today.DayOfWeek, DaysOfTheWeek))
         chosenDay.CalculateNextTimeRun()
         Assert.Equal(Date.Today.AddDays(7).AddHours(7).AddMinutes(5).ToString(), chosenDay.NextRunDateTime)
+        Dim noDay As New Task With {.RunTaskEvery = RunTaskEvery.RunDaily, .StartTime = "7:05 AM", .WeeklyRun = False, .LastRunStatus = "Completed"}
+        noDay.CalculateNextTimeRun()
+        Assert.Equal("No Scheduled", noDay.NextRunDateTime)
 
         Dim hours As New Task With {.RunTaskEvery = RunTaskEvery.RepeatEvery, .RepeatRecur = 3, .LastRunStatus = "Completed"}
         hours.CalculateNextTimeRun()
