@@ -481,6 +481,7 @@ Optional ByRef errorMsg As String = ""
            .PayrollItemWageRef_ListID = PayrollItemWageRef_ListID,
            .PayrollItemWageRef_FullName = PayrollItemWageRef_FullName,
            .Rate = Rate,
+           .Duration = If(Hours & Minutes & Seconds = "", "", "PT" & Val(Hours) & "H" & Val(Minutes) & "M" & Val(Seconds) & "S"),
            .Notes = Notes,
            .IsBillable = IsBillable,
            .IsBilled = IsBilled,

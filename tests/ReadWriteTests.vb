@@ -270,6 +270,7 @@ Public Class ReadWriteTests
                                                                    .Duration = "PT2H30M", .Notes = "Cabinets", .BillableStatus = "Billable", .Operation = "add"}).Single()
             Dim readEntry As TimeTracking = timeTrackings.GetTimeTrackingByTxnIDs(entry.TxnID).Single()
             Assert.Equal({"Duncan, David:Family Room", "Cabinets", "Billable"}, {readEntry.CustomerRef_FullName, readEntry.Notes, readEntry.BillableStatus})
+            Assert.Equal("PT2H30M0S", timeTrackings.AddToTimeTrackingList("", Hours:="2", Minutes:="30").Duration)
         Finally
             Finish(companyFile)
         End Try
