@@ -318,6 +318,7 @@ Partial Public Class ARRefundCreditCards
 
         Try
             mResponseQueue = New Queue(Of String)
+            mARRefundCreditCardParsedQueue = New Queue(Of List(Of ARRefundCreditCard))
             mRecordCount = 0
 
             aRRefundCreditCardList = New List(Of ARRefundCreditCard)

@@ -132,6 +132,7 @@ Partial Public Class BillPaymentChecks
         Dim t As Threading.Thread = Nothing
         Try
             mResponseQueue = New Queue(Of String)
+            mBillPaymentCheckParsedQueue = New Queue(Of List(Of BillPaymentCheck))
             mRecordCount = 0
             billPaymentCheckList = New List(Of BillPaymentCheck)
             RaiseEvent StatusEvent("Querying QuickBooks")

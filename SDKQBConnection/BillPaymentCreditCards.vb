@@ -188,6 +188,7 @@ Public Class BillPaymentCreditCards
         Dim newThread As Thread = Nothing
         Try
             mResponseQueue = New Queue(Of String)
+            mBillPaymentCreditCardParsedQueue = New Queue(Of List(Of BillPaymentCreditCard))
             mRecordCount = 0
 
             billPaymentCreditCardList = New List(Of BillPaymentCreditCard)

@@ -218,6 +218,7 @@ Partial Public Class Bills
 
 
             mResponseQueue = New Queue(Of String)
+            mBillParsedQueue = New Queue(Of List(Of Bill))
             ' Reset so the running count starts from the first page of this load.
             mRecordCount = 0
             billList = New List(Of Bill)

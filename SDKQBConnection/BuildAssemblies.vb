@@ -169,6 +169,7 @@ Public Class BuildAssemblies
 
         Try
             mResponseQueue = New Queue(Of String)
+            mBuildAssemblyParsedQueue = New Queue(Of List(Of BuildAssembly))
             mRecordCount = 0
             buildAssemblyList = New List(Of BuildAssembly)
             RaiseEvent StatusEvent("Querying QuickBooks")

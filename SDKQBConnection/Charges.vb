@@ -180,6 +180,7 @@ Public Class Charges
         Try
 
             mResponseQueue = New Queue(Of String)
+            mChargeParsedQueue = New Queue(Of List(Of Charge))
             mRecordCount = 0
             chargeList = New List(Of Charge)
             RaiseEvent StatusEvent("Querying QuickBooks")

@@ -160,6 +160,7 @@ Partial Public Class Checks
         Dim getRecords As Threading.Thread = Nothing
         Try
             mResponseQueue = New Queue(Of String)
+            mCheckParsedQueue = New Queue(Of List(Of Check))
             mRecordCount = 0
 
             checkList = New List(Of Check)

@@ -138,6 +138,7 @@ Partial Public Class CreditCardCharges
         Dim getRecordsThread As Threading.Thread = Nothing
         Try
             mResponseQueue = New Queue(Of String)()
+            mCreditCardChargeParsedQueue = New Queue(Of List(Of CreditCardCharge))
             mRecordCount = 0
             creditCardChargeList = New List(Of CreditCardCharge)()
 

@@ -150,6 +150,7 @@ Partial Public Class CreditCardCredits
 
         Try
             mResponseQueue = New Queue(Of String)
+            mCreditCardCreditParsedQueue = New Generic.Queue(Of Generic.List(Of CreditCardCredit))
             mRecordCount = 0
             creditCardCreditList = New Generic.List(Of CreditCardCredit)
 

@@ -148,6 +148,7 @@ Partial Public Class CreditMemos
 
     Try
       mResponseQueue = New Queue(Of String)
+      mCreditMemoParsedQueue = New Queue(Of List(Of CreditMemo))
       mRecordCount = 0
       creditMemoList = New List(Of CreditMemo)
       RaiseEvent StatusEvent("Querying QuickBooks")

@@ -19,6 +19,7 @@ Partial Public Class Customers
         Dim mThreadQuerier As Thread = Nothing
         Try
             mResponseQueue = New Queue(Of String)
+            mCustomerParsedQueue = New Queue(Of List(Of Customer))
             mRecordCount = 0
             customerList = New List(Of Customer)
 

@@ -220,6 +220,7 @@ Public Class Deposits
         Try
 
             mResponseQueue = New Queue(Of String)
+            mDepositParsedQueue = New Queue(Of List(Of Deposit))
 
             mRecordCount = 0
 

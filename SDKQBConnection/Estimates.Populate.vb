@@ -179,6 +179,7 @@ Partial Public Class Estimates
         Try
             'release memory from quickbook record queue 
             mResponseQueue = New Queue(Of String)
+            mEstimateParsedQueue = New Queue(Of List(Of Estimate))
             mRecordCount = 0
             estimateList = New List(Of Estimate)
             RaiseEvent StatusEvent("Querying QuickBooks")

@@ -184,6 +184,7 @@ Partial Public Class Invoices
         Dim lQueuePopulator As System.Threading.Thread = Nothing
         Try
             mResponseQueue = New Queue(Of String)
+            mInvoiceParsedQueue = New Queue(Of List(Of Invoice))
             mRecordCount = 0
             invoiceList = New List(Of Invoice)
 

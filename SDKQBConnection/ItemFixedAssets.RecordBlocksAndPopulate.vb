@@ -435,6 +435,7 @@ Partial Public Class ItemFixedAssets
         Try
 
             mResponseQueue = New Queue(Of String)
+            mItemFixedAssetParsedQueue = New Queue(Of List(Of ItemFixedAsset))
             mRecordCount = 0
             itemFixedAssetList = New List(Of ItemFixedAsset)
 

@@ -312,6 +312,7 @@ Partial Public Class ItemPayments
         Try
 
             mResponseQueue = New Queue(Of String)
+            mItemPaymentParsedQueue = New Queue(Of List(Of ItemPayment))
             mRecordCount = 0
             itemPaymentList = New List(Of ItemPayment)
 

@@ -138,6 +138,7 @@ Partial Public Class ItemReceipts
 
         Try
             mResponseQueue = New Queue(Of String)
+            mItemReceiptParsedQueue = New Queue(Of List(Of ItemReceipt))
             mRecordCount = 0
             itemReceiptList = New List(Of ItemReceipt)
 

@@ -251,6 +251,7 @@ Partial Public Class ItemSalesTaxGroups
       Dim GetRecordsFromQbThread As Thread = Nothing
       Try
          mResponseQueue = New Queue(Of String)
+         mItemSalesTaxGroupParsedQueue = New Queue(Of List(Of ItemSalesTaxGroup))
          mRecordCount = 0
          itemSalesTaxGroupList = New List(Of ItemSalesTaxGroup)
          RaiseEvent StatusEvent("Querying QuickBooks")

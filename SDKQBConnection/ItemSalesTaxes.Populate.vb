@@ -236,6 +236,7 @@ Partial Public Class ItemSalesTaxes
         Try
 
             mResponseQueue = New Queue(Of String)
+            mItemSalesTaxParsedQueue = New Queue(Of List(Of ItemSalesTax))
             mRecordCount = 0
             itemSalesTaxList = New List(Of ItemSalesTax)
 

@@ -339,6 +339,7 @@ Public Class ItemSitess
 
             'Send status back to calling project
             mResponseQueue = New Queue(Of String)
+            mItemSitesParsedQueue = New Queue(Of List(Of ItemSites))
             ' mRecordCount is also written by the fetch thread once it starts.
             mRecordCount = 0
             itemSitesList = New List(Of ItemSites)

@@ -719,6 +719,7 @@ TryToSendAgain:
 
         Try
             mResponseQueue = New Queue(Of String)
+            mItemSubtotalParsedQueue = New Queue(Of List(Of ItemSubtotal))
             mRecordCount = 0
             itemSubtotalList = New List(Of ItemSubtotal)
 

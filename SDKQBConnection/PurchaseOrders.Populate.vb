@@ -200,6 +200,7 @@ Partial Public Class PurchaseOrders
         Dim t As Threading.Thread = Nothing
         Try
             mResponseQueue = New Queue(Of String)
+            mPurchaseOrderParsedQueue = New Queue(Of List(Of PurchaseOrder))
             mRecordCount = 0                        'Used in a loop, When value less Then record count get more of data And record from QuickBooks
             purchaseOrderList = New List(Of PurchaseOrder)
             RaiseEvent StatusEvent("Querying QuickBooks")

@@ -208,6 +208,7 @@ Partial Public Class ReceivePayments
         Try
 
             mResponseQueue = New Queue(Of String)
+            mReceivePaymentParsedQueue = New Queue(Of List(Of ReceivePayment))
             mRecordCount = 0
             receivePaymentList = New List(Of ReceivePayment)
 

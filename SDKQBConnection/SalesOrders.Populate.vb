@@ -225,6 +225,7 @@ Partial Public Class SalesOrders
         Dim NewThread As Thread = Nothing
         Try
             mResponseQueue = New Queue(Of String)
+            mSalesOrderParsedQueue = New Queue(Of List(Of SalesOrder))
             mRecordCount = 0
             salesOrderList = New List(Of SalesOrder)
 

@@ -202,6 +202,7 @@ Partial Public Class SalesReceipts
 
         Try
             mResponseQueue = New Queue(Of String)
+            mSalesReceiptParsedQueue = New Queue(Of List(Of SalesReceipt))
             mRecordCount = 0
 
             salesReceiptList = New List(Of SalesReceipt)

@@ -214,6 +214,7 @@ Public Class SalesTaxPaymentChecks
             ' Both counters are reset before the worker starts, because the worker reads and
             ' advances mRecordCount in its loop condition.
             mResponseQueue = New Queue(Of String)
+            mSalesTaxPaymentCheckParsedQueue = New Queue(Of List(Of SalesTaxPaymentCheck))
             mRecordCount = 0
 
             salesTaxPaymentCheckList = New List(Of SalesTaxPaymentCheck)

@@ -398,6 +398,7 @@ Partial Public Class TimeTrackings
         Dim TaskQbAccess As Threading.Thread = Nothing
         Try
             mResponseQueue = New Queue(Of String)
+            mTimeTrackingParsedQueue = New Queue(Of List(Of TimeTracking))
             mRecordCount = 0
 
             timeTrackingList = New List(Of TimeTracking)

@@ -23,6 +23,7 @@ Partial Public Class Transactions
         Dim t As Thread = Nothing
         Try
             mResponseQueue = New Queue(Of String)
+            mTransactionParsedQueue = New Queue(Of List(Of Transaction))
             mRecordCount = 0
             transactionList = New List(Of Transaction)
 

@@ -213,6 +213,7 @@ Public Class TransferInventories
             ' The worker thread reads and writes these instance fields, so they are reset before
             ' it is started.
             mResponseQueue = New Queue(Of String)
+            mTransferInventoryParsedQueue = New Queue(Of List(Of TransferInventory))
             mRecordCount = 0
             transferInventoryList = New List(Of TransferInventory)
             RaiseEvent StatusEvent("Querying QuickBooks") 'This Event Raising is mandatory

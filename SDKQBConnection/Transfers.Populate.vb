@@ -133,6 +133,7 @@ Partial Public Class Transfers
         Dim _thread As System.Threading.Thread = Nothing
         Try
             mResponseQueue = New Queue(Of String)
+            mTransferParsedQueue = New Queue(Of List(Of Transfer))
             mRecordCount = 0
             transferList = New List(Of Transfer)
             RaiseEvent StatusEvent("Querying QuickBooks")

@@ -246,6 +246,7 @@ Public Class VehicleMileages
         Dim myThread As Thread = Nothing
         Try
             mResponseQueue = New Queue(Of String)
+            mVehicleMileageParsedQueue = New Queue(Of List(Of VehicleMileage))
             mRecordCount = 0
             vehicleMileageList = New List(Of VehicleMileage)
 

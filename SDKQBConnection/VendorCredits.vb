@@ -158,6 +158,7 @@ Partial Public Class VendorCredits
         Try
             'Initialize
             mResponseQueue = New Queue(Of String)
+            mVendorCreditParsedQueue = New Queue(Of List(Of VendorCredit))
             mRecordCount = 0
             vendorCreditList = New List(Of VendorCredit)
 

@@ -20,6 +20,7 @@ Partial Public Class Vendors
         Try
 
             mResponseQueue = New Queue(Of String)
+            mVendorParsedQueue = New Queue(Of List(Of Vendor))
             mRecordCount = 0
             vendorList = New List(Of Vendor)
 
