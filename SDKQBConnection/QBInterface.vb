@@ -1654,7 +1654,7 @@ Public Class QBInterface
                 If item.SelectableVersion <= 0 Then
                     i += 1
                 Else
-                    If item.TableNameDB = "check" Or item.TableNameDB = "transaction" Or item.TableNameDB = "currency" Then strTable = "[" & item.TableNameDB & "]" Else strTable = item.TableNameDB
+                    If item.TableNameDB = "check" Then strTable = "checks" Else strTable = item.TableNameDB
                     'Calculate the number of add operations current on the database
                     If item.InsertAllows = True Then
                         returnString = "SELECT COUNT(*) FROM " & strTable & " WHERE Operation = '" & _Add & "'"
