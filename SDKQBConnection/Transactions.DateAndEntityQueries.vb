@@ -431,10 +431,10 @@ Partial Public Class Transactions
 
                 .OpenAggregateOnly("TransactionEntityFilter", "", "", "")
 
-                ' Each entry is written as the enum's integer value, not looked up through gEnum
-                ' as the paid-status and date-macro values are.
+                ' Each entry is written as its XML tag, looked up through gEnum as the paid-status
+                ' and date-macro values are.
                 For Each EntityConsider As qbEntityTypeFilter In otherEntity
-                    .CreateElement("EntityTypeFilter", CStr(CInt(EntityConsider)))
+                    .CreateElement("EntityTypeFilter", gEnum.GetQBEnumByEnumType(EnumType.qbEntityTypeFilter).GetEnumXMLtagByCode(EntityConsider))
                 Next
 
                 .EndAggregate("TransactionEntityFilter")

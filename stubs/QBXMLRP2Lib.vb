@@ -280,6 +280,10 @@ Namespace QBXMLRP2Lib
                     Case "EntityFilter", "AccountFilter", "ClassFilter"
                         ' Any reference of the record (CustomerRef, ARAccountRef, ClassRef, ...) that the filter names.
                         If Not g.First().Elements().Any(Function(f) r.Elements().Any(Function(ref) ref.Name.LocalName.EndsWith("Ref") AndAlso RefMatches(ref, f))) Then Return False
+                    Case "TransactionEntityFilter"
+                        ' An EntityTypeFilter names a list (Customer, Vendor, ...) that the record's EntityRef must be in.
+                        Dim types = g.First().Elements("EntityTypeFilter")
+                        If types.Any() AndAlso Not types.Any(Function(t) Company.Elements(t.Value & "Ret").Any(Function(e) Field(e, "ListID") = Field(r.Element("EntityRef"), "ListID"))) Then Return False
                     Case "NameRangeFilter", "RefNumberRangeFilter"
                         Dim value As String = Field(r, If(g.Key = "NameRangeFilter", If(Field(r, "FullName") <> "", "FullName", "Name"), "RefNumber"))
                         For Each bound In g.First().Elements()

@@ -38,6 +38,8 @@ Public Class ReadWriteTests
                               Invoice("T-1", "1001", "2024-01-10", "2024-04-01", "C-1", "Abercrombie, Kristy", "AR-1"),
                               Invoice("T-2", "1002", "2024-02-10", "2024-02-11", "C-2", "Baker, Chris", "AR-2"),
                               Invoice("T-3", "2001", "2024-03-10", "2024-03-11", "C-6", "Abercrombie, Kristy:Kitchen", "AR-1"),
+                              New XElement("TransactionRet", New XElement("TxnID", "T-1"), New XElement("TxnType", "Invoice"), Ref("EntityRef", "C-1", "Abercrombie, Kristy")),
+                              New XElement("TransactionRet", New XElement("TxnID", "B-1"), New XElement("TxnType", "Bill"), Ref("EntityRef", "V-1", "Bolts Inc")),
                               New XElement("DataExtDefRet", New XElement("DataExtID", "D-1"), New XElement("OwnerID", "0"), New XElement("DataExtName", "Colour"),
                                            New XElement("DataExtType", "STR255TYPE"), New XElement("AssignToObject", "Customer")))
     End Function
@@ -119,6 +121,8 @@ Public Class ReadWriteTests
             Assert.Equal({"1001", "2001"}, Refs(invoices.GetInvoiceByAccountListIDs("AR-1")))
             Assert.Equal({"1001", "1002"}, Refs(invoices.GetInvoiceByRefNumberMatch("100", qbMatchCriterion.StartsWith)))
             Assert.Equal({"1002", "2001"}, Refs(invoices.GetInvoiceByRefNumberRange("1002", "2001")))
+            ' The entity type goes out as its qbXML name, so only the customer's transaction comes back.
+            Assert.Equal({"T-1"}, New Transactions().GetTransactionByEntityEntityTypes(qbEntityTypeFilter.qbCustomer).Select(Function(t) t.TxnID).ToArray())
         Finally
             Finish(companyFile)
         End Try
