@@ -5,9 +5,9 @@ Partial Public Class ARRefundCreditCards
     ''' <summary>
     ''' Writes each refund in the list to arrefundcreditcard, updating rows whose TxnID already
     ''' exists and inserting the rest. When gSupportSubTablesPopulate is set, it then rewrites the
-    ''' appliedtotxnret rows of every refund that has any. oConnAccess must already be open, because
-    ''' every command runs on it and nothing here opens it. A failure in one record is logged,
-    ''' reported through NewError and skipped; only a cancel ends the method early.
+    ''' appliedtotxnret rows of every refund, only deleting them for one with none. oConnAccess must
+    ''' already be open, because every command runs on it and nothing here opens it. A failure in one
+    ''' record is logged, reported through NewError and skipped; only a cancel ends the method early.
     ''' </summary>
     Private Sub AccessPopulate(_aRRefundCreditCardtList As List(Of ARRefundCreditCard))
         Dim sSqlSelect As String = ""
@@ -649,8 +649,8 @@ Partial Public Class ARRefundCreditCards
         ' whose own insert or update failed.
         If gSupportSubTablesPopulate Then
             For Each p As ARRefundCreditCard In _aRRefundCreditCardtList
-                ' Refunds with an empty child list are skipped entirely. No delete runs for them,
-                ' so their existing appliedtotxnret rows stay as they are.
+                ' For refunds with an empty child list only the delete runs, so their existing
+                ' appliedtotxnret rows are removed and nothing is inserted.
                 If p.appliedToTxnRetList.Count > 0 Then
                     ' Cancel is checked only here, once per refund that has children and before
                     ' its rows are cleared. Once a refund's children are started, all of them are
@@ -781,6 +781,8 @@ Partial Public Class ARRefundCreditCards
                             NewError("AppliedToTxnRet", "Populating Access", ex.Message, subp.TxnID, Nothing)
                         End Try
                     Next
+                Else
+                    DeleteChildRecordFromDB("appliedtotxnret", p.TxnID)
                 End If
             Next
         End If

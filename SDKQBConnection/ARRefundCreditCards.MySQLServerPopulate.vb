@@ -661,8 +661,8 @@ Partial Public Class ARRefundCreditCards
             ' The child pass starts only after every parent has been attempted. It runs for each
             ' record whether or not that record's own write succeeded.
             If gSupportSubTablesPopulate Then
-                ' Records with no children are passed over entirely, so any child rows already
-                ' stored for them stay in place.
+                ' Records with no children only get the delete in the Else branch, so any child
+                ' rows already stored for them are removed.
                 If cust.appliedToTxnRetList.Count > 0 Then
 
                     ' Cancellation is checked once per parent here, not per child. Parents are
@@ -814,6 +814,8 @@ Partial Public Class ARRefundCreditCards
                         End Try
                     Next
 
+                Else
+                    DeleteChildRecordFromDB("appliedtotxnret", cust.TxnID)
                 End If
             End If
         Next

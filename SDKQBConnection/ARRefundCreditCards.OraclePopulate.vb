@@ -767,9 +767,10 @@ Partial Public Class ARRefundCreditCards
             If gSupportSubTablesPopulate = False Then
                 Continue For
             End If
-            ' A record with no applied-to lines also skips the delete, so any child rows stored
-            ' earlier for its TxnID stay in place.
+            ' A record with no applied-to lines gets only the delete of the child rows stored
+            ' earlier for its TxnID.
             If aRRefundCreditCard.appliedToTxnRetList.Count <= 0 Then
+                DeleteChildRecordFromDB("appliedtotxnret", aRRefundCreditCard.TxnID)
                 Continue For
             End If
             ' Cancel is checked per parent record, not per child line. Parents already handled in

@@ -780,8 +780,8 @@ Partial Public Class ARRefundCreditCards
                 ' This pass walks the whole list again, including refunds whose own row failed to
                 ' write above. The Count test and the call below sit outside any Try, so a Nothing
                 ' list or an exception from the call ends the whole method. A refund with no
-                ' applied-to entries never reaches the call, so any appliedtotxnret rows already
-                ' stored for its TxnID are left as they are.
+                ' applied-to entries gets only the same delete in the Else branch, so any
+                ' appliedtotxnret rows already stored for its TxnID are removed.
                 If record.appliedToTxnRetList.Count > 0 Then
                     If gCancel = True Then
                         RaiseEvent CancelEvent()
@@ -935,6 +935,8 @@ Partial Public Class ARRefundCreditCards
                             NewError("AppliedToTxnRet", "Populating Sql server", ex.Message, appliedToTxnRet.TxnID)
                         End Try
                     Next
+                Else
+                    DeleteChildRecordFromDB("appliedtotxnret", record.TxnID)
                 End If
             End If
 

@@ -497,8 +497,8 @@ Partial Public Class BillPaymentChecks
             ' payment in the list, including those whose own write failed above.
             If gSupportSubTablesPopulate Then
 
-                ' When a payment has no applied transactions, its existing child rows are not
-                ' deleted and stay as they were.
+                ' When a payment has no applied transactions, its existing child rows are still
+                ' deleted, and no new ones are inserted.
                 If a.appliedToTxnRetList.Count > 0 Then
 
                     ' Cancellation is checked once per payment, not per child row. A payment whose
@@ -658,6 +658,8 @@ Partial Public Class BillPaymentChecks
 
                     Next
 
+                Else
+                    DeleteChildRecordFromDB("appliedtotxnret", a.TxnID)
                 End If
 
             End If

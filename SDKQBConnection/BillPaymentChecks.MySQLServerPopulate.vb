@@ -501,8 +501,8 @@ Partial Public Class BillPaymentChecks
 
             'AppliedToTxnRet
             If gSupportSubTablesPopulate = True Then
-                ' An empty child list skips both the delete and the inserts, so child rows already
-                ' stored for that payment stay as they are.
+                ' An empty child list skips the inserts but still runs the delete, so child rows
+                ' already stored for that payment are removed.
                 If paymentCheck.appliedToTxnRetList.Count > 0 Then
                     ' Payments with no child rows skip this check, so cancellation is noticed only
                     ' at a payment that has children.
@@ -664,6 +664,8 @@ Partial Public Class BillPaymentChecks
                             NewError("AppliedToTxnRet", "Populating MySQL server db", ex.Message, appliedTxn.TxnID, Nothing)
                         End Try
                     Next
+                Else
+                    DeleteChildRecordFromDB("appliedtotxnret", paymentCheck.TxnID)
                 End If
             End If
         Next

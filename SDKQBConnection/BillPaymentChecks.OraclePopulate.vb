@@ -3,9 +3,9 @@ Partial Public Class BillPaymentChecks
 #Region "Database Operations"
     ''' <summary>
     ''' Writes each check to billpaymentcheck, updating the row with the same TxnID or inserting a
-    ''' new one. A second pass then rewrites the appliedtotxnret rows of every check that has any. A
-    ''' failure on one record is logged and the loop moves on to the next. A cancel ends the whole
-    ''' method at once.
+    ''' new one. A second pass then rewrites the appliedtotxnret rows of every check, only deleting
+    ''' them for a check that has none. A failure on one record is logged and the loop moves on to
+    ''' the next. A cancel ends the whole method at once.
     ''' </summary>
     Private Sub OraclePopulate(_billPaymentCheckList As List(Of BillPaymentCheck))
 
@@ -430,8 +430,8 @@ Partial Public Class BillPaymentChecks
             ' for any check.
             If gSupportSubTablesPopulate = True Then
 
-                ' A check with an empty applied list is skipped, so any appliedtotxnret rows
-                ' already stored for it stay as they are.
+                ' A check with an empty applied list gets only the delete in the Else branch, so
+                ' any appliedtotxnret rows already stored for it are removed.
                 If BillPaymentCheck.appliedToTxnRetList.Count > 0 Then
                     ' Cancel is checked before the delete. A check is therefore never left with
                     ' its old detail rows deleted and none inserted because of a cancel.
@@ -571,6 +571,8 @@ Partial Public Class BillPaymentChecks
                         End Try
 
                     Next
+                Else
+                    DeleteChildRecordFromDB("appliedtotxnret", BillPaymentCheck.TxnID)
                 End If
 
             End If

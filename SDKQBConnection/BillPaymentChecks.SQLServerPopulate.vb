@@ -521,7 +521,7 @@ Partial Public Class BillPaymentChecks
                     End If
                     ' The inserts that follow add child rows with no existence check, so this call
                     ' runs first for the parent's TxnID. Parents with an empty list skip this
-                    ' whole block, so whatever child rows they already have stay in place. The
+                    ' whole block and get only the delete in the Else below. The
                     ' call is outside any Try in this method, so an exception from it leaves the
                     ' method and the remaining parents are not processed.
                     DeleteChildRecordFromDB("appliedtotxnret", _billPaymentCheck.TxnID)
@@ -660,6 +660,8 @@ Partial Public Class BillPaymentChecks
                             NewError("AppliedToTxnRet", "Populating Sql server db", ex.Message, appliedTotxnRetChild.TxnID, Nothing)
                         End Try
                     Next
+                Else
+                    DeleteChildRecordFromDB("appliedtotxnret", _billPaymentCheck.TxnID)
                 End If
             End If
         Next

@@ -942,9 +942,9 @@ Public Class BillPaymentCreditCards
 
     ''' <summary>
     ''' Makes two passes over the list. The first upserts each billpaymentcreditcard row. The second
-    ''' replaces the appliedtotxnret rows of every record that has any. Each row has its own Try, so
-    ''' a bad row is logged together with its SQL and the rest still go in. A cancel returns at once
-    ''' and skips the applied-line pass.
+    ''' replaces the appliedtotxnret rows of every record, only deleting them for a record that has
+    ''' none. Each row has its own Try, so a bad row is logged together with its SQL and the rest
+    ''' still go in. A cancel returns at once and skips the applied-line pass.
     ''' </summary>
     Private Sub AccessPopulate(_billPaymentCreditCardList As List(Of BillPaymentCreditCard))
         '*************************************************************************************************
@@ -1234,7 +1234,7 @@ Public Class BillPaymentCreditCards
         '		it was closed during the populate of the Customer (Server connection gets disconnected
         '		) happens sometime with access.
         For Each vbillPaymentCreditCard As BillPaymentCreditCard In _billPaymentCreditCardList
-            ' A record with no applied lines keeps whatever appliedtotxnret rows it already has. A
+            ' A record with no applied lines has its appliedtotxnret rows deleted and none inserted. A
             ' record with lines has them all deleted and inserted again, so a rerun replaces them
             ' instead of adding duplicates.
             If gSupportSubTablesPopulate Then
@@ -1356,6 +1356,8 @@ Public Class BillPaymentCreditCards
                             NewError("AppliedToTxnRet", "Populating Access", ex.Message, vappliedToTxnRet.TxnID)
                         End Try
                     Next
+                Else
+                    DeleteChildRecordFromDB("appliedtotxnret", vbillPaymentCreditCard.TxnID)
                 End If
             End If
         Next
@@ -1742,6 +1744,8 @@ Public Class BillPaymentCreditCards
                             NewError("AppliedToTxnRet", "Populating Sql server db", ex.Message, vappliedToTxnRet.TxnID)
                         End Try
                     Next
+                Else
+                    DeleteChildRecordFromDB("appliedtotxnret", vbillPaymentCreditCard.TxnID)
                 End If
             End If
         Next
@@ -2124,6 +2128,8 @@ Public Class BillPaymentCreditCards
                             NewError("AppliedToTxnRet", "Populating MySQL server db", ex.Message, vappliedToTxnRet.TxnID)
                         End Try
                     Next
+                Else
+                    DeleteChildRecordFromDB("appliedtotxnret", vbillPaymentCreditCard.TxnID)
                 End If
             End If
         Next
@@ -2515,6 +2521,8 @@ Public Class BillPaymentCreditCards
                             NewError("AppliedToTxnRet", "Populating Oracle  db", ex.Message, vappliedToTxnRet.TxnID)
                         End Try
                     Next
+                Else
+                    DeleteChildRecordFromDB("appliedtotxnret", vbillPaymentCreditCard.TxnID)
                 End If
             End If
         Next

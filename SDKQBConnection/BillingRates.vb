@@ -676,8 +676,8 @@ Public Class BillingRates
         'Populates the billingRatePerItemRet table
         For Each _billingRateItem As BillingRate In billingRateList
             If gSupportSubTablesPopulate Then
-                ' Only rates with per-item entries touch the child table. A rate returned with
-                ' none keeps any child rows already stored for it.
+                ' Every rate touches the child table. A rate returned with no per-item entries
+                ' only has its stored child rows deleted.
                 If _billingRateItem.billingRatePerItemRetList.Count > 0 Then
                     'First we need to delete childData
                     If gCancel = True Then
@@ -760,6 +760,8 @@ Public Class BillingRates
                             NewError("BillingRatePerItemRet", "Populating Access", ex.Message, _billingRateItem.ListID)
                         End Try
                     Next
+                Else
+                    DeleteChildRecordFromDB("billingrateperitemret", _billingRateItem.ListID)
                 End If
 
             End If
@@ -986,6 +988,8 @@ Public Class BillingRates
                             NewError("BillingRatePerItemRet", "Populating Sql server db", ex.Message, _billingRateItem.ListID)
                         End Try
                     Next
+                Else
+                    DeleteChildRecordFromDB("billingrateperitemret", _billingRateItem.ListID)
                 End If
             End If
 
@@ -1210,6 +1214,8 @@ Public Class BillingRates
                             NewError("BillingRatePerItemRet", "Populating MySQL server db", ex.Message, _billingRateItem.ListID)
                         End Try
                     Next
+                Else
+                    DeleteChildRecordFromDB("billingrateperitemret", _billingRateItem.ListID)
                 End If
             End If
         Next
@@ -1441,6 +1447,8 @@ Public Class BillingRates
                             NewError("BillingRatePerItemRet", "Populating Oracle  db", ex.Message, _billingRateItem.ListID)
                         End Try
                     Next
+                Else
+                    DeleteChildRecordFromDB("billingrateperitemret", _billingRateItem.ListID)
                 End If
             End If
 

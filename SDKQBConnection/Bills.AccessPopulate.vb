@@ -567,8 +567,8 @@ Partial Public Class Bills
             ' Child tables are written in separate passes over all bills, after every bill header.
             ' A child pass still runs for a bill whose header insert or update failed above.
             For Each tmpBill In _billList
-                ' A bill with an empty list also skips the delete, so any linkedtxnret rows it
-                ' already has stay as they are.
+                ' A bill with an empty list gets only the delete, so any linkedtxnret rows it
+                ' already has are removed.
                 If tmpBill.linkedTxnList.Count > 0 Then
                     RaiseEvent StatusEvent("Sending to database: LinkedTxn")
 
@@ -670,6 +670,8 @@ Partial Public Class Bills
                             NewError("LinkedTxn", "Populating Access", ex.Message, tmpDetail.TxnID)
                         End Try
                     Next
+                Else
+                    DeleteChildRecordFromDB("linkedtxnret", tmpBill.TxnID)
                 End If
             Next
 
@@ -682,7 +684,7 @@ Partial Public Class Bills
                         Exit Sub
                     End If
                     ' Clears the expense lines keyed by the bill's TxnID before inserting. A bill
-                    ' with no expense lines keeps the rows it already has.
+                    ' with no expense lines has its rows cleared by the Else branch below.
                     DeleteChildRecordFromDB("expenselineret", tmpBill.TxnID)
                     RaiseEvent StatusEvent("Sending to database: ExpenseLineRet")
                     Dim intCtr As Long = 0
@@ -903,6 +905,8 @@ Partial Public Class Bills
                             NewError("ExpenseLineRet", "Populating Access", ex.Message, tmpDetail.TxnLineID)
                         End Try
                     Next
+                Else
+                    DeleteChildRecordFromDB("expenselineret", tmpBill.TxnID)
                 End If
             Next
 
@@ -914,7 +918,7 @@ Partial Public Class Bills
                         Exit Sub
                     End If
                     ' Clears the item lines keyed by the bill's TxnID before inserting. A bill
-                    ' with no item lines keeps the rows it already has.
+                    ' with no item lines has its rows cleared by the Else branch below.
                     DeleteChildRecordFromDB("itemlineret", tmpBill.TxnID)
                     RaiseEvent StatusEvent("Sending to database: ItemLineRet")
                     Dim intCtr As Long = 0
@@ -1221,6 +1225,8 @@ Partial Public Class Bills
                             NewError("ItemLineRet", "Populating Access", ex.Message, tmpDetail.TxnLineID)
                         End Try
                     Next
+                Else
+                    DeleteChildRecordFromDB("itemlineret", tmpBill.TxnID)
                 End If
             Next
 
@@ -1232,7 +1238,7 @@ Partial Public Class Bills
                         Exit Sub
                     End If
                     ' Clears the item group lines keyed by the bill's TxnID before inserting. A
-                    ' bill with no group lines keeps the rows it already has.
+                    ' bill with no group lines has its rows cleared by the Else branch below.
                     DeleteChildRecordFromDB("itemgrouplineret", tmpBill.TxnID)
                     RaiseEvent StatusEvent("Sending to database: ItemGroupLine")
                     Dim intCtr As Long = 0
@@ -1740,6 +1746,8 @@ Partial Public Class Bills
                             NewError("ItemGroupLine", "Populating Access", ex.Message, tmpDetail.TxnLineID)
                         End Try
                     Next
+                Else
+                    DeleteChildRecordFromDB("itemgrouplineret", tmpBill.TxnID)
                 End If
             Next
 

@@ -519,8 +519,8 @@ Partial Public Class Bills
         If gSupportSubTablesPopulate Then
             'add all LinkedTxn
             For Each oBill As Bill In _billList
-                ' Only a bill with at least one linked transaction has its old linkedtxnret rows
-                ' deleted and replaced. A bill whose list is empty keeps the rows already stored.
+                ' A bill with at least one linked transaction has its old linkedtxnret rows
+                ' deleted and replaced. A bill whose list is empty only has the stored rows deleted.
                 ' Child rows are written for every bill in the list, including one whose own
                 ' insert or update failed above.
                 If oBill.linkedTxnList.Count > 0 Then
@@ -627,14 +627,16 @@ Partial Public Class Bills
                         End Try
 
                     Next
+                Else
+                    DeleteChildRecordFromDB("linkedtxnret", oBill.TxnID)
                 End If
             Next
 
             'add all ExpenseLineRet
             For Each oBill As Bill In _billList
                 ' This pass replaces expense lines the same way linked transactions are replaced
-                ' above. A bill with no expense lines keeps its stored expenselineret rows, and
-                ' the cancel check comes before the delete.
+                ' above. A bill with no expense lines only has its stored expenselineret rows
+                ' deleted, and the cancel check comes before the delete.
                 If oBill.expenseLineRetList.Count > 0 Then
                     If gCancel Then
                         RaiseEvent CancelEvent()
@@ -846,13 +848,15 @@ Partial Public Class Bills
                         End Try
 
                     Next
+                Else
+                    DeleteChildRecordFromDB("expenselineret", oBill.TxnID)
                 End If
             Next
             'loop for ItemLineRet
             For Each oBill As Bill In _billList
-                ' A bill with no item lines keeps whatever itemlineret rows it already has. The
-                ' cancel check again sits before the delete so a cancel never lands between delete
-                ' and insert.
+                ' A bill with no item lines only has its existing itemlineret rows deleted.
+                ' The cancel check again sits before the delete so a cancel never lands between
+                ' delete and insert.
                 If oBill.itemLineRetList.Count > 0 Then
                     If gCancel Then
                         RaiseEvent CancelEvent()
@@ -1138,6 +1142,8 @@ Partial Public Class Bills
                         End Try
 
                     Next
+                Else
+                    DeleteChildRecordFromDB("itemlineret", oBill.TxnID)
                 End If
             Next
             'loop for ItemGroupLineRet
@@ -1155,7 +1161,7 @@ Partial Public Class Bills
                     DeleteChildRecordFromDB("itemgrouplineret", oBill.TxnID)
 
                     ' This runs once per bill that has at least one group line; a bill without
-                    ' group lines keeps its stored itemgrouplineret rows.
+                    ' group lines only has its stored itemgrouplineret rows deleted.
                     RaiseEvent StatusEvent("Sending to database: ItemGroupLine")
                     Dim iCnt2 As Long = 0
                     ' The total counts group lines only; their child lines are not included in
@@ -1619,6 +1625,8 @@ Partial Public Class Bills
                         End Try
 
                     Next
+                Else
+                    DeleteChildRecordFromDB("itemgrouplineret", oBill.TxnID)
                 End If
             Next
         End If

@@ -606,8 +606,8 @@ Partial Public Class Bills
             ' gSupportSubTablesPopulate is True. Otherwise bills are written without touching any
             ' child table.
             If gSupportSubTablesPopulate = True Then
-                ' Deletion and rewrite happen only when the list has entries. A bill that now has
-                ' no linked transactions keeps whatever rows an earlier run wrote for it. The same
+                ' The rewrite happens only when the list has entries. A bill that now has no linked
+                ' transactions has the rows an earlier run wrote for it deleted. The same
                 ' rule applies to expense lines, item lines and item groups below.
                 If bl.linkedTxnList.Count > 0 Then
                     RaiseEvent StatusEvent("Sending to database: LinkedTxn")
@@ -710,6 +710,8 @@ Partial Public Class Bills
                         End Try
 
                     Next
+                Else
+                    DeleteChildRecordFromDB("linkedtxnret", bl.TxnID)
                 End If
 
                 If bl.expenseLineRetList.Count > 0 Then
@@ -939,6 +941,8 @@ Partial Public Class Bills
                         End Try
 
                     Next
+                Else
+                    DeleteChildRecordFromDB("expenselineret", bl.TxnID)
                 End If
 
                 If bl.itemLineRetList.Count > 0 Then
@@ -1262,6 +1266,8 @@ Partial Public Class Bills
                         End Try
 
                     Next
+                Else
+                    DeleteChildRecordFromDB("itemlineret", bl.TxnID)
                 End If
 
 
@@ -1787,6 +1793,8 @@ Partial Public Class Bills
                             NewError("ItemGroupLine", "Populating Oracle  db", ex.Message, objitemGroupLine.TxnLineID, Nothing)
                         End Try
                     Next
+                Else
+                    DeleteChildRecordFromDB("itemgrouplineret", bl.TxnID)
                 End If
 
             End If

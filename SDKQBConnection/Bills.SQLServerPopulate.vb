@@ -613,9 +613,9 @@ Partial Public Class Bills
 
             'start linkedtxnRet header table
             For Each oBill In _billList
-                ' A bill whose linked transaction list is empty is skipped entirely, including the
-                ' delete of its old rows. The cancel check below also only runs for bills that
-                ' have at least one line.
+                ' A bill whose linked transaction list is empty only gets the delete of its old
+                ' rows, in the Else branch. The cancel check below only runs for bills that have
+                ' at least one line.
                 If oBill.linkedTxnList.Count > 0 Then
                     ' Cancellation is checked once per bill, before that bill's old rows are
                     ' deleted, so a cancel never lands between the delete and the inserts of one
@@ -737,14 +737,16 @@ Partial Public Class Bills
                         End Try
 
                     Next
+                Else
+                    DeleteChildRecordFromDB("linkedtxnret", oBill.TxnID)
                 End If
             Next
 
             'end linkedtxnRet header table
             'start expenselineRet header table
             For Each oBill In _billList
-                ' A bill with no expense lines is skipped, delete included, and the cancel check
-                ' only runs for bills with lines.
+                ' A bill with no expense lines only gets the delete, and the cancel check only
+                ' runs for bills with lines.
                 If oBill.expenseLineRetList.Count > 0 Then
                     ' Checked before the delete, so a cancel never leaves a bill with its old
                     ' expense lines removed and no new ones inserted.
@@ -1004,6 +1006,8 @@ Partial Public Class Bills
                         End Try
 
                     Next
+                Else
+                    DeleteChildRecordFromDB("expenselineret", oBill.TxnID)
                 End If
             Next
 
@@ -1355,14 +1359,16 @@ Partial Public Class Bills
                         End Try
 
                     Next
+                Else
+                    DeleteChildRecordFromDB("itemlineret", oBill.TxnID)
                 End If
             Next
 
             'end itemlineRet header table
             'start itemGroupLine columns table
             For Each oBill In _billList
-                ' Bills with no group lines are skipped, and so are the delete and the cancel
-                ' check.
+                ' Bills with no group lines only get the delete, and the cancel check is skipped
+                ' for them.
                 If oBill.itemGroupLineRetList.Count > 0 Then
                     ' Checked per bill, before its old group lines are deleted, never between one
                     ' group's row and its nested lines.
@@ -1935,6 +1941,8 @@ Partial Public Class Bills
                         End Try
 
                     Next
+                Else
+                    DeleteChildRecordFromDB("itemgrouplineret", oBill.TxnID)
                 End If
             Next
 

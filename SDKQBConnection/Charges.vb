@@ -1440,8 +1440,8 @@ Public Class Charges
 
                     ' The charge's existing linkedtxnret rows are removed before its current links
                     ' are inserted, so a repeated load replaces the set instead of adding
-                    ' duplicates. A charge whose list is empty is skipped entirely, and any child
-                    ' rows it already has stay as they are.
+                    ' duplicates. A charge whose list is empty only gets the delete in the Else
+                    ' branch, so any child rows it already has are removed.
                     DeleteChildRecordFromDB("linkedtxnret", _tempCharge.TxnID)
 
                     RaiseEvent StatusEvent("Sending to database: LinkedTxn")
@@ -1521,6 +1521,8 @@ Public Class Charges
                         End Try
 
                     Next
+                Else
+                    DeleteChildRecordFromDB("linkedtxnret", _tempCharge.TxnID)
                 End If
             Next
         End If
@@ -1931,9 +1933,10 @@ Public Class Charges
 
         If gSupportSubTablesPopulate Then
             For Each _tempCharge As Charge In _chargeList
-                ' Charges without linked transactions are skipped, and any child rows they already
-                ' have are left in place.
+                ' Charges without linked transactions get only the delete of the child rows they
+                ' already have.
                 If _tempCharge.linkedTxnList.Count = 0 Then
+                    DeleteChildRecordFromDB("linkedtxnret", _tempCharge.TxnID)
                     Continue For
                 End If
                 If gCancel Then
@@ -2396,8 +2399,8 @@ Public Class Charges
                         Exit Sub
                     End If
 
-                    ' The charge's child rows are replaced as a set. A charge with no links is
-                    ' skipped and keeps whatever child rows it had.
+                    ' The charge's child rows are replaced as a set. A charge with no links only
+                    ' has its existing child rows deleted.
                     DeleteChildRecordFromDB("linkedtxnret", _tempCharge.TxnID)
 
                     RaiseEvent StatusEvent("Sending to database: LinkedTxn")
@@ -2470,6 +2473,8 @@ Public Class Charges
                         End Try
 
                     Next
+                Else
+                    DeleteChildRecordFromDB("linkedtxnret", _tempCharge.TxnID)
                 End If
             Next
         End If
@@ -2935,6 +2940,8 @@ Public Class Charges
                         End Try
 
                     Next
+                Else
+                    DeleteChildRecordFromDB("linkedtxnret", _tempCharge.TxnID)
                 End If
             Next
         End If

@@ -602,8 +602,8 @@ Partial Public Class Checks
         If gSupportSubTablesPopulate = True Then
             'linkedTxnList
             For Each os As Check In _checkList
-                ' A check with an empty list is skipped entirely, including the delete. Child rows
-                ' stored for it earlier therefore stay in the table.
+                ' A check with an empty list only gets the delete in the Else branch. Child rows
+                ' stored for it earlier are therefore removed from the table.
                 If os.linkedTxnList.Count > 0 Then
                     ' Cancel is tested once per check that has child rows, not once per child row.
                     ' A long list for one check runs to its end before the next test.
@@ -717,6 +717,8 @@ Partial Public Class Checks
                             NewError("LinkedTxn", "Populating Access", ex.Message, oLinked.TxnID)
                         End Try
                     Next
+                Else
+                    DeleteChildRecordFromDB("linkedtxnret", os.TxnID)
                 End If
 
             Next os
@@ -988,6 +990,8 @@ Partial Public Class Checks
                             NewError("ExpenseLineRet", "Populating Access", ex.Message, oExpenseLineRet.TxnLineID)
                         End Try
                     Next
+                Else
+                    DeleteChildRecordFromDB("expenselineret", os.TxnID)
                 End If
 
             Next os
@@ -1356,6 +1360,8 @@ Partial Public Class Checks
                             NewError("ItemLineRet", "Populating Access", ex.Message, oItemLineRet.TxnLineID)
                         End Try
                     Next
+                Else
+                    DeleteChildRecordFromDB("itemlineret", os.TxnID)
                 End If
 
             Next os
@@ -1952,6 +1958,8 @@ Partial Public Class Checks
                             NewError("ItemGroupLine", "Populating Access", ex.Message, oItemGroupLineRet.TxnLineID)
                         End Try
                     Next
+                Else
+                    DeleteChildRecordFromDB("itemgrouplineret", os.TxnID)
                 End If
 
             Next os

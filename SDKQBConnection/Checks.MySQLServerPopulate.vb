@@ -456,8 +456,8 @@ Partial Public Class Checks
         ' for a check whose own insert or update failed above.
         If gSupportSubTablesPopulate = True Then
             For Each objcheck In _checkList
-                ' Stored linked transaction rows are replaced only when the check now brings at
-                ' least one. A check whose list is empty leaves its earlier rows in place.
+                ' Stored linked transaction rows are replaced when the check now brings at least
+                ' one. A check whose list is empty only has its earlier rows deleted.
                 If objcheck.linkedTxnList.Count > 0 Then
                     ' Cancellation is checked once per check that has linked transactions, not
                     ' once per row. A long list runs to its end after cancel is requested.
@@ -556,12 +556,14 @@ Partial Public Class Checks
                             NewError("LinkedTxn", "Populating MySQL server db", ex.Message, objLinkedTxn.TxnID, Nothing)
                         End Try
                     Next
+                Else
+                    DeleteChildRecordFromDB("linkedtxnret", objcheck.TxnID)
                 End If
             Next
 
             For Each objcheck In _checkList
-                ' Expense lines follow the same replace rule. Stored rows for the check are
-                ' deleted and inserted again only when it brings at least one expense line.
+                ' Expense lines follow the same replace rule. Stored rows for the check are always
+                ' deleted, and new ones are inserted only when it brings at least one expense line.
                 If objcheck.expenseLineRetList.Count > 0 Then
                     If gCancel = True Then
                         RaiseEvent CancelEvent()
@@ -768,6 +770,8 @@ Partial Public Class Checks
                             NewError("ExpenseLineRet", "Populating MySQL server db", ex.Message, objExpenseLineRet.TxnLineID, Nothing)
                         End Try
                     Next
+                Else
+                    DeleteChildRecordFromDB("expenselineret", objcheck.TxnID)
                 End If
             Next
 
@@ -1061,6 +1065,8 @@ Partial Public Class Checks
                             NewError("ItemLineRet", "Populating MySQL server db", ex.Message, objItemLineRet.TxnLineID, Nothing)
                         End Try
                     Next
+                Else
+                    DeleteChildRecordFromDB("itemlineret", objcheck.TxnID)
                 End If
             Next
 
@@ -1073,9 +1079,9 @@ Partial Public Class Checks
                         Exit Sub
                     End If
 
-                    ' Group rows are replaced only when the check has at least one group line. A
-                    ' check without group lines keeps its stored group rows and their nested item
-                    ' lines.
+                    ' Group rows are replaced when the check has at least one group line. A check
+                    ' without group lines only has its stored group rows deleted; their nested item
+                    ' lines stay.
                     DeleteChildRecordFromDB("itemgrouplineret", objcheck.TxnID)
 
                     RaiseEvent StatusEvent("Sending to database: ItemGroupLine")
@@ -1541,6 +1547,8 @@ Partial Public Class Checks
                             NewError("ItemGroupLine", "Populating MySQL server db", ex.Message, objItemGroupLineRet.TxnLineID, Nothing)
                         End Try
                     Next
+                Else
+                    DeleteChildRecordFromDB("itemgrouplineret", objcheck.TxnID)
                 End If
             Next
         End If

@@ -485,8 +485,8 @@ Partial Public Class Checks
         If gSupportSubTablesPopulate Then
 
             For Each iCheck As Check In _checkList
-                ' A check whose list is empty is passed over entirely, with no delete call and no
-                ' inserts. Any linkedtxnret rows it already has stay as they were.
+                ' A check whose list is empty gets only the delete call in the Else branch, with no
+                ' inserts. Any linkedtxnret rows it already has are removed.
                 If iCheck.linkedTxnList.Count > 0 Then
                     If gCancel = True Then
                         RaiseEvent CancelEvent()
@@ -593,6 +593,8 @@ Partial Public Class Checks
                         End Try
 
                     Next
+                Else
+                    DeleteChildRecordFromDB("linkedtxnret", iCheck.TxnID)
                 End If
 
             Next
@@ -810,6 +812,8 @@ Partial Public Class Checks
 
 
                     Next
+                Else
+                    DeleteChildRecordFromDB("expenselineret", iCheck.TxnID)
                 End If
             Next
 
@@ -1098,6 +1102,8 @@ Partial Public Class Checks
 
                         End Try
                     Next
+                Else
+                    DeleteChildRecordFromDB("itemlineret", iCheck.TxnID)
                 End If
             Next
 
@@ -1570,6 +1576,8 @@ Partial Public Class Checks
 
                         End Try
                     Next
+                Else
+                    DeleteChildRecordFromDB("itemgrouplineret", iCheck.TxnID)
                 End If
             Next
 

@@ -527,8 +527,8 @@ Partial Public Class Checks
 		' children written here.
 		If gSupportSubTablesPopulate Then
 			For Each obj In _checkList
-				' A check with an empty list is skipped entirely, so any rows already stored for
-				' it in this table are left in place.
+				' A check with an empty list only gets the delete in the Else branch, so any rows
+				' already stored for it in this table are removed.
 				If obj.linkedTxnList.Count > 0 Then
 					' Cancellation is checked between checks, before the delete. It never stops a
 					' check between clearing its rows and reinserting them.
@@ -631,6 +631,8 @@ Partial Public Class Checks
 							NewError("LinkedTxn", "Populating Sql server db", ex.Message, objSub.TxnID)
 						End Try
 					Next
+				Else
+					DeleteChildRecordFromDB("linkedtxnret", obj.TxnID)
 				End If
 			Next
 			For Each obj In _checkList
@@ -861,6 +863,8 @@ Partial Public Class Checks
 							NewError("ExpenseLineRet", "Populating Sql server db", ex.Message, objSub.TxnLineID)
 						End Try
 					Next
+				Else
+					DeleteChildRecordFromDB("expenselineret", obj.TxnID)
 				End If
 			Next
 			For Each obj In _checkList
@@ -1178,6 +1182,8 @@ Partial Public Class Checks
 							NewError("ItemLineRet", "Populating Sql server db", ex.Message, objSub.TxnLineID)
 						End Try
 					Next
+				Else
+					DeleteChildRecordFromDB("itemlineret", obj.TxnID)
 				End If
 			Next
 			For Each obj In _checkList
@@ -1700,6 +1706,8 @@ Partial Public Class Checks
 							NewError("ItemGroupLine", "Populating Sql server db", ex.Message, objSub.TxnLineID)
 						End Try
 					Next
+				Else
+					DeleteChildRecordFromDB("itemgrouplineret", obj.TxnID)
 				End If
 			Next
 		End If

@@ -377,8 +377,8 @@ Partial Public Class CreditCardCharges
             ' list again, including charges whose own insert or update failed above, so lines can
             ' be replaced for a charge whose header row was not written.
             For Each qbTran In _creditCardChargeList
-                ' A charge with no expense lines also skips the delete, so any expense lines
-                ' stored earlier for it remain in the table.
+                ' A charge with no expense lines gets only the delete, so any expense lines
+                ' stored earlier for it are removed from the table.
                 If qbTran.expenseLineRetList.Count > 0 Then
                     ' Cancel is checked once per charge that has lines, not between individual
                     ' lines. A long line list therefore runs to the end before a cancel is
@@ -594,13 +594,15 @@ Partial Public Class CreditCardCharges
                             If commandAccess IsNot Nothing Then commandAccess.Dispose()
                         End Try
                     Next keylineitem
+                Else
+                    DeleteChildRecordFromDB("expenselineret", qbTran.TxnID)
                 End If
             Next qbTran
 
             '--------------------------------------------
             ' ItemLineRet table
             For Each qbTran In _creditCardChargeList
-                ' Item lines get the same treatment as expense lines. The delete is skipped for a
+                ' Item lines get the same treatment as expense lines. Only the delete runs for a
                 ' charge with no item lines, the delete is outside the Try, and cancel is checked
                 ' once per charge.
                 If qbTran.itemLineRetList.Count > 0 Then
@@ -886,6 +888,8 @@ Partial Public Class CreditCardCharges
                             If commandAccess IsNot Nothing Then commandAccess.Dispose()
                         End Try
                     Next keylineitem
+                Else
+                    DeleteChildRecordFromDB("itemlineret", qbTran.TxnID)
                 End If
             Next qbTran
 
@@ -901,7 +905,7 @@ Partial Public Class CreditCardCharges
                         Exit Sub
                     End If
                     ' Group lines are deleted by the charge's TxnID before any group row is
-                    ' inserted. A charge with no group lines keeps any group rows stored earlier.
+                    ' inserted. A charge with no group lines only has its stored group rows deleted.
                     DeleteChildRecordFromDB("itemgrouplineret", qbTran.TxnID)
 
                     ' The status text and the NewError label both use "ItemGroupLine", while the
@@ -1360,6 +1364,8 @@ Partial Public Class CreditCardCharges
                             If commandAccess IsNot Nothing Then commandAccess.Dispose()
                         End Try
                     Next keylineitem
+                Else
+                    DeleteChildRecordFromDB("itemgrouplineret", qbTran.TxnID)
                 End If
             Next qbTran
         End If

@@ -373,9 +373,8 @@ Partial Public Class CreditCardCharges
             For Each oMySQLCreditCardCharge In _creditCardChargeList
                 ' Each child pass runs over every charge in the list, including charges whose
                 ' header row failed above, so child rows can be written for a charge with no
-                ' header row. The delete is called only when the charge has at least one line of
-                ' this kind. An empty list leaves existing expense rows for that TxnID as they
-                ' are.
+                ' header row. The delete is called for every charge. An empty list gets only the
+                ' delete, so existing expense rows for that TxnID are removed.
                 If oMySQLCreditCardCharge.expenseLineRetList.Count > 0 Then
                     ' Cancel is checked only for charges that have lines of this kind, before the
                     ' delete. Exit Sub here also skips the ItemLineRet and ItemGroupLineRet passes
@@ -593,6 +592,8 @@ Partial Public Class CreditCardCharges
                             Continue For
                         End Try
                     Next
+                Else
+                    DeleteChildRecordFromDB("expenselineret", oMySQLCreditCardCharge.TxnID)
                 End If
             Next
 
@@ -883,6 +884,8 @@ Partial Public Class CreditCardCharges
                             Continue For
                         End Try
                     Next
+                Else
+                    DeleteChildRecordFromDB("itemlineret", oMySQLCreditCardCharge.TxnID)
                 End If
             Next
 
@@ -1355,6 +1358,8 @@ Partial Public Class CreditCardCharges
                             Continue For
                         End Try
                     Next
+                Else
+                    DeleteChildRecordFromDB("itemgrouplineret", oMySQLCreditCardCharge.TxnID)
                 End If
             Next
         End If

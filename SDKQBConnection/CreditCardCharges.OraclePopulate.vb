@@ -376,8 +376,8 @@ Partial Public Class CreditCardCharges
 
         'expenseLineRet
         For Each oCreditCardCharge As CreditCardCharge In _creditCardChargeList
-            ' The delete is inside this check. A charge whose expense line list is empty
-            ' therefore keeps whatever expense lines are already stored for it.
+            ' For a charge whose expense line list is empty, the Else below only deletes the
+            ' expense lines already stored for it.
             If oCreditCardCharge.expenseLineRetList.Count > 0 Then
                 ' In each child pass, cancellation is checked once per charge and only for
                 ' charges that have lines of this kind, never between individual lines.
@@ -593,14 +593,16 @@ Partial Public Class CreditCardCharges
                     End Try
 
                 Next expenseLine
+            Else
+                DeleteChildRecordFromDB("expenselineret", oCreditCardCharge.TxnID)
             End If
         Next oCreditCardCharge
 
 
         'itemLineRet
         For Each oCreditCardCharge As CreditCardCharge In _creditCardChargeList
-            ' As with expense lines, a charge with no item lines keeps whatever item lines are
-            ' already stored, because the delete is inside this check.
+            ' As with expense lines, a charge with no item lines only has the item lines stored
+            ' under its TxnID deleted, in the Else below.
             If oCreditCardCharge.itemLineRetList.Count > 0 Then
                 If gCancel = True Then
                     RaiseEvent CancelEvent()
@@ -881,14 +883,16 @@ Partial Public Class CreditCardCharges
                     End Try
 
                 Next itemLine
+            Else
+                DeleteChildRecordFromDB("itemlineret", oCreditCardCharge.TxnID)
             End If
         Next oCreditCardCharge
 
 
         'itemGroupLineRet
         For Each oCreditCardCharge As CreditCardCharge In _creditCardChargeList
-            ' As with the other passes, a charge with no group lines keeps whatever group
-            ' lines are already stored.
+            ' As with the other passes, a charge with no group lines only has its stored group
+            ' lines deleted, in the Else below.
             If oCreditCardCharge.itemGroupLineRetList.Count > 0 Then
                 If gCancel = True Then
                     RaiseEvent CancelEvent()
@@ -1338,6 +1342,8 @@ Partial Public Class CreditCardCharges
                     End Try
 
                 Next itemGroupLine
+            Else
+                DeleteChildRecordFromDB("itemgrouplineret", oCreditCardCharge.TxnID)
             End If
         Next oCreditCardCharge
 

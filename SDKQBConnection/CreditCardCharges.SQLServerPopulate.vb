@@ -360,11 +360,12 @@ Partial Public Class CreditCardCharges
 
                 ' Count on a Nothing list throws, and this check sits outside any Try, so each
                 ' charge's list must be an empty list rather than Nothing. A charge with no
-                ' expense lines never reaches DeleteChildRecordFromDB, and whatever expenselineret
-                ' already holds for it is left as it is.
+                ' expense lines reaches only the DeleteChildRecordFromDB call in the Else below,
+                ' which removes whatever expenselineret already holds for it.
                 If qbCreditCardCharge.expenseLineRetList.Count > 0 Then
                     ' Cancellation is polled once per charge that has expense lines, not between
-                    ' individual lines. A charge with no lines is passed over without a check.
+                    ' individual lines. A charge with no lines gets only the Else delete, without
+                    ' a check.
                     If gCancel Then
                         RaiseEvent CancelEvent()
                         Exit Sub
@@ -570,6 +571,8 @@ Partial Public Class CreditCardCharges
                         End Try
                     Next
 
+                Else
+                    DeleteChildRecordFromDB("expenselineret", qbCreditCardCharge.TxnID)
                 End If
             Next
 
@@ -584,8 +587,8 @@ Partial Public Class CreditCardCharges
                     End If
                     ' This pass runs before the item group pass, which also inserts into
                     ' itemlineret. Keeping that order keeps this call ahead of those inserts. The
-                    ' lists must not be Nothing, and a charge with no item lines keeps its
-                    ' existing itemlineret rows, as in the expense pass.
+                    ' lists must not be Nothing, and a charge with no item lines only has its
+                    ' existing itemlineret rows deleted, as in the expense pass.
                     DeleteChildRecordFromDB("itemlineret", qbCreditCardCharge.TxnID)
                     RaiseEvent StatusEvent("Sending to database: ItemLineRet")
                     Dim iLoop As Long = 0
@@ -849,6 +852,8 @@ Partial Public Class CreditCardCharges
                         End Try
                     Next
 
+                Else
+                    DeleteChildRecordFromDB("itemlineret", qbCreditCardCharge.TxnID)
                 End If
             Next
 
@@ -1302,6 +1307,8 @@ Partial Public Class CreditCardCharges
                         End Try
                     Next
 
+                Else
+                    DeleteChildRecordFromDB("itemgrouplineret", qbCreditCardCharge.TxnID)
                 End If
             Next
 

@@ -407,8 +407,8 @@ Partial Public Class CreditCardCredits
         ' lines at all. Lines are written even for a credit whose header failed above, since
         ' nothing here records which headers succeeded.
         For Each item In _CreditCardCreditList
-            ' A credit with no expense lines is skipped entirely, including the delete, so rows
-            ' already stored for it in expenselineret stay as they were.
+            ' A credit with no expense lines skips this block, and the Else below only deletes
+            ' the rows already stored for it in expenselineret.
             If item.expenseLineRetList.Count > 0 Then
                 Try
                     ' Cancel here is checked once per credit, before its delete. Once a credit's
@@ -681,12 +681,14 @@ Partial Public Class CreditCardCredits
                     glog.LogEntry(gError, "Error Populating Access db. TxnID:" & item.TxnID & ". " & sSql & " " & ex.Message, gMyName, False)
                     NewError(TableNameQB, "Populating Access", ex.Message, "", Nothing)
                 End Try
+            Else
+                DeleteChildRecordFromDB("expenselineret", item.TxnID)
             End If
         Next
         'ItemLineRet
         For Each item In _CreditCardCreditList
-            ' A credit with no item lines skips the delete as well, so its stored itemlineret rows
-            ' stay.
+            ' A credit with no item lines likewise gets only the delete in the Else below, so its
+            ' stored itemlineret rows are removed.
             If item.itemLineRetList.Count > 0 Then
                 Try
                     If gCancel Then
@@ -1050,13 +1052,15 @@ Partial Public Class CreditCardCredits
                     glog.LogEntry(gError, "Error Populating Access db. TxnID:" & item.TxnID & ". " & sSql & " " & ex.Message, gMyName, False)
                     NewError(TableNameQB, "Populating Access", ex.Message, "", Nothing)
                 End Try
+            Else
+                DeleteChildRecordFromDB("itemlineret", item.TxnID)
             End If
         Next
 
         'ItemgrouplineRet
         For Each item In _CreditCardCreditList
-            ' A credit with no group lines skips both the group delete and every nested item-line
-            ' delete.
+            ' A credit with no group lines gets only the group delete in the Else below, and no
+            ' nested item-line delete.
             If item.itemGroupLineRetList.Count > 0 Then
                 Try
                     If gCancel Then
@@ -1645,6 +1649,8 @@ Partial Public Class CreditCardCredits
                     glog.LogEntry(gError, "Error Populating Access db. TxnID:" & item.TxnID & ". " & sSql & " " & ex.Message, gMyName, False)
                     NewError(TableNameQB, "Populating Access", ex.Message, "", Nothing)
                 End Try
+            Else
+                DeleteChildRecordFromDB("itemgrouplineret", item.TxnID)
             End If
         Next
     End Sub

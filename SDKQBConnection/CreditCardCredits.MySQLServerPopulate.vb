@@ -585,6 +585,8 @@ Partial Public Class CreditCardCredits
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & _CreditCardCredit.TxnID & ". " & sql & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("expenselineret", _CreditCardCredit.TxnID)
                 End If
             Next
 #End Region
@@ -884,6 +886,8 @@ Partial Public Class CreditCardCredits
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & _CreditCardCredit.TxnID & ". " & sql & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("itemlineret", _CreditCardCredit.TxnID)
                 End If
             Next
 #End Region
@@ -1352,6 +1356,8 @@ Partial Public Class CreditCardCredits
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & _CreditCardCredit.TxnID & ". " & sql & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("itemgrouplineret", _CreditCardCredit.TxnID)
                 End If
             Next
 #End Region

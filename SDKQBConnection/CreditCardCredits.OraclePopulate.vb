@@ -382,9 +382,9 @@ Partial Public Class CreditCardCredits
             If gSupportSubTablesPopulate Then
                 For Each objCreditCardCredit As CreditCardCredit In _CreditCardCreditList
 
-                    ' The old lines are deleted and replaced only when the incoming list has
-                    ' entries. A credit that arrives with no expense lines keeps whatever expense
-                    ' lines are already stored.
+                    ' The old lines are deleted and replaced when the incoming list has entries.
+                    ' For a credit that arrives with no expense lines, the Else below only deletes
+                    ' the expense lines already stored.
                     If objCreditCardCredit.expenseLineRetList.Count > 0 Then
                         Try
                             ' Cancel is checked once per credit that has lines, before its delete.
@@ -604,13 +604,15 @@ Partial Public Class CreditCardCredits
                             glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & objCreditCardCredit.TxnID & ". " & strSqlUpdate & " " & ex.Message, gMyName, False)
                             NewError(TableNameQB, "Populating Oracle  db", ex.Message, "", Nothing)
                         End Try
+                    Else
+                        DeleteChildRecordFromDB("expenselineret", objCreditCardCredit.TxnID)
                     End If
                 Next
                 For Each objCreditCardCredit As CreditCardCredit In _CreditCardCreditList
 
-                    ' Item lines follow the same rule as expense lines: they are replaced only
-                    ' when the incoming list is non-empty, and an empty list leaves the stored
-                    ' item lines unchanged.
+                    ' Item lines follow the same rule as expense lines: they are replaced when
+                    ' the incoming list is non-empty, and an empty list only deletes the stored
+                    ' item lines.
                     If objCreditCardCredit.itemLineRetList.Count > 0 Then
                         Try
                             If gCancel Then
@@ -889,12 +891,14 @@ Partial Public Class CreditCardCredits
                             glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & objCreditCardCredit.TxnID & ". " & strSqlUpdate & " " & ex.Message, gMyName, False)
                             NewError(TableNameQB, "Populating Oracle  db", ex.Message, "", Nothing)
                         End Try
+                    Else
+                        DeleteChildRecordFromDB("itemlineret", objCreditCardCredit.TxnID)
                     End If
                 Next
                 For Each objCreditCardCredit As CreditCardCredit In _CreditCardCreditList
 
-                    ' Item groups are replaced only when the incoming list is non-empty. An empty
-                    ' list leaves both the stored group rows and their nested item lines
+                    ' Item groups are replaced when the incoming list is non-empty. An empty list
+                    ' only deletes the stored group rows and leaves their nested item lines
                     ' unchanged.
                     If objCreditCardCredit.itemGroupLineRetList.Count > 0 Then
                         Try
@@ -1354,6 +1358,8 @@ Partial Public Class CreditCardCredits
                             ' which line table failed.
                             NewError(TableNameQB, "Populating Oracle  db", ex.Message, "", Nothing)
                         End Try
+                    Else
+                        DeleteChildRecordFromDB("itemgrouplineret", objCreditCardCredit.TxnID)
                     End If
                 Next
             End If

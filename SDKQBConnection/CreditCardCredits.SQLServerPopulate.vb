@@ -528,9 +528,9 @@ Partial Public Class CreditCardCredits
         If gSupportSubTablesPopulate = True Then
             'ExpenseLineRetList
             For Each RecordObj As CreditCardCredit In _CreditCardCreditList
-                ' Only transactions with at least one expense line reach the delete below. A
-                ' transaction whose list is now empty keeps the expense line rows already in the
-                ' table.
+                ' Only transactions with at least one expense line reach the block below. For a
+                ' transaction whose list is now empty, the Else branch only deletes the expense
+                ' line rows already in the table.
                 If RecordObj.expenseLineRetList.Count > 0 Then
                     Try
                         ' The cancellation check comes before the delete. A cancel therefore never
@@ -889,13 +889,15 @@ Partial Public Class CreditCardCredits
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & RecordObj.TxnID & ". " & querestring & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("expenselineret", RecordObj.TxnID)
                 End If
             Next
 
             'ItemLineRetList
             For Each RecordObj As CreditCardCredit In _CreditCardCreditList
                 ' The same rule applies as for expense lines. A transaction with no item lines
-                ' keeps the rows already in itemlineret.
+                ' only has the rows already in itemlineret deleted.
                 If RecordObj.itemLineRetList.Count > 0 Then
                     Try
                         If gCancel = True Then
@@ -1370,6 +1372,8 @@ Partial Public Class CreditCardCredits
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & RecordObj.TxnID & ". " & querestring & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("itemlineret", RecordObj.TxnID)
                 End If
             Next
 
@@ -2154,6 +2158,8 @@ Partial Public Class CreditCardCredits
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & RecordObj.TxnID & ". " & querestring & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("itemgrouplineret", RecordObj.TxnID)
                 End If
             Next
 

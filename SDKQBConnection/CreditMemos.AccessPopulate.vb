@@ -1122,7 +1122,8 @@ Partial Public Class CreditMemos
             ''Populate linkedTxn table
             For Each creditMemoItem As CreditMemo In _creditMemoList
                 ' A memo with no linked transactions skips this whole block, including the
-                ' cancellation check and the DeleteChildRecordFromDB call.
+                ' cancellation check, and gets only the DeleteChildRecordFromDB call in the Else
+                ' below.
                 If creditMemoItem.linkedTxnList.Count > 0 Then
                     Try
 
@@ -1229,6 +1230,8 @@ Partial Public Class CreditMemos
                         NewError(TableNameQB, "Populating Access", ex.Message, "", Nothing)
 
                     End Try
+                Else
+                    DeleteChildRecordFromDB("linkedtxnret", creditMemoItem.TxnID)
                 End If
             Next
             '' End Populate LinkedTxn table
@@ -1236,8 +1239,8 @@ Partial Public Class CreditMemos
 
             ''Populate CreditMemoLineRet Table
             For Each creditMemoItem As CreditMemo In _creditMemoList
-                ' A memo with no top-level lines skips this block and its DeleteChildRecordFromDB
-                ' call.
+                ' A memo with no top-level lines skips this block and gets only the
+                ' DeleteChildRecordFromDB call in the Else below.
                 If creditMemoItem.creditMemoLineRetList.Count > 0 Then
                     Try
                         If gCancel Then
@@ -1702,6 +1705,8 @@ Partial Public Class CreditMemos
                         NewError(TableNameQB, "Populating Access", ex.Message, "", Nothing)
 
                     End Try
+                Else
+                    DeleteChildRecordFromDB("creditmemolineret", creditMemoItem.TxnID)
                 End If
             Next
 
@@ -2367,6 +2372,8 @@ Partial Public Class CreditMemos
                         NewError(TableNameQB, "Populating Access", ex.Message, "", Nothing)
 
                     End Try
+                Else
+                    DeleteChildRecordFromDB("creditmemolinegroupret", creditMemoItem.TxnID)
                 End If
             Next
             ''End CreditMemoLineGroupRet

@@ -909,9 +909,9 @@ Partial Public Class CreditMemos
 			' the list, including any whose header write failed above, since that failure is not
 			' tracked here.
 			For Each creditMemo As CreditMemo In _creditMemoList
-				' A memo with no linked transactions is skipped before any delete, so rows already
-				' stored for it in linkedtxnret stay as they were. The line-item and line-group
-				' passes below follow the same rule for their own lists.
+				' A memo with no linked transactions skips this block, and the Else below only
+				' deletes the rows already stored for it in linkedtxnret. The line-item and
+				' line-group passes below follow the same rule for their own lists.
 				If creditMemo.linkedTxnList.Count > 0 Then
 					Try
 						' The cancel check runs only for memos that have linked transactions, once
@@ -1016,6 +1016,8 @@ Partial Public Class CreditMemos
 						glog.LogEntry(gError, "Error Populating MySQL Server db. TxnID:" & creditMemo.TxnID & ". " & sSQLBuild & " " & ex.Message, gMyName, False)
 						NewError(TableNameQB, "Populating MySQL Server db", ex.Message, "", Nothing)
 					End Try
+				Else
+					DeleteChildRecordFromDB("linkedtxnret", creditMemo.TxnID)
 				End If
 			Next
 		End If
@@ -1421,6 +1423,8 @@ Partial Public Class CreditMemos
 						glog.LogEntry(gError, "Error Populating MySQL Server db. TxnID:" & CreditMemo.TxnID & ". " & sSQLBuild & " " & ex.Message, gMyName, False)
 						NewError(TableNameQB, "Populating MySQL Server db", ex.Message, "", Nothing)
 					End Try
+				Else
+					DeleteChildRecordFromDB("creditmemolineret", CreditMemo.TxnID)
 				End If
 			Next
 		End If
@@ -1994,6 +1998,8 @@ Partial Public Class CreditMemos
 						glog.LogEntry(gError, "Error Populating MySQL Server db. TxnID:" & CreditMemo.TxnID & ". " & sSQLBuild & " " & ex.Message, gMyName, False)
 						NewError(TableNameQB, "Populating MySQL Server db", ex.Message, "", Nothing)
 					End Try
+				Else
+					DeleteChildRecordFromDB("creditmemolinegroupret", CreditMemo.TxnID)
 				End If
 			Next
 		End If

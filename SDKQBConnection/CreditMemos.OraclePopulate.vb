@@ -918,8 +918,8 @@ Partial Public Class CreditMemos
         ' was not.
         For Each oCreditMemo In _creditMemoList
 
-            ' A memo with an empty linked-transaction list is skipped entirely. There is no cancel
-            ' check and no delete for it, so linked rows stored for it earlier stay in place.
+            ' A memo with an empty linked-transaction list skips this block. There is no cancel
+            ' check for it, and the Else below only deletes the linked rows stored for it earlier.
             If oCreditMemo.linkedTxnList.Count > 0 Then
                 Try
                     ' Reached only for memos with at least one linked transaction; memos skipped
@@ -1013,12 +1013,14 @@ Partial Public Class CreditMemos
                     glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & oCreditMemo.TxnID & ". " & strSQL & " " & ex.Message, gMyName, False)
                     NewError(TableNameQB, "Populating Oracle  db", ex.Message, "")
                 End Try
+            Else
+                DeleteChildRecordFromDB("linkedtxnret", oCreditMemo.TxnID)
             End If
         Next
         For Each oCreditMemo In _creditMemoList
 
-            ' Same skip rule as the linked pass: an empty line list leaves the lines stored for
-            ' this memo untouched.
+            ' Same rule as the linked pass: an empty line list only deletes the top-level lines
+            ' stored for this memo.
             If oCreditMemo.creditMemoLineRetList.Count > 0 Then
                 Try
                     If gCancel Then
@@ -1407,11 +1409,14 @@ Partial Public Class CreditMemos
                     glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & oCreditMemo.TxnID & ". " & strSQL & " " & ex.Message, gMyName, False)
                     NewError(TableNameQB, "Populating Oracle  db", ex.Message, "")
                 End Try
+            Else
+                DeleteChildRecordFromDB("creditmemolineret", oCreditMemo.TxnID)
             End If
         Next
         For Each oCreditMemo In _creditMemoList
 
-            ' Same skip rule: a memo with no groups keeps any group rows stored for it earlier.
+            ' Same rule: a memo with no groups only has the group rows stored for it earlier
+            ' deleted.
             If oCreditMemo.creditMemoLineGroupRetList.Count > 0 Then
                 Try
                     If gCancel Then
@@ -1960,6 +1965,8 @@ Partial Public Class CreditMemos
                     glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & oCreditMemo.TxnID & ". " & strSQL & " " & ex.Message, gMyName, False)
                     NewError(TableNameQB, "Populating Oracle  db", ex.Message, "")
                 End Try
+            Else
+                DeleteChildRecordFromDB("creditmemolinegroupret", oCreditMemo.TxnID)
             End If
         Next
     End Sub

@@ -1118,9 +1118,9 @@ Partial Public Class CreditMemos
 
                 ' Count is read outside the Try, so each child list must be non-Nothing. A
                 ' NullReferenceException here is not caught and leaves the method, with the
-                ' remaining children unwritten. A credit memo with an empty list is skipped
-                ' entirely: DeleteChildRecordFromDB is not called for it, and any linkedtxnret
-                ' rows already stored for that TxnID stay as they are.
+                ' remaining children unwritten. A credit memo with an empty list skips this
+                ' block: only DeleteChildRecordFromDB is called for it, in the Else below, so any
+                ' linkedtxnret rows already stored for that TxnID are removed.
                 If oMain.linkedTxnList.Count > 0 Then
 
                     Try
@@ -1248,6 +1248,8 @@ Partial Public Class CreditMemos
                         NewError(TableNameQB, "Populating Sql Server db", ex.Message, "", Nothing)
                     End Try
 
+                Else
+                    DeleteChildRecordFromDB("linkedtxnret", oMain.TxnID)
                 End If
 
             Next
@@ -1256,8 +1258,9 @@ Partial Public Class CreditMemos
             For Each oMain In _creditMemoList
 
                 ' This section follows the same gate, call and insert pattern as the linked
-                ' transactions. A credit memo with no lines keeps its stored creditmemolineret
-                ' rows, because DeleteChildRecordFromDB is not called for it.
+                ' transactions. A credit memo with no lines only has its stored
+                ' creditmemolineret rows removed, by the DeleteChildRecordFromDB call in the Else
+                ' below.
                 If oMain.creditMemoLineRetList.Count > 0 Then
 
                     Try
@@ -1730,6 +1733,8 @@ Partial Public Class CreditMemos
                         NewError(TableNameQB, "Populating Sql Server db", ex.Message, "", Nothing)
                     End Try
 
+                Else
+                    DeleteChildRecordFromDB("creditmemolineret", oMain.TxnID)
                 End If
 
             Next
@@ -2414,6 +2419,8 @@ Partial Public Class CreditMemos
                         NewError(TableNameQB, "Populating Sql Server db", ex.Message, "", Nothing)
                     End Try
 
+                Else
+                    DeleteChildRecordFromDB("creditmemolinegroupret", oMain.TxnID)
                 End If
 
             Next

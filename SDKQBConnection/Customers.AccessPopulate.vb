@@ -1342,9 +1342,9 @@ Partial Public Class Customers
         If gSupportSubTablesPopulate = True Then
             For Each f_Cust As Customer In _customerList
 
-                ' A customer with no ship-to addresses is skipped entirely.
-                ' DeleteChildRecordFromDB is not called for it, so whatever shiptoaddressret
-                ' already holds for that customer is not touched by this pass.
+                ' A customer with no ship-to addresses skips this block. Only
+                ' DeleteChildRecordFromDB is called for it, in the Else below, so whatever
+                ' shiptoaddressret already holds for that customer is removed by this pass.
                 If f_Cust.shipToAddressRetList.Count > 0 Then
                     Try
                         ' The cancel check comes before DeleteChildRecordFromDB. A cancel
@@ -1498,14 +1498,16 @@ Partial Public Class Customers
                         glog.LogEntry(gError, "Error Populating Access db. ListID:" & f_Cust.ListID & ". " & sqlCmd & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Access", ex.Message, "", Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("shiptoaddressret", f_Cust.ListID)
                 End If
             Next
             ' This pass writes the customer-level additional contacts. It runs after every
             ' customer's ship-to addresses are done.
             For Each f_Cust As Customer In _customerList
 
-                ' An empty list skips the customer, and DeleteChildRecordFromDB is not called for
-                ' it in this pass.
+                ' An empty list skips this block, and only DeleteChildRecordFromDB is called for
+                ' the customer in this pass, in the Else below.
                 If f_Cust.additionalContactList.Count > 0 Then
                     Try
                         If gCancel = True Then
@@ -1584,6 +1586,8 @@ Partial Public Class Customers
                         glog.LogEntry(gError, "Error Populating Access db. ListID:" & f_Cust.ListID & ". " & sqlCmd & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Access", ex.Message, "", Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("additionalcontactret", f_Cust.ListID)
                 End If
             Next
 
@@ -1592,8 +1596,8 @@ Partial Public Class Customers
             ' customer-level pass has already written there.
             For Each f_Cust As Customer In _customerList
 
-                ' An empty contacts list skips the customer, including the DeleteChildRecordFromDB
-                ' call for contactsret.
+                ' An empty contacts list skips this block, and only the DeleteChildRecordFromDB
+                ' call for contactsret runs for the customer, in the Else below.
                 If f_Cust.contactsRetList.Count > 0 Then
                     Try
                         If gCancel = True Then
@@ -1711,9 +1715,9 @@ Partial Public Class Customers
                             ' handled.
                             commandAccess.ExecuteNonQuery()
 
-                            ' This is keyed by the contact's ListID, not the customer's. Unlike
-                            ' the customer-level pass, it runs for every contact, even when that
-                            ' contact's additional-contact list is empty.
+                            ' This is keyed by the contact's ListID, not the customer's. It runs
+                            ' for every contact, even when that contact's additional-contact list
+                            ' is empty.
                             DeleteChildRecordFromDB("additionalcontactret", f_ContactsRet.ListID)
                             ' This inner loop raises no RecordEvent and checks no cancel flag. An
                             ' exception here jumps to the outer Catch, which skips the remaining
@@ -1780,14 +1784,16 @@ Partial Public Class Customers
                         glog.LogEntry(gError, "Error Populating Access db. ListID:" & f_Cust.ListID & ". " & sqlCmd & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Access", ex.Message, "", Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("contactsret", f_Cust.ListID)
                 End If
             Next
 
             ' This notes pass runs last, after the contacts pass has finished for every customer.
             For Each f_Cust As Customer In _customerList
 
-                ' An empty notes list skips the customer, and DeleteChildRecordFromDB is not
-                ' called for it.
+                ' An empty notes list skips this block, and only DeleteChildRecordFromDB is
+                ' called for the customer, in the Else below.
                 If f_Cust.additionalNotesRetList.Count > 0 Then
                     Try
                         If gCancel = True Then
@@ -1878,6 +1884,8 @@ Partial Public Class Customers
                         glog.LogEntry(gError, "Error Populating Access db. ListID:" & f_Cust.ListID & ". " & sqlCmd & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Access", ex.Message, "", Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("additionalnotesret", f_Cust.ListID)
                 End If
             Next
 

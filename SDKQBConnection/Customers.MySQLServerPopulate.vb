@@ -1149,8 +1149,9 @@ Partial Public Class Customers
         End If
         'ShipToAddressRet
         For Each customerRet As Customer In _customerList
-            ' Only customers with at least one ship-to address are touched here. A customer whose
-            ' list is empty keeps whatever shiptoaddressret rows are already stored.
+            ' Only customers with at least one ship-to address reach this block. For a customer
+            ' whose list is empty, the Else below only deletes the shiptoaddressret rows already
+            ' stored.
             If customerRet.shipToAddressRetList.Count > 0 Then
                 Try
                     ' Cancellation is checked once per customer in each pass, not per child row.
@@ -1297,6 +1298,8 @@ Partial Public Class Customers
                     NewError(TableNameQB, "Populating MySQL", ex.Message, "", Nothing)
 
                 End Try
+            Else
+                DeleteChildRecordFromDB("shiptoaddressret", customerRet.ListID)
             End If
         Next
         'AdditionalContactRef
@@ -1311,8 +1314,8 @@ Partial Public Class Customers
                         Exit Sub
                     End If
 
-                    ' Runs only when the list has items, so a customer whose list is now empty
-                    ' keeps its stored rows.
+                    ' Runs only when the list has items. A customer whose list is now empty has
+                    ' its stored rows deleted by the Else below instead.
                     ExecMySQLTxnText("START TRANSACTION")
                     DeleteChildRecordFromDB("additionalcontactret", customerRet.ListID)
 
@@ -1389,6 +1392,8 @@ Partial Public Class Customers
                     NewError(TableNameQB, "Populating MySQL", ex.Message, "", Nothing)
 
                 End Try
+            Else
+                DeleteChildRecordFromDB("additionalcontactret", customerRet.ListID)
             End If
         Next
         'ContactsRet & AdditionalRef
@@ -1512,8 +1517,7 @@ Partial Public Class Customers
 
                         ' The delete above runs for every contact, even one with no extra
                         ' contacts, so that contact's stored extra contacts are always cleared.
-                        ' This differs from the outer passes, which delete only when the list has
-                        ' items.
+                        ' The outer passes also delete whether or not the list has items.
                         For Each additionalContactret As AdditionalContact In contactRet.additionalContactList
                             sqlstmtFields = ""
                             sqlstmtValues = ""
@@ -1575,12 +1579,14 @@ Partial Public Class Customers
                     NewError(TableNameQB, "Populating MySQL", ex.Message, "", Nothing)
 
                 End Try
+            Else
+                DeleteChildRecordFromDB("contactsret", customerRet.ListID)
             End If
         Next
         'AdditionalNotesRet
         For Each customerRet As Customer In _customerList
             ' Notes are rewritten only for customers with at least one note, and a customer with
-            ' none keeps its stored rows.
+            ' none only has its stored rows deleted.
             If customerRet.additionalNotesRetList.Count > 0 Then
                 Try
                     If gCancel = True Then
@@ -1671,6 +1677,8 @@ Partial Public Class Customers
                     NewError(TableNameQB, "Populating MySQL", ex.Message, "", Nothing)
 
                 End Try
+            Else
+                DeleteChildRecordFromDB("additionalnotesret", customerRet.ListID)
             End If
         Next
     End Sub

@@ -1133,8 +1133,8 @@ Partial Public Class Customers
             Dim iRowsReceived As Long
             Dim iTotalRows As Long
             For Each oRecord In _customerList
-                ' A customer whose ship-to list is empty is skipped entirely, including the
-                ' delete. Any ship-to rows already stored for it stay as they were.
+                ' A customer whose ship-to list is empty skips this block and gets only the
+                ' delete in the Else below. Any ship-to rows already stored for it are removed.
                 If oRecord.shipToAddressRetList.Count > 0 Then
                     Try
                         ' Cancel is checked once per customer that has ship-to rows. Exit Sub ends
@@ -1269,12 +1269,14 @@ Partial Public Class Customers
                                       "ListID:" & oRecord.ListID & ". " & sSQLIndex & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle", ex.Message, "", Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("shiptoaddressret", oRecord.ListID)
                 End If
             Next
 
             For Each oRecord In _customerList
-                ' Same rules as the ship-to pass. An empty list means no delete, so the stored
-                ' rows stay, and a non-empty list replaces them.
+                ' Same rules as the ship-to pass. An empty list means only the delete, so the
+                ' stored rows are removed, and a non-empty list replaces them.
                 If oRecord.additionalContactList.Count > 0 Then
                     Try
                         ' Checked once per customer with additional contacts, before that
@@ -1343,12 +1345,14 @@ Partial Public Class Customers
                                       "ListID:" & oRecord.ListID & ". " & sSQLIndex & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle", ex.Message, "", Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("additionalcontactret", oRecord.ListID)
                 End If
             Next
 
             For Each oRecord In _customerList
-                ' Contacts are replaced per customer in the same way. An empty list leaves the
-                ' stored contacts untouched.
+                ' Contacts are replaced per customer in the same way. An empty list only deletes
+                ' the stored contacts.
                 If oRecord.contactsRetList.Count > 0 Then
                     Try
                         ' Checked per customer with contacts. The nested additional contacts
@@ -1456,8 +1460,8 @@ Partial Public Class Customers
                             DeleteChildRecordFromDB("additionalcontactret", otestRecord.ListID)
                             ' This delete runs for every contact, even when the contact's own list
                             ' is empty. A contact with no entries therefore has its previously
-                            ' stored ones removed, unlike the customer-level passes, which skip
-                            ' the delete for an empty list. The rows land in the same
+                            ' stored ones removed, as the customer-level passes do for an empty
+                            ' list. The rows land in the same
                             ' additionalcontactret table as the customer-level pass above. Here
                             ' the delete is keyed by the contact's ListID, not the customer's.
                             ' These nested rows raise no RecordEvent, so progress stays on the
@@ -1511,11 +1515,14 @@ Partial Public Class Customers
                                       "ListID:" & oRecord.ListID & ". " & sSQLIndex & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle", ex.Message, "", Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("contactsret", oRecord.ListID)
                 End If
             Next
 
             For Each oRecord In _customerList
-                ' Notes are replaced per customer with the same rule: no notes means no delete.
+                ' Notes are replaced per customer with the same rule: no notes means only the
+                ' delete.
                 If oRecord.additionalNotesRetList.Count > 0 Then
                     Try
                         ' The last cancel point. Exiting here leaves earlier passes complete.
@@ -1587,6 +1594,8 @@ Partial Public Class Customers
                                       "ListID:" & oRecord.ListID & ". " & sSQLIndex & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle", ex.Message, "", Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("additionalnotesret", oRecord.ListID)
                 End If
             Next
         End If

@@ -1143,8 +1143,8 @@ Partial Public Class Customers
 
                 ' Sub-tables are written only when gSupportSubTablesPopulate is set, and each
                 ' child table gets its own full pass over the list. A customer with an empty list
-                ' is skipped entirely, so its rows already stored in that table are left as they
-                ' are.
+                ' skips this block, and the Else below only deletes its rows already stored in
+                ' that table.
                 If cust.shipToAddressRetList.Count > 0 Then
 
                     ' One Try covers a customer's whole list. A failed insert stops the remaining
@@ -1297,6 +1297,8 @@ Partial Public Class Customers
                         NewError(TableNameQB, "Populating Sql", ex.Message, "")
                     End Try
 
+                Else
+                    DeleteChildRecordFromDB("shiptoaddressret", cust.ListID)
                 End If
 
             Next
@@ -1386,6 +1388,8 @@ Partial Public Class Customers
                         NewError(TableNameQB, "Populating Sql", ex.Message, "")
                     End Try
 
+                Else
+                    DeleteChildRecordFromDB("additionalcontactret", cust.ListID)
                 End If
 
             Next
@@ -1505,8 +1509,7 @@ Partial Public Class Customers
                             commandSQL.ExecuteNonQuery()
 
                             ' This delete runs for every contact, including one with no additional
-                            ' contacts, unlike the customer-level pass, which skips empty lists.
-                            ' It is keyed by the contact's ListID, not the customer's.
+                            ' contacts. It is keyed by the contact's ListID, not the customer's.
                             DeleteChildRecordFromDB("additionalcontactret", contact.ListID)
 
                             ' These nested rows raise no progress event. A failure here jumps to
@@ -1568,6 +1571,8 @@ Partial Public Class Customers
                         glog.LogEntry(gError, "Error Populating Sql Server db. ListID:" & cust.ListID & ". " & sSQLCmd & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql", ex.Message, "")
                     End Try
+                Else
+                    DeleteChildRecordFromDB("contactsret", cust.ListID)
                 End If
             Next
             'End Customer Subtable ContactsRet
@@ -1575,8 +1580,8 @@ Partial Public Class Customers
             'Begin Customer Subtable AdditionalNotesRet
             For Each cust As Customer In _customerList
 
-                ' Notes follow the same replace-per-customer rule. A customer with no notes keeps
-                ' whatever rows are already stored for it.
+                ' Notes follow the same replace-per-customer rule. For a customer with no notes,
+                ' the Else below only deletes the rows already stored for it.
                 If cust.additionalNotesRetList.Count > 0 Then
 
                     Try
@@ -1665,6 +1670,8 @@ Partial Public Class Customers
                         NewError(TableNameQB, "Populating Sql", ex.Message, "")
                     End Try
 
+                Else
+                    DeleteChildRecordFromDB("additionalnotesret", cust.ListID)
                 End If
 
             Next

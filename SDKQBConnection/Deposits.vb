@@ -1399,8 +1399,8 @@ ModifyAgain:
         If gSupportSubTablesPopulate Then
             'Populate
             For Each tablerecord In _depositList
-                ' A parent with no cash-back lines skips this block, so its stored cashbackinforet
-                ' rows are not deleted here.
+                ' A parent with no cash-back lines skips this block, and its stored cashbackinforet
+                ' rows are deleted in the Else below instead.
                 If tablerecord.cashBackInfoRetList.Count > 0 Then
 
                     Try
@@ -1488,6 +1488,8 @@ ModifyAgain:
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" & tablerecord.TxnID & ". " & SQLRecord & " " & ex.Message, gMyName)
                         NewError(TableNameQB, "Populating Access", ex.Message, tablerecord.TxnID)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("cashbackinforet", tablerecord.TxnID)
                 End If
             Next
             For Each tablerecord In _depositList
@@ -1624,6 +1626,8 @@ ModifyAgain:
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" & tablerecord.TxnID & ". " & SQLRecord & " " & ex.Message, gMyName)
                         NewError(TableNameQB, "Populating Access", ex.Message, tablerecord.TxnID)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("depositlineret", tablerecord.TxnID)
                 End If
             Next
 
@@ -1942,6 +1946,8 @@ ModifyAgain:
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & tablerecord.TxnID & ". " & SQLRecord & " " & ex.Message, gMyName)
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, tablerecord.TxnID)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("cashbackinforet", tablerecord.TxnID)
                 End If
             Next
             For Each tablerecord In _depositList
@@ -2079,6 +2085,8 @@ ModifyAgain:
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & tablerecord.TxnID & ". " & SQLRecord & " " & ex.Message, gMyName)
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, tablerecord.TxnID)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("depositlineret", tablerecord.TxnID)
                 End If
             Next
 
@@ -2309,8 +2317,8 @@ ModifyAgain:
             End Try
         Next
 
-        ' Lines are written after all parents. A parent with an empty list keeps its stored lines,
-        ' because the delete runs only inside the block.
+        ' Lines are written after all parents. A parent with an empty list only has its stored
+        ' lines deleted, by the Else branch of the block.
         If gSupportSubTablesPopulate Then
             'Populate
             For Each tablerecord In _depositList
@@ -2396,6 +2404,8 @@ ModifyAgain:
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & tablerecord.TxnID & ". " & SQLRecord & " " & ex.Message, gMyName)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, tablerecord.TxnID)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("cashbackinforet", tablerecord.TxnID)
                 End If
             Next
             For Each tablerecord In _depositList
@@ -2533,6 +2543,8 @@ ModifyAgain:
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & tablerecord.TxnID & ". " & SQLRecord & " " & ex.Message, gMyName)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, tablerecord.TxnID)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("depositlineret", tablerecord.TxnID)
                 End If
             Next
 
@@ -2856,6 +2868,8 @@ ModifyAgain:
                         glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & tablerecord.TxnID & ". " & SQLRecord & " " & ex.Message, gMyName)
                         NewError(TableNameQB, "Populating Oracle  db", ex.Message, tablerecord.TxnID)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("cashbackinforet", tablerecord.TxnID)
                 End If
             Next
             For Each tablerecord In _depositList
@@ -2990,6 +3004,8 @@ ModifyAgain:
                         glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & tablerecord.TxnID & ". " & SQLRecord & " " & ex.Message, gMyName)
                         NewError(TableNameQB, "Populating Oracle  db", ex.Message, tablerecord.TxnID)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("depositlineret", tablerecord.TxnID)
                 End If
             Next
 

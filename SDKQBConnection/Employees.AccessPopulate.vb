@@ -1225,8 +1225,8 @@ Partial Public Class Employees
 
             For Each myEmployee In _employeeList
 
-                ' An employee with an empty contact list is skipped entirely. Any contact rows
-                ' stored for it earlier are left in place, not cleared.
+                ' An employee with an empty contact list skips this block. Any contact rows
+                ' stored for it earlier are only cleared, in the Else below.
                 If myEmployee.additionalContactList.Count > 0 Then
 
                     Try
@@ -1328,6 +1328,8 @@ Partial Public Class Employees
 
                     End Try
 
+                Else
+                    DeleteChildRecordFromDB("additionalcontactret", myEmployee.ListID)
                 End If
 
             Next
@@ -1336,7 +1338,7 @@ Partial Public Class Employees
             ' cancel here leaves contacts complete, notes partly written and earnings untouched.
             For Each myEmployee In _employeeList
 
-                ' An empty notes list leaves the stored notes for this employee unchanged.
+                ' An empty notes list only deletes the stored notes for this employee.
                 If myEmployee.AdditionalNotesRetList.Count > 0 Then
 
                     Try
@@ -1426,6 +1428,8 @@ Partial Public Class Employees
 
                     End Try
 
+                Else
+                    DeleteChildRecordFromDB("additionalnotesret", myEmployee.ListID)
                 End If
 
             Next
@@ -1434,8 +1438,8 @@ Partial Public Class Employees
             ' leaves both earlier passes complete.
             For Each myEmployee In _employeeList
 
-                ' An empty earnings list leaves the stored earnings rows for this employee
-                ' unchanged.
+                ' An empty earnings list only deletes the stored earnings rows for this
+                ' employee.
                 If myEmployee.earningsList.Count > 0 Then
 
                     Try
@@ -1533,6 +1537,8 @@ Partial Public Class Employees
 
                     End Try
 
+                Else
+                    DeleteChildRecordFromDB("earningsret", myEmployee.ListID)
                 End If
 
             Next

@@ -1216,8 +1216,8 @@ Partial Public Class Employees
         '=== Processing the child records
         If gSupportSubTablesPopulate Then
             For Each _employee In _employeeList
-                ' An employee with an empty contact list is skipped outright, so its stored
-                ' contact rows are neither deleted nor replaced.
+                ' An employee with an empty contact list skips this block, so its stored
+                ' contact rows are only deleted, in the Else below, and not replaced.
                 If _employee.additionalContactList.Count > 0 Then
                     ' The Try wraps the delete and the whole inner loop. A failure on one contact
                     ' skips the remaining contacts of that employee, and the outer loop continues
@@ -1307,10 +1307,13 @@ Partial Public Class Employees
                         glog.LogEntry(gError, "Error Populating MySQL Server db. ListID:" & _employee.ListID & ". " & MySQLQuery & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL Server db", ex.Message, "", Nothing)
                     End Try
+                Else
+                    Call DeleteChildRecordFromDB("additionalcontactret", _employee.ListID)
                 End If
             Next
             For Each _employee In _employeeList
-                ' An employee with no notes is skipped, so its stored note rows stay as they are.
+                ' An employee with no notes skips this block, so its stored note rows are only
+                ' deleted.
                 If _employee.AdditionalNotesRetList.Count > 0 Then
                     Try
                         ' As in the contact pass, cancellation is seen only between employees that
@@ -1398,11 +1401,13 @@ Partial Public Class Employees
                         glog.LogEntry(gError, "Error Populating MySQL Server db. ListID:" & _employee.ListID & ". " & MySQLQuery & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL Server db", ex.Message, "", Nothing)
                     End Try
+                Else
+                    Call DeleteChildRecordFromDB("additionalnotesret", _employee.ListID)
                 End If
             Next
             For Each _employee In _employeeList
-                ' An employee with no earnings is skipped, so any stored earnings rows for it
-                ' remain.
+                ' An employee with no earnings skips this block, so any stored earnings rows for
+                ' it are only deleted.
                 If _employee.earningsList.Count > 0 Then
                     Try
                         ' Checked once per employee with earnings. A cancel raised during the
@@ -1499,6 +1504,8 @@ Partial Public Class Employees
                         glog.LogEntry(gError, "Error Populating MySQL Server db. ListID:" & _employee.ListID & ". " & MySQLQuery & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL Server db", ex.Message, "", Nothing)
                     End Try
+                Else
+                    Call DeleteChildRecordFromDB("earningsret", _employee.ListID)
                 End If
             Next
         End If

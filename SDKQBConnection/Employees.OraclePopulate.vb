@@ -1021,8 +1021,8 @@ Partial Public Class Employees
 
          'Response
          For Each objemployee In _employeeList
-            ' An employee with no additional contacts is skipped entirely, so any contact rows
-            ' already stored for it stay as they are.
+            ' An employee with no additional contacts skips this block, so any contact rows
+            ' already stored for it are only deleted, in the Else below.
             If objemployee.additionalContactList.Count > 0 Then
                ' Each employee's contacts are in their own Try, so a failure stops only that
                ' employee's remaining contacts.
@@ -1107,13 +1107,15 @@ Partial Public Class Employees
                   glog.LogEntry(gError, "Error Populating Oracle  db. ListID:" & objemployee.ListID & ". " & sqlquery & " " & ex.Message, gMyName, False)
                   NewError(TableNameQB, "Populating Oracle  db", ex.Message, "")
                End Try
+            Else
+               DeleteChildRecordFromDB("additionalcontactret", objemployee.ListID)
             End If
          Next
 
          'Response
          For Each objemployee In _employeeList
-            ' An employee with no additional notes is skipped, so its stored note rows are left in
-            ' place.
+            ' An employee with no additional notes skips this block, so its stored note rows are
+            ' only deleted.
             If objemployee.AdditionalNotesRetList.Count > 0 Then
                Try
                   'Check to see if the user requested we stop.
@@ -1196,13 +1198,15 @@ Partial Public Class Employees
                   glog.LogEntry(gError, "Error Populating Oracle  db. ListID:" & objemployee.ListID & ". " & sqlquery & " " & ex.Message, gMyName, False)
                   NewError(TableNameQB, "Populating Oracle  db", ex.Message, "")
                End Try
+            Else
+               DeleteChildRecordFromDB("additionalnotesret", objemployee.ListID)
             End If
          Next
 
          'Response
          For Each objemployee In _employeeList
-            ' An employee with no earnings lines is skipped, so its stored earnings rows are left
-            ' in place.
+            ' An employee with no earnings lines skips this block, so its stored earnings rows are
+            ' only deleted.
             If objemployee.earningsList.Count > 0 Then
                Try
                   'Check to see if the user requested we stop.
@@ -1292,6 +1296,8 @@ Partial Public Class Employees
                   glog.LogEntry(gError, "Error Populating Oracle  db. ListID:" & objemployee.ListID & ". " & sqlquery & " " & ex.Message, gMyName, False)
                   NewError(TableNameQB, "Populating Oracle  db", ex.Message, "")
                End Try
+            Else
+               DeleteChildRecordFromDB("earningsret", objemployee.ListID)
             End If
          Next
       End If

@@ -1222,8 +1222,8 @@ Partial Public Class Employees
 
 
             For Each _employee As Employee In _employeeList
-                ' An employee with no additional contacts is skipped entirely, delete included, so
-                ' contact rows already stored for it stay as they are.
+                ' An employee with no additional contacts gets only the delete, so contact rows
+                ' already stored for it are removed and none are inserted.
                 If _employee.additionalContactList.Count > 0 Then
 
                     'update child table
@@ -1316,12 +1316,14 @@ Partial Public Class Employees
                         glog.LogEntry(gError, "Error Populating Sql Server db. ListID:" & _employee.ListID & ". " & strSQL & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql Server db", ex.Message, "", Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("additionalcontactret", _employee.ListID)
                 End If
             Next
 
             For Each _employee As Employee In _employeeList
-                ' An employee with no additional notes is skipped, delete included, so its stored
-                ' note rows are kept.
+                ' An employee with no additional notes gets only the delete, so its stored note
+                ' rows are removed.
                 If _employee.AdditionalNotesRetList.Count > 0 Then
 
                     'update child table
@@ -1418,12 +1420,14 @@ Partial Public Class Employees
                         glog.LogEntry(gError, "Error Populating Sql Server db. ListID:" & _employee.ListID & ". " & strSQL & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql Server db", ex.Message, "", Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("additionalnotesret", _employee.ListID)
                 End If
             Next
 
             For Each _employee As Employee In _employeeList
-                ' An employee with no earnings is skipped, delete included, so its stored earnings
-                ' rows are kept.
+                ' An employee with no earnings gets only the delete, so its stored earnings rows
+                ' are removed.
                 If _employee.earningsList.Count > 0 Then
 
                     'update child table
@@ -1526,6 +1530,8 @@ Partial Public Class Employees
                         glog.LogEntry(gError, "Error Populating Sql Server db. ListID:" & _employee.ListID & ". " & strSQL & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql Server db", ex.Message, "", Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("earningsret", _employee.ListID)
                 End If
             Next
 

@@ -844,9 +844,9 @@ Partial Public Class Estimates
         If Module_SDKCore.gSupportSubTablesPopulate = True Then
             Dim iCounter As Long 'for status bar
             For Each dataRecord As Estimate In _estimateList
-                ' The delete and reinsert run only for an estimate with at least one linked
-                ' transaction. Stored rows for an estimate whose list is empty are left as they
-                ' are.
+                ' The reinsert runs only for an estimate with at least one linked transaction.
+                ' Stored rows for an estimate whose list is empty are deleted and nothing is
+                ' written in their place.
                 If dataRecord.linkedTxnList.Count > 0 Then
                     Try
                         ' During the child passes, cancellation is checked once per estimate, not
@@ -952,6 +952,8 @@ Partial Public Class Estimates
                         NewError(TableNameQB, "Populating Access", exADD.Message, "")
 
                     End Try
+                Else
+                    Call DeleteChildRecordFromDB("linkedtxnret", dataRecord.TxnID)
                 End If
             Next dataRecord
 
@@ -1227,14 +1229,16 @@ Partial Public Class Estimates
                         NewError(TableNameQB, "Populating Access", exADD.Message, "")
 
                     End Try
+                Else
+                    Call DeleteChildRecordFromDB("estimatelineret", dataRecord.TxnID)
                 End If
             Next dataRecord
 
 
             ' This third pass writes the line groups, each followed by its member lines.
             For Each dataRecord As Estimate In _estimateList
-                ' Estimates without groups are skipped, so their stored group rows are not
-                ' touched.
+                ' Estimates without groups get only the delete, so their stored group rows are
+                ' removed.
                 If dataRecord.estimateLineGroupRetList.Count > 0 Then
                     Try
                         If gCancel = True Then
@@ -1243,8 +1247,9 @@ Partial Public Class Estimates
                         End If
 
                         ' The group table is cleared here. The member lines inserted below go to
-                        ' estimatelineret, which is cleared here only when the line pass above did
-                        ' not already clear it for this estimate.
+                        ' estimatelineret, which the line pass above has already cleared for this
+                        ' estimate. It is cleared again here when the estimate has no ungrouped
+                        ' lines.
                         Call DeleteChildRecordFromDB("estimatelinegroupret", dataRecord.TxnID)
                         If dataRecord.estimateLineRetList.Count = 0 Then
                             Call DeleteChildRecordFromDB("estimatelineret", dataRecord.TxnID)
@@ -1686,6 +1691,8 @@ Partial Public Class Estimates
                         NewError(TableNameQB, "Populating Access", exADD.Message, "")
 
                     End Try
+                Else
+                    Call DeleteChildRecordFromDB("estimatelinegroupret", dataRecord.TxnID)
                 End If
             Next dataRecord
         End If

@@ -1034,8 +1034,8 @@ Partial Public Class Estimates
 
             'Linked Txn
             For Each qp In _estimateList
-                ' An estimate with no linked transactions is skipped before the delete is reached.
-                ' Any linkedtxnret rows already stored for it are left as they are.
+                ' An estimate with no linked transactions gets only the delete in the Else below.
+                ' Any linkedtxnret rows already stored for it are removed.
                 If qp.linkedTxnList.Count > 0 Then
 
                     Try
@@ -1164,13 +1164,15 @@ Partial Public Class Estimates
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
                     End Try
 
+                Else
+                    DeleteChildRecordFromDB("linkedtxnret", qp.TxnID)
                 End If
             Next
 
             'Estimate Line Ret
             For Each qp In _estimateList
-                ' An estimate with no lines is skipped before the delete is reached. Any
-                ' estimatelineret rows already stored for it are left untouched by this pass.
+                ' An estimate with no lines gets only the delete in the Else below. Any
+                ' estimatelineret rows already stored for it are removed by this pass.
                 If qp.estimateLineRetList.Count > 0 Then
 
                     Try
@@ -1495,6 +1497,8 @@ Partial Public Class Estimates
 
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("estimatelineret", qp.TxnID)
                 End If
             Next
 
@@ -1519,8 +1523,9 @@ Partial Public Class Estimates
                         ExecMySQLTxnText("START TRANSACTION")
                         DeleteChildRecordFromDB("estimatelinegroupret", qp.TxnID)
 
-                        ' estimatelineret is cleared here only when the line pass skipped this
-                        ' estimate, before the member lines below are written into it.
+                        ' estimatelineret is cleared again here when this estimate has no
+                        ' ungrouped lines, before the member lines below are written into it. The
+                        ' line pass has already cleared it in that case.
                         If qp.estimateLineRetList.Count = 0 Then
                             DeleteChildRecordFromDB("estimatelineret", qp.TxnID)
                         End If
@@ -2044,6 +2049,8 @@ Partial Public Class Estimates
 
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("estimatelinegroupret", qp.TxnID)
                 End If
             Next
         End If

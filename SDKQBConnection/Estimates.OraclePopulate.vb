@@ -989,6 +989,8 @@ Partial Public Class Estimates
                         glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" + pEstimateRet.TxnID + ". " + strOraSQL + " " + ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle  db", ex.Message, "", Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("linkedtxnret", pEstimateRet.TxnID)
                 End If
             Next
 
@@ -1239,6 +1241,8 @@ Partial Public Class Estimates
                         glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" + pEstimateRet.TxnID + ". " + strOraSQL + " " + ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle  db", ex.Message, "", Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("estimatelineret", pEstimateRet.TxnID)
                 End If
             Next
 
@@ -1654,6 +1658,8 @@ Partial Public Class Estimates
                         glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" + pEstimateRet.TxnID + ". " + strOraSQL + " " + ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle  db", ex.Message, "", Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("estimatelinegroupret", pEstimateRet.TxnID)
                 End If
             Next
         End If

@@ -943,8 +943,8 @@ Partial Public Class Estimates
         If gSupportSubTablesPopulate = True Then
             ' Child rows are written in three passes over the whole list, after every parent has
             ' been upserted: linked transactions, then lines, then groups. The passes run even for
-            ' an estimate whose upsert failed above. An estimate with an empty list is skipped
-            ' entirely, delete included, so child rows already stored for it are left as they are.
+            ' an estimate whose upsert failed above. An estimate with an empty list gets only the
+            ' delete, so child rows already stored for it are removed and none are written.
             For Each qbEstimate In _estimateList
                 'LinkedTxnRet
                 If qbEstimate.linkedTxnList.Count > 0 Then
@@ -1054,6 +1054,8 @@ Partial Public Class Estimates
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
                     End Try
 
+                Else
+                    DeleteChildRecordFromDB("linkedtxnret", qbEstimate.TxnID)
                 End If
 
             Next
@@ -1361,6 +1363,8 @@ Partial Public Class Estimates
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
                     End Try
 
+                Else
+                    DeleteChildRecordFromDB("estimatelineret", qbEstimate.TxnID)
                 End If
 
             Next
@@ -1377,7 +1381,8 @@ Partial Public Class Estimates
                         End If
 
                         ' Clears estimatelinegroupret for this TxnID. Lines inside the groups are
-                        ' removed here only when the line pass skipped this estimate.
+                        ' removed again here when the estimate has no ungrouped lines. The line
+                        ' pass has already removed them in that case.
                         ExecSQLServerTxnText("BEGIN TRANSACTION")
                         DeleteChildRecordFromDB("estimatelinegroupret", qbEstimate.TxnID)
                         If qbEstimate.estimateLineRetList.Count = 0 Then
@@ -1870,6 +1875,8 @@ Partial Public Class Estimates
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
                     End Try
 
+                Else
+                    DeleteChildRecordFromDB("estimatelinegroupret", qbEstimate.TxnID)
                 End If
 
             Next

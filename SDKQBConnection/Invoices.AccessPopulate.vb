@@ -949,9 +949,9 @@ Partial Public Class Invoices
                 ' iterations. iLine is therefore reset explicitly before each invoice's rows.
                 Dim iLine As Long
                 Dim TotalCount As Long
-                ' Only invoices that carry linked transactions are touched. An invoice with an
-                ' empty list keeps whatever linkedtxnret rows it already had, because the call
-                ' below is skipped as well.
+                ' Only invoices that carry linked transactions get new rows. An invoice with an
+                ' empty list has whatever linkedtxnret rows it already had deleted by the call
+                ' in the Else below, and nothing is inserted.
                 If invoice.linkedTxnList.Count > 0 Then
                     Try
                         ' Cancel is checked once per invoice that has rows to write, not once
@@ -1043,13 +1043,15 @@ Partial Public Class Invoices
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" & invoice.TxnID & ". " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Access", ex.Message, "", Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("linkedtxnret", invoice.TxnID)
                 End If
             Next
             For Each invoice In _invoiceList
                 Dim iLine As Long
                 Dim TotalCount As Long
-                ' An invoice whose plain line list is empty is skipped here even if it has
-                ' line groups. The lines inside its groups are written in the group pass
+                ' An invoice whose plain line list is empty gets only the delete here, even if
+                ' it has line groups. The lines inside its groups are written in the group pass
                 ' below.
                 If invoice.invoiceLineRetList.Count > 0 Then
                     Try
@@ -1323,13 +1325,15 @@ Partial Public Class Invoices
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" & invoice.TxnID & ". " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Access", ex.Message, "", Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("invoicelineret", invoice.TxnID)
                 End If
             Next
             For Each invoice In _invoiceList
                 Dim iLine As Long
                 Dim TotalCount As Long
-                ' Only invoices with line groups reach this pass. An invoice without groups
-                ' keeps whatever invoicelinegroupret rows it already had.
+                ' Only invoices with line groups get new group rows in this pass. An invoice
+                ' without groups has whatever invoicelinegroupret rows it already had deleted.
                 If invoice.invoiceLineGroupRetList.Count > 0 Then
                     Try
                         If gCancel = True Then
@@ -1759,6 +1763,8 @@ Partial Public Class Invoices
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" & invoice.TxnID & ". " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Access", ex.Message, "", Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("invoicelinegroupret", invoice.TxnID)
                 End If
             Next
         End If

@@ -13,7 +13,8 @@ Partial Public Class Invoices
         ' Writes each invoice in _invoiceList to the invoice table. It updates the row when one
         ' with the same TxnID is found and inserts one otherwise. When gSupportSubTablesPopulate
         ' is set, it then replaces the linkedtxnret, invoicelineret and invoicelinegroupret rows
-        ' of every invoice that has children of that kind.
+        ' of every invoice that has children of that kind, and deletes them for an invoice that
+        ' has none.
         Dim sql As String = ""
         Dim sqlins As String = ""
         Dim sqlfld As String = ""
@@ -1073,6 +1074,8 @@ Partial Public Class Invoices
                         glog.LogEntry(gError, "Error Populating MySQL Sever db. TxnID:" & parentInvoice.TxnID & ". " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL Sever", ex.Message, "", Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("linkedtxnret", parentInvoice.TxnID)
                 End If
             Next
 
@@ -1385,6 +1388,8 @@ Partial Public Class Invoices
                         glog.LogEntry(gError, "Error Populating MySQL Sever db. TxnID:" & parentInvoice.TxnID & ". " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL Sever", ex.Message, "", Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("invoicelineret", parentInvoice.TxnID)
                 End If
             Next
 
@@ -1869,6 +1874,8 @@ Partial Public Class Invoices
                         glog.LogEntry(gError, "Error Populating MySQL Sever db. TxnID:" & parentInvoice.TxnID & ". " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL Sever", ex.Message, "", Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("invoicelinegroupret", parentInvoice.TxnID)
                 End If
             Next
 

@@ -939,8 +939,8 @@ Partial Public Class Invoices
         If gSupportSubTablesPopulate = True Then
             ' Second pass: linked transactions.
             For Each invT2 As Invoice In _invoiceList
-                ' Invoices with no linked transactions are skipped before the delete, so any
-                ' linked rows stored earlier for them remain.
+                ' Invoices with no linked transactions get only the delete, so any linked rows
+                ' stored earlier for them are removed.
                 If invT2.linkedTxnList.Count > 0 Then
                     Try
                         ' Cancellation is checked once per invoice in each pass. Any later pass
@@ -1036,12 +1036,14 @@ Partial Public Class Invoices
                         glog.LogEntry(gError, "Error Populating Oracle db. TxnID:" & invT2.TxnID & ". " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle db", ex.Message, "", Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("linkedtxnret", invT2.TxnID)
                 End If
             Next
             ' Third pass: invoice lines that are not inside a group.
             For Each invT3 As Invoice In _invoiceList
-                ' An invoice with no lines is skipped before the delete, so its previously stored
-                ' lines remain.
+                ' An invoice with no lines gets only the delete, so its previously stored lines
+                ' are removed.
                 If invT3.invoiceLineRetList.Count > 0 Then
                     Try
                         If gCancel = True Then
@@ -1323,12 +1325,14 @@ Partial Public Class Invoices
                         glog.LogEntry(gError, "Error Populating Oracle db. TxnID:" & invT3.TxnID & ". " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle db", ex.Message, "", Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("invoicelineret", invT3.TxnID)
                 End If
             Next
             ' Fourth pass: line groups, each followed by the lines it contains.
             For Each invT4 As Invoice In _invoiceList
-                ' An invoice with no groups is skipped before the delete, so its stored groups
-                ' remain.
+                ' An invoice with no groups gets only the delete, so its stored groups are
+                ' removed.
                 If invT4.invoiceLineGroupRetList.Count > 0 Then
                     Try
                         If gCancel = True Then
@@ -1772,6 +1776,8 @@ Partial Public Class Invoices
                         glog.LogEntry(gError, "Error Populating Oracle db. TxnID:" & invT4.TxnID & ". " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle db", ex.Message, "", Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("invoicelinegroupret", invT4.TxnID)
                 End If
             Next
         End If

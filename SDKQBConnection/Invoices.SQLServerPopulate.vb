@@ -949,8 +949,8 @@ Partial Public Class Invoices
         For Each _rec As Invoice In _invoiceList
             ' The Count check sits outside the Try, so linkedTxnList must not be Nothing. A
             ' Nothing list raises out of this method instead of being logged, and the remaining
-            ' invoices and passes are not run. An empty list also skips the delete, so an invoice
-            ' that now has no linked transactions keeps its old rows.
+            ' invoices and passes are not run. An empty list runs only the delete, so an invoice
+            ' that now has no linked transactions loses its old rows.
             If _rec.linkedTxnList.Count > 0 Then
                 Try
                     If gCancel = True Then
@@ -1049,6 +1049,8 @@ Partial Public Class Invoices
                     glog.LogEntry(gError, $"Error Populating Sql Sever db. LinkedTxnRet TxnID:{_rec.TxnID}. {ex.Message}", gMyName, False)
                     NewError(TableNameQB, "Populating Sql Sever", ex.Message, "", Nothing)
                 End Try
+            Else
+                DeleteChildRecordFromDB("linkedtxnret", _rec.TxnID)
             End If
 
 
@@ -1056,8 +1058,8 @@ Partial Public Class Invoices
 
         For Each _rec As Invoice In _invoiceList
             ' As with the linked transactions, this Count check is outside the Try, so
-            ' invoiceLineRetList must not be Nothing. An empty list leaves any lines already
-            ' stored for the invoice untouched, because the delete is skipped too.
+            ' invoiceLineRetList must not be Nothing. An empty list runs only the delete, so any
+            ' lines already stored for the invoice are removed.
             If _rec.invoiceLineRetList.Count > 0 Then
                 Try
                     ' Cancel is checked only for invoices that have lines, right before their
@@ -1340,14 +1342,16 @@ Partial Public Class Invoices
                     glog.LogEntry(gError, $"Error Populating Sql Sever db. InvoiceLineRet TxnID:{_rec.TxnID}. {ex.Message}", gMyName, False)
                     NewError(TableNameQB, "Populating Sql Sever", ex.Message, "", Nothing)
                 End Try
+            Else
+                DeleteChildRecordFromDB("invoicelineret", _rec.TxnID)
             End If
         Next
 
 
         For Each _rec As Invoice In _invoiceList
             ' As with the other passes, this Count check is outside the Try, so
-            ' invoiceLineGroupRetList must not be Nothing. An empty list leaves existing group
-            ' rows and their sub-lines in place.
+            ' invoiceLineGroupRetList must not be Nothing. An empty list runs only the delete,
+            ' so existing group rows are removed.
             If _rec.invoiceLineGroupRetList.Count > 0 Then
                 Try
                     If gCancel = True Then
@@ -1530,8 +1534,8 @@ Partial Public Class Invoices
 
                         ' Sub-lines of a group are cleared using the group's TxnLineID, not the
                         ' invoice TxnID, and only after the group row itself is inserted. This
-                        ' delete runs even when the group has no sub-lines, unlike the
-                        ' invoice-level passes, which delete only when their list is non-empty.
+                        ' delete runs even when the group has no sub-lines, just as the
+                        ' invoice-level passes delete even when their list is empty.
                         DeleteChildRecordFromDB("invoicelineret", _childrec.TxnLineID)
                         ' If the group's sub-line list is Nothing, the exception is caught by the
                         ' invoice-level Catch, and the remaining groups for the invoice are
@@ -1815,6 +1819,8 @@ Partial Public Class Invoices
                     glog.LogEntry(gError, $"Error Populating Sql Sever db. InvoiceLineGroupRet TxnID:{_rec.TxnID}. {ex.Message}", gMyName, False)
                     NewError(TableNameQB, "Populating Sql Sever", ex.Message, "", Nothing)
                 End Try
+            Else
+                DeleteChildRecordFromDB("invoicelinegroupret", _rec.TxnID)
             End If
         Next
     End Sub

@@ -512,8 +512,8 @@ Partial Public Class ItemReceipts
         If gSupportSubTablesPopulate Then
             'Lets do the LinkedTxn
             For Each _mItemReceipt As ItemReceipt In _itemReceipList
-                ' A receipt with an empty linked-transaction list is skipped entirely, including
-                ' the delete. Its rows stored in linkedtxnret are then left as they were.
+                ' A receipt with an empty linked-transaction list gets only the delete. Its rows
+                ' stored in linkedtxnret are then removed and nothing is inserted.
                 If _mItemReceipt.linkedTxnList.Count > 0 Then
                     Try
                         ' Cancel is checked once per receipt in every child pass. Returning here
@@ -608,6 +608,8 @@ Partial Public Class ItemReceipts
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" & _mItemReceipt.TxnID & ". " & sd & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Access", ex.Message, "", Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("linkedtxnret", _mItemReceipt.TxnID)
                 End If
             Next
 
@@ -814,12 +816,14 @@ Partial Public Class ItemReceipts
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" & _mItemReceipt.TxnID & ". " & sd & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Access", ex.Message, "", Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("expenselineret", _mItemReceipt.TxnID)
                 End If
             Next
 
             'Lets do the ItemLineRet
             For Each _mItemReceipt As ItemReceipt In _itemReceipList
-                ' Empty item-line lists are skipped without deleting rows already stored.
+                ' Empty item-line lists get only the delete, which removes rows already stored.
                 If _mItemReceipt.itemLineRetList.Count > 0 Then
                     Try
                         If gCancel Then
@@ -1080,13 +1084,15 @@ Partial Public Class ItemReceipts
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" & _mItemReceipt.TxnID & ". " & sd & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Access", ex.Message, "", Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("itemlineret", _mItemReceipt.TxnID)
                 End If
             Next
 
             'Lets do the ItemGroupLineRet
             For Each _mItemReceipt As ItemReceipt In _itemReceipList
-                ' A receipt with no item groups is skipped, and its stored group rows are left in
-                ' place.
+                ' A receipt with no item groups gets only the delete, so its stored group rows are
+                ' removed.
                 If _mItemReceipt.itemGroupLineRetList.Count > 0 Then
                     Try
                         If gCancel Then
@@ -1508,6 +1514,8 @@ Partial Public Class ItemReceipts
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" & _mItemReceipt.TxnID & ". " & sd & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Access", ex.Message, "", Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("itemgrouplineret", _mItemReceipt.TxnID)
                 End If
             Next
         End If

@@ -604,9 +604,9 @@ Partial Public Class ItemReceipts
         ' whole list again, whether or not that receipt's header write succeeded.
         If gSupportSubTablesPopulate = True Then
             For Each itemReceip As ItemReceipt In _itemReceipList
-                ' Stored rows are deleted and rewritten only when the receipt carries at least one
-                ' linked transaction. With an empty list, the rows already in linkedtxnret stay as
-                ' they are.
+                ' Stored rows are rewritten only when the receipt carries at least one linked
+                ' transaction. With an empty list, the rows already in linkedtxnret are only
+                ' deleted.
                 If itemReceip.linkedTxnList.Count > 0 Then
                     Try
                         ' Cancellation is checked once per receipt that has children, not once per
@@ -721,12 +721,14 @@ Partial Public Class ItemReceipts
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & itemReceip.TxnID & ". " & sSubSQLString & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("linkedtxnret", itemReceip.TxnID)
                 End If
             Next                                                                             'For Each item in ItemReceipt
 
             For Each itemReceip As ItemReceipt In _itemReceipList
-                ' As with linked transactions, an empty expense list leaves the stored
-                ' expenselineret rows untouched.
+                ' As with linked transactions, an empty expense list only deletes the stored
+                ' expenselineret rows.
                 If itemReceip.expenseLineRetList.Count > 0 Then
                     Try
                         If gCancel = True Then
@@ -964,6 +966,8 @@ Partial Public Class ItemReceipts
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & itemReceip.TxnID & ". " & sSubSQLString & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("expenselineret", itemReceip.TxnID)
                 End If
             Next                                                                             'For Each item in ItemReceipt
 
@@ -1282,12 +1286,14 @@ Partial Public Class ItemReceipts
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & itemReceip.TxnID & ". " & sSubSQLString & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("itemlineret", itemReceip.TxnID)
                 End If
             Next                                                                             'For Each item in ItemReceipt
 
             For Each itemReceip As ItemReceipt In _itemReceipList
                 ' Groups follow the same delete-then-insert rule as the other child tables. An
-                ' empty group list leaves the stored itemgrouplineret rows untouched.
+                ' empty group list only deletes the stored itemgrouplineret rows.
                 If itemReceip.itemGroupLineRetList.Count > 0 Then
                     Try
                         If gCancel = True Then
@@ -1794,6 +1800,8 @@ Partial Public Class ItemReceipts
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & itemReceip.TxnID & ". " & sSubSQLString & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("itemgrouplineret", itemReceip.TxnID)
                 End If
             Next
         End If                                                                              ' for line item stuff for ItemReceipt.

@@ -594,8 +594,8 @@ Partial Public Class ItemReceipts
         ' are left untouched, while headers and the items index are still written.
         If gSupportSubTablesPopulate = True Then
             For Each itemReceip As ItemReceipt In _itemReceipList
-                ' A receipt with no linked transactions skips both the removal and the inserts.
-                ' Rows already stored for it in linkedtxnret are left as they are.
+                ' A receipt with no linked transactions gets only the removal, not the inserts.
+                ' Rows already stored for it in linkedtxnret are removed.
                 If itemReceip.linkedTxnList.Count > 0 Then
                     ' The Try covers the removal and all inserts for one receipt. If one line
                     ' fails, the remaining lines of that receipt are skipped, but lines already
@@ -699,12 +699,14 @@ Partial Public Class ItemReceipts
                         glog.LogEntry(gError, "Error Populating Oracle db. TxnID:" + itemReceip.TxnID + ". " + ssql + " " + ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle db", ex.Message, "", Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("linkedtxnret", itemReceip.TxnID)
                 End If
             Next
             For Each itemReceip As ItemReceipt In _itemReceipList
                 ' This phase starts only after every receipt's linked transactions have been
-                ' handled. With an empty expense line list, the removal is skipped and stored
-                ' expense rows for the receipt stay.
+                ' handled. With an empty expense line list, only the removal runs, so stored
+                ' expense rows for the receipt are deleted.
                 If itemReceip.expenseLineRetList.Count > 0 Then
                     Try
                         ' Cancellation is checked again at the start of each receipt in every
@@ -934,11 +936,13 @@ Partial Public Class ItemReceipts
                         glog.LogEntry(gError, "Error Populating Oracle db. TxnID:" + itemReceip.TxnID + ". " + ssql + " " + ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle db", ex.Message, "", Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("expenselineret", itemReceip.TxnID)
                 End If
             Next
             For Each itemReceip As ItemReceipt In _itemReceipList
-                ' With an empty item line list, removal and inserts are both skipped for this
-                ' receipt.
+                ' With an empty item line list, only the removal runs for this receipt and the
+                ' inserts are skipped.
                 If itemReceip.itemLineRetList.Count > 0 Then
                     Try
                         If gCancel = True Then
@@ -1244,11 +1248,13 @@ Partial Public Class ItemReceipts
                         glog.LogEntry(gError, "Error Populating Oracle db. TxnID:" + itemReceip.TxnID + ". " + ssql + " " + ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle db", ex.Message, "", Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("itemlineret", itemReceip.TxnID)
                 End If
             Next
             For Each itemReceip As ItemReceipt In _itemReceipList
-                ' With no group lines, this receipt's itemgrouplineret rows are neither removed
-                ' nor replaced. Neither are the item lines stored under its groups.
+                ' With no group lines, this receipt's itemgrouplineret rows are removed and not
+                ' replaced. The item lines stored under its groups are not cleared in this pass.
                 If itemReceip.itemGroupLineRetList.Count > 0 Then
                     Try
                         If gCancel = True Then
@@ -1739,6 +1745,8 @@ Partial Public Class ItemReceipts
                         glog.LogEntry(gError, "Error Populating Oracle db. TxnID:" + itemReceip.TxnID + ". " + ssql + " " + ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle db", ex.Message, "", Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("itemgrouplineret", itemReceip.TxnID)
                 End If
             Next
         End If

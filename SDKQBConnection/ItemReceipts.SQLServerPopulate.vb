@@ -633,10 +633,10 @@ Partial Public Class ItemReceipts
             If gSupportSubTablesPopulate Then
 
                 For Each parentRecord As ItemReceipt In _itemReceipList
-                    ' A receipt with no linked transactions is skipped entirely, so
-                    ' DeleteChildRecordFromDB is not called for it. Rows already stored for that
-                    ' receipt in linkedtxnret are left as they are. The other three passes follow
-                    ' the same rule for their own lists.
+                    ' A receipt with no linked transactions gets only the DeleteChildRecordFromDB
+                    ' call in the Else below. Rows already stored for that receipt in linkedtxnret
+                    ' are removed and nothing is inserted. The other three passes follow the same
+                    ' rule for their own lists.
                     If parentRecord.linkedTxnList.Count > 0 Then
 
                         Try
@@ -765,6 +765,8 @@ Partial Public Class ItemReceipts
                             NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
                         End Try
 
+                    Else
+                        DeleteChildRecordFromDB("linkedtxnret", parentRecord.TxnID)
                     End If
                 Next
                 For Each parentRecord As ItemReceipt In _itemReceipList
@@ -779,9 +781,9 @@ Partial Public Class ItemReceipts
                                 Exit Sub
                             End If
 
-                            ' The same rule as the linked-transaction pass applies here: the
-                            ' clearing runs only when the expense list is non-empty, and it shares
-                            ' one Try and one transaction with the inserts.
+                            ' The same rule as the linked-transaction pass applies here: an empty
+                            ' expense list gets only the clearing, in the Else below, and here the
+                            ' clearing shares one Try and one transaction with the inserts.
                             ExecSQLServerTxnText("BEGIN TRANSACTION")
                             DeleteChildRecordFromDB("expenselineret", parentRecord.TxnID)
 
@@ -1016,6 +1018,8 @@ Partial Public Class ItemReceipts
                             NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
                         End Try
 
+                    Else
+                        DeleteChildRecordFromDB("expenselineret", parentRecord.TxnID)
                     End If
                 Next
                 For Each parentRecord As ItemReceipt In _itemReceipList
@@ -1343,6 +1347,8 @@ Partial Public Class ItemReceipts
                             NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
                         End Try
 
+                    Else
+                        DeleteChildRecordFromDB("itemlineret", parentRecord.TxnID)
                     End If
                 Next
                 ' Group lines are handled last among the child passes, because each group line's
@@ -1874,6 +1880,8 @@ Partial Public Class ItemReceipts
                             NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
                         End Try
 
+                    Else
+                        DeleteChildRecordFromDB("itemgrouplineret", parentRecord.TxnID)
                     End If
                 Next
             End If

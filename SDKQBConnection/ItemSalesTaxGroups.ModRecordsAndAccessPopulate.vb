@@ -365,7 +365,7 @@ Partial Public Class ItemSalesTaxGroups
 
                         ' Existing child rows for this group are deleted first, so the tax item
                         ' references are replaced rather than added to. A group with no references
-                        ' is skipped, and its old child rows stay.
+                        ' gets only the delete, so its old child rows are removed.
                         DeleteChildRecordFromDB("itemsalestaxrefret", tempItemSalesTaxGroup.ListID)
 
                         RaiseEvent StatusEvent("Sending to database: ItemSalesTaxRef")
@@ -427,6 +427,8 @@ Partial Public Class ItemSalesTaxGroups
                         glog.LogEntry(gError, "Error Populating Access db. ListID:" & tempItemSalesTaxGroup.ListID & ". " & SQLcommand & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Access", ex.Message)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("itemsalestaxrefret", tempItemSalesTaxGroup.ListID)
                 End If
             Next
         End If

@@ -197,8 +197,8 @@ Partial Public Class ItemSalesTaxGroups
         'sub-tables
         If gSupportSubTablesPopulate Then
             For Each _itemSalesTaxGroup In _itemSalesTaxGroupList
-                ' Groups with an empty ref list are skipped before the delete, so any child rows
-                ' already stored for them stay in place.
+                ' Groups with an empty ref list get only the delete, so any child rows already
+                ' stored for them are removed.
                 If _itemSalesTaxGroup.itemSalesTaxRefRetList.Count > 0 Then
                     Try
 
@@ -269,6 +269,8 @@ Partial Public Class ItemSalesTaxGroups
                         glog.LogEntry(gError, "Error Populating MySQL server db. ListID:" & _itemSalesTaxGroup.ListID & ". " & updateMySQLCmdinsert & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("itemsalestaxrefret", _itemSalesTaxGroup.ListID)
                 End If
             Next
         End If

@@ -192,8 +192,8 @@ Partial Public Class ItemSalesTaxGroups
                         Else
                             ' Existing child rows for this group are removed before the inserts,
                             ' so running the same data again does not duplicate them. Groups with
-                            ' no ItemSalesTaxRef entries are skipped entirely, so their old child
-                            ' rows stay in place.
+                            ' no ItemSalesTaxRef entries get only the delete, so their old child
+                            ' rows are removed.
                             DeleteChildRecordFromDB("itemsalestaxrefret", ItemSalesTaxGroup.ListID)
                             RaiseEvent StatusEvent("Sending to database: ItemSalesTaxRef")
 
@@ -253,6 +253,8 @@ Partial Public Class ItemSalesTaxGroups
                     Finally
                         If commandOracle IsNot Nothing Then commandOracle.Dispose()
                     End Try
+                Else
+                    DeleteChildRecordFromDB("itemsalestaxrefret", ItemSalesTaxGroup.ListID)
                 End If
             Next
         End If

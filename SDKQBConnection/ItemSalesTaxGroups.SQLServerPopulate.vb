@@ -10,7 +10,8 @@ Partial Public Class ItemSalesTaxGroups
     ''' Writes the groups in three passes: group rows, then their tax code rows, then the shared
     ''' items rows. Each pass finishes for every group before the next begins. A failed group is
     ''' logged and skipped while the rest are still written; only a group's tax code rows (their
-    ''' delete and inserts) run in a transaction.
+    ''' delete and inserts) run in a transaction. A group with no tax codes gets only the delete,
+    ''' outside any transaction.
     ''' </summary>
     Private Sub SQLServerPopulate(ByVal _itemSalesTaxGroupList As List(Of ItemSalesTaxGroup))
         Dim sqlcmd As String = ""
@@ -321,6 +322,8 @@ Partial Public Class ItemSalesTaxGroups
                         'Save error to db
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("itemsalestaxrefret", element.ListID)
                 End If
             Next
         End If

@@ -991,8 +991,8 @@ ModError:
 
                         ' The per-item rows for this price level are deleted and then inserted
                         ' again from the response. This only happens when the response carries at
-                        ' least one line, so a price level returned with no lines keeps its old
-                        ' per-item rows.
+                        ' least one line; a price level returned with no lines only has its old
+                        ' per-item rows deleted, in the Else branch below.
                         DeleteChildRecordFromDB("pricelevelperitemret", li.ListID)
 
                         RaiseEvent StatusEvent("Sending to database: PriceLevelPerItemRet")
@@ -1083,6 +1083,8 @@ ModError:
                         Continue For
                     End Try
 
+                Else
+                    DeleteChildRecordFromDB("pricelevelperitemret", li.ListID)
                 End If
 
             Next
@@ -1337,7 +1339,8 @@ ModError:
                         End If
 
                         ' The per-item rows are replaced only for price levels whose response
-                        ' carried lines.
+                        ' carried lines. A price level with no lines only has its old rows
+                        ' deleted, in the Else branch below.
                         ' The delete and the inserts run in one transaction, so a failed insert
                         ' leaves the price level's stored rows as they were.
                         ExecSQLServerTxnText("BEGIN TRANSACTION")
@@ -1430,6 +1433,8 @@ ModError:
                         Continue For
                     End Try
 
+                Else
+                    DeleteChildRecordFromDB("pricelevelperitemret", li.ListID)
                 End If
 
             Next
@@ -1683,7 +1688,8 @@ ModError:
                         End If
 
                         ' The per-item rows are replaced only for price levels whose response
-                        ' carried lines.
+                        ' carried lines. A price level with no lines only has its old rows
+                        ' deleted, in the Else branch below.
                         ' The delete and the inserts run in one transaction, so a failed insert
                         ' leaves the price level's stored rows as they were.
                         ExecMySQLTxnText("START TRANSACTION")
@@ -1776,6 +1782,8 @@ ModError:
                         Continue For
                     End Try
 
+                Else
+                    DeleteChildRecordFromDB("pricelevelperitemret", li.ListID)
                 End If
 
             Next
@@ -2036,7 +2044,8 @@ ModError:
                         End If
 
                         ' The per-item rows are replaced only for price levels whose response
-                        ' carried lines.
+                        ' carried lines. A price level with no lines only has its old rows
+                        ' deleted, in the Else branch below.
                         DeleteChildRecordFromDB("pricelevelperitemret", li.ListID)
 
                         RaiseEvent StatusEvent("Sending to database: PriceLevelPerItemRet")
@@ -2124,6 +2133,8 @@ ModError:
                         Continue For
                     End Try
 
+                Else
+                    DeleteChildRecordFromDB("pricelevelperitemret", li.ListID)
                 End If
 
             Next

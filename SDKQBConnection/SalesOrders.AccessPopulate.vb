@@ -894,8 +894,8 @@ Partial Public Class SalesOrders
         If gSupportSubTablesPopulate = True Then
             'populate linkedTxnList table
             For Each _salesOrder In _salesOrderList
-                ' An order whose linked transaction list is empty is skipped entirely, delete
-                ' included, so any rows already stored for it are left as they are.
+                ' An order whose linked transaction list is empty gets only the delete, in the
+                ' Else branch below, so any rows already stored for it are removed.
                 If _salesOrder.linkedTxnList.Count > 0 Then
                     Try
                         ' Cancel is checked again in each child pass, once per order, before that
@@ -994,12 +994,14 @@ Partial Public Class SalesOrders
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" & _salesOrder.TxnID & ". " & _SQLcmd & " " & oExcept.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Access", oExcept.Message, "")
                     End Try
+                Else
+                    DeleteChildRecordFromDB("linkedtxnret", _salesOrder.TxnID)
                 End If
             Next
             'populate salesOrderLineRetList table
             For Each _salesOrder In _salesOrderList
-                ' As with linked transactions, an order with no lines is skipped, delete included,
-                ' so its stored lines stay unchanged.
+                ' As with linked transactions, an order with no lines gets only the delete, so
+                ' its stored lines are removed.
                 If _salesOrder.salesOrderLineRetList.Count > 0 Then
                     Try
                         If gCancel = True Then
@@ -1278,11 +1280,14 @@ Partial Public Class SalesOrders
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" & _salesOrder.TxnID & ". " & _SQLcmd & " " & oExcept.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Access", oExcept.Message, "")
                     End Try
+                Else
+                    DeleteChildRecordFromDB("salesorderlineret", _salesOrder.TxnID)
                 End If
             Next
             'populate salesOrderLineGroupRetList table
             For Each _salesOrder In _salesOrderList
-                ' Orders without groups are skipped, delete included. This pass runs after the
+                ' Orders without groups get only the group-row delete, in the Else branch; the
+                ' lines stored under their old groups are not deleted. This pass runs after the
                 ' ungrouped line pass for every order, and its group lines go into the same
                 ' salesorderlineret table.
                 If _salesOrder.salesOrderLineGroupRetList.Count > 0 Then
@@ -1713,6 +1718,8 @@ Partial Public Class SalesOrders
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" & _salesOrder.TxnID & ". " & _SQLcmd & " " & oExcept.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Access", oExcept.Message, "")
                     End Try
+                Else
+                    DeleteChildRecordFromDB("salesorderlinegroupret", _salesOrder.TxnID)
                 End If
             Next
 

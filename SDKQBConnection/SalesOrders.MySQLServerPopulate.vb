@@ -1132,9 +1132,10 @@ Partial Public Class SalesOrders
             For Each _repo In _salesOrderList
                 ' This test sits outside any Try, so linkedTxnList must not be Nothing; an
                 ' exception here leaves the method instead of being logged, and later orders and
-                ' passes are not written. When the list is empty no delete runs, so linkedtxnret
-                ' rows stored earlier for this order stay in place. The pass covers every order in
-                ' the list, whether or not its header write succeeded in the first loop.
+                ' passes are not written. When the list is empty only the delete in the Else
+                ' branch runs, so linkedtxnret rows stored earlier for this order are removed. The
+                ' pass covers every order in the list, whether or not its header write succeeded
+                ' in the first loop.
                 If _repo.linkedTxnList.Count > 0 Then
                     '
                     'delete everything
@@ -1285,6 +1286,8 @@ Partial Public Class SalesOrders
                         Continue For
 
                     End Try
+                Else
+                    DeleteChildRecordFromDB("linkedtxnret", _repo.TxnID)
                 End If
             Next
             '
@@ -1292,8 +1295,8 @@ Partial Public Class SalesOrders
             ''
             For Each _repo In _salesOrderList
                 ' Same rules as the linked pass: this test is outside the Try, so
-                ' salesOrderLineRetList must not be Nothing, and an empty list skips the delete,
-                ' leaving previously stored lines for this order untouched.
+                ' salesOrderLineRetList must not be Nothing, and an empty list gets only the
+                ' delete, which removes previously stored lines for this order.
                 If _repo.salesOrderLineRetList.Count > 0 Then
 
                     ' The delete and all inserts for one order share this Try, so a failed delete
@@ -1654,6 +1657,8 @@ Partial Public Class SalesOrders
                         Continue For
 
                     End Try
+                Else
+                    DeleteChildRecordFromDB("salesorderlineret", _repo.TxnID)
                 End If
             Next
             '
@@ -1662,8 +1667,9 @@ Partial Public Class SalesOrders
             For Each _repo In _salesOrderList
                 ' Groups are written only after the top-level lines of every order. This pass also
                 ' writes into salesorderlineret, for the lines nested in each group.
-                ' salesOrderLineGroupRetList must not be Nothing, and an empty list skips the
-                ' delete, as in the other passes.
+                ' salesOrderLineGroupRetList must not be Nothing, and an empty list gets only the
+                ' group-row delete, as in the other passes; lines stored under its old groups are
+                ' not deleted.
                 If _repo.salesOrderLineGroupRetList.Count > 0 Then
                     '
                     'load sales order Item group
@@ -1891,8 +1897,8 @@ Partial Public Class SalesOrders
                             'SalesOrderLineRet
                             ''
                             DeleteChildRecordFromDB("salesorderlineret", _salesOrderLineGroupRet.TxnLineID)
-                            ' The delete just above runs for every group, without the Count > 0
-                            ' test the outer passes use, and is keyed by this group's TxnLineID
+                            ' The delete just above runs for every group, without a Count > 0
+                            ' test on the group's lines, and is keyed by this group's TxnLineID
                             ' rather than the order's TxnID. There is no cancel check and no
                             ' progress event inside this nested loop. A failure here is caught by
                             ' the order's Try and ends that order's group pass, rolling back that
@@ -2209,6 +2215,8 @@ Partial Public Class SalesOrders
 
                     End Try
 
+                Else
+                    DeleteChildRecordFromDB("salesorderlinegroupret", _repo.TxnID)
                 End If
             Next
         End If

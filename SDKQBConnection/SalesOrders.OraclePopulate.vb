@@ -930,9 +930,9 @@ Partial Public Class SalesOrders
         ' was written, so an order whose header failed above can still get child rows here.
         If gSupportSubTablesPopulate = True Then
             For Each mySalesOrder As SalesOrder In _salesOrderList
-                ' An order with no linked transactions is skipped entirely, including the delete
-                ' below. Rows already stored for it in linkedtxnret are left as they were, and
-                ' cancel is not checked for that order in this pass.
+                ' An order with no linked transactions gets only the delete, in the Else branch
+                ' below. Rows already stored for it in linkedtxnret are removed, and cancel is
+                ' not checked for that order in this pass.
                 If mySalesOrder.linkedTxnList.Count > 0 Then
                     Try
                         ' In the child passes, cancel is checked only for orders that have rows in
@@ -1036,11 +1036,13 @@ Partial Public Class SalesOrders
                         glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" + mySalesOrder.TxnID + ". " + strSQL + " " + ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle  db", ex.Message, "")
                     End Try
+                Else
+                    DeleteChildRecordFromDB("linkedtxnret", mySalesOrder.TxnID)
                 End If
             Next
             For Each mySalesOrder As SalesOrder In _salesOrderList
-                ' An order with no direct lines skips this pass, so its delete does not run and
-                ' any lines already stored under its TxnID stay.
+                ' An order with no direct lines gets only the delete in this pass, so any lines
+                ' already stored under its TxnID are removed.
                 If mySalesOrder.salesOrderLineRetList.Count > 0 Then
                     Try
                         If gCancel Then
@@ -1306,15 +1308,17 @@ Partial Public Class SalesOrders
                         glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" + mySalesOrder.TxnID + ". " + strSQL + " " + ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle  db", ex.Message, "")
                     End Try
+                Else
+                    DeleteChildRecordFromDB("salesorderlineret", mySalesOrder.TxnID)
                 End If
             Next
             ' Item groups are written after the direct lines. Both this pass and the line pass
             ' above insert into salesorderlineret, so swapping the order of the passes changes
             ' which rows already exist when each delete runs.
             For Each mySalesOrder As SalesOrder In _salesOrderList
-                ' An order with no item groups skips this pass entirely, so neither of the deletes
-                ' below runs for it. Rows already stored for its groups and their lines are left
-                ' as they were.
+                ' An order with no item groups gets only the group-row delete, in the Else
+                ' branch, not the per-group line delete below. Its stored group rows are removed,
+                ' but lines already stored under its old groups are left as they were.
                 If mySalesOrder.salesOrderLineGroupRetList.Count > 0 Then
                     Try
                         If gCancel Then
@@ -1734,6 +1738,8 @@ Partial Public Class SalesOrders
                         glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" + mySalesOrder.TxnID + ". " + strSQL + " " + ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle  db", ex.Message, "")
                     End Try
+                Else
+                    DeleteChildRecordFromDB("salesorderlinegroupret", mySalesOrder.TxnID)
                 End If
             Next
         End If

@@ -912,8 +912,8 @@ Partial Public Class SalesOrders
             ' Each pass checks cancel per order. A cancel during a later pass leaves the rows
             ' written by earlier passes in place.
             For Each vSalesOrder As SalesOrder In _salesOrderList
-                ' An order with no linked transactions is skipped before the delete, so any
-                ' linkedtxnret rows already stored for it stay as they are.
+                ' An order with no linked transactions gets only the delete, in the Else branch
+                ' below, so any linkedtxnret rows already stored for it are removed.
                 If vSalesOrder.linkedTxnList.Count > 0 Then
                     Try
                         If gCancel Then
@@ -1019,12 +1019,14 @@ Partial Public Class SalesOrders
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & vSalesOrder.TxnID & ". " & update_sql & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("linkedtxnret", vSalesOrder.TxnID)
                 End If
             Next
 
             For Each vSalesOrder As SalesOrder In _salesOrderList
-                ' Same skip rule: an order with no lines keeps whatever salesorderlineret rows are
-                ' stored for it.
+                ' Same rule: an order with no lines gets only the delete, so the salesorderlineret
+                ' rows stored under its TxnID are removed.
                 If vSalesOrder.salesOrderLineRetList.Count > 0 Then
                     Try
                         If gCancel Then
@@ -1302,12 +1304,15 @@ Partial Public Class SalesOrders
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & vSalesOrder.TxnID & ". " & update_sql & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("salesorderlineret", vSalesOrder.TxnID)
                 End If
             Next
 
             For Each vSalesOrder As SalesOrder In _salesOrderList
-                ' An order with no line groups skips the group delete and all nested-line
-                ' handling, so its stored group rows and grouped lines stay.
+                ' An order with no line groups gets only the group delete and none of the
+                ' nested-line handling, so its stored group rows are removed but its grouped
+                ' lines stay.
                 If vSalesOrder.salesOrderLineGroupRetList.Count > 0 Then
                     Try
                         If gCancel Then
@@ -1737,6 +1742,8 @@ Partial Public Class SalesOrders
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & vSalesOrder.TxnID & ". " & update_sql & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("salesorderlinegroupret", vSalesOrder.TxnID)
                 End If
             Next
         End If

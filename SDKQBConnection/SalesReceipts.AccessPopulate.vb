@@ -1154,8 +1154,8 @@ Partial Public Class SalesReceipts
         If gSupportSubTablesPopulate = True Then
             ' Second pass: plain line rows, one Try per receipt.
             For Each ml As SalesReceipt In _salesReceiptList
-                ' A receipt with no lines is skipped entirely, including the delete call. Line
-                ' rows already stored for that TxnID are not touched in this call.
+                ' A receipt with no lines gets only the delete call, in the Else branch below.
+                ' Line rows already stored for that TxnID are removed and none are inserted.
                 If ml.salesReceiptLineRetList.Count > 0 Then
                     Try
                         ' Cancel is checked again for each receipt that has lines. Receipts
@@ -1558,12 +1558,14 @@ Partial Public Class SalesReceipts
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" & ml.TxnID & ". " & myInsertQuery & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Access", ex.Message, "")
                     End Try
+                Else
+                    DeleteChildRecordFromDB("salesreceiptlineret", ml.TxnID)
                 End If
             Next
             ' Third pass: line groups, with the lines nested inside each group.
             For Each ml As SalesReceipt In _salesReceiptList
-                ' As with plain lines, a receipt without groups gets no delete and no inserts in
-                ' this pass.
+                ' As with plain lines, a receipt without groups gets only the group-row delete
+                ' and no inserts in this pass.
                 If ml.salesReceiptLineGroupRetList.Count > 0 Then
                     Try
                         ' A cancel here leaves every receipt after this one without its group
@@ -2132,6 +2134,8 @@ Partial Public Class SalesReceipts
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" & ml.TxnID & ". " & myInsertQuery & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Access", ex.Message, "")
                     End Try
+                Else
+                    DeleteChildRecordFromDB("salesreceiptlinegroupret", ml.TxnID)
                 End If
             Next
         End If

@@ -1095,8 +1095,8 @@ Partial Public Class SalesReceipts
             ' Lines and groups are written only when sub-table population is on, and only after
             ' every receipt header has been processed.
             For Each pSalesReceipt In _salesReceiptList
-                ' A receipt with no lines skips the delete, so line rows already stored for it
-                ' stay as they are.
+                ' A receipt with no lines gets only the delete, so line rows already stored for
+                ' it are removed.
                 If pSalesReceipt.salesReceiptLineRetList.Count > 0 Then
                     Try
                         ' Checked per receipt, not per line, so a cancel takes effect only after
@@ -1496,13 +1496,16 @@ Partial Public Class SalesReceipts
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & pSalesReceipt.TxnID & ". " & liSql & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("salesreceiptlineret", pSalesReceipt.TxnID)
                 End If
             Next
 
             'salesReceiptLineGroupRetList
             For Each pSalesReceipt In _salesReceiptList
                 ' Group pass, run after every receipt's plain lines are written. As with lines, a
-                ' receipt with no groups keeps whatever group rows it already had.
+                ' receipt with no groups gets only the delete, which removes its stored group
+                ' rows.
                 If pSalesReceipt.salesReceiptLineGroupRetList.Count > 0 Then
                     Try
                         If gCancel = True Then
@@ -2072,6 +2075,8 @@ Partial Public Class SalesReceipts
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & pSalesReceipt.TxnID & ". " & liSql & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("salesreceiptlinegroupret", pSalesReceipt.TxnID)
                 End If
             Next
         End If

@@ -5,9 +5,9 @@ Partial Public Class SalesReceipts
     ''' <summary>
     ''' Writes each receipt in the list to the salesreceipt table. A receipt is updated when a row
     ''' with its TxnID is found and inserted otherwise. When gSupportSubTablesPopulate is set, two
-    ''' more passes replace the line rows and the group rows of every receipt that has any. Each
-    ''' receipt runs in its own Try, so one failure is logged and the loop moves on. Only gCancel
-    ''' stops the method early.
+    ''' more passes replace the line rows and the group rows of every receipt that has any, and
+    ''' delete them for a receipt that has none. Each receipt runs in its own Try, so one failure
+    ''' is logged and the loop moves on. Only gCancel stops the method early.
     ''' </summary>
     Private Sub OraclePopulate(ByVal _salesReceiptList As List(Of SalesReceipt))
         Dim oraSelectCmd As String = ""
@@ -414,8 +414,8 @@ Partial Public Class SalesReceipts
             ' First pass: plain line items for every receipt. Groups and the lines inside them
             ' follow in a second pass, after all receipts' plain lines.
             For Each receipt In _salesReceiptList
-                ' A receipt with no lines skips both the delete and the inserts. Any line rows
-                ' already stored for its TxnID are left as they are.
+                ' A receipt with no lines gets only the delete, not the inserts. Any line rows
+                ' already stored for its TxnID are removed.
                 If receipt.salesReceiptLineRetList.Count > 0 Then
                     Try
                         ' Cancel is checked once per receipt in this pass as well. Stopping here
@@ -563,14 +563,16 @@ Partial Public Class SalesReceipts
                         glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & receipt.TxnID & ". " & oraInsertCmd & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle  db", ex.Message, "", Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("salesreceiptlineret", receipt.TxnID)
                 End If
             Next receipt
 
             ' Second pass: groups. Each receipt's group rows are replaced, and each group's own
             ' line items are replaced after its group row is written.
             For Each receipt In _salesReceiptList
-                ' Receipts without groups are skipped entirely, leaving any stored group rows for
-                ' their TxnID untouched.
+                ' Receipts without groups get only the group-row delete, which removes any stored
+                ' group rows for their TxnID.
                 If receipt.salesReceiptLineGroupRetList.Count > 0 Then
                     Try
                         If gCancel Then
@@ -771,6 +773,8 @@ Partial Public Class SalesReceipts
                         glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & receipt.TxnID & ". " & oraInsertCmd & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle  db", ex.Message, "", Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("salesreceiptlinegroupret", receipt.TxnID)
                 End If
             Next receipt
         End If

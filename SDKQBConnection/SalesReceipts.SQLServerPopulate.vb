@@ -1421,9 +1421,9 @@ Partial Public Class SalesReceipts
         If gSupportSubTablesPopulate = True Then
             'Sales Receipt Line Ret List
             For Each oSalesReceipt In _salesReceiptList
-                ' The delete and rewrite happen only inside this check. A receipt that arrives
-                ' with an empty line list leaves any salesreceiptlineret rows already stored for
-                ' it untouched.
+                ' The rewrite happens only inside this check. A receipt that arrives with an
+                ' empty line list gets only the delete of the salesreceiptlineret rows already
+                ' stored for it.
                 If oSalesReceipt.salesReceiptLineRetList.Count > 0 Then 'This transaction has line item ?
                     Try
                         ' In the child passes, cancellation is checked once per receipt, not per
@@ -1959,6 +1959,8 @@ Partial Public Class SalesReceipts
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & oSalesReceipt.TxnID & ". " & sqlString & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, "")
                     End Try
+                Else
+                    DeleteChildRecordFromDB("salesreceiptlineret", oSalesReceipt.TxnID)
                 End If
             Next
 
@@ -2695,6 +2697,8 @@ Partial Public Class SalesReceipts
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & oSalesReceipt.TxnID & ". " & sqlString & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, "")
                     End Try
+                Else
+                    DeleteChildRecordFromDB("salesreceiptlinegroupret", oSalesReceipt.TxnID)
                 End If
             Next
         End If

@@ -1460,8 +1460,8 @@ Public Class SalesTaxPaymentChecks
         Next
 
         ' Lines are written in a second pass after every check in the list, and only when sub
-        ' tables are populated. A check whose response carries no lines keeps whatever lines
-        ' are already stored.
+        ' tables are populated. A check whose response carries no lines only has the lines
+        ' already stored for it deleted.
         If gSupportSubTablesPopulate Then
             For Each salesTaxPaymentCheck As SalesTaxPaymentCheck In _salesTaxPaymentCheckList
                 If salesTaxPaymentCheck.salesTaxPaymentCheckLineRetList.Count > 0 Then
@@ -1546,6 +1546,8 @@ Public Class SalesTaxPaymentChecks
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" & salesTaxPaymentCheck.TxnID & ". " & strSql2 & " " & ex.Message, gMyName)
                         NewError(TableNameQB, "Populating Access", ex.Message, salesTaxPaymentCheck.TxnID)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("salestaxpaymentchecklineret", salesTaxPaymentCheck.TxnID)
                 End If
             Next
         End If
@@ -1987,6 +1989,8 @@ Public Class SalesTaxPaymentChecks
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & salesTaxPaymentCheck.TxnID & ". " & strSql2 & " " & ex.Message, gMyName)
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, salesTaxPaymentCheck.TxnID)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("salestaxpaymentchecklineret", salesTaxPaymentCheck.TxnID)
                 End If
             Next
         End If
@@ -2423,6 +2427,8 @@ Public Class SalesTaxPaymentChecks
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & salesTaxPaymentCheck.TxnID & ". " & strSql2 & " " & ex.Message, gMyName)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, salesTaxPaymentCheck.TxnID)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("salestaxpaymentchecklineret", salesTaxPaymentCheck.TxnID)
                 End If
             Next
         End If
@@ -2865,6 +2871,8 @@ Public Class SalesTaxPaymentChecks
                         glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & salesTaxPaymentCheck.TxnID & ". " & strSql2 & " " & ex.Message, gMyName)
                         NewError(TableNameQB, "Populating Oracle  db", ex.Message, salesTaxPaymentCheck.TxnID)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("salestaxpaymentchecklineret", salesTaxPaymentCheck.TxnID)
                 End If
             Next
         End If

@@ -1405,8 +1405,8 @@ Public Class TransferInventories
         ' when gSupportSubTablesPopulate is on.
         If gSupportSubTablesPopulate Then
             For Each Item In _transferInventoryList
-                ' Headers with no parsed lines are skipped here, so any line rows they already
-                ' have in the database are left as they were.
+                ' Headers with no parsed lines get only the delete, in the Else branch below, so
+                ' any line rows they already have in the database are removed.
                 If Item.transferInventoryLineRetList.Count > 0 Then
                     Try
                         If gCancel = True Then 'This if statement is mandatory
@@ -1527,6 +1527,8 @@ Public Class TransferInventories
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" & Item.TxnID & ". " & strSqlStatement & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Access", ex.Message, Item.TxnID, Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("transferinventorylineret", Item.TxnID)
                 End If
             Next
         End If
@@ -1935,6 +1937,8 @@ Public Class TransferInventories
                         glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & Item.TxnID & ". " & strSqlStatement & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, Item.TxnID, Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("transferinventorylineret", Item.TxnID)
                 End If
             Next
         End If
@@ -2337,6 +2341,8 @@ Public Class TransferInventories
                         glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & Item.TxnID & ". " & strSqlStatement & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, Item.TxnID, Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("transferinventorylineret", Item.TxnID)
                 End If
             Next
         End If
@@ -2747,6 +2753,8 @@ Public Class TransferInventories
                         glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & Item.TxnID & ". " & strSqlStatement & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle  db", ex.Message, Item.TxnID, Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("transferinventorylineret", Item.TxnID)
                 End If
             Next
         End If

@@ -906,6 +906,8 @@ Public Class UnitOfMeasureSets
                         NewError(TableNameQB, "Populating Access", ex.Message, "", Nothing)
                     End Try
 
+                Else
+                    DeleteChildRecordFromDB("defaultunitret", tempUnitOfMeasureSet.ListID)
                 End If
 
             Next
@@ -999,6 +1001,8 @@ Public Class UnitOfMeasureSets
                         NewError(TableNameQB, "Populating Access", ex.Message, "", Nothing)
                     End Try
 
+                Else
+                    DeleteChildRecordFromDB("relatedunitret", tempUnitOfMeasureSet.ListID)
                 End If
 
             Next
@@ -1295,6 +1299,8 @@ Public Class UnitOfMeasureSets
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
                     End Try
 
+                Else
+                    DeleteChildRecordFromDB("defaultunitret", tempUnitOfMeasureSet.ListID)
                 End If
 
             Next
@@ -1390,6 +1396,8 @@ Public Class UnitOfMeasureSets
                         NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
                     End Try
 
+                Else
+                    DeleteChildRecordFromDB("relatedunitret", tempUnitOfMeasureSet.ListID)
                 End If
 
             Next
@@ -1682,6 +1690,8 @@ Public Class UnitOfMeasureSets
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
                     End Try
 
+                Else
+                    DeleteChildRecordFromDB("defaultunitret", tempUnitOfMeasureSet.ListID)
                 End If
 
             Next
@@ -1777,6 +1787,8 @@ Public Class UnitOfMeasureSets
                         NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
                     End Try
 
+                Else
+                    DeleteChildRecordFromDB("relatedunitret", tempUnitOfMeasureSet.ListID)
                 End If
 
             Next
@@ -2078,6 +2090,8 @@ Public Class UnitOfMeasureSets
                         NewError(TableNameQB, "Populating Oracle  db", ex.Message, "", Nothing)
                     End Try
 
+                Else
+                    DeleteChildRecordFromDB("defaultunitret", tempUnitOfMeasureSet.ListID)
                 End If
 
             Next
@@ -2168,6 +2182,8 @@ Public Class UnitOfMeasureSets
                         NewError(TableNameQB, "Populating Oracle  db", ex.Message, "", Nothing)
                     End Try
 
+                Else
+                    DeleteChildRecordFromDB("relatedunitret", tempUnitOfMeasureSet.ListID)
                 End If
 
             Next

@@ -429,9 +429,9 @@ Partial Public Class VendorCredits
         'Update LinkedTxn
         If gSupportSubTablesPopulate Then
             For Each itmA As VendorCredit In _vendorCreditList
-                ' A credit with an empty list runs no delete at all. Child rows stored for it by
-                ' an earlier run stay as they were. The same rule holds in the expense, item and
-                ' group passes below.
+                ' A credit with an empty list runs only the delete, in the Else branch. Child rows
+                ' stored for it by an earlier run are removed. The same rule holds in the expense,
+                ' item and group passes below.
                 If itmA.linkedTxnList.Count > 0 Then
                     Try
                         If gCancel Then
@@ -530,6 +530,8 @@ Partial Public Class VendorCredits
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" + itmA.TxnID + ". " + commandString + " " + ex.Message, gMyName)
                         NewError(TableNameQB, "Populating Access", ex.Message)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("linkedtxnret", itmA.TxnID)
                 End If
             Next
 
@@ -770,6 +772,8 @@ Partial Public Class VendorCredits
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" + itmA.TxnID + ". " + commandString + " " + ex.Message, gMyName)
                         NewError(TableNameQB, "Populating Access", ex.Message)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("expenselineret", itmA.TxnID)
                 End If
             Next
 
@@ -1085,6 +1089,8 @@ Partial Public Class VendorCredits
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" + itmA.TxnID + ". " + commandString + " " + ex.Message, gMyName)
                         NewError(TableNameQB, "Populating Access", ex.Message)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("itemlineret", itmA.TxnID)
                 End If
             Next
 
@@ -1585,6 +1591,8 @@ Partial Public Class VendorCredits
                         glog.LogEntry(gError, "Error Populating Access db. TxnID:" + itmA.TxnID + ". " + commandString + " " + ex.Message, gMyName)
                         NewError(TableNameQB, "Populating Access", ex.Message)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("itemgrouplineret", itmA.TxnID)
                 End If
             Next
 

@@ -433,10 +433,10 @@ Partial Public Class VendorCredits
         If gSupportSubTablesPopulate Then
             Try
                 For Each vendorCredit As VendorCredit In _vendorCreditList
-                    ' Existing child rows are deleted only when the credit has at least one entry
-                    ' in this list. A credit whose list is now empty keeps its old linkedtxnret
-                    ' rows. This test sits outside the inner Try, so a list that is Nothing throws
-                    ' out of the whole method and skips every remaining phase.
+                    ' Existing child rows are deleted for every credit. A credit whose list is now
+                    ' empty gets only the delete, in the Else branch, so its old linkedtxnret rows
+                    ' are removed. This test sits outside the inner Try, so a list that is Nothing
+                    ' throws out of the whole method and skips every remaining phase.
                     If vendorCredit.linkedTxnList.Count > 0 Then
                         Try
                             ' In the child phases, cancellation is checked only for credits that
@@ -550,6 +550,8 @@ Partial Public Class VendorCredits
                             glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & vendorCredit.TxnID & ". " & lSQLInsert & " " & ex.Message, gMyName, False)
                             NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
                         End Try
+                    Else
+                        DeleteChildRecordFromDB("linkedtxnret", vendorCredit.TxnID)
                     End If
 
                 Next
@@ -557,8 +559,8 @@ Partial Public Class VendorCredits
 
             End Try
             ' The expense phase follows the same delete-then-insert pattern as linked
-            ' transactions. It deletes only for credits with at least one expense line, and a
-            ' failing line stops the rest of that credit's lines.
+            ' transactions. A credit with no expense lines gets only the delete, and a failing
+            ' line stops the rest of that credit's lines.
             Try
                 For Each vendorCredit As VendorCredit In _vendorCreditList
                     If vendorCredit.expenseLineRetList.Count > 0 Then
@@ -773,14 +775,16 @@ Partial Public Class VendorCredits
                             glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & vendorCredit.TxnID & ". " & lSQLInsert & " " & ex.Message, gMyName, False)
                             NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
                         End Try
+                    Else
+                        DeleteChildRecordFromDB("expenselineret", vendorCredit.TxnID)
                     End If
 
                 Next
             Finally
 
             End Try
-            ' The item-line phase uses the same rules as the expense phase: delete only when the
-            ' list is non-empty, and the first failure ends that credit's remaining lines.
+            ' The item-line phase uses the same rules as the expense phase: only the delete when
+            ' the list is empty, and the first failure ends that credit's remaining lines.
             Try
                 For Each vendorCredit As VendorCredit In _vendorCreditList
                     If vendorCredit.itemLineRetList.Count > 0 Then
@@ -1060,6 +1064,8 @@ Partial Public Class VendorCredits
                             glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & vendorCredit.TxnID & ". " & lSQLInsert & " " & ex.Message, gMyName, False)
                             NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
                         End Try
+                    Else
+                        DeleteChildRecordFromDB("itemlineret", vendorCredit.TxnID)
                     End If
 
                 Next
@@ -1079,8 +1085,8 @@ Partial Public Class VendorCredits
                             End If
 
 
-                            ' Runs once per credit, before any of its group rows are written, and
-                            ' only when the credit has at least one group line.
+                            ' Runs once per credit, before any of its group rows are written. A
+                            ' credit with no group line gets the same delete in the Else branch.
                             ExecMySQLTxnText("START TRANSACTION")
                             DeleteChildRecordFromDB("itemgrouplineret", vendorCredit.TxnID)
 
@@ -1518,6 +1524,8 @@ Partial Public Class VendorCredits
                             glog.LogEntry(gError, "Error Populating MySQL server db. TxnID:" & vendorCredit.TxnID & ". " & lSQLInsert & " " & ex.Message, gMyName, False)
                             NewError(TableNameQB, "Populating MySQL server db", ex.Message, "", Nothing)
                         End Try
+                    Else
+                        DeleteChildRecordFromDB("itemgrouplineret", vendorCredit.TxnID)
                     End If
 
                 Next

@@ -400,8 +400,8 @@ Partial Public Class VendorCredits
         ' pass.
         If gSupportSubTablesPopulate Then
             For Each vCredit In _vendorCreditList
-                ' A credit with no linked transactions is skipped completely. Rows already stored
-                ' for it are neither deleted nor replaced.
+                ' A credit with no linked transactions gets only the delete, in the Else branch.
+                ' Rows already stored for it are deleted and not replaced.
                 If vCredit.linkedTxnList.Count > 0 Then
                     ' A failure here abandons the rest of this credit's linked transactions after
                     ' the delete below has already run. This credit can therefore be left with
@@ -508,13 +508,15 @@ Partial Public Class VendorCredits
                         glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & vCredit.TxnID & ". " & vInsertQuery & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle  db", ex.Message, "", Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("linkedtxnret", vCredit.TxnID)
                 End If
             Next
 
             For Each vCredit In _vendorCreditList
                 ' Expense lines follow the same replace pattern: delete by the credit's TxnID,
-                ' then insert each line. A credit with an empty list keeps whatever rows are
-                ' already stored.
+                ' then insert each line. A credit with an empty list gets only the delete, which
+                ' removes whatever rows are already stored.
                 If vCredit.expenseLineRetList.Count > 0 Then
                     Try
                         If gCancel Then
@@ -729,6 +731,8 @@ Partial Public Class VendorCredits
                         glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & vCredit.TxnID & ". " & vInsertQuery & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle  db", ex.Message, "", Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("expenselineret", vCredit.TxnID)
                 End If
             Next
 
@@ -1005,6 +1009,8 @@ Partial Public Class VendorCredits
                         glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & vCredit.TxnID & ". " & vInsertQuery & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle  db", ex.Message, "", Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("itemlineret", vCredit.TxnID)
                 End If
             Next
 
@@ -1449,6 +1455,8 @@ Partial Public Class VendorCredits
                         glog.LogEntry(gError, "Error Populating Oracle  db. TxnID:" & vCredit.TxnID & ". " & vInsertQuery & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle  db", ex.Message, "", Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("itemgrouplineret", vCredit.TxnID)
                 End If
             Next
         End If

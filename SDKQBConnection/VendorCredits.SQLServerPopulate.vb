@@ -342,8 +342,8 @@ Partial Public Class VendorCredits
       ' This second pass walks the whole list again, including credits whose header row failed
       ' above. The same holds for the expense, item and group passes that follow.
       For Each apVC As VendorCredit In _vendorCreditList
-        ' Children are replaced only when the credit carries at least one. An empty list skips the
-        ' delete, so rows already stored for that credit stay untouched.
+        ' Children are replaced only when the credit carries at least one. An empty list gets only
+        ' the delete, so rows already stored for that credit are removed.
         If apVC.linkedTxnList.Count > 0 Then
           Try
             ' In each child pass, cancellation is checked once per credit, not once per row.
@@ -434,6 +434,8 @@ Partial Public Class VendorCredits
             glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & apVC.TxnID & ". " & SQLText & " " & ex.Message, gMyName, False)
             NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
           End Try
+        Else
+          DeleteChildRecordFromDB("linkedtxnret", apVC.TxnID)
         End If
       Next
 
@@ -637,6 +639,8 @@ Partial Public Class VendorCredits
             glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & apVC.TxnID & ". " & SQLText & " " & ex.Message, gMyName, False)
             NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
           End Try
+        Else
+          DeleteChildRecordFromDB("expenselineret", apVC.TxnID)
         End If
       Next
 
@@ -898,6 +902,8 @@ Partial Public Class VendorCredits
             glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & apVC.TxnID & ". " & SQLText & " " & ex.Message, gMyName, False)
             NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
           End Try
+        Else
+          DeleteChildRecordFromDB("itemlineret", apVC.TxnID)
         End If
       Next
 
@@ -1321,6 +1327,8 @@ Partial Public Class VendorCredits
             glog.LogEntry(gError, "Error Populating Sql server db. TxnID:" & apVC.TxnID & ". " & SQLText & " " & ex.Message, gMyName, False)
             NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
           End Try
+        Else
+          DeleteChildRecordFromDB("itemgrouplineret", apVC.TxnID)
         End If
       Next
 

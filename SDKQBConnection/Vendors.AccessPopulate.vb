@@ -327,13 +327,13 @@ Partial Public Class Vendors
 
         ' Child tables are written only after every vendor row has been processed, in four
         ' separate passes over the same list. Each pass replaces one kind of child row per vendor.
-        ' A vendor whose list for that table is empty is skipped, so any rows already stored for
-        ' it in that table are left as they are.
+        ' A vendor whose list for that table is empty gets only the delete, so any rows already
+        ' stored for it in that table are removed.
         If gSupportSubTablesPopulate = True Then
             '#1
             Try
                 For Each vendorItem As Vendor In _vendorList
-                    ' An empty list means the delete below never runs for this vendor.
+                    ' An empty list means only the delete in the Else branch runs for this vendor.
                     If vendorItem.additionalContactList.Count > 0 Then
                         Try
                             RaiseEvent StatusEvent("Sending to database: AdditionalContactRef")
@@ -381,6 +381,8 @@ Partial Public Class Vendors
                             glog.LogEntry(gError, "Error Populating Access db. ListID:" & vendorItem.ListID & ". " & sqlCommand & " " & ex.Message, gMyName, False)
                             NewError(TableNameQB, "Populating Access", ex.Message, "", Nothing)
                         End Try
+                    Else
+                        DeleteChildRecordFromDB("additionalcontactret", vendorItem.ListID)
                     End If
                 Next
             Finally
@@ -470,6 +472,8 @@ Partial Public Class Vendors
                             glog.LogEntry(gError, "Error Populating Access db. ListID:" & vendorItem.ListID & ". " & sqlCommand & " " & ex.Message, gMyName, False)
                             NewError(TableNameQB, "Populating Access", ex.Message, "", Nothing)
                         End Try
+                    Else
+                        DeleteChildRecordFromDB("contactsret", vendorItem.ListID)
                     End If
                 Next
             Finally
@@ -523,6 +527,8 @@ Partial Public Class Vendors
                             glog.LogEntry(gError, "Error Populating Access db. ListID:" & vendorItem.ListID & ". " & sqlCommand & " " & ex.Message, gMyName, False)
                             NewError(TableNameQB, "Populating Access", ex.Message, "", Nothing)
                         End Try
+                    Else
+                        DeleteChildRecordFromDB("additionalnotesret", vendorItem.ListID)
                     End If
                 Next
             Finally
@@ -579,6 +585,8 @@ Partial Public Class Vendors
                             glog.LogEntry(gError, "Error Populating Access db. ListID:" & vendorItem.ListID & ". " & sqlCommand & " " & ex.Message, gMyName, False)
                             NewError(TableNameQB, "Populating Access", ex.Message, "", Nothing)
                         End Try
+                    Else
+                        DeleteChildRecordFromDB("prefillaccountret", vendorItem.ListID)
                     End If
                 Next
             Finally

@@ -1440,8 +1440,8 @@ Partial Public Class Vendors
         ' and the later ones not run.
         If gSupportSubTablesPopulate Then
             For Each objVendor In _vendorList
-                ' Vendors with an empty list are skipped entirely. No delete runs for them, so any
-                ' rows they already had in this table are kept.
+                ' Vendors with an empty list get only the delete, in the Else branch, so any rows
+                ' they already had in this table are removed.
                 If objVendor.additionalContactList.Count > 0 Then
                     ' The try wraps one vendor's whole list. An error on one item drops the rest
                     ' of that vendor's items, and the pass continues with the next vendor.
@@ -1535,6 +1535,8 @@ Partial Public Class Vendors
                         NewError(TableNameQB, "Populating MySQL server db", excepError.Message, "",
                                  Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("additionalcontactret", objVendor.ListID)
                 End If
             Next
 
@@ -1744,6 +1746,8 @@ Partial Public Class Vendors
                         NewError(TableNameQB, "Populating MySQL server db", excepError.Message, "",
                                  Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("contactsret", objVendor.ListID)
                 End If
             Next
 
@@ -1837,6 +1841,8 @@ Partial Public Class Vendors
                         NewError(TableNameQB, "Populating MySQL server db", excepError.Message, "",
                                  Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("additionalnotesret", objVendor.ListID)
                 End If
             Next
 
@@ -1915,6 +1921,8 @@ Partial Public Class Vendors
                         NewError(TableNameQB, "Populating MySQL server db", excepError.Message, "",
                                  Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("prefillaccountret", objVendor.ListID)
                 End If
 
             Next

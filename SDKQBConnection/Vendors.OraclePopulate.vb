@@ -1164,8 +1164,8 @@ Partial Public Class Vendors
             Dim lngCounter As Long
             Dim lngRecordCount As Long
             For Each vendor As Vendor In _vendorList
-                ' Vendors with an empty list are skipped entirely, so any child rows they already
-                ' have in the database are neither deleted nor replaced.
+                ' Vendors with an empty list get only the delete, in the Else branch, so any child
+                ' rows they already have in this table are deleted and not replaced.
                 If vendor.additionalContactList.Count > 0 Then
                     Try
                         RaiseEvent StatusEvent("Sending to database: AdditionalContactRef")
@@ -1237,6 +1237,8 @@ Partial Public Class Vendors
                         glog.LogEntry(gError, "Error Populating Oracle  db. ListID:" & vendor.ListID & ". " & strI1 & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle  db", ex.Message, "", Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("additionalcontactret", vendor.ListID)
                 End If
             Next
 
@@ -1393,6 +1395,8 @@ Partial Public Class Vendors
                         glog.LogEntry(gError, "Error Populating Oracle  db. ListID:" & vendor.ListID & ". " & strI1 & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle  db", ex.Message, "", Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("contactsret", vendor.ListID)
                 End If
             Next
 
@@ -1462,6 +1466,8 @@ Partial Public Class Vendors
                         glog.LogEntry(gError, "Error Populating Oracle  db. ListID:" & vendor.ListID & ". " & strI1 & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle  db", ex.Message, "", Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("additionalnotesret", vendor.ListID)
                 End If
             Next
 
@@ -1527,6 +1533,8 @@ Partial Public Class Vendors
                         glog.LogEntry(gError, "Error Populating Oracle  db. ListID:" & vendor.ListID & ". " & strI1 & " " & ex.Message, gMyName, False)
                         NewError(TableNameQB, "Populating Oracle  db", ex.Message, "", Nothing)
                     End Try
+                Else
+                    DeleteChildRecordFromDB("prefillaccountret", vendor.ListID)
                 End If
             Next
         End If

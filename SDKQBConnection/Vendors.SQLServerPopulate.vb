@@ -984,8 +984,8 @@ Partial Public Class Vendors
             ' passes do not look at whether a vendor's main row was written, so a vendor whose
             ' UPDATE or INSERT failed above still has its child rows processed here.
             For Each vendor1 As Vendor In _vendorList
-                ' A vendor with an empty list is skipped entirely, including the delete call. Rows
-                ' stored earlier for it in additionalcontactret therefore stay in place.
+                ' A vendor with an empty list gets only the delete call, in the Else branch. Rows
+                ' stored earlier for it in additionalcontactret are therefore removed.
                 If vendor1.additionalContactList.Count > 0 Then
                     Try
                         RaiseEvent StatusEvent("Sending to database: AdditionalContactRef")
@@ -1067,6 +1067,8 @@ Partial Public Class Vendors
                         glog.LogEntry(gError, "Error Populating Sql server db. ListID:" & vendor1.ListID & ". " & commandSQLText & " " & ex.Message, gMyName, False)
                         Call NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
                     End Try
+                Else
+                    Call DeleteChildRecordFromDB("additionalcontactret", vendor1.ListID)
                 End If
             Next
 
@@ -1075,8 +1077,8 @@ Partial Public Class Vendors
             '-------------------------------------------------------------------------'
 
             For Each vendor1 As Vendor In _vendorList
-                ' As in the previous pass, a vendor with no contacts is skipped without the delete
-                ' call, so contacts stored for it earlier remain.
+                ' As in the previous pass, a vendor with no contacts gets only the delete call, so
+                ' contacts stored for it earlier are removed, though not their extra details.
                 If vendor1.contactsRetList.Count > 0 Then
                     Try
                         RaiseEvent StatusEvent("Sending to database: ContactsRet")
@@ -1190,7 +1192,7 @@ Partial Public Class Vendors
 
                             ' A contact's own extra contact details go into the same
                             ' additionalcontactret table as the vendor-level ones, handled under
-                            ' the contact's ListID instead of the vendor's. Unlike the vendor
+                            ' the contact's ListID instead of the vendor's. As in the vendor
                             ' pass, this call is made for every contact, even one whose
                             ' additionalContactList is empty. It runs after the contact's own row
                             ' has been inserted.
@@ -1250,6 +1252,8 @@ Partial Public Class Vendors
                         glog.LogEntry(gError, "Error Populating Sql server db. ListID:" & vendor1.ListID & ". " & commandSQLText & " " & ex.Message, gMyName, False)
                         Call NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
                     End Try
+                Else
+                    Call DeleteChildRecordFromDB("contactsret", vendor1.ListID)
                 End If
             Next
 
@@ -1257,8 +1261,8 @@ Partial Public Class Vendors
             '                       ADDITIONALNOTESRET
             '-------------------------------------------------------------------------'
             For Each vendor1 As Vendor In _vendorList
-                ' Vendors with no notes are skipped without the delete call, so notes stored for
-                ' them earlier remain.
+                ' Vendors with no notes get only the delete call, so notes stored for them
+                ' earlier are removed.
                 If vendor1.AdditionalNotesRetList.Count > 0 Then
                     Try
                         RaiseEvent StatusEvent("Sending to database: AdditionalNotesRet")
@@ -1348,6 +1352,8 @@ Partial Public Class Vendors
                         glog.LogEntry(gError, "Error Populating Sql server db. ListID:" & vendor1.ListID & ". " & commandSQLText & " " & ex.Message, gMyName, False)
                         Call NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
                     End Try
+                Else
+                    Call DeleteChildRecordFromDB("additionalnotesret", vendor1.ListID)
                 End If
             Next
 
@@ -1355,8 +1361,8 @@ Partial Public Class Vendors
             '                       PREFILLACCOUNTRET
             '-------------------------------------------------------------------------'
             For Each vendor1 As Vendor In _vendorList
-                ' Vendors with no prefill accounts are skipped without the delete call, so stored
-                ' rows for them remain.
+                ' Vendors with no prefill accounts get only the delete call, so stored rows for
+                ' them are removed.
                 If vendor1.prefillAccountRetList.Count > 0 Then
                     Try
                         RaiseEvent StatusEvent("Sending to database: PrefillAccountRef")
@@ -1435,6 +1441,8 @@ Partial Public Class Vendors
                         glog.LogEntry(gError, "Error Populating Sql server db. ListID:" & vendor1.ListID & ". " & commandSQLText & " " & ex.Message, gMyName, False)
                         Call NewError(TableNameQB, "Populating Sql server db", ex.Message, "", Nothing)
                     End Try
+                Else
+                    Call DeleteChildRecordFromDB("prefillaccountret", vendor1.ListID)
                 End If
             Next
         End If

@@ -429,7 +429,8 @@ Public Class DatabaseJobsTests
         End Try
     End Sub
 
-    ' QuickBooks sends amounts with a point, whatever the regional settings of the machine.
+    ' QuickBooks sends amounts with a point, whatever the regional settings of the machine. A memo that comes
+    ' again with no linked transactions loses the links stored for it.
     <Fact>
     Public Sub CreditMemoTable_PopulateStoresTheAmountsUnderACommaDecimalCulture()
         Dim database As String = "sdksync_creditmemo_culture"
@@ -439,6 +440,8 @@ Public Class DatabaseJobsTests
         Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
         Try
             OpenDatabase(database)
+            Execute("INSERT INTO linkedtxnret (TxnID, PARENT_IDKEY) VALUES ('I9-1', 'M1-1')", database)
+            gSupportSubTablesPopulate = True
             QBSession.Open(companyFile)
             Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
 
@@ -446,6 +449,7 @@ Public Class DatabaseJobsTests
 
             Threading.Thread.CurrentThread.CurrentCulture = culture
             Assert.Equal({"M1-1 12.50000"}, Column("SELECT CONCAT_WS(' ', TxnID, Subtotal) FROM creditmemo", database))
+            Assert.Empty(Column("SELECT TxnID FROM linkedtxnret", database))
         Finally
             Threading.Thread.CurrentThread.CurrentCulture = culture
             Finish(companyFile, database)
