@@ -1248,12 +1248,8 @@ Partial Public Class Estimates
 
                         ' The group table is cleared here. The member lines inserted below go to
                         ' estimatelineret, which the line pass above has already cleared for this
-                        ' estimate. It is cleared again here when the estimate has no ungrouped
-                        ' lines.
+                        ' estimate.
                         Call DeleteChildRecordFromDB("estimatelinegroupret", dataRecord.TxnID)
-                        If dataRecord.estimateLineRetList.Count = 0 Then
-                            Call DeleteChildRecordFromDB("estimatelineret", dataRecord.TxnID)
-                        End If
 
                         RaiseEvent StatusEvent("Sending to database: EstimateLineGroupRet")
 

@@ -1523,12 +1523,8 @@ Partial Public Class Estimates
                         ExecMySQLTxnText("START TRANSACTION")
                         DeleteChildRecordFromDB("estimatelinegroupret", qp.TxnID)
 
-                        ' estimatelineret is cleared again here when this estimate has no
-                        ' ungrouped lines, before the member lines below are written into it. The
-                        ' line pass has already cleared it in that case.
-                        If qp.estimateLineRetList.Count = 0 Then
-                            DeleteChildRecordFromDB("estimatelineret", qp.TxnID)
-                        End If
+                        ' The member lines below go to estimatelineret, which the line pass has
+                        ' already cleared for this estimate.
                         RaiseEvent StatusEvent("Sending to database: " & "EstimateLineGroupRet")
 
                         ' Shared by the group rows and their member lines for this estimate, and

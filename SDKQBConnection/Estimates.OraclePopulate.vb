@@ -1257,9 +1257,6 @@ Partial Public Class Estimates
                         End If
 
                         DeleteChildRecordFromDB("estimatelinegroupret", pEstimateRet.TxnID)
-                        If pEstimateRet.estimateLineRetList.Count = 0 Then
-                            DeleteChildRecordFromDB("estimatelineret", pEstimateRet.TxnID)
-                        End If
 
                         RaiseEvent StatusEvent("Sending to database: " + "EstimateLineGroupRet")
                         Dim i1 As Long = 0

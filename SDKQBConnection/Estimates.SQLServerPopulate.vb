@@ -1380,14 +1380,10 @@ Partial Public Class Estimates
                             Exit Sub
                         End If
 
-                        ' Clears estimatelinegroupret for this TxnID. Lines inside the groups are
-                        ' removed again here when the estimate has no ungrouped lines. The line
-                        ' pass has already removed them in that case.
+                        ' Clears estimatelinegroupret for this TxnID. Lines inside the groups go
+                        ' to estimatelineret, which the line pass has already cleared.
                         ExecSQLServerTxnText("BEGIN TRANSACTION")
                         DeleteChildRecordFromDB("estimatelinegroupret", qbEstimate.TxnID)
-                        If qbEstimate.estimateLineRetList.Count = 0 Then
-                            DeleteChildRecordFromDB("estimatelineret", qbEstimate.TxnID)
-                        End If
                         RaiseEvent StatusEvent("Sending to database: EstimateLineGroupRet")
                         Dim iCount As Long = 0
                         Dim iTotal As Long = qbEstimate.estimateLineGroupRetList.Count
